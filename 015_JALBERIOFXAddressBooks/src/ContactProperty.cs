@@ -1,0 +1,83 @@
+using System;
+using JALBERIO.Common.AddressBook;
+using JALBERIO.Common.Services;
+using JALBERIO.Common.Types;
+
+namespace JALBERIO.FX.AddressBooks
+{
+    [Serializable]
+    public class ContactProperty : IContactProperty
+    {
+        //------------------------------------------------------------------------------
+        #region Private members
+
+        private eServiceType meServiceType;
+        private string msAddress;
+        /// <summary>
+        /// Starts at 0 until ExportIndex is set.
+        /// </summary>
+        private short mshIndex;
+        private IType moType;
+
+        #endregion Private members
+
+        //------------------------------------------------------------------------------
+        #region Constructor
+
+        public ContactProperty(eServiceType serviceType, string address, IType t)
+        {
+            meServiceType = serviceType;
+            msAddress = address;
+            moType = t;
+        }
+
+        #endregion Constructor
+
+        public IType Type
+        {
+            get { return moType; }
+        }
+
+        /// <summary>
+        /// Fax and SMS are BINDABLE; every other service type, including unmatched ones, is PEOPLE.
+        /// </summary>
+        public PropertyTypes PropertyType
+        {
+            get
+            {
+                PropertyTypes p = PropertyTypes.PEOPLE;
+                if (meServiceType == eServiceType.Fax || meServiceType == eServiceType.SMS)
+                    p = PropertyTypes.BINDABLE;
+                else if (meServiceType == eServiceType.Email || meServiceType == eServiceType.File
+                    || meServiceType == eServiceType.Web)
+                    p = PropertyTypes.PEOPLE;
+                return p;
+            }
+        }
+
+        public short ExportIndex
+        {
+            get { return mshIndex; }
+            set { mshIndex = value; }
+        }
+
+        public eServiceType ServiceType
+        {
+            get { return meServiceType; }
+        }
+
+        public string Address
+        {
+            get { return msAddress; }
+        }
+
+        /// <summary>
+        /// Uses the same NM_CONTACT reference type as Contact, built from this property's own
+        /// ExportIndex.
+        /// </summary>
+        public string DisplayReference
+        {
+            get { return ExportManager.ByteToHex(ExportManager.BuildDisplayReference(mshIndex, ExportManager.eDisplayRefType.NM_CONTACT)); }
+        }
+    }
+}

@@ -1,0 +1,29 @@
+using System.Collections.Generic;
+
+using JALBERIO.Common.UoM;
+using JALBERIO.Common.Resources;
+using JALBERIO.Common.Application.Compiler;
+
+namespace JALBERIO.Common.Devices
+{
+    /// <summary>
+    /// Unknown is the first member, so it is the default value.
+    /// </summary>
+    public enum eExternalInputType
+    {
+        Unknown,
+        Linear,
+        SQRT,
+        Suppression,
+        Resistive
+    }
+
+    /// <summary>
+    /// Analog input type with its input function and the quantities it measures.
+    /// </summary>
+    public interface IAnalogInputExternalDeviceType : IAnalogExternalDeviceType, IExternalDeviceType
+    {
+        eExternalInputType InputFunction { get; }
+        IEnumerable<IQuantity> MeasuredQuantities { get; }
+    }
+}

@@ -1,0 +1,12 @@
+namespace JALBERIO.Common.Displays.Buttons
+{
+    /// <summary>
+    /// Values are explicit, so NoTarget is 2, not 0; the default value is Point.
+    /// </summary>
+    public enum TargetTypeEnum
+    {
+        Point = 0,
+        Page = 1,
+        NoTarget = 2
+    }
+}

@@ -1,0 +1,15 @@
+namespace JALBERIO.Common.Displays.Leds
+{
+    public interface IBlinkingMode
+    {
+        BlinkingModeEnum Id
+        {
+            get;
+        }
+
+        string Description
+        {
+            get;
+        }
+    }
+}

@@ -1,0 +1,16 @@
+namespace JALBERIO.Common.Displays.Points
+{
+    /// <summary>
+    /// NoCategory (0) is the default value.
+    /// </summary>
+    public enum DisplayItemCategory
+    {
+        NoCategory,
+        UoM,
+        Language,
+        N2Comm,
+        Time,
+        DisplaySettings
+    }
+
+}

@@ -1,0 +1,10 @@
+using System;
+
+namespace JALBERIO.Common.Exceptions
+{
+    public class CloningException:BaseException
+    {
+        public CloningException(String msg)
+            : base(msg) { }
+    }
+}

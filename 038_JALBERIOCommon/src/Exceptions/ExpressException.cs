@@ -1,0 +1,10 @@
+using System;
+
+namespace JALBERIO.Common.Exceptions
+{
+    public class ExpressException : ApplicationException
+    {
+        public ExpressException(String msg)
+            : base(msg){}
+    }
+}

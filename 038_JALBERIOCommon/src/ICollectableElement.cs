@@ -1,0 +1,8 @@
+namespace JALBERIO.Common
+{  
+    public interface ICollectableElement
+    {
+        int PositionIndex { get; set; }
+        int ContainerIndex { get; set; }
+     }
+}

@@ -1,0 +1,5 @@
+using System.Collections.Generic;
+
+namespace JALBERIO.Common.Interfaces.IList
+{
+}

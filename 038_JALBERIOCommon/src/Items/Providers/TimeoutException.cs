@@ -1,0 +1,10 @@
+using System;
+
+namespace JALBERIO.Common.Items.Providers
+{
+    public class TimeoutException : ProviderException
+    {
+        public TimeoutException(String msg)
+            : base(msg) { }
+    }
+}

@@ -1,0 +1,11 @@
+namespace JALBERIO.Common.Items
+{
+    /// <summary>
+    /// Tells whether an item's value is kept only in memory or in permanent storage.
+    /// </summary>
+    public enum eStorageType
+    {
+        Volatile,
+        Permanent
+    }
+}

@@ -1,0 +1,16 @@
+namespace JALBERIO.Common.Network.LON
+{
+    /// <summary>
+    /// LON card fitted to a device; NotPresent means there is none.
+    /// </summary>
+    public enum eLONCardType
+    {
+        MasterDisplay,
+        FX05,
+        FX06,
+        FX10,
+        FX15_16,
+        FXGeneric,
+        NotPresent
+    }
+}

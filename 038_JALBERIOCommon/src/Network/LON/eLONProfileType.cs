@@ -1,0 +1,13 @@
+namespace JALBERIO.Common.Network.LON
+{
+    /// <summary>
+    /// FastMap is 0 and the later members follow it in order, so reordering them changes the stored
+    /// values.
+    /// </summary>
+    public enum eLONProfileType
+    {
+        FastMap=0,
+        FixedMap,
+        BackwardCompatibility
+    }
+}

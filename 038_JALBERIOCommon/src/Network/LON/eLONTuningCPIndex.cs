@@ -1,0 +1,13 @@
+namespace JALBERIO.Common.Network.LON
+{
+    /// <summary>
+    /// Resource indexes of the system tuning properties.
+    /// </summary>
+    public enum eLONTuningCPIndex
+    {
+        ReceiveHeartBeat = 48,
+        SendHeartBeat    = 49,
+        MinSendTime      = 52,
+        COV              = 27
+    }
+}

@@ -1,0 +1,10 @@
+using System.Collections.Generic;
+
+namespace JALBERIO.Common.Network.N2
+{
+    public interface IPRNRegion : IRegion
+    {
+        List<IPRNPoint> Points 
+        { get; }
+    }
+}

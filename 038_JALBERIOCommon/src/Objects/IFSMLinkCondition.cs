@@ -1,0 +1,14 @@
+namespace JALBERIO.Common.Objects
+{
+    public interface IFSMLinkCondition
+    {
+        string Key
+        { get; }
+
+        string Name
+        { get; }
+
+        eLinkElementType Type
+        { get; }
+    }
+}

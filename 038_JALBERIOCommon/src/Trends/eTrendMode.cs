@@ -1,0 +1,15 @@
+using JALBERIO.Utilities.Converters;
+
+namespace JALBERIO.Common.Trends
+{
+    /// <summary>
+    /// Both values are explicit, and EnumAttribute gives the display text.
+    /// </summary>
+    public enum eTrendMode
+    {
+        [EnumAttribute("Periodic sample")]
+        Periodic_Sample = 0,
+        [EnumAttribute("On change")]
+        On_Change = 1
+    }
+}

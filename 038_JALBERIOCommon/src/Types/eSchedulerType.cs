@@ -1,0 +1,26 @@
+#region Using directives
+
+
+#endregion
+
+namespace JALBERIO.Common.Types
+{
+    /// <summary>
+    /// Explicit 16-bit codes; NoScheduler is 0.
+    /// </summary>
+    public enum eSchedulerType
+    {
+        /// <summary>
+        /// Each alternate code is its base value plus one.
+        /// </summary>
+        WeekOccupancy = 0x9C72,
+        WeekOccupancyAlternate = 0x9C73,
+        OnOff = 0x9C7C,
+        OnOffAlternate = 0x9C7D,
+        /// <summary>
+        /// Calendar stands alone, with no alternate.
+        /// </summary>
+        Calendar = 0x9C86,
+        NoScheduler = 0x00     
+    }
+}

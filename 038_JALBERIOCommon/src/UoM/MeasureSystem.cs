@@ -1,0 +1,14 @@
+namespace JALBERIO.Common.UoM
+{
+    /// <summary>
+    /// The network variants are 2 and 3. Primary and Secondary in MeasurementSystem map only to 0
+    /// and 1.
+    /// </summary>
+    public enum MeasureSystem
+    {
+        SI = 0,
+        US,
+        NETWORK_SI,
+        NETWORK_US
+    };
+}

@@ -1,0 +1,12 @@
+namespace JALBERIO.Common.UoM
+{
+    /// <summary>
+    /// Values are explicit: SI is 0, US is 1, UK is 2.
+    /// </summary>
+    public enum eMeasureSystem
+	{
+		SI = 0,
+		US = 1,
+		UK =2
+	}
+}

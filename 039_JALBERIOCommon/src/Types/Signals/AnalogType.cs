@@ -1,0 +1,313 @@
+using System;
+using System.Text;
+using System.IO;
+using JALBERIO.Common.UoM;
+
+namespace JALBERIO.Common.Types.Signals
+{
+    /// <summary>
+    /// Analog signal stored as two bytes, scaled between a minimum and a maximum and convertible
+    /// between measure systems.
+    /// </summary>
+    [Serializable]
+    public class AnalogType : SignalType, INumericType
+    {
+        double _min;
+        double _max;
+        string _units;
+        string _sensorName;
+        int _UoMType;
+
+        internal AnalogType(string sID, byte fwID, string sensorName, eDirection dir, double min, double max, string unit, int snvt) :
+            base(sID, fwID, dir)
+        {
+            _min = min;
+            _max = max;
+            _units = unit;
+            _UoMType = snvt;
+            _hasInvalid = false;
+            _defaultValue = this.pGetDefault();
+            _hasDefault = true;
+            _sensorName = sensorName;
+        }
+
+        public override int Length
+        {
+            get
+            {
+                return 2;
+            }
+        }
+
+        public string SensorName
+        {
+            get 
+            { 
+                return _sensorName; 
+            }
+        }
+
+        #region INumericType Members
+        public override int NumericID
+        {
+            get { return _UoMType; }
+        }
+
+        public string Units
+        {
+            get { return _units; }
+        }
+
+        public double Min
+        {
+            get { return _min; }
+        }
+
+        public double Max
+        {
+            get { return _max; }
+        }
+
+        #endregion
+
+        #region IType Members
+
+        public override void Serialize(Stream outputStream, IValue val, SerializedFormat mode)
+        {
+            Serialize(outputStream, val, mode, false);
+        }
+        
+        public override void Serialize(Stream outputStream, IValue val, SerializedFormat mode, bool reverse)
+        {
+            // The numeric value is cast to a 16-bit signed integer, so the fraction is dropped and
+            // values outside the short range wrap.
+            short rawResult = (short)((INumericValue)val).ToNumeric();
+            // BitConverter uses the machine's byte order; reverse flips it for streams in the
+            // other order.
+            byte[] serializedValue = BitConverter.GetBytes(rawResult);
+            if (reverse) Array.Reverse(serializedValue);
+            outputStream.Write(serializedValue, 0, serializedValue.Length);
+        }
+
+        public override IValue Deserialize(Stream inputStream, SerializedFormat mode)
+        {
+            return this.Deserialize(inputStream, mode, false);
+        }
+
+        /// <summary>
+        /// Reads two bytes as an unsigned 16-bit count and maps it linearly as a percentage of the
+        /// range, e.g. min 0, max 50, raw 40 gives 0 + 50*40/100 = 20.
+        /// </summary>
+        public override IValue Deserialize(Stream inputStream, SerializedFormat mode, bool reverse)
+        {
+            double returnVal = 0;
+
+            byte[] serializedValue = new byte[2];
+
+            // ReadByte returns -1 at end of stream, which the byte cast turns into 255.
+            serializedValue[0] = (byte)inputStream.ReadByte();
+            serializedValue[1] = (byte)inputStream.ReadByte();
+
+            if (reverse) Array.Reverse(serializedValue);
+
+            returnVal = BitConverter.ToUInt16(serializedValue, 0);
+            returnVal = _min + ((_max - _min) * returnVal) / 100;
+
+            return this.CreateValue(returnVal);
+        }
+
+        protected internal override IValue create(object parms)
+        {
+            double val = 0;
+            // Any other argument type, including null, gives 0; a string that is not a number
+            // makes double.Parse throw.
+            if (parms is float || parms is int || parms is byte || parms is short || parms is long || parms is double)
+                val = System.Convert.ToDouble(parms);
+            if (parms is string) val = double.Parse((string)parms);
+            return new NumericValue(this, val);
+        }
+
+        protected internal IValue create(object parms, MeasureSystem system)
+        {
+            double val = 0;
+            if (parms is float || parms is int || parms is byte || parms is short || parms is long || parms is double)
+                val = System.Convert.ToDouble(parms);
+            if (parms is string) val = double.Parse((string)parms);
+            return new NumericValue(this, val, false, false, system);
+        }
+        
+        /// <summary>
+        /// The default is the minimum of the range, flagged as default.
+        /// </summary>
+        protected internal override IValue pGetDefault()
+        {
+            return new NumericValue(this, _min, false, true);
+        }
+
+        public eNativeType NativeType
+        {
+            get { return eNativeType.Real4bytes; }
+        }
+
+        public int Decimals
+        {
+            get { return 0; }
+        }
+
+        /// <summary>
+        /// Returns 0 when either unit is not a physical unit; otherwise converts through the base
+        /// SI unit.
+        /// </summary>
+        public double Convert(double value, MeasureSystem from, MeasureSystem to)
+        {           
+            double returnVal = 0;
+
+            IBaseUnit unitFrom = UnitsOfMeasures[from].Unit;
+            IBaseUnit unitTo = UnitsOfMeasures[to].Unit;
+
+            if (unitFrom is IPhysicalUnit && unitTo is IPhysicalUnit)
+            {
+                IPhysicalUnit physUnitFrom = (IPhysicalUnit)unitFrom;
+                IPhysicalUnit phusUnitTo = (IPhysicalUnit)unitTo;
+                double si = physUnitFrom.ConvertToBaseSIUnit(value);
+                returnVal = phusUnitTo.ConvertFromBaseSIUnit(si);
+            }
+
+            return returnVal;
+        }
+
+        /// <summary>
+        /// Builds a .NET numeric format with as many fixed decimals as the unit in that system,
+        /// e.g. 2 decimals gives "0.00".
+        /// </summary>
+        public string GetFormatString(MeasureSystem sys)
+        {
+            StringBuilder builder = new StringBuilder("0.");
+
+            int decimals = UnitsOfMeasures[sys].Decimals;
+
+            for (int i=0; i<decimals; i++)
+            {
+                builder.Append("0");
+            }
+
+            return builder.ToString();
+        }
+
+        #endregion INumericType Members
+
+        #region IType implementation
+        public new INumericValue Default
+        {
+            get { return (INumericValue)base.Default; }
+        }
+
+        public new INumericValue Invalid
+        {
+            get { return (INumericValue)base.Invalid; }
+        }
+
+        INumericValue INumericType.Max
+        {
+            get { return new NumericValue(this, _max, false, false); }
+        }
+
+        INumericValue INumericType.Min
+        {
+            get { return new NumericValue(this, _min, false, true); }
+        }
+
+        public INumericValue CreateValue(object parms)
+        {
+            return (INumericValue)create(parms);
+        }
+
+        public INumericValue CreateValue(double val)
+        {
+            NumericValue nval = new NumericValue(this, val);
+            // Invalid and default flags are set only when the value equals the type's invalid or
+            // default value.
+            bool hasInvalid = HasInvalid && ((NumericValue)Invalid) == nval;
+            bool hasDefault = HasDefault && ((NumericValue)Default) == nval;
+            NumericValue nvMax = new NumericValue(this, Max);
+            NumericValue nvMin = new NumericValue(this, Min);
+            // The range check has no effect; out-of-range values are still created.
+            if (nval > nvMax || nval < nvMin)
+            {
+            }
+            return new NumericValue(this, val, hasInvalid, hasDefault);
+        }
+
+        public INumericValue CreateValue(int val)
+        {
+            return CreateValue((double)val);
+        }
+
+        public INumericValue CreateValue(string val)
+        {
+            return CreateValue(double.Parse(val));
+        }
+
+        public INumericValue CreateValue(object parms, MeasureSystem system)
+        {
+            return (INumericValue)this.create(parms, system);
+        }
+
+        /// <summary>
+        /// Input in a non-metric system is converted to the metric unit before storing, and the
+        /// value keeps the given system for display.
+        /// </summary>
+        public INumericValue CreateValue(double val, MeasureSystem system)
+        {
+            IBaseUnit unitFrom = UnitsOfMeasures[system].Unit;
+
+            double convertedValue = val;
+            if (unitFrom is IPhysicalUnit && system != MeasureSystem.Metric)
+            {
+                IPhysicalUnit physUnitCurrent = (IPhysicalUnit)UnitsOfMeasures[UoM.MeasureSystem.Metric].Unit;
+                IPhysicalUnit physUnitFrom = (IPhysicalUnit)unitFrom;
+                convertedValue = physUnitFrom.ConvertToBaseSIUnit(val);
+                convertedValue = physUnitCurrent.ConvertFromBaseSIUnit(convertedValue);
+            }
+
+            INumericValue nval = CreateValue(convertedValue);
+            nval.System = system;
+
+            return nval;
+        }
+
+        public INumericValue CreateValue(int val, MeasureSystem system)
+        {
+            return CreateValue((double)val, system);
+        }
+
+        public INumericValue CreateValue(string val, MeasureSystem system)
+        {
+            return CreateValue(double.Parse(val), system);
+        }
+
+        public IQuantity Quantity
+        {
+            get {
+                // The quantity is looked up by the numeric type ID as a string.
+                return UoMManager.GetQuantity("" + this._UoMType);
+            }
+        }
+
+        public IUnits UnitsOfMeasures
+        {
+            get 
+            {
+                return UoMManager.GetUoMList(this);
+            }
+        }
+
+        public ICompatibleUnits CompatibleUnits
+        {
+            get { return null; }
+        }
+
+        #endregion IType implemenation
+
+    }
+}

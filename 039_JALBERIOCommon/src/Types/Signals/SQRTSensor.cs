@@ -1,0 +1,17 @@
+using System;
+
+namespace JALBERIO.Common.Types.Signals
+{
+	/// <summary>
+	/// Created by SignalsManager for the SQRT sub-category; adds nothing to ActiveSensor but its
+	/// type.
+	/// </summary>
+	[Serializable]
+	public class SQRTSensor : ActiveSensor
+	{
+		internal SQRTSensor(string sID, byte fwID, string sensorName, eDirection dir, double min, double max, string unit, int snvt) : base(sID, fwID, sensorName, dir, min, max, unit, snvt)
+		{
+		}
+
+	}
+}

@@ -1,0 +1,21 @@
+Namespace JALBERIO.FX
+Public Class CDBTable
+    Inherits CDBArea
+
+    Private maArea() As Byte
+
+    Public Sub New(ByVal area() As Byte, ByVal fwCode As Int16, ByVal description As String)
+        MyBase.New(fwCode, description)
+        ' Keeps the caller's array itself, so header updates written through Area change that same
+        ' array.
+        maArea = area
+    End Sub
+
+    Public Overrides ReadOnly Property [Area]() As Byte()
+        Get
+            Return maArea
+        End Get
+    End Property
+
+End Class
+End Namespace

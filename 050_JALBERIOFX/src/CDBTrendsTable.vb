@@ -1,0 +1,24 @@
+Namespace JALBERIO.FX
+''' <summary>
+''' Table tagged with its eCDBTrendTable kind. Type returns the kind given at construction.
+''' </summary>
+Public Class CDBTrendsTable
+    Inherits CDBTable
+
+    Private maArea() As Byte
+    Private meType As Common.Types.eCDBTrendTable
+
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBTrendTable)
+        MyBase.New(area, fwCode, description)
+        maArea = area
+        meType = type
+    End Sub
+
+    Public ReadOnly Property [Type]() As Common.Types.eCDBTrendTable
+        Get
+            Return meType
+        End Get
+    End Property
+
+End Class
+End Namespace

@@ -1,0 +1,54 @@
+using System.Xml;
+using JALBERIO.Common.Types;
+using JALBERIO.Common.Application;
+using JALBERIO.Common.Application.Compiler;
+using JALBERIO.Utilities;
+using JALBERIO.Utilities.DesignByContract;
+using JALBERIO.Utilities.Converters;
+
+using JALBERIO.FX.Common.Devices.FaceBlock;
+
+namespace JALBERIO.FX.Common.Database
+{
+   /// <summary>
+   /// Lays out the XML sections of a standalone database. This is the same as sections 1 to 7 of
+   /// the intermediate layout.
+   /// </summary>
+   public class StandaloneLinker : Linker
+   {
+      #region constructor
+
+      public StandaloneLinker(FwDatabase db)
+         : base(db)
+      { }
+
+      #endregion
+
+      #region public methods
+
+      public override XmlNode Link()
+      {
+         XmlDocument doc = new XmlDocument();
+         XmlNode export = doc.CreateNode(XmlNodeType.Element, "Export", "");
+
+
+         AddInnerNode(doc, export, "Header", "Header of Application", 1, eDBArea.HEADER_NO_DISTRIBUTION_AREA, new eDBTable[] { eDBTable.HEADER_IDENTIFIER_TABLE, eDBTable.POINTERS_TABLE });
+         AddInnerNode(doc, export, "Section", "Objects Table", 2, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.OBJECTS_TABLE);
+         AddInnerNode(doc, export, "Section", "NV Definition Table", 3, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.NV_DEFINITION_TABLE);
+         AddInnerNode(doc, export, "Section", "CP Definition Table", 4, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.CP_DEFINITION_TABLE);
+         AddInnerNode(doc, export, "Section", "N2 Points Table", 5, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.N2_POINTS_TABLE);
+         AddInnerNode(doc, export, "Section", "LON Table", 6, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.LON_TABLE);
+         AddInnerNode(doc, export, "Section", "CP Values Table", 7, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.CP_VALUES_TABLE);
+
+         IDBArea area = m_Db.GetArea(eDBArea.DISPLAY_AREA);
+         // The display section is written only when the display area exists and is not empty.
+         if (area != null && area.GetSize() > 0)
+         {
+            AddInnerNode(doc, export, "Display", "Display", 8, eDBArea.DISPLAY_AREA, eDBTable.FORMATTED_DISPLAY_TABLE);
+         }
+         return export;
+      }
+      #endregion
+
+   }
+}

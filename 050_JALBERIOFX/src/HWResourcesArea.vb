@@ -1,0 +1,77 @@
+Namespace JALBERIO.FX
+Public Class HWResourcesArea
+    Inherits CDBArea
+
+    Private maArea() As Byte
+    Private miAreaLength As Integer
+
+    Public Sub New(ByVal fwCode As Int16, ByVal description As String)
+        MyBase.New(fwCode, description)
+
+        moTables = New CDBTables
+        miAreaLength = -1
+    End Sub
+
+    Public Sub New(ByVal area() As Byte, ByVal fwCode As Int16, ByVal description As String)
+        MyBase.New(fwCode, description)
+
+        maArea = area
+    End Sub
+
+    Public Sub AddTable(ByVal table As CDBTable)
+        moTables.Add(table)
+
+        miAreaLength += table.Area.GetLength(0)
+    End Sub
+
+    Public Overrides ReadOnly Property Area() As Byte()
+        Get
+            Dim aArea(miAreaLength) As Byte
+            Dim iCurrent As Integer
+
+            'Loop through the areas
+            For Each oTable As CDBTable In moTables
+                Array.Copy(oTable.Area, 0, aArea, iCurrent, oTable.Area.GetLength(0))
+                iCurrent += oTable.Area.GetLength(0)
+            Next oTable
+
+            Return aArea
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Area(ByVal areaType As eAreaType) As Byte()
+        Get
+            Dim aTempFixed() As Byte = Nothing
+            Dim aTempVariable() As Byte = Nothing
+            Dim iCurrent As Integer
+
+            If areaType = eAreaType.Fixed_Area Then
+                'Loop through the areas
+                For Each oTable As CDBResTable In moTables
+                    'Only if it is not an HWResource table
+                    If (oTable.Type <> eCDBHWResourcesTable.ResourcesCFG) Then
+                        ReDim Preserve aTempFixed((iCurrent + oTable.Area.GetLength(0) - 1))
+                        oTable.Area.CopyTo(aTempFixed, iCurrent)
+                        iCurrent += oTable.Area.GetLength(0)
+                    End If
+                Next oTable
+                Return aTempFixed
+            ElseIf areaType = eAreaType.Variable_Area Then
+                'Loop through the areas
+                For Each oTable As CDBResTable In moTables
+                    'Only if it is an HWResource table
+                    If (oTable.Type = eCDBHWResourcesTable.ResourcesCFG) Then
+                        ReDim Preserve aTempVariable((iCurrent + oTable.Area.GetLength(0) - 1))
+                        oTable.Area.CopyTo(aTempVariable, iCurrent)
+                        iCurrent += oTable.Area.GetLength(0)
+                    End If
+                Next oTable
+                Return aTempVariable
+            Else
+                Return Nothing
+            End If
+        End Get
+    End Property
+
+End Class
+End Namespace

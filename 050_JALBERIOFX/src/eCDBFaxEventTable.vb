@@ -1,0 +1,10 @@
+Namespace JALBERIO.FX
+  ''' <summary>
+  ''' Values run 0 to 1; reordering changes stored values.
+  ''' </summary>
+  Public Enum eCDBFaxEventTable
+    FaxEventHeader
+    FaxEventDescriptors
+  End Enum
+
+End Namespace

@@ -1,0 +1,11 @@
+namespace JALBERIO.FX
+{
+    public enum eServiceType
+    {
+        Sms = 1,
+        Email,
+        Fax,
+        Printer,
+        Web
+    }
+}

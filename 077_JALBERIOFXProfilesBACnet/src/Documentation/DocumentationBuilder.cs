@@ -1,0 +1,17 @@
+using FXIf = JALBERIO.FX.Profiles.BACnet.Interfaces;
+using BACApp = JALBERIO.BACnet.Application;
+using JALBERIO.Common.DB;
+using BACCore = JALBERIO.BACnet.Core;
+
+namespace JALBERIO.FX.Profiles.BACnet.Documentation
+{
+    /// <summary>
+    /// Holds no state and has no members beyond the constructor.
+    /// </summary>
+    internal class DocumentationBuilder
+    {
+        public DocumentationBuilder()
+        {
+        }
+    }
+}

@@ -1,0 +1,32 @@
+namespace JALBERIO.FX.Profiles.BACnet.Interfaces
+{
+	using System.Collections.Generic;
+
+	using JALBERIO.Common.Network;
+	using JALBERIO.BACnet.Core;
+	using JALBERIO.Common.UoM;
+	using JALBERIO.Common.Application;
+
+	/// <summary>
+	/// Creates profiles and objects and keeps profiles synchronized with an application.
+	/// </summary>
+	public interface IBACnetProfileManager
+	{
+    #region Properties
+
+    #endregion
+
+    #region Methods
+    IBACnetProfile Create(eMeasureSystem ms);
+    void Synchronize(IBACnetProfile profile, IApplication application);
+    IFXBACnetObject CreateObject(eBACnetObjectTypes type);
+
+    List<IBACnetObjTemplate> GetObjsTemplate { get; }
+
+    /// <summary>
+    /// Builds the item and event lookup used by objects to refresh their properties.
+    /// </summary>
+    IBACnetItemsSupplier BuildItemsSupplier(IApplication application);
+    #endregion
+  }
+}

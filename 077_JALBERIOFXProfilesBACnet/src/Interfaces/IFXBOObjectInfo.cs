@@ -1,0 +1,26 @@
+namespace JALBERIO.FX.Profiles.BACnet.Interfaces
+{
+#region Using Statments
+	using Values;
+	using JALBERIO.Common.Objects;
+#endregion
+
+	/// <summary>
+	/// Binary output polarity link key and its serialized polarity value.
+	/// </summary>
+	public interface IFXBOObjectInfo : IFXObjectInfo
+  {
+    #region Properties
+    string RefPolarityKey
+    {
+      get;
+    }
+
+    string Polarity
+    {
+      get;
+    }
+    #endregion
+
+	}
+}

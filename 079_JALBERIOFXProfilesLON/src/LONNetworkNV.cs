@@ -1,0 +1,82 @@
+using System;
+using JALBERIO.Common.Network.LON;
+
+namespace JALBERIO.FX.Profiles.LON
+{
+	/// <summary>
+	/// Marked [Serializable] so it can be serialized along with the LONProfile that lists it. Any
+	/// field added here must be serializable too.
+	/// </summary>
+	[Serializable]
+	public class LONNetworkNV : LONNetworkItem, ILONNetworkNV
+	{
+		private int				m_nFBIndex						= -1;
+
+		private bool			_hasCOV;
+		private bool			_hasHeartBeat;
+		/// <summary>
+		/// New NVs use the vertical-bar separator until another is set.
+		/// </summary>
+		private eSelfDocumentationSeparator _selfDocumentationSeparator = eSelfDocumentationSeparator.U7VerticalBar;
+		private int _memberIndex;
+
+
+
+		#region -> Properties ------------------------------------
+
+
+		public bool HasCOV
+		{
+			get 
+			{
+				return _hasCOV;
+			}
+			set
+			{
+				_hasCOV = value;
+			}
+		}
+
+
+		public bool HasHeartBeat
+		{
+			get 
+			{
+				return _hasHeartBeat;
+			}
+			set
+			{
+				_hasHeartBeat = value;
+			}
+		}
+
+
+		public int MemberIndex
+		{
+			get
+			{
+				return _memberIndex;
+			}
+			set
+			{
+				_memberIndex = value;
+			}
+		}
+
+
+		public eSelfDocumentationSeparator SelfDocumentationSeparator
+		{
+			get
+			{
+				return _selfDocumentationSeparator;
+			}
+			set
+			{
+				_selfDocumentationSeparator = value;
+			}
+		}
+
+
+		#endregion
+	}
+}

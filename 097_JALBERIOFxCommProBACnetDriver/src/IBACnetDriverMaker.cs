@@ -1,0 +1,7 @@
+namespace JALBERIO.FxCommProBACnet.Driver
+{
+    public abstract class IBACnetDriverMaker
+    {
+        public abstract IBACnetDriver MakeDriver(); 
+    }
+}

@@ -1,0 +1,12 @@
+namespace JALBERIO.FXCommProBacNet.Engine
+{
+    //---------------------------------------------------------------
+    public interface IEngineMaker
+    //---------------------------------------------------------------
+    {
+        /// <summary>
+        /// Builds the engine manager instance used by the application.
+        /// </summary>
+        IEngineManager MakeEngine();
+    }
+}

@@ -1,0 +1,93 @@
+using System;
+using System.Collections.Generic;
+using JALBERIO.Common.Items;
+using JALBERIO.Common.Network.N2;
+using JALBERIO.Common.Types;
+
+
+namespace JALBERIO.FXCommProN2.Client
+{
+    /// <summary>
+    /// A region is identified by its eN2Type index. The tag is set only for the seven known types,
+    /// and any other index leaves Name null.
+    /// </summary>
+    class PRNRegion : ICommProN2Region
+    {
+        //fields
+        int _regionIndex;
+        string _regionTag;
+        List<ICommProN2Point> _points;
+
+        public PRNRegion(int num, List<ICommProN2Point> Points)
+        {
+            _regionIndex = num;
+            // The list passed in is stored directly, so Add changes the caller's list.
+            _points = Points;
+
+            switch (_regionIndex)
+            {
+                case (int)FXCommProN2.eN2Type.Analog_In:
+                    _regionTag = "AI";
+                    break;
+                case (int)FXCommProN2.eN2Type.Digital_In:
+                    _regionTag = "BI";
+                    break;
+                case (int)FXCommProN2.eN2Type.Analog_Out:
+                    _regionTag = "AO";
+                    break;
+                case (int)FXCommProN2.eN2Type.Digital_Out:
+                    _regionTag = "BO";
+                    break;
+                case (int)FXCommProN2.eN2Type.Analog_DefaultFloating_In:
+                    _regionTag = "ADF";
+                    break;
+                case (int)FXCommProN2.eN2Type.Analog_DefaultInteger_In:
+                    _regionTag = "ADI";
+                    break;
+                case (int)FXCommProN2.eN2Type.Binary_Default_In:
+                    _regionTag = "BD";
+                    break;
+            }
+        }
+
+        public eN2Type Index
+        {
+            get
+            {
+                return (eN2Type)_regionIndex;
+            }
+        }
+
+        public string Description
+        {
+            get
+            {
+                return _regionTag;
+            }
+        }
+
+        public string Name
+        {
+            get
+            {
+                return _regionTag;
+            }
+        }
+
+
+
+        public List<ICommProN2Point> N2Points
+        { 
+            get
+            {
+                return _points;
+            }
+        }//read-only
+
+        public void Add(PRNPoint point)
+        {
+            _points.Add(point as ICommProN2Point);
+        }
+
+    }
+}

@@ -1,0 +1,11 @@
+namespace JALBERIO.FXCommProN2.Client
+{
+    /// <summary>
+    /// NoProfile means no profile exists at all, unlike an ID mismatch.
+    /// </summary>
+    public enum eExploreProfileCheckFailure
+    {
+        ApplicationID_Mismatch,
+        NoProfile
+    }
+}

@@ -1,0 +1,102 @@
+namespace JALBERIO.UI.Editors
+{
+    using JALBERIO.Common.Items;
+    using JALBERIO.Common.Signals;
+    using JALBERIO.Common.Types;
+    using JALBERIO.UI.Editors.Items;
+    using JALBERIO.UI.Editors.Signals;
+
+    /// <summary>
+    /// Chooses the editing dialog for a device item from its type's editing kind. Kinds not matched
+    /// by any case give a null editor instead of an exception.
+    /// </summary>
+    public class EditorFactory : IEditorfactory
+    {
+        public IItemEditor CreateEditor(JALBERIO.Common.UoM.eMeasureSystem unitSystem, IItem item)
+        {
+            var type = item.Type;
+            IItemEditor editor = null;
+
+            switch (item.Type.TypeInfo.EditingType)
+            {
+                case eEditingType._NUMERIC:
+                    {
+                        var wk = new FrmNumeric(item.Name, item.Type as INumericType, item.Value as INumericValue);
+                        wk.UnitsSystem = unitSystem;
+                        editor = wk;
+
+                        // override min/max limits if unit dependent values can be obtained by device item
+                        var dep = item as IUnitDependentAttribute;
+                        if (dep != null)
+                        {
+                            var values = dep.GetUnitDependentValues(item.Type.NumericID);
+                            if (values != null)
+                            {
+                                // Applies only when the item supplies values for this type's
+                                // numeric ID; otherwise the limits the dialog takes from the
+                                // numeric type stay in force.
+                                wk.ForceRange(values.MinValue, values.MaxValue);
+                            }
+                        }
+                    }
+                    break;
+                case eEditingType._IP_NUMERIC:
+                    editor = new FrmIPAddress(item.Name, item.Type as INumericType, item.Value as INumericValue);
+                    break;
+                case eEditingType._ENUM:
+                    {
+                        // A type override takes precedence over the declared type for the choice
+                        // list. The cast assumes every enum item implements IOverridableItem.
+                        if (((IOverridableItem)item).TypeOverride != null)
+                        {
+                            editor = new FrmEnum(item.Name, ((IOverridableItem)item).TypeOverride as IEnumType, item.Value as IEnumValue);
+                        }
+                        else
+                        {
+                            editor = new FrmEnum(item.Name, item.Type as IEnumType, item.Value as IEnumValue);
+                        }
+                    }
+                    break;
+                case eEditingType._TEXT:
+                    editor = new FrmText(item.Name, item.Type as ITextType, item.Value as ITextValue);
+                    break;
+                case eEditingType._BITFIELD:
+                    editor = new FrmBitfield(item.Name, item.Type as INumericType, item.Value as INumericValue);
+                    break;
+                case eEditingType._STRUCT:
+                // PID settings are edited as grouped values with the same dialog as structs, so
+                // they also need the unit system.
+                case eEditingType._PID:
+                    {
+                        var wk = new FrmStructItem(item as IStructItem);
+                        wk.UnitsSystem = unitSystem;
+                        editor = wk;
+                    }
+                    break;
+                case eEditingType._SCHEDULER:
+                    editor = new FrmSchedulerEditor(item as IStructItem);
+                    break;
+                case eEditingType._SIGNAL_ASSIGNMENT:
+                    // Digital channels are edited as a choice list and analog channels as numbers
+                    // with units. This cast assumes the type of a signal-assignment item is an
+                    // ISignalType.
+                    if ((type as ISignalType).ChannelType == JALBERIO.Common.Devices.eChannelType.DIGITAL)
+                    {
+                        editor = new FrmDigital(item.Name, item.Type as IEnumType, item.Value as IEnumValue);
+                    }
+                    else
+                    {
+                        var wk = new FrmAnalog(item.Name, item.Type as INumericType, item.Value as INumericValue);
+                        wk.UnitsSystem = unitSystem;
+                        editor = wk;
+                    }
+                    break;
+                case eEditingType._UNKNOWN:
+                    // Only the explicit unknown kind is rejected here.
+                    throw new System.ArgumentException("Unknown item type");
+            }
+
+            return editor;
+        }
+    }
+}
