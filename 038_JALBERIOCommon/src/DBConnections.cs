@@ -7,6 +7,16 @@ using JALBERIO.Common.Exceptions;
 namespace JALBERIO.Common
 {
     /// <summary>
+    /// Database a host works on.
+    /// </summary>
+    public enum DBTypeEnum
+    {
+        DBFXBUILDER,
+        DBFXTool,
+        DBTest
+    }
+
+    /// <summary>
     /// Process-wide singleton holding every database folder and file path, all built from one root
     /// folder.
     /// </summary>
@@ -42,10 +52,11 @@ namespace JALBERIO.Common
         private static DBConnections _instance = null;
 
         /// <summary>
-        /// Initializes all database paths. Every other path is a subpath of this one
+        /// Initializes all database paths. Every other path is a subpath of this one. The first
+        /// instance built becomes the one GetInstance returns.
         /// </summary>
         /// <param name="sDBRoot">Database root directory</param>
-        private DBConnections(String sDBRoot)
+        public DBConnections(String sDBRoot)
         {
             // An empty or missing root throws at once, so an instance always has resolved paths.
             if (!String.IsNullOrEmpty(sDBRoot) && Directory.Exists(sDBRoot))
@@ -59,6 +70,7 @@ namespace JALBERIO.Common
                     // these folders.
                     this._setPaths();
                     this._setFiles();
+                    _register(this);
                 }
                 else
                 {
@@ -72,7 +84,28 @@ namespace JALBERIO.Common
         }
 
         /// <summary>
-        /// Throws instead of creating lazily; a CreateInstance overload must have run first.
+        /// Picks the layout from the host's database type: the FX Builder's database has the
+        /// old builder client layout.
+        /// </summary>
+        public DBConnections(String sDBRoot, DBTypeEnum dbType)
+            : this(sDBRoot, dbType == DBTypeEnum.DBFXBUILDER)
+        {
+        }
+
+        /// <summary>
+        /// Code that builds its own instance and code that asks GetInstance share the first one.
+        /// </summary>
+        private static void _register(DBConnections connections)
+        {
+            if (_instance == null)
+            {
+                _instance = connections;
+            }
+        }
+
+        /// <summary>
+        /// Throws instead of creating lazily; a CreateInstance overload or a constructor must have
+        /// run first.
         /// </summary>
         public static DBConnections GetInstance()
         {
@@ -126,7 +159,7 @@ namespace JALBERIO.Common
         /// </summary>
         /// <param name="sDBRoot">Database root directory</param>
         [Obsolete("Method to be used by 2c-4a interoperablility procedure as Configurable Method")]
-        private DBConnections(String sDBRoot, bool IsOldBuilderClient)
+        public DBConnections(String sDBRoot, bool IsOldBuilderClient)
         {
             if (!String.IsNullOrEmpty(sDBRoot) && Directory.Exists(sDBRoot))
             {
@@ -142,6 +175,7 @@ namespace JALBERIO.Common
                         this._ResetPaths();
                         this._ResetFiles();
                     }
+                    _register(this);
                 }
                 else
                 {
@@ -294,7 +328,7 @@ namespace JALBERIO.Common
         /// <summary>
         /// The path to the SNVT attributes file
         /// </summary>
-        public String SnvtFile
+        public String SNVTFile
         {
             get { return _SNVTFile; }
         }

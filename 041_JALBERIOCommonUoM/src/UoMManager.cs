@@ -297,8 +297,8 @@ namespace JALBERIO.Common.UoM
         }
         
         /// <summary>
-        /// Returns null when no representation is found. Unlike the US branch, the UK branch looks
-        /// only at SI, and the fallback lookup repeats the same SI query.
+        /// Returns null when no representation is found. UK falls back to SI, and US falls back to UK
+        /// and then to SI.
         /// </summary>
         public string GetUnitLabel(string typeID, eMeasureSystem system)
         {
@@ -312,8 +312,8 @@ namespace JALBERIO.Common.UoM
 
                 case eMeasureSystem.UK:     // Busquem UK
 
-                    // busquem al SI
-                    iUnit = _GetUnit(typeID, "SI");
+                    // busquem al UK
+                    iUnit = _GetUnit(typeID, "UK");
 
                     // si no es , busquem al SI
                     if (iUnit == 0)

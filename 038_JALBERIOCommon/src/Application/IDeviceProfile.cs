@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using JALBERIO.Common.OverridingBank;
 using JALBERIO.Common.Items;
 
 namespace JALBERIO.Common.Application

@@ -16,7 +16,22 @@ namespace JALBERIO.Common.DeviceNetwork
         XtXp,
         RemoteDisplay,
         RoomSensor,
-        IOM
+        IOM,
+
+        // Members the callers use under these names.
+        PrimitiveController = 7,
+        LocalIO = 8,
+        RemoteTerminal = 9,
+        Device = 10,
+        NRMSensor = 11,
+        XT9100 = 12,
+        Display = 13,
+        REMOTE_DISPLAY = RemoteDisplay,
+        FX_DEVICE = FXDevice,
+        VlcLogic = 14,
+        GATEWAY = Gateway,
+        XT_XP = XtXp,
+        ROOM_SENSOR = RoomSensor,
     }
 
     /// <summary>

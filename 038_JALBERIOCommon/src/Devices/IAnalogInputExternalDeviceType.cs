@@ -15,7 +15,14 @@ namespace JALBERIO.Common.Devices
         Linear,
         SQRT,
         Suppression,
-        Resistive
+        Resistive,
+
+        // Members the callers use under these names.
+        eUndefined = 5,
+        eLinear = Linear,
+        eSquareRoot = 6,
+        eSuppression = Suppression,
+        eResistive = Resistive,
     }
 
     /// <summary>

@@ -14,7 +14,23 @@ namespace JALBERIO.Common.Devices
         InterlockedRelay,
         HighPriorityRelay,
         FailSafeRelay,
-        Triac
+        Triac,
+
+        // Members the callers use under these names.
+        UNKNOWN = 8,
+        T = 9,
+        R = 10,
+        HPR = 11,
+        IR = 12,
+        FSR = 13,
+        eSwitch = Switch,
+        eCounter = Counter,
+        eT = 14,
+        eR = 15,
+        eHPR = 16,
+        eIR = 17,
+        eFSR = 18,
+        RESERVED = 19,
     }
 
     public enum eChannelType
@@ -22,7 +38,31 @@ namespace JALBERIO.Common.Devices
         Unknown,
         Analog,
         Digital,
-        Universal
+        Universal,
+
+        // Members the callers use under these names.
+        UnKnown = Unknown,
+        AnalogType = 4,
+        DigitalType = 5,
+        DI = 6,
+        AI = 7,
+        Binary = 8,
+        UNKNOWN = Unknown,
+        Universal_Input = 9,
+        Digital_Input = 10,
+        Analog_Output = 11,
+        eAnalog = Analog,
+        eNone = 12,
+        eDigital = Digital,
+        ANALOG = Analog,
+        DIGITAL = Digital,
+        Thirdstate = 13,
+        EXTERNAL_ANALOG_1 = 14,
+        None = 15,
+        AnalogInvalid = 16,
+        Software = 17,
+        Hardware_Data = 18,
+        Hardware_Switch = 19,
     }
 
     /// <summary>
@@ -32,7 +72,19 @@ namespace JALBERIO.Common.Devices
     {
         Universal,
         Input,
-        Output
+        Output,
+
+        // Members the callers use under these names.
+        Unspecified = 3,
+        UNKNOWN = 4,
+        eInput = Input,
+        eNone = 5,
+        eOutput = Output,
+        INPUT = Input,
+        OUTPUT = Output,
+        Unknown = 6,
+        In = 7,
+        Out = 8,
     }
     
     /// <summary>

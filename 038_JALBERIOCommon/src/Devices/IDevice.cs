@@ -15,7 +15,16 @@ namespace JALBERIO.Common.Devices
     public enum eFXDisplayMode
     {
         Local,
-        Remote
+        Remote,
+
+        // Members the callers use under these names.
+        eLocale = 2,
+        PC = 3,
+        eFX203 = 4,
+        LocaleDisplayMode = 5,
+        LOCAL = Local,
+        REMOTE = Remote,
+        OPERATOR = 6,
     }
 
     public enum eDeviceType
@@ -23,7 +32,32 @@ namespace JALBERIO.Common.Devices
         Unknown,
         High,
         Intermediate,
-        Low
+        Low,
+
+        // Members the callers use under these names.
+        Control_CPU = 4,
+        ApdDA = 5,
+        MASTER = 6,
+        H = 7,
+        I = 8,
+        L = 9,
+        Undefined = 10,
+        MasterDevice = 11,
+        Standalone = 12,
+        Zonemaster = 13,
+        CCP = 14,
+        X200 = 15,
+        X100 = 16,
+        FX16 = 17,
+        FX14 = 18,
+        FX06 = 19,
+        FX15 = 20,
+        DEVICE_FACE_PLATE_MMI = 21,
+        DEVICE_AS_INVARIANT = 22,
+        DEVICE_TCCOMMISSIONER = 23,
+        DISTRIBUTED = 24,
+        FREE_PROGRAMMING = 25,
+        PRESET = 26,
     }
 
 
@@ -38,7 +72,12 @@ namespace JALBERIO.Common.Devices
         WeekOccupancy = 0x1,
         OnOff = 0x2,
         Calendar = 0x4,
-        All = 0x7
+        All = 0x7,
+
+        // Members the callers use under these names.
+        AS = 8,
+        AS_WS = 16,
+        IOM = 32,
     }
 
     /// <summary>

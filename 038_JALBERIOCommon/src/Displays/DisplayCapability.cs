@@ -14,6 +14,16 @@ namespace JALBERIO.Common.Displays
         Events,
         Schedulers,
         Accounts,
-        MenuItems
+        MenuItems,
+
+        // Members the callers use under these names.
+        eSchedulers = Schedulers,
+        eEnablingConditions = 9,
+        eFolders = 10,
+        eButtons = Buttons,
+        eMenu = 11,
+        eAccounts = Accounts,
+        eEvents = Events,
+        eTrends = Trends,
     }
 }

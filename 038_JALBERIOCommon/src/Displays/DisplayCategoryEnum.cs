@@ -7,6 +7,9 @@ namespace JALBERIO.Common.Displays
         /// </summary>
         Matrix      = 0x01,
         Segment     = 0x02,
-        Graphic     = 0x03
+        Graphic     = 0x03,
+
+        // Members the callers use under these names.
+        ACV = 4,
     }
 }

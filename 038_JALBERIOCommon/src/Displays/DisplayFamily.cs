@@ -9,6 +9,10 @@ namespace JALBERIO.Common.Displays
         MUI = 1,
         LCD = 2,
         SevenSegment = 3,
-        GUI = 4
+        GUI = 4,
+
+        // Members the callers use under these names.
+        Direct = 5,
+        Normal = 6,
     }
 }

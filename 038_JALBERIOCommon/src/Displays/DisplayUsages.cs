@@ -21,7 +21,12 @@ namespace JALBERIO.Common.Displays
         Trend = 8,
         LEDCondition = 16,
         ButtonTask = 32,
-        FolderEnablerCondition = 64
+        FolderEnablerCondition = 64,
+
+        // Members the callers use under these names.
+        EnCond = 128,
+        Led = 256,
+        Button = 512,
     }
 
 }// End of namespace

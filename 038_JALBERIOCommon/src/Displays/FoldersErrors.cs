@@ -13,6 +13,10 @@ namespace JALBERIO.Common.Displays
         /// <summary>
         /// The application contains a page that is empty (does not have a point)
         /// </summary>
-        PageWithNoPoints = 1
+        PageWithNoPoints = 1,
+
+        // Members the callers use under these names.
+        eAtLeastOnePage = 2,
+        eAtLeastOnePointPerPage = 3,
     }
 }

@@ -3,7 +3,6 @@ using System.Xml;
 using JALBERIO.Common.Application.Display;
 using JALBERIO.Utilities.Attributes;
 using JALBERIO.Common.Devices;
-using JALBERIO.Utilities.Clipboard;
 
 namespace JALBERIO.Common.Displays
 {

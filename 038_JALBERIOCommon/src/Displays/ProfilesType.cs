@@ -11,7 +11,12 @@ namespace JALBERIO.Common.Displays
     {
         NoProfiles = 0,
         ApplicationProfile = 1,
-        DeviceProfile = 2
+        DeviceProfile = 2,
+
+        // Members the callers use under these names.
+        None = 4,
+        Logic = 8,
+        Numeric = 16,
     }
 
     /// <summary>
@@ -20,6 +25,10 @@ namespace JALBERIO.Common.Displays
     public enum StatisticType
     {
         Application,
-        Memory
+        Memory,
+
+        // Members the callers use under these names.
+        eApplication = Application,
+        eMemory = Memory,
     }
 }

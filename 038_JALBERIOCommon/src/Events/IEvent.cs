@@ -1,6 +1,6 @@
 using System;
 
-using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
 
 namespace JALBERIO.Common.Events
 {
@@ -28,7 +28,28 @@ namespace JALBERIO.Common.Events
         Time_event,
 
         [EnumAttribute("Trend")]
-        Trend_system_event
+        Trend_system_event,
+
+        // Members the callers use under these names.
+        System = System_event,
+        User = Logic_event,
+        File = 5,
+        Logic = Logic_event,
+        Macro = 6,
+        Time = Time_event,
+        Trend = Trend_system_event,
+        UserEvent = Logic_event,
+        TrendEvent = Trend_system_event,
+        SystemEvent = System_event,
+        State = 7,
+        OutOfLimit = 8,
+        LogicInputEvent = 9,
+        Boolean = 10,
+        Multistate = 11,
+        LogicEvent = Logic_event,
+        ValueChangeEvent = 12,
+        Manual = 13,
+        Binary = 14,
     }
 
 	/// <summary>

@@ -1,4 +1,3 @@
-using JALBERIO.Common.Constants;
 using JALBERIO.Common.Services;
 
 namespace JALBERIO.Common.Events

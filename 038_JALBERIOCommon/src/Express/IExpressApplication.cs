@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Application;
-using JALBERIO.Common.LinkingBank;
 using JALBERIO.Common.Types;
 
 namespace JALBERIO.Common.Express

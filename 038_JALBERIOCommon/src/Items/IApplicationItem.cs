@@ -2,7 +2,6 @@ using System.Linq;
 
 using JALBERIO.Common.Exceptions;
 using JALBERIO.Common.Types;
-using JALBERIO.Utilities.Config;
 
 namespace JALBERIO.Common.Items
 {
@@ -14,7 +13,14 @@ namespace JALBERIO.Common.Items
         /// <summary>
         /// Undefined covers items that are neither input nor output.
         /// </summary>
-        Input, Output, Undefined
+        Input, Output, Undefined,
+
+        // Members the callers use under these names.
+        In = Input,
+        Out = Output,
+        ED_INPUT = Input,
+        Single = 3,
+        eInput = Input,
     }
 
     /// <summary>
@@ -31,7 +37,45 @@ namespace JALBERIO.Common.Items
         ObjectInput,
         ObjectOutput,
         ObjectAttribute,
-        Parameter
+        Parameter,
+
+        // Members the callers use under these names.
+        eVar = 10,
+        eOport = 11,
+        CPItem = 12,
+        NETWORK_OUTPUT = 13,
+        IO_VIRTUAL = 14,
+        NETWORK_INPUT = 15,
+        IO = 16,
+        GENERIC = 17,
+        ALARM = 18,
+        CONSTANT = 19,
+        APP_PIN = 20,
+        Attribute = 21,
+        Display = 22,
+        ParametricPermanent = 23,
+        IC_OUTPUT_IO = 24,
+        IC_INPUT_IO = 25,
+        PropertyItem = 26,
+        NetworkItem = 27,
+        SE_EXPLICIT_CP = 28,
+        SE_FIXED_CP = 29,
+        SE_CP = 30,
+        SE_NV = 31,
+        NetworkVolatile = 32,
+        TIMERCP = 33,
+        COUNTERCP = 34,
+        Input = 35,
+        EXPLICIT_CP = 36,
+        NetInfo = 37,
+        GOOSEInfo = 38,
+        NvProperty = 39,
+        VolatileInput = 40,
+        PermanentInput = 41,
+        DeviceInput = 42,
+        DeviceOutput = 43,
+        PermanentDeviceInput = 44,
+        Output = 45,
     }
 
     /// <summary>

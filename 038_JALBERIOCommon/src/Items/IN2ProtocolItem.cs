@@ -30,7 +30,17 @@ namespace JALBERIO.Common.Items
         /// <summary>
         /// Disable an override on the VMA
         /// </summary>
-        WriteAsOverride
+        WriteAsOverride,
+
+        // Members the callers use under these names.
+        InvalidProcolCommand = 4,
+        NULL = 5,
+        IGNORE = 6,
+        ReadTemp = 7,
+        None = 8,
+        OnDemandRead = 9,
+        OverrideAcknowledge = 10,
+        ReadOverride = 11,
     }
 
     /// <summary>
@@ -61,7 +71,21 @@ namespace JALBERIO.Common.Items
         /// <summary>
         /// Update on change of state.
         /// </summary>
-        Cos
+        Cos,
+
+        // Members the callers use under these names.
+        Unknown = 5,
+        eN2PollMode_HeartBeat = 6,
+        eN2PollMode_On = 7,
+        eN2PollMode_OffErrorOnly = 8,
+        eN2PollMode_Off = 9,
+        eN2PollMode_HeartBeatOnChanges = 10,
+        eN2PollMode_OnChanges = 11,
+        eN2PollMode_ReadHeartBeatOnChanges = 12,
+        Algorithmic = 13,
+        AlwaysPoll = 14,
+        PollOnOverride = 15,
+        OverrideCheck = 16,
     }
 
     /// <summary>

@@ -1,5 +1,4 @@
 using JALBERIO.Common.Types;
-using JALBERIO.Common.Types.Logic.Operand;
 using JALBERIO.Common.Events;
 
 namespace JALBERIO.Common.Items

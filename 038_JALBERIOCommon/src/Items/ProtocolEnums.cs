@@ -9,7 +9,20 @@ namespace JALBERIO.Common.Items
         Cov = 0x01,
         Slow = 0x02,
         Fast = 0x03,
-        Cos = 0x04
+        Cos = 0x04,
+
+        // Members the callers use under these names.
+        Init = 5,
+        Change = 6,
+        ReadOnly = 7,
+        WriteOnly = 8,
+        ReadWrite = 9,
+        ReadWriteOnly = 10,
+        A = 11,
+        M = 12,
+        AM = 13,
+        NS = 14,
+        READ = 15,
     }
 
     public enum eProtocolCommand
@@ -17,6 +30,19 @@ namespace JALBERIO.Common.Items
         Write = 0x00,
         Override = 0x01,
         Read = 0x02,
-        Disable = 0x03
+        Disable = 0x03,
+
+        // Members the callers use under these names.
+        CUSTOM_READ = 4,
+        AllWrite = 5,
+        WriteDefault = 6,
+        READ_VALUE = 7,
+        WRITE_VALUE = 8,
+        Undefined = 9,
+        OVERRIDE_VALUE = 10,
+        AlarmMask = 11,
+        WhiteCMD = 12,
+        ActualValue = 13,
+        READ_MULTIPLE = 14,
     }
 }

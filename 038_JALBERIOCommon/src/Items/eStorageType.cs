@@ -6,6 +6,15 @@ namespace JALBERIO.Common.Items
     public enum eStorageType
     {
         Volatile,
-        Permanent
+        Permanent,
+
+        // Members the callers use under these names.
+        Profile = 2,
+        Dynamic = 3,
+        PERMANENT = Permanent,
+        VOLATILE = Volatile,
+        ST_CP = 4,
+        ST_VOLATILE = 5,
+        NonPersistant = 6,
     }
 }

@@ -11,7 +11,29 @@ namespace JALBERIO.Common.Network
         None    = 0x00,
         N2Open  = 0x01,
         LON     = 0x02,
-        BACnet  = 0x04
+        BACnet  = 0x04,
+
+        // Members the callers use under these names.
+        N2FX = N2Open,
+        N2Profile = N2Open,
+        BACnetProfile = BACnet,
+        N2ASCII = 8,
+        LON_FT_xA = 16,
+        N2 = N2Open,
+        BACnetIP = 32,
+        LonBACnet = 64,
+        LONProfiles = LON,
+        Bacnet = BACnet,
+        BACNet = BACnet,
+        LonWorks = 128,
+        LONWorksApplicationLayer = 256,
+        BACNET = BACnet,
+        BacNET = BACnet,
+        Modbus_RTU = 512,
+        N2_SA = 1024,
+        BACnet_Profile = BACnet,
+        N2_Profile = N2Open,
+        LON_Profile = LON,
     }
 
 }

@@ -13,7 +13,16 @@ namespace JALBERIO.Common.Objects
 		UnitDependent,
 		Behavior,
 		DeviceDependent,
-        Gateway
+        Gateway,
+
+        // Members the callers use under these names.
+        Attribute = 6,
+        Configured = 7,
+        Configuration = 8,
+        Hardware = 9,
+        NotAttribute = 10,
+        Advanced = 11,
+        Value = UnitDependent,
 	}
 
 	/// <summary>
@@ -27,7 +36,22 @@ namespace JALBERIO.Common.Objects
 		DIChannel,
 		DOChannel,
 		AISetup,
-		AOSetup
+		AOSetup,
+
+		// Members the callers use under these names.
+		AnalogInput = 7,
+		AnalogInputSetup = 8,
+		AnalogOutput = 9,
+		AnalogOutputSetup = 10,
+		DigitalInput = 11,
+		DigitalOutput = 12,
+		NotHwAttribute = 13,
+		DigitalIn = 14,
+		DigitalOut = 15,
+		AnalogIn = 16,
+		AnalogOut = 17,
+		SensorSetupIn = 18,
+		SensorSetupOut = 19,
 	}
 
     //Action
@@ -40,6 +64,11 @@ namespace JALBERIO.Common.Objects
         Int_Bit = 4,
         Int_Byte = 5,
         Int_Bitfield = 8,
+
+        // Members the callers use under these names.
+        Int32 = 9,
+        Bit = 10,
+        InternalTimer = 11,
     }
 
     //CA-addon
@@ -51,7 +80,14 @@ namespace JALBERIO.Common.Objects
         Is_Not_Connected = 0,
         Is_External_Connected,
         Is_Macro_Connected,
-        Is_Internal_Connected
+        Is_Internal_Connected,
+
+        // Members the callers use under these names.
+        Empty = 4,
+        DDB = 5,
+        SNVT = 6,
+        VarField2 = 7,
+        Internal = 8,
     }
     public enum ePLCType
     {
@@ -98,7 +134,10 @@ namespace JALBERIO.Common.Objects
     public enum eCompileType
     {
         Simple = 0,
-        DebugList
+        DebugList,
+
+        // Members the callers use under these names.
+        BuildEntirely = 2,
     }
 
     public enum eChannelSetupType
@@ -107,7 +146,13 @@ namespace JALBERIO.Common.Objects
         AnalogInput,
         AnalogOutput,
         DigitalInput,
-        DigitalOutput
+        DigitalOutput,
+
+        // Members the callers use under these names.
+        AI = 5,
+        AO = 6,
+        DI = 7,
+        DO = 8,
     }
 
     //CA-addon end
@@ -121,7 +166,20 @@ namespace JALBERIO.Common.Objects
         CDB,
         DDB,
         SDB,
-        ADB
+        ADB,
+
+        // Members the callers use under these names.
+        EepromOrBackup = 4,
+        FromObject = 5,
+        DI = 6,
+        DO = 7,
+        AI = 8,
+        e_CDB_FIELD = 9,
+        e_VDB_FIELD = 10,
+        e_SDB_FIELD = 11,
+        e_ADB_FIELD = 12,
+        Output = 13,
+        Attribute = 14,
     }
 
 }

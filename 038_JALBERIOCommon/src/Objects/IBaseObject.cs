@@ -1,4 +1,3 @@
-using JALBERIO.Common.Import;
 using JALBERIO.Common.Drawing;
 
 namespace JALBERIO.Common.Objects

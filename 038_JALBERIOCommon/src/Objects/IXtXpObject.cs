@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 
 using JALBERIO.Common.Items;
 using JALBERIO.Utilities.Collections.Generics;
@@ -17,7 +16,15 @@ namespace JALBERIO.Common.Objects
         Powerline_Freq = 3,
         Behaviour_OnCommFailure = 4,
         MaxTimeBetweenComm = 5,
-        DO_PulseTime = 6
+        DO_PulseTime = 6,
+
+        // Members the callers use under these names.
+        SiteName = 7,
+        DeviceDescription = 8,
+        Analog_Input_Swap = 9,
+        Analog_Input_RTD = 10,
+        System_Auto_Adjust = 11,
+        Value_On_Communication_Failure = 12,
     }
 
     /// <summary>

@@ -15,6 +15,12 @@ namespace JALBERIO.Common.Objects
         /// <summary>
         /// 2 | 4 = 6, i.e. DeviceDependent combined with HwObject.
         /// </summary>
-        DeviceDependentHwObject = 2 | HwObject
+        DeviceDependentHwObject = 2 | HwObject,
+
+        // Members the callers use under these names.
+        NotSet = 8,
+        AOT_Template = 16,
+        AOT_Dev_Dependent = 32,
+        AOT_Hardware = 64,
 	}
 }

@@ -12,6 +12,15 @@ namespace JALBERIO.Common.Resources
         Fax = 5,
         Bluetooth = 6,
         ZigBee = 7,
-        WiFi = 8
+        WiFi = 8,
+
+        // Members the callers use under these names.
+        RESERVED = 9,
+        ModemResource = 10,
+        RS232Resource = 11,
+        eRT_RS485_1 = 12,
+        eRT_RS485_0 = 13,
+        RS_232 = RS232,
+        Modem_Cell = 14,
     }
 }

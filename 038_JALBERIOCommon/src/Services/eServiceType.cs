@@ -11,6 +11,15 @@ namespace JALBERIO.Common.Services
         Email = 2,
         Fax = 3,
         Printer = 4,
-        Web = 5
+        Web = 5,
+
+        // Members the callers use under these names.
+        Phone = 6,
+        Browser = 7,
+        Folder = 8,
+        GSM_SMS = 9,
+        GSM_MMS = 10,
+        Console = 11,
+        LCD = 12,
     }
 }

@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 
 using JALBERIO.Common.Items;
 using JALBERIO.Utilities.Collections.Generics;
@@ -13,7 +12,10 @@ namespace JALBERIO.Common.Skin
     {
         NETWORK = 1,
         INTERNAL = 2,
-        DEVICE = 3
+        DEVICE = 3,
+
+        // Members the callers use under these names.
+        Internal = INTERNAL,
     }
 
     /// <summary>

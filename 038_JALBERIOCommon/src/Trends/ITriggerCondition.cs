@@ -1,5 +1,5 @@
 using JALBERIO.Common.Items;
-using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
 
 namespace JALBERIO.Common.Trends
 {

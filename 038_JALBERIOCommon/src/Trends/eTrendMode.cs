@@ -1,4 +1,4 @@
-using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
 
 namespace JALBERIO.Common.Trends
 {
@@ -10,6 +10,11 @@ namespace JALBERIO.Common.Trends
         [EnumAttribute("Periodic sample")]
         Periodic_Sample = 0,
         [EnumAttribute("On change")]
-        On_Change = 1
+        On_Change = 1,
+
+        // Members the callers use under these names.
+        BuildInAtCycle = 2,
+        StoreInMemory = 3,
+        EQUALTIMED = 4,
     }
 }

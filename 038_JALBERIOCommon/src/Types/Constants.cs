@@ -22,6 +22,13 @@ namespace JALBERIO.Common.Types
         public const int INVALID_FLOAT = 0x7F810000;
         public const int INVALID_SHORT_FLOAT = 0x00007FF0;
 
+        /// <summary>
+        /// Byte lengths of the N2 point types.
+        /// </summary>
+        public const int N2IO_UInt8 = 1;
+        public const int N2IO_UInt16 = 2;
+        public const int N2IO_FLOAT = 4;
+
         public static readonly Byte MIN_BF1 = 0;
         public static readonly Byte MAX_BF1 = 0x00ff;
         public static readonly ushort MIN_BF2 = 0;

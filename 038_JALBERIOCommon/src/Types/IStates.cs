@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities.Generics;

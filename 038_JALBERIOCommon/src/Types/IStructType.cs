@@ -16,7 +16,7 @@ namespace JALBERIO.Common.Types
         /// <summary>
         /// The order of fields here matches the order of values in IStructValue.Fields.
         /// </summary>
-        IReadOnlyList<IType> Fields
+        JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IType> Fields
         {
             get;
         }

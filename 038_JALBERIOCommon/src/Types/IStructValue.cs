@@ -1,4 +1,3 @@
-using System.Collections.Generic;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Types;
 

@@ -31,7 +31,14 @@ namespace JALBERIO.Common.Types
         /// </summary>
         [EnumAttribute("Custom Point")]
         Record = 100,
-        MaxValue = Region_7
+        MaxValue = Region_7,
+
+        // Members the callers use under these names.
+        ArrayType = 101,
+        BI = Region_2,
+        CS = 102,
+        AI = Region_1,
+        BO = Region_4,
     }
 
 }

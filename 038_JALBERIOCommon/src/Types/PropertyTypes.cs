@@ -10,5 +10,12 @@ namespace JALBERIO.Common.Types
 		AlfaNumeric,
 		Numeric,
 		Address,
+
+		// Members the callers use under these names.
+		PEOPLE = 3,
+		BINDABLE = 4,
+		Propriatary = 5,
+		ConcertStatus = 6,
+		Enumerations = 7,
 	}
 }

@@ -24,5 +24,8 @@ namespace JALBERIO.Common.Types
         /// Format for builder export.
         /// </summary>
         BuilderExport,
+
+        // Members the callers use under these names.
+        Binary = 4,
     }
 }

@@ -23,6 +23,29 @@ namespace JALBERIO.Common.Types
         /// </summary>
         Swicth,
         Signal,
-        Unknown
+        Unknown,
+
+        // Members the callers use under these names.
+        None = 10,
+        NumberTextStates = 11,
+        TimeStateAndTimerValue = 12,
+        BinaryStates = 13,
+        NumberValue = 14,
+        States = 15,
+        MultiValue = 16,
+        Time = 17,
+        Readonly = 18,
+        _NUMERIC = Numeric,
+        _IP_NUMERIC = IPAddress,
+        _ENUM = Enum,
+        _TEXT = Textual,
+        _BITFIELD = Bitfield,
+        _STRUCT = GenericStruct,
+        _PID = 19,
+        _SCHEDULER = Scheduler,
+        _SIGNAL_ASSIGNMENT = Signal,
+        _UNKNOWN = Unknown,
+        DatePicker = 20,
+        Enumeration = Enum,
     }
 }

@@ -12,6 +12,15 @@ namespace JALBERIO.Common.Types
       Struct,
       Textual,
         Array,
-      Unknown   
+      Unknown,
+
+      // Members the callers use under these names.
+      Text = Textual,
+      Enum = Enumeration,
+      TEXT = 6,
+      NUMERIC = Numeric,
+      ENUM = 7,
+      BITFIELD = 8,
+      USER = 9,
     }
 }

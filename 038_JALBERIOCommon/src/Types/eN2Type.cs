@@ -1,4 +1,4 @@
-using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
 
 namespace JALBERIO.Common.Types
 {
@@ -29,6 +29,50 @@ namespace JALBERIO.Common.Types
 
         //IOM
         [EnumAttribute("Custom Point")]
-        Record=100
+        Record=100,
+
+        // Members the callers use under these names.
+        AI = Region_1,
+        AO = Region_3,
+        BI = Region_2,
+        BO = Region_4,
+        AV = 101,
+        BV = 102,
+        MV = 103,
+        CUSTOM = 104,
+        FLOAT = Region_1,
+        SIGNED_INT = Region_3,
+        INCR = Region_5,
+        TIME = Region_6,
+        UNSIGNED_INT = Region_2,
+        DATE = Region_4,
+        ENUM = Region_7,
+        N2_ARRAY = 112,
+        Analog_In = 113,
+        Digital_In = 114,
+        Analog_Out = 115,
+        Digital_Out = 116,
+        Analog_DefaultFloating_In = 117,
+        Analog_DefaultInteger_In = 118,
+        Binary_Default_In = 119,
+        AnalogInput = 120,
+        BinaryInput = 121,
+        BinData = 122,
+        AnalogOutput = 123,
+        BinaryOutput = 124,
+        AnalogDataEntry = 125,
+        AnalogDataInput = 126,
+        BinaryDataEntry = 127,
+        AnalogFloat = 128,
+        AnalogInt = 129,
+        analog = 130,
+        binary = 131,
+        multi = 132,
+        pulseAccum = 133,
+        genericAccum = 134,
+        trend = 135,
+        sequence = 136,
+        extend = 137,
+        DigitalInput = 138,
     }
 }

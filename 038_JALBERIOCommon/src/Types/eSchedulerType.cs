@@ -21,6 +21,21 @@ namespace JALBERIO.Common.Types
         /// Calendar stands alone, with no alternate.
         /// </summary>
         Calendar = 0x9C86,
-        NoScheduler = 0x00     
+        NoScheduler = 0x00,
+
+        // Members the callers use under these names.
+        GENERAL = NoScheduler,
+        ND = NoScheduler,
+        None = 40073,
+        EventSchedulerFull = 40074,
+        WeekSchedulerNotOverride = 40075,
+        WeekSchedulerOverride = 40076,
+        OnOffSchedulerNotOverride = 40077,
+        OnOffSchedulerOverride = 40078,
+        xDate_yTime_byDay = 40079,
+        xDate_yTime_bySet = 40080,
+        xDate_yTime_byWeek = 40081,
+        BoolSelect = 40082,
+        SNVT = 40083,
     }
 }

@@ -8,6 +8,13 @@ namespace JALBERIO.Common.Types
         Default,
         N2XDR,
         LonXDR,
-        BuilderExport
+        BuilderExport,
+
+        // Members the callers use under these names.
+        UDPArrayByteMSB = 4,
+        UDPStandardByteMSB = 5,
+        BER = 6,
+        Raw = 7,
+        Binary = 8,
     }
 }

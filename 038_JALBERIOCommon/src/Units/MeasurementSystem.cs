@@ -7,6 +7,13 @@ namespace JALBERIO.Common.Units
     public enum MeasurementSystem
     {
         Primary = 0,
-        Secondary
+        Secondary,
+
+        // Members the callers use under these names.
+        Inch = Secondary,
+        ISystem = Primary,
+        USSystem = Secondary,
+        METRIC = Primary,
+        IMPERIAL = 2,
     }
 }

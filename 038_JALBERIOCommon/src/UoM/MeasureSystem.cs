@@ -9,6 +9,16 @@ namespace JALBERIO.Common.UoM
         SI = 0,
         US,
         NETWORK_SI,
-        NETWORK_US
+        NETWORK_US,
+
+        // Members the callers use under these names.
+        IP = US,
+        International = SI,
+        Metric = SI,
+        Undefined = 4,
+        English = 5,
+        Unit = 6,
+        IMPERIAL = 7,
+        USCustomary = US,
     };
 }

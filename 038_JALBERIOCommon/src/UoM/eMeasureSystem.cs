@@ -7,6 +7,22 @@ namespace JALBERIO.Common.UoM
 	{
 		SI = 0,
 		US = 1,
-		UK =2
+		UK =2,
+
+		// Members the callers use under these names.
+		eMsMetric = SI,
+		English = 3,
+		IP = US,
+		Secondary = US,
+		Primary = SI,
+		Metric = SI,
+		JALBERIO_SI = SI,
+		US_Eng = US,
+		UK_Eng = UK,
+		eIP = US,
+		eSI = SI,
+		Default = 4,
+		eMeasureSystem_P = 5,
+		Internal = 6,
 	}
 }

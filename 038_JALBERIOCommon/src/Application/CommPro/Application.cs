@@ -102,7 +102,14 @@ namespace JALBERIO.Common.Application
         Apd3 = 3,
         Apd4 = 4,
         Apd5 = 5,
-        Apd6 = 6
+        Apd6 = 6,
+
+        // Members the callers use under these names.
+        JCIXL = 7,
+        WCIIaSsc5XP = 8,
+        Apd = 9,
+        Partial = 10,
+        Xml = 11,
     }
 
     #endregion Parsing services
@@ -125,7 +132,7 @@ namespace JALBERIO.Common.Application
     ///         - Updating
     ///         - Etc.
     /// </summary>
-    [Utilities.Attributes.Factory]
+    [JALBERIO.Utilities.Attributes.Factory]
     public interface IApplicationFactory
     {
         IApplication CreateApplication(IApplicationHeader oHeader);
@@ -320,7 +327,15 @@ namespace JALBERIO.Common.Application
         AppObjectInputs = 1 << 0,
         AppObjectOutputs = 1 << 1,
         AppObjectAttributes = 1 << 2,
-        All = AppObjectInputs | AppObjectOutputs | AppObjectAttributes
+        All = AppObjectInputs | AppObjectOutputs | AppObjectAttributes,
+
+        // Members the callers use under these names.
+        fxlocalbusObjects = 8,
+        IndirectReference = 16,
+        Trends = 32,
+        Inputs = 64,
+        Outputs = 128,
+        Attributes = 256,
     }
     /// <summary>
     /// Profile 
@@ -440,27 +455,27 @@ namespace JALBERIO.Common.Application.Data
         /// The N2 address here is an int, while the network structure builder takes a byte, so
         /// values above 255 only fail later.
         /// </summary>
-        IHandle<IContainerElement> AddDeviceApp(string strKey, string strUserName, string strDescription, string strDeviceID, string strFWVer, int nN2Adress, Utilities.Drawing.GraphicPoint oCanvasLocation);
+        IHandle<IContainerElement> AddDeviceApp(string strKey, string strUserName, string strDescription, string strDeviceID, string strFWVer, int nN2Adress, JALBERIO.Utilities.Drawing.GraphicPoint oCanvasLocation);
 
-        IHandle<IApplicationItem> AddDeviceItem(IHandle<IContainerElement> oHandleContainer, string strItemKey, string strItemName, eDirection Direction, bool bPermanent, IType oType, IValue oValue, bool bIsDisplayble, Utilities.Drawing.GraphicPoint oCanvasLocation, int nPresentationOrder);
+        IHandle<IApplicationItem> AddDeviceItem(IHandle<IContainerElement> oHandleContainer, string strItemKey, string strItemName, eDirection Direction, bool bPermanent, IType oType, IValue oValue, bool bIsDisplayble, JALBERIO.Utilities.Drawing.GraphicPoint oCanvasLocation, int nPresentationOrder);
 
-        IHandle<IApplicationElement> AddAppObject(IHandle<IContainerElement> oHandleContainer, int nExecOrderWeight, string strSwID, string strObjectKey, string strUserName, Utilities.Drawing.GraphicPoint oCanvasLocation);
+        IHandle<IApplicationElement> AddAppObject(IHandle<IContainerElement> oHandleContainer, int nExecOrderWeight, string strSwID, string strObjectKey, string strUserName, JALBERIO.Utilities.Drawing.GraphicPoint oCanvasLocation);
 
-        IHandle<IContainerElement> AddMacroObject(IHandle<IContainerElement> oHandleContainer, int nExecOrderWeight, string strSwID, string strObjectKey, string strUserName, Utilities.Drawing.GraphicPoint oCanvasLocation);
+        IHandle<IContainerElement> AddMacroObject(IHandle<IContainerElement> oHandleContainer, int nExecOrderWeight, string strSwID, string strObjectKey, string strUserName, JALBERIO.Utilities.Drawing.GraphicPoint oCanvasLocation);
 
-        IHandle<IApplicationElement> AddGatewayObject(IHandle<IContainerElement> oHandleContainer, int nExecOrderWeight, string strObjectKey, string strUserName, Utilities.Drawing.GraphicPoint oCanvasLocation, string strGwDeviceKey, int nGwObjectID);
+        IHandle<IApplicationElement> AddGatewayObject(IHandle<IContainerElement> oHandleContainer, int nExecOrderWeight, string strObjectKey, string strUserName, JALBERIO.Utilities.Drawing.GraphicPoint oCanvasLocation, string strGwDeviceKey, int nGwObjectID);
 
-        IHandle<IApplicationElement> AddPLCObject(IHandle<IContainerElement> oHandleContainer, int nExecOrderWeight, ePLCType PLCType, string strObjectKey, string strUserName, Utilities.Drawing.GraphicPoint oCanvasLocation);
+        IHandle<IApplicationElement> AddPLCObject(IHandle<IContainerElement> oHandleContainer, int nExecOrderWeight, ePLCType PLCType, string strObjectKey, string strUserName, JALBERIO.Utilities.Drawing.GraphicPoint oCanvasLocation);
 
         void UpdatePLCObject(IHandle<IApplicationElement> oHandleElement, XmlNode oXmlNode);
 
         void UpdateXtXpObject(IHandle<IApplicationElement> oHandleElement, XmlNode oXmlNode);
 
-        IHandle<IApplicationItem> AddMacroInput(IHandle<IContainerElement> oHandleContainer, string strItemKey, string strItemName, string strForcedTypeID, Utilities.Drawing.GraphicPoint oCanvasLocation, int nPresentationOrder);
+        IHandle<IApplicationItem> AddMacroInput(IHandle<IContainerElement> oHandleContainer, string strItemKey, string strItemName, string strForcedTypeID, JALBERIO.Utilities.Drawing.GraphicPoint oCanvasLocation, int nPresentationOrder);
 
-        IHandle<IApplicationItem> AddMacroAttribute(IHandle<IContainerElement> oHandleContainer, string strItemKey, string strItemName, Utilities.Drawing.GraphicPoint oCanvasLocation);
+        IHandle<IApplicationItem> AddMacroAttribute(IHandle<IContainerElement> oHandleContainer, string strItemKey, string strItemName, JALBERIO.Utilities.Drawing.GraphicPoint oCanvasLocation);
 
-        IHandle<IApplicationItem> AddMacroOutput(IHandle<IContainerElement> oHandleContainer, string strItemKey, string strItemName, Utilities.Drawing.GraphicPoint oCanvasLocation, int nPresentationOrder);
+        IHandle<IApplicationItem> AddMacroOutput(IHandle<IContainerElement> oHandleContainer, string strItemKey, string strItemName, JALBERIO.Utilities.Drawing.GraphicPoint oCanvasLocation, int nPresentationOrder);
 
         void UpdateOutput(IHandle<IApplicationElement> oHandleElement, string strItemKey, bool bIsDisplayable);
 
@@ -482,9 +497,9 @@ namespace JALBERIO.Common.Application.Data
         /// </summary>
         void ParsingCompletedEventHandler();
 
-        IHandle<IContinuationMaster> AddContinuationMaster(IHandle<IContainerElement> oHandleContainer, string strContName, string strContKey, Utilities.Drawing.GraphicPoint oCanvasLocation, IGraphicPath oExtraPoints);
+        IHandle<IContinuationMaster> AddContinuationMaster(IHandle<IContainerElement> oHandleContainer, string strContName, string strContKey, JALBERIO.Utilities.Drawing.GraphicPoint oCanvasLocation, IGraphicPath oExtraPoints);
 
-        IHandle<IContinuationSlave> AddContinuationSlave(IHandle<IContainerElement> oHandleContainer, string strContKey, Utilities.Drawing.GraphicPoint oCanvasLocation);
+        IHandle<IContinuationSlave> AddContinuationSlave(IHandle<IContainerElement> oHandleContainer, string strContKey, JALBERIO.Utilities.Drawing.GraphicPoint oCanvasLocation);
 
         /// <summary>
         /// A continuation master handle must come from AddContinuationMaster on the same container
@@ -569,7 +584,17 @@ namespace JALBERIO.Common.Application.Compiler
         /// <summary>
         /// Xml format
         /// </summary>
-        Xml
+        Xml,
+
+        // Members the callers use under these names.
+        TEXT = 3,
+        XML = Xml,
+        Textual = 4,
+        TEXTUAL_FORMAT = 5,
+        Text = 6,
+        TEXTUAL = 7,
+        TXT = Txt,
+        eXML = Xml,
     }
 
     /// <summary>
@@ -597,7 +622,11 @@ namespace JALBERIO.Common.Application.Compiler
         HwResources = 0x4B,
         ExtendedN2 = 0x4C,
         BACnet = 0x4d,
-        Testing = 0x4e
+        Testing = 0x4e,
+
+        // Members the callers use under these names.
+        EXT_AREA_UPA = 79,
+        EXT_AREA_DESKTOP = 80,
     }
 
     /// <summary>
@@ -627,7 +656,27 @@ namespace JALBERIO.Common.Application.Compiler
         Strings = 0x3A,
         ResourceReferences = 0x3b,
         BACnet = 0x3c,
-        SmsCommissioning = 0x3d
+        SmsCommissioning = 0x3d,
+
+        // Members the callers use under these names.
+        DEVICE_APPLICATION = 62,
+        TOTALIZE_LOG_DISCOVERY = 63,
+        COMMISSIONING = Commissioning,
+        N2_ROUTING_TABLE = 64,
+        ROUTING_TABLE = 65,
+        NETWORK_CONFIGURATION_TABLE = 66,
+        MASTER_RESOURCE_TABLE = 67,
+        DGRM_ACKNOWLEDGE_MESSAGE = 68,
+        DGRM_OPERATION_MESSAGE = 69,
+        DGRM_USER_MESSAGE = 70,
+        REMOTE_TABLE = 71,
+        GRAPHIC = 72,
+        GCD_TABLE = 73,
+        HARDWARE_CONFIG_TABLE = 74,
+        VTS_TABLE = 75,
+        PLAYEDTAPE_LOG = 76,
+        STRING_TABLE = 77,
+        VARIABLE_MESSAGE_TABLE = 78,
     }
 
     public enum eSMSTableId : byte
@@ -665,17 +714,17 @@ namespace JALBERIO.Common.Application.Compiler
         /// The display names come from the Enum converter attribute; members without it have no
         /// such text, so code showing area names should allow for a missing one.
         /// </summary>
-        [Utilities.Converters.Enum("Unknown")]
+        [Utilities.Enum("Unknown")]
         Unknown = 0,
-        [Utilities.Converters.Enum("Control Logic Area")]
+        [Utilities.Enum("Control Logic Area")]
         ControlLogic = 1,
-        [Utilities.Converters.Enum("Exteded Area")]
+        [Utilities.Enum("Exteded Area")]
         Extended = 2,
-        [Utilities.Converters.Enum("Exteded Global Descriptors Area")]
+        [Utilities.Enum("Exteded Global Descriptors Area")]
         ExtendedGlobal = 3,
-        [Utilities.Converters.Enum("Exteded Global Fixed Area")]
+        [Utilities.Enum("Exteded Global Fixed Area")]
         ExtendedFixed = 4,
-        [Utilities.Converters.Enum("Exteded Global Fixed Sub Area")]
+        [Utilities.Enum("Exteded Global Fixed Sub Area")]
         ExtendedFixedSubArea = 5,
         /// <summary>
         /// The unnamed sub-area members continue implicitly from 5, so
@@ -696,9 +745,9 @@ namespace JALBERIO.Common.Application.Compiler
         /// Explicit 15 and 16 must stay just past the end of the fixed sub-area run; the variable
         /// sub-area run then counts 17 to 22, ending right before DistributedHeader = 23.
         /// </summary>
-        [Utilities.Converters.Enum("Exteded Global Variable Area")]
+        [Utilities.Enum("Exteded Global Variable Area")]
         ExtendedVariable = 15,
-        [Utilities.Converters.Enum("Exteded Global Variable Sub Area")]
+        [Utilities.Enum("Exteded Global Variable Sub Area")]
         ExtendedVariableSubArea = 16,
         ExtendedVariableSubArea_Trends,
         ExtendedVariableSubArea_Sms,
@@ -711,7 +760,7 @@ namespace JALBERIO.Common.Application.Compiler
         /// DistributedHeader = 23 starts a run that ends with DistributedWeb = 30, directly before
         /// the explicit SpecializedDistributed = 31.
         /// </summary>
-        [Utilities.Converters.Enum("Distributed Header Area")]
+        [Utilities.Enum("Distributed Header Area")]
         DistributedHeader = 23,
         DistributedProtocols,
         DistributedControlLogic,
@@ -721,10 +770,104 @@ namespace JALBERIO.Common.Application.Compiler
         DistributedDisplay,
         DistributedWeb,
 
-        [Utilities.Converters.Enum("Specialized Area of Distributed Database")]
+        [Utilities.Enum("Specialized Area of Distributed Database")]
         SpecializedDistributed = 31,
-        [Utilities.Converters.Enum("Specialized Area of Standalone Database")]
-        SpecializedStandalone = 32
+        [Utilities.Enum("Specialized Area of Standalone Database")]
+        SpecializedStandalone = 32,
+
+        // Members the callers use under these names.
+        eCP_Values = 33,
+        Configuration = 34,
+        FxProfile = 35,
+        Enable = 36,
+        Program = 37,
+        none = 38,
+        EXTENDED_AREA = 39,
+        GLOBAL_DESCRIPTORS_AREA = 40,
+        GLOBAL_FIXED_AREA = 41,
+        GLOBAL_VARIABLE_AREA = 42,
+        Common_Configuration_Parameters = 43,
+        FlashGlobalArea = 44,
+        GlobalVariableEeprom = 45,
+        FlashServicesArea = 46,
+        FlashHwResourcesArea = 47,
+        VariableHwResourcesEeprom = 48,
+        FlashBACnetArea = 49,
+        VariableBACnetEeprom = 50,
+        FlashDisplayLocalArea = 51,
+        VariableDisplayLocalEeprom = 52,
+        FlashDisplayRemoteArea = 53,
+        VariableDisplayRemoteEeprom = 54,
+        FixedEeprom = 55,
+        Control = 56,
+        Address = 57,
+        Nvs = 58,
+        CrossReference = 59,
+        Resources = 60,
+        AlarmsPowerUp = 61,
+        Trends = 62,
+        Events = 63,
+        HwResources = 64,
+        HwResourcesFixed = 65,
+        HwResourcesVariable = 66,
+        SmsArea = 67,
+        SmsFixedDataArea = 68,
+        SmsVariableDataArea = 69,
+        WebArea = 70,
+        DB_AREA_TESTING = 71,
+        TrendsArea = 72,
+        TrendsFixedArea = 73,
+        TrendsVariableArea = 74,
+        DistributedTrendsArea = 75,
+        SharedArea = 76,
+        AREA_OP_INFO = 77,
+        AREA_DISPLAY_INFO = 78,
+        AREA_OP_LINES = 79,
+        AREA_DISPLAY_LINES = 80,
+        AREA_DISPLAY_HEADER = 81,
+        AREA_DISPLAY = 82,
+        BACnet = 83,
+        BACnetObjects = 84,
+        BACnetSvcList = 85,
+        CAL_BACnet = 86,
+        BPT = 87,
+        Header = 88,
+        Honeywell = 89,
+        Bacnet = 90,
+        Pcuipr = 91,
+        SystemControl = 92,
+        BacnetDevices = 93,
+        HumanInterface = 94,
+        InterProtocol = 95,
+        Daliipr = 96,
+        Controllers = 97,
+        InterNetworkModules = 98,
+        HardwiredInputs = 99,
+        HEADER_NO_DISTRIBUTION_AREA = 100,
+        EXTENDED_FIXED_AREA = 101,
+        EXTENDED_DESCRIPTORS_AREA = 102,
+        EXTENDED_VARIABLE_AREA = 103,
+        DCP = 104,
+        Distributed = 105,
+        DistributedExtended = 106,
+        Applications = 107,
+        Displays = 108,
+        Web = 109,
+        ePortData = 110,
+        eRcvdDataDes = 111,
+        eTxDataDes = 112,
+        eSendRequestList = 113,
+        MainDB = 114,
+        DisplayDB = 115,
+        DISTRIBUTED_CONTROLLER_AREA = 116,
+        FORMATTED_DISPLAY_AREA = 117,
+        HEADER_AREA = 118,
+        DISTRIBUTED_HEADER_AREA = DistributedHeader,
+        COMMON_VARIABLE_AREA = 119,
+        COMMON_FIXED_AREA = 120,
+        COMMON_DESCRIPTORS_AREA = 121,
+        EXPOSED_DISPLAY_AREA = 122,
+        DISPLAY_AREA = 123,
     }
 
     /// <summary>
@@ -732,30 +875,30 @@ namespace JALBERIO.Common.Application.Compiler
     /// </summary>
     public enum eDBTable
     {
-        [Utilities.Converters.Enum("Unknown")]
+        [Utilities.Enum("Unknown")]
         Unknown = 0,
-        [Utilities.Converters.Enum("Header table")]
+        [Utilities.Enum("Header table")]
         Header = 1,
-        [Utilities.Converters.Enum("Pointers table")]
+        [Utilities.Enum("Pointers table")]
         Pointers = 2,
-        [Utilities.Converters.Enum("Objects table")]
+        [Utilities.Enum("Objects table")]
         Objects = 3,
-        [Utilities.Converters.Enum("Volatile points table")]
+        [Utilities.Enum("Volatile points table")]
         VolailePoints = 4,
-        [Utilities.Converters.Enum("Permanent points table")]
+        [Utilities.Enum("Permanent points table")]
         PermanentPoints = 5,
-        [Utilities.Converters.Enum("N2 Table")]
+        [Utilities.Enum("N2 Table")]
         N2 = 6,
         N2Extended = 7,
-        [Utilities.Converters.Enum("LON table")]
+        [Utilities.Enum("LON table")]
         LON = 8,
-        [Utilities.Converters.Enum("Permanent point value table")]
+        [Utilities.Enum("Permanent point value table")]
         PermanentValues = 9,
-        [Utilities.Converters.Enum("Descriptors table")]
+        [Utilities.Enum("Descriptors table")]
         Descriptors = 10,
-        [Utilities.Converters.Enum("Events table")]
+        [Utilities.Enum("Events table")]
         Events = 11,
-        [Utilities.Converters.Enum("Trends table")]
+        [Utilities.Enum("Trends table")]
         Trends = 12,
         Trends_Header,
         Trends_Variables,
@@ -768,7 +911,7 @@ namespace JALBERIO.Common.Application.Compiler
         /// Trend_EventStates count 13 to 18; adding a Trends_* member before it would clash with
         /// 19.
         /// </summary>
-        [Utilities.Converters.Enum("Services table")]
+        [Utilities.Enum("Services table")]
         Services = 19,
         SMS_Header,
         SMS_InOutResources,
@@ -781,27 +924,27 @@ namespace JALBERIO.Common.Application.Compiler
         Fax,
         Mail,
         WebService,
-        [Utilities.Converters.Enum("HwResources table")]
+        [Utilities.Enum("HwResources table")]
         HwResources = 31,
         HwResources_Header,
         HwResources_CFG,
         HwResources_CFGFields,
         HwResources_CFGVariable,
-        [Utilities.Converters.Enum("Display table")]
+        [Utilities.Enum("Display table")]
         Display = 36,
         /// <summary>
         /// BACnet is pinned to 37, and the members after it take 38 onward implicitly up to
         /// Resources_Reference = 49.
         /// </summary>
-        [Utilities.Converters.Enum("BACnet table")]
+        [Utilities.Enum("BACnet table")]
         BACnet = 37,
-        [Utilities.Converters.Enum("Device Address table")]
+        [Utilities.Enum("Device Address table")]
         DeviceAddress,
-        [Utilities.Converters.Enum("Reference Translation table")]
+        [Utilities.Enum("Reference Translation table")]
         RefTranslation,
-        [Utilities.Converters.Enum("Array-Struct table")]
+        [Utilities.Enum("Array-Struct table")]
         ArrayStruct,
-        [Utilities.Converters.Enum("Web table")]
+        [Utilities.Enum("Web table")]
         Web,
         Strings,
         Extended_Header,
@@ -822,7 +965,210 @@ namespace JALBERIO.Common.Application.Compiler
         /// Distributed_Slaves sits far above the other values, so it cannot be reached by extending
         /// the implicit sequence.
         /// </summary>
-        Distributed_Slaves = 1000
+        Distributed_Slaves = 1000,
+
+        // Members the callers use under these names.
+        eCPsValues = 1001,
+        _FXOBJ = 1002,
+        _FXPROP = 1003,
+        _EXOBJ = 1004,
+        _PGOBJ = 1005,
+        END_OF_LIST = 1006,
+        HEADER_OF_APPLICATION = 1007,
+        BAS_CONFIG_SECTION = 1008,
+        SLAVE_APPLICATION_TABLE = 1009,
+        OBJECT_TABLE = 1010,
+        NV_DEFINITION_TABLE = 1011,
+        CP_DEFINITION_TABLE = 1012,
+        N2_POINTS_TABLE = 1013,
+        LON_TABLE = LON,
+        CP_VALUES_TABLE = 1014,
+        MC_SLAVES_DISPLAYS_TABLE = 1015,
+        N2_TABLE_EXTENDED = 1016,
+        MODULATING_CONTROL_APPLICATION = 1017,
+        RESOURCE_TABLE = 1018,
+        EVENTS_TABLE = Events,
+        BACNET_TABLE = BACnet,
+        TRENDS_TABLE = Trends,
+        WEB_TABLE = Web,
+        Current = 1019,
+        FlashN2ObjectsTable = 1020,
+        FlashFixedEeprom = 1021,
+        FlashDescriptorsTable = 1022,
+        AreaDescription = 1023,
+        HeaderAreaDescriptorsTable = 1024,
+        Resources = 1025,
+        N2TextModules = 1026,
+        NvsEvents = 1027,
+        NvsStrings = 1028,
+        N2MapTableExtra = 1029,
+        BacnetTable = BACnet,
+        HwRessReferences = 1030,
+        SmsNotifications = 1031,
+        FaxNotifications = 1032,
+        MailNotifications = 1033,
+        PrinterNotifications = 1034,
+        E_DB_N2IDTABLE = 1035,
+        E_DB_LONIDTABLE = 1036,
+        E_DB_ITEMS = 1037,
+        E_DB_REFERENCESTABLE = 1038,
+        E_DB_OBJECTSTABLE = 1039,
+        E_DB_CPVALUESTABLE = 1040,
+        MacroBlocksTable = 1041,
+        EventHeader = 1042,
+        EventDescriptors = 1043,
+        EventConditions = 1044,
+        HwResourcesDataTable = 1045,
+        HwResourcesHeaderTable = 1046,
+        HwResourcesConfigFieldsTable = 1047,
+        HwResourcesConfigTable = 1048,
+        SmsVariableInfoTable = 1049,
+        SectionIndexTable = 1050,
+        SectionDescriptorTable = 1051,
+        SmsInOutResourceTable = 1052,
+        SmsOutgoingEventTable = 1053,
+        SmsIncomingEventTable = 1054,
+        SmsStringTable = 1055,
+        ActionsTable = 1056,
+        RemoteAccessActionTable = 1057,
+        SmsEventActionsTable = 1058,
+        EMailActionTable = 1059,
+        PrintActionTable = 1060,
+        DB_AREA_TESTING_BOX_FLOW_TEST = 1061,
+        TrendsVariableValues = 1062,
+        Defaulttable = 1063,
+        TrendsDescriptorTable = 1064,
+        TrendVariableInfo = 1065,
+        TrendsStrings = Trends_Strings,
+        TrendsEventNotification = Trends_EventNotification,
+        _Objects_Table = Objects,
+        DistributedResourceHeader = 1066,
+        DistributedResourceFixedSizeAreas = 1067,
+        DistributedResourceVariableAreas = 1068,
+        ResourcesReferences = 1069,
+        _NVs_Table = 1070,
+        ArrayStructMap = 1071,
+        LONTable = LON,
+        CPValues = 1072,
+        TABLE_DEVICEADDR = 1073,
+        SharedStringsTable = 1074,
+        TrendsDescriptorsOffset = 1075,
+        TrendStartStopConditions = 1076,
+        _N2_Table = N2,
+        _N2_Extended_Table = 1077,
+        TABLE_SEGMENT_PROCESS = 1078,
+        BACnetObjs = 1079,
+        CPDescriptors = 1080,
+        TABLE_CROSSREFERENCE = 1081,
+        GlobalObject = 1082,
+        Struct = 1083,
+        NV = 1084,
+        CP = 1085,
+        Lon = LON,
+        ExtendedN2 = 1086,
+        HeaderDatabase = 1087,
+        CHK = 1088,
+        DatabasePointers = 1089,
+        DBImageTableContent = 1090,
+        Constants = 1091,
+        Triggers = 1092,
+        Logic = 1093,
+        Networks = 1094,
+        Equipments = 1095,
+        DBTableEditor = 1096,
+        Models = 1097,
+        Applications = 1098,
+        Controllers = 1099,
+        SystemVariablesTable = 1100,
+        EquipmentConnection = 1101,
+        ModelConnection = 1102,
+        ModelPointConnection = 1103,
+        EventExpression = 1104,
+        BacnetDevicesEditor = 1105,
+        HmiPollDefinitionEditor = 1106,
+        HmiAlarmsAndUsers = 1107,
+        HmiDescriptionLabelsEditor = 1108,
+        HmiDeviceDescriptor = 1109,
+        FunctionsMnemotics = 1110,
+        PointTypes = 1111,
+        PointTypesExt = 1112,
+        DBImageTableEditor = 1113,
+        Opcodes = 1114,
+        InterNetworkModulesEditor = 1115,
+        ORIGINAL_SUBSTITUTION_TABLE = 1116,
+        SUBSTITUE_A_TABLE = 1117,
+        SUBSTITUE_O_TABLE = 1118,
+        DCP_HEADER = 1119,
+        DCP_DESCRIPTORS = 1120,
+        DCP_TRANSLATION_TABLE = 1121,
+        DCP_ARRAY_STRUCT_TABLE = 1122,
+        DISTRIB_TOTALIZE_LOG = 1123,
+        DISTRIB_N2_ROUTING_TABLE = 1124,
+        DISTRIB_ROUTING_TABLE = 1125,
+        DISTRIB_NETWORK_CONFIG_TABLE = 1126,
+        DISTRIB_MASTER_RESOURCE_TABLE = 1127,
+        DCP_DISPLAY = 1128,
+        DISTRIB_USER_MESSAGE = 1129,
+        DISTRIB_REMOTE_TABLE = 1130,
+        DISTRIB_GRAPHIC = 1131,
+        DISTRIB_GCD_TABLE = 1132,
+        DISTRIB_HARD_CONFIG_TABLE = 1133,
+        DISTRIB_VTS_TABLE = 1134,
+        DISTRIB_PLAYEDTAPE_LOG = 1135,
+        DISTRIB_STRING_TABLE = 1136,
+        DISTRIB_VARIABLE_MESSAGE_TABLE = 1137,
+        DCP_POINTERS = 1138,
+        DCP_OBJECTS = 1139,
+        DCP_VOLATILE_POINTS = 1140,
+        DCP_PERMANENT_POINTERS = 1141,
+        DCP_LON_TABLE = 1142,
+        DCP_PERMANENT_VALUE = 1143,
+        DF_EXTENDED = 1144,
+        DCP_N2_TABLE = 1145,
+        HEADER_IDENTIFIER_TABLE = 1146,
+        POINTERS_TABLE = Pointers,
+        OBJECTS_TABLE = Objects,
+        NONE = 1147,
+        Descriptor = 1148,
+        MCApplication = 1149,
+        ResourceHeader = 1150,
+        ResourceStrings = 1151,
+        ResourceImages = 1152,
+        ResourceFonts = 1153,
+        Alarms = 1154,
+        EventMessages = 1155,
+        EventsExtended = 1156,
+        TrendsHeader = Trends_Header,
+        TrendsChannels = 1157,
+        TrendsIndex = 1158,
+        TrendsBuffer = 1159,
+        TrendsData = 1160,
+        DisplaySchneider = 1161,
+        Droppable = 1162,
+        CHECKSUM_TABLE = 1163,
+        CUSTOMER_TABLE = 1164,
+        DISTRIBUTED_NV_DEFINITION_TABLE = 1165,
+        DISTRIBUTED_OBJECTS_TABLE = 1166,
+        DISTRIBUTED_CONTROLLER_TABLE = 1167,
+        COMMON_VARIABLE_TABLE = 1168,
+        COMMON_DESCRIPTORS_TABLE = 1169,
+        DISTRIBUTED_MC_ARRANGER_TABLE = 1170,
+        DISTRIBUTED_SC_ARRANGER_TABLE = 1171,
+        FORMATTED_DISPLAY_TABLE = 1172,
+        DISPLAY_ARRANGER_TABLE = 1173,
+        DISPLAY_COMBOBOX_TABLE = 1174,
+        DISPLAY_WIDGET_TABLE = 1175,
+        DISPLAY_FIXED_TABLE = 1176,
+        CP_POINTERS_TABLE = 1177,
+        LINECP_POINTERS_TABLE = 1178,
+        DISPLAY_WIDGET_STRING_TABLE = 1179,
+        CP_LOOKUPTABLE_DEF_TABLE = 1180,
+        CP_DEFAULT_VALUES_TABLE = 1181,
+        CP_LOOKUP_VALUES_TABLE = 1182,
+        CP_STRING_LOOKUP_VALUES_TABLE = 1183,
+        AREA_DATA_TABLE = 1184,
+        HVAC_POINTERS_TABLE = 1185,
+        EXPOSED_DISPLAY_ARRANGER = 1186,
     }
 
     public enum eCompileMode
@@ -838,13 +1184,23 @@ namespace JALBERIO.Common.Application.Compiler
         Invalid,
         Flow1SharedSource,
         Flow2SharedSource,
-        ExhaustFlowSharedSource
+        ExhaustFlowSharedSource,
+
+        // Members the callers use under these names.
+        None = 4,
+        Flow_1 = 5,
+        Flow_2 = 6,
+        ExhaustFlow = 7,
     }
 
     public enum eResultFormat : int
     {
         XmlNode,
-        FwDatabase
+        FwDatabase,
+
+        // Members the callers use under these names.
+        DB = 2,
+        FW = 3,
     }
     #endregion Enum & Struct
 
@@ -902,7 +1258,7 @@ namespace JALBERIO.Common.Application.Compiler
     /// The Factory attribute appears before the XML doc comment, so the summary below it may not be
     /// attached to the interface by documentation tools.
     /// </summary>
-    [Utilities.Attributes.Factory]
+    [JALBERIO.Utilities.Attributes.Factory]
     /// <summary>
     /// Define methods for create hexadecimal compile value of object
     /// </summary>

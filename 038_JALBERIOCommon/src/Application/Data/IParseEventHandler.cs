@@ -21,7 +21,30 @@ namespace JALBERIO.Common.Application.Data
         LoadingGateways,
         LoadingExport,
         LoadingDeviceNetworkStructure,
-        ApplicationLoaded
+        ApplicationLoaded,
+
+        // Members the callers use under these names.
+        DeviceApplicationsBegin = 17,
+        ServicesBegin = 18,
+        eParseApdEvents = 19,
+        TrendsBegin = 20,
+        PARSING_GATEWAY_DEVICES = 21,
+        Template_conditions = 22,
+        BACnet_profile = 23,
+        NetworkProfilesBegin = 24,
+        eParseApdDisplays = 25,
+        PARSING_EXPORT = 26,
+        PARSING_LON_PROFILE = 27,
+        Address_book = 28,
+        ParsingCompleted = 29,
+        ProgressParseDeviceAppStarted = 30,
+        PARSING_HW_RESOURCES = 31,
+        Application_header = 32,
+        CurrentPart = 33,
+        PostProcessing = 34,
+        READY_TO_USE = 35,
+        LoadingProgressStep = 36,
+        PARSING_N2_PROFILE = 37,
     };
 
     /// <summary>

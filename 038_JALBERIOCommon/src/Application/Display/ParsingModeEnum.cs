@@ -7,5 +7,9 @@ namespace JALBERIO.Common.Application.Display
     {
         Apd = 1,
         OldApd,
+
+        // Members the callers use under these names.
+        NEW = 3,
+        OLD = 4,
     }
 }

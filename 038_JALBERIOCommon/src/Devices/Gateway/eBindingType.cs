@@ -14,6 +14,20 @@ namespace JALBERIO.Common.Devices.Gateway
     {
         IN,
         OUT,
-        ATT
+        ATT,
+
+        // Members the callers use under these names.
+        bbInput = 3,
+        bbOutput = 4,
+        bbAttribute = 5,
+        INP_BINDING = 6,
+        OUT_BINDING = 7,
+        ATT_BINDING = 8,
+        Input = 9,
+        Output = 10,
+        Variable = 11,
+        PollingReadBinding = 12,
+        WriteBinding = 13,
+        ReadBinding = 14,
     }
 }

@@ -12,6 +12,15 @@ namespace JALBERIO.Common.Devices.Gateway
     public enum eGwDeviceType
     {
         N2Open,                                     
-        Sys91                                       
+        Sys91,
+
+        // Members the callers use under these names.
+        eN2Gw = 2,
+        eStargate = 3,
+        N2 = 4,
+        SYS91 = Sys91,
+        GW_N2 = 5,
+        NoDevice = 6,
+        BACnet = 7,
     }
 }

@@ -7,6 +7,14 @@ namespace JALBERIO.Common.Displays.Buttons
     {
         Point = 0,
         Page = 1,
-        NoTarget = 2
+        NoTarget = 2,
+
+        // Members the callers use under these names.
+        NodeNumber = 3,
+        PageId = 4,
+        Object = 5,
+        OBJECT = 6,
+        DATAPOINT = 7,
+        NONE = 8,
     }
 }

@@ -13,7 +13,11 @@ namespace JALBERIO.Common.Displays.Buttons
         FP = 3,
         Enum = 4,
         Page = 5,
-        System = 6
+        System = 6,
+
+        // Members the callers use under these names.
+        TARGET_DP = 7,
+        TARGET_OBJECT = 8,
     }
 
 } // End of namespace JALBERIO.Common.Displays.Buttons

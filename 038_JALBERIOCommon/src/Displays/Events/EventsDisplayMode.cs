@@ -1,4 +1,4 @@
-using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
 
 namespace JALBERIO.Common.Displays.Events
 {
@@ -14,6 +14,9 @@ namespace JALBERIO.Common.Displays.Events
         [Enum("EventName+StateName")]
         EventName_StateName = 0x01,
         EventName = 0x04,
-        StateName = 0x02
+        StateName = 0x02,
+
+        // Members the callers use under these names.
+        None = 5,
     }
 }

@@ -8,6 +8,12 @@ namespace JALBERIO.Common.Displays.Leds
         Off   = 0x01,
         Slow  = 0x02,
         Fast  = 0x03,
-        On    = 0x04
+        On    = 0x04,
+
+        // Members the callers use under these names.
+        STATIC = 5,
+        NO_BLINKING = 6,
+        ON = On,
+        BLINKFAST = 7,
     }
 }

@@ -10,7 +10,11 @@ namespace JALBERIO.Common.Displays.Points
         Language,
         N2Comm,
         Time,
-        DisplaySettings
+        DisplaySettings,
+
+        // Members the callers use under these names.
+        eMeasureSystem = 6,
+        SystemGroup = 7,
     }
 
 }

@@ -1,5 +1,4 @@
 using JALBERIO.Common.Displays.Compilers;
-using JALBERIO.Common.Exceptions.Display;
 using JALBERIO.Common.Types;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Items;

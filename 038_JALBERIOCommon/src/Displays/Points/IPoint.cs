@@ -1,10 +1,8 @@
 using System;
 
 using JALBERIO.Common.Drawing;
-using JALBERIO.Common.Displays.Labels;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Displays.Buttons;
-using JALBERIO.Common.Images;
 using JALBERIO.Common.Application.Display;
 using JALBERIO.Common.Types;
 

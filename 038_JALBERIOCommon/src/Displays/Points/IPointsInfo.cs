@@ -1,5 +1,4 @@
 using JALBERIO.Common.UoM;
-using JALBERIO.Common.Displays.DataTemplate;
 using JALBERIO.Utilities.Collections.Generics;
 
 namespace JALBERIO.Common.Displays.Points

@@ -6,6 +6,10 @@ namespace JALBERIO.Common.Displays.Points
     public enum NumericRepresentations
     {
         Primary,
-        Secondary
+        Secondary,
+
+        // Members the callers use under these names.
+        primary = Primary,
+        secondary = Secondary,
     }
 }

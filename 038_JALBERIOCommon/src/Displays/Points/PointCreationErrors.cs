@@ -29,6 +29,18 @@ namespace JALBERIO.Common.Displays.Points
         /// <summary>
         /// Highest bit, 0x0100; add new errors after it to keep existing values.
         /// </summary>
-        UnsupportedSNVT = OvelappingPoints << 1
+        UnsupportedSNVT = OvelappingPoints << 1,
+
+        // Members the callers use under these names.
+        None = 512,
+        NoRoom = 1024,
+        AlreadyExists = 2048,
+        BackgroundNotEmpty = 4096,
+        NoAccessRight = 8192,
+        NoAccount = 16384,
+        NoBackground = 32768,
+        ReadOnly = 65536,
+        ElementMaxNbrReached = 131072,
+        NotAllowed = 262144,
     }
 }

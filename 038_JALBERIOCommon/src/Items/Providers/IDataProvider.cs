@@ -1,5 +1,4 @@
 using JALBERIO.Common.UoM;
-using JALBERIO.Common.Font;
 
 namespace JALBERIO.Common.Items.Providers
 {

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using JALBERIO.Common.Types;
+using JALBERIO.Common.Items;
 
 namespace JALBERIO.Common.Network.BACnet
 {

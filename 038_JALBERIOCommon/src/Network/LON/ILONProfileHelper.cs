@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Application;
 using JALBERIO.Common.Items;
+using JALBERIO.Common.Types;
 
 namespace JALBERIO.Common.Network.LON
 {

@@ -7,7 +7,17 @@ namespace JALBERIO.Common.Network.LON
     {
         FastMap,
         FixedMap,
-        BackwardCompatibility
+        BackwardCompatibility,
+
+        // Members the callers use under these names.
+        FunctionalBlock = 3,
+        Backwards = 4,
+        LogicConfig = 5,
+        unknown = 6,
+        ecOnline = 7,
+        ReverseEngineering = 8,
+        ForwardEngineering = 9,
+        DeviceCommissioning = 10,
     }
 
 }

@@ -8,6 +8,22 @@ namespace JALBERIO.Common.Network.LON
     {
         FastMap=0,
         FixedMap,
-        BackwardCompatibility
+        BackwardCompatibility,
+
+        // Members the callers use under these names.
+        COMMISSIONED = 3,
+        BakwardWithRoomConle = 4,
+        LC = 5,
+        FASTMAP = FastMap,
+        FIXEDMAP = FixedMap,
+        Dynamic = 6,
+        Fixed = 7,
+        FixedMaps = 8,
+        BackwardCompatility = 9,
+        ACTIVE = 10,
+        LONMarkDevice = 11,
+        LON = 12,
+        MNL = 13,
+        MNLOnly = 14,
     }
 }

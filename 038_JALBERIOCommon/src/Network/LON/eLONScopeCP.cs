@@ -7,6 +7,24 @@ namespace JALBERIO.Common.Network.LON
     {
         Standard,
         UserUsage=5,
-        UserSPID=6
+        UserSPID=6,
+
+        // Members the callers use under these names.
+        DeviceAndSubDevice = 7,
+        Legacy = 8,
+        Private = 9,
+        eLONScopeCPDefaultAll = 10,
+        LocalUnviolatable = 11,
+        modConfigProp = 12,
+        SCIsUnique = 13,
+        ecDevice = 14,
+        ecSubNetworkNode = 15,
+        SNVT = 16,
+        Configuration = 17,
+        LocalDevice = 18,
+        CP_SCOP_GENERAL = 19,
+        CP_SCOP_INODE = 20,
+        Public = 21,
+        Global = 22,
     }
 }

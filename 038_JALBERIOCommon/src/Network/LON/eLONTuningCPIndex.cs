@@ -8,6 +8,13 @@ namespace JALBERIO.Common.Network.LON
         ReceiveHeartBeat = 48,
         SendHeartBeat    = 49,
         MinSendTime      = 52,
-        COV              = 27
+        COV              = 27,
+
+        // Members the callers use under these names.
+        ecOutsideAirTemp = 53,
+        ecAverageOutdoorAirTemp = 54,
+        CPINX_SEND_HEARTBEAT = 55,
+        CPINX_RECEIVE_HEARTBEAT = 56,
+        CPINX_MINSENDTIME = 57,
     }
 }

@@ -6,6 +6,12 @@ namespace JALBERIO.Common.Network.LON
     public enum eSPIDFormat
     {
         Standard=8,
-        Development=9
+        Development=9,
+
+        // Members the callers use under these names.
+        LonMarkCertified = 10,
+        StandardDevelopmentWith7mSelfID = 11,
+        Format9 = 12,
+        Format8 = 13,
     }
 }

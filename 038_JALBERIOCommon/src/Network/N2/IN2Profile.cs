@@ -3,7 +3,6 @@ using System.Collections.Generic;
 
 using JALBERIO.Common.Application;
 using JALBERIO.Common.Types;
-using JALBERIO.Common.MessageBox;
 using JALBERIO.Common.Exceptions;
 using JALBERIO.Common.Devices;
 

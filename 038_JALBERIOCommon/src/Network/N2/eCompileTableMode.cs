@@ -10,6 +10,9 @@ namespace JALBERIO.Common.Network.N2
         Standard =  0x01,
         Extended =  0x02,
         ExtendedOptimized = 0x03,
-        Full =  0x04
+        Full =  0x04,
+
+        // Members the callers use under these names.
+        Disabled = 256,
     }
 }

@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Devices;
@@ -58,6 +57,31 @@ namespace JALBERIO.Common.Objects.Items
         Filter_Constant,
         ContactType,
         Prescaler,
-        Type
+        Type,
+
+        // Members the callers use under these names.
+        Sqrt = 16,
+        UOM = 17,
+        HighRange = High_Range,
+        LowRange = Low_Range,
+        HighLimit = 18,
+        LowLimit = 19,
+        Deadband = 20,
+        Filter = 21,
+        Contact = 22,
+        ScaleFactor = 23,
+        InnerAnalog = 24,
+        ReportHighAlarm = 25,
+        ReportLowAlarm = 26,
+        ReportWarningAlarm = 27,
+        FaultEnable = 28,
+        AnalogHighAlarm = 29,
+        AnalogLowAlarm = 30,
+        WarningHighValut = 31,
+        WarningLowValue = 32,
+        FaultHighValue = 33,
+        FaultLowValue = 34,
+        InputType = 35,
+        OutputType = 36,
     }
 }

@@ -45,7 +45,7 @@ namespace JALBERIO.Common.Collections
         /// While true, the On* helpers raise nothing and report no cancel, so Adding and Removing
         /// handlers cannot veto changes.
         /// </summary>
-        private bool _freezed = false;
+        protected bool _freezed = false;
         /// <summary>
         /// Permet de bloque l'envoi des evenements lors des changement dans le set
         /// </summary>
@@ -553,7 +553,7 @@ namespace JALBERIO.Common.Collections
         /// </summary>
         /// <param name="item">The item.</param>
         /// <returns></returns>
-        private bool OnAdding(object item)
+        protected virtual bool OnAdding(object item)
         {
             bool toReturn = false;
             if (!_freezed)
@@ -575,7 +575,7 @@ namespace JALBERIO.Common.Collections
         /// </summary>
         /// <param name="item">The item.</param>
         /// <returns></returns>
-        private void OnAdd(object item)
+        protected virtual void OnAdd(object item)
         {
             if (!_freezed)
             {
@@ -596,7 +596,7 @@ namespace JALBERIO.Common.Collections
         /// </summary>
         /// <param name="item">The item.</param>
         /// <returns></returns>
-        private bool OnRemoving(object item)
+        protected virtual bool OnRemoving(object item)
         {
             bool toReturn = false;
             if (!_freezed)
@@ -616,7 +616,7 @@ namespace JALBERIO.Common.Collections
         /// </summary>
         /// <param name="item">The item.</param>
         /// <returns></returns>
-        private void OnRemove(object item)
+        protected virtual void OnRemove(object item)
         {
             if (!_freezed)
             {

@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
 
 namespace JALBERIO.FX.Profiles.LON
 {
@@ -20,82 +20,82 @@ namespace JALBERIO.FX.Profiles.LON
             /// <summary>
             /// Device type not supported
             /// </summary>
-            [Utilities.Converters.EnumAttribute("Device type not supported")]
+            [EnumAttribute("Device type not supported")]
             DeviceUnknown,
             /// <summary>
             /// Device type not supported
             /// </summary>
-            [Utilities.Converters.EnumAttribute("Device type not supported by template selected")]
+            [EnumAttribute("Device type not supported by template selected")]
             DeviceNotSupported,
             /// <summary>
             /// StorageClass not supported
             /// </summary>
-            [Utilities.Converters.EnumAttribute("StorageClass attribute value not supported")]
+            [EnumAttribute("StorageClass attribute value not supported")]
             StorageClassNotSupported,
             /// <summary>
             /// System NV are not compatible
             /// </summary>
-            [Utilities.Converters.EnumAttribute("System NV are not compatible with firmware device")]
+            [EnumAttribute("System NV are not compatible with firmware device")]
             SystemNVNotCompatibleWithDevice,
             /// <summary>
             /// Direction not supported
             /// </summary>
-            [Utilities.Converters.EnumAttribute("Direction attribute value not supported")]
+            [EnumAttribute("Direction attribute value not supported")]
             DirectionNotSupported,
             /// <summary>
             /// PlugInMappingMode not supported
             /// </summary>
-            [Utilities.Converters.EnumAttribute("PlugInMappingMode attribute value not supported")]
+            [EnumAttribute("PlugInMappingMode attribute value not supported")]
             PlugInMappingModeNotSupported,
             /// <summary>
             /// Name attribute is empty
             /// </summary>
-            [Utilities.Converters.EnumAttribute("Name attribute value cannot be empty")]
+            [EnumAttribute("Name attribute value cannot be empty")]
             NameAttributeEmpty,
             /// <summary>
             /// SNVT type is empty
             /// </summary>
-            [Utilities.Converters.EnumAttribute("SNVT attribute value cannot be empty")]
+            [EnumAttribute("SNVT attribute value cannot be empty")]
             SNVTTypeAttributeEmpty,
             /// <summary>
             /// LonCardType is not supported
             /// </summary>
-            [Utilities.Converters.EnumAttribute("LON Card Type not supported")]
+            [EnumAttribute("LON Card Type not supported")]
             LONCardTypeNotSupported,
             /// <summary>
             /// Attribute xmlNode is not supported
             /// </summary>
-            [Utilities.Converters.EnumAttribute("Attribute xmlNode not supported")]
+            [EnumAttribute("Attribute xmlNode not supported")]
             ArgumentOutOfRangeException,
             /// <summary>
             /// Program ID is not valid
             /// </summary>
-            [Utilities.Converters.EnumAttribute("Program ID not valid")]
+            [EnumAttribute("Program ID not valid")]
             ProgramIDNotValid,
             /// <summary>
             /// SPID Format is not supported
             /// </summary>
-            [Utilities.Converters.EnumAttribute("SPID Format not supported")]
+            [EnumAttribute("SPID Format not supported")]
             SPIDFormatNotSupported,
             /// <summary>
             /// Self Documentation not valid
             /// </summary>
-            [Utilities.Converters.EnumAttribute("Self Documentation not valid")]
+            [EnumAttribute("Self Documentation not valid")]
             SelfDocumentationNotValid,
             /// <summary>
             /// UCPTs file not created
             /// </summary>
-            [Utilities.Converters.EnumAttribute("UCPTs file not generated")]
+            [EnumAttribute("UCPTs file not generated")]
             UCPTsFileNotCreated,
             /// <summary>
             /// Filename cannot be empty
             /// </summary>
-            [Utilities.Converters.EnumAttribute("Filename cannot be empty")]
+            [EnumAttribute("Filename cannot be empty")]
             FilenameEmpty,
             /// <summary>
             /// Argument parameter cannot be null
             /// </summary>
-            [Utilities.Converters.EnumAttribute("Argument parameter cannot be null")]
+            [EnumAttribute("Argument parameter cannot be null")]
             ArgumentNull,
 
             #endregion

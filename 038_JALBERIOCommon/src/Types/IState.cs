@@ -1,0 +1,14 @@
+using System;
+
+using JALBERIO.Utilities.Generics;
+
+namespace JALBERIO.Common.Types
+{
+    /// <summary>
+    /// Named state of an enumerated type: the name shown to the user and the integer value it
+    /// stands for.
+    /// </summary>
+    public interface IState : INameValueCouple<int, String>
+    {
+    }
+}

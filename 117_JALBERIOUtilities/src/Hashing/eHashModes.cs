@@ -1,0 +1,7 @@
+namespace JALBERIO.Utilities.Hashing
+{
+    public enum eHashModes
+    {
+        SHA256
+    }
+}
