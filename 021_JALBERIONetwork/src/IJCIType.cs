@@ -16,7 +16,19 @@ namespace JALBERIO.Network
         TEXTUAL,
         STRUCT,
         BITFIELD,
-        UNKNOWN
+        UNKNOWN,
+        UNSUPPORTED,
+        Array,
+        DOUBLE = NUMERIC,
+        Basic = NUMERIC,
+        Numeric = NUMERIC,
+        ENUM_STATE = ENUM,
+        Enum = ENUM,
+        MUTABLE = TEXTUAL,
+        Text = TEXTUAL,
+        Textual = TEXTUAL,
+        Structure = STRUCT,
+        Unknown = UNKNOWN
     }
 
     /// <summary>

@@ -3,8 +3,7 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using SoftwareFX.ChartFX;
 using JALBERIO.Common.Utilities;
-using JALBERIO.Common.Interfaces;
-using Loggers;
+using JALBERIO.Loggers;
 
 namespace GraphicViewer
 {

@@ -12,7 +12,7 @@ namespace JALBERIO.Catalogue.FS
         IApplicationIDs applications;        
 
         public Category ( string	path,
-                          SkinCollection skins )
+                          Catalogue.SkinCollection skins )
         {
             // Replace strips every "cat_" in the folder name, wherever it occurs: "cat_audio"
             // becomes "audio".

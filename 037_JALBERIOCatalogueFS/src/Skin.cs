@@ -16,7 +16,7 @@ namespace JALBERIO.Catalogue.FS
 
         public Skin ( ICategory categ, 
                       string path,
-                      SkinCollection skins,
+                      Catalogue.SkinCollection skins,
                       string model )
         {
             this.path = path;

@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.InteropServices;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.UoM;
 
 namespace JALBERIO.Common.Interop

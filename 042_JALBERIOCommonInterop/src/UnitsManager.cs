@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.InteropServices;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Items;
@@ -14,7 +13,7 @@ namespace JALBERIO.Common.Interop
         /// <summary>
         /// Stays null until SNVT_File is assigned.
         /// </summary>
-        private ITypeBuilder typeBuilder = null;
+        private SNVTTypeBuilder typeBuilder = null;
         [ComVisible(true)]
         public string SNVT_File
         {

@@ -8,7 +8,6 @@ namespace JALBERIO.Skin.Core
 	using JALBERIO.Common.Items.Providers;
 	using JALBERIO.Common.Types;
 	using JALBERIO.Common.UoM;
-	using JALBERIO.Skin.Core.CustomEnums;
 	using JALBERIO.Utilities.Collections.Generics;
 	
 	/// <summary>

@@ -8,5 +8,8 @@ namespace JALBERIO.Skin.Core
 		Transparent,
 		Cache,
 		TransparentSingleRead,
+
+		// Name EditableUnit uses for NoCache properties: read through the expiring cache.
+		NoCache = TransparentSingleRead,
 	}
 }

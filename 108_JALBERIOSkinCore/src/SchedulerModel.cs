@@ -9,5 +9,10 @@ namespace JALBERIO.Skin.Core
         OnOffScheduler,
         OccupancyScheduler,
         Calendar,
+
+        // Names SchedulerHost uses.
+        AsOnOffScheduler = OnOffScheduler,
+        AsOccupancyScheduler = OccupancyScheduler,
+        AsCalendarScheduler = Calendar,
     }
 }

@@ -75,17 +75,18 @@ namespace JALBERIO.Skin.Core
 		}
 
 		/// <summary>
-		/// The == operator calls Equals and so shares its rules; with a null left side it throws
-		/// instead of comparing.
+		/// The == operator calls Equals and so shares its rules; a null on either side is compared
+		/// by reference, so Condition's "entry == null" tests find a missing entry.
 		/// </summary>
 		public static bool operator == (SkinType a, object b)
 		{
+			if ((object)a == null || b == null) return (object)a == b;
 			return a.Equals(b);
 		}
 
 		public static bool operator != (SkinType a, object b)
 		{
-			return !a.Equals(b);
+			return !(a == b);
 		}
 	}
 

@@ -1,6 +1,5 @@
 using System;
 using System.Windows.Forms;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.Items.Providers;
 
 namespace JALBERIO.Skin.Core

@@ -10,5 +10,9 @@ namespace JALBERIO.Skin.Core
         Scheduler,
         Summary,
         Custom,
+
+        // Names SkinEngine uses.
+        Embedded = Standard,
+        EmbeddedSummary = Summary,
     }
 }

@@ -5,7 +5,6 @@ using System.Reflection;
 using System.Windows.Forms;
 
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Interfaces;
 
 namespace JALBERIO.Skin.Core.UI.Controls
 {

@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 
-using JALBERIO.Common.Helpers;
 using DevComponents.DotNetBar;
 
 namespace JALBERIO.Skin.Core.UI.Controls

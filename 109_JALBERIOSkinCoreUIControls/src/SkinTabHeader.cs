@@ -3,7 +3,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.Drawing.Design;
 
-using JALBERIO.Common.Helpers;
 
 namespace JALBERIO.Skin.Core.UI.Controls
 {

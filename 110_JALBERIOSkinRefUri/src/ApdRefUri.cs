@@ -16,7 +16,15 @@ namespace JALBERIO.Skin.RefUri
         /// <summary>
         /// Level is taken from the first one or two query keys, not from the path.
         /// </summary>
-        public enum APDRequestLevel { Network, Device, Object };
+        public enum APDRequestLevel
+        {
+            Network,
+            Device,
+            Object,
+            NETWORK_LEVEL = Network,
+            DEVICE_LEVEL = Device,
+            OBJECT_LEVEL = Object
+        };
 
         public enum APDRequestType
         {
@@ -26,7 +34,11 @@ namespace JALBERIO.Skin.RefUri
             NvFieldPoint,
             AttributePoint,
             AttributeFieldPoint,
-            Unknown
+            Unknown,
+            APD_DATA = CpPoint,
+            APD_INTERNALDATA = CpFieldPoint,
+            OBJ_DYN_CP_DATA = CpPoint,
+            OBJ_DYN_CP_INTERNAL_DATA = CpFieldPoint
         };
 
         #endregion

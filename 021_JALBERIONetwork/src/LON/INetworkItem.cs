@@ -6,7 +6,9 @@ namespace JALBERIO.Network.LON
     public enum NetworkVarType
     {
         CP,
-        NV
+        NV,
+        CONFIGURATION_PROPERTY = CP,
+        NETWORK_VARIABLE = NV
     }
 
     public interface INetworkItem : IBaseItem

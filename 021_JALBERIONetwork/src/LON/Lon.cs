@@ -24,6 +24,8 @@ namespace JALBERIO.Network.LON
         const string STR_NODE_STATE_ABSENT = "Absent";
         public const byte NODE_STATE_UNKNOWN = 0xe1;
         const string STR_NODE_STATE_UNKNOWN = "Unknown";
+        public const byte ABSENT = NODE_STATE_ABSENT;
+        public const byte UNKNOWN = NODE_STATE_UNKNOWN;
         byte[] payload;
         /// <summary>
         /// Built from a null reply, the status reports this Absent default.
@@ -122,6 +124,17 @@ namespace JALBERIO.Network.LON
         public const int CONFIGURED    = 4;
         public const int UNCONFIGURED  = 5;
         public const int HARD_OFFLINE  = 6;
+        public const int OFFLINE       = SOFT_OFFLINE;
+        public const int nmOffline     = SOFT_OFFLINE;
+        public const int CONFIGURATION = SOFT_OFFLINE;
+        public const int NORMAL        = ONLINE;
+        public const int Normal        = ONLINE;
+        public const int nmOnline      = ONLINE;
+        public const int FLUSH_WAIT    = APPLESS;
+        public const int FLUSH         = CONFIGURED;
+        public const int ForceOnline   = CONFIGURED;
+        public const int DISABLED      = HARD_OFFLINE;
+        public const int WINK          = HARD_OFFLINE;
 
 		/// <summary>
 		/// A default LonNodeMode holds 0, which is SOFT_OFFLINE.

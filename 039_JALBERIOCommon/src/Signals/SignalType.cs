@@ -10,7 +10,7 @@ namespace JALBERIO.Common.Signals
     /// This class represents a signal type. 
     /// </summary>
     [Serializable]
-    abstract class SignalType : AbstractType, ISignalType
+    public abstract class SignalType : AbstractType, ISignalType
     {
         /// <summary>
         /// Stays Unspecified when built with the single-argument constructor.

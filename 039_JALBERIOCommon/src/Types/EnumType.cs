@@ -142,13 +142,14 @@ namespace JALBERIO.Common.Types
 
             switch (mode)
             {
+                case eSerializedFormat.Default:
                 case eSerializedFormat.UDPArrayByteMSB:
                 case eSerializedFormat.UDPStandardByteMSB:
                     value = stateValue;
                     break;
             }
 
-            // Any mode other than the two UDP byte modes writes 0.
+            // Any mode other than the plain and the two UDP byte modes writes 0.
             outputStream.WriteByte(value);
         }
 
@@ -165,13 +166,14 @@ namespace JALBERIO.Common.Types
 
             switch (mode)
             {
+                case eSerializedFormat.Default:
                 case eSerializedFormat.UDPArrayByteMSB:
                 case eSerializedFormat.UDPStandardByteMSB:
                     val = CreateValue(readValue);
                     break;
             }
 
-            // Other modes return null without error, even though a byte has already been consumed.
+            // The other modes return null without error, even though a byte has already been consumed.
             return val;
         }
 

@@ -11,7 +11,7 @@ using JALBERIO.Common.Types.Signals;
 namespace JALBERIO.Common.Types
 {
 	[Serializable]
-	public class SNVTTypeBuilder : ITypeBuilder
+	public class SNVTTypeBuilder
 	{
 		// Private class for building types from SNVT_Schema.xml
 		private class MyType
@@ -169,9 +169,9 @@ namespace JALBERIO.Common.Types
 
 				switch (region)
 				{
-					case N2Types.Region1:
-					case N2Types.Region3:
-					case N2Types.Region5:
+					case N2Types.Region_1:
+					case N2Types.Region_3:
+					case N2Types.Region_5:
 						t = new NumericType(ID,
 						TYPE_N2,
 						name,
@@ -186,7 +186,7 @@ namespace JALBERIO.Common.Types
 						);
 						break;
 
-					case N2Types.Region6:
+					case N2Types.Region_6:
 						t = new NumericType(ID,
 						TYPE_N2,
 						name,
@@ -201,9 +201,9 @@ namespace JALBERIO.Common.Types
 						);
 						break;
 
-					case N2Types.Region2:
-					case N2Types.Region4:
-					case N2Types.Region7:
+					case N2Types.Region_2:
+					case N2Types.Region_4:
+					case N2Types.Region_7:
 						t = new NumericType(ID,
 						TYPE_N2,
 						name,
@@ -222,7 +222,7 @@ namespace JALBERIO.Common.Types
 					case N2Types.ArrayType:
 						// The element type is built through this same method, so Region7 is cached
 						// first and the array shares that pooled instance.
-						t = new ArrayType(ID,TYPE_N2,name,0,0,null,null, BuildN2Type( N2Types.Region7));
+						t = new ArrayType(ID,TYPE_N2,name,0,0,null,null, BuildN2Type( N2Types.Region_7));
 
 						break;
 				}
@@ -459,9 +459,8 @@ namespace JALBERIO.Common.Types
 		{
 			MyType t = new MyType();
 			t = pGetTypeFromSNVT("SNVT_" + id);
-			// This compares against the enum member name "Struct", which is the same text as
-			// TYPE_STRUCT in the schema.
-			return (t.nativeType == System.Enum.GetName(typeof(eNativeType), eNativeType.Struct));
+			// Compares against TYPE_STRUCT, the text the schema uses for structs.
+			return (t.nativeType == TYPE_STRUCT);
 		}
 
 		public void ClearPool()
@@ -873,15 +872,15 @@ namespace JALBERIO.Common.Types
 					}
 					else if (nd.Name == XML_ELEM_SNVT_A_COEF) 
 					{
-						myType.ACoef = double.Parse(JALBERIO.Common.Items.Converter.FixDecimal(nd.FirstChild.Value));
+						myType.ACoef = double.Parse(JALBERIO.Utilities.Converters.BaseConverter.FixDecimal(nd.FirstChild.Value));
 					}
 					else if (nd.Name == XML_ELEM_SNVT_B_COEF) 
 					{
-						myType.BCoef = double.Parse(JALBERIO.Common.Items.Converter.FixDecimal(nd.FirstChild.Value));
+						myType.BCoef = double.Parse(JALBERIO.Utilities.Converters.BaseConverter.FixDecimal(nd.FirstChild.Value));
 					}
 					else if (nd.Name == XML_ELEM_SNVT_C_COEF) 
 					{
-						myType.CCoef = double.Parse(JALBERIO.Common.Items.Converter.FixDecimal(nd.FirstChild.Value));
+						myType.CCoef = double.Parse(JALBERIO.Utilities.Converters.BaseConverter.FixDecimal(nd.FirstChild.Value));
 					}
 					else if (nd.Name == XML_ELEM_SNVT_INVALID_VALUE) 
 					{
@@ -890,7 +889,7 @@ namespace JALBERIO.Common.Types
 							string val = nd.FirstChild.Value;
 							// Numeric text is passed through FixDecimal before double.Parse, so
 							// the parse depends on the current culture's decimal separator.
-							invalid = double.Parse(JALBERIO.Common.Items.Converter.FixDecimal(val));
+							invalid = double.Parse(JALBERIO.Utilities.Converters.BaseConverter.FixDecimal(val));
 							myType.oInvalidVal = new NumericValue(invalid);
 						}
 					}
@@ -899,7 +898,7 @@ namespace JALBERIO.Common.Types
 						if (nd.FirstChild!=null)
 						{
 							string val = nd.FirstChild.Value;
-							min = double.Parse(JALBERIO.Common.Items.Converter.FixDecimal(val));
+							min = double.Parse(JALBERIO.Utilities.Converters.BaseConverter.FixDecimal(val));
 							myType.oMinVal = new NumericValue(min);
 
 						}
@@ -909,7 +908,7 @@ namespace JALBERIO.Common.Types
 						if (nd.FirstChild!=null)
 						{
 							string val = nd.FirstChild.Value;
-							max = double.Parse(JALBERIO.Common.Items.Converter.FixDecimal(val));
+							max = double.Parse(JALBERIO.Utilities.Converters.BaseConverter.FixDecimal(val));
 							myType.oMaxVal = new NumericValue(max);
 						}
 					}
@@ -919,7 +918,7 @@ namespace JALBERIO.Common.Types
 						if (nd.FirstChild!=null)
 						{
 							string val = nd.FirstChild.Value;
-							defaultValue = double.Parse(JALBERIO.Common.Items.Converter.FixDecimal(val));
+							defaultValue = double.Parse(JALBERIO.Utilities.Converters.BaseConverter.FixDecimal(val));
 							myType.oDefaultVal = new NumericValue(defaultValue);
 						}
 					}
@@ -1064,7 +1063,7 @@ namespace JALBERIO.Common.Types
 		public static eSpecialType GetSpecialType(IType t)
 		{
 			// Signal types are checked first, before the NumericID switch.
-			if(t is JALBERIO.Common.Types.Signals.SignalType)
+			if(t is JALBERIO.Common.Signals.SignalType)
 				return eSpecialType.Signal;
 
 			Type ut = t as Type;

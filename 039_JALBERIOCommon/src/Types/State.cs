@@ -9,7 +9,7 @@ namespace JALBERIO.Common.Types
     /// Named integer state; the integer is the value carried on the wire by an enumerated type.
     /// </summary>
     [Serializable]
-    class State : NameValueCouple<int, String>, IState
+    public class State : NameValueCouple<int, String>, IState
     {
         public State(String name, int val) : base (name, val) { }
 
@@ -20,6 +20,14 @@ namespace JALBERIO.Common.Types
             // Returns null when the text does not parse into a name and value.
             if (nVC != null) return new State(nVC.Name, nVC.Value);
             return null;
+        }
+
+        /// <summary>
+        /// "(value,name)", e.g. "(3,ON)": the form EnumType.CreateValue(string) reads back.
+        /// </summary>
+        public override string ToString()
+        {
+            return "(" + Value + "," + Name + ")";
         }
 
     }

@@ -4,8 +4,10 @@ using System.Collections.Generic;
 using JALBERIO.Common.Exceptions;
 using System.Xml;
 using JALBERIO.Common.Signals;
+using JALBERIO.Common.Types.Signals;
 using JALBERIO.Utilities.Generics;
 using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
 namespace JALBERIO.Common.Types
 {
     #region Based SNVT XML Description
@@ -57,12 +59,12 @@ namespace JALBERIO.Common.Types
         {
             // Loading the definition file happens once in the constructor; later edits to the file
             // are not seen by this instance.
-            _oXmlDocument.Load(DBConnections.GetInstance().SnvtFile);
+            _oXmlDocument.Load(DBConnections.GetInstance().SNVTFile);
             _pool = new Hashtable(100, 0.8f);
 
             m_oDictSpecialTypes = new Dictionary<string, IType>();
 
-            SignalsManager.CreateInstance();
+            SignalsManager.GetInstance();
             UoM.UoMManager.CreateInstance();
           
             TypeDefaultManager.CreateInstance();
@@ -162,7 +164,7 @@ namespace JALBERIO.Common.Types
                     case eN2Type.SIGNED_INT:     //N2 region 3
                     case eN2Type.INCR:    //N2 region 5
                         type = new NumericType(sID, TYPE_N2, sName, 0x0, (byte)region, 4, "", new NumericValue((float)Constants.MIN_FLOAT), new NumericValue((float)Constants.MAX_FLOAT),
-                            1.0, 0.0, 0.0, null, new NumericValue((float)0), eNativeType.FLOAT);
+                            1.0, 0.0, 0.0, null, new NumericValue((float)0), eNativeType.Float);
                     break;
                     #endregion
 
@@ -416,7 +418,7 @@ namespace JALBERIO.Common.Types
         {
             MyType oMyType = new MyType();
             oMyType = pGetTypeFromSNVT("SNVT_" + id);
-            return oMyType.nativeType == Enum.GetName(typeof(eNativeType), eNativeType.STRUCT);
+            return oMyType.nativeType == TYPE_STRUCT;
         }
 
         public string GetIDFromName(string STRUCT_ID, string name)
@@ -546,7 +548,7 @@ namespace JALBERIO.Common.Types
 
                         #region any other size = Float
                         default:
-                            retVal = eNativeType.FLOAT;
+                            retVal = eNativeType.Float;
                             break;
                         #endregion
                     }
@@ -555,13 +557,13 @@ namespace JALBERIO.Common.Types
 
                 #region Enum
                 case TYPE_ENUM:
-                    retVal = eNativeType.ENUM;
+                    retVal = eNativeType.Enumeration;
                     break;
                 #endregion Enum
 
                 #region Struct
                 case TYPE_STRUCT:
-                    retVal = eNativeType.STRUCT;
+                    retVal = eNativeType.Struct;
                     break;
                 #endregion
 
@@ -595,7 +597,7 @@ namespace JALBERIO.Common.Types
 
                 #region Textual
                 case TYPE_TEXTUAL:
-                    retVal = eNativeType.TEXT;
+                    retVal = eNativeType.Textual;
                     break;
                 #endregion
                 #endregion
@@ -856,7 +858,7 @@ namespace JALBERIO.Common.Types
 
                     return eGenericType.NUMERIC;
 
-                case eNativeType.FLOAT:
+                case eNativeType.Float:
                     if (myType.oMaxVal == null)
                         myType.oMaxVal = new NumericValue(Constants.MAX_FLOAT);
                     if (myType.oMinVal == null)
@@ -897,7 +899,7 @@ namespace JALBERIO.Common.Types
                 #endregion
 
                 #region Enum types
-                case eNativeType.ENUM:
+                case eNativeType.Enumeration:
 
                     //Setta o InvalidValue do tipo se não foi setado
                     
@@ -926,14 +928,14 @@ namespace JALBERIO.Common.Types
                 #endregion
 
                 #region Struct
-                case eNativeType.STRUCT:
+                case eNativeType.Struct:
                     // STRUCT maps to BITFIELD, which Build turns into a StructType from the parsed
                     // fields.
                     return eGenericType.BITFIELD;
                 #endregion
 
                 #region Text
-                case eNativeType.TEXT:
+                case eNativeType.Textual:
                     return eGenericType.TEXT;
                 #endregion
 
@@ -1118,7 +1120,7 @@ namespace JALBERIO.Common.Types
                             n = GetNativeType(fieldType.nativeType, fieldType.size);
                             // Enum fields are always one byte, matching the rule pGetTypeFromSNVT
                             // applies to whole enum types.
-                            if (n == eNativeType.ENUM)
+                            if (n == eNativeType.Enumeration)
                                 fieldType.size = 1;
 
                             #region Carregar e setar o Field com o nome para depois o delimited generics saber pegar certinho no DefaultValues

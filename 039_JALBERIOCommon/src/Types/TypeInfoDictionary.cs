@@ -94,7 +94,7 @@ namespace JALBERIO.Common.Types
 			List <TypeInfo> sorted = this.GetFilteredList(compatibleSNVTs);
 			string theString = null;
 			if (sorted != null)
-				theString = sorted[0].ID.ToString();
+				theString = sorted[0].Id.ToString();
 			return theString;
 		}
 	}

@@ -12,6 +12,16 @@ namespace JALBERIO.Common.Types
       : base(innerList)
     { }
 
+    public Types(int capacity)
+    {
+      m_innerList.Capacity = capacity;
+    }
+
+    internal void Add(IType type)
+    {
+      m_innerList.Add(type);
+    }
+
     /// <summary>
     /// Returns the first type whose Name matches, or null if there is none, assuming Find follows
     /// List semantics.

@@ -808,7 +808,7 @@ namespace JALBERIO.CommPro.UI.Layout
                 {
                     if (_WindowsList[i].WindowGroupIdx == _LastWindowGroupIdxLoop)
                     {
-                        docDockContainerList[_LastWindowGroupIdxLoop].Orientation = _WindowsList[i].DockOrientation;
+                        docDockContainerList[_LastWindowGroupIdxLoop].Orientation = (eOrientation)_WindowsList[i].DockOrientation;
                         break;
                     }
                 }
@@ -1487,7 +1487,7 @@ namespace JALBERIO.CommPro.UI.Layout
                      so we need to know if the direct windows would be dock vertical or horizontal
                      tile
                     */
-                    _docDockingOrientation = Orientation;
+                    _docDockingOrientation = (eOrientation)Orientation;
 
                 }
                 else if (SubjectWindow.SubWindowIdx != INVALID_INDEX) //Rule 1

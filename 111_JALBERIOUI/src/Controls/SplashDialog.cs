@@ -10,7 +10,7 @@ namespace JALBERIO.UI.Controls
     /// </summary>
     public class SplashDialog : Component
     {
-        private JALBERIO.UI.Forms.SplashForm m_splashForm;
+        private JALBERIO.Common.UI.Forms.SplashForm m_splashForm;
         private bool m_automaticClosing = true;
         private double _opacityStep = 0.02;
         private int _splashTimeout = 4000;
@@ -25,7 +25,7 @@ namespace JALBERIO.UI.Controls
             // SplashDialog("it-IT") would.
             InitializeComponent();
 
-            m_splashForm = new JALBERIO.UI.Forms.SplashForm("it-IT");
+            m_splashForm = new JALBERIO.Common.UI.Forms.SplashForm("it-IT");
         }
 
         /// <summary>
@@ -34,7 +34,7 @@ namespace JALBERIO.UI.Controls
         public SplashDialog(string info)
         {
             InitializeComponent();
-            m_splashForm = new JALBERIO.UI.Forms.SplashForm(info);
+            m_splashForm = new JALBERIO.Common.UI.Forms.SplashForm(info);
         }
 
         public SplashDialog(System.ComponentModel.IContainer container)
@@ -46,7 +46,7 @@ namespace JALBERIO.UI.Controls
 
             InitializeComponent();
 
-            m_splashForm = new JALBERIO.UI.Forms.SplashForm("it-IT");
+            m_splashForm = new JALBERIO.Common.UI.Forms.SplashForm("it-IT");
         }
 
         /// <summary>

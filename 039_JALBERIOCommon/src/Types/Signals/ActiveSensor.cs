@@ -1,4 +1,5 @@
 using System;
+using JALBERIO.Common.Devices;
 
 namespace JALBERIO.Common.Types.Signals
 {
@@ -8,7 +9,7 @@ namespace JALBERIO.Common.Types.Signals
     [Serializable]
     public class ActiveSensor : AnalogType
     {
-        internal ActiveSensor(string sID, byte fwID, string sensorName, eDirection dir, double min, double max, string unit, int snvt) :
+        internal ActiveSensor(string sID, byte fwID, string sensorName, eChannelDirection dir, double min, double max, string unit, int snvt) :
             base(sID, fwID, sensorName, dir, min, max, unit, snvt) { }
     }
 }

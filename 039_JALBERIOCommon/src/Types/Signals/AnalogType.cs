@@ -1,6 +1,8 @@
 using System;
 using System.Text;
 using System.IO;
+using JALBERIO.Common.Devices;
+using JALBERIO.Common.Signals;
 using JALBERIO.Common.UoM;
 
 namespace JALBERIO.Common.Types.Signals
@@ -18,7 +20,7 @@ namespace JALBERIO.Common.Types.Signals
         string _sensorName;
         int _UoMType;
 
-        internal AnalogType(string sID, byte fwID, string sensorName, eDirection dir, double min, double max, string unit, int snvt) :
+        internal AnalogType(string sID, byte fwID, string sensorName, eChannelDirection dir, double min, double max, string unit, int snvt) :
             base(sID, fwID, dir)
         {
             _min = min;
@@ -26,7 +28,7 @@ namespace JALBERIO.Common.Types.Signals
             _units = unit;
             _UoMType = snvt;
             _hasInvalid = false;
-            _defaultValue = this.pGetDefault();
+            _defaultValue = this.DoCreateDefaultValue();
             _hasDefault = true;
             _sensorName = sensorName;
         }
@@ -45,6 +47,16 @@ namespace JALBERIO.Common.Types.Signals
             { 
                 return _sensorName; 
             }
+        }
+
+        public override eChannelType ChannelType
+        {
+            get { return eChannelType.Analog; }
+        }
+
+        public override string SignalName
+        {
+            get { return _sensorName; }
         }
 
         #region INumericType Members
@@ -72,12 +84,12 @@ namespace JALBERIO.Common.Types.Signals
 
         #region IType Members
 
-        public override void Serialize(Stream outputStream, IValue val, SerializedFormat mode)
+        public override void Serialize(Stream outputStream, IValue val, eSerializedFormat mode)
         {
             Serialize(outputStream, val, mode, false);
         }
         
-        public override void Serialize(Stream outputStream, IValue val, SerializedFormat mode, bool reverse)
+        public override void Serialize(Stream outputStream, IValue val, eSerializedFormat mode, bool reverse)
         {
             // The numeric value is cast to a 16-bit signed integer, so the fraction is dropped and
             // values outside the short range wrap.
@@ -89,7 +101,7 @@ namespace JALBERIO.Common.Types.Signals
             outputStream.Write(serializedValue, 0, serializedValue.Length);
         }
 
-        public override IValue Deserialize(Stream inputStream, SerializedFormat mode)
+        public override IValue Deserialize(Stream inputStream, eSerializedFormat mode)
         {
             return this.Deserialize(inputStream, mode, false);
         }
@@ -98,7 +110,7 @@ namespace JALBERIO.Common.Types.Signals
         /// Reads two bytes as an unsigned 16-bit count and maps it linearly as a percentage of the
         /// range, e.g. min 0, max 50, raw 40 gives 0 + 50*40/100 = 20.
         /// </summary>
-        public override IValue Deserialize(Stream inputStream, SerializedFormat mode, bool reverse)
+        public override IValue Deserialize(Stream inputStream, eSerializedFormat mode, bool reverse)
         {
             double returnVal = 0;
 
@@ -127,7 +139,7 @@ namespace JALBERIO.Common.Types.Signals
             return new NumericValue(this, val);
         }
 
-        protected internal IValue create(object parms, MeasureSystem system)
+        protected internal IValue create(object parms, eMeasureSystem system)
         {
             double val = 0;
             if (parms is float || parms is int || parms is byte || parms is short || parms is long || parms is double)
@@ -139,7 +151,7 @@ namespace JALBERIO.Common.Types.Signals
         /// <summary>
         /// The default is the minimum of the range, flagged as default.
         /// </summary>
-        protected internal override IValue pGetDefault()
+        protected internal override IValue DoCreateDefaultValue()
         {
             return new NumericValue(this, _min, false, true);
         }
@@ -158,7 +170,7 @@ namespace JALBERIO.Common.Types.Signals
         /// Returns 0 when either unit is not a physical unit; otherwise converts through the base
         /// SI unit.
         /// </summary>
-        public double Convert(double value, MeasureSystem from, MeasureSystem to)
+        public double Convert(double value, eMeasureSystem from, eMeasureSystem to)
         {           
             double returnVal = 0;
 
@@ -180,7 +192,7 @@ namespace JALBERIO.Common.Types.Signals
         /// Builds a .NET numeric format with as many fixed decimals as the unit in that system,
         /// e.g. 2 decimals gives "0.00".
         /// </summary>
-        public string GetFormatString(MeasureSystem sys)
+        public string GetFormatString(eMeasureSystem sys)
         {
             StringBuilder builder = new StringBuilder("0.");
 
@@ -248,7 +260,7 @@ namespace JALBERIO.Common.Types.Signals
             return CreateValue(double.Parse(val));
         }
 
-        public INumericValue CreateValue(object parms, MeasureSystem system)
+        public INumericValue CreateValue(object parms, eMeasureSystem system)
         {
             return (INumericValue)this.create(parms, system);
         }
@@ -257,14 +269,14 @@ namespace JALBERIO.Common.Types.Signals
         /// Input in a non-metric system is converted to the metric unit before storing, and the
         /// value keeps the given system for display.
         /// </summary>
-        public INumericValue CreateValue(double val, MeasureSystem system)
+        public INumericValue CreateValue(double val, eMeasureSystem system)
         {
             IBaseUnit unitFrom = UnitsOfMeasures[system].Unit;
 
             double convertedValue = val;
-            if (unitFrom is IPhysicalUnit && system != MeasureSystem.Metric)
+            if (unitFrom is IPhysicalUnit && system != eMeasureSystem.SI)
             {
-                IPhysicalUnit physUnitCurrent = (IPhysicalUnit)UnitsOfMeasures[UoM.MeasureSystem.Metric].Unit;
+                IPhysicalUnit physUnitCurrent = (IPhysicalUnit)UnitsOfMeasures[UoM.eMeasureSystem.SI].Unit;
                 IPhysicalUnit physUnitFrom = (IPhysicalUnit)unitFrom;
                 convertedValue = physUnitFrom.ConvertToBaseSIUnit(val);
                 convertedValue = physUnitCurrent.ConvertFromBaseSIUnit(convertedValue);
@@ -276,12 +288,12 @@ namespace JALBERIO.Common.Types.Signals
             return nval;
         }
 
-        public INumericValue CreateValue(int val, MeasureSystem system)
+        public INumericValue CreateValue(int val, eMeasureSystem system)
         {
             return CreateValue((double)val, system);
         }
 
-        public INumericValue CreateValue(string val, MeasureSystem system)
+        public INumericValue CreateValue(string val, eMeasureSystem system)
         {
             return CreateValue(double.Parse(val), system);
         }
@@ -290,7 +302,7 @@ namespace JALBERIO.Common.Types.Signals
         {
             get {
                 // The quantity is looked up by the numeric type ID as a string.
-                return UoMManager.GetQuantity("" + this._UoMType);
+                return UoMManager.GetInstance().GetQuantity("" + this._UoMType);
             }
         }
 
@@ -298,13 +310,31 @@ namespace JALBERIO.Common.Types.Signals
         {
             get 
             {
-                return UoMManager.GetUoMList(this);
+                return UoMManager.GetInstance().GetUoMList(this);
             }
         }
 
         public ICompatibleUnits CompatibleUnits
         {
             get { return null; }
+        }
+
+        /// <summary>
+        /// Signal values are already in engineering units: A = 1, B = 0, C = 0.
+        /// </summary>
+        public double A_Coef
+        {
+            get { return 1; }
+        }
+
+        public double B_Coef
+        {
+            get { return 0; }
+        }
+
+        public double C_Coef
+        {
+            get { return 0; }
         }
 
         #endregion IType implemenation

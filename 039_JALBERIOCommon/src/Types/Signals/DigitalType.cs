@@ -4,6 +4,8 @@ using System.IO;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Types.UI;
 using JALBERIO.Common.Exceptions;
+using JALBERIO.Common.Devices;
+using JALBERIO.Common.Signals;
 
 namespace JALBERIO.Common.Types.Signals
 {
@@ -22,12 +24,12 @@ namespace JALBERIO.Common.Types.Signals
 		{
 			_states = states;
 
-			// These flags are set before pGetDefault because it goes through CreateValue, which
+			// These flags are set before DoCreateDefaultValue because it goes through CreateValue, which
 			// reads them. The default is the first state, or none when States is empty.
 			_invalidValue = null;
 			_hasInvalid = false;
 
-			_defaultValue = pGetDefault();
+			_defaultValue = DoCreateDefaultValue();
 			_hasDefault = (_defaultValue != null);
 		}
 		#endregion
@@ -46,6 +48,16 @@ namespace JALBERIO.Common.Types.Signals
 		public States States
 		{
 			get	{ return _states; }
+		}
+
+		public override eChannelType ChannelType
+		{
+			get { return eChannelType.Digital; }
+		}
+
+		public override string SignalName
+		{
+			get { return ID; }
 		}
 
 		/// <summary>
@@ -74,12 +86,12 @@ namespace JALBERIO.Common.Types.Signals
 		/// This method writes the state value of an IValue to the stream as a single byte.
 		/// </summary>
 		/// <param name="val">IValue</param>
-		public override void Serialize(Stream outputStream, IValue val, SerializedFormat mode)
+		public override void Serialize(Stream outputStream, IValue val, eSerializedFormat mode)
 		{
 			Serialize(outputStream, val, mode, false);
 		}
 		
-		public override void Serialize(Stream outputStream, IValue val, SerializedFormat mode, bool reverse)
+		public override void Serialize(Stream outputStream, IValue val, eSerializedFormat mode, bool reverse)
 		{
 			// mode and reverse have no effect on a single byte. State values must fit 0-255 to
 			// survive the round trip.
@@ -95,12 +107,12 @@ namespace JALBERIO.Common.Types.Signals
 		/// This method reads a single byte from the stream into an IValue.
 		/// </summary>
 		/// <returns>IValue</returns>
-		public override IValue Deserialize(Stream inputStream, SerializedFormat mode)
+		public override IValue Deserialize(Stream inputStream, eSerializedFormat mode)
 		{
 			return Deserialize(inputStream, mode, false);
 		}
 
-		public override IValue Deserialize(Stream inputStream, SerializedFormat mode, bool reverse)
+		public override IValue Deserialize(Stream inputStream, eSerializedFormat mode, bool reverse)
 		{
 			// At end of stream ReadByte returns -1, and that is passed on as a state id.
 			int val = inputStream.ReadByte();
@@ -138,7 +150,7 @@ namespace JALBERIO.Common.Types.Signals
 		#endregion
 
 		#region IType's getters
-		protected internal override IValue pGetDefault()
+		protected internal override IValue DoCreateDefaultValue()
 		{
 			IValue v = null;
 

@@ -1,4 +1,5 @@
 using System;
+using JALBERIO.Common.Devices;
 
 namespace JALBERIO.Common.Types.Signals
 {
@@ -9,7 +10,7 @@ namespace JALBERIO.Common.Types.Signals
 	[Serializable]
 	public class SQRTSensor : ActiveSensor
 	{
-		internal SQRTSensor(string sID, byte fwID, string sensorName, eDirection dir, double min, double max, string unit, int snvt) : base(sID, fwID, sensorName, dir, min, max, unit, snvt)
+		internal SQRTSensor(string sID, byte fwID, string sensorName, eChannelDirection dir, double min, double max, string unit, int snvt) : base(sID, fwID, sensorName, dir, min, max, unit, snvt)
 		{
 		}
 

@@ -10,6 +10,8 @@ using JALBERIO.Common.Types.Signals;
 using JALBERIO.Common.Exceptions;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Items;
+using JALBERIO.Common.Devices;
+using JALBERIO.Utilities.Converters;
 
 namespace JALBERIO.Common.Types.Signals
 {
@@ -117,7 +119,7 @@ namespace JALBERIO.Common.Types.Signals
 			string sSubCategory = null;
 			string sRelSNVT = null;
 
-			eDirection dir = eDirection.None;
+			eChannelDirection dir = eChannelDirection.Unspecified;
 
 			// If no entry has this key, the loop never runs, sCategory stays null, no case matches
 			// and the method returns null.
@@ -126,7 +128,7 @@ namespace JALBERIO.Common.Types.Signals
 			while (iterator.MoveNext())
 			{
 				// Element names are matched case-insensitively, but Direction values are not: only
-				// "In" and "Out" are recognised, anything else gives None.
+				// "In" and "Out" are recognised, anything else gives Unspecified.
 				string name = iterator.Current.Name.ToUpper();
 
 				switch (name)
@@ -147,10 +149,10 @@ namespace JALBERIO.Common.Types.Signals
 						sRelSNVT = iterator.Current.Value;
 						break;
 					case "MIN":
-						sMin = Converter.FixDecimal(iterator.Current.Value);
+						sMin = BaseConverter.FixDecimal(iterator.Current.Value);
 						break;
 					case "MAX":
-						sMax = Converter.FixDecimal(iterator.Current.Value);
+						sMax = BaseConverter.FixDecimal(iterator.Current.Value);
 						break;
 					case "DIRECTION":
 						sDir = iterator.Current.Value;
@@ -158,13 +160,13 @@ namespace JALBERIO.Common.Types.Signals
 						switch (sDir)
 						{
 							case "In":
-								dir = eDirection.In;
+								dir = eChannelDirection.Input;
 								break;
 							case "Out":
-								dir = eDirection.Out;
+								dir = eChannelDirection.Output;
 								break;
 							default:
-								dir = eDirection.None;
+								dir = eChannelDirection.Unspecified;
 								break;
 						}
 
@@ -218,7 +220,7 @@ namespace JALBERIO.Common.Types.Signals
 					{
 						// Retrieve coefs
 						string coef = navigator.SelectSingleNode("//AnalogTypes/AnalogType[Key='" + sID + "']/SensorCoefs/SensorCoef[Index='" + c + "']/Coef").Value;
-						coefs[c] = double.Parse(Converter.FixDecimal(coef));
+						coefs[c] = double.Parse(BaseConverter.FixDecimal(coef));
 					}
 
 					type = new PassiveSensor(sID, byte.Parse(sFwID), sTypeName, dir, double.Parse(sMin), double.Parse(sMax), sUnit, int.Parse(sRelSNVT), coefs);
@@ -240,6 +242,17 @@ namespace JALBERIO.Common.Types.Signals
 		public DigitalType GetSignal(States states)
 		{
 			return new DigitalType("Binary", states);
+		}
+
+		/// <summary>
+		/// The plain binary signal: Off is 0 and On is 1, the values FrmDigital shows.
+		/// </summary>
+		public DigitalType GetDigitalSignal()
+		{
+			States states = new States();
+			states.Add(new State("Off", 0));
+			states.Add(new State("On", 1));
+			return GetSignal(states);
 		}
 
 		#endregion

@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Types.Signals;
 using JALBERIO.Common.Items;
+using JALBERIO.Utilities.Converters;
 
 namespace JALBERIO.Common.Types.UI
 {
@@ -27,7 +28,7 @@ namespace JALBERIO.Common.Types.UI
 		private double        _min;
 		private double        _max;
 		private int           _decimals;
-		private UoM.MeasureSystem _measureSystem;
+		private UoM.eMeasureSystem _measureSystem;
 		private string formatString;
 		/// <summary>
 		/// Required designer variable.
@@ -147,7 +148,7 @@ namespace JALBERIO.Common.Types.UI
 		protected void _init(IType oType, IValue oValue)
 		{
 			UoM.ISystemUoM uom = null;
-			if (oType is Types.NumericType)
+			if (oType is NumericType)
 			{
 				_numType = (INumericType)oType;
 				uom  = _numType.UnitsOfMeasures[_measureSystem];
@@ -167,16 +168,16 @@ namespace JALBERIO.Common.Types.UI
 			}
 			else
 			{
-				this._measureSystem = UoM.MeasureSystem.US;
+				this._measureSystem = UoM.eMeasureSystem.US;
 				if (oType.HasInvalid)
 				{
-					_numValue = _numType.Invalid;
+					_numValue = (INumericValue)_numType.Invalid;
 					_numValue.System = this._measureSystem;
 				}
 				else
 				{
-					if (this._numType is Types.NumericType)
-						this._numValue = (INumericValue)((Types.NumericType)this._numType).GetDefault();
+					if (this._numType is NumericType)
+						this._numValue = (INumericValue)((NumericType)this._numType).GetDefault();
 					else
 						this._numValue = (INumericValue)this._anaType.GetDefault();
 				}
@@ -251,7 +252,7 @@ namespace JALBERIO.Common.Types.UI
 				// When the rounded entry lies within epsilon of the value the dialog opened with,
 				// the original is kept, so confirming an unedited value does not shift it by
 				// rounding.
-				if (Converter.DoubleEquals(d, this.m_dblEnterValue, this.epsilon))
+				if (BaseConverter.DoubleEquals(d, this.m_dblEnterValue, this.epsilon))
 					d = this.m_dblEnterValue;
 				if (_numType != null)
 					_numValue = this._numType.CreateValue(d, this._measureSystem);
@@ -380,7 +381,7 @@ namespace JALBERIO.Common.Types.UI
 					{
 						txtValue.Enabled = false;
 						txtValue.Text = "Invalid";
-						_numValue = _numType.Invalid;
+						_numValue = (INumericValue)_numType.Invalid;
 					}
 					else
 						chkInvalid.Checked = false;
@@ -418,8 +419,8 @@ namespace JALBERIO.Common.Types.UI
 			{
 				// The value is switched to the new system and the form is re-initialised, so
 				// limits, units and text are reformatted.
-				this._measureSystem = value;
-				this._numValue.System = value;
+				this._measureSystem = (UoM.eMeasureSystem)value;
+				this._numValue.System = this._measureSystem;
 				if (this._numType != null)
 					this._init(this._numType, this._numValue);
 				else

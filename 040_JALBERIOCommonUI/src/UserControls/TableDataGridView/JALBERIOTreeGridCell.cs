@@ -2,6 +2,7 @@ using System.Windows.Forms;
 using System.Drawing;
 
 using JALBERIO.Common.UI.Properties;
+using JALBERIO.UI.UserControls.TableDataGridView;
 
 namespace JALBERIO.Common.UI.UserControls.TableDataGridView
 {

@@ -3,6 +3,7 @@ using System.Drawing;
 using System.Drawing.Design;
 using System.Windows.Forms.Design;
 using System.ComponentModel.Design;
+using JALBERIO.UI.DataGridViewCells;
 
 namespace JALBERIO.UI.UserControls.TableDataGridView
 {

@@ -7,9 +7,7 @@ using JALBERIO.Common;
 using JALBERIO.Common.Resources;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
-using JALBERIO.Common.Presentation;
 using JALBERIO.Common.Utilities;
-using JALBERIO.Common.Interfaces;
 namespace JALBERIO.UI.Editors.Items.Schedulers
 {
 	internal class SchedulerException : Exception

@@ -135,13 +135,13 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 						EndHour = 24;
 					}
 				 
-					fs[count][0] = SType.Fields[count].Fields[0].CreateValue(BeginHour);
-					fs[count][1] = SType.Fields[count].Fields[1].CreateValue(BeginMinute);
-					fs[count][2] = SType.Fields[count].Fields[2].CreateValue(EndHour);
-					fs[count][3] = SType.Fields[count].Fields[3].CreateValue(EndMinute);						
-					fs[count][4] = SType.Fields[count].Fields[4].CreateValue(Event.Value);
+					fs[count][0] = ((IStructType)SType.Fields[count]).Fields[0].CreateValue(BeginHour);
+					fs[count][1] = ((IStructType)SType.Fields[count]).Fields[1].CreateValue(BeginMinute);
+					fs[count][2] = ((IStructType)SType.Fields[count]).Fields[2].CreateValue(EndHour);
+					fs[count][3] = ((IStructType)SType.Fields[count]).Fields[3].CreateValue(EndMinute);						
+					fs[count][4] = ((IStructType)SType.Fields[count]).Fields[4].CreateValue(Event.Value);
 					// The day mask is built from the event's row list.
-					fs[count][5] = SType.Fields[count].Fields[5].CreateValue(WOCompiler.CalcDayMask(Event.IdArray));
+					fs[count][5] = ((IStructType)SType.Fields[count]).Fields[5].CreateValue(WOCompiler.CalcDayMask(Event.IdArray));
 					count++;
 					if (count > DefSchedVal.Fields.Count)
 						return null;
@@ -150,12 +150,12 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 				//compilatzione finale
 				for (; count < DefSchedVal.Fields.Count; count++)
 				{
-					fs[count][0] = SType.Fields[count].Fields[0].CreateValue(0);
-					fs[count][1] = SType.Fields[count].Fields[1].CreateValue(0);
-					fs[count][2] = SType.Fields[count].Fields[2].CreateValue(0);
-					fs[count][3] = SType.Fields[count].Fields[3].CreateValue(0);
-					fs[count][4] = SType.Fields[count].Fields[4].CreateValue(255);
-					fs[count][5] = SType.Fields[count].Fields[5].CreateValue(0);
+					fs[count][0] = ((IStructType)SType.Fields[count]).Fields[0].CreateValue(0);
+					fs[count][1] = ((IStructType)SType.Fields[count]).Fields[1].CreateValue(0);
+					fs[count][2] = ((IStructType)SType.Fields[count]).Fields[2].CreateValue(0);
+					fs[count][3] = ((IStructType)SType.Fields[count]).Fields[3].CreateValue(0);
+					fs[count][4] = ((IStructType)SType.Fields[count]).Fields[4].CreateValue(255);
+					fs[count][5] = ((IStructType)SType.Fields[count]).Fields[5].CreateValue(0);
 				}
 
 				Object vv = new CSchedulerValues( DefSchedVal.Type as IStructType, fs);

@@ -196,11 +196,11 @@ namespace JALBERIO.FX.UI.Schedulers
                     // _AddAppointment checks this same limit when adding.
                     if (index1 < DefSchedVal.Fields.Count)
                     {
-                        array[index1][0] = ((IStructType)DefSchedVal.Type.Fields[index1]).Fields[0].CreateValue((object)(double)slot.dateBegin.Month);
-                        array[index1][1] = ((IStructType)DefSchedVal.Type.Fields[index1]).Fields[1].CreateValue((object)(double)slot.dateBegin.Day);
-                        array[index1][2] = ((IStructType)DefSchedVal.Type.Fields[index1]).Fields[2].CreateValue((object)(double)slot.dateEnd.Month);
-                        array[index1][3] = ((IStructType)DefSchedVal.Type.Fields[index1]).Fields[3].CreateValue((object)(double)slot.dateEnd.Day);
-                        array[index1][4] = ((IStructType)DefSchedVal.Type.Fields[index1]).Fields[4].CreateValue((object)slot.Value);
+                        array[index1][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[index1]).Fields[0].CreateValue((object)(double)slot.dateBegin.Month);
+                        array[index1][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[index1]).Fields[1].CreateValue((object)(double)slot.dateBegin.Day);
+                        array[index1][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[index1]).Fields[2].CreateValue((object)(double)slot.dateEnd.Month);
+                        array[index1][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[index1]).Fields[3].CreateValue((object)(double)slot.dateEnd.Day);
+                        array[index1][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[index1]).Fields[4].CreateValue((object)slot.Value);
                         ++index1;
                     }
                 }
@@ -208,11 +208,11 @@ namespace JALBERIO.FX.UI.Schedulers
                 // IsEventNull treat the slot as empty on the next load.
                 for (; index1 < DefSchedVal.Fields.Count; ++index1)
                 {
-                    array[index1][0] = ((IStructType)DefSchedVal.Type.Fields[index1]).Fields[0].CreateValue((object)0.0);
-                    array[index1][1] = ((IStructType)DefSchedVal.Type.Fields[index1]).Fields[1].CreateValue((object)0.0);
-                    array[index1][2] = ((IStructType)DefSchedVal.Type.Fields[index1]).Fields[2].CreateValue((object)0.0);
-                    array[index1][3] = ((IStructType)DefSchedVal.Type.Fields[index1]).Fields[3].CreateValue((object)0.0);
-                    array[index1][4] = ((IStructType)DefSchedVal.Type.Fields[index1]).Fields[4].CreateValue((object)255);
+                    array[index1][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[index1]).Fields[0].CreateValue((object)0.0);
+                    array[index1][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[index1]).Fields[1].CreateValue((object)0.0);
+                    array[index1][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[index1]).Fields[2].CreateValue((object)0.0);
+                    array[index1][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[index1]).Fields[3].CreateValue((object)0.0);
+                    array[index1][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[index1]).Fields[4].CreateValue((object)255);
                 }
                 CSchedulerValues cschedulerValues = new CSchedulerValues(DefSchedVal.Type, array);
                 IValue newValue = DefSchedVal.Type.CreateValue((object)cschedulerValues);

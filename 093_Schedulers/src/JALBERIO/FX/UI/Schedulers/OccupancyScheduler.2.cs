@@ -963,11 +963,11 @@ namespace JALBERIO.FX.UI.Schedulers
 					result[j] = new IValue[5];
 					// Type fields are indexed by k or j here. This only picks the field type for
 					// the record, since every slot has the same type.
-					result[j][0] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[0].CreateValue((object)GroupIndex);
-					result[j][1] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[1].CreateValue((object)hour);
-					result[j][2] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[2].CreateValue((object)min);
-					result[j][3] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[3].CreateValue((object)((SchedEvent)CurrGroupElem[k]).Value);
-					result[j][4] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[4].CreateValue((object)WOCompiler.CalcDayMask(((SchedEvent)CurrGroupElem[k]).IdArray));
+					result[j][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[0].CreateValue((object)GroupIndex);
+					result[j][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[1].CreateValue((object)hour);
+					result[j][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[2].CreateValue((object)min);
+					result[j][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[3].CreateValue((object)((SchedEvent)CurrGroupElem[k]).Value);
+					result[j][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[4].CreateValue((object)WOCompiler.CalcDayMask(((SchedEvent)CurrGroupElem[k]).IdArray));
 					j++;
 				}
 				else
@@ -988,21 +988,21 @@ namespace JALBERIO.FX.UI.Schedulers
 								min=0;
 								hour=24;
 							}
-							result[j][0] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[0].CreateValue((object)GroupIndex);
-							result[j][1] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[1].CreateValue((object)hour);
-							result[j][2] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[2].CreateValue((object)min);
-							result[j][3] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[3].CreateValue((object)(int)OccupancyValues.Unoccupied);
-							result[j][4] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[4].CreateValue((object)WOCompiler.CalcDayMask(((SchedEvent)CurrGroupElem[0]).IdArray));
+							result[j][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[0].CreateValue((object)GroupIndex);
+							result[j][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[1].CreateValue((object)hour);
+							result[j][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[2].CreateValue((object)min);
+							result[j][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[3].CreateValue((object)(int)OccupancyValues.Unoccupied);
+							result[j][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[4].CreateValue((object)WOCompiler.CalcDayMask(((SchedEvent)CurrGroupElem[0]).IdArray));
 							j++;
 						}
 						if (((SchedEvent)CurrGroupElem[k]).Value!=((SchedEvent)CurrGroupElem[k-1]).Value)
 						{
 							result[j] = new IValue[5];
-							result[j][0] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[0].CreateValue((object)GroupIndex);
-							result[j][1] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[1].CreateValue((object)((SchedEvent)CurrGroupElem[k]).dateBegin.Hour);
-							result[j][2] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[2].CreateValue((object)((SchedEvent)CurrGroupElem[k]).dateBegin.Minute);
-							result[j][3] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[3].CreateValue((object)((SchedEvent)CurrGroupElem[k]).Value);
-							result[j][4] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[4].CreateValue((object)WOCompiler.CalcDayMask(((SchedEvent)CurrGroupElem[k]).IdArray));
+							result[j][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[0].CreateValue((object)GroupIndex);
+							result[j][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[1].CreateValue((object)((SchedEvent)CurrGroupElem[k]).dateBegin.Hour);
+							result[j][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[2].CreateValue((object)((SchedEvent)CurrGroupElem[k]).dateBegin.Minute);
+							result[j][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[3].CreateValue((object)((SchedEvent)CurrGroupElem[k]).Value);
+							result[j][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[4].CreateValue((object)WOCompiler.CalcDayMask(((SchedEvent)CurrGroupElem[k]).IdArray));
 							j++;
 						}
 						else
@@ -1015,11 +1015,11 @@ namespace JALBERIO.FX.UI.Schedulers
 							//next day will result not initialized. Setting the status in the Eunit to invalid
 							//DIDN'T work. Must be an AnyOf (see documentation)
 							result[j] = new IValue[5];
-							result[j][0] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[0].CreateValue((object)GroupIndex);
-							result[j][1] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[1].CreateValue((object)((SchedEvent)CurrGroupElem[k]).dateBegin.Hour);
-							result[j][2] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[2].CreateValue((object)((SchedEvent)CurrGroupElem[k]).dateBegin.Minute);
-							result[j][3] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[3].CreateValue((object)((SchedEvent)CurrGroupElem[k]).Value);
-							result[j][4] = ((IStructType)DefSchedVal.Type.Fields[k]).Fields[4].CreateValue((object)WOCompiler.CalcDayMask(((SchedEvent)CurrGroupElem[k]).IdArray));
+							result[j][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[0].CreateValue((object)GroupIndex);
+							result[j][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[1].CreateValue((object)((SchedEvent)CurrGroupElem[k]).dateBegin.Hour);
+							result[j][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[2].CreateValue((object)((SchedEvent)CurrGroupElem[k]).dateBegin.Minute);
+							result[j][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[3].CreateValue((object)((SchedEvent)CurrGroupElem[k]).Value);
+							result[j][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[k]).Fields[4].CreateValue((object)WOCompiler.CalcDayMask(((SchedEvent)CurrGroupElem[k]).IdArray));
 							j++;
 						}
 				}
@@ -1040,11 +1040,11 @@ namespace JALBERIO.FX.UI.Schedulers
 			//when we are inter-boundaries, this statement will cut out the fact that we are in both the groups
 			if(LastSecsE!=1)
 			{
-				result[j][0] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[0].CreateValue((object)GroupIndex);
-				result[j][1] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[1].CreateValue((object)LasthourE);
-				result[j][2] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[2].CreateValue((object)LastminE);
-				result[j][3] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[3].CreateValue((object)OccupancyValues.Unoccupied);
-				result[j][4] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[4].CreateValue((object)WOCompiler.CalcDayMask(((SchedEvent)CurrGroupElem[0]).IdArray));
+				result[j][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[0].CreateValue((object)GroupIndex);
+				result[j][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[1].CreateValue((object)LasthourE);
+				result[j][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[2].CreateValue((object)LastminE);
+				result[j][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[3].CreateValue((object)OccupancyValues.Unoccupied);
+				result[j][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[4].CreateValue((object)WOCompiler.CalcDayMask(((SchedEvent)CurrGroupElem[0]).IdArray));
 				j++;
 			}
 			// Fills up to five records per group. If a group already has five or more records,
@@ -1055,11 +1055,11 @@ namespace JALBERIO.FX.UI.Schedulers
 				{
 					// the standard value for the disabled day event
 					result[j] = new IValue[5];
-					result[j][0] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[0].CreateValue((object)GroupIndex);
-					result[j][1] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[1].CreateValue((object)0);
-					result[j][2] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[2].CreateValue((object)0);
-					result[j][3] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[3].CreateValue((object)OccupancyValues.Invalid);
-					result[j][4] = ((IStructType)DefSchedVal.Type.Fields[j]).Fields[4].CreateValue((object)0);
+					result[j][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[0].CreateValue((object)GroupIndex);
+					result[j][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[1].CreateValue((object)0);
+					result[j][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[2].CreateValue((object)0);
+					result[j][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[3].CreateValue((object)OccupancyValues.Invalid);
+					result[j][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[j]).Fields[4].CreateValue((object)0);
 					
 				}
 			}
@@ -1169,11 +1169,11 @@ namespace JALBERIO.FX.UI.Schedulers
 		{
 			for(int i=0;i<newSchedElem.GetLength(0);i++)
 			{
-				if(newSchedElem[i][0]==null) newSchedElem[i][0] = ((IStructType)DefSchedVal.Type.Fields[i]).Fields[0].CreateValue((object)(int)(i/5));
-				if(newSchedElem[i][1]==null) newSchedElem[i][1] = ((IStructType)DefSchedVal.Type.Fields[i]).Fields[1].CreateValue((object)0);
-				if(newSchedElem[i][2]==null) newSchedElem[i][2] = ((IStructType)DefSchedVal.Type.Fields[i]).Fields[2].CreateValue((object)0);
-				if(newSchedElem[i][3]==null) newSchedElem[i][3] = ((IStructType)DefSchedVal.Type.Fields[i]).Fields[3].CreateValue((object)255);
-				if(newSchedElem[i][4]==null) newSchedElem[i][4] = ((IStructType)DefSchedVal.Type.Fields[i]).Fields[4].CreateValue((object)0);
+				if(newSchedElem[i][0]==null) newSchedElem[i][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[i]).Fields[0].CreateValue((object)(int)(i/5));
+				if(newSchedElem[i][1]==null) newSchedElem[i][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[i]).Fields[1].CreateValue((object)0);
+				if(newSchedElem[i][2]==null) newSchedElem[i][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[i]).Fields[2].CreateValue((object)0);
+				if(newSchedElem[i][3]==null) newSchedElem[i][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[i]).Fields[3].CreateValue((object)255);
+				if(newSchedElem[i][4]==null) newSchedElem[i][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[i]).Fields[4].CreateValue((object)0);
 			}
 		}
 		///
@@ -1185,11 +1185,11 @@ namespace JALBERIO.FX.UI.Schedulers
 			for(int i=0;i<25;i++)
 			{
 				result[i] = new IValue[5];
-				result[i][0] = ((IStructType)DefSchedVal.Type.Fields[i]).Fields[0].CreateValue((object)(int)(i/5)); //5 events for each group
-				result[i][1] = ((IStructType)DefSchedVal.Type.Fields[i]).Fields[1].CreateValue((object)0);
-				result[i][2] = ((IStructType)DefSchedVal.Type.Fields[i]).Fields[2].CreateValue((object)0);
-				result[i][3] = ((IStructType)DefSchedVal.Type.Fields[i]).Fields[3].CreateValue((object)255);
-				result[i][4] = ((IStructType)DefSchedVal.Type.Fields[i]).Fields[4].CreateValue((object)0);
+				result[i][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[i]).Fields[0].CreateValue((object)(int)(i/5)); //5 events for each group
+				result[i][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[i]).Fields[1].CreateValue((object)0);
+				result[i][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[i]).Fields[2].CreateValue((object)0);
+				result[i][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[i]).Fields[3].CreateValue((object)255);
+				result[i][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[i]).Fields[4].CreateValue((object)0);
 			}
 			return result;
 		}

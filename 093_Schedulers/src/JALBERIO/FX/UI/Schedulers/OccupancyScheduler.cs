@@ -2,7 +2,6 @@ using System;
 using JALBERIO;
 using JALBERIO.FX;
 using JALBERIO.FX.UI;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.Types;
 using System.Windows.Forms;
 using System.Collections;

@@ -107,7 +107,7 @@ namespace JALBERIO.FX.UI.Schedulers
 				// the device's event capacity and more events cannot be stored.
 				if (WeekEvents.Count >  DefSchedVal.Fields.Count)
 				{
-					 throw new JALBERIO.Common.SchedulerException("The number of events exceed the limits.");
+					 throw new SchedulerException("The number of events exceed the limits.");
 				}
 				
 				foreach (SchedEvent ev in WeekEvents)
@@ -125,14 +125,14 @@ namespace JALBERIO.FX.UI.Schedulers
 						mEnd = 0;
 						hEnd = 24;
 					}
-                    vals[n][0] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[0].CreateValue(hBegin);
-                    vals[n][1] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[1].CreateValue(mBegin);
-                    vals[n][2] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[2].CreateValue(hEnd);
-                    vals[n][3] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[3].CreateValue(mEnd);
-                    vals[n][4] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[4].CreateValue(ev.Value);
+                    vals[n][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[0].CreateValue(hBegin);
+                    vals[n][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[1].CreateValue(mBegin);
+                    vals[n][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[2].CreateValue(hEnd);
+                    vals[n][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[3].CreateValue(mEnd);
+                    vals[n][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[4].CreateValue(ev.Value);
                     // The event's list of days is packed into a single mask field by CalcDayMask;
                     // DefaultValue unpacks it again with DeCalcDayMask.
-                    vals[n][5] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[5].CreateValue(WOCompiler.CalcDayMask(ev.IdArray));
+                    vals[n][5] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[5].CreateValue(WOCompiler.CalcDayMask(ev.IdArray));
 					n++;
           if (n > DefSchedVal.Fields.Count)
             return null;
@@ -142,12 +142,12 @@ namespace JALBERIO.FX.UI.Schedulers
         // these as empty, so the padding is skipped when the value is read back.
         for (; n < DefSchedVal.Fields.Count; n++)
         {
-          vals[n][0] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[0].CreateValue(0);
-          vals[n][1] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[1].CreateValue(0);
-          vals[n][2] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[2].CreateValue(0);
-          vals[n][3] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[3].CreateValue(0);
-          vals[n][4] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[4].CreateValue(255);
-          vals[n][5] = ((IStructType)DefSchedVal.Type.Fields[n]).Fields[4].CreateValue(0);
+          vals[n][0] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[0].CreateValue(0);
+          vals[n][1] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[1].CreateValue(0);
+          vals[n][2] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[2].CreateValue(0);
+          vals[n][3] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[3].CreateValue(0);
+          vals[n][4] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[4].CreateValue(255);
+          vals[n][5] = ((IStructType)((IStructType)DefSchedVal.Type).Fields[n]).Fields[5].CreateValue(0);
         }
 
         IValue sv; 

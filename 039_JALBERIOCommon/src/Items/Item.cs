@@ -1,0 +1,152 @@
+using System;
+using JALBERIO.Common.Types;
+
+namespace JALBERIO.Common.Items
+{
+    /// <summary>
+    /// A named value of a type. Inside a struct item it is a field: it knows its parent and its
+    /// position there.
+    /// </summary>
+    [Serializable]
+    public class Item : IFieldItem
+    {
+        string _name;
+        string _key;
+        IType _type;
+        IType _typeOverride;
+        IValue _value;
+        bool _readOnly;
+        int _index;
+        IStructItem _parent;
+
+        public event ValueChangedHandler ValueChanged;
+
+        /// <summary>
+        /// The item starts with its type's default value.
+        /// </summary>
+        public Item(IType type, string name)
+            : this(type, name, 0, null)
+        {
+        }
+
+        public Item(IType type, string name, int index, IStructItem parent)
+        {
+            _type = type;
+            _name = name;
+            _key = name;
+            _index = index;
+            _parent = parent;
+            if (type != null)
+                _value = type.GetDefault();
+        }
+
+        public string Name
+        {
+            get { return _name; }
+            set { _name = value; }
+        }
+
+        /// <summary>
+        /// A field takes its name from the struct, so only a root item can be renamed.
+        /// </summary>
+        public bool EditableName
+        {
+            get { return _parent == null; }
+        }
+
+        public virtual IValue Value
+        {
+            get { return _value; }
+            set
+            {
+                _value = value;
+                OnValueChanged(value);
+            }
+        }
+
+        public bool ReadOnly
+        {
+            get { return _readOnly; }
+            set { _readOnly = value; }
+        }
+
+        public IType Type
+        {
+            get { return _type; }
+            set { _type = value; }
+        }
+
+        /// <summary>
+        /// A field's type is fixed by its struct.
+        /// </summary>
+        public bool FixedType
+        {
+            get { return _parent != null; }
+        }
+
+        public string Key
+        {
+            get { return _key; }
+            set { _key = value; }
+        }
+
+        public IType TypeOverride
+        {
+            get { return _typeOverride; }
+            set { _typeOverride = value; }
+        }
+
+        public void ResetToInvalid()
+        {
+            Value = _type.Invalid;
+        }
+
+        public void ResetToDefault()
+        {
+            Value = _type.GetDefault();
+        }
+
+        public bool IsLeaf
+        {
+            get { return !(_type is IStructType); }
+        }
+
+        public int Index
+        {
+            get { return _index; }
+            set { _index = value; }
+        }
+
+        public IStructItem Parent
+        {
+            get { return _parent; }
+            set { _parent = value; }
+        }
+
+        /// <summary>
+        /// The byte position of this field in its parent: the lengths of the fields before it.
+        /// </summary>
+        public short Offset
+        {
+            get
+            {
+                short offset = 0;
+                if (_parent != null)
+                {
+                    foreach (IFieldItem field in _parent.Fields)
+                    {
+                        if (field.Index < _index)
+                            offset += (short)field.Type.Length;
+                    }
+                }
+                return offset;
+            }
+        }
+
+        protected void OnValueChanged(IValue newValue)
+        {
+            if (ValueChanged != null)
+                ValueChanged(this, newValue);
+        }
+    }
+}

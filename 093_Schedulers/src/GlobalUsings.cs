@@ -1,0 +1,2 @@
+global using JALBERIO.FX.UI.Schedulers;
+global using JALBERIO.UI.Editors.Items.Schedulers;
