@@ -43,7 +43,7 @@ namespace JALBERIO.FX.AddressBooks
                     // be null.
                     foreach (IContact contact in group.Contacts)
                     {
-                        bool smsPropertyExists = (contact.GetProperty(eServiceType.SMS) != null);
+                        bool smsPropertyExists = (contact.GetProperty(eServiceType.Sms) != null);
                         if (smsPropertyExists)
                             nrOfPhoneNumbers += 1;
                     }
@@ -51,6 +51,25 @@ namespace JALBERIO.FX.AddressBooks
 
                 return nrOfPhoneNumbers;
             }
+        }
+
+        /// <summary>
+        /// Counts contacts that have at least one property of the given service.
+        /// </summary>
+        public int GetNumberOfContacts(eServiceType type)
+        {
+            int nrOfContacts = 0;
+
+            foreach (IGroup group in Groups)
+            {
+                foreach (IContact contact in group.Contacts)
+                {
+                    if (contact.GetProperty(type) != null)
+                        nrOfContacts += 1;
+                }
+            }
+
+            return nrOfContacts;
         }
 
         /// <summary>

@@ -176,7 +176,7 @@ namespace JALBERIO.FX.AddressBooks
                                             sType = "SNVT_4021";
                                             break;
                                         }
-                                    case eServiceType.SMS:
+                                    case eServiceType.Sms:
                                     case eServiceType.Fax:
                                         {
                                             sType = "SNVT_4004";
@@ -212,7 +212,7 @@ namespace JALBERIO.FX.AddressBooks
             else if (string.Compare(serviceID, MAIL_SERVICE_ID) == 0)
                 eRet = eServiceType.Email;
             else if (string.Compare(serviceID, SMS_SERVICE_ID) == 0)
-                eRet = eServiceType.SMS;
+                eRet = eServiceType.Sms;
             else if (string.Compare(serviceID, WEB_SERVICE_ID) == 0)
                 eRet = eServiceType.Web;
             else if (string.Compare(serviceID, PRINTER_SERVICE_ID) == 0)

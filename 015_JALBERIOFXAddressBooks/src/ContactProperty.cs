@@ -18,6 +18,7 @@ namespace JALBERIO.FX.AddressBooks
         /// </summary>
         private short mshIndex;
         private IType moType;
+        private string msGlobalKey;
 
         #endregion Private members
 
@@ -46,13 +47,22 @@ namespace JALBERIO.FX.AddressBooks
             get
             {
                 PropertyTypes p = PropertyTypes.PEOPLE;
-                if (meServiceType == eServiceType.Fax || meServiceType == eServiceType.SMS)
+                if (meServiceType == eServiceType.Fax || meServiceType == eServiceType.Sms)
                     p = PropertyTypes.BINDABLE;
                 else if (meServiceType == eServiceType.Email || meServiceType == eServiceType.File
                     || meServiceType == eServiceType.Web)
                     p = PropertyTypes.PEOPLE;
                 return p;
             }
+        }
+
+        /// <summary>
+        /// Phone numbers (the BINDABLE services, SMS and fax) are telephone properties; the others
+        /// hold an e-mail like address.
+        /// </summary>
+        ePropertyType IContactProperty.PropertyType
+        {
+            get { return (PropertyType == PropertyTypes.BINDABLE) ? ePropertyType.Tel : ePropertyType.Email; }
         }
 
         public short ExportIndex
@@ -69,6 +79,13 @@ namespace JALBERIO.FX.AddressBooks
         public string Address
         {
             get { return msAddress; }
+            set { msAddress = value; }
+        }
+
+        public string GlobalKey
+        {
+            get { return msGlobalKey; }
+            set { msGlobalKey = value; }
         }
 
         /// <summary>

@@ -63,6 +63,11 @@ namespace JALBERIO.FX.AddressBooks
             get { return msKey; }
         }
 
+        public string Name
+        {
+            get { return "Group" + miIndex.ToString(); }
+        }
+
         public IList<IContact> Contacts
         {
             get { return moContacts; }

@@ -273,7 +273,7 @@ Module mMain
                                     Else
 
                                         '/ check the number of authorized lines
-                                        If plcInstrs.Count >= MAX_LINEs Then
+                                        If uid >= MAX_LINEs Then
                                             ln = False
                                             ok = False
                                             plcErrors.Create(idx, ePLC_ERRORs.eERR_SRC_TOO_MANY_LINES)
@@ -386,10 +386,8 @@ Module mMain
             rdSrc.Close()
             Return ok
         Catch ex As Exception
-            If Not m Is Nothing Then
-                err = plcErrors.Create(m.Line, ePLC_ERRORs.eERR_OTHER)
-                err.Advanced = ex.Message
-            End If
+            err = plcErrors.Create(idx, ePLC_ERRORs.eERR_OTHER)
+            err.Advanced = ex.Message
             rdSrc.Close()
             Return False
         End Try

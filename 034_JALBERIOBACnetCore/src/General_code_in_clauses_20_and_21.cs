@@ -26,6 +26,11 @@ namespace JALBERIO.BACnet.Core
         SegmentedTransmit,
         SegmentedReceive,
         NoSegmentation,
+        // Members the callers use under these names.
+        SEGMENTED_BOTH = SegmentedBoth,
+        SEGMENTATION_BOTH = SegmentedBoth,
+        SEGMENTED_TRANSMIT = SegmentedTransmit,
+        SEGMENTATION_TRANSMIT = SegmentedTransmit,
     }
 
     /// <summary>
@@ -48,6 +53,9 @@ namespace JALBERIO.BACnet.Core
         DownloadRequired,
         DownloadInProgress,
         NonOperational,
-        BackupInProgress
+        BackupInProgress,
+        // Members the callers use under these names.
+        NON_JALBERIO,
+        NON_OPERATIONAL = NonOperational,
     }
 }

@@ -63,6 +63,8 @@ namespace JALBERIO.BACnet.Core
         utcTimeSynchronization=36,
         whoHas=33,
         whoIs=34,
+        // Members the callers use under these names.
+        READ_PROPERTY_MULTIPLE = readPropertyMultiple,
     }
 
     public enum eBACnetFileAccessMethod
@@ -82,5 +84,8 @@ namespace JALBERIO.BACnet.Core
         ZippedApplication = 200,
         PullP2P = 138,
         PushP2P = 139,
+        // Members the callers use under these names.
+        Bacoem10 = Application,
+        Bacoem11 = ZippedApplication,
     }
 }

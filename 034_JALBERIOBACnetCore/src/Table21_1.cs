@@ -17,6 +17,8 @@ namespace JALBERIO.BACnet.Core
         Idle=0,
         Busy,
         Initialization,
-        Working
+        Working,
+        // Members the callers use under these names.
+        EBFX_STATUS_READY = Idle,
     }
 }

@@ -15,6 +15,9 @@ namespace JALBERIO.BACnet.Core
 		/// against 0x80.
 		/// </summary>
 		NotRequired = 0x00,
-        Required	= 0x80
+        Required	= 0x80,
+		// Members the callers use under these names.
+		NO_ACK_REQUIRED = NotRequired,
+		ACK_REQUIRED = Required
 	}
 }

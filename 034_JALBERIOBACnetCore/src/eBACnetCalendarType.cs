@@ -12,6 +12,9 @@ namespace JALBERIO.BACnet.Core
 		/// Numbering starts at 1, so a default 0 value of this enum matches no named member.
 		/// </summary>
 		Holiday = 1,
-		Alternate = 2
+		Alternate = 2,
+		// Members the callers use under these names.
+		EXCEPTION_DAY = Holiday,
+		ALTERNATIVE_DAY = Alternate
 	}
 }

@@ -38,7 +38,7 @@ namespace JALBERIO.FX.AddressBook
                 switch (service.Type)
                 {
                     case eServiceType.Phone:
-                    case eServiceType.eMail:
+                    case eServiceType.Email:
                     case eServiceType.Browser:
                         // Entries start with a null address; the address is filled in later
                         // through the Address setter.
@@ -61,7 +61,7 @@ namespace JALBERIO.FX.AddressBook
             string sTypeKey = "4002";
             switch (ServiceType)
             {
-                case eServiceType.eMail:
+                case eServiceType.Email:
                     sTypeKey = "4021";
                     break;
                 case eServiceType.Phone:

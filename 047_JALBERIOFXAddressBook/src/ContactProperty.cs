@@ -40,7 +40,7 @@ namespace JALBERIO.FX.AddressBook
                 {
                     eProperty = ePropertyType.Tel;
                 }
-                else if (meServiceType == Common.Services.eServiceType.eMail | meServiceType == Common.Services.eServiceType.Fax | meServiceType == Common.Services.eServiceType.Folder)
+                else if (meServiceType == Common.Services.eServiceType.Email | meServiceType == Common.Services.eServiceType.Fax | meServiceType == Common.Services.eServiceType.Folder)
                 {
                     eProperty = ePropertyType.Email;
                 }

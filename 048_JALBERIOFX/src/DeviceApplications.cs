@@ -4,7 +4,6 @@ using JALBERIO.Common.Exceptions;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Application;
 
-using JALBERIO.Common.Devices.Repositories;
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Applications;
 
@@ -45,7 +44,7 @@ public class DeviceApplications : ReadOnlyList<IDeviceApplication>, IDeviceAppli
     /// <param name="devApp">The Device Application to be added to the collection</param>
     public void Add(IDeviceApplication devApp)
     {
-        Application app;
+        IApplication app;
 
         //check if new key is repeated
         string newKey = devApp.Key;
@@ -53,9 +52,8 @@ public class DeviceApplications : ReadOnlyList<IDeviceApplication>, IDeviceAppli
         // other form throws FormatException, and a null or empty key also throws.
         int newLong = Int32.Parse(newKey.Substring(1));
 
-        // The cast requires the parent to be an Application. With no parent, duplicate keys are
-        // not checked and the key is kept as given.
-        app = (Application)devApp.Application;
+        // With no parent, duplicate keys are not checked and the key is kept as given.
+        app = devApp.Application;
         if (app != null)
         {
             // Keeps counting up until the key is unused in the parent application's collection.

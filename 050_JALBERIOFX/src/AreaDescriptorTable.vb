@@ -13,7 +13,7 @@ Public Class AreaDescriptorTable
     Private Const OFFSET_SIZE As Integer = 4
     Private maArea() As Byte
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBApplicationTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBApplicationTable)
         MyBase.New(area, fwCode, description, type)
     End Sub
 

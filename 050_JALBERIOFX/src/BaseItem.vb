@@ -45,11 +45,11 @@ Namespace JALBERIO.FX
             End Get
         End Property
 
-        Property AvailableTypes() As FX.Types.VariableTypeIDs
+        Property AvailableTypes() As ITypeInfoList Implements IApplicationItem.AvailableTypes
             Get
                 Return moAvalivableTypes
             End Get
-            Set(ByVal value As FX.Types.VariableTypeIDs)
+            Set(ByVal value As ITypeInfoList)
                 moAvalivableTypes = value
             End Set
         End Property
@@ -74,9 +74,23 @@ Namespace JALBERIO.FX
             End Set
         End Property
 
-        Public MustOverride ReadOnly Property Direction() As eDirection
+        Public MustOverride ReadOnly Property Direction() As eDirection Implements IApplicationItem.Direction
 
-        Public Property UserName() As String
+        Public MustOverride ReadOnly Property ItemCategory() As eItemCategory Implements IApplicationItem.ItemCategory
+
+        ''' <summary>
+        ''' Stays -1 until the compiler gives the item its index in the export.
+        ''' </summary>
+        Public Property ExportIndex() As Short Implements IApplicationItem.ExportIndex
+            Get
+                Return mshExportIndex
+            End Get
+            Set(ByVal value As Short)
+                mshExportIndex = value
+            End Set
+        End Property
+
+        Public Property UserName() As String Implements IApplicationItem.UserName
             Get
                 Return msUserName
             End Get
@@ -85,7 +99,7 @@ Namespace JALBERIO.FX
             End Set
         End Property
 
-        Public ReadOnly Property Connected() As Boolean
+        Public ReadOnly Property Connected() As Boolean Implements IApplicationItem.IsConnected
             Get
                 ' For struct types, any connected field makes the whole item connected. The check
                 ' recurses through nested fields before it looks at the item's own links.
@@ -169,7 +183,8 @@ Namespace JALBERIO.FX
         Private msUserName As String
         Private mbIsFieldItem As Boolean
 
-        Private moAvalivableTypes As FX.Types.VariableTypeIDs
+        Private moAvalivableTypes As ITypeInfoList
+        Private mshExportIndex As Short = -1
 
         ''' <summary>
         ''' Derived classes set these. Nothing means there is no link in that direction.
@@ -178,7 +193,7 @@ Namespace JALBERIO.FX
         Protected moSource As ISource
 #End Region
 
-        Public Property IsFieldItem() As Boolean
+        Public Property IsFieldItem() As Boolean Implements IApplicationItem.IsFieldItem
             Get
                 Return mbIsFieldItem
             End Get
@@ -187,12 +202,12 @@ Namespace JALBERIO.FX
             End Set
         End Property
 
-        Public Overridable ReadOnly Property CompleteName() As String
+        Public Overridable ReadOnly Property CompleteName() As String Implements IApplicationItem.CompleteName
             Get
                 Return MyBase.CompleteName
             End Get
         End Property
 
-        Public MustOverride ReadOnly Property IsPermanent() As Boolean
+        Public MustOverride ReadOnly Property IsPermanent() As Boolean Implements IApplicationItem.IsPermanent
     End Class
 End Namespace

@@ -45,7 +45,7 @@ Namespace JALBERIO.FX
 
         End Sub
 #End Region
-        Public ReadOnly Property ObjIcon() As System.Drawing.Icon Implements IBaseObject.Icon
+        Public ReadOnly Property ObjIcon() As System.Drawing.Icon
             Get
                 Return moIcon
             End Get
@@ -83,10 +83,13 @@ Namespace JALBERIO.FX
         Public MustOverride Sub ResetAllInnerKeys()
 
 #Region " Properties "
-        ReadOnly Property Description() As String Implements IBaseObject.Description
+        Property Description() As String Implements IBaseObject.Description
             Get
                 Return msDescription
             End Get
+            Set(ByVal Value As String)
+                msDescription = Value
+            End Set
         End Property
 
         Public Property Key() As String Implements IBaseObject.Key

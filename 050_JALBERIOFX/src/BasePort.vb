@@ -5,7 +5,7 @@ Namespace JALBERIO.FX
 	''' </summary>
 	<Serializable()> _
     Public MustInherit Class BasePort
-        Protected meDirection As JALBERIO.Common.Types.eDirection
+        Protected meDirection As JALBERIO.Common.Items.eDirection
 
 
         Public Sub New(ByVal name As String, ByVal numCh As Short)
@@ -16,12 +16,12 @@ Namespace JALBERIO.FX
         ''' <summary>
         ''' The channel count stays zero with this overload.
         ''' </summary>
-        Public Sub New(ByVal name As String, ByVal direction As JALBERIO.Common.Types.eDirection)
+        Public Sub New(ByVal name As String, ByVal direction As JALBERIO.Common.Items.eDirection)
             msName = name
             meDirection = direction
         End Sub
 
-        Public Sub New(ByVal name As String, ByVal direction As JALBERIO.Common.Types.eDirection, ByVal numChannel As Short)
+        Public Sub New(ByVal name As String, ByVal direction As JALBERIO.Common.Items.eDirection, ByVal numChannel As Short)
             msName = name
             meDirection = direction
             mshNumChannel = numChannel
@@ -42,7 +42,7 @@ Namespace JALBERIO.FX
             End Get
         End Property
 
-        Overridable ReadOnly Property Direction() As JALBERIO.Common.Types.eDirection
+        Overridable ReadOnly Property Direction() As JALBERIO.Common.Items.eDirection
             Get
                 Return meDirection
             End Get

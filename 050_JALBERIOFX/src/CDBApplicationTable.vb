@@ -6,15 +6,15 @@ Public Class CDBApplicationTable
     Inherits CDBTable
 
     Private maArea() As Byte
-    Private meType As Common.Types.eCDBApplicationTable
+    Private meType As eCDBApplicationTable
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBApplicationTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBApplicationTable)
         MyBase.New(area, fwCode, description)
         maArea = area
         meType = type
     End Sub
 
-    Public ReadOnly Property [Type]() As Common.Types.eCDBApplicationTable
+    Public ReadOnly Property [Type]() As eCDBApplicationTable
         Get
             Return meType
         End Get

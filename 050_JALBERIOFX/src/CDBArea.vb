@@ -55,19 +55,19 @@ Namespace JALBERIO.FX
         ''' The area type is ignored here. Areas that hold more than one kind of table override
         ''' this.
         ''' </summary>
-        Overridable ReadOnly Property Area(ByVal areaType As eAreaType) As Byte() Implements ICDBArea.Area
+        Overridable ReadOnly Property Area(ByVal areaType As eAreaType) As Byte()
             Get
                 Return maArea
             End Get
         End Property
 
-        ReadOnly Property Tables() As CDBTables Implements ICDBArea.Tables
+        ReadOnly Property Tables() As CDBTables
             Get
                 Return moTables
             End Get
         End Property
 
-        ReadOnly Property CDBAreas() As CDBAreas Implements ICDBArea.CDBAreas
+        ReadOnly Property CDBAreas() As CDBAreas
             Get
                 Return moAreas
             End Get

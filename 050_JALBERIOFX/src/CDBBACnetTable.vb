@@ -6,15 +6,15 @@ Public Class CDBBACnetTable
     Inherits CDBTable
 
     Private maArea() As Byte
-    Private meType As Common.Types.eCDBBACnetTable
+    Private meType As eCDBBACnetTable
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBBACnetTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBBACnetTable)
         MyBase.New(area, fwCode, description)
         maArea = area
         meType = type
     End Sub
 
-    Public ReadOnly Property [Type]() As Common.Types.eCDBBACnetTable
+    Public ReadOnly Property [Type]() As eCDBBACnetTable
         Get
             Return meType
         End Get

@@ -6,15 +6,15 @@ Public Class CDBDisplayTable
     Inherits CDBTable
 
     Private maArea() As Byte
-    Private meType As Common.Types.eCDBDisplayTable
+    Private meType As eCDBDisplayTable
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBDisplayTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBDisplayTable)
         MyBase.New(area, fwCode, description)
         maArea = area
         meType = type
     End Sub
 
-    Public ReadOnly Property [Type]() As Common.Types.eCDBDisplayTable
+    Public ReadOnly Property [Type]() As eCDBDisplayTable
         Get
             Return meType
         End Get

@@ -3,15 +3,15 @@ Public Class CDBEmailEventTable
     Inherits CDBTable
 
     Private maArea() As Byte
-    Private meType As Common.Types.eCDBEmailEventTable
+    Private meType As eCDBEmailEventTable
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBEmailEventTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBEmailEventTable)
         MyBase.New(area, fwCode, description)
         maArea = area
         meType = type
     End Sub
 
-    Public ReadOnly Property [Type]() As Common.Types.eCDBEmailEventTable
+    Public ReadOnly Property [Type]() As eCDBEmailEventTable
         Get
             Return meType
         End Get

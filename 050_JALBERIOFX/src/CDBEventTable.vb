@@ -6,15 +6,15 @@ Public Class CDBEventTable
     Inherits CDBTable
 
     Private maArea() As Byte
-    Private meType As Common.Types.eCDBEventTable
+    Private meType As eCDBEventTable
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBEventTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBEventTable)
         MyBase.New(area, fwCode, description)
         maArea = area
         meType = type
     End Sub
 
-    Public ReadOnly Property [Type]() As Common.Types.eCDBEventTable
+    Public ReadOnly Property [Type]() As eCDBEventTable
         Get
             Return meType
         End Get

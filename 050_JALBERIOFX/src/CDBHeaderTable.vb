@@ -6,7 +6,7 @@ Public Class CDBHeaderTable
     Private Const CHECKSUM_INDEX As Integer = 0
     Private Const APPLICATION_ID_INDEX As Integer = 8 '10
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBApplicationTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBApplicationTable)
         MyBase.New(area, fwCode, description, type)
     End Sub
 

@@ -6,15 +6,15 @@ Public Class CDBResTable
     Inherits CDBTable
 
     Private maArea() As Byte
-    Private meType As Common.Types.eCDBHWResourcesTable
+    Private meType As eCDBHWResourcesTable
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBHWResourcesTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBHWResourcesTable)
         MyBase.New(area, fwCode, description)
         maArea = area
         meType = type
     End Sub
 
-    Public ReadOnly Property [Type]() As Common.Types.eCDBHWResourcesTable
+    Public ReadOnly Property [Type]() As eCDBHWResourcesTable
         Get
             Return meType
         End Get

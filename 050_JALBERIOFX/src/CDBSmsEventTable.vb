@@ -3,15 +3,15 @@ Public Class CDBSmsEventTable
     Inherits CDBTable
 
     Private maArea() As Byte
-    Private meType As Common.Types.eCDBSmsEventTable
+    Private meType As eCDBSmsEventTable
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBSmsEventTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBSmsEventTable)
         MyBase.New(area, fwCode, description)
         maArea = area
         meType = type
     End Sub
 
-    Public ReadOnly Property [Type]() As Common.Types.eCDBSmsEventTable
+    Public ReadOnly Property [Type]() As eCDBSmsEventTable
         Get
             Return meType
         End Get

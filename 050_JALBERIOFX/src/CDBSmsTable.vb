@@ -6,15 +6,15 @@ Public Class CDBSmsTable
     Inherits CDBTable
 
     Private maArea() As Byte
-    Private meType As Common.Types.eCDBSmsTable
+    Private meType As eCDBSmsTable
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBSmsTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBSmsTable)
         MyBase.New(area, fwCode, description)
         maArea = area
         meType = type
     End Sub
 
-    Public ReadOnly Property [Type]() As Common.Types.eCDBSmsTable
+    Public ReadOnly Property [Type]() As eCDBSmsTable
         Get
             Return meType
         End Get

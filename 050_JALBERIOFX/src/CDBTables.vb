@@ -24,7 +24,7 @@ Public Class CDBTables
     ''' Casts every table it passes. A table before the match that is not a CDBApplicationTable
     ''' throws InvalidCastException. Returns the first match, or Nothing.
     ''' </summary>
-    Default Public ReadOnly Property Item(ByVal Type As Common.Types.eCDBApplicationTable) As CDBTable
+    Default Public ReadOnly Property Item(ByVal Type As eCDBApplicationTable) As CDBTable
         Get
             For i As Integer = 0 To Me.InnerList.Count - 1
                 If (DirectCast(Me.InnerList(i), CDBApplicationTable).Type = Type) Then Return DirectCast(Me.InnerList(i), CDBTable)
@@ -33,7 +33,7 @@ Public Class CDBTables
             Return Nothing
         End Get
     End Property
-    Default Public ReadOnly Property Item(ByVal Type As Common.Types.eCDBDisplayTable) As CDBTable
+    Default Public ReadOnly Property Item(ByVal Type As eCDBDisplayTable) As CDBTable
         Get
             For i As Integer = 0 To Me.InnerList.Count - 1
                 ' Same rule, but every table passed must be a CDBDisplayTable.
@@ -43,7 +43,7 @@ Public Class CDBTables
             Return Nothing
         End Get
     End Property
-    Default Public ReadOnly Property Item(ByVal Type As Common.Types.eCDBEventTable) As CDBTable
+    Default Public ReadOnly Property Item(ByVal Type As eCDBEventTable) As CDBTable
         Get
             For i As Integer = 0 To Me.InnerList.Count - 1
                 ' Same rule, but every table passed must be a CDBEventTable.

@@ -6,15 +6,15 @@ Public Class CDBTrendsTable
     Inherits CDBTable
 
     Private maArea() As Byte
-    Private meType As Common.Types.eCDBTrendTable
+    Private meType As eCDBTrendTable
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBTrendTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBTrendTable)
         MyBase.New(area, fwCode, description)
         maArea = area
         meType = type
     End Sub
 
-    Public ReadOnly Property [Type]() As Common.Types.eCDBTrendTable
+    Public ReadOnly Property [Type]() As eCDBTrendTable
         Get
             Return meType
         End Get

@@ -3,15 +3,15 @@ Public Class CDBWebEventTable
     Inherits CDBTable
 
     Private maArea() As Byte
-    Private meType As Common.Types.eCDBWebEventTable
+    Private meType As eCDBWebEventTable
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBWebEventTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBWebEventTable)
         MyBase.New(area, fwCode, description)
         maArea = area
         meType = type
     End Sub
 
-    Public ReadOnly Property [Type]() As Common.Types.eCDBWebEventTable
+    Public ReadOnly Property [Type]() As eCDBWebEventTable
         Get
             Return meType
         End Get

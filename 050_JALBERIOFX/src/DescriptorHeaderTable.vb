@@ -8,7 +8,7 @@ Public Class DescriptorHeaderTable
     Private Const NUM_OF_DESCRIPTORS_INDEX As Integer = 6
     Private maArea() As Byte
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBApplicationTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBApplicationTable)
         MyBase.New(area, fwCode, description, type)
     End Sub
 

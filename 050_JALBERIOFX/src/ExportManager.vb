@@ -13,11 +13,22 @@ Public Class ExportManager
         DistribNVSupply = 24
         DistribCPSupply
         DistribLocalLink
+
+        ' Members the callers use under these names.
+        DevRead = NVISupply
+        CPValue = CPSupply
+        FRAMEWORK_CP = CPSupply
+        FRAMEWORK_CP_NV_DTC = NVISupply
+        FRAMEWORK_OBJECT = OutputSupply
+        PreviousItem = OutputSupply
     End Enum
 
     Public Enum eDisplayRefType
         ServiceParameter
         TrendParameter
+
+        ' Members the callers use under these names.
+        NM_CONTACT
     End Enum
 
     Public Overloads Shared Function BuildDisplayReference(ByVal expIndex As Int16, ByVal dispRefType As eDisplayRefType) As Byte()

@@ -6,7 +6,7 @@ Public Class ExtendedHeaderTable
     Private Const CHECKSUM_INDEX As Integer = 0
     Private Const SIZE_INDEX As Integer = 2
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBApplicationTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBApplicationTable)
         MyBase.New(area, fwCode, description, type)
     End Sub
 

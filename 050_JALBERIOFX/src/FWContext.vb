@@ -11,7 +11,7 @@ Namespace JALBERIO.FX
 
 		Private _btDevIndex As Byte
 		Private _ushIndex As UInt16
-		Private _eDirection As JALBERIO.Common.Types.eDirection
+		Private _eDirection As JALBERIO.Common.Items.eDirection
 
 
 		''' <summary>
@@ -22,7 +22,7 @@ Namespace JALBERIO.FX
 			_btDevIndex = devIndex
 		End Sub
 
-        Sub New(index As UInt16, devIndex As Byte, dir As JALBERIO.Common.Types.eDirection)
+        Sub New(index As UInt16, devIndex As Byte, dir As JALBERIO.Common.Items.eDirection)
             _ushIndex = index
             _btDevIndex = devIndex
             _eDirection = dir
@@ -40,7 +40,7 @@ Namespace JALBERIO.FX
 			End Get
 		End Property
 
-        Public ReadOnly Property Direction() As JALBERIO.Common.Types.eDirection
+        Public ReadOnly Property Direction() As JALBERIO.Common.Items.eDirection
 			Get
 				Return _eDirection
 			End Get
@@ -75,11 +75,11 @@ Namespace JALBERIO.FX
 
 		Private _eVarType As eVarType
 
-        Sub New(index As UInt16, devIndex As Byte, dir As JALBERIO.Common.Types.eDirection)
+        Sub New(index As UInt16, devIndex As Byte, dir As JALBERIO.Common.Items.eDirection)
             MyBase.New(index, devIndex, dir)
 		End Sub
 
-        Sub New(index As UInt16, devIndex As Byte, dir As JALBERIO.Common.Types.eDirection, varType As eVarType)
+        Sub New(index As UInt16, devIndex As Byte, dir As JALBERIO.Common.Items.eDirection, varType As eVarType)
             MyBase.New(index, devIndex, dir)
 			_eVarType = varType
 		End Sub
@@ -96,7 +96,7 @@ Namespace JALBERIO.FX
 
 		Private _ePortType As ePortType
 
-        Sub New(index As UInt16, devIndex As Byte, dir As JALBERIO.Common.Types.eDirection, portType As ePortType)
+        Sub New(index As UInt16, devIndex As Byte, dir As JALBERIO.Common.Items.eDirection, portType As ePortType)
             MyBase.New(index, devIndex, dir)
 			_ePortType = portType
 		End Sub
@@ -115,7 +115,7 @@ Namespace JALBERIO.FX
         Private _numXTXPObjs As Byte
         Private _chAddr As Short
 
-        Sub New(ByVal index As UInt16, ByVal devIndex As Byte, ByVal dir As JALBERIO.Common.Types.eDirection, ByVal portType As ePortType, ByVal numXTXP As Byte, ByVal channelAddr As Integer)
+        Sub New(ByVal index As UInt16, ByVal devIndex As Byte, ByVal dir As JALBERIO.Common.Items.eDirection, ByVal portType As ePortType, ByVal numXTXP As Byte, ByVal channelAddr As Integer)
             MyBase.New(index, devIndex, dir)
             _ePortType = portType
             _numXTXPObjs = numXTXP
@@ -174,7 +174,7 @@ Namespace JALBERIO.FX
             Return 1
         End Function
 
-        Sub New(ByVal index As UInt16, ByVal devIndex As Byte, ByVal dir As JALBERIO.Common.Types.eDirection, ByVal offset As UInt16, ByVal size As UInt16, ByVal dbType As eFWDBType)
+        Sub New(ByVal index As UInt16, ByVal devIndex As Byte, ByVal dir As JALBERIO.Common.Items.eDirection, ByVal offset As UInt16, ByVal size As UInt16, ByVal dbType As eFWDBType)
             MyBase.New(index, devIndex, dir)
             _eDBType = dbType
             _ushOffset = offset

@@ -45,7 +45,7 @@ Namespace JALBERIO.FX
         ''' For an input, the internal side is its targets; for an output, it is its source. Any
         ''' other direction returns Nothing, which as a Boolean is False.
         ''' </summary>
-        Public ReadOnly Property InternalConnected() As Boolean
+        Public ReadOnly Property InternalConnected() As Boolean Implements IConnectionItem.InternalConnected
             Get
                 If Direction = eDirection.Input Then
                     If Not moTargets Is Nothing Then
@@ -65,7 +65,7 @@ Namespace JALBERIO.FX
         ''' Mirror of InternalConnected: for an input, the external side is its source; for an
         ''' output, it is its targets.
         ''' </summary>
-        Public ReadOnly Property ExternalConnected() As Boolean
+        Public ReadOnly Property ExternalConnected() As Boolean Implements IConnectionItem.ExternalConnected
             Get
                 If Direction = eDirection.Input Then
                     Return Not moSource Is Nothing
@@ -114,7 +114,7 @@ Namespace JALBERIO.FX
             End Get
         End Property
 
-        Public Property Key() As String Implements IConnectionItem.Key
+        Public Property Key() As String
             Get
                 Return msKey
             End Get

@@ -10,17 +10,17 @@ Public Class GlobalDescriptorTable
     Private Const OFFSET_SIZE As Integer = 4
     Private maArea() As Byte
 
-    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As Common.Types.eCDBApplicationTable)
+    Public Sub New(ByVal area As Byte(), ByVal fwCode As Int16, ByVal description As String, ByVal type As eCDBApplicationTable)
         MyBase.New(area, fwCode, description, type)
     End Sub
 
     ''' <summary>
     ''' Reads the table's first byte as the referenced area's type.
     ''' </summary>
-    Public ReadOnly Property DescriptorID() As Common.Types.eAreaType
+    Public ReadOnly Property DescriptorID() As eAreaType
         Get
             Dim ver() As Byte = MyBase.Area
-            Return CType(ver(0), Common.Types.eAreaType)
+            Return CType(ver(0), eAreaType)
         End Get
     End Property
     ''' <summary>

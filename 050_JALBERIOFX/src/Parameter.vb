@@ -68,27 +68,27 @@ Public Class Parameter
         End Get
     End Property
 
-    Public ReadOnly Property ParameterType() As PropertyTypes Implements IParameter.ParameterType
+    Public ReadOnly Property ParameterType() As ePropertyType Implements IParameter.ParameterType
         Get
-            Dim propType As PropertyTypes = PropertyTypes.Propriatary
+            Dim propType As ePropertyType = ePropertyType.Propriatary
             ' NumericID 4004 is reported as ConcertStatus before any special-type check. Type must
             ' be an AbstractType or the cast throws.
             If DirectCast(Me.Type, AbstractType).NumericID = 4004 Then
-                propType = PropertyTypes.ConcertStatus
+                propType = ePropertyType.ConcertStatus
             Else
                 Select Case SNVTTypeBuilder.GetSpecialType(CType(Me.Type, IType))
                     Case eSpecialType.Enumeration
-                        propType = PropertyTypes.Enumerations
+                        propType = ePropertyType.Enumerations
                     Case eSpecialType.Numeric
                         ' A numeric type with B_Coef 0 counts as ConcertStatus; any other
                         ' coefficient gives Propriatary.
                         If DirectCast(Me.Type, NumericType).B_Coef = 0 Then
-                            propType = PropertyTypes.ConcertStatus
+                            propType = ePropertyType.ConcertStatus
                         Else
-                            propType = PropertyTypes.Propriatary
+                            propType = ePropertyType.Propriatary
                         End If
                     Case Else
-                        propType = PropertyTypes.Propriatary
+                        propType = ePropertyType.Propriatary
                 End Select
             End If
             Return propType
@@ -110,14 +110,14 @@ Public Class Parameter
         End Get
     End Property
 
-    Public ReadOnly Property Doublevalue() As Double Implements IParameter.Doublevalue
+    Public ReadOnly Property Doublevalue() As Double
         Get
             Dim val As String = Value.ToSingle.ToString
             Return Double.Parse(val)
         End Get
     End Property
 
-    Public ReadOnly Property IntValue() As Integer Implements IParameter.IntValue
+    Public ReadOnly Property IntValue() As Integer
         Get
             ' All numeric getters format the Single and parse the text back, so a fractional value
             ' such as 2.5 becomes "2.5" and Integer.Parse throws FormatException; out-of-range
@@ -127,43 +127,57 @@ Public Class Parameter
         End Get
     End Property
 
-    Public ReadOnly Property LongValue() As Long Implements IParameter.LongValue
+    Public ReadOnly Property LongValue() As Long
         Get
             Dim val As String = Value.ToSingle.ToString
             Return Long.Parse(val)
         End Get
     End Property
 
-    Public ReadOnly Property ShortValue() As Short Implements IParameter.ShortValue
+    Public ReadOnly Property ShortValue() As Short
         Get
             Dim val As String = Value.ToSingle.ToString
             Return Short.Parse(val)
         End Get
     End Property
 
-    Public ReadOnly Property ByteValue() As Byte Implements IParameter.ByteValue
+    Public ReadOnly Property ByteValue() As Byte
         Get
             Dim val As String = Value.ToSingle.ToString
             Return Byte.Parse(val)
         End Get
     End Property
 
-    Public ReadOnly Property SingleValue() As Single Implements IParameter.SingleValue
+    Public ReadOnly Property SingleValue() As Single
         Get
             Dim val As String = Value.ToSingle.ToString
             Return Single.Parse(val)
         End Get
     End Property
 
-    Public ReadOnly Property StringValue() As String Implements IParameter.StringValue
+    Public ReadOnly Property StringValue() As String
         Get
             Return Value.ToString
         End Get
     End Property
 
-    Public Overrides ReadOnly Property Direction As JALBERIO.Common.Types.eDirection
+    ''' <summary>
+    ''' Parses the value's text as T, as the typed getters above do.
+    ''' </summary>
+    Public Function GetValue(Of T)() As T Implements IParameter.GetValue
+        If GetType(T) Is GetType(String) Then Return CType(CObj(StringValue), T)
+        Return CType(Convert.ChangeType(Value.ToSingle.ToString, GetType(T)), T)
+    End Function
+
+    Public Overrides ReadOnly Property Direction As JALBERIO.Common.Items.eDirection
         Get
-            Return JALBERIO.Common.Types.eDirection.SNVTout
+            Return JALBERIO.Common.Items.eDirection.SNVTout
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ItemCategory As eItemCategory
+        Get
+            Return eItemCategory.Parameter
         End Get
     End Property
 
@@ -184,8 +198,8 @@ Public Class Parameter
         For Each fld As Type In stType.Fields
             Dim fldItem As Item = New Parameter(DirectCast(fld, AbstractType).FieldName, fld, Me.mbDisplayChangeable)
             fldItem.HasFixedType = True
-            fldItem.setParent(CType(Me, IStructItem))
-            fldItem.setIndex(i)
+            fldItem.Parent = CType(Me, IStructItem)
+            fldItem.Index = i
             i += 1
             CType(Fields, FieldItems).Add(CType(fldItem, IFieldItem))
         Next
@@ -195,10 +209,13 @@ Public Class Parameter
 
     Private m_GlobalKey As String = ""
 
-    Public ReadOnly Property GlobalKey As String Implements IParameter.GlobalKey
+    Public Property GlobalKey As String Implements IParameter.GlobalKey
         Get
             Return m_GlobalKey
         End Get
+        Set(ByVal value As String)
+            m_GlobalKey = value
+        End Set
     End Property
 
     ''' <summary>

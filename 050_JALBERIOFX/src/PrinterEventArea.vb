@@ -39,7 +39,7 @@ Public Class PrinterEventArea
         End Get
     End Property
 
-    Public Overloads Overrides ReadOnly Property [Area](ByVal areaType As Common.Types.eAreaType) As Byte()
+    Public Overloads Overrides ReadOnly Property [Area](ByVal areaType As eAreaType) As Byte()
         Get
             Return Me.Area
         End Get

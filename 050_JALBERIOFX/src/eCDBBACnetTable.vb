@@ -5,6 +5,10 @@ Namespace JALBERIO.FX
   Public Enum eCDBBACnetTable
     BACnetFixedTable
     BACnetVariableTable
+
+    ' Members the callers use under these names.
+    BACnet = 2
+    BACnetMstp = 3
   End Enum
 
 End Namespace

@@ -5,6 +5,10 @@ Namespace JALBERIO.FX
   Public Enum eCDBEmailEventTable
     EmailEventHeader
     EmailEventDescriptors
+
+    ' Members the callers use under these names.
+    DestinationTable = EmailEventHeader
+    MessageTable = EmailEventDescriptors
   End Enum
 
 End Namespace

@@ -5,6 +5,10 @@ Namespace JALBERIO.FX
   Public Enum eCDBFaxEventTable
     FaxEventHeader
     FaxEventDescriptors
+
+    ' Members the callers use under these names.
+    DestinationTable = FaxEventHeader
+    MessageTable = FaxEventDescriptors
   End Enum
 
 End Namespace

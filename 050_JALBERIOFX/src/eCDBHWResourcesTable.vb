@@ -7,6 +7,11 @@ Namespace JALBERIO.FX
     ResourcesDescriptors
     FieldDescription
     ResourcesCFG
+
+    ' Members the callers use under these names.
+    ResourcesCfgHeader = ResourcesHeader
+    ResourcesList = ResourcesDescriptors
+    ResourcesConfig = ResourcesCFG
   End Enum
 
 End Namespace

@@ -10,5 +10,12 @@ Namespace JALBERIO.FX
     SmsOutcomingEvent
     SmsStringSection
     SmsVariableInfo
+
+    ' Members the callers use under these names.
+    TableTypeNumber = SmsHeader
+    SectionsOffset = SmsDescriptors
+    InOurRes = SmsInOutResourceSection
+    TelephonySection = SmsOutcomingEvent
+    SmsDynamicInfo = SmsVariableInfo
   End Enum
 End Namespace

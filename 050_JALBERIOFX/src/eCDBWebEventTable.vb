@@ -5,5 +5,9 @@ Namespace JALBERIO.FX
   Public Enum eCDBWebEventTable
     WebEventHeader
     WebEventDescriptors
+
+    ' Members the callers use under these names.
+    DestinationTable = WebEventHeader
+    MessageTable = WebEventDescriptors
   End Enum
 End Namespace

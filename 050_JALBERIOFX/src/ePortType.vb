@@ -5,5 +5,14 @@ Namespace JALBERIO.FX
   Public Enum ePortType
     Analog
     Digital
+
+    ' Members the callers use under these names.
+    AnalogPort = Analog
+    DigitalPort = Digital
+    DIPort = Digital
+    DI = Digital
+    Binary = Digital
+    Input = 2
+    kFBlock = 3
   End Enum
 End Namespace

@@ -6,5 +6,12 @@ Namespace JALBERIO.FX
     Input
     Output
     InpOut
+
+    ' Members the callers use under these names.
+    InputOutput = InpOut
+    DIRECTION_TO_SIM = Input
+    DIRECTION_FROM_SIM = Output
+    OnLine = 3
+    NOT_DEFINED = 4
   End Enum
 End Namespace

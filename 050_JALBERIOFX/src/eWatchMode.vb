@@ -5,5 +5,15 @@ Namespace JALBERIO.FX
   Public Enum eWatchMode
     Monitoring
     InstantWatching
+
+    ' Members the callers use under these names.
+    Normal = Monitoring
+    Query = InstantWatching
+    weWatchModeRunning = InstantWatching
+    Add = 2
+    HighPriorityItemFired = 3
+    NormalUpdated = 4
+    eWatchRead = 5
+    eWatchWrite = 6
   End Enum
 End Namespace

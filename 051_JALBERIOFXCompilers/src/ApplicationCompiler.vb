@@ -121,7 +121,7 @@ Namespace JALBERIO.FX.Compilers
             ContAppArea.AddTable(cpTable.Area, cpTable.Description, eCDBApplicationTable.CPsTable)
 
             'CpValues Table
-            cpValuesTable = CompileCPValues(devApp.Profile)
+            cpValuesTable = CompileCPValues(CType(devApp.Profile, DeviceProfile))
             If (Not cpValuesTable Is Nothing) Then
                 ContAppArea.AddTable(cpValuesTable.Area, cpValuesTable.Description, eCDBApplicationTable.CPValuesTable)
             End If
@@ -274,7 +274,7 @@ Namespace JALBERIO.FX.Compilers
             If (Not profile Is Nothing AndAlso Not profile.NVs Is Nothing) Then
                 shExportIndex = 0
                 For Each ndeNV In profile.NVs
-                    If Not ndeNV.Type Is Nothing And ndeNV.Connected Then
+                    If Not ndeNV.Type Is Nothing And ndeNV.IsConnected Then
                         If ndeNV.Direction = eDirection.Input Then
                             ' Input and output NVs keep separate running offsets, each starting at
                             ' 0. Example: inputs of length 2 and 4 get offsets 0 and 2, and an
@@ -335,7 +335,7 @@ Namespace JALBERIO.FX.Compilers
             If (Not profile Is Nothing AndAlso Not profile.CPs Is Nothing) Then
                 shExportIndex = 0
                 For Each ndeCP In profile.CPs
-                    If ndeCP.Connected Then
+                    If ndeCP.IsConnected Then
                         ' shCurrDim is this CP's offset into the CP values table. CompileCPValues
                         ' lays values out in the same ExportIndex order with the same lengths, so
                         ' the two must stay in step. Example: CPs of length 2, 4 and 1 get offsets
@@ -446,7 +446,7 @@ Namespace JALBERIO.FX.Compilers
 
             If (Not profile Is Nothing AndAlso Not profile.CPs Is Nothing) Then
                 For Each cp In profile.CPs
-                    If cp.Exported Then
+                    If cp.IsExported Then
                         If Not TypeOf cp.Type Is StructType Then
                             byCpItem = Converter.ValueToRaw(cp, True)
                             sTmp = ExportManager.ByteToHex(byCpItem)
@@ -490,7 +490,7 @@ Namespace JALBERIO.FX.Compilers
             Dim sAddressBook As AddressBook
             Dim dev As Device
             Dim dbServices As IntermediateDBServicesCompiler
-            Dim devServices As Services
+            Dim devServices As Services.Services
             Dim smsDbArea As SmsArea = Nothing
             Dim evManager As EventManager
             Dim trdEvent As JALBERIO.FX.Events.TrendEvent
@@ -1158,10 +1158,10 @@ Namespace JALBERIO.FX.Compilers
                 For Each ndeNV In profile.NVs
                     ' Only input NVs feed objects; output NVs get their source link in _CompileNV.
                     If ndeNV.Direction = eDirection.Input Then
-                        If ndeNV.Connected And Not ndeNV.Type Is Nothing Then
+                        If ndeNV.IsConnected And Not ndeNV.Type Is Nothing Then
                             ' The reference carries the NV's ExportIndex with sub-index -1; struct
                             ' fields use their Offset instead.
-                            _supplyInputs(ndeNV, ExportManager.eRefType.DevRead, ndeNV.ExportIndex, -1, ndeNV.Type.Factor)
+                            _supplyInputs(ndeNV, ExportManager.eRefType.DevRead, ndeNV.ExportIndex, -1, ndeNV.Type.TypeInfo.Factor)
                         End If
 
                         'supply each field of a struct
@@ -1174,8 +1174,8 @@ Namespace JALBERIO.FX.Compilers
             If Not profile Is Nothing AndAlso Not profile.CPs Is Nothing Then
                 ' Struct fields are supplied below whether or not the CP itself is connected.
                 For Each ndeCP In profile.CPs
-                    If ndeCP.Connected Then
-                        _supplyInputs(ndeCP, ExportManager.eRefType.CPValue, ndeCP.ExportIndex, -1, ndeCP.Type.Factor)
+                    If ndeCP.IsConnected Then
+                        _supplyInputs(ndeCP, ExportManager.eRefType.CPValue, ndeCP.ExportIndex, -1, ndeCP.Type.TypeInfo.Factor)
                     End If
 
                     'supply each field of a struct
@@ -1203,9 +1203,9 @@ Namespace JALBERIO.FX.Compilers
                     If Not obj.Outputs Is Nothing Then
                         For Each outp In obj.Outputs
                             If outp.Connected Then
-                                objOut = Connector.GetOutputSource(outp)
+                                objOut = JALBERIO.FX.Objects.Connector.GetOutputSource(outp)
                                 _supplyInputs(outp, ExportManager.eRefType.PreviousItem, _
-                                    objOut.ContainerObject.ExecOrder, objOut.Index, objOut.Type.Factor)
+                                    objOut.ContainerObject.ExecOrder, objOut.Index, objOut.Type.TypeInfo.Factor)
                             End If
                         Next
                     End If
@@ -1256,7 +1256,7 @@ Namespace JALBERIO.FX.Compilers
                     If item.Connected And Not item.Type Is Nothing Then
                         ' Each field uses the parent item's ExportIndex and its own Offset as the
                         ' sub-index.
-                        _supplyInputs(CType(item, ISource), refType, devItem.ExportIndex, CType(item, StructItem).Offset, item.Type.Factor)
+                        _supplyInputs(CType(item, ISource), refType, devItem.ExportIndex, CType(item, StructItem).Offset, item.Type.TypeInfo.Factor)
                     End If
                 Next
             End If
@@ -1366,9 +1366,9 @@ Namespace JALBERIO.FX.Compilers
                 bytLnks(0) = 0
                 bytLnks(1) = 0
                 bytAttr = eAttribs.GRLD
-                bytFactor = devNV.Type.Factor
+                bytFactor = devNV.Type.TypeInfo.Factor
             Else
-                srcLnk = Connector.GetOutputSource(devNV)
+                srcLnk = JALBERIO.FX.Objects.Connector.GetOutputSource(devNV)
                 srcBlck = CType(srcLnk.ContainerObject, AppObject)
                 ' Output NVs reference the object and output that drive them, so ExecOrder must
                 ' already be set.
@@ -1407,7 +1407,7 @@ Namespace JALBERIO.FX.Compilers
             Dim bytOffset() As Byte = New Byte(1) {}
 
             ' Compile LinkInfo()
-            bytItem(1) = devCP.Type.Factor
+            bytItem(1) = devCP.Type.TypeInfo.Factor
             bytOffset = ExportManager.SwapBytes(BitConverter.GetBytes(offset))
             bytOffset.CopyTo(bytItem, 2)
             bytItem(0) = CType(devCP.Type.Length, Byte)

@@ -8,11 +8,9 @@ using JALBERIO.FX.Compilers;
 using JALBERIO.FX.Compilers.Objetcs;
 using JALBERIO.FX.Common.Database;
 using JALBERIO.FX.Compilers.Translators;
-using JALBERIO.FX.Compilers.Objetcs.BACnet;
 using JALBERIO.FX.Compilers.BACnet; //bacnet
 using JALBERIO.FX.Compilers.Loggers; //bacnet
 
-using OCTypes		= JALBERIO.FX.Compilers.Objetcs.ObjectCompiler.eOutputBlockType;
 using IDBTable		= JALBERIO.Common.Application.Compiler.IDBTable;
 
 using JALBERIO.Common;

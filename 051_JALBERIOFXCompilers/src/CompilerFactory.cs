@@ -15,17 +15,13 @@ using JALBERIO.Common.Application.Compiler;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Items;
+using JALBERIO.Common.Utilities;
 
-using IDBField			= JALBERIO.Common.Application.Compiler.IDBField;
-using IDBRecord			= JALBERIO.Common.Application.Compiler.IDBRecord;
 using IDBTable			= JALBERIO.Common.Application.Compiler.IDBTable;
 using IDBArea			= JALBERIO.Common.Application.Compiler.IDBArea;
-using IDatabase			= JALBERIO.Common.Application.Compiler.IDatabase;
 
 using IAppObject		= JALBERIO.Common.Objects.IAppObject;
-using IFunctionProfile	= JALBERIO.Common.Objects.IFunctionProfile;
 using INetworkItem		= JALBERIO.Common.Items.INetworkItem;
-using IUserItem			= JALBERIO.Common.Items.IUserItem;
 using IApplicationItem	= JALBERIO.Common.Items.IApplicationItem;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Network.LON;

@@ -48,7 +48,7 @@ Namespace JALBERIO.FX.Compilers
         ''' <param name="events">Device's Events Collection.</param>
         ''' <param name="trendEvent">Device's Trend Event which buffers every trend .</param>
         ''' --------------------------------------------------------------------------------
-        Public Sub New(ByVal services As FX.Devices.Services, ByVal events As EventsCollection, ByVal trendEvent As TrendEvent)
+        Public Sub New(ByVal services As FX.Devices.Services.Services, ByVal events As EventsCollection, ByVal trendEvent As TrendEvent)
             MyBase.New(services, events, trendEvent)
         End Sub
 

@@ -22,7 +22,7 @@ Namespace JALBERIO.FX.Compilers
         Private miStringAreaOffset As Integer
 
         ' Constructor
-        Public Sub New(ByVal compilingInfo As JALBERIO.Common.Items.CompileDictionary, ByVal typeBuilder As JALBERIO.FX.Types.TypeBuilderEx, ByVal trends As TrendsCollection, ByVal trendEvent As TrendEvent, ByVal iStringAreaOffset As Integer, ByVal services As FX.Devices.Services)
+        Public Sub New(ByVal compilingInfo As JALBERIO.Common.Items.CompileDictionary, ByVal typeBuilder As JALBERIO.FX.Types.TypeBuilderEx, ByVal trends As TrendsCollection, ByVal trendEvent As TrendEvent, ByVal iStringAreaOffset As Integer, ByVal services As FX.Devices.Services.Services)
             MyBase.New(compilingInfo, typeBuilder, trends, trendEvent, services)
             miStringAreaOffset = iStringAreaOffset
         End Sub
@@ -118,7 +118,7 @@ Namespace JALBERIO.FX.Compilers
             If Not moPeriodicOffload Is Nothing Then
                 ' When a periodic offload is configured, its trimmed string plus one byte is added
                 ' to the string length passed on.
-                liStringLength += CType(moPeriodicOffload.Parameters(PARAM_TREND_STRING), BaseItem).Value.ToString().TrimEnd().Length + 1
+                liStringLength += CType(moPeriodicOffload.EventParameters(PARAM_TREND_STRING), BaseItem).Value.ToString().TrimEnd().Length + 1
             End If
 
             ' The buffer must hold at least 2 + 8 bytes per trend, since references are copied
@@ -159,13 +159,13 @@ Namespace JALBERIO.FX.Compilers
             For Each trendItem In moTrends
                 ' Build the start condition, if applicable 
                 If Not trendItem.StartCondition Is Nothing Then
-                    ExportManager.HexToByte(moCompilingInfo.GetReference(trendItem.StartCondition.Key)).CopyTo(lsTrendCondTable, liStartStopCondOffset)
+                    ExportManager.HexToByte(moCompilingInfo.GetReference(trendItem.StartCondition.LinkedItemKey)).CopyTo(lsTrendCondTable, liStartStopCondOffset)
                     liStartStopCondOffset += 8
                 End If
 
                 ' Build the stop condition, if applicable
                 If Not trendItem.StopCondition Is Nothing Then
-                    ExportManager.HexToByte(moCompilingInfo.GetReference(trendItem.StopCondition.Key)).CopyTo(lsTrendCondTable, liStartStopCondOffset)
+                    ExportManager.HexToByte(moCompilingInfo.GetReference(trendItem.StopCondition.LinkedItemKey)).CopyTo(lsTrendCondTable, liStartStopCondOffset)
                     liStartStopCondOffset += 8
                 End If
             Next

@@ -19,7 +19,7 @@ Namespace JALBERIO.FX.Compilers
         Private Const DIST_EVENT_AREA As Short = &H1E
         Private Const DIST_EVENT_AREA_DESC As String = "Event Area"
 
-        Private _services As JALBERIO.FX.Devices.Services
+        Private _services As JALBERIO.FX.Devices.Services.Services
 
         ''' -----------------------------------------------------------------------------
         ''' <exclude />
@@ -27,7 +27,7 @@ Namespace JALBERIO.FX.Compilers
         ''' Constructor 
         ''' </summary>
         ''' -----------------------------------------------------------------------------
-        Public Sub New(ByVal ItemDictionary As CompileDictionary, ByVal services As JALBERIO.FX.Devices.Services)
+        Public Sub New(ByVal ItemDictionary As CompileDictionary, ByVal services As JALBERIO.FX.Devices.Services.Services)
             MyBase.New(ItemDictionary)
             Me._services = services
         End Sub

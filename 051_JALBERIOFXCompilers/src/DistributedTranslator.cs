@@ -289,15 +289,15 @@ namespace JALBERIO.FX.Compilers
             if (alarmsArea.GetSize() > 0)
             {
                 dictAlarms.Add("EVENT_AREA", pTranslateSingleDescriptor(EVENT_AREA_TYPE_ID, controlCode, ref offset, alarmsArea.GetTable(eDBTable.Events).Size));
-                if (m_application.Services[eServiceType.SMS] != null)
+                if (m_application.Services[eServiceType.Sms] != null)
                 {
                     dictAlarms.Add("SMS", pTranslateSingleDescriptor(SMS_EVENT_AREA_TYPE_ID, controlCode, ref offset, alarmsArea.GetTable(eDBTable.SmsNotifications).Size));
                 }
-                if (m_application.Services[eServiceType.FAX] != null)
+                if (m_application.Services[eServiceType.Fax] != null)
                 {
                     dictAlarms.Add("FAX", pTranslateSingleDescriptor(FAX_EVENT_AREA_TYPE_ID, controlCode, ref offset, alarmsArea.GetTable(eDBTable.FaxNotifications).Size));
                 }
-                if (m_application.Services[eServiceType.EMAIL] != null)
+                if (m_application.Services[eServiceType.Email] != null)
                 {
                     dictAlarms.Add("MAIL", pTranslateSingleDescriptor(EMAIL_EVENT_AREA_TYPE_ID, controlCode, ref offset, alarmsArea.GetTable(eDBTable.MailNotifications).Size));
                 }
@@ -449,9 +449,9 @@ namespace JALBERIO.FX.Compilers
 
             //Notifications
             DBArea notificationDBArea = m_ServicesTranslator.TranslateEventsNotifications(m_application);
-            pAddTreatment(area, notificationDBArea, m_application.Services[eServiceType.SMS], eDBTable.SmsNotifications);
-            pAddTreatment(area, notificationDBArea, m_application.Services[eServiceType.FAX], eDBTable.FaxNotifications);
-            pAddTreatment(area, notificationDBArea, m_application.Services[eServiceType.EMAIL], eDBTable.MailNotifications);
+            pAddTreatment(area, notificationDBArea, m_application.Services[eServiceType.Sms], eDBTable.SmsNotifications);
+            pAddTreatment(area, notificationDBArea, m_application.Services[eServiceType.Fax], eDBTable.FaxNotifications);
+            pAddTreatment(area, notificationDBArea, m_application.Services[eServiceType.Email], eDBTable.MailNotifications);
             pAddTreatment(area, notificationDBArea, m_application.Services[eServiceType.Printer], eDBTable.PrinterNotifications);
 
             // String Area
@@ -567,15 +567,15 @@ namespace JALBERIO.FX.Compilers
             if (m_application.DeviceApplications[0].Events.Count > 0)
             {
                 m_numAreas++; // ALARMS/EVEN AREA
-                if (m_application.Services[eServiceType.SMS] != null)
+                if (m_application.Services[eServiceType.Sms] != null)
                 {
                     m_numAreas++;
                 }
-                if (m_application.Services[eServiceType.FAX] != null)
+                if (m_application.Services[eServiceType.Fax] != null)
                 {
                     m_numAreas++;
                 }
-                if (m_application.Services[eServiceType.EMAIL] != null)
+                if (m_application.Services[eServiceType.Email] != null)
                 {
                     m_numAreas++;
                 }
@@ -584,7 +584,7 @@ namespace JALBERIO.FX.Compilers
                     m_numAreas++;
                 }
                 // WEB is counted here, but no WEB descriptor is written.
-                if (m_application.Services[eServiceType.WEB] != null)
+                if (m_application.Services[eServiceType.Web] != null)
                 {
                     m_numAreas++;
                 }

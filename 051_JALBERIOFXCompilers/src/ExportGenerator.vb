@@ -228,7 +228,7 @@ Public Class ExportGenerator
                 ' Device outputs go into sbNVsIn and everything else into sbNVsOut. Each group
                 ' keeps its own byte offset starting at 0, and the group in sbNVsIn is written
                 ' first.
-                If Not oNV.Type Is Nothing And oNV.Connected Then
+                If Not oNV.Type Is Nothing And oNV.IsConnected Then
                     If oNV.Direction = eDirection.Output Then
                         sNV = Me.pExportNV(oNV, snOffsetIn)
                         sbNVsIn.Append(sNV)
@@ -280,7 +280,7 @@ Public Class ExportGenerator
         If Not profile Is Nothing AndAlso Not profile.CPs Is Nothing Then
             snCPNTotal = 0
             For Each oCP In profile.CPs
-                If oCP.Connected Then
+                If oCP.IsConnected Then
                     sCP = Me.pExportCP(oCP, snOffset)
                     sbCPs.Append(sCP)
                     ' The offset is taken before adding this CP's length, so the first CP sits at
@@ -312,7 +312,7 @@ Public Class ExportGenerator
 
             For Each oCP In profile.CPs
                 ' This selects on Exported, not on the Connected flag that ExportCPs uses.
-                If oCP.Exported Then
+                If oCP.IsExported Then
                     If Not TypeOf oCP.Type Is StructType Then
                         aRaw = JALBERIO.Common.Items.Converter.ValueToRaw(oCP, True)
                         sCPVal = ExportManager.ByteToHex(aRaw)
@@ -344,14 +344,14 @@ Public Class ExportGenerator
         If Not profile Is Nothing AndAlso Not profile.NVs Is Nothing Then
             For Each oDevNV In profile.NVs
                 If oDevNV.Direction = eDirection.Output Then
-                    If oDevNV.Connected And Not oDevNV.Type Is Nothing Then
+                    If oDevNV.IsConnected And Not oDevNV.Type Is Nothing Then
                         ' A sub-index of -1 references the whole item; struct fields pass their
                         ' own offset through pSupplyWithFields instead.
                         pSupplyInputs(oDevNV, _
                                       ExportManager.eRefType.FRAMEWORK_CP_NV_DTC, _
                                       oDevNV.ExportIndex, _
                                       -1, _
-                                      oDevNV.Type.Factor)
+                                      oDevNV.Type.TypeInfo.Factor)
                     End If
                     ' Struct fields are wired even when the parent NV itself is not connected.
                     pSupplyWithFields(oDevNV, ExportManager.eRefType.FRAMEWORK_CP_NV_DTC)
@@ -361,12 +361,12 @@ Public Class ExportGenerator
 
         If Not profile Is Nothing AndAlso Not profile.CPs Is Nothing Then
             For Each oDevCP In profile.CPs
-                If oDevCP.Connected Then
+                If oDevCP.IsConnected Then
                     pSupplyInputs(oDevCP, _
                                   ExportManager.eRefType.FRAMEWORK_CP, _
                                   oDevCP.ExportIndex, _
                                   -1, _
-                                  oDevCP.Type.Factor)
+                                  oDevCP.Type.TypeInfo.Factor)
                 End If
                 pSupplyWithFields(oDevCP, ExportManager.eRefType.FRAMEWORK_CP)
             Next
@@ -388,12 +388,12 @@ Public Class ExportGenerator
                         If outItem.Connected Then
                             ' The reference names the resolved source output, meaning its object's
                             ' ExecOrder and output index, not outItem itself.
-                            outSource = Connector.GetOutputSource(outItem)
+                            outSource = JALBERIO.FX.Objects.Connector.GetOutputSource(outItem)
                             pSupplyInputs(outItem, _
                                           ExportManager.eRefType.FRAMEWORK_OBJECT, _
                                           outSource.ContainerObject.ExecOrder, _
                                           outSource.Index, _
-                                          outSource.Type.Factor)
+                                          outSource.Type.TypeInfo.Factor)
                         End If
                     Next
                 End If
@@ -498,9 +498,9 @@ Public Class ExportGenerator
             abObjID(0) = 0
             abObjID(1) = 0
             bStorage = 0
-            bDataType = devNV.Type.Factor
+            bDataType = devNV.Type.TypeInfo.Factor
         Else
-            Dim outputSrc As Output = Connector.GetOutputSource(devNV)
+            Dim outputSrc As Output = JALBERIO.FX.Objects.Connector.GetOutputSource(devNV)
             Dim oParentObj As AppObject = CType(outputSrc.ContainerObject, AppObject)
             abObjID = ExportManager.BuildItemReference(ExportManager.eRefType.FRAMEWORK_OBJECT, _
                                            oParentObj.ExecOrder, _
@@ -531,7 +531,7 @@ Public Class ExportGenerator
         Dim abOffset(1) As Byte
 
         abCP(0) = CByte(devCP.Type.Length)
-        abCP(1) = devCP.Type.Factor
+        abCP(1) = devCP.Type.TypeInfo.Factor
         abOffset = ExportManager.SwapBytes(System.BitConverter.GetBytes(offset))
         abOffset.CopyTo(abCP, 2)
         Return ExportManager.ByteToHex(abCP)
@@ -599,7 +599,7 @@ Public Class ExportGenerator
                                   refType, _
                                   devItem.ExportIndex, _
                                   CType(oField, StructItem).Offset, _
-                                  oField.Type.Factor)
+                                  oField.Type.TypeInfo.Factor)
                 End If
             Next
         End If

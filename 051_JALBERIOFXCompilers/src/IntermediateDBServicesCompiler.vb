@@ -50,7 +50,7 @@ Namespace JALBERIO.FX.Compilers
         ' *   IntermediateDB Services Compiler constructor
         ' *
         ' ******************************************************************************************************
-        Public Sub New(ByVal services As Services, ByVal events As EventsCollection, ByVal trendEvent As TrendEvent)
+        Public Sub New(ByVal services As Services.Services, ByVal events As EventsCollection, ByVal trendEvent As TrendEvent)
             MyBase.New(services, events, trendEvent)
         End Sub
 
@@ -172,8 +172,8 @@ Namespace JALBERIO.FX.Compilers
             Dim bTemp As Byte
             ' Integer division by 5, so 32 becomes 6. CByte throws above 255, and only 0-31 keep
             ' all their bits after the 3-bit shift below.
-            Dim bRetryInterval As Byte = CByte(oSmsService.RetryInterval.LongValue \ 5)
-            Dim bNumOfRetries As Byte = oSmsService.NumberOfRetries.ByteValue
+            Dim bRetryInterval As Byte = CByte(oSmsService.RetryInterval.GetValue(Of Long)() \ 5)
+            Dim bNumOfRetries As Byte = oSmsService.NumberOfRetries.GetValue(Of Byte)()
 
             ' Interval 30 gives 6, and with 3 retries (6 << 3) Or 3 = 51. Retries must stay within
             ' 0-7 or they run into the interval bits.
@@ -289,7 +289,7 @@ Namespace JALBERIO.FX.Compilers
                             iNumOfEventSlots += 1
 
                             'Filling up Descriptor array
-                            baOutEventDescriptior(0) = Convert.ToByte(moTrendEvent.ID)
+                            baOutEventDescriptior(0) = Convert.ToByte(moTrendEvent.EventKey)
                             baOutEventDescriptior(1) = CByte(oSmsTrendEventState.Value)
                             baOutEventDescriptior(2) = GetDestinationIndex(oSmsTreat, addBook)
 

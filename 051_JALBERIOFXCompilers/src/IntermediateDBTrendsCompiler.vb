@@ -45,7 +45,7 @@ Namespace JALBERIO.FX.Compilers
         ' *************************************************************************************
         Public Sub New(ByVal compilingInfo As CompileDictionary, ByVal typeBuilder As TypeBuilderEx, _
                         ByVal trends As TrendsCollection, ByVal trendEvent As TrendEvent, _
-                        ByVal services As Services)
+                        ByVal services As Services.Services)
 
             MyBase.New(compilingInfo, typeBuilder, trends, trendEvent, services)
 
@@ -196,7 +196,7 @@ Namespace JALBERIO.FX.Compilers
             If Not moPeriodicOffload Is Nothing Then
                 ' Trend string length after trimming trailing spaces, plus one terminator: "ROOM1
                 ' " gives 6. It stays 0 without a periodic offload.
-                iTrendStringLen = CType(moPeriodicOffload.Parameters.Item(PARAM_TREND_STRING), BaseItem).Value.ToString().TrimEnd.Length + 1
+                iTrendStringLen = CType(moPeriodicOffload.EventParameters.Item(PARAM_TREND_STRING), BaseItem).Value.ToString().TrimEnd.Length + 1
             End If
 
             baVarInforHeader = CompileTrendsDescriptor(iTrendStringLen)
@@ -234,11 +234,11 @@ Namespace JALBERIO.FX.Compilers
 
             For Each oTrend As Trend In moTrends
                 If Not oTrend.StartCondition Is Nothing Then
-                    ExportManager.HexToByte(moCompilingInfo.GetReference(oTrend.StartCondition.Key)).CopyTo(baSSCondHeader, iIndex)
+                    ExportManager.HexToByte(moCompilingInfo.GetReference(oTrend.StartCondition.LinkedItemKey)).CopyTo(baSSCondHeader, iIndex)
                     iIndex += 8
                 End If
                 If Not oTrend.StopCondition Is Nothing Then
-                    ExportManager.HexToByte(moCompilingInfo.GetReference(oTrend.StopCondition.Key)).CopyTo(baSSCondHeader, iIndex)
+                    ExportManager.HexToByte(moCompilingInfo.GetReference(oTrend.StopCondition.LinkedItemKey)).CopyTo(baSSCondHeader, iIndex)
                     iIndex += 8
                 End If
             Next

@@ -56,7 +56,7 @@ Namespace JALBERIO.FX.Compilers
         ''' state (value, service bitmask). Blocks are concatenated in collection order, and other
         ''' event types are skipped. For example, 3 states give 7 bytes.
         ''' </summary>
-        Protected Shared Function CreateEventDecriptionTables(ByVal eCollection As EventsCollection, ByVal services As JALBERIO.FX.Devices.Services) As CDBEventTable
+        Protected Shared Function CreateEventDecriptionTables(ByVal eCollection As EventsCollection, ByVal services As JALBERIO.FX.Devices.Services.Services) As CDBEventTable
             Dim tempCDBEventTable As Byte() = Nothing
             Dim tempByte As Byte()
             Dim stateDescriptor As Byte() = New Byte(DIM_STATE_OPTION - 1) {}

@@ -37,7 +37,7 @@ Namespace JALBERIO.FX.Compilers
                 sObjCode = CType(appObj, JALBERIO.FX.Objects.PLC_FSM).CompileCode(eCompileType.CompileForFourT)
             Else
                 plcObj = CType(appObj, JALBERIO.FX.Objects.PLCObject)
-                sObjCode = plcObj.CompileCode()
+                sObjCode = plcObj.CompileCode(eCompileType.Simple)
             End If
 
             'check the connected inputs

@@ -159,22 +159,22 @@ namespace JALBERIO.FX.Compilers
             {
                 switch(oService.Type)
                 {
-                    case eServiceType.MAIL:
+                    case eServiceType.Mail:
                         pAddMailAreaReferences(oService as IMailService, application.AddressBook, ref index);
                         break;
-                    case eServiceType.FAX:
+                    case eServiceType.Fax:
                         pAddFaxAreaReferences(oService as IFaxService, application.AddressBook, ref index);
                         break;
-                    case eServiceType.PRINTER:
+                    case eServiceType.Printer:
                         pAddPrinterAreaReferences(oService as IPrinterService, ref index);
                         break;
-                    case eServiceType.SMS:
+                    case eServiceType.Sms:
                         pAddSmsAreaReferences(oService as ISMSService, application.AddressBook, ref index);
                         break;
-                    case eServiceType.WEB:
+                    case eServiceType.Web:
                         // The web service also reads the mail service's ISP parameters, so the
                         // MAIL service must exist when WEB is present.
-                        pAddWebAreaReferences(oService as IWebService, application.Services[eServiceType.MAIL] as IMailService,ref index);
+                        pAddWebAreaReferences(oService as IWebService, application.Services[eServiceType.Mail] as IMailService,ref index);
                         break;
                 }
             }
@@ -183,7 +183,7 @@ namespace JALBERIO.FX.Compilers
             {
                 switch(oResource.Type)
                 {
-                    case eResourceType.MODEM:
+                    case eResourceType.Modem:
                         pAddModemAreaReferences(oResource as IModemResource, ref index);
                         break;
                 }
@@ -306,7 +306,7 @@ namespace JALBERIO.FX.Compilers
                 {
                     foreach (IContact contact in group.Contacts)
                     {
-                        if (m_eCDBApplicationFormat == eCDBApplicationFormat.STANDARD)
+                        if (m_eCDBApplicationFormat == eCDBApplicationFormat.Standard)
                         {
                             // In STANDARD format each contact is re-numbered and added for every
                             // service that exports the address book, so a second such service adds
@@ -567,7 +567,7 @@ namespace JALBERIO.FX.Compilers
 
                 if (format == eCDBApplicationFormat.INTER_VAX)
                 {
-                    if (netItem.Direction == eDirection.OUTPUT)
+                    if (netItem.Direction == eDirection.Output)
                     {
                         // An OUTPUT item is assumed to be an ISource and an input item an ITarget;
                         // the cast to null otherwise throws on the next line.

@@ -25,17 +25,17 @@ Namespace JALBERIO.FX.Compilers
 
         Private Const DIM_HW_RS232_CONFIG_PARAM = 2
 
-        Public Shared Function CompileResources(ByVal hwResources As JALBERIO.FX.Devices.HWResources) As JALBERIO.FX.Compilers.HWResourcesArea
-            Dim hwResourcesArea As JALBERIO.FX.Compilers.HWResourcesArea
+        Public Shared Function CompileResources(ByVal hwResources As JALBERIO.FX.Devices.HWResources) As JALBERIO.FX.HWResourcesArea
+            Dim hwResourcesArea As JALBERIO.FX.HWResourcesArea
             Dim header As Byte() = {0, 0}
-            Dim cdbTable As JALBERIO.FX.Compilers.CDBTable
+            Dim cdbTable As JALBERIO.FX.CDBTable
 
-            hwResourcesArea = New JALBERIO.FX.Compilers.HWResourcesArea(FX06_HW_RESOURCES_AREA_ID, HW_RESOURCES_AREA_DESCRIPTION)
+            hwResourcesArea = New JALBERIO.FX.HWResourcesArea(FX06_HW_RESOURCES_AREA_ID, HW_RESOURCES_AREA_DESCRIPTION)
 
             ' The count is stored in one byte, so more than 255 resources cannot be converted and
             ' the assignment fails.
             header(0) = hwResources.Count
-            cdbTable = New JALBERIO.FX.Compilers.CDBResTable(header, -1, "", eCDBHWResourcesTable.ResourcesCfgHeader)
+            cdbTable = New JALBERIO.FX.CDBResTable(header, -1, "", eCDBHWResourcesTable.ResourcesCfgHeader)
             hwResourcesArea.AddTable(cdbTable)
 
             hwResourcesArea.AddTable(pCompileResourcesDescriptors(hwResources))
@@ -47,7 +47,7 @@ Namespace JALBERIO.FX.Compilers
             Return hwResourcesArea
         End Function
 
-        Private Shared Function pCompileResourcesDescriptors(ByVal hwResources As JALBERIO.FX.Devices.HWResources) As JALBERIO.FX.Compilers.CDBTable
+        Private Shared Function pCompileResourcesDescriptors(ByVal hwResources As JALBERIO.FX.Devices.HWResources) As JALBERIO.FX.CDBTable
             ' The first sub-area offset skips the 2-byte header and 4 bytes per descriptor. With 3
             ' resources it is 2 + 12 = 14, then 16 and 18, one 2-byte entry each in the field
             ' description table.
@@ -58,7 +58,7 @@ Namespace JALBERIO.FX.Compilers
             Dim resDescriptor(3) As Byte
             Dim cdbResDesc As Byte()
             Dim offsetToSubArea(1) As Byte
-            Dim cdbTable As JALBERIO.FX.Compilers.CDBTable
+            Dim cdbTable As JALBERIO.FX.CDBTable
             Dim index As Integer
 
             ' With no resources this is ReDim to -1, which gives an empty array.
@@ -75,12 +75,12 @@ Namespace JALBERIO.FX.Compilers
                 index += DIM_HW_RES_DESCRIPTOR
             Next
 
-            cdbTable = New JALBERIO.FX.Compilers.CDBResTable(cdbResDesc, -1, "", eCDBHWResourcesTable.ResourcesList)
+            cdbTable = New JALBERIO.FX.CDBResTable(cdbResDesc, -1, "", eCDBHWResourcesTable.ResourcesList)
             Return cdbTable
         End Function
 
-        Private Shared Function pCompileFieldsDescription(ByVal hwResources As JALBERIO.FX.Devices.HWResources) As JALBERIO.FX.Compilers.CDBTable
-            Dim cdbTable As JALBERIO.FX.Compilers.CDBTable
+        Private Shared Function pCompileFieldsDescription(ByVal hwResources As JALBERIO.FX.Devices.HWResources) As JALBERIO.FX.CDBTable
+            Dim cdbTable As JALBERIO.FX.CDBTable
             Dim cdbFieldDescription As Byte()
             Dim offset(1) As Byte, index, size As Integer
 
@@ -100,11 +100,11 @@ Namespace JALBERIO.FX.Compilers
                 index += DIM_HW_RES_OFFSET_TO_DATA_STRUCT
             Next
 
-            cdbTable = New JALBERIO.FX.Compilers.CDBResTable(cdbFieldDescription, -1, "", eCDBHWResourcesTable.ResourcesList)
+            cdbTable = New JALBERIO.FX.CDBResTable(cdbFieldDescription, -1, "", eCDBHWResourcesTable.ResourcesList)
             Return cdbTable
         End Function
 
-        Private Shared Function pCompileResVariableConfig(ByVal hwResources As JALBERIO.FX.Devices.HWResources) As JALBERIO.FX.Compilers.CDBTable
+        Private Shared Function pCompileResVariableConfig(ByVal hwResources As JALBERIO.FX.Devices.HWResources) As JALBERIO.FX.CDBTable
             Dim rawData As Byte() = Nothing
             Dim rawResListRaw(DIM_HW_MODEM_DATA_STRUCT - 1) As Byte
             Dim configModem(1) As Byte
@@ -126,11 +126,11 @@ Namespace JALBERIO.FX.Compilers
 
                     ReDim Preserve rawData(currentOffset + DIM_HW_MODEM_DATA_STRUCT)
                     ' Compila campi di configurazione
-                    dial = CType(hwRes, JALBERIO.FX.Devices.ModemResource).Dial.ByteValue
-                    bod = CType(hwRes, JALBERIO.FX.Devices.ModemResource).BaudRate.ByteValue
-                    ab = CType(hwRes, JALBERIO.FX.Devices.ModemResource).AutoBaud.ByteValue
-                    ring = CType(hwRes, JALBERIO.FX.Devices.ModemResource).RingNumbers.ByteValue
-                    retries = CType(hwRes, JALBERIO.FX.Devices.ModemResource).NumbersOfRetries.ByteValue
+                    dial = CType(hwRes, JALBERIO.FX.Devices.ModemResource).Dial.GetValue(Of Byte)()
+                    bod = CType(hwRes, JALBERIO.FX.Devices.ModemResource).BoudRate.GetValue(Of Byte)()
+                    ab = CType(hwRes, JALBERIO.FX.Devices.ModemResource).AutoBaud.GetValue(Of Byte)()
+                    ring = CType(hwRes, JALBERIO.FX.Devices.ModemResource).RingNumbers.GetValue(Of Byte)()
+                    retries = CType(hwRes, JALBERIO.FX.Devices.ModemResource).NumberOfRetries.GetValue(Of Byte)()
 
                     ' Config byte 0 holds dial in bit 7, baud in bits 4-6, autobaud in bit 3 and
                     ' ring count in bits 0-2. Fields wider than their bits overlap or are shifted
@@ -159,7 +159,7 @@ Namespace JALBERIO.FX.Compilers
 
                     ReDim Preserve rawData(currentOffset + DIM_HW_RS232_CONFIG_PARAM)
 
-                    bod = CType(hwRes, JALBERIO.FX.Devices.RS232Resource).BaudRate.ByteValue
+                    bod = CType(hwRes, JALBERIO.FX.Devices.RS232Resource).BaudRate.GetValue(Of Byte)()
                     ' The Single is narrowed to Byte with rounding; values outside 0-255 throw.
                     flwCtr = CType(hwRes, JALBERIO.FX.Devices.RS232Resource).FlowControl.Value.ToSingle
                     stpBit = CType(hwRes, JALBERIO.FX.Devices.RS232Resource).StopBits.Value.ToSingle
@@ -180,7 +180,7 @@ Namespace JALBERIO.FX.Compilers
             Next
 
             ' rawData is still Nothing when no resource is a modem or RS232.
-            Dim cdbTable As JALBERIO.FX.Compilers.CDBTable = New JALBERIO.FX.Compilers.CDBResTable(rawData, -1, "", eCDBHWResourcesTable.ResourcesConfig)
+            Dim cdbTable As JALBERIO.FX.CDBTable = New JALBERIO.FX.CDBResTable(rawData, -1, "", eCDBHWResourcesTable.ResourcesConfig)
             Return cdbTable
         End Function
 

@@ -29,7 +29,7 @@ Namespace JALBERIO.FX.Compilers
 
 #Region "Member Variables"
 
-        Protected moServices As JALBERIO.FX.Devices.Services
+        Protected moServices As JALBERIO.FX.Devices.Services.Services
         Protected moEvents As JALBERIO.FX.Events.EventsCollection
         Protected moTrendEvent As JALBERIO.FX.Events.TrendEvent
 
@@ -37,7 +37,7 @@ Namespace JALBERIO.FX.Compilers
 
 #Region "Constructor"
 
-        Public Sub New(ByVal services As JALBERIO.FX.Devices.Services, ByVal events As JALBERIO.FX.Events.EventsCollection, ByVal trendEvent As JALBERIO.FX.Events.TrendEvent)
+        Public Sub New(ByVal services As JALBERIO.FX.Devices.Services.Services, ByVal events As JALBERIO.FX.Events.EventsCollection, ByVal trendEvent As JALBERIO.FX.Events.TrendEvent)
             moServices = services
             moEvents = events
             moTrendEvent = trendEvent
@@ -47,30 +47,30 @@ Namespace JALBERIO.FX.Compilers
 
 #Region "Compile Methods"
 
-        Public Overridable Function CompileSmsArea(ByVal addBook As JALBERIO.FX.AddressBooks.AddressBook, ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.Compilers.SmsArea
+        Public Overridable Function CompileSmsArea(ByVal addBook As JALBERIO.FX.AddressBooks.AddressBook, ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.SmsArea
             '//serve per essere sicuro che deve essere sempre compilata per alarme a seconda del tipo e del target
             Return Nothing
         End Function
 
-        Public Overridable Function CompileSmsEventArea(ByVal addBook As JALBERIO.FX.AddressBooks.AddressBook, ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.Compilers.SmsEventArea
+        Public Overridable Function CompileSmsEventArea(ByVal addBook As JALBERIO.FX.AddressBooks.AddressBook, ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.SmsEventArea
             Return Nothing
         End Function
 
-        Public Overridable Function CompileMailEventArea(ByVal addBook As JALBERIO.FX.AddressBooks.AddressBook, ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.Compilers.EmailEventArea
+        Public Overridable Function CompileMailEventArea(ByVal addBook As JALBERIO.FX.AddressBooks.AddressBook, ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.EmailEventArea
             Return Nothing
         End Function
 
-        Public Overridable Function CompileFaxEventArea(ByVal addBook As JALBERIO.FX.AddressBooks.AddressBook, ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.Compilers.FaxEventArea
+        Public Overridable Function CompileFaxEventArea(ByVal addBook As JALBERIO.FX.AddressBooks.AddressBook, ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.FaxEventArea
             '//serve per essere sicuro che deve essere sempre compilata per alarme a seconda del tipo e del target
             Return Nothing
         End Function
 
-        Public Overridable Function CompilePrinterEventArea(ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.Compilers.PrinterEventArea
+        Public Overridable Function CompilePrinterEventArea(ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.PrinterEventArea
             '//serve per essere sicuro che deve essere sempre compilata per alarme a seconda del tipo e del target
             Return Nothing
         End Function
 
-        Public Overridable Function CompileWebEventArea(ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.Compilers.WebEventArea
+        Public Overridable Function CompileWebEventArea(ByVal tags As JALBERIO.FX.Events.NotificationTags) As JALBERIO.FX.WebEventArea
             '//serve per essere sicuro che deve essere sempre compilata per alarme a seconda del tipo e del target
             Return Nothing
         End Function

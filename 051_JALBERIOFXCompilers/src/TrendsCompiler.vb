@@ -73,7 +73,7 @@ Namespace JALBERIO.FX.Compilers
         Protected moPeriodicOffload As JALBERIO.FX.Events.TrendEventState
         Private moTypeBuilder As TypeBuilderEx
         Private moNotificationPriorities() As JALBERIO.FX.Events.NotificationPriority
-        Private moServices As JALBERIO.FX.Devices.Services
+        Private moServices As JALBERIO.FX.Devices.Services.Services
         Private moBufferFull As JALBERIO.FX.Events.TrendEventState
 
 
@@ -86,7 +86,7 @@ Namespace JALBERIO.FX.Compilers
                        ByVal typeBuilder As TypeBuilderEx, _
                        ByVal trends As JALBERIO.FX.Trends.TrendsCollection, _
                        ByVal trendEvent As JALBERIO.FX.Events.TrendEvent, _
-                       ByVal services As JALBERIO.FX.Devices.Services)
+                       ByVal services As JALBERIO.FX.Devices.Services.Services)
             moCompilingInfo = compilingInfo
             moTypeBuilder = typeBuilder
             moTrends = trends
@@ -162,9 +162,9 @@ Namespace JALBERIO.FX.Compilers
 
             For Each trend In moTrends
 
-                If trend.TrendMode = eTrendMode.Change Then
+                If trend.Mode = eTrendMode.Change Then
                     bytTrendInfo(0) = 1
-                ElseIf trend.TrendMode = eTrendMode.Sample Then
+                ElseIf trend.Mode = eTrendMode.Sample Then
                     bytTrendInfo(0) = 2
                 End If
 
@@ -219,11 +219,11 @@ Namespace JALBERIO.FX.Compilers
 
             ' Byte 0 is the buffer-full percentage, and byte 1 stays zero. The Single is narrowed
             ' to Byte, so values outside 0..255 throw.
-            bytTrendEventParams(0) = CType(moBufferFull.Parameters.Item(PARAM_PERCENTAGE), BaseItem).Value.ToSingle
+            bytTrendEventParams(0) = CType(moBufferFull.EventParameters.Item(PARAM_PERCENTAGE), BaseItem).Value.ToSingle
 
             ' Without periodic offload, bytes 2-3 stay zero.
             If Not moPeriodicOffload Is Nothing Then
-                Dim iEndPeriodicOffload As Int32 = Convert.ToInt32(CType(moPeriodicOffload.Parameters(PARAM_OFFLOAD_PERIOD), BaseItem).Value.ToSingle)
+                Dim iEndPeriodicOffload As Int32 = Convert.ToInt32(CType(moPeriodicOffload.EventParameters(PARAM_OFFLOAD_PERIOD), BaseItem).Value.ToSingle)
                 bytEndPeriodicOffload = ExportManager.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(iEndPeriodicOffload)))
                 bytEndPeriodicOffload.CopyTo(bytTrendEventParams, 2)
             End If
@@ -254,7 +254,7 @@ Namespace JALBERIO.FX.Compilers
             ' The offload string comes before all trend names, so the offsets passed to
             ' CompileTrendsDescriptor must start past it when offload is present.
             If Not moPeriodicOffload Is Nothing Then
-                strName = CType(moPeriodicOffload.Parameters(PARAM_TREND_STRING), BaseItem).Value.ToString
+                strName = CType(moPeriodicOffload.EventParameters(PARAM_TREND_STRING), BaseItem).Value.ToString
                 arrNameBytes = ExportManager.StringToByte(strName)
                 iLengthString += strName.Length + 1
                 ' With no offload and no trends, arrOutput stays Nothing when the table is built.
@@ -298,7 +298,7 @@ Namespace JALBERIO.FX.Compilers
             End If
 
             'fill bits 5 and 4 which has  information about the end mode option.
-            shtEndMode = CShort(CType(moBufferFull.Parameters.Item(PARAM_END_MODE), BaseItem).Value.ToSingle)
+            shtEndMode = CShort(CType(moBufferFull.EventParameters.Item(PARAM_END_MODE), BaseItem).Value.ToSingle)
 
             ' Any end mode other than 1 or 2 leaves bits 4 and 5 both clear.
             Select Case shtEndMode
@@ -338,7 +338,7 @@ Namespace JALBERIO.FX.Compilers
             bytReference = New Byte(0 To 1) {}
             bytVarInfo = New Byte(0 To 1) {}
 
-            propType = moTypeBuilder.Build(moCompilingInfo.GetItemType(condition.Key))
+            propType = moTypeBuilder.Build(moCompilingInfo.GetItemType(condition.LinkedItemKey))
 
             'Initialize the array of byte with ff
             For iIndex = 0 To bytValue.GetUpperBound(0)
@@ -357,13 +357,13 @@ Namespace JALBERIO.FX.Compilers
                 Case 1
                     bitOptionField(5) = True
                     ' Convert.ToByte throws for values outside 0..255.
-                    bytValue(0) = Convert.ToByte(condition.Value)
+                    bytValue(0) = Convert.ToByte(condition.ValueAsByte)
             End Select
 
 
             ' Bits 0-1 give the comparison: 01 is equal to, 10 is different from, and 11 is
             ' DifferentTrue. Any other type leaves both bits clear.
-            Select Case condition.TriggerCondition
+            Select Case condition.TriggerConditionType
                 Case eTriggerConditionType.DifferentTrue
                     bitOptionField(1) = True
                     bitOptionField(0) = True
@@ -376,7 +376,7 @@ Namespace JALBERIO.FX.Compilers
             End Select
 
             bytCondition(0) = ExportManager.BitsToByte(bitOptionField)
-            bytCondition(1) = propType.Factor
+            bytCondition(1) = propType.TypeInfo.Factor
 
             bytValue.CopyTo(bytCondition, 4)
 

@@ -135,7 +135,7 @@ Public Class XTXPObjectCompiler
                 If ao.PointType = ePortType.Analog Then
                     If ao.Input.Connected Then
                         ao.Input.FWInfo.Raw.CopyTo(bAOConfig, 0)
-                        bAOConfig(2) = Connector.GetRootSource(ao.Input).Type.Factor
+                        bAOConfig(2) = JALBERIO.FX.Objects.Connector.GetRootSource(ao.Input).Type.TypeInfo.Factor
                     Else
                         ' The buffer is reused across points, so an unconnected point must clear
                         ' what the previous point left.

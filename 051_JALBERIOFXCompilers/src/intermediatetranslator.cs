@@ -89,8 +89,8 @@ namespace JALBERIO.FX.Compilers
                 // Trends, services, hardware resources, BACnet and displays each come back as one
                 // area that holds a flash part and an EEPROM part, so the two parts are sent to
                 // different parents.
-                archiveArea.AddArea(trendsArea.GetArea (eDBArea .FlashTrendsArea));
-                varArea.AddArea(trendsArea.GetArea(eDBArea .VariableTrendsEeprom ));
+                archiveArea.AddArea((DBArea)trendsArea.GetArea(eDBArea .FlashTrendsArea));
+                varArea.AddArea((DBArea)trendsArea.GetArea(eDBArea .VariableTrendsEeprom ));
             }
 
             //Services translation
@@ -103,8 +103,8 @@ namespace JALBERIO.FX.Compilers
 
                 if (servicesArea != null)
                 {
-                    archiveArea.AddArea(servicesArea.GetArea(eDBArea.FlashServicesArea));
-                    varArea.AddArea(servicesArea.GetArea(eDBArea .VariableServicesEeprom));
+                    archiveArea.AddArea((DBArea)servicesArea.GetArea(eDBArea.FlashServicesArea));
+                    varArea.AddArea((DBArea)servicesArea.GetArea(eDBArea .VariableServicesEeprom));
                 }
             }
 
@@ -117,8 +117,8 @@ namespace JALBERIO.FX.Compilers
             // to the database.
             if ((!m_IsSlave) && (hwResourcesArea != null))
             {
-                archiveArea.AddArea(hwResourcesArea.GetArea(eDBArea.FlashHwResourcesArea));
-                varArea.AddArea(hwResourcesArea.GetArea(eDBArea.VariableHwResourcesEeprom));
+                archiveArea.AddArea((DBArea)hwResourcesArea.GetArea(eDBArea.FlashHwResourcesArea));
+                varArea.AddArea((DBArea)hwResourcesArea.GetArea(eDBArea.VariableHwResourcesEeprom));
             }
 
             // N2 objects and BACnet are exclusive. N2 goes in whenever the used protocol flag is
@@ -160,8 +160,8 @@ namespace JALBERIO.FX.Compilers
                     DBArea bacnetArea = bacnetTranslator.Translate(this.m_application);
                     if (bacnetArea != null)
                     {
-                        archiveArea.AddArea(bacnetArea.GetArea(eDBArea.FlashBACnetArea));
-                        varArea.AddArea(bacnetArea.GetArea(eDBArea.VariableBACnetEeprom));
+                        archiveArea.AddArea((DBArea)bacnetArea.GetArea(eDBArea.FlashBACnetArea));
+                        varArea.AddArea((DBArea)bacnetArea.GetArea(eDBArea.VariableBACnetEeprom));
                     }
                 }
             }
@@ -175,16 +175,16 @@ namespace JALBERIO.FX.Compilers
             {
                 DBArea localDisplayArea =
                     displayTranslator.Translate(this.m_MainDeviceApplication.Displays.Locale);
-                archiveArea.AddArea(localDisplayArea.GetArea(eDBArea.FlashDisplayLocalArea));
-                varArea.AddArea(localDisplayArea.GetArea(eDBArea.VariableDisplayLocalEeprom));
+                archiveArea.AddArea((DBArea)localDisplayArea.GetArea(eDBArea.FlashDisplayLocalArea));
+                varArea.AddArea((DBArea)localDisplayArea.GetArea(eDBArea.VariableDisplayLocalEeprom));
             }
 
             if (this.m_MainDeviceApplication.Displays.Remote != null)
             {
                 DBArea remoteDisplayArea =
                         displayTranslator.Translate(this.m_MainDeviceApplication.Displays.Remote);
-                archiveArea.AddArea(remoteDisplayArea.GetArea(eDBArea.FlashDisplayRemoteArea));
-                varArea.AddArea(remoteDisplayArea.GetArea(eDBArea.VariableDisplayRemoteEeprom));
+                archiveArea.AddArea((DBArea)remoteDisplayArea.GetArea(eDBArea.FlashDisplayRemoteArea));
+                varArea.AddArea((DBArea)remoteDisplayArea.GetArea(eDBArea.VariableDisplayRemoteEeprom));
             }
 
             // Each global area needs its own header and descriptor table before it is nested,
@@ -209,8 +209,8 @@ namespace JALBERIO.FX.Compilers
                     new DBExtendedArea(0,eDBArea .BarcodeArea );
             // The barcode area reuses flashDb's header and descriptor table. Descriptors and
             // subareas then end up in one contiguous block.
-            barcodeArea.AddTable(flashDb.GetTable(eDBTable.FlashFixedEeprom));			
-            barcodeArea.AddTable(flashDb.GetTable (eDBTable .FlashDescriptorsTable ));
+            barcodeArea.AddTable((DBTable)flashDb.GetTable(eDBTable.FlashFixedEeprom));			
+            barcodeArea.AddTable((DBTable)flashDb.GetTable(eDBTable .FlashDescriptorsTable ));
             
             DBExtendedArea areaToHex = new DBExtendedArea(0, eDBArea.FixedEeprom);
             areaToHex.AddArea(barcodeArea);

@@ -272,11 +272,11 @@ namespace JALBERIO.FX.Devices
         #region cloning method
 
         /// <summary>
-        /// Delegates to the generic cloning extension. The result is a Channel boxed as object.
+        /// Delegates to the generic serialization cloning. The result is a Channel boxed as object.
         /// </summary>
         public object Clone()
         {
-            return this.Clone<Channel>();
+            return CloningUtility.Clone<Channel>(this);
         }
         
         #endregion

@@ -68,7 +68,7 @@ namespace JALBERIO.FX.Devices
         private int _maxIOMChannels;
 
         protected bool _mbIsMaster;
-        private IReadOnlyList<IDeviceTemplate> _slaves;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IDeviceTemplate> _slaves;
 
         /// <summary>
         /// -1 means "not yet counted". Each channel count is computed once from SupportedChannels
@@ -81,13 +81,13 @@ namespace JALBERIO.FX.Devices
         private int _nOfDOChannels = -1;
 
         private int _MaxSlaves;
-        private IReadOnlyList<IChannel> _SupportedChannels;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> _SupportedChannels;
 
         /// <summary>
         /// Enumerated Hardware resources types ("DX_...", "Logical .....", "Phiysicals ...", "CC_...")
         /// </summary>
         private VariableTypes m_oHwEnumTypeList;
-        private IReadOnlyList<INotificationTag> m_notificationTag;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INotificationTag> m_notificationTag;
 
         private bool _isConfigurableMethodTarget = false;
 
@@ -104,7 +104,7 @@ namespace JALBERIO.FX.Devices
                         Icon Icon, string Description,
                         string FamilyID, short MaxNumObjects, List<HWPort> HWPorts,
                         short MaxNumNV, short MaxNumCP,
-                        List<string> objectsList, int numIOMChannels, IReadOnlyList<IChannel> oChannels, bool canBeConfigurableMethodTarget) : base(Name, Category, Description, Icon)
+                        List<string> objectsList, int numIOMChannels, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oChannels, bool canBeConfigurableMethodTarget) : base(Name, Category, Description, Icon)
         {
             _isConfigurableMethodTarget = canBeConfigurableMethodTarget;
             this._isVirtualDevice = isVirtualDevice;
@@ -143,6 +143,18 @@ namespace JALBERIO.FX.Devices
         {
             _msFWVersion = FWVersion;
             _moDeviceType = FXPlatform.RetriveDeviceType(Name);
+        }
+
+        /// <summary>
+        /// Device read by the XML builder of the VB tools: no channels, objects or slaves; the type
+        /// is resolved from the name as in the minimal constructor.
+        /// </summary>
+        public Device(string Name, string FWVersion, string Category, IFwDimension FwDimension, Icon Icon,
+                        string Description, string FamilyID, short MaxNumObjects, List<HWPort> HWPorts,
+                        short MaxNumNV, short MaxNumCP)
+            : this(Name, FWVersion, FXPlatform.RetriveDeviceType(Name), Category, false, false, FwDimension, Icon,
+                   Description, FamilyID, MaxNumObjects, HWPorts, MaxNumNV, MaxNumCP, null, 0, null, false)
+        {
         }
 
         internal void SetMaxSlaves(int max) {
@@ -187,7 +199,17 @@ namespace JALBERIO.FX.Devices
         {
             _moTrendSettings = trendNode;
         }
-        public void SetSlavesList(IReadOnlyList<IDeviceTemplate> oSlaves) {
+
+        /// <summary>
+        /// Builds the default notification tags from the NotificationTags node of the firmware
+        /// version; no node gives no tags.
+        /// </summary>
+        public void SetNotificationSettings(XmlNode notificationNode)
+        {
+            this.m_notificationTag = new ReadOnlyList<INotificationTag>(
+                new Parsers.DeviceParser5(null).pParseEventNotificationTags(notificationNode as XmlElement));
+        }
+        public void SetSlavesList(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IDeviceTemplate> oSlaves) {
             this._slaves = oSlaves;
         }
         public void AddServices(IServices services) {
@@ -288,7 +310,7 @@ namespace JALBERIO.FX.Devices
                 return this._moFWDimension;
             }
         }
-        public IReadOnlyList<INotificationTag> DefaultNotificationTags { 
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INotificationTag> DefaultNotificationTags { 
             get {
                 return this.m_notificationTag;
             } set { 
@@ -299,7 +321,7 @@ namespace JALBERIO.FX.Devices
 
         #region IDevice Members
 
-        public IReadOnlyList<IDeviceTemplate> SupportedSlaves
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IDeviceTemplate> SupportedSlaves
         {
             get { return this._slaves; }
         }
@@ -577,7 +599,7 @@ namespace JALBERIO.FX.Devices
             get { return this._MaxSlaves; }
         }
 
-        public IReadOnlyList<IChannel> SupportedChannels
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> SupportedChannels
         {
             get { return this._SupportedChannels; }
         }

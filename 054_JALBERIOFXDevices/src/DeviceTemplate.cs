@@ -22,6 +22,23 @@ namespace JALBERIO.FX.Devices
             m_Products = oProducts;
         }
 
+        /// <summary>
+        /// Template listing only the codes of its firmware versions, as the XML builder of the VB
+        /// tools reads them.
+        /// </summary>
+        public DeviceTemplate(string name, string Category, System.Collections.IEnumerable FWVersionCodes)
+            : this(name, Category, "", pGetFwVersions(FWVersionCodes), null, null)
+        {
+        }
+
+        private static IEnumerable<IFwVersion> pGetFwVersions(System.Collections.IEnumerable codes)
+        {
+            List<IFwVersion> versions = new List<IFwVersion>();
+            foreach (string code in codes)
+                versions.Add(new FwVersion(code, "Unknown"));
+            return versions;
+        }
+
         public IEnumerable<IFwVersion> SupportedFWVersions
         {
             get

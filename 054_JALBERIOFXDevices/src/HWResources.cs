@@ -16,6 +16,11 @@ namespace JALBERIO.FX.Devices
 
         public HWResources(IEnumerable<IHWResource> list) : base(list) { }
 
+        public void Add(IHWResource resource)
+        {
+            m_innerList.Add(resource);
+        }
+
         /// <summary>
         /// Returns the first resource of the given type, or null if none; later entries of the same
         /// type are unreachable.

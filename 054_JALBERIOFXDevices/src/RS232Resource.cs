@@ -1,5 +1,4 @@
 using System;
-using JALBERIO.Components;
 using JALBERIO.Common.Services;
 using JALBERIO.Common.Resources;
 

@@ -5,7 +5,6 @@ using JALBERIO.Common.Services;
 using JALBERIO.Common.Trends;
 using JALBERIO.Common.Types;
 
-using JALBERIO.FX.Common.EventsHandler;
 
 /// <summary>
 /// This class is used by applications to get device specific trends configuration data such as maximum ammount of

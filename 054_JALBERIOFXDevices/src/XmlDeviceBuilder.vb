@@ -115,7 +115,7 @@ Namespace JALBERIO.FX.Devices
 			Dim oNotificationTag, oEventsConfig, oTrendsConfig As XmlNode
 			Dim oFWVersionConfig As XmlNode
 			Dim devAppDimension, devRamDimension, devBackupDimension As Int32
-			Dim oFWDimension As FWDimension
+			Dim oFWDimension As JALBERIO.FX.Common.FwDimension
 			Dim sDLLName, sFamilyID As String
 			Dim nMaxNV, nMaxCP, nMaxSlaves As Int16
 			Dim oHWPorts As HWPorts
@@ -179,21 +179,21 @@ Namespace JALBERIO.FX.Devices
                             nMaxSlaves = oNode.FirstChild.Value
                         Case XML_ELEM_DEV_AI_CHANNEL
                             oChannelEl = DirectCast(oNode, XmlElement)
-                            Me.pBuildPorts(oHWPorts, oChannelEl, ePortType.Analog, eDirection.Input)
+                            Me.pBuildPorts(oHWPorts, oChannelEl, eChannelType.Analog, eDirection.Input)
                         Case XML_ELEM_DEV_AO_CHANNEL
                             oChannelEl = DirectCast(oNode, XmlElement)
-                            Me.pBuildPorts(oHWPorts, oChannelEl, ePortType.Analog, eDirection.Output)
+                            Me.pBuildPorts(oHWPorts, oChannelEl, eChannelType.Analog, eDirection.Output)
                         Case XML_ELEM_DEV_DI_CHANNEL
                             oChannelEl = DirectCast(oNode, XmlElement)
-                            Me.pBuildPorts(oHWPorts, oChannelEl, ePortType.Digital, eDirection.Input)
+                            Me.pBuildPorts(oHWPorts, oChannelEl, eChannelType.Digital, eDirection.Input)
                         Case XML_ELEM_DEV_DO_CHANNEL
                             oChannelEl = DirectCast(oNode, XmlElement)
-                            Me.pBuildPorts(oHWPorts, oChannelEl, ePortType.Digital, eDirection.Output)
+                            Me.pBuildPorts(oHWPorts, oChannelEl, eChannelType.Digital, eDirection.Output)
                     End Select
                 End If
             Next
             'Create the Dimension object
-            oFWDimension = New FWDimension(devAppDimension, devRamDimension, devBackupDimension)
+            oFWDimension = New JALBERIO.FX.Common.FwDimension(devAppDimension, devRamDimension, devBackupDimension)
 
             ' Each firmware version is a child element of FWVersion named after the version
             ' string. A version with no matching element, or one that is not a valid XPath name
@@ -267,12 +267,12 @@ Namespace JALBERIO.FX.Devices
 		''' by one type per element under AISetup for Input, or under AOSetup for any other
 		''' direction. The chosen setup element must exist, or the loop throws.
 		''' </summary>
-		Public Function BuildSignals(ByVal typeBuilder As TypeBuilderEx, ByVal deviceName As String, ByVal dir As eDirection) As Signals.SignalTypes
+		Public Overloads Function BuildSignals(ByVal typeBuilder As TypeBuilderEx, ByVal deviceName As String, ByVal dir As eDirection) As Signals.SignalTypes
 
 			Dim doc As New XmlDocument
             Dim oNode As XmlNode
             Dim Els As XmlElement
-            Dim oSig As Signals.SignalType
+            Dim oSig As JALBERIO.Common.Signals.SignalType
             Dim oSigTypes As Signals.SignalTypes
             Dim bID As Byte
             Dim oStates As States
@@ -326,7 +326,7 @@ Namespace JALBERIO.FX.Devices
             Dim oInputSignalsNode As XmlNode
             Dim oOutputSignalsNode As XmlNode
             Dim Els As XmlElement
-            Dim oSig As Signals.SignalType
+            Dim oSig As JALBERIO.Common.Signals.SignalType
             Dim oSigTypes As Signals.SignalTypes
             Dim bID As Byte
             Dim oStates As States
@@ -408,11 +408,11 @@ Namespace JALBERIO.FX.Devices
         ''' Reads FWVersion/&lt;version&gt;/Treatments/Services. It returns Nothing, not an empty
         ''' collection, when the version has no Services element, so callers must check for that.
         ''' </summary>
-        Protected Function pBuildServices(ByVal typeBuilder As TypeBuilderEx, ByVal deviceName As String, ByVal fwVersion As String, ByVal withGlobalKey As Boolean) As Services
+        Protected Function pBuildServices(ByVal typeBuilder As TypeBuilderEx, ByVal deviceName As String, ByVal fwVersion As String, ByVal withGlobalKey As Boolean) As Services.Services
 
             Dim doc As New XmlDocument
-            Dim oParameterBuilder As ParameterBuilder
-            Dim oParameters As Parameters
+            Dim oParameterBuilder As JALBERIO.FX.Common.ParameterBuilder
+            Dim oParameters As IParameters
             Dim Els As XmlElement
             Dim oService As Service = Nothing
 
@@ -425,7 +425,7 @@ Namespace JALBERIO.FX.Devices
             Els = doc.DocumentElement
             Dim oServicesNode As XmlNode = Els.SelectSingleNode(String.Format("{0}{1}{2}{3}{4}{5}{6}", XML_ELEM_DEV_FW_VERSION, "/", fwVersion, "/", XML_ELEM_TREATMENTS, "/", XML_ELEM_SERVICES))
 
-            Dim oServices As Services = Nothing
+            Dim oServices As Services.Services = Nothing
             Dim sName As String = Nothing
             Dim bHasDestination As Boolean
             Dim nPriority As Int16
@@ -434,7 +434,7 @@ Namespace JALBERIO.FX.Devices
             oParameters = Nothing
 
             If Not oServicesNode Is Nothing Then
-                oServices = New Services
+                oServices = New Services.Services
 
                 For Each oNode As XmlNode In oServicesNode
                     oService = Nothing
@@ -456,7 +456,7 @@ Namespace JALBERIO.FX.Devices
                                 Case XML_ELEM_TREATS_DEFAULT_MESSAGE
                                     sMessage = oServiceElem.FirstChild.Value
                                 Case XML_ELEM_PARAMETERS
-                                    oParameterBuilder = New ParameterBuilder(typeBuilder)
+                                    oParameterBuilder = New JALBERIO.FX.Common.ParameterBuilder()
                                     ' withGlobalKey is passed through to the parameter builder.
                                     ' BuildServices always passes False.
                                     oParameters = oParameterBuilder.BuildParameters(oServiceElem, withGlobalKey)
@@ -489,7 +489,7 @@ Namespace JALBERIO.FX.Devices
         ''' <summary>
         ''' Builds services without the global key option.
         ''' </summary>
-        Public Overrides Function BuildServices(ByVal typeBuilder As TypeBuilderEx, ByVal deviceName As String, ByVal fwVersion As String) As Services
+        Public Overrides Function BuildServices(ByVal typeBuilder As TypeBuilderEx, ByVal deviceName As String, ByVal fwVersion As String) As Services.Services
             Return Me.pBuildServices(typeBuilder, deviceName, fwVersion, False)
         End Function
 
@@ -501,9 +501,9 @@ Namespace JALBERIO.FX.Devices
 
             Dim doc As New XmlDocument
             Dim oHwResource As HwResource = Nothing
-            Dim oParameterBuilder As ParameterBuilder
+            Dim oParameterBuilder As JALBERIO.FX.Common.ParameterBuilder
             Dim oHWResources As HWResources = Nothing
-            Dim oParameters As Parameters = Nothing
+            Dim oParameters As IParameters = Nothing
             Dim devConfigFWNode As XmlNode
             Dim Els As XmlElement
             Dim sResourceName As String = Nothing
@@ -527,7 +527,7 @@ Namespace JALBERIO.FX.Devices
                                 Case XML_ELEM_HW_RESOURCES_NAME
                                     sResourceName = oResourceElem.FirstChild.Value
                                 Case XML_ELEM_PARAMETERS
-                                    oParameterBuilder = New ParameterBuilder(typeBuilder)
+                                    oParameterBuilder = New JALBERIO.FX.Common.ParameterBuilder()
                                     oParameters = oParameterBuilder.BuildParameters(oResourceElem)
                             End Select
                         Next
@@ -554,12 +554,12 @@ Namespace JALBERIO.FX.Devices
         ''' collection must already hold an entry for each applied type, since it is indexed by
         ''' service type.
         ''' </summary>
-        Public Overrides Sub UpdateServices(ByVal services As Services, ByVal serviceEl As XmlElement, ByVal typeBuilder As TypeBuilderEx)
+        Public Overrides Sub UpdateServices(ByVal services As Services.Services, ByVal serviceEl As XmlElement, ByVal typeBuilder As TypeBuilderEx)
 
-            Dim oParameters As Parameters
+            Dim oParameters As IParameters
             Dim oParametersEl As XmlNode
 
-            Dim oParamBuilder As New ParameterBuilder(typeBuilder)
+            Dim oParamBuilder As New JALBERIO.FX.Common.ParameterBuilder()
             Dim serviceType As eServiceType
             Dim oMessageEl As XmlNode
 
@@ -595,9 +595,9 @@ Namespace JALBERIO.FX.Devices
         ''' </summary>
         Public Overrides Sub UpdateResources(ByVal resources As HWResources, ByVal serviceEl As XmlElement, ByVal typeBuilder As TypeBuilderEx)
 
-            Dim oParameters As Parameters
+            Dim oParameters As IParameters
             Dim oParametersEl As XmlNode
-            Dim oParamBuilder As New ParameterBuilder(typeBuilder)
+            Dim oParamBuilder As New JALBERIO.FX.Common.ParameterBuilder()
             Dim deviceResourceType As eResourceType
 
             For Each oNode As XmlNode In serviceEl.ChildNodes
@@ -617,12 +617,12 @@ Namespace JALBERIO.FX.Devices
         ''' <summary>
         ''' Get the different ports group HW IOs from HardwareClasses part from an xml file
         ''' </summary>
-        Protected Sub pBuildPorts(ByVal oHWPorts As HWPorts, ByVal oPortEl As XmlElement, ByVal ePortType As ePortType, ByVal eDirection As eDirection)
+        Protected Sub pBuildPorts(ByVal oHWPorts As HWPorts, ByVal oPortEl As XmlElement, ByVal ePortType As eChannelType, ByVal eDirection As eDirection)
 
             Dim sChannelNodeVal, channelName As String
             Dim nNumChannel As Int16
             Dim nPinNumber As Int16
-            Dim arrSignalTypeIDs As ArrayList
+            Dim arrSignalTypeIDs As List(Of String)
             Dim oPort As HWPort
 
             ' Each child element becomes one port named after the element, added in document
@@ -656,8 +656,8 @@ Namespace JALBERIO.FX.Devices
 
 #Region " Private Method "
 
-		Private Function pGetSignalTypeIDs(ByVal sChannelValue As String) As ArrayList
-			Dim Ids As New ArrayList
+		Private Function pGetSignalTypeIDs(ByVal sChannelValue As String) As List(Of String)
+			Dim Ids As New List(Of String)
 			' The channel text has the form "count:id;id;...". For "4:1;2;3", pGetChannelLen
 			' returns 2, so Right keeps the last 5 characters, "1;2;3", and the split yields "1",
 			' "2" and "3". A value with no ":" leaves nothing here, so the list is empty.

@@ -69,6 +69,20 @@ namespace JALBERIO.FX.Events
 			m_strItemKey = key;
 		}
 
+		/// <summary>
+		/// Initializes the event with its name only; the key stays null until a derived event sets it.
+		/// </summary>
+		public BaseEvent(string name) : this(name, null, null)
+		{
+		}
+
+		/// <summary>
+		/// Initializes the event with its name and its notification priorities.
+		/// </summary>
+		public BaseEvent(string name, INotificationPriority[] value) : this(name, null, value)
+		{
+		}
+
 		#endregion // Constructor
 
 		#region Public Properties
@@ -101,7 +115,7 @@ namespace JALBERIO.FX.Events
 		/// <summary>
 		/// Get the type of the event.
 		/// </summary>
-		public eEventType Type
+		public virtual eEventType Type
 		{
 			get
 			{
@@ -156,7 +170,7 @@ namespace JALBERIO.FX.Events
 		/// <summary>
 		/// Gets the reference key of the raiser of the event
 		/// </summary>
-		public string EventKey
+		public virtual string EventKey
 		{
 			get
 			{

@@ -109,11 +109,11 @@ Public Class EventMngrAttrBase
 
         Select Case eventType
             Case eEventType.Logic
-                result = New UserLogicEvent(name, key, states, priorities)
+                result = New UserLogicEvent(name, key, priorities, states)
             Case eEventType.System
-                result = New SystemEvent(name, XML_SYSEVENT_ID, states, priorities)
+                result = New SystemEvent(name, XML_SYSEVENT_ID, priorities, states)
             Case eEventType.Trend
-                result = New TrendEvent(name, XML_SYSEVENT_ID, states, priorities)
+                result = New TrendEvent(name, XML_SYSEVENT_ID, priorities, states)
         End Select
         result.Broadcast = broadcast
         result.SendUI = sendUI
@@ -135,7 +135,7 @@ Public Class EventMngrAttrBase
 
         For Each n As XmlNode In prioritiesNode.ChildNodes
             If n.NodeType <> XmlNodeType.Comment Then
-                Dim item As NotificationPriority = Nothing
+                Dim item As New NotificationPriority
                 For Each attr As XmlAttribute In n.Attributes
                     Select Case attr.Name
                         Case "ServiceID"

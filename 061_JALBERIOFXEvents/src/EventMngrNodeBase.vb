@@ -126,11 +126,11 @@ Public Class EventMngrNodeBase
             Case eEventType.System
                 ' System and Trend events take no priorities here, so a Priorities element is
                 ' parsed but kept only for Logic events.
-                Return New SystemEvent(name, key, states)
+                Return New SystemEvent(name, key, Nothing, states)
             Case eEventType.Trend
-                Return New TrendEvent(name, key, states)
+                Return New TrendEvent(name, key, Nothing, states)
             Case eEventType.Logic
-                Return New UserLogicEvent(name, key, states, priorities)
+                Return New UserLogicEvent(name, key, priorities, states)
             Case Else
                 Return Nothing
         End Select
@@ -151,7 +151,7 @@ Public Class EventMngrNodeBase
 
         For Each n As XmlNode In prioritiesNode.ChildNodes
             If n.NodeType <> XmlNodeType.Comment Then
-                Dim item As NotificationPriority = Nothing
+                Dim item As New NotificationPriority
                 For Each xn As XmlNode In n.ChildNodes()
                     If (xn.NodeType <> XmlNodeType.Comment) Then
                         Select Case xn.Name

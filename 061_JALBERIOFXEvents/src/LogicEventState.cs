@@ -28,6 +28,15 @@ namespace JALBERIO.FX.Events
 			m_treatments = new Notifications();
 		}
 
+		/// <summary>
+		/// Instanciate a new object of type LogicEventState with its notifications.
+		/// </summary>
+		public LogicEventState(string name, string displayName, short value, INotifications treatments)
+			: this(name, displayName, value)
+		{
+			m_treatments = treatments;
+		}
+
 		#endregion //Constructor
 
 		#region Protected Members

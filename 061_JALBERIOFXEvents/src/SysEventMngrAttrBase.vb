@@ -47,9 +47,9 @@ Public Class SysEventMngrAttrBase
     Dim stateNd As XmlNode
     Dim paramNd As XmlNode
     Dim trendEvState As TrendEventState
-    Dim paramBuilder As ParameterBuilder
+    Dim paramBuilder As Common.ParameterBuilder
 
-    paramBuilder = New ParameterBuilder(typeBuilder)
+    paramBuilder = New Common.ParameterBuilder()
 
     trendEventEl = trendSettings.SelectSingleNode(XML_ELEM_TREND_EVENT)
     trendEvent = DirectCast(innerBuildEvent(trendEventEl), TrendEvent)
@@ -63,7 +63,7 @@ Public Class SysEventMngrAttrBase
         ' Each state takes its parameters from the first node whose Name child text equals the
         ' state name. A state with no matching node keeps the parameters it already had.
         If trendEvState.Name = paramNd.SelectSingleNode("Name").FirstChild.Value Then
-          trendEvState.Parameters = paramBuilder.BuildParameters(paramNd.SelectSingleNode(XML_ELEM_PARAMETERS))
+          trendEvState.EventParameters = paramBuilder.BuildParameters(paramNd.SelectSingleNode(XML_ELEM_PARAMETERS))
           Exit For
         End If
       Next paramNd
@@ -88,7 +88,7 @@ Public Class SysEventMngrAttrBase
     Dim eventPriorityNode As XmlNode
     Dim prioritiesArr() As String
     Dim broadcastInt16 As Int16
-    Dim paramNode As Parameter
+    Dim paramNode As JALBERIO.Common.Services.IParameter
     Dim paramNodeVals2() As String
     Dim msgNode As XmlNode
     Dim notification As Notification
@@ -135,7 +135,7 @@ Public Class SysEventMngrAttrBase
         eventStateParamsNode = XMLUtility.AddNode(xmldoc, eventStateNode, XML_ELEM_PARAMETERS)
 
         'Set the state parameters
-        For Each paramNode In trendEvState.Parameters
+        For Each paramNode In trendEvState.EventParameters
           ReDim paramNodeVals2(1)
           paramNodeVals2(0) = String.Concat(XML_ATTR_PARAM_KEY, "=", paramNode.Key)
           ' The value is written as text. _UpdateParameters reads it back through
@@ -325,10 +325,10 @@ Public Class SysEventMngrAttrBase
   ''' </summary>
   Private Sub _UpdateParameters(ByVal tEventState As TrendEventState, ByVal paramsNode As XmlNode)
     Dim vv As JALBERIO.Common.Types.Value
-    Dim param As Parameter
+    Dim param As JALBERIO.Common.Services.IParameter
 
-    If Not tEventState.Parameters Is Nothing Then
-      For Each param In tEventState.Parameters
+    If Not tEventState.EventParameters Is Nothing Then
+      For Each param In tEventState.EventParameters
         For Each paramNode As XmlNode In paramsNode
           If param.Key = paramNode.Attributes.GetNamedItem(XML_ATTR_PARAM_KEY).Value Then
             vv = param.Type.CreateValue(paramNode.Attributes.GetNamedItem("Value").Value)

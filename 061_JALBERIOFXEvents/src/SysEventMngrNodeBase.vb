@@ -52,9 +52,9 @@ Public Class SysEventMngrNodeBase
     Dim stateNd As XmlNode
     Dim paramNd As XmlNode
     Dim trendEvState As TrendEventState
-    Dim paramBuilder As ParameterBuilder
+    Dim paramBuilder As Common.ParameterBuilder
 
-    paramBuilder = New ParameterBuilder(typeBuilder)
+    paramBuilder = New Common.ParameterBuilder()
 
     trendEventEl = trendSettings.SelectSingleNode(XML_ELEM_TREND_EVENT)
     trendEvent = DirectCast(innerBuildEvent(trendEventEl, eEventType.Trend), TrendEvent)
@@ -64,7 +64,7 @@ Public Class SysEventMngrNodeBase
     For Each trendEvState In trendEvent.States
       For Each paramNd In stateNd.ChildNodes
         If trendEvState.Name = paramNd.SelectSingleNode("Name").FirstChild.Value Then
-          trendEvState.Parameters = paramBuilder.BuildParameters(paramNd.SelectSingleNode(XML_ELEM_PARAMETERS))
+          trendEvState.EventParameters = paramBuilder.BuildParameters(paramNd.SelectSingleNode(XML_ELEM_PARAMETERS))
           Exit For
         End If
       Next paramNd
@@ -214,8 +214,8 @@ Public Class SysEventMngrNodeBase
   ''' </summary>
   Private Sub _UpdateParameters(ByVal tEventState As TrendEventState, ByVal paramsNode As XmlNode)
     Dim vv As JALBERIO.Common.Types.Value
-    If Not tEventState.Parameters Is Nothing Then
-      For Each param As Parameter In tEventState.Parameters
+    If Not tEventState.EventParameters Is Nothing Then
+      For Each param As JALBERIO.Common.Services.IParameter In tEventState.EventParameters
         For Each paramNode As XmlNode In paramsNode
           ' For example, key Limit matches an element named Limit, or one named with any single
           ' leading character before Limit.

@@ -1,6 +1,7 @@
 namespace JALBERIO.FX.Events
 {
     using System;
+    using System.Collections.Generic;
     using JALBERIO.Common.Events;
 
 	/// <summary>
@@ -24,6 +25,15 @@ namespace JALBERIO.FX.Events
         {
 			// This runs after the base constructor, so the type set there to UserEvent is
 			// replaced.
+			m_eEventType = eEventType.SystemEvent;
+        }
+
+		/// <summary>
+		/// Initializes a new instance of the SystemEvent class with its states.
+		/// </summary>
+		public SystemEvent(string name, string strID, INotificationPriority[] priorities, IEnumerable<ILogicEventState> states)
+            : base(name, strID, priorities, states)
+        {
 			m_eEventType = eEventType.SystemEvent;
         }
 

@@ -40,6 +40,16 @@ namespace JALBERIO.FX.Events
 			this.m_Hidden = hidden;
 		}
 
+		/// <summary>
+		/// Instantiates a new object of type SystemEventState with its notifications.
+		/// </summary>
+		public SystemEventState(string name, string displayName,
+			short value, INotifications treatments, bool hidden)
+			: base(name, displayName, value, treatments)
+		{
+			this.m_Hidden = hidden;
+		}
+
 		#endregion // Constructor
 
 		#region Public Properties

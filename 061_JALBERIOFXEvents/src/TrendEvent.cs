@@ -1,6 +1,7 @@
 namespace JALBERIO.FX.Events
 {
     using System;
+    using System.Collections.Generic;
     using JALBERIO.Common.Events;
 
 	/// <summary>
@@ -23,6 +24,15 @@ namespace JALBERIO.FX.Events
 		{
 			// Overrides the SystemEvent type set by the base constructor; trend events also keep
 			// AckRequired always false.
+			this.m_eEventType = eEventType.TrendEvent;
+		}
+
+		/// <summary>
+		/// Creates a new instance of type trend event with its states.
+		/// </summary>
+		public TrendEvent(string strName, string strID, INotificationPriority[] oPriorityList, IEnumerable<ILogicEventState> oStateList)
+			: base(strName, strID, oPriorityList, oStateList)
+		{
 			this.m_eEventType = eEventType.TrendEvent;
 		}
 

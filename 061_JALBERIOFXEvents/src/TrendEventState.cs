@@ -45,6 +45,15 @@ namespace JALBERIO.FX.Events
 		{
 		}
 
+		/// <summary>
+		/// Instantiates a new object of type TrendEventState with its notifications.
+		/// </summary>
+		public TrendEventState(string name, string displayName,
+			short value, INotifications oNotifications)
+			: base(name, displayName, value, oNotifications, false)
+		{
+		}
+
         /// <summary>
         /// Instantiates a new object of type TrendEventState.
         /// For the meaning of the parameters see the constructor of the

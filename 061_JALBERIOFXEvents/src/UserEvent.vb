@@ -28,10 +28,13 @@ Public MustInherit Class UserEvent
     ''' <summary>
     ''' EventKey is the item key, so SetKey changes both ItemKey and EventKey.
     ''' </summary>
-    Public Overrides ReadOnly Property EventKey() As String
+    Public Overrides Property EventKey() As String
         Get
             Return _itemKey
         End Get
+        Set(ByVal value As String)
+            _itemKey = value
+        End Set
     End Property
 
     Public Sub SetKey(ByVal itemKey As String)

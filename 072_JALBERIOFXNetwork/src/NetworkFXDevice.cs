@@ -43,7 +43,7 @@ namespace JALBERIO.FX.Network
 
 		#region INetworkFXDevice Members
 
-		virtual public IReadOnlyList<INetworkDevice> LocalBusDevices
+		virtual public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INetworkDevice> LocalBusDevices
 		{
 			get
 			{

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Drawing;
 using System.Runtime.Serialization;
 using System.Runtime.Serialization.Formatters.Binary;
@@ -19,7 +20,7 @@ namespace JALBERIO.FX.Objects
     /// serialization; fields marked NonSerialized (icon, container) are not part of that copy.
     /// </summary>
     [Serializable]
-    public abstract class AppObject : ICloneable, IAppObjectExt
+    public abstract class AppObject : ICloneable, IAppObjectExt, IApplicationElement, JALBERIO.Common.Drawing.ICanvasElement
     {
         #region Private fields        
         // Variable specifying a reference to the object's profile
@@ -128,7 +129,8 @@ namespace JALBERIO.FX.Objects
         #region Profile Handling
         /// <summary>
         /// Stores the profile and points every input, output and attribute at this object as its
-        /// container. A null item list is skipped.
+        /// container. A null item list is skipped; items of the VB object builder get their
+        /// container from it.
         /// </summary>
         public void AttachProfile(ObjectProfile ObjProfile)
         {
@@ -136,7 +138,7 @@ namespace JALBERIO.FX.Objects
             // Set the container of all inputs
             if (ObjProfile.Inputs != null)
             {
-                foreach (ObjectItem inp in ObjProfile.Inputs)
+                foreach (ObjectItem inp in ObjProfile.Inputs.OfType<ObjectItem>())
                 {
                     inp.SetContainerObject(this);
                 }
@@ -144,7 +146,7 @@ namespace JALBERIO.FX.Objects
             // Set the container of all outputs
             if (ObjProfile.Outputs != null)
             {
-                foreach (ObjectItem outp in ObjProfile.Outputs)
+                foreach (ObjectItem outp in ObjProfile.Outputs.OfType<ObjectItem>())
                 {
                     outp.SetContainerObject(this);
                 }
@@ -152,7 +154,7 @@ namespace JALBERIO.FX.Objects
             // Set the container of all attributes
             if (ObjProfile.Attributes != null)
             {
-                foreach (ObjectItem att in ObjProfile.Attributes)
+                foreach (ObjectItem att in ObjProfile.Attributes.OfType<ObjectItem>())
                 {
                     att.SetContainerObject(this);
                 }
@@ -207,7 +209,7 @@ namespace JALBERIO.FX.Objects
 
             if (Inputs != null)
             {
-                foreach (ObjectItem oItem in Inputs)
+                foreach (IObjectItem oItem in Inputs)
                 {
                     oItem.Key = sKey + sInKeySection + oItem.Name;
                 }
@@ -215,7 +217,7 @@ namespace JALBERIO.FX.Objects
 
             if (Outputs != null)
             {
-                foreach (ObjectItem oItem in Outputs)
+                foreach (IObjectItem oItem in Outputs)
                 {
                     oItem.Key = sKey + sOutKeySection + oItem.Name;
                 }
@@ -223,13 +225,13 @@ namespace JALBERIO.FX.Objects
 
             if (Attributes != null)
             {
-                foreach (ObjectItem oItem in Attributes)
+                foreach (IObjectItem oItem in Attributes)
                 {
                     oItem.Key = sKey + sAttKeySection + oItem.Name;
                 }
             }
         }
-        internal ObjectProfile Profile
+        public ObjectProfile Profile
         {
             get
             {
@@ -282,7 +284,7 @@ namespace JALBERIO.FX.Objects
         /// Returns null, not an empty list, when no profile is attached, so callers must check for
         /// null.
         /// </summary>
-        public virtual IReadOnlyList<IInput> Inputs
+        public virtual JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IInput> Inputs
         {
             get
             {
@@ -297,7 +299,7 @@ namespace JALBERIO.FX.Objects
             }
         }
 
-        public virtual IReadOnlyList<IOutput> Outputs
+        public virtual JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IOutput> Outputs
         {
             get
             {
@@ -312,7 +314,7 @@ namespace JALBERIO.FX.Objects
             }
         }
 
-        public virtual IReadOnlyList<IAttribute> Attributes
+        public virtual JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IAttribute> Attributes
         {
             get
             {
@@ -487,7 +489,7 @@ namespace JALBERIO.FX.Objects
         /// Explicit interface versions of Attributes, Inputs and Outputs never return null. They
         /// give an empty list when no profile is attached.
         /// </summary>
-        IReadOnlyList<IApplicationItem> JALBERIO.Common.Macro.IApplicationElement.Attributes
+        JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IApplicationItem> JALBERIO.Common.Macro.IApplicationElement.Attributes
         {
             get 
             {
@@ -503,7 +505,7 @@ namespace JALBERIO.FX.Objects
             }
         }
 
-        IReadOnlyList<IApplicationItem> JALBERIO.Common.Macro.IApplicationElement.Inputs
+        JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IApplicationItem> JALBERIO.Common.Macro.IApplicationElement.Inputs
         {
             get 
             {
@@ -519,7 +521,7 @@ namespace JALBERIO.FX.Objects
             }
         }
 
-        IReadOnlyList<IApplicationItem> JALBERIO.Common.Macro.IApplicationElement.Outputs
+        JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IApplicationItem> JALBERIO.Common.Macro.IApplicationElement.Outputs
         {
             get 
             {

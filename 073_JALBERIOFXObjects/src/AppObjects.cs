@@ -59,7 +59,7 @@ namespace JALBERIO.FX.Objects
                         oMacro = (MacroObject)oObj;
                         //search recursive within the macroobject whose 
                         //key may be looked for
-                        oObj = oMacro.AppObjects[key];
+                        oObj = ((IAppObjects)oMacro.AppObjects)[key];
                         if (oObj != null)
                         {
                             return oObj;
@@ -97,7 +97,7 @@ namespace JALBERIO.FX.Objects
         /// Sorts the internal list in place by ExecOrderWeight. The original order is lost, and the
         /// returned list wraps the same sorted items.
         /// </summary>
-        public IReadOnlyList<IAppObject> GetOrderdList()
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IAppObject> GetOrderdList()
         {
             m_innerList.Sort(new ExecOrderComparer());
 

@@ -8,6 +8,7 @@ Namespace JALBERIO.FX.Objects
     <Serializable()>
     Public MustInherit Class Attribute
         Inherits ObjectItem
+        Implements IAttribute
 
 #Region "Enumerations"
 #End Region ' Enumerations
@@ -18,7 +19,7 @@ Namespace JALBERIO.FX.Objects
 #Region "Data Members"
 
         Private msTypeID As String
-        Protected moDefValue As Common.Types.Value
+        Protected moDefValue As JALBERIO.Common.Types.Value
 
 #End Region ' Data Members
 
@@ -123,15 +124,37 @@ Namespace JALBERIO.FX.Objects
         ''' <summary>
         ''' Attributes are never inputs or outputs, so this is always INTERNAL.
         ''' </summary>
-        Public Overrides ReadOnly Property Direction() As Common.Types.eDirection
+        Public Overrides ReadOnly Property Direction() As JALBERIO.Common.Items.eDirection
             Get
-                Return Common.Types.eDirection.INTERNAL
+                Return JALBERIO.Common.Items.eDirection.INTERNAL
             End Get
         End Property
 
         Public Overrides ReadOnly Property IsPermanent() As Boolean
             Get
                 Return True
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property ItemCategory() As eItemCategory
+            Get
+                Return eItemCategory.Attribute
+            End Get
+        End Property
+
+        Private ReadOnly Property AttributeDefaultValue() As IValue Implements IAttribute.DefaultValue
+            Get
+                Return moDefValue
+            End Get
+        End Property
+
+        Public Overridable Function GetRawValue() As Byte() Implements IAttribute.GetRawValue
+            Return Converter.ValueToRaw(Me, True)
+        End Function
+
+        Public Overridable ReadOnly Property AttributeType() As JALBERIO.Common.Objects.eAttributeType Implements IAttribute.AttributeType
+            Get
+                Return JALBERIO.Common.Objects.eAttributeType.None
             End Get
         End Property
 

@@ -12,6 +12,12 @@ Namespace JALBERIO.FX.Objects
     Public Class BehaviorAttribute
         Inherits Attribute
 
+        Public Overrides ReadOnly Property AttributeType() As JALBERIO.Common.Objects.eAttributeType
+            Get
+                Return JALBERIO.Common.Objects.eAttributeType.Behavior
+            End Get
+        End Property
+
 #Region "Enumerations"
 #End Region ' Enumerations
 
@@ -56,9 +62,9 @@ Namespace JALBERIO.FX.Objects
                     ' items too.
                     Dim item As JALBERIO.Common.Items.Item = New BehaviorAttribute(field.FieldName, field, visible, fwInfo)
 
-                    item.setParent(Me)
+                    item.Parent = Me
                     ' Indexes are zero-based, in the struct's field order.
-                    item.setIndex(index)
+                    item.Index = index
                     index += 1
                     MyBase.Fields.Add(CType(item, JALBERIO.Common.Items.IFieldItem))
                 Next

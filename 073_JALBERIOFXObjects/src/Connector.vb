@@ -58,12 +58,12 @@ Namespace JALBERIO.FX.Objects
                     ' CShort throw an OverflowException.
                     nidx = CShort(locNode.SelectSingleNode(XML_ELEM_CONN_INDEX).FirstChild.Value)
                     niSubidx = CShort(locNode.SelectSingleNode(XML_ELEM_CONN_SUBINDEX).FirstChild.Value)
-                    srcItem = CType(pGetConnectedItem(objs, Common.Types.eDirection.OUTPUT, nidx, niSubidx), ISource)
+                    srcItem = CType(pGetConnectedItem(objs, JALBERIO.Common.Items.eDirection.OUTPUT, nidx, niSubidx), ISource)
 
                     targetNode = tempNode.SelectSingleNode(XML_ELEM_CONN_TARGET)
                     nidx = CShort(targetNode.SelectSingleNode(XML_ELEM_CONN_INDEX).FirstChild.Value)
                     niSubidx = CShort(targetNode.SelectSingleNode(XML_ELEM_CONN_SUBINDEX).FirstChild.Value)
-                    trgItem = CType(pGetConnectedItem(objs, Common.Types.eDirection.INPUT_, nidx, niSubidx), ITarget)
+                    trgItem = CType(pGetConnectedItem(objs, JALBERIO.Common.Items.eDirection.INPUT_, nidx, niSubidx), ITarget)
 
                     ' A connection is recorded only when both ends resolve. Both sides are
                     ' updated, so the link can be walked either way.
@@ -194,15 +194,15 @@ Namespace JALBERIO.FX.Objects
         ''' <param name="itemIndex"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Private Shared Function pGetConnectedItem(ByVal objs As AppObjects, ByVal dir As Common.Types.eDirection, ByVal objIndex As Short, ByVal itemIndex As Short) As IConnectionItem
+        Private Shared Function pGetConnectedItem(ByVal objs As AppObjects, ByVal dir As JALBERIO.Common.Items.eDirection, ByVal objIndex As Short, ByVal itemIndex As Short) As IConnectionItem
             ' objIndex is used as given. Link keys, by contrast, are one-based and shifted in
             ' pGetConnectedNode.
-            Dim oAppObject As AppObject = objs.Item(objIndex)
+            Dim oAppObject As AppObject = CType(objs.Item(objIndex), AppObject)
             Dim oBaseItem As BaseItem
-            If dir = Common.Types.eDirection.INPUT_ Then
-                oBaseItem = oAppObject.Inputs.Item(CInt(itemIndex))
+            If dir = JALBERIO.Common.Items.eDirection.INPUT_ Then
+                oBaseItem = CType(oAppObject.Inputs.Item(CInt(itemIndex)), BaseItem)
             Else
-                oBaseItem = oAppObject.Outputs.Item(CInt(itemIndex))
+                oBaseItem = CType(oAppObject.Outputs.Item(CInt(itemIndex)), BaseItem)
             End If
             Return oBaseItem
         End Function
@@ -222,20 +222,20 @@ Namespace JALBERIO.FX.Objects
             End If
             ' The first character of the object part is skipped; the rest must be an integer.
             Dim hIndex As Integer = CInt(appObjSIdx.Substring(1))
-            Dim oAppObject As AppObject = objs.Item(hIndex - 1)
+            Dim oAppObject As AppObject = CType(objs.Item(hIndex - 1), AppObject)
 
             Dim itemKey As String = sKey.Substring(Len(appObjSIdx) + 5)
             Dim itemTypeKey As String = sKey.Substring(Len(appObjSIdx) + 1)
             itemTypeKey = itemTypeKey.Substring(0, Len(itemTypeKey) - (Len(itemKey) + 1))
 
             If itemTypeKey = "RIN" Then
-                Dim oInput As Input = oAppObject.Inputs.Item(itemKey)
+                Dim oInput As Input = CType(oAppObject.Inputs, Inputs).Item(itemKey)
                 Return oInput
             ElseIf itemTypeKey = "ROU" Then
-                Dim oOutput As Output = oAppObject.Outputs.Item(itemKey)
+                Dim oOutput As Output = CType(oAppObject.Outputs, Outputs).Item(itemKey)
                 Return oOutput
             ElseIf itemTypeKey = "ATT" Then
-                Dim attr As Attribute = oAppObject.Attributes.Item(itemKey)
+                Dim attr As Attribute = CType(oAppObject.Attributes, Attributes).Item(itemKey)
                 Return attr
             Else
                 ' Any kind other than RIN, ROU or ATT gives Nothing.

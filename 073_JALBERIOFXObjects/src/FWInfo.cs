@@ -103,7 +103,7 @@ namespace JALBERIO.FX.Objects
 		/// <summary>
 		/// offset for firmware database, outside domain knowledge
 		/// </summary>
-		internal void SetOffset(short offset)
+		public void SetOffset(short offset)
 		{
 			_shOffset = offset;
 		}	

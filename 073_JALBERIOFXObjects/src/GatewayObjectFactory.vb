@@ -83,7 +83,7 @@ Namespace JALBERIO.FX.Objects
                                     End If
                                 End If
                                 ' Every gateway input gets the same fixed FWInfo.
-                                Dim oInput As Input = New Input(inSubNode.Name, True, sSNVTList, False, New FWInfo(eFWDBType.UNKNOWN, 2, 0), False)
+                                Dim oInput As Input = New Input(inSubNode.Name, True, sSNVTList, False, New FWInfo(JALBERIO.Common.Objects.eFwDBType.EepromOrBackup, 2, 0), False)
                                 oInputs.Add(oInput)
                             Next
 

@@ -13,6 +13,12 @@ Namespace JALBERIO.FX.Objects
     Public Class HWAttribute
         Inherits Attribute
 
+        Public Overrides ReadOnly Property AttributeType() As JALBERIO.Common.Objects.eAttributeType
+            Get
+                Return JALBERIO.Common.Objects.eAttributeType.DeviceDependent
+            End Get
+        End Property
+
 #Region "Enumerations"
 #End Region ' Enumerations
 
@@ -63,9 +69,9 @@ Namespace JALBERIO.FX.Objects
                     ' field type's name.
                     Dim item As JALBERIO.Common.Items.Item = New HWAttribute(field.FieldName, field, visible, fwInfo)
 
-                    item.setParent(Me)
+                    item.Parent = Me
                     ' Indexes are zero-based, in the struct's field order.
-                    item.setIndex(index)
+                    item.Index = index
                     index += 1
                     MyBase.Fields.Add(CType(item, JALBERIO.Common.Items.IFieldItem))
                 Next

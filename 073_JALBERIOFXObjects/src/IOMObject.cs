@@ -50,7 +50,7 @@ namespace JALBERIO.FX.Objects
         /// Built anew on every read, so edits to the returned items do not reach the inner objects'
         /// inputs.
         /// </summary>
-        public override IReadOnlyList<IInput> Inputs
+        public override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IInput> Inputs
         {
             get
             {
@@ -58,13 +58,13 @@ namespace JALBERIO.FX.Objects
 
                 if (m_InnerObjects != null)
                     foreach (IIOMVirtualObject oVirObj in m_InnerObjects)
-                        foreach (IInput oInput in oVirObj.Inputs)
+                        foreach (IInput oInput in ((IAppObject)oVirObj).Inputs)
                         {
-                            string compatibleList = oInput.CompatibleList.ToString();
+                            string compatibleList = ((ITarget)oInput).CompatibleList.ToString();
                             // Only name, visibility, compatible list and mandatory flag are
                             // carried over, plus the source set below.
                             IInput new_input = new Input(oInput.Name, oInput.IsVisible, compatibleList, oInput.IsMandatory);
-                            new_input.Source = oInput.Source;
+                            ((ITarget)new_input).Source = ((ITarget)oInput).Source;
                             // prefix the key by adding the objectkey
                             new_input.Key = oVirObj.ObjectKey + "_" + oInput.Name;
                             inputList.Add(new_input);
@@ -73,7 +73,7 @@ namespace JALBERIO.FX.Objects
             }
         }
 
-        public override IReadOnlyList<IAttribute> Attributes
+        public override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IAttribute> Attributes
         {
             get
             {
@@ -87,7 +87,7 @@ namespace JALBERIO.FX.Objects
         /// Built anew on every read; each output gets a copy of its targets list, though the
         /// targets themselves are the same instances.
         /// </summary>
-        public override IReadOnlyList<IOutput> Outputs
+        public override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IOutput> Outputs
         {
             get
             {
@@ -95,11 +95,11 @@ namespace JALBERIO.FX.Objects
 
                 if (m_InnerObjects != null)
                     foreach (IIOMVirtualObject oVirObj in m_InnerObjects)
-                        foreach (JALBERIO.Common.Items.IOutput oOutput in oVirObj.Outputs)
+                        foreach (JALBERIO.Common.Items.IOutput oOutput in ((IAppObject)oVirObj).Outputs)
                         {
                             JALBERIO.Common.Items.IOutput new_output = new Output(oOutput.Name, oOutput.Type, oOutput.IsVisible, (FWInfo)oOutput.FWInfo, oOutput.IsInternal, oOutput.IsUIWritable, oOutput.IsTypeDependent);
-                            foreach (ITarget oTarget in oOutput.Targets)
-                                new_output.Targets.Add(oTarget);
+                            foreach (ITarget oTarget in ((ISource)oOutput).Targets)
+                                ((ISource)new_output).Targets.Add(oTarget);
 
                             // prefix the key by adding the objectkey
                             new_output.Key = oVirObj.ObjectKey + "_" + oOutput.Name;

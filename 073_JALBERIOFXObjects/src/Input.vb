@@ -17,7 +17,7 @@ Namespace JALBERIO.FX.Objects
     <Serializable()> _
     Public Class Input
         Inherits ObjectItem
-        Implements ISimulableOutput
+        Implements ISimulableOutput, IInput
 
         Private mbMandatory As Boolean
         Private mbIsExtended As Boolean
@@ -78,7 +78,7 @@ Namespace JALBERIO.FX.Objects
             End Get
         End Property
 
-        Public ReadOnly Property IsExtended() As Boolean
+        Public ReadOnly Property IsExtended() As Boolean Implements IInput.IsExtended
             Get
                 ' Size 2 means normal addressing and size 3 means extended addressing.
                 Select Case FWInfo.Size
@@ -94,10 +94,19 @@ Namespace JALBERIO.FX.Objects
             End Get
         End Property
 
-        Public ReadOnly Property TypeChangeable() As Boolean
+        Public ReadOnly Property TypeChangeable() As Boolean Implements IInput.IsTypeDependent
             Get
                 Return mbTypeDependent
             End Get
+        End Property
+
+        Protected Overrides Property ObjectItemMandatory() As Boolean
+            Get
+                Return mbMandatory
+            End Get
+            Set(ByVal value As Boolean)
+                mbMandatory = value
+            End Set
         End Property
 
 #End Region
@@ -116,7 +125,7 @@ Namespace JALBERIO.FX.Objects
         ''' Get the type info of this input
         ''' </summary>
         ''' 
-        Public Function GetTypeInfo() As AbstractType Implements ISimulableOutput.GetType
+        Public Function GetTypeInfo() As AbstractType Implements ISimulableOutput.GetTypeInfo
 
             If Connected Then
                 ' Following the connector to the root source resolves chained connections to the
@@ -157,6 +166,12 @@ Namespace JALBERIO.FX.Objects
             End Get
         End Property
 
+        Public Overrides ReadOnly Property ItemCategory() As eItemCategory
+            Get
+                Return eItemCategory.IC_INPUT_IO
+            End Get
+        End Property
+
 #Region "Private Methods"
 
         Private Function pBuildCompList(ByVal list As String) As VariableTypeIDs
@@ -191,7 +206,6 @@ Namespace JALBERIO.FX.Objects
             Dim oList As VariableTypeIDs
             Dim rList As New VariableTypeIDs
             Dim target As ITarget
-            Dim res As FWResources = FWResources.GetInstance
             Dim typeList As VariableTypeIDs
 
             If Targets.Count > 0 Then
@@ -200,7 +214,7 @@ Namespace JALBERIO.FX.Objects
 
                     ' Starting from the shortest list keeps the outer loop small, and nothing
                     ' outside it can end up in the result.
-                    oList = Targets(0).CompatibleList
+                    oList = Targets.Item(0).CompatibleList
 
                     'find the target with minimum compatible types
                     For Each target In Targets
@@ -241,7 +255,7 @@ Namespace JALBERIO.FX.Objects
 
                     ' With one target there is nothing to intersect, so its list is used as it
                     ' stands.
-                    rList = Targets(0).CompatibleList
+                    rList = Targets.Item(0).CompatibleList
 
                 End If
 

@@ -9,22 +9,15 @@ using JALBERIO.Common.Macro;
 using JALBERIO.Common.Items;
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Common.Drawing;
-using JALBERIO.FX.Common.Expiration;
-using JALBERIO.FX.Common.Items;
-using JALBERIO.FX.Common.MacroXml;
-using JALBERIO.Common.Macro.Exceptions;
 using JALBERIO.Common.Utilities;
-using JALBERIO.FX.Common.Devices;
+using JALBERIO.Common.Devices;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Drawing;
-using JALBERIO.Common.Macro.Options;
 using JALBERIO.Common.Objects.Items;
-using JALBERIO.Common.Objects.Events;
 using JALBERIO.Common.Application.Compiler;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Resources;
 using JALBERIO.Common.Exceptions;
-using JALBERIO.Common.Ballast;
 
 namespace JALBERIO.FX.Objects
 {
@@ -33,7 +26,7 @@ namespace JALBERIO.FX.Objects
     /// continuations.
     /// </summary>
     [Serializable]
-    public class MacroObject : AppObject, IMacroObject
+    public class MacroObject : AppObject, IMacroObject, IMacroObjectExt, IContainerElement
     {
         private IAppObjects m_AppObjects;
         private IList<IGraphicObject> m_oGraphicObjectList;
@@ -237,7 +230,7 @@ namespace JALBERIO.FX.Objects
 
         #region "IMacroObject Members"
 
-        public IReadOnlyList<IAppObject> AppObjects
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IAppObject> AppObjects
         {
             get { return m_AppObjects; }
         }
@@ -252,7 +245,7 @@ namespace JALBERIO.FX.Objects
             get { return m_Continuation; }
         }
 
-        public IReadOnlyList<IApplicationElement> AppElements
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IApplicationElement> AppElements
         {
             get { return new ReadOnlyList<IApplicationElement>(m_AppObjects); }
         }
@@ -357,7 +350,7 @@ namespace JALBERIO.FX.Objects
 
         #region IMacroObjectExt Members
 
-        IReadOnlyList<IAppObjectExt> IMacroObjectExt.AppObjects
+        JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IAppObjectExt> IMacroObjectExt.AppObjects
         {
             get
             {

@@ -31,7 +31,7 @@ Partial Friend Class NativeObjectFactory
 	Public Overrides Function CreateInstance(ByVal swID As String, ByVal el As XmlElement) As AppObject
 		Dim sysName As String = Nothing, desc As String = Nothing, category As String = Nothing
 		Dim fwId As Short, ramUsage As Short, bckUsage As Short, romUsage As Short
-		Dim dimension As FWDimension, objIcon As Icon = Nothing
+		Dim dimension As JALBERIO.FX.Common.FwDimension, objIcon As Icon = Nothing
 		Dim [Object] As NativeObject, elDimension As XmlNode
 		Dim objFolder As String, iconPath As String
 
@@ -63,12 +63,12 @@ Partial Friend Class NativeObjectFactory
         ' object gets no icon.
         If File.Exists(iconPath) Then objIcon = New Icon(iconPath)
 
-        dimension = New FWDimension(romUsage, ramUsage, bckUsage)
+        dimension = New JALBERIO.FX.Common.FwDimension(romUsage, ramUsage, bckUsage)
         [Object] = New NativeObject(sysName, desc, objIcon, swID, category, dimension, fwId)
         Return [Object]
     End Function
 
-    Public Overrides Sub CreateProfile(ByVal appObj As Common.Interfaces.AppObject, ByVal oEl As System.Xml.XmlElement)
+    Public Overrides Sub CreateProfile(ByVal appObj As AppObject, ByVal oEl As System.Xml.XmlElement)
         Dim oAtts As Attributes = Nothing, oInps As Inputs = Nothing, oOuts As Outputs = Nothing, oObjProfileEl As XmlElement = Nothing, objProfile As ObjectProfile
 
         oObjProfileEl = oEl.SelectSingleNode(XML_ELEM_OBJ_ATTS)
@@ -110,7 +110,7 @@ Partial Friend Class NativeObjectFactory
         appObj.AttachProfile(objProfile)
     End Sub
 
-    Public Overrides Function Update(ByVal templateObj As Common.Interfaces.AppObject, ByVal el As System.Xml.XmlElement) As Common.Interfaces.AppObject
+    Public Overrides Function Update(ByVal templateObj As AppObject, ByVal el As System.Xml.XmlElement) As AppObject
         Dim sysName As String = Nothing, key As String = Nothing, typeAtt As BehaviorAttribute = Nothing, oUnitAttElSample As XmlNode = Nothing, oObjUpdateEl As XmlNode = Nothing, oObjProfileEl As XmlNode = Nothing
         Dim oAtt As Attribute = Nothing, sID As String = Nothing, oOrigAtts As Attributes = Nothing
         Dim NatObj As NativeObject = Nothing, objOut As Output
@@ -192,7 +192,7 @@ Partial Friend Class NativeObjectFactory
                     Dim elOutSample As XmlNode
                     For Each elOutSample In oObjUpdateEl.ChildNodes
                         ' The child element name must match an existing output name.
-                        objOut = NatObj.Outputs.Item(elOutSample.Name)
+                        objOut = CType(NatObj.Outputs, Outputs).Item(elOutSample.Name)
 
                         ' Only the presence of the attribute counts, whatever its value.
                         ' Displayable is never set back to False here.
@@ -289,7 +289,7 @@ Partial Friend Class NativeObjectFactory
         Dim power_saved As Boolean, bSameType As Boolean
         ' outputIndex starts at 0 on every call. Internal outputs appended by a second call
         ' therefore restart their indexes at 0.
-        Dim typeObj As Common.Types.Type, outputIndex As Integer = 0
+        Dim typeObj As JALBERIO.Common.Types.Type, outputIndex As Integer = 0
         Dim Value As Short
 
         For Each elOut In oOutsEl.ChildNodes
@@ -378,7 +378,7 @@ Partial Friend Class NativeObjectFactory
             ' The current state value of the type attribute names the type to build for every
             ' type-changeable output.
             Dim tstring As String = CType(typeAtt.CurrentState().Value, String)
-            Dim tType As Common.Types.Type = moTypeBuilder.Build(tstring)
+            Dim tType As JALBERIO.Common.Types.Type = moTypeBuilder.Build(tstring)
             For Each oOut As Output In outs
                 If oOut.TypeChangeable Then
                     oOut.UpdateType(tType)

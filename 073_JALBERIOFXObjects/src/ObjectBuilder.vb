@@ -410,7 +410,7 @@ Public Class ObjectBuilder
             Dim sKey As String = Nothing
             Dim sHId As String
             Dim nEE As Short, nRam As Short, nBckRam As Short
-            Dim oFw As FWDimension
+            Dim oFw As JALBERIO.FX.Common.FwDimension
             Dim oMacoObj As MacroObject
 
             ' Comments are skipped, but other non-element nodes are still compared by name. The
@@ -438,7 +438,7 @@ Public Class ObjectBuilder
                     End If
                 End If
             Next
-            oFw = New FWDimension(CInt(nEE), CInt(nRam), CInt(nBckRam))
+            oFw = New JALBERIO.FX.Common.FwDimension(CInt(nEE), CInt(nRam), CInt(nBckRam))
             oMacoObj = New MacroObject(sName, sDesc, swID, oFw)
             If Not sKey Is Nothing Then
                 oMacoObj.Key = sKey

@@ -140,20 +140,20 @@ Namespace JALBERIO.FX.Objects
         ''' </summary>
         ''' <remarks>
         ''' </remarks>
-        Public Sub Clear() Implements ISource.Clear
+        Public Sub Clear() Implements ITarget.Clear
         End Sub
 
 #End Region
 
 #Region " ISource Members "
 
-        Public ReadOnly Property CompatibleList() As VariableTypeIDs Implements ISource.CompatibleList
+        Public ReadOnly Property CompatibleList() As VariableTypeIDs Implements ITarget.CompatibleList
             Get
                 Return moVarTypeIDs
             End Get
         End Property
 
-        Public ReadOnly Property Link() As BaseLink Implements ISource.Link
+        Public ReadOnly Property Link() As BaseLink Implements ITarget.Link
             Get
                 Return Nothing
             End Get
@@ -189,6 +189,70 @@ Namespace JALBERIO.FX.Objects
 
 #End Region
 
+#Region " IObjectItem Members "
+
+        Private ReadOnly Property ObjectItemFWInfo() As IFwInfo Implements IObjectItem.FWInfo
+            Get
+                Return moFWInfo
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Keeps the type IDs of the given list as this item's compatible list.
+        ''' </summary>
+        Private Sub SetCompatibleList(ByVal list As JALBERIO.Common.Types.ITypeInfoList) Implements IObjectItem.SetCompatibleList
+            moVarTypeIDs = New VariableTypeIDs(list.ToString)
+        End Sub
+
+        Protected Overridable Property ObjectItemMandatory() As Boolean Implements IInternalItem.IsMandatory
+            Get
+                Return False
+            End Get
+            Set(ByVal value As Boolean)
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Visibility is fixed when the item is built, so the setter changes nothing.
+        ''' </summary>
+        Private Property ObjectItemVisible() As Boolean Implements IInternalItem.IsVisible
+            Get
+                Return mbVisible
+            End Get
+            Set(ByVal value As Boolean)
+            End Set
+        End Property
+
+        Protected Overridable Property ObjectItemUIVisible() As Boolean Implements IInternalItem.IsUIVisible
+            Get
+                Return False
+            End Get
+            Set(ByVal value As Boolean)
+            End Set
+        End Property
+
+        Protected Overridable Property ObjectItemUIWritable() As Boolean Implements IInternalItem.IsUIWritable
+            Get
+                Return False
+            End Get
+            Set(ByVal value As Boolean)
+            End Set
+        End Property
+
+        Private ReadOnly Property ObjectItemCanChangeVisibility() As Boolean Implements IInternalItem.CanChangeVisibility
+            Get
+                Return False
+            End Get
+        End Property
+
+        Private ReadOnly Property ObjectItemCanChangeUIVisibility() As Boolean Implements IInternalItem.CanChangeUIVisibility
+            Get
+                Return False
+            End Get
+        End Property
+
+#End Region
+
 	End Class
 
 #End Region
@@ -202,12 +266,12 @@ Namespace JALBERIO.FX.Objects
 	''' <remarks>
 	''' </remarks>
     <Serializable()> _
-    Public Class Inputs : Inherits BaseSet
+    Public Class Inputs : Inherits Items.ObjectItemList(Of IInput)
 
         ''' <summary>
         ''' Items of any other type are dropped silently, with no exception.
         ''' </summary>
-        Public Overrides Sub Add(ByVal item As BaseItem)
+        Public Overloads Sub Add(ByVal item As BaseItem)
             If TypeOf item Is Input Then
                 MyBase.Add(item)
             End If
@@ -219,7 +283,7 @@ Namespace JALBERIO.FX.Objects
 
         Public Default ReadOnly Property Item(ByVal iIndex As Integer) As Input
             Get
-                Return DirectCast(Me.InnerList(iIndex), Input)
+                Return DirectCast(m_innerList(iIndex), Input)
             End Get
         End Property
 
@@ -228,7 +292,7 @@ Namespace JALBERIO.FX.Objects
         ''' </summary>
         Public Default ReadOnly Property Item(ByVal sName As String) As Input
             Get
-                For Each Inp As Input In MyBase.InnerList
+                For Each Inp As Input In m_innerList
                     If Inp.Name = sName Then
                         Return Inp
                     End If
@@ -243,7 +307,7 @@ Namespace JALBERIO.FX.Objects
         ''' </summary>
         Public ReadOnly Property ItemByKey(ByVal sKey As String) As Input
             Get
-                For Each Inp As Input In MyBase.InnerList
+                For Each Inp As Input In m_innerList
                     If Inp.Key = sKey Then
                         Return Inp
                     End If
@@ -257,10 +321,10 @@ Namespace JALBERIO.FX.Objects
         ''' the input at position 4. The lowest position has no previous item and gives Nothing.
         ''' Every input scanned must have FWInfo set.
         ''' </summary>
-        Public Overrides Function DBPrevious(ByVal item As BaseItem) As BaseItem
+        Public Function DBPrevious(ByVal item As BaseItem) As BaseItem
             If TypeOf item Is Input Then
                 Dim NewInp As Input = CType(item, Input)
-                For Each Inp As Input In MyBase.InnerList
+                For Each Inp As Input In m_innerList
                     If Inp.FWInfo.Position = NewInp.FWInfo.Position - 1 Then Return Inp
                 Next
             End If
@@ -276,26 +340,30 @@ Namespace JALBERIO.FX.Objects
 	''' <remarks>
 	''' </remarks>
     <Serializable()> _
-    Public Class Outputs : Inherits BaseSet
+    Public Class Outputs : Inherits Items.ObjectItemList(Of IOutput)
 
         ''' <summary>
         ''' Items of any other type are dropped silently, with no exception.
         ''' </summary>
-        Public Overrides Sub Add(ByVal item As BaseItem)
+        Public Overloads Sub Add(ByVal item As BaseItem)
             If TypeOf item Is Output Then
                 MyBase.Add(item)
             End If
         End Sub
 
+        Public Overloads Sub Add(ByVal outp As Output)
+            MyBase.Add(outp)
+        End Sub
+
         Public Default ReadOnly Property Item(ByVal iIndex As Integer) As Output
             Get
-                Return DirectCast(Me.InnerList(iIndex), Output)
+                Return DirectCast(m_innerList(iIndex), Output)
             End Get
         End Property
 
         Public Default ReadOnly Property Item(ByVal sName As String) As Output
             Get
-                For Each Outp As Output In MyBase.InnerList
+                For Each Outp As Output In m_innerList
                     If Outp.Name = sName Then
                         Return Outp
                     End If
@@ -306,7 +374,7 @@ Namespace JALBERIO.FX.Objects
 
         Public ReadOnly Property ItemByKey(ByVal oKey As String) As Output
             Get
-                For Each Oup As Output In MyBase.InnerList
+                For Each Oup As Output In m_innerList
                     If Oup.Key = oKey.ToString Then
                         Return Oup
                     End If
@@ -319,10 +387,10 @@ Namespace JALBERIO.FX.Objects
         ''' Same rule as Inputs.DBPrevious, applied to outputs. Every output scanned must have
         ''' FWInfo set.
         ''' </summary>
-        Public Overrides Function DBPrevious(ByVal item As BaseItem) As BaseItem
+        Public Function DBPrevious(ByVal item As BaseItem) As BaseItem
             If TypeOf item Is Output Then
                 Dim NewOup As Output = CType(item, Output)
-                For Each Inp As Output In MyBase.InnerList
+                For Each Inp As Output In m_innerList
                     If Inp.FWInfo.Position = NewOup.FWInfo.Position - 1 Then Return Inp
                 Next
             End If
@@ -337,9 +405,9 @@ Namespace JALBERIO.FX.Objects
 	''' <remarks>
 	''' </remarks>
     <Serializable()> _
-    Public Class Attributes : Inherits BaseSet
+    Public Class Attributes : Inherits Items.Attributes
 
-        Public Overrides Sub Add(ByVal item As BaseItem)
+        Public Overloads Sub Add(ByVal item As BaseItem)
             If TypeOf item Is [Attribute] Then
                 MyBase.Add(item)
             End If
@@ -348,9 +416,9 @@ Namespace JALBERIO.FX.Objects
         ''' <summary>
         ''' Only Attribute items are inserted at the index. Others are ignored.
         ''' </summary>
-        Public Overrides Sub Add(ByVal item As BaseItem, ByVal index As Integer)
+        Public Overloads Sub Add(ByVal item As BaseItem, ByVal index As Integer)
             If TypeOf item Is [Attribute] Then
-                MyBase.Add(item, index)
+                m_innerList.Insert(index, CType(item, [Attribute]))
             End If
         End Sub
 
@@ -360,13 +428,13 @@ Namespace JALBERIO.FX.Objects
 
         Public Default ReadOnly Property Item(ByVal iIndex As Integer) As [Attribute]
             Get
-                Return DirectCast(Me.InnerList(iIndex), [Attribute])
+                Return DirectCast(m_innerList(iIndex), [Attribute])
             End Get
         End Property
 
         Public Default ReadOnly Property Item(ByVal sName As String) As [Attribute]
             Get
-                For Each att As [Attribute] In MyBase.InnerList
+                For Each att As [Attribute] In m_innerList
                     If att.Name = sName Then
                         Return att
                     End If
@@ -375,10 +443,10 @@ Namespace JALBERIO.FX.Objects
             End Get
         End Property
 
-        Public Overrides Function DBPrevious(ByVal item As BaseItem) As BaseItem
+        Public Function DBPrevious(ByVal item As BaseItem) As BaseItem
             If TypeOf item Is Input Then
                 Dim NewAtt As Input = CType(item, Input)
-                For Each Att As Input In MyBase.InnerList
+                For Each Att As Input In m_innerList
                     If Att.FWInfo.Position = NewAtt.FWInfo.Position - 1 Then Return Att
                 Next
             End If
@@ -390,7 +458,7 @@ Namespace JALBERIO.FX.Objects
         ''' matches are never seen.
         ''' </summary>
         Public Function RetrieveUnit() As BehaviorAttribute
-            For Each att As [Attribute] In MyBase.InnerList
+            For Each att As [Attribute] In m_innerList
                 If TypeOf att Is BehaviorAttribute Then
                     Dim ba As BehaviorAttribute = CType(att, BehaviorAttribute)
                     If ba.IsUnit Then
@@ -404,7 +472,7 @@ Namespace JALBERIO.FX.Objects
         ''' Returns the first BehaviorAttribute marked as type, or Nothing if there is none.
         ''' </summary>
         Public Function RetrieveType() As BehaviorAttribute
-            For Each att As [Attribute] In MyBase.InnerList
+            For Each att As [Attribute] In m_innerList
                 If TypeOf att Is BehaviorAttribute Then
                     Dim ba As BehaviorAttribute = CType(att, BehaviorAttribute)
                     If ba.IsType Then
@@ -426,7 +494,7 @@ Namespace JALBERIO.FX.Objects
     ''' </remarks>
     <Serializable()> _
     Public Class Output : Inherits ObjectItem
-        Implements ISimulableInput, ISimulableOutput
+        Implements ISimulableInput, ISimulableOutput, IOutput
 
 #Region " Fields "
 
@@ -477,8 +545,8 @@ Namespace JALBERIO.FX.Objects
         Public Overrides ReadOnly Property CompleteName() As String
             Get
                 Dim sName As String = ""
-                If Not ObjParent Is Nothing Then
-                    sName = CType(ObjParent, BaseItem).CompleteName & "." & Name
+                If Not Parent Is Nothing Then
+                    sName = CType(Parent, BaseItem).CompleteName & "." & Name
                 Else
                     If Not ContainerObject Is Nothing Then
                         sName &= CType(ContainerObject, IBaseObject).UserName
@@ -498,7 +566,7 @@ Namespace JALBERIO.FX.Objects
             End Set
         End Property
 
-        Public ReadOnly Property Internal() As Boolean
+        Public ReadOnly Property Internal() As Boolean Implements IOutput.IsInternal
             Get
                 Return mbInternal
             End Get
@@ -521,15 +589,39 @@ Namespace JALBERIO.FX.Objects
         ''' <summary>
         ''' Reports the type-dependent flag passed at construction.
         ''' </summary>
-        Public ReadOnly Property [TypeChangeable]() As Boolean
+        Public ReadOnly Property [TypeChangeable]() As Boolean Implements IOutput.IsTypeDependent
             Get
                 Return mbTypeDependent
             End Get
         End Property
-        Public Overrides ReadOnly Property Direction() As JALBERIO.Common.Types.eDirection
+        Public Overrides ReadOnly Property Direction() As JALBERIO.Common.Items.eDirection
             Get
-                Return JALBERIO.Common.Types.eDirection.Out
+                Return JALBERIO.Common.Items.eDirection.Out
             End Get
+        End Property
+
+        Public Overrides ReadOnly Property ItemCategory() As eItemCategory
+            Get
+                Return eItemCategory.IC_OUTPUT_IO
+            End Get
+        End Property
+
+        Protected Overrides Property ObjectItemUIVisible() As Boolean
+            Get
+                Return mbIsDisplayable
+            End Get
+            Set(ByVal value As Boolean)
+                mbIsDisplayable = value
+            End Set
+        End Property
+
+        Protected Overrides Property ObjectItemUIWritable() As Boolean
+            Get
+                Return mbDisplayOverridable
+            End Get
+            Set(ByVal value As Boolean)
+                mbDisplayOverridable = value
+            End Set
         End Property
 
 #End Region
@@ -577,8 +669,8 @@ Namespace JALBERIO.FX.Objects
                     Dim fieldItem As JALBERIO.Common.Items.Item = New Output(DirectCast(fieldType, JALBERIO.Common.Types.AbstractType).FieldName, fieldType, visible, FWInfo, [internal], displayOverridable, typeDependent)
                     CType(fieldItem, BaseItem).IsFieldItem = True
                     fieldItem.HasFixedType = True ' field item type is fixed.
-                    fieldItem.setParent(Me)
-                    fieldItem.setIndex(fieldCount)
+                    fieldItem.Parent = Me
+                    fieldItem.Index = fieldCount
                     fieldCount += 1
                     Me.Fields.Add(CType(fieldItem, JALBERIO.Common.Items.IFieldItem))
                 Next
@@ -612,19 +704,19 @@ Namespace JALBERIO.FX.Objects
                 RamOffset = Convert.ToUInt16(oThisObject.FWInfo.Offset)
             End If
             Dim Size As UInt16 = Convert.ToUInt16(oThisObject.Type.Length)
-            Dim ofwType As eFWDBType = eFWDBType.None
+            Dim ofwType As JALBERIO.Common.Objects.eFwDBType = JALBERIO.Common.Objects.eFwDBType.EepromOrBackup
             ' The database type comes from this item's own FWInfo, while offset and size come from
             ' the root output.
             Dim myFieldFWInfo As FWInfo = Me.FWInfo
             If Not myFieldFWInfo Is Nothing Then
                 ofwType = myFieldFWInfo.Type
             End If
-            ' Variable is reported as None in the context.
-            If ofwType = eFWDBType.Variable Then
-                ofwType = eFWDBType.None
+            ' An item stored with its object is reported as EEPROM or backup in the context.
+            If ofwType = JALBERIO.Common.Objects.eFwDBType.FromObject Then
+                ofwType = JALBERIO.Common.Objects.eFwDBType.EepromOrBackup
             End If
 
-            Return New FWObjectItemDesc(ExecID, 0, JALBERIO.Common.Types.eDirection.Out, RamOffset, Size, ofwType)
+            Return New FWObjectItemDesc(ExecID, 0, JALBERIO.Common.Items.eDirection.Out, RamOffset, Size, CType(ofwType, eFWDBType))
         End Function
 
 
@@ -664,7 +756,7 @@ Namespace JALBERIO.FX.Objects
         ''' <param name="oVal">new type to set</param>
         ''' <remarks>
         ''' </remarks>
-        Public Sub UpdateValue(ByVal oVal As JALBERIO.Common.Types.Value)
+        Public Sub UpdateValue(ByVal oVal As JALBERIO.Common.Types.Value) Implements ISimulableOutput.UpdateValue
             Me.Value = oVal
         End Sub
 

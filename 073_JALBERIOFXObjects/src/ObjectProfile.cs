@@ -28,17 +28,17 @@ namespace JALBERIO.FX.Objects
             this.moAttributes = oAtts;
         }
 
-        internal ObjectItemList<IInput> Inputs
+        public ObjectItemList<IInput> Inputs
         {
             get{ return(this.moInputs); }
         }
 
-        internal ObjectItemList<IOutput> Outputs
+        public ObjectItemList<IOutput> Outputs
         {
             get{ return(this.moOutputs); }
         }
 
-        internal Attributes Attributes
+        public Attributes Attributes
         {
             get{ return(this.moAttributes); }
         }

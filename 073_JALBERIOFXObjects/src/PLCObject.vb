@@ -66,7 +66,7 @@ Namespace JALBERIO.FX.Objects
                       ByVal Icon As System.Drawing.Icon, _
                       ByVal SwID As String, _
                       ByVal Category As String, _
-                      ByVal FWDimension As FWDimension, _
+                      ByVal FWDimension As JALBERIO.FX.Common.FwDimension, _
                       ByVal FwID As Short)
 
             MyBase.New(Name, Description, Icon, SwID, Category, FWDimension, FwID)

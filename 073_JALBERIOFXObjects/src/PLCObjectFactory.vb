@@ -86,7 +86,7 @@ Namespace JALBERIO.FX.Objects
                             Dim oOutput As Output
 
                             For Each outputNode As Xml.XmlNode In oOutputsNode.ChildNodes()
-                                oOutput = templateObj.Outputs.Item(outputNode.Name)
+                                oOutput = CType(templateObj.Outputs, Outputs).Item(outputNode.Name)
                                 ' The attribute's presence alone sets the flag to True, whatever
                                 ' its value. When the attribute is absent, the existing flag is
                                 ' left as it is and never reset to False.
@@ -157,7 +157,7 @@ Namespace JALBERIO.FX.Objects
             ' Every child name must match an attribute in the cloned profile, and the element must
             ' have text.
             For Each subNode As Xml.XmlNode In oAttsNode.ChildNodes
-                Dim oAtt As Attribute = oPlcObj.Profile.Attributes(subNode.Name)
+                Dim oAtt As Attribute = CType(oPlcObj.Profile.Attributes, Attributes).Item(subNode.Name)
                 oAtt.SetValue(subNode.FirstChild.Value)
             Next
 
@@ -168,14 +168,14 @@ Namespace JALBERIO.FX.Objects
         ''' FSM produces a PLC_FSM. Ladder, IL and any other value produce a plain PLCObject.
         ''' </summary>
         Private Function pClonePlc(ByVal tempObj As NativeObject, ByVal type As ePLCType) As PLCObject
-            Dim objFWDim As FWDimension
+            Dim objFWDim As JALBERIO.FX.Common.FwDimension
 
             Dim plc As PLCObject = Nothing
 
-            Dim oDim As FWDimension = tempObj.FWDimension
+            Dim oDim As JALBERIO.FX.Common.FwDimension = tempObj.FWDimension
             ' A new FWDimension is built from CDB, DDB and SDB, so the clone does not hold the
             ' template's instance.
-            objFWDim = New FWDimension(oDim.CDB, oDim.DDB, oDim.SDB)
+            objFWDim = New JALBERIO.FX.Common.FwDimension(oDim.CDB, oDim.DDB, oDim.SDB)
 
             Select Case type
                 Case ePLCType.PLC_IL, ePLCType.PLC_Ladder

@@ -33,7 +33,7 @@ Namespace JALBERIO.FX.Objects
                        ByVal icon As System.Drawing.Icon, _
                        ByVal SwID As String, _
                        ByVal Category As String, _
-                       ByVal FWDimension As FWDimension, _
+                       ByVal FWDimension As JALBERIO.FX.Common.FwDimension, _
                        ByVal FwID As Short)
 
             MyBase.New(name, description, icon, SwID, Category, FWDimension, FwID)

@@ -12,8 +12,8 @@ Namespace JALBERIO.FX.Objects
 
         Private _n2ObjNumber As String
         Private _attributeNumber As String
-        Private _writingMode As eProtocolCommand
-        Private _pollingMode As eMode
+        Private _writingMode As eN2ProtocolCommand
+        Private _pollingMode As eN2PollMode
 
         ''' <summary>
         ''' min and max go only to the base class. writingMode is returned by ProtocolCommand, and
@@ -27,8 +27,8 @@ Namespace JALBERIO.FX.Objects
                        ByVal max As Single, _
                        ByVal n2ObjNum As String, _
                        ByVal attributeNum As String, _
-                       ByVal writingMode As eProtocolCommand, _
-                       ByVal pollingMode As eMode)
+                       ByVal writingMode As eN2ProtocolCommand, _
+                       ByVal pollingMode As eN2PollMode)
             MyBase.New(name, type, visible, fwInfo, min, max)
             Me._n2ObjNumber = n2ObjNum
             Me._attributeNumber = attributeNum
@@ -42,7 +42,7 @@ Namespace JALBERIO.FX.Objects
             End Get
         End Property
 
-        Public ReadOnly Property Mode() As eMode Implements IN2ObjectItem.Mode
+        Public ReadOnly Property Mode() As eN2PollMode Implements IN2ObjectItem.Mode
             Get
                 Return Me._pollingMode
             End Get
@@ -54,7 +54,7 @@ Namespace JALBERIO.FX.Objects
             End Get
         End Property
 
-        Public ReadOnly Property ProtocolCommand() As eProtocolCommand Implements IN2ObjectItem.ProtocolCommand
+        Public ReadOnly Property ProtocolCommand() As eN2ProtocolCommand Implements IN2ObjectItem.ProtocolCommand
             Get
                 Return Me._writingMode
             End Get
@@ -64,7 +64,7 @@ Namespace JALBERIO.FX.Objects
             Get
                 ' Computed on every read from Type.N2Region rather than stored. If Type is
                 ' Nothing, this throws a NullReferenceException.
-                Return Me.Type.N2Region.ToString
+                Return Me.Type.TypeInfo.N2NativeRegion.ToString
             End Get
         End Property
 

@@ -12,8 +12,8 @@ Namespace JALBERIO.FX.Objects
         Implements IN2ObjectItem
 
         Private _n2ObjNumber As String
-        Private _writingMode As eProtocolCommand
-        Private _pollingMode As eMode
+        Private _writingMode As eN2ProtocolCommand
+        Private _pollingMode As eN2PollMode
         Private _regionNumber As String
         Private _attributeNumber As String
 
@@ -29,8 +29,8 @@ Namespace JALBERIO.FX.Objects
                        ByVal typeDep As Boolean, _
                        ByVal n2ObjNum As String, _
                        ByVal attributeNum As String, _
-                       ByVal writingMode As eProtocolCommand, _
-                       ByVal pollingMode As eMode)
+                       ByVal writingMode As eN2ProtocolCommand, _
+                       ByVal pollingMode As eN2PollMode)
             MyBase.New(name, visible, compList, mandatory, fwInfo, typeDep)
             Me._n2ObjNumber = n2ObjNum
             Me._attributeNumber = attributeNum
@@ -57,7 +57,7 @@ Namespace JALBERIO.FX.Objects
             End Get
         End Property
 
-        Public ReadOnly Property Mode() As eMode Implements IN2ObjectItem.Mode
+        Public ReadOnly Property Mode() As eN2PollMode Implements IN2ObjectItem.Mode
             Get
                 Return Me._pollingMode
             End Get
@@ -72,7 +72,7 @@ Namespace JALBERIO.FX.Objects
         ''' <summary>
         ''' ProtocolCommand exposes the writingMode argument, and Mode exposes pollingMode.
         ''' </summary>
-        Public ReadOnly Property ProtocolCommand() As eProtocolCommand Implements IN2ObjectItem.ProtocolCommand
+        Public ReadOnly Property ProtocolCommand() As eN2ProtocolCommand Implements IN2ObjectItem.ProtocolCommand
             Get
                 Return Me._writingMode
             End Get

@@ -44,7 +44,7 @@ Namespace JALBERIO.FX.Objects
             ' text must convert to Integer.
             Dim dbd As Integer = CType(el.SelectSingleNode(XML_ELEM_OBJ_FIXED_DDB).FirstChild.Value, Integer)
             Dim she As Integer = CType(el.SelectSingleNode(XML_ELEM_OBJ_FIXED_SHDB).FirstChild.Value, Integer)
-            Dim r As New FWDimension(0, dbd, 0, she)
+            Dim r As New JALBERIO.FX.Common.FwDimension(0, dbd, 0, she)
 
             ' Only the name, description, icon, IDs and category of the base-built object are
             ' kept. The fixed dimension replaces its own.
@@ -57,8 +57,8 @@ Namespace JALBERIO.FX.Objects
             Dim a0 As New Attributes()
 
             Dim n2ObjNum As String
-            Dim pMode As eMode
-            Dim wMode As eProtocolCommand
+            Dim pMode As eN2PollMode
+            Dim wMode As eN2ProtocolCommand
 
             ' Runs before the loops below, which read appObj.Inputs, Outputs and Attributes.
             MyBase.CreateProfile(appObj, oEl)
@@ -80,8 +80,8 @@ Namespace JALBERIO.FX.Objects
                             Dim attNum As String = chNode.Attributes(XML_ATTR_ATTRIBUTE_NUM).Value
 
                             'Writing Mode is now stored in the XML file instead of reading it from settings.ini
-                            wMode = CType(CInt(chNode.Attributes(XML_ATTR_WRITING_MODE).Value), eProtocolCommand)
-                            pMode = CType(CInt(chNode.Attributes(XML_ATTR_POLLING_MODE).Value), eMode)
+                            wMode = CType(CInt(chNode.Attributes(XML_ATTR_WRITING_MODE).Value), eN2ProtocolCommand)
+                            pMode = CType(CInt(chNode.Attributes(XML_ATTR_POLLING_MODE).Value), eN2PollMode)
                             i0.Add(New RoomSensorInput(Inp.Name, Inp.IsVisible, Inp.CompatibleList.ToString, Inp.Mandatory, _
                                                     Inp.FWInfo, Inp.TypeChangeable, n2ObjNum, attNum, wMode, pMode))
                         Else
@@ -105,7 +105,7 @@ Namespace JALBERIO.FX.Objects
                         n2ObjNum = chNode.Attributes(XML_ATTR_N2_OBJ_NUM).Value
                         Dim attNum As String = chNode.Attributes(XML_ATTR_ATTRIBUTE_NUM).Value
 
-                        pMode = CType(CInt(chNode.Attributes(XML_ATTR_POLLING_MODE).Value), eMode)
+                        pMode = CType(CInt(chNode.Attributes(XML_ATTR_POLLING_MODE).Value), eN2PollMode)
                         ' No writing mode is read for outputs, because RoomSensorOutput always
                         ' reports CUSTOM_READ.
                         o0.Add(New RoomSensorOutput(Out.Name, Out.Type, Out.IsVisible, n2ObjNum, attNum, pMode))
@@ -130,8 +130,8 @@ Namespace JALBERIO.FX.Objects
                             Dim attNum As String = chNode.Attributes(XML_ATTR_ATTRIBUTE_NUM).Value
 
                             'Writing Mode is now stored in the XML file instead of reading it from settings.ini
-                            wMode = CType(CInt(chNode.Attributes(XML_ATTR_WRITING_MODE).Value), eProtocolCommand)
-                            pMode = CType(CInt(chNode.Attributes(XML_ATTR_POLLING_MODE).Value), eMode)
+                            wMode = CType(CInt(chNode.Attributes(XML_ATTR_WRITING_MODE).Value), eN2ProtocolCommand)
+                            pMode = CType(CInt(chNode.Attributes(XML_ATTR_POLLING_MODE).Value), eN2PollMode)
 
                             'Instanciate attribute
                             Dim arTmp As New RoomSensorAttribute(Att.Name, Att.Type, Att.IsVisible, Att.FWInfo, Att.Min, Att.Max, n2ObjNum, attNum, wMode, pMode)
@@ -158,7 +158,7 @@ Namespace JALBERIO.FX.Objects
 
             If Not iEl Is Nothing Then
                 For Each Inp As System.Xml.XmlNode In iEl.ChildNodes
-                    Dim i0 As Input = newObj.Inputs.Item(Inp.Name)
+                    Dim i0 As Input = CType(newObj.Inputs, Inputs).Item(Inp.Name)
                     ' Every imported input needs a Reference element, and its name must exist in
                     ' the template, or Item lookup fails.
                     Dim refVal As String = Inp.SelectSingleNode(XML_NODE_REFERENCE).FirstChild.Value
@@ -182,7 +182,7 @@ Namespace JALBERIO.FX.Objects
             If Not oEl Is Nothing Then
                 For Each Outp As System.Xml.XmlNode In oEl.ChildNodes
                     ' Every imported output must be a RoomSensorOutput, or the cast throws.
-                    Dim rStO As RoomSensorOutput = CType(newObj.Outputs.Item(Outp.Name), RoomSensorOutput)
+                    Dim rStO As RoomSensorOutput = CType(CType(newObj.Outputs, Outputs).Item(Outp.Name), RoomSensorOutput)
                     rStO.IsConnected = True
                     If Not Outp.SelectSingleNode(XML_NODE_N2_REGION) Is Nothing Then
                         rStO.Region = Outp.SelectSingleNode(XML_NODE_N2_REGION).FirstChild.Value
@@ -202,13 +202,13 @@ Namespace JALBERIO.FX.Objects
         Implements JALBERIO.Common.Items.IN2ObjectItem
 
         Private _n2ObjNumber As String
-        Private _pollingMode As eMode
+        Private _pollingMode As eN2PollMode
         Private _regionNumber As String
         Private _attributeNumber As String
         Private _IsConnected As Boolean
 
         Public Sub New(ByVal name As String, ByVal type As JALBERIO.Common.Types.Type, ByVal visible As Boolean, ByVal n2ObjNum As String, _
-                            ByVal attributeNum As String, ByVal pollingMode As eMode)
+                            ByVal attributeNum As String, ByVal pollingMode As eN2PollMode)
 
             MyBase.New(name, type, visible)
 
@@ -232,7 +232,7 @@ Namespace JALBERIO.FX.Objects
             End Get
         End Property
 
-        Public ReadOnly Property Mode() As JALBERIO.Common.Items.eMode Implements JALBERIO.Common.Items.IN2ObjectItem.Mode
+        Public ReadOnly Property Mode() As JALBERIO.Common.Items.eN2PollMode Implements JALBERIO.Common.Items.IN2ObjectItem.Mode
             Get
                 Return _pollingMode
             End Get
@@ -246,9 +246,9 @@ Namespace JALBERIO.FX.Objects
             End Get
         End Property
 
-        Public ReadOnly Property ProtocolCommand() As JALBERIO.Common.Items.eProtocolCommand Implements JALBERIO.Common.Items.IN2ObjectItem.ProtocolCommand
+        Public ReadOnly Property ProtocolCommand() As JALBERIO.Common.Items.eN2ProtocolCommand Implements JALBERIO.Common.Items.IN2ObjectItem.ProtocolCommand
             Get
-                Return eProtocolCommand.CUSTOM_READ
+                Return eN2ProtocolCommand.InvalidProcolCommand
             End Get
         End Property
 
@@ -256,7 +256,7 @@ Namespace JALBERIO.FX.Objects
             Get
                 ' Both Nothing and an empty string fall back to the region of the output's type.
                 If String.IsNullOrEmpty(_regionNumber) Then
-                    Return Type.N2Region.ToString
+                    Return Type.TypeInfo.N2NativeRegion.ToString
                 End If
                 Return _regionNumber
             End Get
@@ -279,6 +279,12 @@ Namespace JALBERIO.FX.Objects
     <Serializable()> Public Class StandardAttribute
 
         Inherits Attribute
+
+        Public Overrides ReadOnly Property AttributeType() As JALBERIO.Common.Objects.eAttributeType
+            Get
+                Return JALBERIO.Common.Objects.eAttributeType.Standard
+            End Get
+        End Property
 
         Private mfMin As Single
         Private mfMax As Single
@@ -319,8 +325,8 @@ Namespace JALBERIO.FX.Objects
                     ' Nested fields start with limits 0 and 0 and the override flag on. They are
                     ' indexed from 0 in the order of the struct type's fields.
                     Dim fi As JALBERIO.Common.Items.Item = New StandardAttribute(t.FieldName, t, visible, fwInfo, 0, 0)
-                    fi.setParent(Me)
-                    fi.setIndex(index)
+                    fi.Parent = Me
+                    fi.Index = index
                     index += 1
                     CType(Me, StructItem).Fields.Add(CType(fi, IFieldItem))
                 Next
@@ -395,6 +401,12 @@ Namespace JALBERIO.FX.Objects
     ''' </summary>
     <Serializable()> Public Class UnitDependentAttribute
         Inherits Attribute
+
+        Public Overrides ReadOnly Property AttributeType() As JALBERIO.Common.Objects.eAttributeType
+            Get
+                Return JALBERIO.Common.Objects.eAttributeType.UnitDependent
+            End Get
+        End Property
 
         Private msUnitDependent As String
         Private maDefValues() As Single

@@ -293,7 +293,7 @@ Namespace JALBERIO.FX.Objects
 
                 ' The attribute's firmware entry is an input sized by its type's length, at
                 ' position 0.
-                fwinfo = New FWInfo(eFWDBType.Input, type.Length, 0)
+                fwinfo = New FWInfo(JALBERIO.Common.Objects.eFwDBType.CDB, type.Length, 0)
 
                 ' Equal limits mean no range, and this includes both being absent (both 0). For
                 ' example, Min 0 and Max 100 give a range, while Min 5 and Max 5 give none.
@@ -493,7 +493,7 @@ Namespace JALBERIO.FX.Objects
             oVarType = moTypeBuilder.Build(Me.msTypeID)
             ' The entry is sized by the built type's length. CByte throws if that length is over
             ' 255.
-            oFWInfo = New FWInfo(eFWDBType.Output, CByte(oVarType.Length), pos)
+            oFWInfo = New FWInfo(JALBERIO.Common.Objects.eFwDBType.DDB, CByte(oVarType.Length), pos)
             ' Moved here. Should be called only when DDB needs to be generated
             oFWInfo.SetOffset(DDBoffset)
             moOutput = New Output(aliasName, moTypeBuilder.Build(msTypeID), True, oFWInfo, False, False, True)
@@ -535,9 +535,9 @@ Namespace JALBERIO.FX.Objects
 
             ' Analog outputs take a 3-byte firmware input entry and binary outputs a 2-byte one.
             If mType = ePortType.Analog Then
-                oFWInfo = New FWInfo(eFWDBType.Input, CDB_INPUTS_SIZE_EXTD, pos)
+                oFWInfo = New FWInfo(JALBERIO.Common.Objects.eFwDBType.CDB, CDB_INPUTS_SIZE_EXTD, pos)
             Else
-                oFWInfo = New FWInfo(eFWDBType.Input, CDB_INPUTS_SIZE, pos)
+                oFWInfo = New FWInfo(JALBERIO.Common.Objects.eFwDBType.CDB, CDB_INPUTS_SIZE, pos)
             End If
 
             ' Moved here. Should be called only when DDB needs to be generated

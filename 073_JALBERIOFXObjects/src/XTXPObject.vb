@@ -110,7 +110,7 @@ Namespace JALBERIO.FX.Objects
 
         End Sub
 
-        Public Sub New(ByVal path As String, ByVal name As String, ByVal description As String, ByVal icon As System.Drawing.Icon, ByVal swID As String, ByVal category As String, ByVal fwSize As FWDimension, ByVal fwID As Short, ByVal numOfInstance As Integer)
+        Public Sub New(ByVal path As String, ByVal name As String, ByVal description As String, ByVal icon As System.Drawing.Icon, ByVal swID As String, ByVal category As String, ByVal fwSize As JALBERIO.FX.Common.FwDimension, ByVal fwID As Short, ByVal numOfInstance As Integer)
 
             MyBase.New(name, description, icon, swID, category, fwSize, fwID)
             ' The path always ends with a backslash after the object's folder name and is passed
@@ -123,7 +123,7 @@ Namespace JALBERIO.FX.Objects
 
         End Sub
 
-        Public Sub New(ByVal path As String, ByVal name As String, ByVal description As String, ByVal icon As System.Drawing.Icon, ByVal swID As String, ByVal category As String, ByVal fwSize As FWDimension, ByVal fwID As Short, ByVal rowIndex As Byte, ByVal colIndex As Byte, ByVal TB As TypeBuilderEx, ByVal numOfInstance As Integer)
+        Public Sub New(ByVal path As String, ByVal name As String, ByVal description As String, ByVal icon As System.Drawing.Icon, ByVal swID As String, ByVal category As String, ByVal fwSize As JALBERIO.FX.Common.FwDimension, ByVal fwID As Short, ByVal rowIndex As Byte, ByVal colIndex As Byte, ByVal TB As TypeBuilderEx, ByVal numOfInstance As Integer)
 
             MyBase.New(name, description, icon, swID, category, fwSize, fwID)
             Me.msPath = path & "\" & SW_ID_OBJ_XT_XP & "\"
@@ -246,14 +246,14 @@ Namespace JALBERIO.FX.Objects
             Me.mbtNumCnts = Me.moConfigurationElement.NumberOfCounters
             Me.moModules = New XPModules
             If Me.mbtNumMods > 0 Then
-                ' The loop runs over Names, not NumberOfModules. IOs(i) selects the table column
-                ' that supplies each module's IO type and its AO, DI and DO counts.
+                ' The loop runs over Names, not NumberOfModules. IOs(i) holds each module's AI,
+                ' AO, DI and DO counts.
                 For i = 0 To Me.moConfigurationElement.Names.Length - 1
                     sName = Me.moConfigurationElement.Names(i)
-                    bIO = CByte(Me.moConfigurationElement.Item(CInt(Me.moConfigurationElement.IOs(i))))
-                    bNumAOs = CByte(Me.moConfigurationElement.NumAOs(CInt(Me.moConfigurationElement.IOs(i))))
-                    bNumDIs = CByte(Me.moConfigurationElement.NumDIs(CInt(Me.moConfigurationElement.IOs(i))))
-                    bNumDOs = CByte(Me.moConfigurationElement.NumDOs(CInt(Me.moConfigurationElement.IOs(i))))
+                    bIO = Me.moConfigurationElement.NumAIs(Me.moConfigurationElement.IOs(i))
+                    bNumAOs = Me.moConfigurationElement.NumAOs(Me.moConfigurationElement.IOs(i))
+                    bNumDIs = Me.moConfigurationElement.NumDIs(Me.moConfigurationElement.IOs(i))
+                    bNumDOs = Me.moConfigurationElement.NumDOs(Me.moConfigurationElement.IOs(i))
                     oModule = New XPModule(sName, Me.msPath, bIO, bNumAOs, bNumDIs, bNumDOs, Me.moTypeBuilder, Me.msIndex)
                     ' msIndex advances by the module's total point count, so each module starts
                     ' numbering where the previous one ended. Module order therefore fixes the

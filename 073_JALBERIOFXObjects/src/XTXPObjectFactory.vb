@@ -86,7 +86,7 @@ Namespace JALBERIO.FX.Objects
             mi_Num_Instance = numInst + 1
         End Sub
 
-        Public Overrides Function CreateInstance(ByVal swID As String, ByVal el As Xml.XmlElement) As JALBERIO.FX.Common.AppObject
+        Public Overrides Function CreateInstance(ByVal swID As String, ByVal el As Xml.XmlElement) As AppObject
             'Architect:
             'Setting the object icon and the object in general.
             'Loads the node information form an xml file (Welcome_Default.xml).
@@ -97,7 +97,7 @@ Namespace JALBERIO.FX.Objects
 
             Dim lDDB As Integer   ' fixed data db length
             Dim lSHDB As Integer  ' fixed string heap db length
-            Dim oDims As FWDimension
+            Dim oDims As JALBERIO.FX.Common.FwDimension
 
             Dim oNO As NativeObject = MyBase.CreateInstance(swID, el)
             Dim oXP As XTXPObject
@@ -106,14 +106,14 @@ Namespace JALBERIO.FX.Objects
             ' and non-numeric text raises InvalidCastException.
             lDDB = CInt(el.SelectSingleNode(XML_ELEM_OBJ_XTXP_DDB).FirstChild.Value)
             lSHDB = CInt(el.SelectSingleNode(XML_ELEM_OBJ_XTXP_SHDB).FirstChild.Value)
-            oDims = New FWDimension(0, lDDB, 0, lSHDB)
+            oDims = New JALBERIO.FX.Common.FwDimension(0, lDDB, 0, lSHDB)
 
             oXP = New XTXPObject(msPath, oNO.Name, oNO.Description, oNO.ObjIcon, swID, oNO.Category, _
                                  oDims, oNO.FwID, mbtRow, mbtCol, moTB, mi_Num_Instance)
             Return oXP
         End Function
 
-        Public Overrides Sub CreateProfile(ByVal appObj As JALBERIO.FX.Common.AppObject, ByVal oEl As System.Xml.XmlElement)
+        Public Overrides Sub CreateProfile(ByVal appObj As AppObject, ByVal oEl As System.Xml.XmlElement)
             Dim atts As Attributes = Nothing
             Dim lHasCounters As Boolean = False
             Dim oAttsEl As Xml.XmlElement
@@ -209,10 +209,10 @@ Namespace JALBERIO.FX.Objects
                     Else
                         iFWLen = 2
                     End If
-                    Dim fw As New FWInfo(eFWDBType.BITFIELD, iFWLen, 0S)
+                    Dim fw As New FWInfo(JALBERIO.Common.Objects.eFwDBType.Output, iFWLen, 0S)
                     fw.SetOffset(xtxpObj.GetObjectOutputsOffset)
                     Dim output As New Output(strDesc, moTypeBuilder.Build(strType), _
-                                             True, fw)
+                                             True, fw, False, False, True)
                     output.SetIndex(0)
                     Outs.Add(output)
                 End If
@@ -223,12 +223,12 @@ Namespace JALBERIO.FX.Objects
                 For i As Integer = 0 To xtxpObj.NumberOfCounters - 1
                     Dim strDesc As String = "Binary (" & i & ") Counter"
                     Dim strType As String = "51"
-                    Dim fw As New FWInfo(eFWDBType.BITFIELD, 4, CType(i, Int16))
+                    Dim fw As New FWInfo(JALBERIO.Common.Objects.eFwDBType.Output, 4, CType(i, Int16))
                     ' Counter i sits 4 past counter i-1. With an outputs offset of 20, counters 0,
                     ' 1 and 2 sit at 20, 24 and 28.
                     fw.SetOffset(xtxpObj.GetObjectOutputsOffset + CType(i * 4, Int16))
                     Dim oType As JALBERIO.Common.Types.Type = moTypeBuilder.Build(strType)
-                    Dim output As New Output(strDesc, oType, True, fw)
+                    Dim output As New Output(strDesc, oType, True, fw, False, False, True)
                     output.SetIndex(CInt(i))
                     ' Unlike point outputs, counter outputs are marked writable in the display.
                     output.DisplayWritable = True
@@ -265,7 +265,7 @@ Namespace JALBERIO.FX.Objects
                             sAttrDef = pointNode.FirstChild.Value
                         End If
                     Next
-                    fw = New FWInfo(eFWDBType.FIXED, CInt(oType.Length), 0S)
+                    fw = New FWInfo(JALBERIO.Common.Objects.eFwDBType.Attribute, CInt(oType.Length), 0S)
                     oAttbt = New StandardAttribute(sName, oType, _
                                                    True, fw)
                     oAttbt.SetDefault(sAttrDef)
@@ -310,7 +310,7 @@ Namespace JALBERIO.FX.Objects
         ''' <param name="appObj"></param>
         ''' <param name="oEl"></param>
         ''' <remarks></remarks>
-        Public Overrides Function Update(ByVal appObj As JALBERIO.FX.Common.AppObject, ByVal oEl As System.Xml.XmlElement) As JALBERIO.FX.Common.AppObject
+        Public Overrides Function Update(ByVal appObj As AppObject, ByVal oEl As System.Xml.XmlElement) As AppObject
             'Instance Specific Implementation:
             'After dropping down an Object, this function updates any information the user sets
             'from any blank or default fields that the user sets.  It also updates the types of
@@ -663,6 +663,16 @@ Namespace JALBERIO.FX.Objects
         Int_Bit = 4
         Int_Byte = 5
         Int_Bitfield = 8
+
+        ' Members the callers use under these names.
+        INT = Int_Constant
+        BIT = Int_Bit
+        BITFIELD = Int_Bitfield
+        WRD = Int_Byte
+        INTERNAL_VAR_BIT_CONSTANT = Int_Constant
+        INTERNAL_VAR_BIT = Int_Bit
+        INTERNAL_VAR_BITFIELD = Int_Bitfield
+        INTERNAL_VAR_BYTE = Int_Byte
     End Enum
 
     Public Enum eLinkElementType As Integer

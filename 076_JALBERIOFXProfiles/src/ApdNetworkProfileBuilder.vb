@@ -74,7 +74,7 @@ Namespace JALBERIO.FX.Profiles
 
 #Region " Other Functions "
 
-        Protected Overrides Function InnerBuild(ByVal profEl As System.Xml.XmlElement) As Profile
+        Protected Overrides Function InnerBuild(ByVal profEl As System.Xml.XmlElement) As Object
 
             Dim sProfileName As String = Nothing
             Dim sDescription As String = Nothing
@@ -132,7 +132,7 @@ Namespace JALBERIO.FX.Profiles
         End Function
 
         Private Sub pSetValuesForCP(ByVal profile As NetworkProfile)
-            Dim oCPs As NetworkCPs
+            Dim oCPs As JALBERIO.Utilities.Collections.Generics.IReadOnlyList(Of INetworkItem)
             Dim oType As IType
 
             If profile IsNot Nothing Then
@@ -155,10 +155,10 @@ Namespace JALBERIO.FX.Profiles
                 nCount += 1
                 ' The count starts at 1 for each collection. The second NV of profile "AHU" gets
                 ' the key "PAHU\NVS\NV2".
-                CType(oNV, StructItem).Key = String.Concat("P", netProfile.Name, "\NVS\NV", nCount)
+                CType(oNV, StructItem).Key = String.Concat("P", netProfile.Name, "\NVS\NV", CStr(nCount))
                 oNV.PointKey = "P" & mCountPoint
                 mCountPoint += 1
-                netProfile.NVs.Add(oNV)
+                netProfile.AddItem(oNV)
             Next
         End Sub
 
@@ -169,10 +169,10 @@ Namespace JALBERIO.FX.Profiles
             For Each oNode As XmlNode In cpsNode.ChildNodes
                 oCP = pBuildCPItem(oNode, typeBuilder)
                 nCount += 1
-                CType(oCP, StructItem).Key = String.Concat("P", netProfile.Name, "\CPS\CP", nCount)
+                CType(oCP, StructItem).Key = String.Concat("P", netProfile.Name, "\CPS\CP", CStr(nCount))
                 oCP.PointKey = "P" & mCountPoint
                 mCountPoint += 1
-                netProfile.CPs.Add(oCP)
+                netProfile.AddItem(oCP)
             Next
         End Sub
 
@@ -262,8 +262,8 @@ Namespace JALBERIO.FX.Profiles
                 oFields.Clear()
                 For Each oField As IType In oStructType.Fields
                     oItem = pInnerBuildNVItem(oField.ID, typeBuilder, oNV)
-                    oItem.setIndex(nIndex)
-                    oItem.setParent(CType(oNV, IStructItem))
+                    oItem.Index = nIndex
+                    oItem.Parent = CType(oNV, IStructItem)
                     oFields.Add(CType(oItem, IFieldItem))
                 Next
             End If
@@ -303,7 +303,7 @@ Namespace JALBERIO.FX.Profiles
                         If node.FirstChild IsNot Nothing AndAlso node.FirstChild.Value IsNot Nothing Then
                             ' If there is no Value element, sValue stays Nothing and sStrValue
                             ' stays "".
-                            sValue = Converter.FixDecimal(node.FirstChild.Value)
+                            sValue = JALBERIO.Utilities.Converters.BaseConverter.FixDecimal(node.FirstChild.Value)
                             sStrValue = sValue
                         End If
                     Case XML_ELEM_MANDATORY

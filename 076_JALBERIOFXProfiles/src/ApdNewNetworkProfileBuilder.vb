@@ -97,7 +97,7 @@ Namespace JALBERIO.FX.Profiles
 #Region "---   Non-Public Methods   ---"
 
 		''' <summary>Uses the XPath iterator to parse the profile object.</summary>
-		Protected Overloads Function InnerBuild(ByVal it As XPathNodeIterator) As Profile
+		Protected Overloads Function InnerBuild(ByVal it As XPathNodeIterator) As Object
 			
 			Dim netProfile As NetworkProfile = Nothing
 			
@@ -288,9 +288,9 @@ Namespace JALBERIO.FX.Profiles
 			     	nvN+=1
 			     	' The stored Key goes to PointKey. Key itself is regenerated from the NV
 			     	' count, so the third NV gets "PGeneric_Profile\NVS\NV3".
-			     	item.Key = String.Concat("P","Generic_Profile","\NVS\NV", nvN )
+			     	item.Key = String.Concat("P","Generic_Profile","\NVS\NV", CStr(nvN))
      		     	    
-			      	netProfile.NVs.Add(item)
+			      	netProfile.AddItem(item)
 		     		
 		     	Else
 			    	' Value is checked before the item is built, so the exception can name the
@@ -303,8 +303,8 @@ Namespace JALBERIO.FX.Profiles
 			     	permanentCpN+=1
 			     	' CPs have their own counter, so the first permanent point is
 			     	' "PGeneric_Profile\CPS\CP1" however many NVs precede it.
-			     	item.Key = String.Concat("P","Generic_Profile","\CPS\CP", permanentCpN )
-		     		netProfile.CPs.Add(CType(item, NetworkCP))
+			     	item.Key = String.Concat("P","Generic_Profile","\CPS\CP", CStr(permanentCpN))
+		     		netProfile.AddItem(CType(item, NetworkCP))
 		     	End If
 			    item.ExportIndex = short.Parse(exportIndex)
 			    item.Location = location

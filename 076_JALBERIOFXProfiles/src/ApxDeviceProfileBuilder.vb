@@ -50,11 +50,11 @@ Namespace JALBERIO.FX.Profiles
 					item = pBuildItem(itemEl)
 					' Anything that is not a DeviceNV goes to CPs.
 					If TypeOf(item) Is DeviceNV Then
-						profile.NVs.Add(item)
+						profile.AddItem(item)
 					Else 
-						profile.CPs.Add(item)
+						profile.AddItem(item)
 					End If
-					item.SetPositionIndex(offset)		
+					item.PositionIndex = offset		
 					offset+=1
 				End If				
 			Next
@@ -101,7 +101,7 @@ Namespace JALBERIO.FX.Profiles
 					item = New DeviceNV(itemNode.Name, direction, itemType)
 				Case eVarType.CP
 		     		item = New DeviceCP(itemNode.Name, itemType, False, itemValue)
-					CType(item, DeviceCP).IsExplicit = isDisplayable
+					CType(item, DeviceCP).IsUIVisible = isDisplayable
 			End Select
 			
 			With item

@@ -66,7 +66,7 @@ Namespace JALBERIO.FX.Profiles
 #Region "---   Non-Public Methods   ---"
 
 		''' <summary>Uses the XPath iterator to parse the profile object.</summary>
-		Protected Overloads Function InnerBuild(ByVal it As XPathNodeIterator) As Profile
+		Protected Overloads Function InnerBuild(ByVal it As XPathNodeIterator) As Object
 			' Keys come from the ItemKey attribute, and ExtendedInfo Location and ExportIndex are
 			' not read here.
 			Dim permanentCpN As Integer, nvN As Integer
@@ -102,7 +102,7 @@ Namespace JALBERIO.FX.Profiles
 	    	 		End If
 	    	 		nvN+=1
 					item.Key=itemKey
-					netProfile.NVs.Add(item)
+					netProfile.AddItem(item)
      			Else
 		     		checker = it.Current.SelectSingleNode("@Value")
 	     			' A permanent point without Value fails here with a message that does not name
@@ -114,11 +114,11 @@ Namespace JALBERIO.FX.Profiles
 		     		item.Value = item.Type.CreateValue(sValue)
 			     	permanentCpN+=1
 		     		item.Key=itemKey
-			     	netProfile.CPs.Add(CType(item, NetworkCP))
+			     	netProfile.AddItem(CType(item, NetworkCP))
 		     	End If 
 		     	
 			     	
-			     item.PointKey = pointKey 
+			     CType(item, NetworkItem).PointKey = pointKey
 			     specialType = SNVTTypeBuilder.GetSpecialType(item.Type)
 			     
      			' Schedule types always get the fixed states below, and any stored TypeOverride is

@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 using JALBERIO.Common.Drawing;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
@@ -12,7 +11,7 @@ namespace JALBERIO.FX.Profiles
     /// Class to manage a device CP (configuration property)
     /// </summary>
     [Serializable]
-    class DeviceCP : DeviceItem, ISimulableInput
+    public class DeviceCP : DeviceItem, ISimulableInput
     {
         private IValue moDefVal;
 
@@ -60,7 +59,7 @@ namespace JALBERIO.FX.Profiles
         }
 
         public override eDirection Direction
-        { get { return eDirection.IN; } }
+        { get { return eDirection.In; } }
 
         public IValue DefaultValue { get { return moDefVal; } }
 

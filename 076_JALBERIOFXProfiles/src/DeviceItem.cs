@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using JALBERIO.Common.Drawing;
@@ -11,7 +10,7 @@ using JALBERIO.Utilities.Collections.Generics;
 namespace JALBERIO.FX.Profiles
 {
     [Serializable]
-    abstract class DeviceItem : BaseItem, IDeviceItem
+    public abstract class DeviceItem : BaseItem, IDeviceItem, IGraphicTarget, ISource
     {
         private bool mbMandatory;
         private int m_nPresentationOrder;
@@ -98,7 +97,7 @@ namespace JALBERIO.FX.Profiles
                 if (IsConnected)
                 {
                     //CPs are producers in cross connections
-                    if (this.Direction == eDirection.IN)
+                    if (this.Direction == eDirection.In)
                     {
                         retValue = true;
                     }

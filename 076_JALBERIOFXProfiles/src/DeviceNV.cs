@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 using JALBERIO.Common.Drawing;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
@@ -9,7 +8,7 @@ using JALBERIO.Utilities.Collections.Generics;
 namespace JALBERIO.FX.Profiles
 {
     [Serializable]
-    class DeviceNV : DeviceItem, ISimulableOutput
+    public class DeviceNV : DeviceItem, ISimulableOutput
     {
         private eDirection m_Direction;
 

@@ -7,7 +7,7 @@ using JALBERIO.Utilities.Collections.Generics;
 namespace JALBERIO.FX.Profiles
 {
     [Serializable]
-    class DeviceProfile : Profile<IDeviceItem>
+    public class DeviceProfile : Profile<IDeviceItem>
     {
         #region IProfile<T> implementation
 

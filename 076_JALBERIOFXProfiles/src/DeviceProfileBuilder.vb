@@ -89,7 +89,7 @@ Namespace JALBERIO.FX.Profiles
         '''     the analyze of profile.
         ''' </summary>
         ''' <param name="profEl"></param>
-        Protected Overrides Function InnerBuild(ByVal profEl As XmlElement) As Profile
+        Protected Overrides Function InnerBuild(ByVal profEl As XmlElement) As Object
             Dim devProf As DeviceProfile = Nothing
 
             ' Must resolve to an I_AppObject child of profEl. If it is absent, the reference
@@ -139,8 +139,8 @@ Namespace JALBERIO.FX.Profiles
             ' Copies name, type, mandatory flag, position index and targets into a new DeviceCP.
             ' The key is cleared and the offset zeroed. The index is not copied; a DeviceCPs list
             ' assigns it when the item is added.
-            Dim names As DeviceCP = New DeviceCP(devNV.Name, devNV.Type, devNV.Mandatory)
-            names.SetPositionIndex(devNV.PositionIndex)
+            Dim names As DeviceCP = New DeviceCP(devNV.Name, devNV.Type, devNV.IsMandatory)
+            names.PositionIndex = devNV.PositionIndex
             names.Key = ""
             names.Offset = 0
 
@@ -176,7 +176,7 @@ Namespace JALBERIO.FX.Profiles
                         If CurrentCP.PositionIndex = i Then
                             ' CPs are renumbered from 0 in ascending PositionIndex order,
                             ' independent of their current list order.
-                            CurrentCP.setIndex(CType(CPIndex, Int16))
+                            CurrentCP.Index = CType(CPIndex, Int16)
                             CPIndex += 1
                         End If
                     Next
@@ -185,7 +185,7 @@ Namespace JALBERIO.FX.Profiles
             End If
 
             ' Sorting happens after the indexes are rewritten.
-            profile.CPs.Sort()
+            profile.SortCPs()
         End Sub
 
 #End Region
@@ -199,7 +199,7 @@ Namespace JALBERIO.FX.Profiles
         Private Sub pSetValues(ByVal profile As DeviceProfile)
             If profile IsNot Nothing Then
                 Dim nv As DeviceNV
-                Dim itemType As Common.Types.Type
+                Dim itemType As JALBERIO.Common.Types.Type
                 For Each nv In profile.NVs
                     itemType = nv.Type
                     If itemType IsNot Nothing Then

@@ -70,7 +70,7 @@ Namespace JALBERIO.FX.Profiles
                         ' Type is Nothing.
                         NetworkVariable = New DeviceNV(itemName, eDirection.Input, Nothing)
                         NetworkVariable.HasFixedType = False
-                        profile.NVs.Add(NetworkVariable)
+                        profile.AddItem(NetworkVariable)
 
                     End If
                 Next
@@ -90,7 +90,7 @@ Namespace JALBERIO.FX.Profiles
                         ' The type counts as fixed only when the type builder returned a type for
                         ' the string.
                         NetworkVariable.HasFixedType = (snvtType IsNot Nothing)
-                        profile.NVs.Add(NetworkVariable)
+                        profile.AddItem(NetworkVariable)
 
                     End If
                 Next

@@ -8,7 +8,7 @@ using JALBERIO.Utilities.Converters;
 namespace JALBERIO.FX.Profiles
 {
     [Serializable]
-    class NetworkCP : NetworkItem, ISource
+    public class NetworkCP : NetworkItem, ISource
     {
         private IValue moDefVal;
 
@@ -92,7 +92,7 @@ namespace JALBERIO.FX.Profiles
         { Value = moDefVal;}
         
         public override eDirection Direction
-        { get { return eDirection.IN; } }
+        { get { return eDirection.In; } }
 
         public override bool IsPermanent
         { get { return true; } }

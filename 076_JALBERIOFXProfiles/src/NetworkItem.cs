@@ -10,7 +10,7 @@ using JALBERIO.Utilities.Collections.Generics;
 namespace JALBERIO.FX.Profiles
 {
     [Serializable]
-    abstract class NetworkItem : BaseItem, INetworkItem
+    public abstract class NetworkItem : BaseItem, INetworkItem
     {
         private bool m_Visible;
         private bool m_Mandatory;
@@ -21,6 +21,8 @@ namespace JALBERIO.FX.Profiles
         /// References start as "0000" until they are set.
         /// </summary>
         private String m_Reference = "0000";
+
+        private string m_PointKey;
 
         /// <summary>
         /// The counters are static, so numbering runs on across all network items until
@@ -99,6 +101,11 @@ namespace JALBERIO.FX.Profiles
         }
 
         public string Reference { get { return m_Reference; } set { m_Reference = value; } }
+
+        /// <summary>
+        /// Until a point key is set, the item's Key serves as its point key.
+        /// </summary>
+        public string PointKey { get { return m_PointKey ?? Key; } set { m_PointKey = value; } }
 
         public override string ToString()
         {

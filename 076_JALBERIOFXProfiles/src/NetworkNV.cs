@@ -2,23 +2,18 @@ using System;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Language;
-using JALBERIO.Common.System;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Network.LON;
 using JALBERIO.Common.Network.N2;
-using JALBERIO.Common.Library;
-using JALBERIO.Common.Language.Terms;
 using JALBERIO.Common.Drawing;
-using JALBERIO.Common.Connections;
 using JALBERIO.Common.Application;
 using JALBERIO.Utilities.DesignByContract;
 
 namespace JALBERIO.FX.Profiles
 {
     [Serializable]
-    internal class NetworkNV : NetworkItem, IGraphicTarget, IConnectionItem
+    public class NetworkNV : NetworkItem, IGraphicTarget, IConnectionItem, ISource
     {
         private const byte NVI_DESC_TABLE_HIGH_BYTE = (byte)174;
         private const byte NVO_DESC_TABLE_HIGH_BYTE = (byte)142;

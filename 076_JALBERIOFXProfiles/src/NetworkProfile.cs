@@ -14,7 +14,7 @@ namespace JALBERIO.FX.Profiles
     /// Network profile that keeps at most one protocol profile per protocol kind.
     /// </summary>
     [Serializable]
-    internal class NetworkProfile : Profile<INetworkItem>, INetworkProfile
+    public class NetworkProfile : Profile<INetworkItem>, INetworkProfile
     {
         #region Private members
         private Dictionary<eProtocolProfiles, IProtocolProfile> m_ProtocolProfilesMap;
@@ -40,7 +40,7 @@ namespace JALBERIO.FX.Profiles
         /// Builds a new list on each call, volatile items first and then permanent items; changes
         /// made later to the profile are not reflected in a list already returned.
         /// </summary>
-        public IReadOnlyList<INetworkItem> NetworkItems
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INetworkItem> NetworkItems
         {
             get
             {

@@ -117,7 +117,7 @@ Namespace JALBERIO.FX.Profiles
         '''     Scans all XML file with profile definition
         ''' </summary>
         ''' <param name="profEl"></param>
-        Protected Overrides Function InnerBuild(ByVal profEl As XmlElement) As Profile
+        Protected Overrides Function InnerBuild(ByVal profEl As XmlElement) As Object
             ' Root element = NetworkProfile
             If profEl Is Nothing Then
                 ' With no root element the result is Nothing, and Build returns Nothing as well.
@@ -257,7 +257,7 @@ Namespace JALBERIO.FX.Profiles
                 ' ExportIndex comes from the file's ConnectionIndex. LonIndex is assigned by
                 ' NVs.Add from list position.
                 nv.ExportIndex = nvConnIndex
-                netProfile.NVs.Add(nv)
+                netProfile.AddItem(nv)
                 nv.Offset = 0
 
             Next
@@ -293,7 +293,7 @@ Namespace JALBERIO.FX.Profiles
                         Case XML_ELEM_SNVT_TYPE
                             snvtType = valueNode.FirstChild.Value
                         Case XML_ELEM_VALUE
-                            oValue = Converter.FixDecimal(valueNode.FirstChild.Value)
+                            oValue = JALBERIO.Utilities.Converters.BaseConverter.FixDecimal(valueNode.FirstChild.Value)
                         Case XML_ELEM_MANDATORY
                             mandatory = CType(valueNode.FirstChild.Value, Boolean)
                         Case XML_ELEM_SISD
@@ -324,7 +324,7 @@ Namespace JALBERIO.FX.Profiles
                 cp = New NetworkCP(name, cpType, cpValue, visible, mandatory, False)
                 ' ExportIndex comes from the file; the LonIndex is assigned by CPs.Add.
                 cp.ExportIndex = cpConnIndex
-                netProfile.CPs.Add(cp)
+                netProfile.AddItem(cp)
                 cp.Offset = 0
             Next
 
@@ -337,8 +337,8 @@ Namespace JALBERIO.FX.Profiles
         ''' <param name="profile">profile with all CPs</param>
         Private Sub pSetValuesForCP(ByVal profile As NetworkProfile)
             If profile IsNot Nothing Then
-                Dim cps As NetworkCPs = profile.CPs
-                Dim cpType As Common.Types.Type
+                Dim cps As JALBERIO.Utilities.Collections.Generics.IReadOnlyList(Of INetworkItem) = profile.CPs
+                Dim cpType As JALBERIO.Common.Types.Type
                 Dim cp As NetworkCP
 
                 For Each cp In cps

@@ -13,7 +13,7 @@ namespace JALBERIO.FX.Profiles
     /// </summary>
     /// <typeparam name="T"></typeparam>
     [Serializable]
-    abstract partial class Profile<T> : IProfile<T> where T : IApplicationItem
+    public abstract partial class Profile<T> : IProfile<T> where T : IApplicationItem
     {
         private string msName;
         private string msDescription;
@@ -124,7 +124,7 @@ namespace JALBERIO.FX.Profiles
         /// <summary>
         /// Each call wraps the live list, so later changes show through the returned view.
         /// </summary>
-        public IReadOnlyList<T> PermanentItems
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<T> PermanentItems
         {
             get
             {
@@ -132,7 +132,7 @@ namespace JALBERIO.FX.Profiles
             }
         }
 
-        public IReadOnlyList<T> VolatilesItems
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<T> VolatilesItems
         {
             get
             {
@@ -140,7 +140,20 @@ namespace JALBERIO.FX.Profiles
             }
         }
 
-        public IReadOnlyList<IMacroAttribute> Attributes
+        /// <summary>
+        /// The volatile items (NVs), as PermanentItems gives the CPs.
+        /// </summary>
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<T> NVs
+        {
+            get { return VolatilesItems; }
+        }
+
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<T> CPs
+        {
+            get { return PermanentItems; }
+        }
+
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IMacroAttribute> Attributes
         {
             get
             {
@@ -169,5 +182,14 @@ namespace JALBERIO.FX.Profiles
             return CloningUtility.Clone<IProfile<T>>(this);
         }
         #endregion IProfile<T> implementation
+
+        /// <summary>
+        /// Network items are found by their PointKey, the key the protocol profiles refer to them
+        /// by; other items by Key. Returns default(T) when no item matches.
+        /// </summary>
+        private T SearchInCollection(string key, List<T> list)
+        {
+            return list.Find(item => (item is INetworkItem ? ((INetworkItem)item).PointKey : item.Key) == key);
+        }
     }
 }

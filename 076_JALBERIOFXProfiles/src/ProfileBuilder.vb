@@ -31,7 +31,7 @@ Namespace JALBERIO.FX.Profiles
         '''     Overloaded method.
         ''' </summary>
         ''' <param name="profEl"></param>
-        Overridable Overloads Function Build(ByVal profEl As XmlElement) As Profile
+        Overridable Overloads Function Build(ByVal profEl As XmlElement) As Object
             ' Delegates to InnerBuild unchanged. Derived builders add overloads with typed
             ' results.
             Return InnerBuild(profEl)
@@ -41,7 +41,7 @@ Namespace JALBERIO.FX.Profiles
         '''     Overloaded method.
         ''' </summary>
         ''' <param name="filename"></param>
-        Overridable Overloads Function Build(ByVal filename As String) As Profile
+        Overridable Overloads Function Build(ByVal filename As String) As Object
             ' Always returns Nothing at this level, and no file is read.
             Return Nothing
         End Function
@@ -55,7 +55,7 @@ Namespace JALBERIO.FX.Profiles
         '''     the analyze of XML file
         ''' </summary>
         ''' <param name="profEl"></param>
-        Protected MustOverride Function InnerBuild(ByVal profEl As XmlElement) As Profile
+        Protected MustOverride Function InnerBuild(ByVal profEl As XmlElement) As Object
 
 #End Region
 

@@ -70,9 +70,9 @@ Namespace JALBERIO.FX.Profiles
                 If (node.NodeType = XmlNodeType.Element) Then
                     item = pBuildItem(node)
                     If (TypeOf item Is DeviceNV) Then
-                        profile.NVs.Add(item)
+                        profile.AddItem(item)
                     Else
-                        profile.CPs.Add(item)
+                        profile.AddItem(item)
                     End If
                 End If
             Next node

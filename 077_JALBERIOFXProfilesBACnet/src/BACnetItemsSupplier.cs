@@ -116,8 +116,8 @@ namespace JALBERIO.FX.Profiles.BACnet
                 case (CLOCK_DATA_SET_OBJ_ID):
 				    if (isFethDevApp)
                     { 
-                        itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.TIME_COMMAND, eDirection.OUTPUT);
-                        itemKey2 = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.ALTERNATE_EVENT_STATE, eDirection.OUTPUT);
+                        itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.TIME_COMMAND, eDirection.Output);
+                        itemKey2 = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.ALTERNATE_EVENT_STATE, eDirection.Output);
 				    
                         // A clock is mapped when either of its two outputs is connected.
                         if ((itemKey != string.Empty) || (itemKey2 != string.Empty))
@@ -127,7 +127,7 @@ namespace JALBERIO.FX.Profiles.BACnet
                     }
                     break;
                 case (ANALOG_INPUT_OBJ_ID):
-                    itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.ANALOG_INPUT_CMD, eDirection.OUTPUT);
+                    itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.ANALOG_INPUT_CMD, eDirection.Output);
                     if (itemKey != string.Empty)
                     {
                         fxObjInf = new FXAIObjectInfo(obj, itemKey);
@@ -137,14 +137,14 @@ namespace JALBERIO.FX.Profiles.BACnet
                 case (DAT_OUTPUT_OBJ_ID):
                 case (PAT_OUTPUT_OBJ_ID):
                 case (DAMP_PAT_OUTPUT_OBJ_ID):
-                    itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.ANALOG_OUTPUT_CMD, eDirection.OUTPUT);
+                    itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.ANALOG_OUTPUT_CMD, eDirection.Output);
                     if (itemKey != string.Empty)
                     {
                         fxObjInf = new FXAOObjectInfo(obj, itemKey);
                     }
                     break;
                 case (DIGITAL_INPUT_OBJ_ID):
-                    itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.DIGITAL_INPUT_CMD, eDirection.OUTPUT);
+                    itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.DIGITAL_INPUT_CMD, eDirection.Output);
                     if (itemKey != string.Empty)
                     {
                         fxObjInf = new FXBIObjectInfo(obj, itemKey);
@@ -152,7 +152,7 @@ namespace JALBERIO.FX.Profiles.BACnet
                     break;
                 case (ON_OFF_OUTPUT_OBJ_ID):
                     // On/off outputs are read from the same output index as digital inputs.
-                    itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.DIGITAL_INPUT_CMD, eDirection.OUTPUT);
+                    itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.DIGITAL_INPUT_CMD, eDirection.Output);
                     if (itemKey != string.Empty)
                     {
                         fxObjInf = new FXBOObjectInfo(obj, itemKey);
@@ -163,8 +163,8 @@ namespace JALBERIO.FX.Profiles.BACnet
 				case (ON_OFF_TIME_SCHEDULER_OBJ):
 				    if (isFethDevApp)
                     { 
-                        itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.ANALOG_INPUT_CMD, eDirection.OUTPUT);
-                        itemKey2 = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.ANALOG_INPUT_CMD, eDirection.INPUT);
+                        itemKey = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.ANALOG_INPUT_CMD, eDirection.Output);
+                        itemKey2 = ConnectionParser.GetConnectedNetworkItemKey(obj, (int)FXForceUIMasterLogicItems.ANALOG_INPUT_CMD, eDirection.Input);
 				    
 				        // Schedulers and calendars need both the output and the input at the same
 				        // index connected.
@@ -395,7 +395,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 		    string keyToReturn = string.Empty;
 		    IConnectionItem conn = null;
 
-            if (direction == eDirection.INPUT)
+            if (direction == eDirection.Input)
             {
 			    conn = (IConnectionItem)natObj.Inputs[itmIndx];
             }
@@ -428,7 +428,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 		    bool isConnected = false;
 		    IAppObject conObj = null;
         
-		    if (objItem != null && objItem.Direction == eDirection.INPUT)
+		    if (objItem != null && objItem.Direction == eDirection.Input)
             {
 			    ITarget targIt = (ITarget)objItem;
 			    ISource sourceIt = targIt.Source;
@@ -444,8 +444,8 @@ namespace JALBERIO.FX.Profiles.BACnet
 					    INativeObject natObj =  (INativeObject)conObj;
 					    if (natObj.FwID.ToString() == "1103")
                         {
-						    if (GetConnectedNetworkItemKey(natObj, (int)FXForceUIMasterLogicItems.DATE, eDirection.OUTPUT) != string.Empty &&
-                                GetConnectedNetworkItemKey(natObj, (int)FXForceUIMasterLogicItems.DATE, eDirection.INPUT) != string.Empty)
+						    if (GetConnectedNetworkItemKey(natObj, (int)FXForceUIMasterLogicItems.DATE, eDirection.Output) != string.Empty &&
+                                GetConnectedNetworkItemKey(natObj, (int)FXForceUIMasterLogicItems.DATE, eDirection.Input) != string.Empty)
 						    {
 							    isConnected = true;
 						    }

@@ -25,7 +25,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 		private const int MAX_OBJ_DESC_LEN = 24;
 		private eMeasureSystem _ms;
 		private List<IFXBACnetObject> _objs = new List<IFXBACnetObject>();
-		private eProtocolProfiles _protocolType = eProtocolProfiles.BACnetIP;
+		private eProtocolProfiles _protocolType = eProtocolProfiles.BACnet;
 		#endregion
 		#region Constructors
 		/// <summary>

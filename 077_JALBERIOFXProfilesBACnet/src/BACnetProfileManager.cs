@@ -14,6 +14,8 @@ using JALBERIO.FX.Profiles.BACnet.Interfaces;
 
 using JALBERIO.BACnet.Core;
 
+using Type = System.Type;
+
 namespace JALBERIO.FX.Profiles.BACnet
 {
     public class BACnetProfileManager : IBACnetProfileManager, IProtocolSynchronizer<IApplication>
@@ -153,11 +155,11 @@ namespace JALBERIO.FX.Profiles.BACnet
                         case eBACnetObjectTypes.ANALOG_OUTPUT:
                         case eBACnetObjectTypes.BINARY_INPUT:
                         case eBACnetObjectTypes.BINARY_OUTPUT:
-                        case eBACnetObjectTypes.CALENDAR:
-                        case eBACnetObjectTypes.SCHEDULE:
+                        case eBACnetObjectTypes.Calendar:
+                        case eBACnetObjectTypes.Schedule:
                             fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as FXBACnetProperty;
                             everyThingSynchronized = _synchronizeItem(fxBacProperty, true, false);
-                            if (obj.Type == eBACnetObjectTypes.SCHEDULE)
+                            if (obj.Type == eBACnetObjectTypes.Schedule)
                             {
                                 fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE) as FXBACnetProperty;
                                 everyThingSynchronized = everyThingSynchronized && _synchronizeItem(fxBacProperty, false, false);
@@ -207,7 +209,7 @@ namespace JALBERIO.FX.Profiles.BACnet
                             fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as FXBACnetProperty;
                             // A binary value that belongs to a schedule is skipped here; the flag
                             // stays true and the schedule handling links it.
-                            bool isBelonging = (profile as BACnetProfile).BelongsToObject(eBACnetObjectTypes.SCHEDULE, obj.Identifier, obj.Type);
+                            bool isBelonging = (profile as BACnetProfile).BelongsToObject(eBACnetObjectTypes.Schedule, obj.Identifier, obj.Type);
                             if (isBelonging == false)
                             {
                                 everyThingSynchronized = _synchronizeItem(fxBacProperty, false, false);
@@ -231,7 +233,7 @@ namespace JALBERIO.FX.Profiles.BACnet
                             // schedule are linked through those objects, so they are not checked
                             // here.
                             bool isBelongingToSchedule = (profile as BACnetProfile).BelongsToObject(eBACnetObjectTypes.EVENT_ENROLLMENT, obj.Identifier, obj.Type);
-                            isBelongingToSchedule = isBelongingToSchedule || (profile as BACnetProfile).BelongsToObject(eBACnetObjectTypes.SCHEDULE, obj.Identifier, obj.Type);
+                            isBelongingToSchedule = isBelongingToSchedule || (profile as BACnetProfile).BelongsToObject(eBACnetObjectTypes.Schedule, obj.Identifier, obj.Type);
 
                             if (isBelongingToSchedule == false)
                             {
@@ -268,15 +270,21 @@ namespace JALBERIO.FX.Profiles.BACnet
                             }
                             break;
 
+                        // File objects are taken out here; the two files are added again at
+                        // the end.
+                        case eBACnetObjectTypes.File:
+                            everyThingSynchronized = false;
+                            break;
+
                         // Command, device and averaging objects need no linking; the flag keeps
                         // its true value and they are only updated.
-                        case eBACnetObjectTypes.COMMAND:
+                        case eBACnetObjectTypes.Command:
                             break;
 
-                        case eBACnetObjectTypes.DEVICE:
+                        case eBACnetObjectTypes.Device:
                             break;
 
-                        case eBACnetObjectTypes.AVERAGING:
+                        case eBACnetObjectTypes.Averaging:
                             break;
                     }
 
@@ -310,17 +318,16 @@ namespace JALBERIO.FX.Profiles.BACnet
             device.GetPropertyById(eBACnetPropertyIdentifier.MODEL_NAME).Value.Value = deviceName;
             device.UpdateProperties(_bacItemsSup);
 
-            // Two file objects are added with event ids 199 and 200. Each call to _synchronize
-            // adds them again.
-            newBacnetObject = (IFXBACnetObject)_getObject(eBACnetObjectTypes.FILE);
+            // Two file objects are added with file ids 199 and 200.
+            newBacnetObject = (IFXBACnetObject)_getObject(eBACnetObjectTypes.File);
             profile.AddObject(newBacnetObject);
-            strValue = (FXBACnetProperty)newBacnetObject.GetPropertyById(eBACnetPropertyIdentifier.EVENT_ID);
+            strValue = (FXBACnetProperty)newBacnetObject.GetPropertyById((eBACnetPropertyIdentifier)Items.eFXBACnetPropertyIdentifier.FILE_ID);
             strValue.Value.Value = 199.ToString();
             newBacnetObject.UpdateProperties(_bacItemsSup);
 
-            newBacnetObject = (IFXBACnetObject)_getObject(eBACnetObjectTypes.FILE);
+            newBacnetObject = (IFXBACnetObject)_getObject(eBACnetObjectTypes.File);
             profile.AddObject(newBacnetObject);
-            strValue = (FXBACnetProperty)newBacnetObject.GetPropertyById(eBACnetPropertyIdentifier.EVENT_ID);
+            strValue = (FXBACnetProperty)newBacnetObject.GetPropertyById((eBACnetPropertyIdentifier)Items.eFXBACnetPropertyIdentifier.FILE_ID);
             strValue.Value.Value = 200.ToString();
             newBacnetObject.UpdateProperties(_bacItemsSup);
         }
@@ -345,7 +352,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 
             if (isExtendedItem == true)
             {
-                if ((bacItemsSup as BACnetItemsSupplier).GetFXObjectInfo(key) != null)
+                if (bacItemsSup.GetFXObjectInfo(key) != null)
                 {
                     // GetFXObjectInfo only confirms object info for the key; the indexer then
                     // requires the same key to exist in FXBACnetItems too, or it throws.
@@ -483,7 +490,7 @@ namespace JALBERIO.FX.Profiles.BACnet
                 // STEP 1 : retrieve Objects Item from database and assign related item to field
                 foreach (IFXBACnetObject obj in profile.FXBACnetObjs)
                 {
-                    if (obj.Type == eBACnetObjectTypes.SCHEDULE)
+                    if (obj.Type == eBACnetObjectTypes.Schedule)
                     {
                         itemProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE) as IFXBACnetItemProperty;
                         presentValueProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as IFXBACnetItemProperty;
@@ -515,7 +522,7 @@ namespace JALBERIO.FX.Profiles.BACnet
                                 if (altObj == null && schedulerInfo.IsRefExceptionDayConnected == true && String.IsNullOrEmpty(schedulerInfo.RefAlternateEventKey) == false)
                                 {
                                     // create new object because informations stored in database impose it
-                                    altObj = (IFXBACnetObject)_getObject(eBACnetObjectTypes.SCHEDULE);
+                                    altObj = (IFXBACnetObject)_getObject(eBACnetObjectTypes.Schedule);
                                     
                                     calendarInputProperty = altObj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as IFXBACnetItemProperty;
                                     calendarInputProperty.Item = presentValueProperty.Item;
@@ -614,7 +621,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 
             foreach (IFXBACnetObject obj in profile.FXBACnetObjs)
             {
-                if (obj.Type == eBACnetObjectTypes.SCHEDULE)
+                if (obj.Type == eBACnetObjectTypes.Schedule)
                 {
                     itemProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE) as IFXBACnetItemProperty;
                     if (itemProperty.Item.Key == schedulerInfo.RefAlternateEventKey)
@@ -632,7 +639,7 @@ namespace JALBERIO.FX.Profiles.BACnet
         {
             foreach (IFXBACnetObject obj in profile.FXBACnetObjs)
             {
-                if (obj.Type == eBACnetObjectTypes.CALENDAR && Convert.ToInt32(obj.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE).Value.Value) == (int)calendarType)
+                if (obj.Type == eBACnetObjectTypes.Calendar && Convert.ToInt32(obj.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE).Value.Value) == (int)calendarType)
                     return obj;
             }
 
@@ -699,7 +706,7 @@ namespace JALBERIO.FX.Profiles.BACnet
             }
 
             // --> Prepare the calendar
-            calendar = (IFXBACnetObject)_getObject(eBACnetObjectTypes.CALENDAR);
+            calendar = (IFXBACnetObject)_getObject(eBACnetObjectTypes.Calendar);
 
             // Link the present value property
             calendarOutputProperty = calendar.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as IFXBACnetItemProperty;
@@ -716,7 +723,7 @@ namespace JALBERIO.FX.Profiles.BACnet
             profile.UpdateMappedObject(calendar);
 
             // --> prepare the alternative calendar
-            calendar2 = (IFXBACnetObject)_getObject(eBACnetObjectTypes.CALENDAR);
+            calendar2 = (IFXBACnetObject)_getObject(eBACnetObjectTypes.Calendar);
             
             // Link the present value property
             calendarOutputProperty = calendar2.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as IFXBACnetItemProperty;

@@ -1,7 +1,6 @@
 using System;
 using System.Xml.Serialization;
 using JALBERIO.BACnet.Core;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Types;

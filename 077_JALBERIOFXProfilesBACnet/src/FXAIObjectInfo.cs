@@ -42,8 +42,8 @@ namespace JALBERIO.FX.Profiles.BACnet
             : base(obj)
         {
             _refOutputKey = refOutputKey;
-            _refInputKey = ConnectionParser.GetConnectedNetworkItemKey(obj, REMOTE_VALUE_INP_INDX, eDirection.INPUT);
-            _refUnreliableKey = ConnectionParser.GetConnectedNetworkItemKey(obj, UNRELIABLE_OUT_INDX, eDirection.OUTPUT);
+            _refInputKey = ConnectionParser.GetConnectedNetworkItemKey(obj, REMOTE_VALUE_INP_INDX, eDirection.Input);
+            _refUnreliableKey = ConnectionParser.GetConnectedNetworkItemKey(obj, UNRELIABLE_OUT_INDX, eDirection.Output);
             // The reliability limits are kept as serialized strings, not as numeric values.
             _reliabilityHighLimit = ((IAttribute)obj.Attributes[REL_HIGH_LIMIT_ATT_INDX]).Value.Serialize();
             _reliabilityLowLimit = ((IAttribute)obj.Attributes[REL_LOW_LIMIT_ATT_INDX]).Value.Serialize();

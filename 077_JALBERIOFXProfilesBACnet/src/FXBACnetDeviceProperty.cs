@@ -1,9 +1,7 @@
 using System;
 
 using BACCore = JALBERIO.BACnet.Core;
-using BACApp = JALBERIO.BACnet.Application;
 using JALBERIO.Common.Items;
-using FXComm = JALBERIO.Common.Network.FX;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 
 namespace JALBERIO.FX.Profiles.BACnet

@@ -1,7 +1,6 @@
 using System;
 
 using BACCore = JALBERIO.BACnet.Core;
-using BACApp  = JALBERIO.BACnet.Application;
 
 namespace JALBERIO.FX.Profiles.BACnet
 {

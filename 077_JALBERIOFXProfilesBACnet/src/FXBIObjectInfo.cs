@@ -9,25 +9,13 @@ namespace JALBERIO.FX.Profiles.BACnet
   using JALBERIO.Common.Types;
   using JALBERIO.Common.UoM;
   using JALBERIO.BACnet.Core;
-  using JALBERIO.BACnet.Core.ApplicationTags;
-  using JALBERIO.BACnet.Core.ConstructedData;
-  using JALBERIO.BACnet.Core.Properties;
-  using JALBERIO.BACnet.Core.DataTypes;
-  using JALBERIO.Common.Utilities.Serialization;
 
-  using JALBERIO.Common.TypeInformation;
 
-  using JALBERIO.Common.Items.Extensions;
 
   using JALBERIO.Common.Exceptions;
   using JALBERIO.Common.Network;
-  using JALBERIO.Common.Network.ProtocolStack;
-  using JALBERIO.Common.Network.ProtocolStack.Transport;
   using JALBERIO.Common.Application;
-  using JALBERIO.BACnet.Core.Objects;
   using JALBERIO.FX.Profiles.BACnet.Interfaces;
-  using JALBERIO.BACnet.Core.ProtocolStack;
-  using JALBERIO.BACnet.Core.ProtocolStack.Transport.Bip;
 
   #endregion
 

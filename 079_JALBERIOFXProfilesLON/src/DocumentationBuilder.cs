@@ -2,6 +2,7 @@ using System;
 using System.Windows.Forms;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Types;
+using JALBERIO.Common.Items;
 using JALBERIO.FX.WordComponent;
 using JALBERIO.Common.Network.LON;
 using System.Drawing;
@@ -32,10 +33,10 @@ namespace JALBERIO.FX.Profiles.LON {
 			LONNetworkFactory factory = new LONNetworkFactory( _measureSystem );
 
 			if( string.IsNullOrEmpty( this._fileName ) )
-				throw new Exception.LONProfileException( Exception.LONProfileException.eLONProfileExceptionType.FilenameEmpty );
+				throw new LONProfileException( LONProfileException.eLONProfileExceptionType.FilenameEmpty );
 
 			if( this._profile == null )
-				throw new Exception.LONProfileException( Exception.LONProfileException.eLONProfileExceptionType.FilenameEmpty );
+				throw new LONProfileException( LONProfileException.eLONProfileExceptionType.FilenameEmpty );
 
 			// The caller's cursor is saved here and restored only after a successful run. An
 			// exception leaves the wait cursor set.
@@ -136,7 +137,7 @@ namespace JALBERIO.FX.Profiles.LON {
 						cell = table.Cell( row, 2 );
 						cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
 
-						cell.Range.Text = ( (ILONNetworkItem)_profile.NVItems[i] ).Direction == eDirection.IN ? "Input" : "Output";
+						cell.Range.Text = ( (ILONNetworkItem)_profile.NVItems[i] ).Direction == eDirection.Input ? "Input" : "Output";
 
 						cell = table.Cell( row, 3 );
 						cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
@@ -153,19 +154,19 @@ namespace JALBERIO.FX.Profiles.LON {
 							cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
 
 							INumericType nt = (INumericType)( (ILONNetworkItem)_profile.NVItems[i] ).Type;
-							cell.Range.Text = nt.UnitsOfMeasures[_measureSystem].Unit.Label;
+							cell.Range.Text = nt.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
 						}
 
 						// COV applies only to outputs and heartbeat only to inputs, so each row
 						// leaves one of columns 5 and 6 empty.
-						if( ( (ILONNetworkItem)_profile.NVItems[i] ).Direction == eDirection.OUT ) {
+						if( ( (ILONNetworkItem)_profile.NVItems[i] ).Direction == eDirection.Output ) {
 							cell = table.Cell( row, 5 );
 							cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
 
 							cell.Range.Text = Convert.ToString( _profile.NVItems[i].HasCOV );
 						}
 
-						if( ( (ILONNetworkItem)_profile.NVItems[i] ).Direction == eDirection.IN ) {
+						if( ( (ILONNetworkItem)_profile.NVItems[i] ).Direction == eDirection.Input ) {
 							cell = table.Cell( row, 6 );
 							cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
 
@@ -258,7 +259,7 @@ namespace JALBERIO.FX.Profiles.LON {
 						else if( ( (ILONNetworkItem)_profile.CPItems[i] ).Value != null && ( (ILONNetworkItem)_profile.CPItems[i] ).Value is EnumValue ) {
 							cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
 
-							cell.Range.Text = Convert.ToString( ( (EnumValue)( (ILONNetworkItem)_profile.CPItems[i] ).Value ).ToNumeric() ) + ", " + ( (EnumValue)( (ILONNetworkItem)_profile.CPItems[i] ).Value ).StringValue;
+							cell.Range.Text = Convert.ToString( ( (EnumValue)( (ILONNetworkItem)_profile.CPItems[i] ).Value ).ToNumeric() ) + ", " + ( (EnumValue)( (ILONNetworkItem)_profile.CPItems[i] ).Value ).ToString();
 						}
 						else {
 							cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
@@ -278,7 +279,7 @@ namespace JALBERIO.FX.Profiles.LON {
 							cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
 
 							INumericType nt = (INumericType)( (ILONNetworkItem)_profile.CPItems[i] ).Type;
-							cell.Range.Text = nt.UnitsOfMeasures[_measureSystem].Unit.Label;
+							cell.Range.Text = nt.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
 						}
 
 						cell = table.Cell( row, 5 );

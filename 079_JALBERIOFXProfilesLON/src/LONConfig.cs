@@ -333,6 +333,7 @@ namespace JALBERIO.FX.Profiles.LON
 
 		eCrossTable m_eCrossTableType;
 		eLONCardType m_eLONCardType = eLONCardType.INVALID;
+		JALBERIO.Common.UoM.eMeasureSystem m_eMeasureSystem;
 
 		/// <summary>
 		/// Reads every limit eagerly, so an unsupported device or incomplete card entry fails here
@@ -358,6 +359,13 @@ namespace JALBERIO.FX.Profiles.LON
 			this.m_nMaxCOVCPs			= LONConfig.GetInstance().GetMaxMaxCovCPS( strDeviceName );
 
 			this.m_oListStandardProfiles = LONConfig.GetInstance().GetStandardProfiles(strDeviceName);
+		}
+
+		public static LONDeviceCaps CreateInstance(ILONProfile oLONProfile, string strDeviceName, JALBERIO.FX.Types.TypeBuilderEx typeBuilder, JALBERIO.Common.UoM.MeasureSystem measureSystem)
+		{
+			LONDeviceCaps oDeviceCaps = new LONDeviceCaps(oLONProfile, strDeviceName);
+			oDeviceCaps.m_eMeasureSystem = (JALBERIO.Common.UoM.eMeasureSystem)measureSystem;
+			return oDeviceCaps;
 		}
 
 		/// <summary>
@@ -393,7 +401,7 @@ namespace JALBERIO.FX.Profiles.LON
 
 			IType oType = TypeBuilder.GetInstance().Build( strSnvt );
 			
-			eDirection eDir = eDirection.eINPUT;
+			eDirection eDir = eDirection.eInput;
 			// Any direction text other than "Input" exactly, including different casing, is
 			// treated as output.
 			if( strDirA != "Input" )
@@ -473,6 +481,24 @@ namespace JALBERIO.FX.Profiles.LON
 		public eLONCardType LONCardType
 		{
 			get {return this.m_eLONCardType;}
+		}
+
+		public string ProgramIDSuffix
+		{
+			get {return LONConfig.GetInstance().GetProgramIDSuffix(this.m_strDeviceName);}
+		}
+
+		/// <summary>
+		/// The system items in the measure system given to CreateInstance.
+		/// </summary>
+		public IList<ILONNetworkNV> SystemNVs
+		{
+			get {return this.GetSystemNVs(this.m_eMeasureSystem);}
+		}
+
+		public IList<ILONTuningCP> SystemCPs
+		{
+			get {return this.GetSystemCPs(this.m_eMeasureSystem);}
 		}
 
 		#endregion

@@ -340,8 +340,6 @@ namespace JALBERIO.FX.Profiles.LON
         /// </summary>
         private void pFirstMap(INetworkProfile networkProfile, ILONProfile profile, ILONProfileHelper lonProfHelp)
         {
-            ILONProfileValidator lonProfileValidator = this.CreateProfileValidator(profile);
-
             // Counts only NVs that take a member index, so mapped NVs are numbered 1, 2, 3 in
             // order of appearance.
             int memberIndexLonNV = 0;
@@ -366,7 +364,7 @@ namespace JALBERIO.FX.Profiles.LON
                     // stands; on failure the CP is taken out again.
                     profile.CPItems.Add(networkCP);
                     // Validation that cancels if not valid
-                    if (!lonProfileValidator.IsValid())
+                    if (!this.CreateProfileValidator(profile).IsValid())
                     {
                         // The removed CP's index is free again, so the next CP added gets the same
                         // count-based index.
@@ -401,7 +399,7 @@ namespace JALBERIO.FX.Profiles.LON
                         }
 
                         // Validation that cancels if not valid
-                        if (!lonProfileValidator.IsValid())
+                        if (!this.CreateProfileValidator(profile).IsValid())
                         {
                             // Remove item because is not valid
                             profile.NVItems.Remove(networkNV);

@@ -14,6 +14,10 @@ namespace JALBERIO.FX.Profiles.LON
         private string m_strName;
         private long m_nKey;
 
+        public LONFunctionalBlock()
+        {
+        }
+
         public LONFunctionalBlock(long nKey, string strName)
         {
             m_nKey = nKey;

@@ -5,6 +5,7 @@ using JALBERIO.FX.Types;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.UoM;
+using JALBERIO.Common.Network.LON;
 
 namespace JALBERIO.FX.Profiles.LON
 {
@@ -51,7 +52,7 @@ namespace JALBERIO.FX.Profiles.LON
 		public JALBERIO.Common.Network.LON.ILONNetworkItem BuildLONNetworkItem( LONProfile profile, XmlElement element, TypeBuilderEx typeBuilder ) 
 		{	
 			if(element == null)
-				throw new Exception.LONProfileException( Exception.LONProfileException.eLONProfileExceptionType.ArgumentNull );
+				throw new LONProfileException( LONProfileException.eLONProfileExceptionType.ArgumentNull );
 
 			string name = this.pReadAttribute( element, ATTRIBUTE_NAME );
 			string pointKey = this.pReadAttribute( element, ATTRIBUTE_POINTKEY );
@@ -68,16 +69,16 @@ namespace JALBERIO.FX.Profiles.LON
             bool hasHeartBeat = this.pReadAttribute( element, ATTRIBUTE_RECEIVE_HEART_BEAT ) == "1"; 
 
 			if(name == "")
-				throw new Exception.LONProfileException( Exception.LONProfileException.eLONProfileExceptionType.NameAttributeEmpty );
+				throw new LONProfileException( LONProfileException.eLONProfileExceptionType.NameAttributeEmpty );
 			
 			if(storage.ToUpper() != "NV" && storage.ToUpper() != "CP")
-				throw new Exception.LONProfileException( Exception.LONProfileException.eLONProfileExceptionType.StorageClassNotSupported );
+				throw new LONProfileException( LONProfileException.eLONProfileExceptionType.StorageClassNotSupported );
 			
 			if(direction.ToUpper() != "INPUT" && direction.ToUpper() != "OUTPUT" && storage.ToUpper() == "NV")
-				throw new Exception.LONProfileException( Exception.LONProfileException.eLONProfileExceptionType.DirectionNotSupported );
+				throw new LONProfileException( LONProfileException.eLONProfileExceptionType.DirectionNotSupported );
 			
 			if(snvt == "") 
-				throw new Exception.LONProfileException( Exception.LONProfileException.eLONProfileExceptionType.SNVTTypeAttributeEmpty );
+				throw new LONProfileException( LONProfileException.eLONProfileExceptionType.SNVTTypeAttributeEmpty );
 
 			// A missing Index defaults to the current count of the matching list. For example,
 			// with two NVs already in the profile, the next NV gets index 2. Built items that are
@@ -93,7 +94,7 @@ namespace JALBERIO.FX.Profiles.LON
 			JALBERIO.Common.Network.LON.ILONFunctionalBlock functionalBlock = null;
 
 			if(functionalBlockKey != "") 
-				functionalBlock = profile.GetFunctionalBlockFromKey(Convert.ToUInt64(functionalBlockKey));
+				functionalBlock = profile.GetFunctionalBlockFromKey(Convert.ToInt64(functionalBlockKey));
 
 			JALBERIO.Common.Network.LON.ILONNetworkItem item;
 			if(profile.Type == JALBERIO.Common.Network.LON.eLONProfileType.LON) 
@@ -162,7 +163,7 @@ namespace JALBERIO.FX.Profiles.LON
 					byte[] rawByte = JALBERIO.FX.ExportManager.HexToByte(rawValue);
 					item.Value = JALBERIO.Common.Items.Converter.RawToValue( type, rawByte, true );
 					if(item.Value is INumericValue)
-						((INumericValue)item.Value).System = this._measureSystem;
+						((INumericValue)item.Value).System = (eMeasureSystem)this._measureSystem;
 				}
 
 				item.Direction = eDirection.Input;
@@ -300,7 +301,7 @@ namespace JALBERIO.FX.Profiles.LON
 				// created on the first such NV, so a tuning CP with none has no child element.
 				for( int index = 0; index < ((LONNetworkTuningCP)item).LinkedItem.Count; index++ )
 				{
-					nv = ((LONNetworkTuningCP)item).LinkedItem[index];
+					nv = (LONNetworkNV)((LONNetworkTuningCP)item).LinkedItem[index];
 					if(nv.OnTheNetwork) 
 					{
 						if(elementLinkedItem == null)
@@ -351,7 +352,7 @@ namespace JALBERIO.FX.Profiles.LON
 					item.Applicability = (JALBERIO.Common.Network.LON.eLONApplicability)Convert.ToUInt32(arr[0]);
 					item.Select = arr[1];
 					item.Scope = (JALBERIO.Common.Network.LON.eLONScopeCP)Convert.ToUInt32(arr[2].Substring(0,1));  //Scope is "[112]\x80, ....".
-					item.ResourceIndex = Convert.ToUInt32(arr[3]);
+					item.ResourceIndex = Convert.ToInt32(arr[3]);
 					if(arr.Length > 6) 
 					{	
 						string[] minmaxs = arr[6].Split(':');
@@ -386,7 +387,7 @@ namespace JALBERIO.FX.Profiles.LON
 							arr = selfDoc.Split(Convert.ToChar(eSelfDocumentationSeparator.ProfileDefined));
 							item.SelfDocumentationSeparator = eSelfDocumentationSeparator.ProfileDefined;
 						}
-						item.MemberIndex = Convert.ToUInt32(arr[1]);							
+						item.MemberIndex = Convert.ToInt32(arr[1]);							
 					}
 				}
 				catch 

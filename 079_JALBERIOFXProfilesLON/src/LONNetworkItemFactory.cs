@@ -1,8 +1,6 @@
 using System;
 using System.Xml;
 
-using JALBERIO.Common.Interfaces.Profile;
-using JALBERIO.Common.Interfaces.Utilities;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Network.LON;
 using JALBERIO.Common.Types;

@@ -18,7 +18,6 @@ namespace JALBERIO.FX.Profiles.LON
 		/// New NVs use the vertical-bar separator until another is set.
 		/// </summary>
 		private eSelfDocumentationSeparator _selfDocumentationSeparator = eSelfDocumentationSeparator.U7VerticalBar;
-		private int _memberIndex;
 
 
 
@@ -55,12 +54,21 @@ namespace JALBERIO.FX.Profiles.LON
 		{
 			get
 			{
-				return _memberIndex;
+				return m_nFBIndex;
 			}
 			set
 			{
-				_memberIndex = value;
+				m_nFBIndex = value;
 			}
+		}
+
+		/// <summary>
+		/// The member index under its older name; -1 while the NV has none.
+		/// </summary>
+		public int FBIndex
+		{
+			get { return m_nFBIndex; }
+			set { m_nFBIndex = value; }
 		}
 
 

@@ -52,6 +52,11 @@ namespace JALBERIO.FX.Profiles.LON
             get { return _listLinkedItem; }
         }
 
+        public IList<ILONNetworkNV> LinkedItem
+        {
+            get { return _listLinkedItem; }
+        }
+
         public bool AlwaysCreate
         {
             set { m_bAlwaysCreate = value; }

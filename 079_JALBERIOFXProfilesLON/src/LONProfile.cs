@@ -166,11 +166,20 @@ namespace JALBERIO.FX.Profiles.LON
 		}
 		#endregion
 		#region IProtocolProfile Members
-		public eProtocolProfiles Type
+		eProtocolProfiles IProtocolProfile.Type
 		{
 			get { return eProtocolProfiles.LONProfiles; }	    
 		}
 		#endregion
+
+		/// <summary>
+		/// The mapping mode (FastMap, FixedMap, BackwardCompatibility), kept in PluginMode.
+		/// </summary>
+		public eLONProfileType Type
+		{
+			get { return (eLONProfileType)m_ePluginMode; }
+			set { m_ePluginMode = (eLONPluginMode)value; }
+		}
 		#region -> Protected/Private Members ---------------------
 		//Returns the Function Block it if it finds it, null if it doesn't
 
@@ -186,6 +195,21 @@ namespace JALBERIO.FX.Profiles.LON
 				}
 			}
 			return null;
+		}
+
+		public ILONFunctionalBlock GetPrimaryFunctionalBlock()
+		{
+			return m_oFunctionalBlockList.GetPrimaryFunctionalBlock();
+		}
+
+		public int GetFunctionalBlockIndex(long key)
+		{
+			return m_oFunctionalBlockList.GetFunctionalBlockIndex(key);
+		}
+
+		public LONNetworkTuningCP GetReceiveHeartBeatVariable()
+		{
+			return (LONNetworkTuningCP)new LONProfileHelper(this, JALBERIO.Common.UoM.eMeasureSystem.SI).GetReceiveHeartBeatVariable();
 		}
 
 		public ILONFunctionalBlock GetFunctionalBlockFromName(string name)

@@ -2,17 +2,13 @@ using System;
 using System.Collections.Generic;
 using System.Xml;
 using JALBERIO.Common.Network.LON;
-using JALBERIO.Common.Network.LON.Util;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.FX.Types;
 using JALBERIO.Common.Utilities;
 using JALBERIO.Common.UoM;
-using JALBERIO.FX.AppDeconverter;
 using JALBERIO.FX.Common;
-using JALBERIO.Common.DataTypes;
-using JALBERIO.FX.Profiles.LON.Exception;
 
 namespace JALBERIO.FX.Profiles.LON
 {
@@ -139,7 +135,7 @@ namespace JALBERIO.FX.Profiles.LON
             attribute = xmlNodeHeader.Attributes.Append(xmlDocument.CreateAttribute(PROFILE_LOCATION_ATTRIBUTE));
             attribute.Value = profile.DeviceLocation;
             attribute = xmlNodeHeader.Attributes.Append(xmlDocument.CreateAttribute(PROFILE_PLUGINMAPPINGMODE_ATTRIBUTE));
-            attribute.Value = profile.Type.ToString();
+            attribute.Value = profile.PluginMode.ToString();
             attribute = xmlNodeHeader.Attributes.Append(xmlDocument.CreateAttribute("NodeSelfDocString"));
             attribute.Value = profile.DeviceSelfDoc;
             attribute = xmlNodeHeader.Attributes.Append(xmlDocument.CreateAttribute("UserCPFile"));
@@ -254,7 +250,7 @@ namespace JALBERIO.FX.Profiles.LON
                 element = (XmlElement)nodeList.Item(i);
                 fb = new LONFunctionalBlock();
                 // Key must be a decimal string that fits in a UInt64; otherwise Convert throws.
-                fb.Key = Convert.ToUInt64(element.Attributes["Key"].Value);
+                fb.Key = Convert.ToInt64(element.Attributes["Key"].Value);
                 fb.Name = element.Attributes["Name"].Value;
                 profile.FunctionalBlocks.Add(fb);
             }

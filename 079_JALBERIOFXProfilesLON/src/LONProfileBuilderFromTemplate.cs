@@ -1,17 +1,13 @@
 using System;
 using System.Xml;
 using JALBERIO.Common.Network.LON;
-using JALBERIO.Common.Network.LON.Util;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.FX.Types;
 using JALBERIO.Common.Utilities;
 using JALBERIO.Common.UoM;
-using JALBERIO.FX.AppDeconverter;
 using JALBERIO.FX.Common;
-using JALBERIO.Common.DataTypes;
-using JALBERIO.FX.Profiles.LON.Exception;
 
 namespace JALBERIO.FX.Profiles.LON
 {

@@ -545,7 +545,7 @@ namespace JALBERIO.FX.Profiles.LON
             ILONDeviceCaps oDevCaps = m_oLONProfile.DeviceCapabilities;
             // System CPs are taken in the helper's active measure system, so the returned CP
             // carries that system's units.
-            IList<ILONNetworkCP> oSystemCPs = oDevCaps.GetSystemCPs(m_eMeasureSystem);
+            IList<ILONTuningCP> oSystemCPs = oDevCaps.GetSystemCPs(m_eMeasureSystem);
 
             //Is CP min send time system variable
             foreach (ILONNetworkCP oLonCP in oSystemCPs)

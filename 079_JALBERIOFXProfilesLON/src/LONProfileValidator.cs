@@ -102,7 +102,7 @@ namespace JALBERIO.FX.Profiles.LON
 
 					// Heartbeat is counted on inputs only and change-of-value on outputs only; the
 					// other pairing is not counted.
-					if( oNV.Direction == eDirection.eINPUT && oNV.HasHeartBeat )
+					if( oNV.Direction == eDirection.eInput && oNV.HasHeartBeat )
 						nNumRxHbtNVIs++;
 					if( oNV.Direction == eDirection.eOUTPUT && oNV.HasCOV )
 						m_nNumCovNVOs ++ ;

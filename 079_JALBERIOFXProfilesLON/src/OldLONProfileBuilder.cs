@@ -135,7 +135,7 @@ namespace JALBERIO.FX.Profiles.LON
                     // A token with no leading digits, including an empty one between two commas,
                     // still adds a block, with key 0.
                     ulong.TryParse(pGetFunBlockPart(strToken, EnumFuncBlockParts.Key), out nKey);
-                    funcBlock.Key = nKey;
+                    funcBlock.Key = (long)nKey;
 
                     // get name of funcitonal block (possible empty)
                     funcBlock.Name = pGetFunBlockPart(strToken, EnumFuncBlockParts.Name);
@@ -397,7 +397,7 @@ namespace JALBERIO.FX.Profiles.LON
                     }
                     else
                     {
-                        point.FunctionalBlock = profile.GetSystemFunctionalBlock();
+                        point.FunctionalBlock = profile.FunctionalBlocks.GetSystemFunctionalBlock();
                     }
                 }
                 else
@@ -433,15 +433,15 @@ namespace JALBERIO.FX.Profiles.LON
                 switch (direction)
                 {
                     case "Input":
-                        point.Direction = JALBERIO.Common.Types.eDirection.Input;
+                        point.Direction = JALBERIO.Common.Items.eDirection.Input;
                         break;
                     case "Output":
-                        point.Direction = JALBERIO.Common.Types.eDirection.Output;
+                        point.Direction = JALBERIO.Common.Items.eDirection.Output;
                         break;
                     // The match is case-sensitive, so any value other than exactly "Input" or
                     // "Output" becomes InputOutput.
                     default:
-                        point.Direction = JALBERIO.Common.Types.eDirection.InputOutput;
+                        point.Direction = JALBERIO.Common.Items.eDirection.InputOutput;
                         break;
                 }
 

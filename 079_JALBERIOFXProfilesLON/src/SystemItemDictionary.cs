@@ -4,6 +4,7 @@ using System.Collections.Generic;
 using System.Xml;
 
 using JALBERIO.Common.Types;
+using JALBERIO.Common.Items;
 
 using JALBERIO.Common.Network.LON;
 
@@ -93,7 +94,7 @@ namespace JALBERIO.FX.Profiles.LON
                                     oLONNetworkTuningCP.Scope                 =     (eLONScopeCP)Enum.Parse(typeof(eLONScopeCP), strScope);
                                     // UInt32.Parse throws on an empty, negative or non-numeric
                                     // ResourceIndex, e.g. "" or "-1".
-                                    oLONNetworkTuningCP.ResourceIndex         =     UInt32.Parse(strResourceIndex);
+                                    oLONNetworkTuningCP.ResourceIndex         =     Int32.Parse(strResourceIndex);
                                     // Only the exact value "1" turns AlwaysCreate on; "true" or an
                                     // absent attribute leave it false.
                                     oLONNetworkTuningCP.AlwaysCreate          =     (strAlwaysCreate=="1");

@@ -22,7 +22,7 @@ namespace JALBERIO.FX.Profiles.LON
             // The same unit object does the conversion both ways. Subtracting its conversion of 0
             // removes a pure offset, for example a unit where x maps to x*1.8+32 gives 1.8*v+32-32
             // = 1.8*v. This suits differences rather than absolute readings.
-            JALBERIO.Common.UoM.IPhysicalUnit internalUnit = type.UnitsOfMeasures[measureSystem].Unit;
+            JALBERIO.Common.UoM.IPhysicalUnit internalUnit = (JALBERIO.Common.UoM.IPhysicalUnit)type.UnitsOfMeasures[measureSystem].Unit;
 
             double value1 = internalUnit.ConvertFromBaseSIUnit(value.InternalValue);
             double value2 = internalUnit.ConvertFromBaseSIUnit(0);
@@ -35,8 +35,8 @@ namespace JALBERIO.FX.Profiles.LON
         public static double ConvertFromMeasureSystemToInternalValue(JALBERIO.Common.UoM.eMeasureSystem measureSystem, JALBERIO.Common.Types.INumericType type, double value)
         {
             double val;
-            JALBERIO.Common.UoM.IPhysicalUnit fromUnit = type.UnitsOfMeasures[measureSystem].Unit;
-            JALBERIO.Common.UoM.IPhysicalUnit toUnit = type.UnitsOfMeasures[JALBERIO.Common.UoM.eMeasureSystem.SI].Unit;
+            JALBERIO.Common.UoM.IPhysicalUnit fromUnit = (JALBERIO.Common.UoM.IPhysicalUnit)type.UnitsOfMeasures[measureSystem].Unit;
+            JALBERIO.Common.UoM.IPhysicalUnit toUnit = (JALBERIO.Common.UoM.IPhysicalUnit)type.UnitsOfMeasures[JALBERIO.Common.UoM.eMeasureSystem.SI].Unit;
 
             // The input is taken from the measure-system unit to the base unit, then from the base
             // unit into the SI entry's unit. The result of converting 0 the same way is
@@ -115,6 +115,36 @@ namespace JALBERIO.FX.Profiles.LON
                 }
             }
             return false;
+        }
+
+        public static void AssignResourceIndex(JALBERIO.Common.Network.LON.ILONProfile oLONProfile)
+        {
+            new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).AssignResourceIndex();
+        }
+
+        public static int GetLonIndexMaxValueNVs(JALBERIO.Common.Network.LON.ILONProfile oLONProfile)
+        {
+            return new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).GetLonIndexMaxValueNVs();
+        }
+
+        public static int GetLonIndexMaxValueCPs(JALBERIO.Common.Network.LON.ILONProfile oLONProfile)
+        {
+            return new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).GetLonIndexMaxValueCPs();
+        }
+
+        public static LONNetworkItem GetLonNVFromLonIndex(JALBERIO.Common.Network.LON.ILONProfile oLONProfile, int nLonIndex)
+        {
+            return (LONNetworkItem)new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).GetLonNVFromLonIndex(nLonIndex);
+        }
+
+        public static LONNetworkItem GetLONNetworkItemFromLONName(JALBERIO.Common.Network.LON.ILONProfile oLONProfile, string lonName)
+        {
+            return (LONNetworkItem)new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).GetLONNetworkItemFromLONName(lonName);
+        }
+
+        public static string CalculateLONNameUnique(JALBERIO.Common.Network.LON.ILONProfile oLONProfile, JALBERIO.Common.Network.LON.ILONNetworkItem networkItem)
+        {
+            return new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).CalculateLONNameUnique(networkItem);
         }
 
         /// <summary>
@@ -390,6 +420,27 @@ namespace JALBERIO.FX.Profiles.LON
             #endregion
 
             return p;
+        }
+
+        /// <summary>
+        /// The item's value as text: struct fields flattened, enums by number, "" without a value.
+        /// </summary>
+        private static string pGetValue(JALBERIO.Common.Network.LON.ILONNetworkItem item)
+        {
+            JALBERIO.Common.Types.IValue val = item.Value;
+            if (val == null)
+            {
+                return "";
+            }
+            if (val is JALBERIO.Common.Types.IStructValue)
+            {
+                return ToFlatString((JALBERIO.Common.Types.IStructValue)val);
+            }
+            if (val is JALBERIO.Common.Types.IEnumValue)
+            {
+                return ((JALBERIO.Common.Types.IEnumValue)val).ToSingle().ToString();
+            }
+            return val.ToString();
         }
 
         private static string ToFlatString(JALBERIO.Common.Types.IStructValue structVal)

@@ -124,68 +124,68 @@ namespace JALBERIO.FX.Profiles.N2
                 // first steps can set a lower percentage than before.
                 int iPercentValue = 12;
                 double dStepValue;
-                foreach (KeyValuePair<String, IN2Region> oRegion in _profile.Regions)
+                foreach (IN2Region oRegion in _profile.Regions)
                 {
-                    if (oRegion.Value.Points.Count > 0)
+                    if (oRegion.NumberOfPoints > 0)
                     {
                         // Integer division happens before the assignment to double, so the step is
                         // truncated: 5 points give 12 / 6 = 2, and 12 or more points give 0, so
                         // the bar stops advancing for large regions.
-                        dStepValue = 12 / (oRegion.Value.Points.Count + 1);
+                        dStepValue = 12 / (oRegion.NumberOfPoints + 1);
                     }
                     else
                     {
                         dStepValue = 12;
                     }
 
-                    foreach (KeyValuePair<String, IN2Point> oPoint in oRegion.Value.Points)
+                    foreach (IN2Point oPoint in oRegion.Points)
                     {
                         // Only points flagged as on the network get a row; the cast assumes every
                         // point in the profile is an N2Point and throws otherwise, which is caught
                         // below and returned as the message.
-                        if (((N2Point)oPoint.Value).OnTheNetwork)
+                        if (((N2Point)oPoint).OnTheNetwork)
                         {
 
                             oWordTable.InsertRow();
                             iCurrentRow++;
                             oWordCell = oWordTable.Cell(iCurrentRow, 1);
                             oWordCell.Range.Alignment = WdAlignment.wdAlignLeft;
-                            oWordCell.Range.Text = oRegion.Value.Name;
+                            oWordCell.Range.Text = oRegion.Name;
 
                             oWordCell = oWordTable.Cell(iCurrentRow, 2);
                             oWordCell.Range.Alignment = WdAlignment.wdAlignCenter;
-                            oWordCell.Range.Text = Convert.ToString(oPoint.Value.PRNNumber);
+                            oWordCell.Range.Text = Convert.ToString(oPoint.PRNNumber);
 
                             oWordCell = oWordTable.Cell(iCurrentRow, 3);
                             oWordCell.Range.Alignment = WdAlignment.wdAlignLeft;
                             // Any direction other than Input is written as Output.
-                            oWordCell.Range.Text = (oPoint.Value.Item.Direction == eDirection.Input) ? "Input" : "Output";
+                            oWordCell.Range.Text = (oPoint.Item.Direction == eDirection.Input) ? "Input" : "Output";
 
                             oWordCell = oWordTable.Cell(iCurrentRow, 4);
                             oWordCell.Range.Alignment = WdAlignment.wdAlignJustify;
-                            oWordCell.Range.Text = oPoint.Value.LongName;
+                            oWordCell.Range.Text = oPoint.LongName;
 
                             oWordCell = oWordTable.Cell(iCurrentRow, 5);
                             oWordCell.Range.Alignment = WdAlignment.wdAlignLeft;
-                            oWordCell.Range.Text = oPoint.Value.ShortName;
+                            oWordCell.Range.Text = oPoint.ShortName;
 
                             oWordCell = oWordTable.Cell(iCurrentRow, 6);
-                            if (oPoint.Value.Item.Value != null && oPoint.Value.Item.Value is NumericValue)
+                            if (oPoint.Item.Value != null && oPoint.Item.Value is NumericValue)
                             {
                                 oWordCell.Range.Alignment = WdAlignment.wdAlignRight;
-                                NumericValue oNumericValue = (NumericValue)oPoint.Value.Item.Value;
+                                NumericValue oNumericValue = (NumericValue)oPoint.Item.Value;
                                 // This sets the measure system on the value object held by the
                                 // point, so that setting stays on the profile after the export.
-                                oNumericValue.System = _measureSystem;
+                                oNumericValue.System = (eMeasureSystem)_measureSystem;
                                 string sValue = oNumericValue.ToString();
                                 oWordCell.Range.Text = sValue;
                             }
-                            else if (oPoint.Value.Item.Value != null && oPoint.Value.Item.Value is EnumValue)
+                            else if (oPoint.Item.Value != null && oPoint.Item.Value is EnumValue)
                             {
                                 oWordCell.Range.Alignment = WdAlignment.wdAlignLeft;
                                 // An enum default is written as its numeric code followed by its
                                 // text, separated by a comma.
-                                oWordCell.Range.Text = Convert.ToString(((EnumValue)oPoint.Value.Item.Value).ToNumeric()) + ", " + ((EnumValue)oPoint.Value.Item.Value).StringValue;
+                                oWordCell.Range.Text = Convert.ToString(((EnumValue)oPoint.Item.Value).ToNumeric()) + ", " + ((EnumValue)oPoint.Item.Value).ToString();
                             }
                             else
                             {
@@ -195,14 +195,14 @@ namespace JALBERIO.FX.Profiles.N2
 
                             // Column 7 is filled only for numeric types; other types leave the
                             // unit cell empty.
-                            if (oPoint.Value.Item.Type != null && oPoint.Value.Item.Type is INumericType)
+                            if (oPoint.Item.Type != null && oPoint.Item.Type is INumericType)
                             {
                                 oWordCell = oWordTable.Cell(iCurrentRow, 7);
                                 oWordCell.Range.Alignment = WdAlignment.wdAlignCenter;
-                                INumericType oNumericType = (INumericType)oPoint.Value.Item.Type;
+                                INumericType oNumericType = (INumericType)oPoint.Item.Type;
                                 // Throws if the type has no unit entry for the chosen measure
                                 // system, which aborts the whole export with that message.
-                                oWordCell.Range.Text = oNumericType.UnitsOfMeasures[_measureSystem].Unit.Label;
+                                oWordCell.Range.Text = oNumericType.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
                             }
                         }
 

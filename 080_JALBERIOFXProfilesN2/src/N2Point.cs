@@ -78,6 +78,14 @@ namespace JALBERIO.FX.Profiles.N2
             }
         }
 
+        /// <summary>
+        /// The point key of the network item the point exposes.
+        /// </summary>
+        public string PointKey
+        {
+            get { return m_oNetworkItemWrapper.Object.PointKey; }
+        }
+
         public INetworkItem Item
         {
             get

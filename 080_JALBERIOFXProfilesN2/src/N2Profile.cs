@@ -122,6 +122,49 @@ namespace JALBERIO.FX.Profiles.N2
         #endregion
 
         /// <summary>
+        /// The region of the given N2 point type (N2Types and eN2Type number the regions alike).
+        /// </summary>
+        public IN2Region GetRegionFromIndex(N2Types eRegionIndex)
+        {
+            return GetN2Region((eN2Type)eRegionIndex);
+        }
+
+        /// <summary>
+        /// Position of the point with the given key among all the profile's points, -1 when none.
+        /// </summary>
+        public int GetPointPosition(string strPointKey)
+        {
+            int nPosition = 0;
+            foreach (IN2Point oPoint in AllN2Points)
+            {
+                if (((N2Point)oPoint).PointKey == strPointKey)
+                    return nPosition;
+                nPosition++;
+            }
+            return -1;
+        }
+
+        public IN2Point GetPointFromShortName(string strShortName)
+        {
+            foreach (IN2Point oPoint in AllN2Points)
+            {
+                if (oPoint.ShortName == strShortName)
+                    return oPoint;
+            }
+            return null;
+        }
+
+        public IN2Point GetPointFromLongName(string strLongName)
+        {
+            foreach (IN2Point oPoint in AllN2Points)
+            {
+                if (oPoint.LongName == strLongName)
+                    return oPoint;
+            }
+            return null;
+        }
+
+        /// <summary>
         /// Initialize the regions capabilities for the real device
         /// </summary>
         public void InitializeRegionsCapabilities(IDevice oDevice)

@@ -13,7 +13,6 @@ using JALBERIO.FX.Devices;
 using JALBERIO.FX.Devices.Network.N2;
 #else
 using JALBERIO.FX.Common;
-using JALBERIO.FX.Devices.Device.Network.N2;
 #endif
 
 namespace JALBERIO.FX.Profiles.N2
@@ -138,14 +137,14 @@ namespace JALBERIO.FX.Profiles.N2
 
             n2ProfileNode = doc.CreateNode(XmlNodeType.Element, XML_N2PROFILE, "");
 
-            foreach (KeyValuePair<string, IN2Region> regionItem in n2Profile.Regions)
+            foreach (IN2Region regionItem in n2Profile.Regions)
             {
                 regionNode = n2ProfileNode.AppendChild(doc.CreateNode(XmlNodeType.Element, XML_N2REGION, ""));
                 attr = regionNode.Attributes.Append(doc.CreateAttribute("ID"));
-                attr.Value = ((int)regionItem.Value.Index).ToString();
-                foreach (KeyValuePair<string, IN2Point> pointItem in regionItem.Value.Points)
+                attr.Value = ((int)regionItem.Index).ToString();
+                foreach (IN2Point pointItem in regionItem.Points)
                 {
-                    p = pointItem.Value;
+                    p = pointItem;
                     if (((N2Point)p).OnTheNetwork)
                     {
                         someItemFound = true;
@@ -220,7 +219,7 @@ namespace JALBERIO.FX.Profiles.N2
                                     // Check if with firmware configuration item can be exposed on the current region.
                                     bool couldImport = false;
                                     // An output item that is not a structure may be exposed in another region supported by the configuration
-                                    if ((int)(region.Index) == ((NetworkItem)item).Type.N2Region)
+                                    if ((int)(region.Index) == ((NetworkItem)item).Type.TypeInfo.N2NativeRegion)
                                         couldImport = true;
                                     else if (item.Direction == eDirection.Out && !(item.Type is IStructType))
                                     {
@@ -230,8 +229,7 @@ namespace JALBERIO.FX.Profiles.N2
                                         {
                                             for (int d = 0; d < regionsCompati.Length; d++)
                                             {
-                                                N2Region tmp = new N2Region(regionsCompati[d]);
-                                                if (tmp.Index == region.Index)
+                                                if (String.Compare(regionsCompati[d], region.Name, true) == 0)
                                                 {
                                                     couldImport = true;
                                                     break;
@@ -245,16 +243,15 @@ namespace JALBERIO.FX.Profiles.N2
                                     // Expose Item into N2 Profile.
                                     if (couldImport)
                                     {
-                                        point = new N2Point
+                                        point = new N2Point(item)
                                         {
-                                            Item = item,
                                             Region = region,
                                             ShortName = atts["SName"].Value,
                                             LongName = atts["LName"].Value,
                                             ObjectNumber = Convert.ToUInt16(atts["Number"].Value),
                                             OnTheNetwork = true
                                         };
-                                        region.Points.Add(atts["PointKey"].InnerText, point);
+                                        region.AddPoint(point);
                                     }
                                 }
                                 else
@@ -302,23 +299,22 @@ namespace JALBERIO.FX.Profiles.N2
                 if (onTheNetwork)
                 {
                     // Check if it is possible to exposed item into the current region.
-                    IN2Region region = (N2Region)((N2Profile)n2Profile).GetRegionFromIndex((N2Types)(((NetworkItem)item).Type.N2Region));
+                    IN2Region region = (N2Region)((N2Profile)n2Profile).GetRegionFromIndex((N2Types)(((NetworkItem)item).Type.TypeInfo.N2NativeRegion));
                     if (region.RegionCapabilities != null)
                     {
-                        if (region.Points.Count >= region.RegionCapabilities.MaxPointsSupported)
+                        if (region.NumberOfPoints >= region.RegionCapabilities.MaxPointsSupported)
                             onTheNetwork = false;
                     }
 
                     if (onTheNetwork)
                     {
-                        IN2Point point = new N2Point
+                        IN2Point point = new N2Point(item)
                         {
                             Region = region,
-                            Item = item,
                             OnTheNetwork = onTheNetwork,
-                            ObjectNumber = Convert.ToUInt16((region.Points.Count)),
+                            ObjectNumber = Convert.ToUInt16((region.NumberOfPoints)),
                         };
-                        region.Points.Add(((NetworkItem)item).PointKey, point);
+                        region.AddPoint(point);
                         ((N2Point)point).ShortName = Utility.CalculateShortNameUnique(n2Profile, point.Item, ((N2Point)point).PointKey);
                         ((N2Point)point).LongName = Utility.CalculateLongNameUnique(n2Profile, ((NetworkItem)point.Item).CompleteName, ((N2Point)point).PointKey);
                     }
@@ -334,13 +330,10 @@ namespace JALBERIO.FX.Profiles.N2
             XmlConfigurationN2Profile config = XmlConfigurationN2Profile.GetInstance(_deviceName, _firmware);
 
             // For each region build region capability object.
-            foreach (KeyValuePair<string, IN2Region> pair in profile.Regions)
+            foreach (IN2Region region in profile.Regions)
             {
-                IN2RegionCapabilities rc = new N2RegionCapabilities
-                {
-                    MaxPointsSupported = config.GetMaxPointIntoRegion(pair.Value.Name),
-                };
-                ((N2Region)(pair.Value)).RegionCapabilities = rc;
+                IN2RegionCapabilities rc = new N2RegionCapabilities(config.GetMaxPointIntoRegion(region.Name));
+                ((N2Region)region).RegionCapabilities = rc;
             }
         }
         #endregion

@@ -1,4 +1,5 @@
-using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
+using JALBERIO.Common.Exceptions;
 namespace JALBERIO.FX.Profiles.N2
 {
     public class N2ProfileException : N2Exception

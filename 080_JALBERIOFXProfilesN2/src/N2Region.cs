@@ -6,7 +6,7 @@ using JALBERIO.Common.Network.N2;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Items;
-using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
 
 namespace JALBERIO.FX.Profiles.N2
 {
@@ -108,6 +108,7 @@ namespace JALBERIO.FX.Profiles.N2
         public IN2RegionCapabilities RegionCapabilities
         {
             get { return m_oRegionCapabilities; }
+            internal set { m_oRegionCapabilities = value; }
         }
 
         /// <summary>

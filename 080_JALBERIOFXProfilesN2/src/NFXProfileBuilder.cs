@@ -131,22 +131,22 @@ namespace JALBERIO.FX.Profiles.N2
             xmlRecords = xmlN2Profile.CreateNode(XmlNodeType.Element, XML_RECORD, "");
 
             // Loads Custom Structured Points
-            foreach ( KeyValuePair < string, ICustomPoint> kvp in oProfile.CustomPoints)
+            foreach (ICustomPoint oCustomPoint in oProfile.CustomPoints)
             {
                 // Only points marked OnTheNetwork are written. The cast means every value must be
                 // a CustomPoint.
-                if ( ((CustomPoint)(kvp.Value)).OnTheNetwork)
+                if ( ((CustomPoint)oCustomPoint).OnTheNetwork)
                 {
                     //                        [..]  Create Element and Set Attributes PointKey and Reference    
                     xmlRecord = xmlRecords.AppendChild(xmlN2Profile.CreateNode(XmlNodeType.Element, "Record", ""));
 
                     xmlAttribute = xmlRecord.Attributes.Append(xmlN2Profile.CreateAttribute("PointKey"));
-                    xmlAttribute.Value = kvp.Key;
+                    xmlAttribute.Value = oCustomPoint.Item.PointKey;
 
                     xmlAttribute = xmlRecord.Attributes.Append(xmlN2Profile.CreateAttribute("PointReference"));
                     // An item with a negative export index gets a reference built from two zero
                     // bytes.
-                    xmlAttribute.Value = pBuildItemReference(((CustomPoint)(kvp.Value)).Item, DeviceName, FirmwareVersion);
+                    xmlAttribute.Value = pBuildItemReference(((CustomPoint)oCustomPoint).Item, DeviceName, FirmwareVersion);
 
                     props = true;
                 }
@@ -223,14 +223,13 @@ namespace JALBERIO.FX.Profiles.N2
 
                         if ( item != null && item.Type is IStructType)
                         {
-                            CustomPoint customPoint = new CustomPoint();
-                            customPoint.Item = item;
+                            CustomPoint customPoint = new CustomPoint(item);
                             customPoint.OnTheNetwork = true;
                             // The stored reference string is kept as RecordID rather than rebuilt
                             // from the item.
                             customPoint.RecordID = xmlAttributeCol["PointReference"].Value;
 
-                            profile.CustomPoints.Add(xmlAttributeCol["PointKey"].Value, customPoint);
+                            profile.CustomPoints.Add(customPoint);
                         }
                         else
                         {
@@ -267,12 +266,11 @@ namespace JALBERIO.FX.Profiles.N2
                     // catches it. Only the exact value "1" adds the point.
                     if (Convert.ToString(xmlAttributeCollection["OnTheNetwork"].Value) == "1")
                     {
-                        ICustomPoint oCustomPoint = new CustomPoint();
-                        ((CustomPoint)oCustomPoint).Item = item;
+                        ICustomPoint oCustomPoint = new CustomPoint(item);
                         ((CustomPoint)oCustomPoint).OnTheNetwork = true;
 
                         // The key is the item's PointKey, so the item must be a NetworkItem.
-                        n2Profile.CustomPoints.Add(((NetworkItem)item).PointKey, oCustomPoint);
+                        n2Profile.CustomPoints.Add(oCustomPoint);
                     }
                 }            
             }
@@ -339,7 +337,7 @@ namespace JALBERIO.FX.Profiles.N2
             oDevice = oDeviceBuilder.Build(deviceName, firmwareVersion);
 
             // 2 Validate Distribuited Application    
-            return ( (eDeviceType.ApdDA == oDevice.DevType) ? true : false );
+            return ( (eDeviceType.ApdDA == oDevice.DeviceType) ? true : false );
         }
         #endregion
 
@@ -476,14 +474,13 @@ namespace JALBERIO.FX.Profiles.N2
                 else if (_loadSchedulerAsCustomPoints)
                 {
 
-                    CustomPoint customPoint = new CustomPoint();
-                    customPoint.Item = networkItem;
+                    CustomPoint customPoint = new CustomPoint(networkItem);
                     customPoint.OnTheNetwork = true;
                     // A missing RefExport element throws here, and this branch has no catch.
                     customPoint.RecordID = shortName = ((XPath.XPathNavigator)(current.SelectSingleNode("RefExport"))).Value;
 
 
-                    profile.CustomPoints.Add(networkItem.PointKey, customPoint);
+                    profile.CustomPoints.Add(customPoint);
                 }
             }
             else
@@ -530,16 +527,15 @@ namespace JALBERIO.FX.Profiles.N2
                         // under.
                         region = (N2Region) ((N2FXProfile)profile).GetRegionFromIndex(n2types);
 
-                        oPoint = new N2Point();
+                        oPoint = new N2Point(networkItem);
                         oPoint.Region = region;
                         oPoint.ShortName = shortName;
                         oPoint.LongName = longName;
                         oPoint.ObjectNumber = objectNumber;
                         oPoint.OnTheNetwork = true;
-                        oPoint.Item = networkItem;
 
                         // Points are keyed by PointKey within their region.
-                        region.Points.Add(networkItem.PointKey, oPoint);
+                        region.AddPoint(oPoint);
                     }
                 }
                 catch { }   // Catch is empty because in old cdbs some points don't have this attributes
@@ -693,7 +689,7 @@ namespace JALBERIO.FX.Profiles.N2
                     }
                     else if (filter.Length + result.Length - i <= 7)
                     {
-                        short2 = prefix + filter + result.Substring(0, result.Length - i);
+                        short2 = prefix + filter + result.Substring(i, result.Length - i);
                         break;
                     }
                 }

@@ -217,7 +217,7 @@ namespace JALBERIO.FX.Profiles.N2
 
         private void pWriteRegionAO(StreamWriter fileOutput)
         {
-            fileOutput.WriteLine("ANALOG OUTPUTS  (* Denotes OPERATOR-DEFINED AO)");
+            fileOutput.WriteLine("ANALOG OUTPUTS (* Denotes OPERATOR-DEFINED AO)");
 
             if (m_oN2Profile != null) 
             {
@@ -253,7 +253,7 @@ namespace JALBERIO.FX.Profiles.N2
 
         private void pWriteRegionBO(StreamWriter fileOutput)
         {
-            fileOutput.WriteLine("BINARY OUTPUTS  (* Denotes OPERATOR-DEFINED BO)");
+            fileOutput.WriteLine("BINARY OUTPUTS (* Denotes OPERATOR-DEFINED BO)");
 
             if (m_oN2Profile != null) 
             {

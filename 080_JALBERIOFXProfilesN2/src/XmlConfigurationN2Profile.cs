@@ -23,6 +23,8 @@ namespace JALBERIO.FX.Profiles.N2
         protected const int MAX_POINTS_INTO_REGION = 255;
 
         private bool m_bIsCustomPointsTabVisible = false;
+        private string m_strDeviceName = "";
+        private string m_strFirmware = "";
 
         private XmlDocument m_oXmlDoc;
 
@@ -72,31 +74,7 @@ namespace JALBERIO.FX.Profiles.N2
                 XmlNode oXmlFirmwareNode = oXmlDeviceNode.SelectSingleNode("descendant::Firmware[@Version='" + oDevice.FWVersion + "']");
                 if (oXmlFirmwareNode != null)
                 {
-                    try
-                    {
-                        XmlNode oXmlCosNode = oXmlFirmwareNode.SelectSingleNode("COS");
-                        if (oXmlCosNode.Attributes["Support"].Value.ToUpper() == "YES")
-                        {
-                            oXmlCosNode = oXmlFirmwareNode.SelectSingleNode("COS/SNVTS");
-                            string sSequenceKey = oXmlCosNode.Attributes["SequenceKey"].Value;
-
-                            oXmlCosNode = m_oXmlDoc.SelectSingleNode(XML_CONFIGURATION_SEQUENCES);
-                            // The SNVTS node only carries a key; the actual Analog and Binary
-                            // lists come from the shared Sequences section, so several firmwares
-                            // can reuse one sequence. Returns null if no sequence has that key.
-                            return oXmlCosNode.SelectSingleNode("descendant::Sequence[@Key='" + sSequenceKey + "']");
-                        }
-                        else
-                        {
-                            return null;
-                        }
-
-
-                    }
-                    catch (XmlException)
-                    {
-                        return null;
-                    }
+                    return pGetCosSequence(oXmlFirmwareNode);
                 }
                 else
                 {
@@ -108,6 +86,35 @@ namespace JALBERIO.FX.Profiles.N2
             else
             {
                 throw new N2ProfileException(N2ProfileException.eN2ProfileExceptionType.DeviceNotSupported);
+            }
+        }
+
+        private XmlNode pGetCosSequence(XmlNode oXmlFirmwareNode)
+        {
+            try
+            {
+                XmlNode oXmlCosNode = oXmlFirmwareNode.SelectSingleNode("COS");
+                if (oXmlCosNode.Attributes["Support"].Value.ToUpper() == "YES")
+                {
+                    oXmlCosNode = oXmlFirmwareNode.SelectSingleNode("COS/SNVTS");
+                    string sSequenceKey = oXmlCosNode.Attributes["SequenceKey"].Value;
+
+                    oXmlCosNode = m_oXmlDoc.SelectSingleNode(XML_CONFIGURATION_SEQUENCES);
+                    // The SNVTS node only carries a key; the actual Analog and Binary
+                    // lists come from the shared Sequences section, so several firmwares
+                    // can reuse one sequence. Returns null if no sequence has that key.
+                    return oXmlCosNode.SelectSingleNode("descendant::Sequence[@Key='" + sSequenceKey + "']");
+                }
+                else
+                {
+                    return null;
+                }
+
+
+            }
+            catch (XmlException)
+            {
+                return null;
             }
         }
 
@@ -183,26 +190,91 @@ namespace JALBERIO.FX.Profiles.N2
 
                 if (oXmlCosNode != null)
                 {
-                    XmlElement oXmlDefaultRange = (XmlElement)oXmlCosNode.SelectSingleNode("Analog");
-                    XmlElement oXmlBooleanRange = (XmlElement)oXmlCosNode.SelectSingleNode("Binary");
-
-                    // The Analog list is tried first, so a type listed under both Analog and
-                    // Binary gets the Analog regions.
-                    String[] sArrayRegions = pGetRegionsSupportedByItem(oNetworkItem, oXmlDefaultRange);
-
-                    if (sArrayRegions == null)
-                    {
-                        return pGetRegionsSupportedByItem(oNetworkItem, oXmlBooleanRange);
-                    }
-                    else
-                    {
-                        return sArrayRegions;
-                    }
+                    return pGetRegionsSupportedByItem(oNetworkItem, oXmlCosNode);
                 }
             }
 
             return null;
         }
+
+        private String[] pGetRegionsSupportedByItem(INetworkItem oNetworkItem, XmlNode oXmlCosNode)
+        {
+            XmlElement oXmlDefaultRange = (XmlElement)oXmlCosNode.SelectSingleNode("Analog");
+            XmlElement oXmlBooleanRange = (XmlElement)oXmlCosNode.SelectSingleNode("Binary");
+
+            // The Analog list is tried first, so a type listed under both Analog and
+            // Binary gets the Analog regions.
+            String[] sArrayRegions = pGetRegionsSupportedByItem(oNetworkItem, oXmlDefaultRange);
+
+            if (sArrayRegions == null)
+            {
+                return pGetRegionsSupportedByItem(oNetworkItem, oXmlBooleanRange);
+            }
+            else
+            {
+                return sArrayRegions;
+            }
+        }
+
+        #region Device given by name and firmware
+
+        /// <summary>
+        /// The configuration for the device and firmware the N2 profile builders work on; the
+        /// members below answer for it. A device or firmware the file does not list gets the
+        /// defaults: no region besides the item's own, 255 points per region.
+        /// </summary>
+        internal static XmlConfigurationN2Profile GetInstance(string strDeviceName, string strFirmware)
+        {
+            XmlConfigurationN2Profile oConfiguration = (XmlConfigurationN2Profile)GetInstance();
+            oConfiguration.m_strDeviceName = strDeviceName;
+            oConfiguration.m_strFirmware = strFirmware;
+            return oConfiguration;
+        }
+
+        private XmlNode pGetFirmwareNode()
+        {
+            return m_oXmlDoc.SelectSingleNode("ProfileConfigure/Devices/Device[@Type='" + m_strDeviceName + "']/Firmware[@Version='" + m_strFirmware + "']");
+        }
+
+        /// <summary>
+        /// The StructuredItem node of the type with the given numeric ID, null when none.
+        /// </summary>
+        public XmlNode GetNodeStructuredItem(string strTypeID)
+        {
+            return m_oXmlDoc.SelectSingleNode("ProfileConfigure/StructuredItems/StructuredItem[@Type='" + strTypeID + "']");
+        }
+
+        public String[] GetRegionSupportedByItem(INetworkItem oNetworkItem)
+        {
+            XmlNode oXmlFirmwareNode = pGetFirmwareNode();
+            if (oXmlFirmwareNode == null)
+            {
+                return null;
+            }
+
+            XmlNode oXmlCosNode = pGetCosSequence(oXmlFirmwareNode);
+            return oXmlCosNode != null ? pGetRegionsSupportedByItem(oNetworkItem, oXmlCosNode) : null;
+        }
+
+        public int GetMaxPointIntoRegion(string strRegionName)
+        {
+            XmlNode oXmlFirmwareNode = pGetFirmwareNode();
+            if (oXmlFirmwareNode == null)
+            {
+                return MAX_POINTS_INTO_REGION;
+            }
+
+            XmlNode oXmlCosNode = oXmlFirmwareNode.SelectSingleNode("COS");
+            if (oXmlCosNode == null || oXmlCosNode.Attributes["Support"].Value.ToUpper() != "YES")
+            {
+                return MAX_POINTS_INTO_REGION;
+            }
+
+            XmlNode oXmlLimitsNode = oXmlFirmwareNode.SelectSingleNode("descendant::RegionLimits[@Name='" + strRegionName + "']");
+            return oXmlLimitsNode != null ? System.Convert.ToInt32(oXmlLimitsNode.Attributes["MaxPoints"].Value) : MAX_POINTS_INTO_REGION;
+        }
+
+        #endregion
 
 
         /// <summary>

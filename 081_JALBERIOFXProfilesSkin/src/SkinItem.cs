@@ -4,12 +4,8 @@ using System.Text;
 using System.Xml;
 
 using JALBERIO.Utilities.Xml;
-using JALBERIO.Utilities.Types;
-using JALBERIO.Utilities.UoM;
-using JALBERIO.Utilities.Log;
 
 using JALBERIO.Common;
-using JALBERIO.Common.Components;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Network.N2;
 using JALBERIO.Common.Items;
@@ -188,7 +184,7 @@ namespace JALBERIO.FX.Profiles.Skin
             }
         }
 
-        public IReadOnlyList<ISkinItem> Fields
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<ISkinItem> Fields
         {
             get { return new ReadOnlyList<ISkinItem>(_fields); }
         }

@@ -32,7 +32,7 @@ namespace JALBERIO.FX.Profiles.Skin
 
         #endregion internal methods
 
-        public IReadOnlyList<ISkinItem> SkinItems
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<ISkinItem> SkinItems
         {
             // Each read returns a new read-only wrapper over the live list, so callers cannot add
             // or remove items.

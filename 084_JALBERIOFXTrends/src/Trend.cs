@@ -3,10 +3,8 @@ using System;
 using JALBERIO.Common.Trends;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.UoM;
-using JALBERIO.Common.Providers;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Events;
-using JALBERIO.Common.Managers;
 
 using JALBERIO.Utilities.Cloning;
 
@@ -49,6 +47,11 @@ namespace JALBERIO.FX.Trends
             m_eTrendMode = trendMode;
             m_nSamplePeriod = samplePeriod;
             m_strItemKey = strItemKey;				
+        }
+
+        public Trend(String displayName, eTrendMode trendMode, int samplePeriod)
+            : this(displayName, trendMode, samplePeriod, eMeasureSystem.SI, null)
+        {
         }
         #endregion Constructors ends ---------------------------------------
 

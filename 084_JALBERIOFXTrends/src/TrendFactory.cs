@@ -2,8 +2,6 @@ using JALBERIO.Common.Trends;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.UoM;
-using JALBERIO.Common.Managers;
-using JALBERIO.Common.Providers;
 using JALBERIO.Common.Events;
 
 using JALBERIO.Utilities.Cloning;

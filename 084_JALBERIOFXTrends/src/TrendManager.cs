@@ -4,9 +4,13 @@ using System.Linq;
 using System.Xml;
 using JALBERIO.FX.Types;
 using JALBERIO.Common.Utilities;
+using JALBERIO.Common.Trends;
 
 namespace JALBERIO.FX.Trends
 {
+    // Older copies of JALBERIO.Common.Trends.eTrendMode and eTriggerConditionType, which ITrend and
+    // ITriggerCondition use; they stay out of the build.
+#if OBSOLETE_TREND_ENUMS
     /// <summary>
     /// The numeric values are written to and read from XML, so they must not be renumbered.
     /// </summary>
@@ -34,6 +38,7 @@ namespace JALBERIO.FX.Trends
         [EnumAttribute("<")]
         Low = 3,
     }
+#endif
 
     /// <summary>
     /// Stores only Trend items through Add; the indexer casts back and throws InvalidCastException
@@ -134,7 +139,7 @@ namespace JALBERIO.FX.Trends
                 // Attribute names match the XML_ATTR constants read by TrendMngrAttrBase, so saved
                 // output reloads through the attribute-based layout, not the element-based one.
                 string[] sAttr = { "ItemKey="+trd.Key, "DisplayName="+trd.DisplayName,
-                    "TrendMode="+checked((short)trd.TrendMode).ToString(),
+                    "TrendMode="+checked((short)trd.Mode).ToString(),
                     "SamplePeriod="+trd.SamplePeriod.ToString()
                 };
                 XmlNode trdNode = XMLUtility.AddNode(xmldoc, trndsNode, XML_ELEM_TREND, null, sAttr);
@@ -149,13 +154,13 @@ namespace JALBERIO.FX.Trends
 
           return trndsNode;
         }
-        private void pSaveCondition(TriggerCondition condition, XmlDocument xmldoc, XmlNode fatherNode, string nodeName)
+        private void pSaveCondition(ITriggerCondition condition, XmlDocument xmldoc, XmlNode fatherNode, string nodeName)
         {
                 // Condition attributes use the same names pBuildCondition in TrendMngrAttrBase
                 // looks for.
-                string[] sAttr = { "ItemKey="+condition.Key, 
-                    "TriggerType=" + checked((short)condition.Type).ToString(),
-                    "Value="+condition.Value.ToString()
+                string[] sAttr = { "ItemKey="+condition.LinkedItemKey, 
+                    "TriggerType=" + checked((short)condition.TriggerConditionType).ToString(),
+                    "Value="+condition.ValueAsByte.ToString()
                 };
 
                 XMLUtility.AddNode(xmldoc, fatherNode, nodeName, null, sAttr);
@@ -230,9 +235,9 @@ namespace JALBERIO.FX.Trends
                 }
 
                 Trend trd = new Trend(disp, mode, sperd);
-                trd.SetKey(key);
-                trd.SetStartCondition(startCnd);
-                trd.SetStopCondition(stopCnd);
+                trd.Key = key;
+                trd.StartCondition = startCnd;
+                trd.StopCondition = stopCnd;
 
                 tc.Add(trd);
             }
@@ -256,8 +261,7 @@ namespace JALBERIO.FX.Trends
                     bVal = Convert.ToByte(att.Value);
             }
 
-            TriggerCondition tCnd =  new TriggerCondition(tc,bVal);
-            tCnd.SetKey(key);
+            TriggerCondition tCnd =  new TriggerCondition(key, tc,bVal);
 
             return tCnd;
         }
@@ -328,9 +332,9 @@ namespace JALBERIO.FX.Trends
                 }
 
                 Trend trd = new Trend(disp, mode, sperd);
-                trd.SetKey(key);
-                trd.SetStartCondition(startCnd);
-                trd.SetStopCondition(stopCnd);
+                trd.Key = key;
+                trd.StartCondition = startCnd;
+                trd.StopCondition = stopCnd;
 
                 tc.Add(trd);
             }
@@ -358,8 +362,7 @@ namespace JALBERIO.FX.Trends
                     bVal = Convert.ToByte(cNode.FirstChild.Value);
             }
 
-            TriggerCondition tCnd = new TriggerCondition(tc, bVal);
-            tCnd.SetKey(key);
+            TriggerCondition tCnd = new TriggerCondition(key, tc, bVal);
 
             return tCnd;
         }

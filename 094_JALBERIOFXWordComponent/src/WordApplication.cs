@@ -181,8 +181,9 @@ namespace JALBERIO.FX.WordComponent
             // wdSaveChanges saves every open document without prompting before Word exits.
             _wordApplication.Quit(ref saveChangeWhenQUit, ref missingValue, ref missingValue);
             // Releases the interop reference so the Word process can end; the object must not be
-            // used after Quit.
-            Marshal.ReleaseComObject(_wordApplication);
+            // used after Quit. Only a COM object holds such a reference.
+            if (Marshal.IsComObject(_wordApplication))
+                Marshal.ReleaseComObject(_wordApplication);
         }
 
         /** 

@@ -34,6 +34,9 @@ namespace JALBERIO.FX.WordComponent
           *
           */ 
         Baseline = 3,
+
+        // Members the callers use under these names.
+        wdBaselineAlignCenter = Center,
     }
     #endregion
     #region Word.WdAlignment (Enumeration)
@@ -68,6 +71,15 @@ namespace JALBERIO.FX.WordComponent
           *
           */ 
         Justify = 3,
+
+        // Members the callers use under these names.
+        wdAlignLeft = Left,
+        wdAlignCenter = Center,
+        wdAlignRight = Right,
+        wdAlignJustify = Justify,
+        wdAlignParagraphLeft = Left,
+        wdAlignParagraphCenter = Center,
+        wdAlignParagraphRight = Right,
     }
     #endregion
 

@@ -21,7 +21,7 @@ namespace JALBERIO.Common.Devices
         eLocale = 2,
         PC = 3,
         eFX203 = 4,
-        LocaleDisplayMode = 5,
+        LocaleDisplayMode = Local,
         LOCAL = Local,
         REMOTE = Remote,
         OPERATOR = 6,

@@ -9,8 +9,8 @@ namespace JALBERIO.Common.Items
         Permanent,
 
         // Members the callers use under these names.
-        Profile = 2,
-        Dynamic = 3,
+        Profile = Permanent,
+        Dynamic = Volatile,
         PERMANENT = Permanent,
         VOLATILE = Volatile,
         ST_CP = 4,

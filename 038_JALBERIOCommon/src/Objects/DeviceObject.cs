@@ -69,6 +69,13 @@ namespace JALBERIO.Common.Objects
         Int32 = 9,
         Bit = 10,
         InternalTimer = 11,
+        Const = Int_Constant,
+        Constant = Int_Constant,
+        BitVar = Int_Bit,
+        Boolean = Int_Bit,
+        ByteVar = Int_Byte,
+        IntVar = Int_Byte,
+        Bitfield = Int_Bitfield,
     }
 
     //CA-addon
@@ -97,19 +104,32 @@ namespace JALBERIO.Common.Objects
         PLC_NONE = 0x0,
         PLC_Ladder = 0x1,
         PLC_IL = 0x2,
-        PLC_FSM = 0x3
+        PLC_FSM = 0x3,
+
+        // Members the callers use under these names.
+        PLC = PLC_IL,
+        PLC_SFC = PLC_IL,
+        PLC_NotDefined = PLC_NONE,
+        FSM = PLC_FSM,
     }
 
     public enum eOptimizedCode
     {
         Not_Optimized = 0,
-        Optimized
+        Optimized,
+
+        // Members the callers use under these names.
+        Non_Optimized = Not_Optimized,
     }
 
     public enum eOutputValueType
     {
         Numeric_Value = 1,
-        Internal_Variable
+        Internal_Variable,
+
+        // Members the callers use under these names.
+        NONE = 0,
+        HEXA_CONFIG_OUTPUT = Numeric_Value,
     }
 
     public enum eLinkElementType
@@ -121,14 +141,28 @@ namespace JALBERIO.Common.Objects
         Binary_Operator,
         Variable,
         Open_Parenthesis,
-        Close_Parenthesis
+        Close_Parenthesis,
+
+        // Members the callers use under these names.
+        NONE = 0,
+        TRANSITION = Binary_Operator,
+        NEGATION = Unary_Operator,
+        EVENT = Variable,
+        OPEN_PARANTHESES = Open_Parenthesis,
+        CLOSED_PARANTHESES = Close_Parenthesis,
     }
 
     public enum eUserCodePosition
     {
         During_Output_Update = 0,
         Before_Test,
-        After_Test
+        After_Test,
+
+        // Members the callers use under these names.
+        BEFORE = During_Output_Update,
+        BEFORE_LOAD_OUTPUTS = During_Output_Update,
+        BEFORE_EVALUATING_LINKS = Before_Test,
+        AFTER_EVALUATING_LINKS = After_Test,
     }
 
     public enum eCompileType
@@ -174,10 +208,10 @@ namespace JALBERIO.Common.Objects
         DI = 6,
         DO = 7,
         AI = 8,
-        e_CDB_FIELD = 9,
-        e_VDB_FIELD = 10,
-        e_SDB_FIELD = 11,
-        e_ADB_FIELD = 12,
+        e_CDB_FIELD = CDB,
+        e_VDB_FIELD = DDB,
+        e_SDB_FIELD = SDB,
+        e_ADB_FIELD = ADB,
         Output = 13,
         Attribute = 14,
     }

@@ -12,5 +12,8 @@ namespace JALBERIO.Common.Objects
 
         bool IsVisible
         { get; }
+
+        IFwDimension VariableFwDimension
+        { get; }
     }
 }

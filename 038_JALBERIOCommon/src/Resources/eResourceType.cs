@@ -16,8 +16,8 @@ namespace JALBERIO.Common.Resources
 
         // Members the callers use under these names.
         RESERVED = 9,
-        ModemResource = 10,
-        RS232Resource = 11,
+        ModemResource = Modem,
+        RS232Resource = RS232,
         eRT_RS485_1 = 12,
         eRT_RS485_0 = 13,
         RS_232 = RS232,

@@ -18,7 +18,15 @@ namespace JALBERIO.Common.Trends
         [EnumAttribute(">")]
         High,
         [EnumAttribute("<")]
-        Low
+        Low,
+
+        // Members the callers use under these names.
+        DontCare = Different,
+        Greater = High,
+        Less = Low,
+        DifferentFromValue = Different,
+        EqualToValue = Equal,
+        DifferentTrue = 4,
     }
 
     public interface ITriggerCondition

@@ -15,6 +15,8 @@ namespace JALBERIO.Common.Trends
         // Members the callers use under these names.
         BuildInAtCycle = 2,
         StoreInMemory = 3,
-        EQUALTIMED = 4,
+        EQUALTIMED = Periodic_Sample,
+        Sample = Periodic_Sample,
+        Change = On_Change,
     }
 }

@@ -48,5 +48,10 @@ namespace JALBERIO.Common.Types
          AIFan = eAIFanSetup,
          AOSetup = eAOSetup,
          Refrigerant = eRefrigerant,
+         AI_SETUP = eAISetup,
+         AI_FAN_SETUP = eAIFanSetup,
+         AO_SETUP = eAOSetup,
+         SUPPORTED_REFRIGERANT = eRefrigerant,
+         DI_LED_COLORS = 27,
 	}
 }

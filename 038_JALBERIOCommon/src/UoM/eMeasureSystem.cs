@@ -11,7 +11,7 @@ namespace JALBERIO.Common.UoM
 
 		// Members the callers use under these names.
 		eMsMetric = SI,
-		English = 3,
+		English = US,
 		IP = US,
 		Secondary = US,
 		Primary = SI,
@@ -23,6 +23,6 @@ namespace JALBERIO.Common.UoM
 		eSI = SI,
 		Default = 4,
 		eMeasureSystem_P = 5,
-		Internal = 6,
+		Internal = SI,
 	}
 }

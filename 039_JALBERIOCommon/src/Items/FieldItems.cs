@@ -10,7 +10,7 @@ namespace JALBERIO.Common.Items
     /// Represents a fields collection.
     /// </summary>
     [Serializable]
-    class FieldItems : ReadOnlyList<IFieldItem>, IFieldItems
+    public class FieldItems : ReadOnlyList<IFieldItem>, IFieldItems
     {
         #region CTORs
 
@@ -18,6 +18,11 @@ namespace JALBERIO.Common.Items
         /// Initializes a new instance of this object class. This is a default CTOR.
         /// </summary>
         public FieldItems() : base() { }
+
+        /// <summary>
+        /// Initializes a new empty instance sized for the given number of fields.
+        /// </summary>
+        public FieldItems(int capacity) : base() { m_innerList.Capacity = capacity; }
 
         /// <summary>
         /// Initializes a new instance of this object class.

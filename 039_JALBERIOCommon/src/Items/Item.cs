@@ -18,6 +18,8 @@ namespace JALBERIO.Common.Items
         bool _readOnly;
         int _index;
         IStructItem _parent;
+        short _offset;
+        bool _hasFixedType;
 
         public event ValueChangedHandler ValueChanged;
 
@@ -47,6 +49,14 @@ namespace JALBERIO.Common.Items
         }
 
         /// <summary>
+        /// The name, preceded by the parent's complete name for a field: "AHU1.Temp.High".
+        /// </summary>
+        public virtual string CompleteName
+        {
+            get { return _parent is Item ? ((Item)_parent).CompleteName + "." + _name : _name; }
+        }
+
+        /// <summary>
         /// A field takes its name from the struct, so only a root item can be renamed.
         /// </summary>
         public bool EditableName
@@ -70,10 +80,18 @@ namespace JALBERIO.Common.Items
             set { _readOnly = value; }
         }
 
-        public IType Type
+        public virtual IType Type
         {
             get { return _type; }
-            set { _type = value; }
+            set { DoSetType(value); }
+        }
+
+        /// <summary>
+        /// Sets the type; a derived item extends it to rebuild what depends on the type.
+        /// </summary>
+        protected virtual void DoSetType(IType type)
+        {
+            _type = type;
         }
 
         /// <summary>
@@ -90,18 +108,27 @@ namespace JALBERIO.Common.Items
             set { _key = value; }
         }
 
+        /// <summary>
+        /// True when the item's type may not be changed by the user.
+        /// </summary>
+        public bool HasFixedType
+        {
+            get { return _hasFixedType; }
+            set { _hasFixedType = value; }
+        }
+
         public IType TypeOverride
         {
             get { return _typeOverride; }
             set { _typeOverride = value; }
         }
 
-        public void ResetToInvalid()
+        public virtual void ResetToInvalid()
         {
             Value = _type.Invalid;
         }
 
-        public void ResetToDefault()
+        public virtual void ResetToDefault()
         {
             Value = _type.GetDefault();
         }
@@ -124,13 +151,14 @@ namespace JALBERIO.Common.Items
         }
 
         /// <summary>
-        /// The byte position of this field in its parent: the lengths of the fields before it.
+        /// The byte position of this field in its parent: the lengths of the fields before it, added
+        /// to the offset set on the item (0 unless set).
         /// </summary>
         public short Offset
         {
             get
             {
-                short offset = 0;
+                short offset = _offset;
                 if (_parent != null)
                 {
                     foreach (IFieldItem field in _parent.Fields)
@@ -141,6 +169,7 @@ namespace JALBERIO.Common.Items
                 }
                 return offset;
             }
+            set { _offset = value; }
         }
 
         protected void OnValueChanged(IValue newValue)

@@ -10,7 +10,7 @@ namespace JALBERIO.Common.Types
     /// type has no fixed length.
     /// </summary>
     [Serializable]
-    class ArrayType : Type, IArrayType
+    public class ArrayType : Type, IArrayType
     {
         IType _elementType;
 

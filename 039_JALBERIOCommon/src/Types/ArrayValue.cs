@@ -5,7 +5,7 @@ using System.Collections.Generic;
 namespace JALBERIO.Common.Types
 {
     [Serializable]
-    class ArrayValue : Value, IArrayValue
+    public class ArrayValue : Value, IArrayValue
     {
         Values _elements;
 

@@ -10,7 +10,7 @@ using JALBERIO.Common.Network;
 namespace JALBERIO.Common.Types
 {
     [Serializable]
-    class EnumType : Type, IEnumType
+    public class EnumType : Type, IEnumType
     {
         private IStates _states;
 

@@ -6,7 +6,7 @@ namespace JALBERIO.Common.Types
     /// A value of an enumerated type: one of the type's states.
     /// </summary>
     [Serializable]
-    class EnumValue : Value, IEnumValue
+    public class EnumValue : Value, IEnumValue
     {
         IState _state;
 

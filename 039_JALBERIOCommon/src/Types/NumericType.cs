@@ -12,7 +12,7 @@ namespace JALBERIO.Common.Types
     /// representation; the raw number travels in the native format.
     /// </summary>
     [Serializable]
-    class NumericType : Type, INumericType
+    public class NumericType : Type, INumericType
     {
         string _units;
         INumericValue _min;

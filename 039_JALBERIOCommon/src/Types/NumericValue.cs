@@ -8,7 +8,7 @@ namespace JALBERIO.Common.Types
     /// presentation value is the same value in the value's measure system.
     /// </summary>
     [Serializable]
-    class NumericValue : Value, INumericValue
+    public class NumericValue : Value, INumericValue
     {
         double _value;
         eMeasureSystem _system = eMeasureSystem.SI;

@@ -10,7 +10,7 @@ namespace JALBERIO.Common.Types
     /// travel as the fields one after the other.
     /// </summary>
     [Serializable]
-    class StructType : Type, IStructType
+    public class StructType : Type, IStructType
     {
         Types _fields;
 

@@ -7,7 +7,7 @@ namespace JALBERIO.Common.Types
     /// A value of a struct type: one value per field, in field order.
     /// </summary>
     [Serializable]
-    class StructValue : Value, IStructValue
+    public class StructValue : Value, IStructValue
     {
         Values _fields;
 

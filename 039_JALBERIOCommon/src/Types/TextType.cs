@@ -8,7 +8,7 @@ namespace JALBERIO.Common.Types
     /// A fixed-length text type; values travel as ASCII padded with zeros to the type's length.
     /// </summary>
     [Serializable]
-    class TextType : Type, ITextType
+    public class TextType : Type, ITextType
     {
         internal TextType(string id, string typeName, string name, byte factor, byte N2Region, int length, ITextValue invalidValue, ITextValue defaultValue)
             : base(id, typeName, name, factor, N2Region, length, invalidValue, defaultValue)

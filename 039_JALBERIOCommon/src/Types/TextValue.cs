@@ -3,7 +3,7 @@ using System;
 namespace JALBERIO.Common.Types
 {
     [Serializable]
-    class TextValue : Value, ITextValue
+    public class TextValue : Value, ITextValue
     {
         string _text;
 

@@ -3,7 +3,7 @@ using System;
 namespace JALBERIO.Common.Types
 {
     [Serializable]
-    abstract class Type : AbstractType
+    public abstract class Type : AbstractType
     {
         int     _lenght;
         string  _typeName = "";

@@ -706,8 +706,14 @@ namespace JALBERIO.Common.Types
 
          
             #region minutes and Text
+            // The device's channel and setup tables (AIChannel, AISetup, ...) take the same form,
+            // "number[:signals]", with the element name as the state name.
             if ((hwEnumType == eHwEnumType.TEXT) ||
-                (hwEnumType == eHwEnumType.MINUTES))
+                (hwEnumType == eHwEnumType.MINUTES) ||
+                (hwEnumType == eHwEnumType.AI) || (hwEnumType == eHwEnumType.AISetup) ||
+                (hwEnumType == eHwEnumType.AIFan) || (hwEnumType == eHwEnumType.AO) ||
+                (hwEnumType == eHwEnumType.AOSetup) || (hwEnumType == eHwEnumType.DI) ||
+                (hwEnumType == eHwEnumType.DO) || (hwEnumType == eHwEnumType.Refrigerant))
             {
                 State state;
 

@@ -13,7 +13,7 @@ namespace JALBERIO.Common.Types
     /// can be rewrited.
     /// </summary>
     [Serializable ()]
-	abstract class Value : IValue, IStringConvertable
+	public abstract class Value : IValue, IStringConvertable
 	{
 		IType   _type;
         bool    _invalid;

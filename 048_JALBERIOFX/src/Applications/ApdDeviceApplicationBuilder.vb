@@ -77,12 +77,11 @@ Namespace JALBERIO.FX.Applications
             ' Replaces each input NV fed by a NetworkCP with a CP clone, then drops those NVs from
             ' the profile.
             Dim newCP As DeviceCP       ' New generated CP
-            Dim source As ISource
-            Dim target As ITarget
+            Dim source As JALBERIO.Common.Items.ISource
+            Dim target As JALBERIO.Common.Items.ITarget
             Dim indexes As New ArrayList
             Dim index As Integer
             Dim i As Integer
-            Dim nvList As BaseSet
             Dim profile As DeviceProfile
             Dim oNV As DeviceNV
 
@@ -99,13 +98,13 @@ Namespace JALBERIO.FX.Applications
                         source = target.Source
                         If TypeOf source Is NetworkCP Then
                             newCP = CType(ApdDeviceProfileBuilder.CloneDeviceItem(oNV), DeviceCP)
-                            CType(newCP, DeviceItem).AddSource(source)
+                            newCP.Source = source
                             ' The index is taken before RemoveAt so the clone takes the NV's exact
                             ' place in the source's target order.
-                            index = CType(source, NetworkCP).Targets.Index(target)
+                            index = CType(source, NetworkCP).Targets.IndexOf(target)
                             CType(source, NetworkCP).Targets.RemoveAt(index)
-                            CType(source, NetworkCP).Targets.Add(newCP, index)
-                            profile.CPs.Add(newCP)
+                            CType(source, NetworkCP).Targets.Insert(index, newCP)
+                            profile.AddItem(newCP)
                             ' Indexes are recorded in the order of profile.NVs, so they ascend.
                             indexes.Add(CType(oNV, Item).Index)
                         End If
@@ -115,8 +114,6 @@ Namespace JALBERIO.FX.Applications
 
             ApdDeviceProfileBuilder.UpdateIndexes(profile)
 
-            'set tempo variable
-            nvList = profile.NVs
             'workaround for workbench not being able to remove from the middle of a collection
             ' what it does do is shift the items and whack the last one in the list.
             Dim k As Integer = 0
@@ -124,7 +121,7 @@ Namespace JALBERIO.FX.Applications
             ' by one. For example, recorded 2 and 5 remove positions 2 and then 4. This assumes
             ' each Index equals the NV's position in nvList.
             For Each i In indexes
-                nvList.RemoveAt(CType(i, Integer) - k)
+                profile.RemoveNV(CType(i, Integer) - k)
                 k += 1
             Next
 
@@ -240,7 +237,7 @@ Namespace JALBERIO.FX.Applications
         ''' <param name="devProfile">device profile.</param>
         ''' <param name="objs">application objects</param>
         ''' <param name="el">xml element</param>
-        Protected Overrides Sub InnerBuildConnections(ByVal devProfile As Profile, ByVal objs As AppObjects, ByVal el As XmlElement)
+        Protected Overrides Sub InnerBuildConnections(ByVal devProfile As DeviceProfile, ByVal objs As AppObjects, ByVal el As XmlElement)
             Dim connBuilder As ConnectionManager
             Dim appObjsNode As XmlElement
 

@@ -164,7 +164,7 @@ Namespace JALBERIO.FX.Applications
                 ' Only application points are built here, with no N2 or LON protocol profile.
                 Dim prof As NetworkProfile = pLoadNetworkProfile(appDoc, True)
                 Dim oToken As New SkinStudioTokens(prof)
-                Dim expApp As ExpressApplication = New ExpressApplication(root.SelectSingleNode(XML_ELEM_NAME).Value, bNewVersion, oToken.ApplicationToken)
+                Dim expApp As Application = New ExpressApplication(root.SelectSingleNode(XML_ELEM_NAME).Value, bNewVersion, oToken.ApplicationToken)
 
                 Dim XDocBuilder As DeviceApplicationBuilder
                 XDocBuilder = New ApdDeviceApplicationBuilder(moTypeBuilder, moObjBuilder, New ApdDeviceBuilder)
@@ -409,7 +409,7 @@ Namespace JALBERIO.FX.Applications
         End Function
 
         Public Function saveCommProN2Application(ByVal app As ICommProN2Application, ByVal apd() As Byte) As Byte()
-            Dim appFX As FX.Common.Application = app
+            Dim appFX As Application = app
             Dim node As XmlNode = Nothing
             Dim macroNodeMainMacro As XmlElement
             Dim niagaraNodeInRefers As XmlElement = Nothing
@@ -450,7 +450,7 @@ Namespace JALBERIO.FX.Applications
                 For Each devApd As DeviceApplication In appFX.DeviceApplications
 
 
-                    Select Case devApd.Device.DevType
+                    Select Case devApd.Device.DeviceType
                         Case eDeviceType.Control_CPU
                             'root node...
                             macroNodeMainMacro = CType(root.SelectSingleNode("AppObjects/O_Macro/I_AppObject"), XmlElement)
@@ -469,10 +469,10 @@ Namespace JALBERIO.FX.Applications
 
                     End Select
                     If devApd.Profile IsNot Nothing AndAlso _
-                        devApd.Profile.CPs IsNot Nothing Then
+                        CType(devApd.Profile, DeviceProfile).CPs IsNot Nothing Then
 
 
-                        For Each dc As DeviceCP In devApd.Profile.CPs
+                        For Each dc As DeviceCP In CType(devApd.Profile, DeviceProfile).CPs
                             If dc.IsExplicit Then
                                 'recherche du  noeud de la valeur a changer
                                 singleNode = niagaraNodeInRefers.SelectSingleNode(dc.Name)
@@ -501,7 +501,7 @@ Namespace JALBERIO.FX.Applications
         End Function
 
         Public Function SaveCommProBACnetApplication(ByVal CommProBACnetApplication As ICommProBACnetApplication, ByVal appFile() As Byte) As Byte()
-            Dim appFX As FX.Common.Application = CommProBACnetApplication
+            Dim appFX As Application = CommProBACnetApplication
             Dim node As XmlNode = Nothing
             Dim macroNodeMainMacro As XmlElement
             Dim niagaraNodeInRefers As XmlElement = Nothing
@@ -537,7 +537,7 @@ Namespace JALBERIO.FX.Applications
                 For Each devApd As DeviceApplication In appFX.DeviceApplications
 
 
-                    Select Case devApd.Device.DevType
+                    Select Case devApd.Device.DeviceType
                         Case eDeviceType.Control_CPU
                             macroNodeMainMacro = CType(root.SelectSingleNode("AppObjects/O_Macro/I_AppObject"), XmlElement)
                             niagaraNodeInRefers = CType(macroNodeMainMacro.SelectSingleNode(XML_ELEM_INPUTS), XmlElement)
@@ -552,10 +552,10 @@ Namespace JALBERIO.FX.Applications
                             End If
                     End Select
                     If devApd.Profile IsNot Nothing AndAlso _
-                        devApd.Profile.CPs IsNot Nothing Then
+                        CType(devApd.Profile, DeviceProfile).CPs IsNot Nothing Then
 
 
-                        For Each dc As DeviceCP In devApd.Profile.CPs
+                        For Each dc As DeviceCP In CType(devApd.Profile, DeviceProfile).CPs
                             If dc.IsExplicit Then
                                 'recherche du  noeud de la valeur a changer
                                 singleNode = niagaraNodeInRefers.SelectSingleNode(dc.Name)
@@ -581,7 +581,7 @@ Namespace JALBERIO.FX.Applications
             Return System.Text.Encoding.UTF8.GetBytes(appDom.OuterXml)
         End Function
 
-        Public Function LoadApplication(ByVal sFileName As String) As FX.Common.Application
+        Public Function LoadApplication(ByVal sFileName As String) As Application
 
             Dim oXDoc As New XmlDocument
 
@@ -592,7 +592,7 @@ Namespace JALBERIO.FX.Applications
             Dim userProfileXMLElement As XmlElement = Nothing
             ' appName is never assigned, so the application is created with Nothing as its name.
             Dim appName As String = Nothing
-            Dim _application As FX.Common.Application = Nothing
+            Dim _application As Application = Nothing
             Dim lstDeviceApp As ArrayList = Nothing
             Dim deviceApp As DeviceApplication = Nothing
             Dim nkProfile As NetworkProfile = Nothing
@@ -728,8 +728,8 @@ Namespace JALBERIO.FX.Applications
 
             If servicesElem IsNot Nothing Then
                 'Update Services from Xml
-                Me.moDevBuilder.UpdateServices(app.DeviceApplications(0).Device.Services, servicesElem, Me.moTypeBuilder)
-                Me.moDevBuilder.UpdateResources(app.DeviceApplications(0).Device.HWResources, servicesElem, Me.moTypeBuilder)
+                Me.moDevBuilder.UpdateServices(app.DeviceApplications(0).Device.SupportedServices, servicesElem, Me.moTypeBuilder)
+                Me.moDevBuilder.UpdateResources(app.DeviceApplications(0).Device.SupportedHwResources, servicesElem, Me.moTypeBuilder)
 
                 addrBookElem = CType(servicesElem.SelectSingleNode(XML_ELEM_ADDRESS_BOOK), XmlElement)
 
@@ -760,7 +760,7 @@ Namespace JALBERIO.FX.Applications
         End Function
 
         Public Sub SaveExpressApplication(ByVal expApp As IExpressApplication, ByVal srcDoc As XmlDocument, ByVal trgFileName As String)
-            Dim appFX As FX.Common.Application = expApp
+            Dim appFX As Application = expApp
             Dim decompiler As ApplicationDecompiler
             Dim node As XmlNode = Nothing
             Dim niagaraNodeInRefers As XmlElement = Nothing
@@ -802,7 +802,7 @@ Namespace JALBERIO.FX.Applications
                     For Each devApd As DeviceApplication In .DeviceApplications
                         ' Same device-to-node mapping as the CommPro saves. slaveCnt starts at
                         ' zero as an Integer default and advances once per slave found.
-                        Select Case devApd.Device.DevType
+                        Select Case devApd.Device.DeviceType
                             Case eDeviceType.Control_CPU
                                 'root node...
                                 macroNodeMainMacro = CType(root.SelectSingleNode("AppObjects/O_Macro/I_AppObject"), XmlElement)
@@ -819,9 +819,9 @@ Namespace JALBERIO.FX.Applications
                         End Select
 
                         If devApd.Profile IsNot Nothing AndAlso _
-                            devApd.Profile.CPs IsNot Nothing Then
+                            CType(devApd.Profile, DeviceProfile).CPs IsNot Nothing Then
 
-                            For Each dc As DeviceCP In devApd.Profile.CPs
+                            For Each dc As DeviceCP In CType(devApd.Profile, DeviceProfile).CPs
                                 If dc.IsExplicit Then
                                     singleNode = niagaraNodeInRefers.SelectSingleNode(dc.Name)
                                     NodeValue = singleNode.SelectSingleNode("Value")

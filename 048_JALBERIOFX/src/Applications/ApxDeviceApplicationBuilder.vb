@@ -60,7 +60,7 @@ Public Class ApxDeviceApplicationBuilder
         Dim oDev As Devices.Device
         Dim oProfile As Profiles.DeviceProfile
         Dim mainDevAppKey As String = Nothing
-        Dim oService As Devices.Services
+        Dim oService As Devices.Services.Services
         Dim oHWResource As Devices.HWResources
         Dim oVts As JALBERIO.Common.Types.VariableTypes
 
@@ -186,7 +186,7 @@ Public Class ApxDeviceApplicationBuilder
     ''' Nothing is connected when the O_Macro child is missing. The cast below throws if devProfile
     ''' is not a DeviceProfile.
     ''' </summary>
-    Protected Overrides Sub InnerBuildConnections(ByVal devProfile As Profiles.Profile, ByVal objs As Objects.AppObjects, ByVal el As System.Xml.XmlElement)
+    Protected Overrides Sub InnerBuildConnections(ByVal devProfile As Profiles.DeviceProfile, ByVal objs As Objects.AppObjects, ByVal el As System.Xml.XmlElement)
 
         Dim oCm As ConnectionManager
         Dim oElOrigin As System.Xml.XmlElement

@@ -28,7 +28,7 @@ Public Class CommProN2Application
             If (Me.NetworkProfile Is Nothing) Then
                 Return Nothing
             Else
-                Return CType(Me.NetworkProfile.ProtocolProfile, IN2FXProfile)
+                Return CType(CType(Me.NetworkProfile, Profiles.NetworkProfile).ProtocolProfile, IN2FXProfile)
             End If
         End Get
     End Property

@@ -9,6 +9,7 @@ Namespace JALBERIO.FX.Applications
 ''' Class responsible of creating connections between network and device items.
 ''' </summary>
 Public Class ConnectionManager
+    Implements IConnectionManager
 
 #Region " Constants... "
 
@@ -54,11 +55,11 @@ Public Class ConnectionManager
     ''' and SubIndex. A missing element or non-numeric text throws. Sources may be network NVs or
     ''' CPs (2, 3) or object outputs (8); targets may be network NVs (2) or object inputs (7).
     ''' </summary>
-    Public Sub Build(ByVal netProfile As NetworkProfile, ByVal devApps As DeviceApplications, ByVal el As XmlElement)
+    Public Sub Build(ByVal netProfile As NetworkProfile, ByVal devApps As DeviceApplications, ByVal el As XmlElement) Implements IConnectionManager.Build
 
         Dim xmlSource, xmlTarget As XmlNode
-        Dim src As ISource = Nothing
-        Dim trg As ITarget = Nothing
+        Dim src As JALBERIO.Common.Items.ISource = Nothing
+        Dim trg As JALBERIO.Common.Items.ITarget = Nothing
         Dim infoNode As XmlNode
         Dim tipo, idx, subIdx As Short
 
@@ -73,7 +74,7 @@ Public Class ConnectionManager
                 subIdx = CType(xmlSource.SelectSingleNode(XML_ELEM_CONN_ITEM_SUBINDEX).FirstChild.Value, Short)
 
                 If tipo = NV_ID Or tipo = CP_ID Then 'Networ Connection
-                    src = CType(pGetNetworkItem(netProfile, tipo, idx, subIdx), ISource)
+                    src = CType(pGetNetworkItem(netProfile, tipo, idx, subIdx), JALBERIO.Common.Items.ISource)
                 ElseIf tipo = OBJ_OUT_ID Then 'OutputObject
                     src = pGetDeviceItem(devApps, tipo, idx, subIdx)
                 End If
@@ -85,7 +86,7 @@ Public Class ConnectionManager
                 subIdx = CType(xmlTarget.SelectSingleNode(XML_ELEM_CONN_ITEM_SUBINDEX).FirstChild.Value, Short)
 
                 If tipo = NV_ID Then 'Networ Connection
-                    trg = CType(pGetNetworkItem(netProfile, tipo, idx, subIdx), ITarget)
+                    trg = CType(pGetNetworkItem(netProfile, tipo, idx, subIdx), JALBERIO.Common.Items.ITarget)
                 ElseIf tipo = OBJ_INP_ID Then 'Input object 
                     trg = pGetDeviceItem(devApps, tipo, idx, subIdx)
                 End If
@@ -94,7 +95,7 @@ Public Class ConnectionManager
                 If (src IsNot Nothing) And (trg IsNot Nothing) Then
 
                     src.Targets.Add(trg)
-                    trg.AddSource(src)
+                    trg.Source = src
 
                 End If
 
@@ -182,7 +183,7 @@ Public Class ConnectionManager
         If type = NV_ID Then
 
             For Each oNv In netProfile.NVs
-                If oNv.LonIndex = index Then
+                If oNv.Index = index Then
                     Return oNv
                 End If
             Next
@@ -192,7 +193,7 @@ Public Class ConnectionManager
         ElseIf type = CP_ID Then
 
             For Each oCp In netProfile.CPs
-                If oCp.LonIndex = index Then
+                If oCp.Index = index Then
                     Return oCp
                 End If
             Next

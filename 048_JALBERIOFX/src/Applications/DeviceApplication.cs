@@ -28,7 +28,7 @@ namespace JALBERIO.FX.Applications
     /// fields are NonSerialized and come back null after deserialization.
     /// </summary>
     [Serializable]
-    public class DeviceApplication : BaseApplication, IDeviceApplication
+    public class DeviceApplication : BaseApplication, IDeviceApplication, IContainerElement
     {
         #region Definitions
 
@@ -111,6 +111,24 @@ namespace JALBERIO.FX.Applications
         }
 
         /// <summary>
+        /// Creates the application of a device read from an application file; the builders set
+        /// the key afterwards with SetKey.
+        /// </summary>
+        public DeviceApplication(IDevice oDevice)
+            : this(null, null, null, oDevice)
+        {
+        }
+
+        /// <summary>
+        /// Creates the application of a device read from an application file, under the given name.
+        /// </summary>
+        public DeviceApplication(IDevice oDevice, string strName)
+            : this(oDevice)
+        {
+            m_strName = strName;
+        }
+
+        /// <summary>
         /// Copy ctor
         /// </summary>
         /// <param name="oDevApp"></param>
@@ -176,7 +194,7 @@ namespace JALBERIO.FX.Applications
         /// <summary>
         /// Returns the attributes Items
         /// </summary>
-        public IReadOnlyList<IApplicationItem> Attributes
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IApplicationItem> Attributes
         {
             // Unlike Inputs and Outputs, this does not check for a null profile, so it throws when
             // no profile is loaded.
@@ -186,7 +204,7 @@ namespace JALBERIO.FX.Applications
         /// <summary>
         /// Gets the collection of input types
         /// </summary>
-        public IReadOnlyList<IApplicationItem> Inputs
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IApplicationItem> Inputs
         {
             get
             {
@@ -217,7 +235,7 @@ namespace JALBERIO.FX.Applications
         /// <summary>
         /// Gets the collection of output types
         /// </summary>
-        public IReadOnlyList<IApplicationItem> Outputs
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IApplicationItem> Outputs
         {
             get
             {
@@ -254,7 +272,7 @@ namespace JALBERIO.FX.Applications
         }
 
 
-        public IReadOnlyList<IApplicationElement> AppElements
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IApplicationElement> AppElements
         {
             get { return new ReadOnlyList<IApplicationElement>(m_oAppObjects); }            
         }
@@ -574,6 +592,30 @@ namespace JALBERIO.FX.Applications
                 }
                 return m_oTrends;
             }
+        }
+
+        /// <summary>
+        /// Sets the key of a newly built application, before its objects and profile are loaded.
+        /// </summary>
+        public void SetKey(string strKey)
+        {
+            m_strKey = strKey;
+        }
+
+        /// <summary>
+        /// Sets the name the user gave the application.
+        /// </summary>
+        public void SetName(string strName)
+        {
+            m_strUserName = strName;
+        }
+
+        /// <summary>
+        /// Loads the application objects read from an application file.
+        /// </summary>
+        public void LoadObjects(IAppObjects oAppObjects)
+        {
+            LoadAppObjects(oAppObjects);
         }
 
         /// <summary>

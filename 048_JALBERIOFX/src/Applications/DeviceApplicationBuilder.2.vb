@@ -10,6 +10,17 @@ Namespace JALBERIO.FX.Applications
         Device
         DeviceProfile
         DeviceProfileObject
+
+        ' Members the callers use under these names.
+        BasicInfo = Device
+        Objects = DeviceProfileObject
+    End Enum
+
+    ''' <summary>
+    ''' The scope whose objects a builder reads; its value is the index the object keys start from.
+    ''' </summary>
+    Public Enum eScope
+        Physical = 1
     End Enum
 
     ''' <summary>

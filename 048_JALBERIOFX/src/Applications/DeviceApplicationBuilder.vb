@@ -138,21 +138,21 @@ Public MustInherit Class DeviceApplicationBuilder
 
         If Not profile.NVs Is Nothing Then
             Dim nv As DeviceNV
-            Dim iSrc As ISource
-            Dim iTgt As ITarget
+            Dim iSrc As JALBERIO.Common.Items.ISource
+            Dim iTgt As JALBERIO.Common.Items.ITarget
             For Each nv In profile.NVs
                 If nv.Direction = eDirection.In Then
                     iTgt = nv
                     iSrc = iTgt.Source
                     If TypeOf iSrc Is NetworkCP Then
                         cp = DeviceProfileBuilder.CloneDeviceItem(nv)
-                        cp.AddSource(iSrc)
+                        cp.Source = iSrc
                         ' The clone goes in at the same index as the NV it replaces, so the order
                         ' of the source's targets is kept.
-                        index = iSrc.Targets.Index(iTgt)
+                        index = iSrc.Targets.IndexOf(iTgt)
                         iSrc.Targets.RemoveAt(index)
-                        iSrc.Targets.Add(cp, index)
-                        profile.CPs.Add(cp)
+                        iSrc.Targets.Insert(index, cp)
+                        profile.AddItem(cp)
                         ' NVs are removed only after the loop, because removing them during For
                         ' Each would break the enumeration.
                         listIndexes.Add(nv.Index)
@@ -170,7 +170,7 @@ Public MustInherit Class DeviceApplicationBuilder
         Dim removedCount As Int16 = 0
         Dim i As Object
         For Each i In listIndexes
-            profile.NVs.RemoveAt(CType(CType(i, Short) - removedCount, Short))
+            profile.RemoveNV(CType(CType(i, Short) - removedCount, Short))
             removedCount = CType(removedCount + 1, Short)
         Next
 
@@ -536,7 +536,7 @@ Public MustInherit Class DeviceApplicationBuilder
     ''' <param name="devProfile"></param>
     ''' <param name="objs"></param>
     ''' <param name="el"></param>
-    Protected Overridable Sub InnerBuildConnections(ByVal devProfile As Profile, ByVal objs As AppObjects, ByVal el As XmlElement)
+    Protected Overridable Sub InnerBuildConnections(ByVal devProfile As DeviceProfile, ByVal objs As AppObjects, ByVal el As XmlElement)
 
         'Specific devices (for specific families) implement this function
     End Sub
@@ -566,8 +566,8 @@ Public MustInherit Class DeviceApplicationBuilder
     ''' </summary>
     Private Sub pBuildPorts(ByVal portBuilder As PortBuilder, ByVal objs As AppObjects, ByVal devApplication As DeviceApplication)
         Dim oAppObj As AppObject
-        Dim oPorts As Ports = Nothing
-        Dim miNumAInPorts As Integer = devApplication.Device.HWPorts.Count
+        Dim oPorts As Ports.Ports = Nothing
+        Dim miNumAInPorts As Integer = CType(devApplication.Device, Device).HWPorts.Count
         If Not objs Is Nothing Then
             For Each oAppObj In objs
                 If TypeOf oAppObj Is HWObject Or TypeOf oAppObj Is XTXPObject Then
@@ -590,7 +590,7 @@ Public MustInherit Class DeviceApplicationBuilder
                         ' are left unchanged.
                         Dim oPortFromDev As SWPort = devApplication.Ports.Exist(oPort.NumChannel, oPort.Direction, oPort.Type)
                         If oPortFromDev Is Nothing Then
-                            If oPort.Type = ePortType.Analog AndAlso oPort.Direction = eDirection.In Then
+                            If oPort.Type = JALBERIO.Common.Devices.eChannelType.Analog AndAlso oPort.Direction = eDirection.In Then
                                 ' Analog inputs whose signal type has FwID 0 are not added.
                                 If Not oPort.SignalType.FwID = 0 Then devApplication.Ports.Add(oPort)
                             Else

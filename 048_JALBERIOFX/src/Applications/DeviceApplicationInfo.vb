@@ -68,7 +68,7 @@ Public Class DeviceApplicationInfo
             End Get
         End Property
 
-        Public Function CompareTo(ByVal obj As Object) As Integer
+        Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
             ' An argument that is not an IObjectInstance throws an InvalidCastException.
             Dim oApp As IObjectInstance = CType(obj, IObjectInstance)
             Return Me.SwId.CompareTo(oApp.SwId)
@@ -131,7 +131,7 @@ Public Class DeviceApplicationInfo
                     oHwObj = CType(oAppObj, HWObject)
                     ' One hardware object can cover several channels, and each is checked
                     ' separately.
-                    For Each miCh In oHwObj.NumChannel
+                    For Each miCh In oHwObj.ChannelNumbers
                         ' The key is the signal value and the channel, so signal 1 on channel 3
                         ' gives "1_3". Direction is not part of the key, so the first object to
                         ' use a key decides whether it counts as input or output, and later ones

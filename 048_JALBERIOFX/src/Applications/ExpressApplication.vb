@@ -69,7 +69,7 @@ Namespace JALBERIO.FX.Applications
         ''' base collection unchanged. Each base entry is cast to DeviceApplication, so any other
         ''' type throws InvalidCastException.
         ''' </summary>
-        Public ReadOnly Property DeviceApplications() As List(Of JALBERIO.Common.Application.IDeviceApplication)
+        Public ReadOnly Property DeviceApplications() As List(Of JALBERIO.Common.Application.IDeviceApplication) Implements IExpressApplication.DeviceApplications
             Get
                 If _DevAppList Is Nothing Then
                     _DevAppList = New List(Of JALBERIO.Common.Application.IDeviceApplication)

@@ -122,9 +122,9 @@ Namespace JALBERIO.FX.Applications
                         sCategory = _parseKey(key, OBJS_INPS_OUTS_POSITION, PROFILE_KEY_DELIMITER)
                         Select Case sCategory
                             Case OBJS_INP_KEY
-                                Return oAppObject.Inputs.ItemByKey(key)
+                                Return CType(oAppObject.Inputs, Inputs).ItemByKey(key)
                             Case OBJS_OUT_KEY
-                                Return oAppObject.Outputs.ItemByKey(key)
+                                Return CType(oAppObject.Outputs, Outputs).ItemByKey(key)
                         End Select
                     End If
             End Select

@@ -27,7 +27,7 @@ Namespace JALBERIO.FX.Applications
             End If
             Return objs
         End Function
-        Protected Overrides Sub InnerBuildConnections(ByVal devProfile As Profile, ByVal objs As AppObjects, ByVal el As System.Xml.XmlElement)
+        Protected Overrides Sub InnerBuildConnections(ByVal devProfile As DeviceProfile, ByVal objs As AppObjects, ByVal el As System.Xml.XmlElement)
             Dim oConnMgr As New ConnectionManager(moTypeBuilder)
             ' The profile must be a DeviceProfile, or the cast throws.
             oConnMgr.Build(DirectCast(devProfile, DeviceProfile), objs, el)

@@ -22,9 +22,9 @@ Namespace JALBERIO.FX.Applications
         ''' <summary>
         ''' Any other object type yields an empty Ports collection.
         ''' </summary>
-        Public Function Build(ByVal oAppObj As AppObject, ByVal hwCount As Integer) As Ports ' hwCount = Maximum number of Hardware AIs/DIs/AOs/DOs per device
+        Public Function Build(ByVal oAppObj As AppObject, ByVal hwCount As Integer) As Ports.Ports ' hwCount = Maximum number of Hardware AIs/DIs/AOs/DOs per device
 
-            Dim oPorts As New Ports
+            Dim oPorts As New Ports.Ports
             Dim oPort As SWPort
             Dim oHwObject As HWObject
             Dim oXT_XPObject As XTXPObject
@@ -45,7 +45,8 @@ Namespace JALBERIO.FX.Applications
 
             If TypeOf oAppObj Is HWObject Then
                 oHwObject = DirectCast(oAppObj, HWObject)
-                signTypeType = oHwObject.SupportedSignal
+                ' The hardware object gives its signal as a channel type.
+                signTypeType = If(oHwObject.SupportedSignal = JALBERIO.Common.Devices.eChannelType.AnalogType, ePortType.AnalogPort, ePortType.DigitalPort)
                 direction = oHwObject.Direction
                 If signTypeType = ePortType.AnalogPort Then ' Only for Analog Input
                     SignTypeFromInputCombo = pGetSignalType(oHwObject)
@@ -272,7 +273,7 @@ Namespace JALBERIO.FX.Applications
 
         Private Function pChannels(ByVal hwObject As HWObject) As Short()
 
-            Return hwObject.NumChannel
+            Return hwObject.ChannelNumbers
 
         End Function
 

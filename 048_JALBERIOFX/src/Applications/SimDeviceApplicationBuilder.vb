@@ -45,7 +45,7 @@ Namespace JALBERIO.FX.Applications
             Return Nothing
         End Function
 
-        Protected Overrides Sub InnerBuildConnections(ByVal devProfile As Profiles.Profile, ByVal objs As AppObjects, ByVal el As XmlElement)
+        Protected Overrides Sub InnerBuildConnections(ByVal devProfile As Profiles.DeviceProfile, ByVal objs As AppObjects, ByVal el As XmlElement)
             Dim oConnBuilder As New ConnectionManager(moTypeBuilder)
 
             ' devProfile must really be a DeviceProfile, or the cast throws InvalidCastException.

@@ -3,7 +3,6 @@ using System;
 using JALBERIO.Common.Drawing;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Objects;
-using JALBERIO.Common.Systems;
 using JALBERIO.Common.Types;
 using JALBERIO.Utilities.Drawing;
 
@@ -14,7 +13,7 @@ namespace JALBERIO.FX.Common
     /// shared with its nested fields.
     /// </summary>
     [Serializable]
-    public abstract class BaseItem : StructItem, IConnectionItem, IApplicationItem, IStructFieldItem
+    public abstract class BaseItem : StructItem, IConnectionItem, IApplicationItem, IStructFieldItem, ICanvasElement
     {
         private string m_UserName;
         private bool m_IsFieldItem;
@@ -90,6 +89,20 @@ namespace JALBERIO.FX.Common
                 }
             }
             return oResult;
+        }
+        /// <summary>
+        /// Gives each field the key baseKey + "." + its name, and so on down its own fields.
+        /// </summary>
+        protected void ptSetInnerKeys(string baseKey, IFieldItems fields)
+        {
+            foreach (IStructFieldItem field in fields)
+            {
+                field.Key = baseKey + "." + field.Name;
+                if (field.Fields != null)
+                {
+                    ptSetInnerKeys(field.Key, field.Fields);
+                }
+            }
         }
         /// <summary>
         /// Walks the field tree depth first, so every nested field ends up with the same export

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Text;
 using JALBERIO.Common.Application;
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Interfaces.Resources;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Network.N2;
@@ -135,7 +134,7 @@ namespace JALBERIO.FX.Common
         /// channel 4 stored with 2 instances plus an incoming 1 gives 3. The stored entry is
         /// replaced rather than changed, because IChannelInfo exposes no setter.
         /// </summary>
-        private void pUpdateUsedChannels(Dictionary<int, IChannelInfo> oDictToUpdate, IReadOnlyList<IChannelInfo> oChannelInfoList)
+        private void pUpdateUsedChannels(Dictionary<int, IChannelInfo> oDictToUpdate, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannelInfo> oChannelInfoList)
         {
             int key;
             int newNumValue;
@@ -163,7 +162,7 @@ namespace JALBERIO.FX.Common
         /// setup enum value. Entries from different objects with the same setup add up, e.g. 1 + 1
         /// gives one entry with a count of 2.
         /// </summary>
-        private void pUpdateChannelSetups(Dictionary<int, IHwObjectSetupInfo> oDictToUpdate, IReadOnlyList<IHwObjectSetupInfo> oHwObjectSetupInfoList)
+        private void pUpdateChannelSetups(Dictionary<int, IHwObjectSetupInfo> oDictToUpdate, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IHwObjectSetupInfo> oHwObjectSetupInfoList)
         {
             int key;
             int newNumValue;
@@ -190,7 +189,7 @@ namespace JALBERIO.FX.Common
         /// entry. On a merge the Name and SwId of the incoming item replace the stored ones, and
         /// the counts add.
         /// </summary>
-        private void pUpdateAppObjectInfoDictionary(IReadOnlyList<IAppObjectInfo> oAppObjectInfoList)
+        private void pUpdateAppObjectInfoDictionary(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IAppObjectInfo> oAppObjectInfoList)
         {
             string key;
             int newNumValue;
@@ -299,7 +298,7 @@ namespace JALBERIO.FX.Common
         /// Each call wraps the current dictionary values in a new list. The order follows the
         /// dictionary and is not sorted.
         /// </summary>
-        public IReadOnlyList<IAppObjectInfo> DistinctObjects
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IAppObjectInfo> DistinctObjects
         {
             get { return new ReadOnlyList<IAppObjectInfo>(m_oDictAppObjectInfos.Values); }
         }
@@ -314,33 +313,33 @@ namespace JALBERIO.FX.Common
             get { return m_nNumRoomSensors; }
         }
 
-        public IReadOnlyList<IHwObjectSetupInfo> AIChannelSetup
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IHwObjectSetupInfo> AIChannelSetup
         {
             get { return new ReadOnlyList<IHwObjectSetupInfo>(m_oDictAIChannelSetups.Values); }
         }
 
-        public IReadOnlyList<IHwObjectSetupInfo> AOChannelSetup
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IHwObjectSetupInfo> AOChannelSetup
         {
             get { return new ReadOnlyList<IHwObjectSetupInfo>(m_oDictAOChannelSetups.Values); }
         }
 
 
-        public IReadOnlyList<IChannelInfo> UsedAIChannels
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannelInfo> UsedAIChannels
         {
             get { return new ReadOnlyList<IChannelInfo>(m_oDictUsedAIChannels.Values); }
         }
 
-        public IReadOnlyList<IChannelInfo> UsedAOChannels
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannelInfo> UsedAOChannels
         {
             get { return new ReadOnlyList<IChannelInfo>(m_oDictUsedAOChannels.Values); }
         }
 
-        public IReadOnlyList<IChannelInfo> UsedDIChannels
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannelInfo> UsedDIChannels
         {
             get { return new ReadOnlyList<IChannelInfo>(m_oDictUsedDIChannels.Values); }
         }
 
-        public IReadOnlyList<IChannelInfo> UsedDOChannels
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannelInfo> UsedDOChannels
         {
             get { return new ReadOnlyList<IChannelInfo>(m_oDictUsedDOChannels.Values); }
         }

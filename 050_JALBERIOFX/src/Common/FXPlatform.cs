@@ -68,7 +68,7 @@ namespace JALBERIO.FX.Common
         /// Rescans the disk and recreates templates on every read; cache the result if read
         /// repeatedly.
         /// </summary>
-        public IReadOnlyList<IDeviceTemplate> SupportedFXDeviceTemplates
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IDeviceTemplate> SupportedFXDeviceTemplates
         {
             get
             {
@@ -77,7 +77,7 @@ namespace JALBERIO.FX.Common
             }
         }
 
-        public IReadOnlyList<IIOMModel> SupportedIOM
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IIOMModel> SupportedIOM
         {
             get
             {
@@ -91,7 +91,7 @@ namespace JALBERIO.FX.Common
         /// <summary>
         /// Also rescans on each read, producing one device per template and firmware version.
         /// </summary>
-        public IReadOnlyList<IDevice> SupportedFXDevices
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IDevice> SupportedFXDevices
         {
             get
             {

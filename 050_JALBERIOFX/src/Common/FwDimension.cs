@@ -2,7 +2,6 @@ using System;
 using System.Runtime;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Objects;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.Utilities;
 
 namespace JALBERIO.FX.Common

@@ -2,7 +2,6 @@ using System;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Devices;
-using JALBERIO.Common.Profiles;
 
 namespace JALBERIO.FX.Compilers.Objetcs
 {

@@ -7,7 +7,7 @@ using JALBERIO.Common;
 using JALBERIO.Common.Utilities;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Objects;
-using JALBERIO.FX.Common.Database.DBTable;
+using ByteArray = JALBERIO.FX.Common.Database.DBTable.ByteArray;
 using JALBERIO.Utilities.Converters;
 
 namespace JALBERIO.FX.Compilers.Objetcs

@@ -2,7 +2,7 @@ using System.Collections.Generic;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Types;
-using JALBERIO.FX.Common.Database.DBTable;
+using ByteArray = JALBERIO.FX.Common.Database.DBTable.ByteArray;
 using JALBERIO.Utilities.Converters;
 
 namespace JALBERIO.FX.Compilers.Objetcs

@@ -1,6 +1,6 @@
 using System;
 using JALBERIO.Common.Objects;
-using JALBERIO.FX.Common.Database.DBTable;
+using ByteArray = JALBERIO.FX.Common.Database.DBTable.ByteArray;
 using JALBERIO.FX.Objects.PLC;
 using JALBERIO.Utilities.Converters;
 using JALBERIO.Common.Items;
@@ -25,7 +25,7 @@ namespace JALBERIO.FX.Compilers.Objetcs
 
         #region Parametri e Variabili Interne
 
-        private Compiler m_PlcCompiler;
+        private JALBERIO.FX.Objects.PLC.Compiler m_PlcCompiler;
 
         #endregion
 
@@ -36,7 +36,7 @@ namespace JALBERIO.FX.Compilers.Objetcs
         /// </summary>
         public PLCObjectCompiler()
         {
-            m_PlcCompiler = new Compiler();
+            m_PlcCompiler = new JALBERIO.FX.Objects.PLC.Compiler();
         }
 
         #endregion

@@ -108,8 +108,8 @@ namespace JALBERIO.FX.Compilers.Translators
             //Compiling Services
             oBACnetCompilingService = new BACnetCompilerService();
             // Every database gets the same single service with these two constant boolean entries.
-            oBACnetCompilingService.Properties.Add(new BACnetCompilerPropConst(0x00, 0x01, "16", eDataType.Bool));
-            oBACnetCompilingService.Properties.Add(new BACnetCompilerPropConst(0x01, 0x01, "0", eDataType.Bool));
+            oBACnetCompilingService.Properties.Add(new BACnetCompilerPropConst(0x00, 0x01, "16", eDataType.UInt8));
+            oBACnetCompilingService.Properties.Add(new BACnetCompilerPropConst(0x01, 0x01, "0", eDataType.UInt8));
             oCompilingInfo.Services.Add(oBACnetCompilingService);
 
             //compilin Objects
@@ -337,19 +337,19 @@ namespace JALBERIO.FX.Compilers.Translators
             switch (valueType)
             {
                 case BACnetTypes.BACNET_BOOL:
-                    oType = eDataType.Bool;
+                    oType = eDataType.UInt8;
                     break;
                 case BACnetTypes.BACNET_ENUM:
-                    oType = eDataType.Enum;
+                    oType = eDataType.UInt8;
                     break;
                 case BACnetTypes.BACNET_INT:
-                    oType = eDataType.Int;
+                    oType = eDataType.UInt16;
                     break;
                 case BACnetTypes.BACNET_FLOAT:
                     oType = eDataType.Float;
                     break;
                 case BACnetTypes.BACNET_UINT:
-                    oType = eDataType.UInt;
+                    oType = eDataType.UInt32;
                     break;
                 case BACnetTypes.BACNET_STRING:
                     oType = eDataType.String;

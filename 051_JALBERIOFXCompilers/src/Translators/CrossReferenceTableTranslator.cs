@@ -43,7 +43,7 @@ namespace JALBERIO.FX.Compilers.Translators
 
         public override DBTable Translate(object source)
         {
-            DBTable table = DatabaseFactory.CreateTable(eDBTable.TABLE_CROSSREFERENCE);
+            DBTable table = (DBTable)DatabaseFactory.CreateTable(eDBTable.TABLE_CROSSREFERENCE);
             IApplication app = source as IApplication;
             Check.Assert(app != null, "Source must be an IApplication");
             Initialize(app);
@@ -61,7 +61,7 @@ namespace JALBERIO.FX.Compilers.Translators
             {
                 // The type is taken from the source side's direction: a connection whose source
                 // item points out is written as Input, any other as Output.
-                row = CreateRow((c.Direction == eDirection.OUT ? eCrossReferenceType.Input : eCrossReferenceType.Output), c);
+                row = CreateRow((c.Direction == eDirection.Out ? eCrossReferenceType.Input : eCrossReferenceType.Output), c);
                 table.AddBytes(index + ": " + c.Name, row);
                 index++;
             }
@@ -153,7 +153,7 @@ namespace JALBERIO.FX.Compilers.Translators
                 // adds secondary rows for extra targets.
                 m_CountConnections++;
 
-                if (iRun.Direction == eDirection.OUT) //source
+                if (iRun.Direction == eDirection.Out) //source
                 {
                     ISource source = iRun as ISource;
                     ITarget firstTarget = null;

@@ -1,7 +1,6 @@
 using JALBERIO.Common.Application;
 using JALBERIO.Common.Application.Compiler;
 using JALBERIO.FX.Common.Database;
-using JALBERIO.FX.Common.Objects;
 using JALBERIO.Common.Items;
 using JALBERIO.Utilities.DesignByContract;
 
@@ -19,7 +18,7 @@ namespace JALBERIO.FX.Compilers.Translators
 
         public override DBTable Translate(object source)
         {
-            DBTable table = DatabaseFactory.CreateTable(eDBTable.TABLE_DEVICEADDR);
+            DBTable table = (DBTable)DatabaseFactory.CreateTable(eDBTable.TABLE_DEVICEADDR);
             IApplication app = source as IApplication;
             Check.Assert(app != null, "Source must be an IApplication");
             int numDevices = app.DeviceApplications.Count;

@@ -1,18 +1,15 @@
 using System;
 using System.Linq;
 
-using JALBERIO.BACnet.Core.Types;
 
 using JALBERIO.Common.Application;
 using JALBERIO.Common.Application.Compiler;
-using JALBERIO.Common.Data;
 using JALBERIO.Common.Events;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Trends;
 using JALBERIO.Common.Types;
 
 using JALBERIO.FX.Common.Database;
-using JALBERIO.FX.Compilers.BACnet.Common.Consts;
 
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities.Converters;
@@ -58,7 +55,7 @@ namespace JALBERIO.FX.Compilers.Translators
 
                 // m_Database must be an FwDistributedDatabase. Otherwise the as cast gives null
                 // and GetArea throws NullReferenceException.
-                DBArea sharedArea = ((FwDatabase)(m_Database as FwDistributedDatabase)).GetArea(eDBArea.SharedArea);
+                DBArea sharedArea = (DBArea)((FwDatabase)(m_Database as FwDistributedDatabase)).GetArea(eDBArea.SharedArea);
                 DBTable oSharedStrings = (DBTable)sharedArea.GetTable(eDBTable.SharedStringsTable);
                 DBStringTable backStrings = (DBStringTable)oSharedStrings;
 

@@ -7,6 +7,7 @@ namespace JALBERIO.FX.Compilers.Translators{
 	using JALBERIO.Common.Network;
     using JALBERIO.Common.Application;
     using JALBERIO.Common.Items;
+    using JALBERIO.Common.Application.Compiler;
 
 	/// <summary>
 	/// This class provides the functionality to compile an <see cref="ILONProfile"/> instance into an array of bytes representing the LON table.

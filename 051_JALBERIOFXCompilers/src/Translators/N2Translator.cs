@@ -2,13 +2,10 @@ using System;
 using System.Collections.Generic;
 using JALBERIO.FX.Common.Database;
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Network.LON.FX1;
 using JALBERIO.Common.Network;
 using JALBERIO.Utilities.Converters;
 using JALBERIO.Common.Application;
-using JALBERIO.Common.Connectivity;
 using JALBERIO.Common.Objects;
-using JALBERIO.Common.Blocks;
 using JALBERIO.FX.Common;
 using JALBERIO.Common.Network.N2;
 using JALBERIO.Common.Devices;
@@ -90,10 +87,10 @@ namespace JALBERIO.FX.Compilers.Translators
                 switch ( m_TableType )
                 {
                     case eDBTable._N2_Table:
-			            tableResult = DatabaseFactory.CreateTable( m_TableType, "000000" );
+			            tableResult = (DBTable)DatabaseFactory.CreateTable( m_TableType, "000000" );
                         break;
                     case eDBTable._N2_Extended_Table:
-                        tableResult = DatabaseFactory.CreateTable( m_TableType, "0000000000000000" );
+                        tableResult = (DBTable)DatabaseFactory.CreateTable( m_TableType, "0000000000000000" );
                         break;
                 }
             }

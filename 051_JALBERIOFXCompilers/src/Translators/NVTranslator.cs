@@ -6,10 +6,8 @@ using JALBERIO.FX.Common.Database;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Macro;
 
-using JALBERIO.Common.Network.LON.FX1;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Application;
-using JALBERIO.Common.Connectivity;
 using System.Collections;
 using JALBERIO.Common.Network;
 using JALBERIO.Utilities.Converters;
@@ -206,12 +204,12 @@ namespace JALBERIO.FX.Compilers.Translators
                     if ( di.Direction == eDirection.Input )
                     {
                         ITarget t = di as ITarget;
-                        net = ( t.ApplicationProfileTerminalItem );
+                        net = ( t.ApplicationProfileTerminalItem as INetworkItem );
                     }
                     else
                     {
                         ISource s = di as ISource;
-                        net = ( s.ApplicationProfileTerminalItem );
+                        net = ( s.ApplicationProfileTerminalItem as INetworkItem );
                     }
                     return net.ExportIndex;
                 }

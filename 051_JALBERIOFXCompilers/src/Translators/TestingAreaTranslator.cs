@@ -7,7 +7,6 @@ using JALBERIO.Common.Macro;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Types;
 using JALBERIO.FX.Common.Database;
-using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities;
 using JALBERIO.Utilities.Converters;
 using JALBERIO.Utilities.DesignByContract;
@@ -15,6 +14,8 @@ using System;
 
 namespace JALBERIO.FX.Compilers.Translators
 {
+    using JALBERIO.Utilities.Collections.Generics; // before System.Collections.Generic.IReadOnlyList
+
     /// <summary>
     /// Builds the testing database area from box flow test objects; Translate returns null when no
     /// object qualifies, so no area is produced at all.
@@ -190,7 +191,7 @@ namespace JALBERIO.FX.Compilers.Translators
                 return false;
 
             // Second criteria: it musn't be an IContainerElement Object.
-            return (oItem.Direction == eDirection.OUT && (oItem.ContainerObject is IContainerElement) == false);
+            return (oItem.Direction == eDirection.Out && (oItem.ContainerObject is IContainerElement) == false);
         }
 
         private eBoxFlowTestMode pGetBoxFlowTestMode(ISource oFlowInputLinkedSource, IReadOnlyList<IAppObject> oBalanceOverrideObjectList)

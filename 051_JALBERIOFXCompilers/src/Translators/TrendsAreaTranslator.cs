@@ -2,11 +2,9 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 
-using CoreTypes=JALBERIO.BACnet.Core.Types;
 
 using JALBERIO.Common.Application;
 using JALBERIO.Common.Application.Compiler;
-using JALBERIO.Common.Data;
 using JALBERIO.Common.Events;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Services;
@@ -15,14 +13,11 @@ using JALBERIO.Common.Types;
 
 using JALBERIO.FX.Common.Database;
 
-using JALBERIO.FX.Compilers.BACnet.Common.Consts;
 
-using JALBERIO.FX.Objects.PLCCompiler;
 
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities.Converters;
 using JALBERIO.Utilities.DesignByContract;
-using JALBERIO.Utilities.MultiLanguage;
 
 namespace JALBERIO.FX.Compilers.Translators
 {
@@ -238,7 +233,7 @@ namespace JALBERIO.FX.Compilers.Translators
 
             UInt16 byte_index = 0x0;
             // SwapBytes reverses BitConverter's byte order, giving the high byte first.
-            oHeaderTable.AddBytes("",Converters.BaseConverter.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(byte_index))));
+            oHeaderTable.AddBytes("",BaseConverter.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(byte_index))));
             oHeaderTable.Add("Number Of Areas",NumberOfAreas);
             oHeaderTable.Add("Unused",(byte)0x0);
         }
@@ -422,7 +417,7 @@ namespace JALBERIO.FX.Compilers.Translators
                     descriptors.Add((Byte)0xff);
 
 				// Convert.ToUInt16 throws OverflowException if the offset goes past 65535.
-				descriptors.AddRange( Converters.BaseConverter.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(startOffset))));
+				descriptors.AddRange( BaseConverter.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(startOffset))));
 				
                 // Each name takes its length plus a terminator, e.g. names "T1" and "Temp"
                 // starting at 8 get offsets 8 and 11.

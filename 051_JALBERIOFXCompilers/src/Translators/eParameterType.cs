@@ -7,7 +7,6 @@ using JALBERIO.Common.Objects;
 using JALBERIO.Common.Application;
 using JALBERIO.Common.Application.Compiler;
 using JALBERIO.Utilities.Collections.Generics;
-using JALBERIO.Utilities.Files;
 using JALBERIO.Utilities;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common;

@@ -63,7 +63,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
                                     if (ledCondMode.BlinkingMode.Id != BlinkingModeEnum.STATIC)
                                     {
                                         retval.Append(info.ToHex(ledCondMode.State.Value, 2));
-                                        retval.Append(info.ToHex(ledCondMode.BlinkingMode.FirmwareCode, 2));
+                                        retval.Append(info.ToHex((ledCondMode.BlinkingMode as IFirmwareItem).FirmwareCode, 2));
                                     }
                                 }
 

@@ -55,7 +55,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
                         string data = "";
                         foreach (IButton b in f.InactiveButtons)
                         {
-                            data += info.ToHex(b.FirmwareCode, 2);
+                            data += info.ToHex((b as IFirmwareItem).FirmwareCode, 2);
                         }
 
                         // The offset returned by FixedTable.Add is stored on the folder so that

@@ -532,14 +532,14 @@ namespace JALBERIO.FX.Devices.Gateway
                             if (oN2Command.IsMasterDeviceClassSupported(oGwAttribute.GwPoint.GwDevice.MasterDeviceClass))
                             {
                                 oN2CommandList.Add(oN2Command.N2Cmd);
-                                if (oN2Command.N2Cmd.ID == eN2ProtocolCommand.None)
+                                if (oN2Command.N2Cmd.ID == (int)eN2ProtocolCommand.None)
                                 {
                                     fAddBinding = true;
                                 }
                                 // OverrideAcknowledge becomes the selected command when it is
                                 // offered. If it is not offered, N2Cmd keeps whatever value the
                                 // binding was constructed with.
-                                if (oN2Command.N2Cmd.ID == eN2ProtocolCommand.OverrideAcknowledge)
+                                if (oN2Command.N2Cmd.ID == (int)eN2ProtocolCommand.OverrideAcknowledge)
                                 {
                                     oGwAttribBinding.N2Cmd = oN2Command.N2Cmd;
                                     fAddBinding = true;

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Xml.XPath;
-using JALBERIO.FX.Devices.CommonHWComponents;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Devices.IOMs;
@@ -70,7 +69,7 @@ namespace JALBERIO.FX.Devices.IOMs
 
         #endregion
 
-        public IReadOnlyList<IIOMModel> SupportedIOMs
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IIOMModel> SupportedIOMs
         {
             // Wraps the current cache values; calling FreeInstance followed by a rebuild replaces
             // what later calls see.
@@ -123,12 +122,12 @@ namespace JALBERIO.FX.Devices.IOMs
 
                     // SupportedSetup and Channels must exist; a missing node yields null and
                     // throws in the next call.
-                    Dictionary<string, IReadOnlyList<IExternalDeviceType>> hashSetups = ParseSetup(oFwNav.SelectSingleNode("SupportedSetup"));
+                    Dictionary<string, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IExternalDeviceType>> hashSetups = ParseSetup(oFwNav.SelectSingleNode("SupportedSetup"));
                     XPathNavigator oChannels = oFwNav.SelectSingleNode("Channels");
                     // PhysicalChannels must be an integer; the parsed value is not passed on to
                     // the model.
                     int physicalChannelNum = int.Parse(oChannels.GetAttribute("PhysicalChannels", ""));
-                    IReadOnlyList<IChannel> channels = ParseChannels(oChannels, hashSetups);
+                    JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> channels = ParseChannels(oChannels, hashSetups);
 
                     XPathNodeIterator oIterObjects = oFwNav.Select("SupportedObjects/Object");
                     List<IIOMObjectTemplate> listObjects = new List<IIOMObjectTemplate>();
@@ -164,9 +163,9 @@ namespace JALBERIO.FX.Devices.IOMs
         /// Keys are Type followed by Direction, e.g. Type "DI" and Direction "In" give "DIIn";
         /// ParseChannels rebuilds the same key.
         /// </summary>
-        private Dictionary<string, IReadOnlyList<IExternalDeviceType>> ParseSetup(XPathNavigator oSetupNav)
+        private Dictionary<string, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IExternalDeviceType>> ParseSetup(XPathNavigator oSetupNav)
         {
-            Dictionary<string/*DO, DI.. etc*/, IReadOnlyList<IExternalDeviceType>> setupDictionary = new Dictionary<string, IReadOnlyList<IExternalDeviceType>>();
+            Dictionary<string/*DO, DI.. etc*/, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IExternalDeviceType>> setupDictionary = new Dictionary<string, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IExternalDeviceType>>();
             List<IChannel> listRet = new List<IChannel>();
 
             XPathNodeIterator oIterSetup = oSetupNav.SelectChildren(XPathNodeType.Element);
@@ -193,7 +192,7 @@ namespace JALBERIO.FX.Devices.IOMs
             return setupDictionary;
         }
 
-        private IReadOnlyList<IChannel> ParseChannels(XPathNavigator oChannelsNav, Dictionary<string/*DO, DI.. etc*/, IReadOnlyList<IExternalDeviceType>> oSetupDictionary)
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> ParseChannels(XPathNavigator oChannelsNav, Dictionary<string/*DO, DI.. etc*/, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IExternalDeviceType>> oSetupDictionary)
         {
             List<IChannel> listRet = new List<IChannel>();
 

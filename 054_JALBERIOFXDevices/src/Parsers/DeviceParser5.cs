@@ -11,7 +11,6 @@ using JALBERIO.Utilities.Xml;
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Devices.ExternalDevices;
 using JALBERIO.FX.Devices.Factories;
-using JALBERIO.FX.Devices.Properties;
 using JALBERIO.FX.Devices.Services;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Events;
@@ -137,7 +136,7 @@ namespace JALBERIO.FX.Devices.Parsers
             // Channels are built from the root before the switch below builds ports from the same
             // channel elements. Both read the same text values, so a malformed value fails in
             // pBuildChannels first.
-            IReadOnlyList<IChannel> oChannels = pBuildChannels(oRootEl);
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oChannels = pBuildChannels(oRootEl);
 
             // Getting HW File information
             foreach (XmlNode oChildNd in oRootEl.ChildNodes)
@@ -188,19 +187,19 @@ namespace JALBERIO.FX.Devices.Parsers
                             break;
                         case XML_ELEM_DEV_AI_CHANNEL:
                             oPortEl = (XmlElement) oChildNd;
-                            pBuildPorts(oHWPorts, oPortEl, eChannelType.ANALOG, eDirection.INPUT);
+                            pBuildPorts(oHWPorts, oPortEl, eChannelType.ANALOG, eDirection.Input);
                             break;
                         case XML_ELEM_DEV_AO_CHANNEL:
                             oPortEl = (XmlElement) oChildNd;
-                            pBuildPorts(oHWPorts, oPortEl, eChannelType.ANALOG, eDirection.OUTPUT);
+                            pBuildPorts(oHWPorts, oPortEl, eChannelType.ANALOG, eDirection.Output);
                             break;
                         case XML_ELEM_DEV_DI_CHANNEL:
                             oPortEl = (XmlElement) oChildNd;
-                            pBuildPorts(oHWPorts, oPortEl, eChannelType.DIGITAL, eDirection.INPUT);
+                            pBuildPorts(oHWPorts, oPortEl, eChannelType.DIGITAL, eDirection.Input);
                             break;
                         case XML_ELEM_DEV_DO_CHANNEL:
                             oPortEl = (XmlElement) oChildNd;
-                            pBuildPorts(oHWPorts, oPortEl, eChannelType.DIGITAL, eDirection.OUTPUT);
+                            pBuildPorts(oHWPorts, oPortEl, eChannelType.DIGITAL, eDirection.Output);
                             break;
                     }
                 }
@@ -441,19 +440,19 @@ namespace JALBERIO.FX.Devices.Parsers
                         // Create Service
                         switch (Converter.GetServiceType(oNd.Name))
                         {
-                            case eServiceType.SMS:
+                            case eServiceType.Sms:
                                 oServiceObj = new SmsService(sName, iDefPriority, hasDestinations, sDefMessage, parameters);
                                 break;
-                            case eServiceType.MAIL:
+                            case eServiceType.Mail:
                                 oServiceObj = new MailService(sName, iDefPriority, hasDestinations, sDefMessage, parameters);
                                 break;
-                            case eServiceType.FAX:
+                            case eServiceType.Fax:
                                 oServiceObj = new FaxService(sName, iDefPriority, hasDestinations, sDefMessage, parameters);
                                 break;
                             case eServiceType.PRINT:
                                 oServiceObj = new PrintService(sName, iDefPriority, hasDestinations, sDefMessage, parameters);
                                 break;
-                            case eServiceType.WEB:
+                            case eServiceType.Web:
                                 oServiceObj = new WebService(sName, iDefPriority, hasDestinations, sDefMessage, parameters);
                                 break;
                         }
@@ -509,7 +508,7 @@ namespace JALBERIO.FX.Devices.Parsers
                         // Create Resource
                         switch (Converter.GetResourceType(oNd.Name))
                         {
-                            case eResourceType.MODEM:
+                            case eResourceType.Modem:
                                 oResourceObj = new ModemResource(sName, parameters);
                                 break;
                             case eResourceType.RS_232:
@@ -526,9 +525,9 @@ namespace JALBERIO.FX.Devices.Parsers
         }
 
         /// <override></override>
-        public override IReadOnlyList<INotificationTag> ParseNotificationTags(String sDeviceName, String sFWVersion, XmlDocument oFwDoc)
+        public override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INotificationTag> ParseNotificationTags(String sDeviceName, String sFWVersion, XmlDocument oFwDoc)
         {
-            IReadOnlyList<INotificationTag> oNotificationTags = null;
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INotificationTag> oNotificationTags = null;
             // This path is rooted at "Device", so the firmware document's root element must be
             // named Device.
             XmlNode oFWNode = oFwDoc.SelectSingleNode(
@@ -742,7 +741,7 @@ namespace JALBERIO.FX.Devices.Parsers
 
         #endregion DisplayParser overrides
         // Channels
-        private IReadOnlyList<IChannel> pBuildChannels(XmlElement oRootEl)
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> pBuildChannels(XmlElement oRootEl)
         {
             var oChannels = new List<IChannel>();
 
@@ -879,7 +878,7 @@ namespace JALBERIO.FX.Devices.Parsers
         }
 
         // Load Tags
-        private List<INotificationTag> pParseEventNotificationTags(XmlElement notificationTags)
+        internal List<INotificationTag> pParseEventNotificationTags(XmlElement notificationTags)
         {
             // Notificator
             XmlNode oNd;

@@ -3,7 +3,6 @@ using System.Xml;
 using System.Collections;
 using System.Collections.Generic;
 using JALBERIO.FX.Devices.Services;
-using JALBERIO.Components;
 using JALBERIO.FX.Devices.Factories;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Types;
@@ -11,11 +10,9 @@ using JALBERIO.Common.Services;
 using JALBERIO.Utilities.Xml;
 using JALBERIO.Common.Resources;
 using JALBERIO.FX.Devices;
-using JALBERIO.FX.Devices.Resources;
 using JALBERIO.FX.Devices.ExternalDevices;
 using JALBERIO.Common.Events;
 using JALBERIO.Common.Trends;
-using JALBERIO.Common.Colorings;
 
 namespace JALBERIO.FX.Devices.Parsers
 {

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using JALBERIO.Components;
 using JALBERIO.Common.Services;
 using JALBERIO.Utilities.Collections.Generics;
 namespace JALBERIO.FX.Devices.Services
@@ -387,6 +386,14 @@ namespace JALBERIO.FX.Devices.Services
         public Services(IEnumerable<IService> list)
             : base(list)
         {
+        }
+
+        /// <summary>
+        /// Appends a service, for the builders that fill the list one service at a time.
+        /// </summary>
+        public void Add(IService service)
+        {
+            m_innerList.Add(service);
         }
 
         #region IServices Members

@@ -122,12 +122,12 @@ public class ObjectFactoryHelper
 
 
   /// <summary>
-  /// Set offset of outputs, grouped by their firmware database type (DI, DO and AI).
+  /// Set offset of outputs, grouped by their firmware database type (DDB, SDB and ADB).
   /// </summary>
   /// <param name="outs"></param>
   public static void SetOffset(IEnumerable<IOutput> outs)
   {
-  // Each firmware type DI, DO and AI is counted and laid out separately, so each type's offsets
+  // Each firmware type DDB, SDB and ADB is counted and laid out separately, so each type's offsets
   // start at 0.
   int cntDI = 0;
   int cntDO = 0;
@@ -141,7 +141,7 @@ public class ObjectFactoryHelper
   {
     foreach (Output objItem in outs)
     {
-    if (objItem.FWInfo.Type == eFwDBType.DI)
+    if (objItem.FWInfo.Type == eFwDBType.e_VDB_FIELD)
     {
       cntDI++;
       // This records min(position, 1) of the last item seen of that type, so it is 1 for any
@@ -149,21 +149,21 @@ public class ObjectFactoryHelper
       // and 0-based indexing.
       startDI = Math.Min(objItem.FWInfo.Position, (short)1);
     }
-    else if (objItem.FWInfo.Type == eFwDBType.DO)
+    else if (objItem.FWInfo.Type == eFwDBType.e_SDB_FIELD)
     {
       cntDO++;
       startDO = Math.Min(objItem.FWInfo.Position, (short)1);
     }
-    else if (objItem.FWInfo.Type == eFwDBType.AI)
+    else if (objItem.FWInfo.Type == eFwDBType.e_ADB_FIELD)
     {
       cntAI++;
       startAI = Math.Min(objItem.FWInfo.Position, (short)1);
     }
     }
    
-    SetOffsetOuts(outs, eFwDBType.DI, cntDI, startDI);
-    SetOffsetOuts(outs, eFwDBType.DO, cntDO, startDO);
-    SetOffsetOuts(outs, eFwDBType.AI, cntAI, startAI);
+    SetOffsetOuts(outs, eFwDBType.e_VDB_FIELD, cntDI, startDI);
+    SetOffsetOuts(outs, eFwDBType.e_SDB_FIELD, cntDO, startDO);
+    SetOffsetOuts(outs, eFwDBType.e_ADB_FIELD, cntAI, startAI);
   }
   }
 

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.IO;
 using System.Xml.XPath;
 using JALBERIO.Common;
-using JALBERIO.Utilities.IO;
 using JALBERIO.Utilities.Cloning;
 using JALBERIO.Common.Objects;
 using JALBERIO.FX.Common;

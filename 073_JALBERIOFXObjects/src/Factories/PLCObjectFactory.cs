@@ -2,9 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Xml;
 using JALBERIO.Common.Objects;
-using JALBERIO.Common.Objects.FSMElements;
 using JALBERIO.FX.Objects.Items;
-using Common = JALBERIO.FX.Common.Items;
 using JALBERIO.FX.Objects.PLC.FSM;
 using JALBERIO.FX.Common.Drawing;
 using JALBERIO.Common.Drawing;
@@ -919,7 +917,7 @@ namespace JALBERIO.FX.Objects.Factories
                     pBuildFSMStructure((PLC_FSM)localPlcObject, oPlcExtNode);
                     break;
 
-                case ePLCType.PLC_LADDER:
+                case ePLCType.PLC_Ladder:
                     // A ladder object fails only after the profile and default values have already
                     // been applied to it.
                     throw new NotImplementedException("ObjectBuilder, PLCObjectFactory_Update: Type Ladder not managed!");

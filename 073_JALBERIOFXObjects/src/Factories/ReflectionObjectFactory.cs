@@ -19,7 +19,6 @@ using JALBERIO.Common.Devices.IOMs;
 using JALBERIO.Common.Signals;
 using JALBERIO.Common.Application.Compiler;
 using JALBERIO.Utilities.Cloning;
-using JALBERIO.Common.Expressions;
 using JALBERIO.Utilities.DesignByContract;
 using JALBERIO.FX.Common;
 #endregion
@@ -98,10 +97,10 @@ namespace JALBERIO.FX.Objects.Factories
         {
             IAppObject oAppObject = pCreateObject(strSwID, oDevice.IsIOMDevice);
 
-            AppObjectType oAppObjectType = oAppObject.AppObjectType;
+            eAppObjectType oAppObjectType = oAppObject.AppObjectType;
             // DeviceDependent is a flag bit inside AppObjectType, so it is tested with a mask
             // rather than with equality.
-            bool bIsDeviceDependent = (((int)oAppObjectType & (int)AppObjectType.DeviceDependent) == (int)AppObjectType.DeviceDependent);
+            bool bIsDeviceDependent = (((int)oAppObjectType & (int)eAppObjectType.DeviceDependent) == (int)eAppObjectType.DeviceDependent);
             if (bIsDeviceDependent)
             {
                 // The device is already dereferenced above when IsIOMDevice is read, so a null

@@ -1,6 +1,5 @@
 namespace JALBERIO.FX.Objects.Factories
 {
-	using JALBERIO.Common.Keys;
 	using JALBERIO.Common.Objects;
 	using JALBERIO.Common.Utilities;
 	using JALBERIO.FX.Common;

@@ -6,7 +6,6 @@ namespace JALBERIO.FX.Objects.Factories
 	using System.Xml;
 	using JALBERIO.Common.Objects;
 	using JALBERIO.Common.Items;
-	using JALBERIO.Common.Keys;
 	using JALBERIO.Common.Utilities;
 	using JALBERIO.Common.Types;
 	using JALBERIO.FX.Common;

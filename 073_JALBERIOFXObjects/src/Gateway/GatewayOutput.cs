@@ -3,7 +3,6 @@ using JALBERIO.Common.Devices.Gateway;
 using JALBERIO.FX.Objects.Items;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
-using JALBERIO.Common.Compiler;
 using JALBERIO.FX.Common;
 using JALBERIO.Utilities.DesignByContract;
 

@@ -1,7 +1,6 @@
 using System;
 
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Namings;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Objects;
 

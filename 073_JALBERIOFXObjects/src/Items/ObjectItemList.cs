@@ -45,11 +45,10 @@ namespace JALBERIO.FX.Objects.Items
         {
             if (item is IObjectItem)
             {
-                // Cast to the concrete ObjectItem, so each list element must also be an ObjectItem
-                // or the loop throws.
+                // Cast to the concrete ObjectItem, so the given item must be an ObjectItem.
                 ObjectItem objectItem = (ObjectItem)(object)item;
 
-                foreach (ObjectItem x in this)
+                foreach (T x in this)
                 {
                     if (x.FWInfo.Position == objectItem.FWInfo.Position - 1)
                     {

@@ -1,7 +1,6 @@
 using System;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Compiler;
 using JALBERIO.Common.Objects;
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Common.Simulator;

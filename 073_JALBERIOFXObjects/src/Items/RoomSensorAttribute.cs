@@ -3,9 +3,7 @@ using JALBERIO.Common.Items;
 using JALBERIO.Common.Resources;
 using JALBERIO.Common.Types;
 using JALBERIO.Utilities.Generics;
-using JALBERIO.Common.Namings;
 using JALBERIO.Common.Objects;
-using JALBERIO.Common.N2;
 
 namespace JALBERIO.FX.Objects.Items
 {

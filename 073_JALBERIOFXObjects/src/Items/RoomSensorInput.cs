@@ -1,9 +1,7 @@
 using System;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Resources;
-using JALBERIO.Common.Namings;
 using JALBERIO.Common.Objects;
-using JALBERIO.Common.N2;
 
 
 namespace JALBERIO.FX.Objects.Items

@@ -1,8 +1,6 @@
 using System;
 
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Namings;
-using JALBERIO.Common.N2;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Resources;
 using JALBERIO.Common.Types;

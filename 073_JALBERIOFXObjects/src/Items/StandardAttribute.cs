@@ -1,13 +1,11 @@
 using System;
 using System.Xml;
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Namings;
 using JALBERIO.Common.Resources;
 using JALBERIO.Common.Types;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Objects.Items;
 using JALBERIO.Common.Objects;
-using JALBERIO.Common.Visitors;
 namespace JALBERIO.FX.Objects.Items
 {
     /// <summary>

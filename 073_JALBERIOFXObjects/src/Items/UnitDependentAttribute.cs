@@ -8,7 +8,6 @@ using JALBERIO.Common.Drawing;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities.Generics;
 using JALBERIO.Utilities.Cloning;
-using JALBERIO.FX.Objects.Types;
 
 namespace JALBERIO.FX.Objects.Items
 {
@@ -66,7 +65,7 @@ namespace JALBERIO.FX.Objects.Items
         private Dictionary<int, IUnitDependentValues> m_oDictUnitDependentValues = new Dictionary<int, IUnitDependentValues> ();
 
         public UnitDependentAttribute(string strName, IType oType, IType oOriginalType, bool bVisible, FWInfo oFwInfo, 
-            IReadOnlyList<INameValueCouple<int, string>> oUnitIDList, Dictionary<string, float> oDictDefaultValues, Dictionary<string, float> oDictMinValues, Dictionary<string, float> oDictMaxValues,
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INameValueCouple<int, string>> oUnitIDList, Dictionary<string, float> oDictDefaultValues, Dictionary<string, float> oDictMinValues, Dictionary<string, float> oDictMaxValues,
             bool bKeepFloat, bool bIsDifferential) : base (strName, bVisible, eAttributeType.Advanced, oType, oFwInfo)
         {
             // Per-unit values are filled only when all three dictionaries are given; if any is

@@ -1,5 +1,4 @@
 using System;
-using JALBERIO.Common.Core;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Objects.Items;
@@ -119,7 +118,7 @@ namespace JALBERIO.FX.Objects.PLC
 	{
 		#region contructors
 
-		public PLCIntBitfieldVar(String Name, PLCBit[] aBits) : base(Name, eIntVarType.BITFIELD, aBits) 
+		public PLCIntBitfieldVar(String Name, PLCBit[] aBits) : base(Name, eIntVarType.Bitfield, aBits) 
 		{
 		}
 		#endregion
@@ -132,7 +131,7 @@ namespace JALBERIO.FX.Objects.PLC
 	{
 		#region contructors
 
-		public PLCIntBitVar(String Name) : base(Name, eIntVarType.BIT) 
+		public PLCIntBitVar(String Name) : base(Name, eIntVarType.BitVar) 
 		{
 		}
 		#endregion
@@ -145,7 +144,7 @@ namespace JALBERIO.FX.Objects.PLC
 	{
 		#region contructors
 
-		public PLCIntByteVar(String Name) : base(Name, eIntVarType.BYTE) 
+		public PLCIntByteVar(String Name) : base(Name, eIntVarType.ByteVar) 
 		{
 		}
 		#endregion
@@ -161,7 +160,7 @@ namespace JALBERIO.FX.Objects.PLC
 	{
 		#region contructors
 
-		public PLCIntConstVar(String Name, Int32 Value) : base(Name, eIntVarType.CONST, Value) 
+		public PLCIntConstVar(String Name, Int32 Value) : base(Name, eIntVarType.Const, Value) 
 		{
 		}
 		#endregion

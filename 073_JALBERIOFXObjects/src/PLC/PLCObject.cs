@@ -3,13 +3,11 @@ using System.Collections.Generic;
 using System.IO;
 using System.Drawing;
 
-using JALBERIO.Common.Actions;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Objects.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Application.ConfiguarableMethod;
-using JALBERIO.FX.Objects.Types;
 using System.Reflection;
 using JALBERIO.FX.Common;
 using JALBERIO.Common.Resources;
@@ -416,7 +414,7 @@ namespace JALBERIO.FX.Objects.PLC
         {
             ICompilerFactory factory = FactoryRepository.GetFactory<ICompilerFactory>();
             IAppObjectCompiler compiler = factory.CreateAppObjectCompiler(this);
-            byte[] test = compiler.GetHexStream(this);
+            string test = compiler.GetHexStream(this);
         }
     }
 }

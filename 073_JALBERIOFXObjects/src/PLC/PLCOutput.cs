@@ -1,7 +1,6 @@
 using System;
 using JALBERIO.Common;
 using JALBERIO.Common.Types;
-using JALBERIO.FX.Objects.Types;
 using JALBERIO.Common.Items;
 using JALBERIO.FX.Objects.Items;
 using JALBERIO.Common.Objects.Items;

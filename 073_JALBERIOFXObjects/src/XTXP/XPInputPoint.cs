@@ -68,9 +68,9 @@ namespace JALBERIO.FX.Objects.XTXP
             this.m_Output = new Output(
                 aliasName,
                 m_VarType,
-                isWritable: true,
-                oFwInfo: m_FWInfo,
-				isUserDefined:false, bIsObjectDependent: true);
+                true,
+                m_FWInfo,
+				false, false, true);
         }
         #endregion
 

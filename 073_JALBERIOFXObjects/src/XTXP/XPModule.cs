@@ -6,21 +6,15 @@ using System.Xml.XPath;
 using JALBERIO.Common.Devices;   //eUnitType
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
-using JALBERIO.Common.Expressions;
 using JALBERIO.Common.Resources;
 using JALBERIO.FX.Objects.Items;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Objects.Items;
-using JALBERIO.Common.Attributes;
-using JALBERIO.Common.Settings;
 using JALBERIO.Common.Application.Compiler;
 
-using JALBERIO.Utilities.XPath;
 using JALBERIO.Utilities.Cloning;
 using JALBERIO.Utilities.Collections.Generics;
-using JALBERIO.Common.Expressions.Builders;
 using JALBERIO.Common.Signals;
-using JALBERIO.FX.Signals.Types;
 
 namespace JALBERIO.FX.Objects.XTXP
 {
@@ -222,7 +216,7 @@ namespace JALBERIO.FX.Objects.XTXP
         /// <summary>
         /// Returns the collection of Input points for this instance of the module
         /// </summary>
-        public IReadOnlyList<IXPPoint> XPInputPoints
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IXPPoint> XPInputPoints
         {
             get
             {
@@ -233,7 +227,7 @@ namespace JALBERIO.FX.Objects.XTXP
         /// <summary>
         /// Returns the collection of XPOutputPoints for this module instance
         /// </summary>
-        public IReadOnlyList<IXPPoint> XPOutputPoints
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IXPPoint> XPOutputPoints
         {
             get
             {
@@ -249,7 +243,7 @@ namespace JALBERIO.FX.Objects.XTXP
             get { return moSignalTypes; }
         }
 
-        public IReadOnlyList<IXPPoint> XPPoints
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IXPPoint> XPPoints
         {
             get
             {

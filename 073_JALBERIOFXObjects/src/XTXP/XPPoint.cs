@@ -8,7 +8,6 @@ using JALBERIO.Common;
 using JALBERIO.Common.Resources;
 using JALBERIO.Common.Application.Compiler;
 using JALBERIO.FX.Common;
-using JALBERIO.Common.Values;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Objects.Items;
 using JALBERIO.Utilities.Collections.Generics;
@@ -97,7 +96,7 @@ namespace JALBERIO.FX.Objects.XTXP
             get { return mePointType; }
         }
 
-        public IReadOnlyList<IStandardAttribute> PointAttributes
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IStandardAttribute> PointAttributes
         {
             get { return moAttributes; }
         }

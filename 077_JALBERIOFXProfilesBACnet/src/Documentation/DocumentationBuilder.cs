@@ -1,6 +1,4 @@
 using FXIf = JALBERIO.FX.Profiles.BACnet.Interfaces;
-using BACApp = JALBERIO.BACnet.Application;
-using JALBERIO.Common.DB;
 using BACCore = JALBERIO.BACnet.Core;
 
 namespace JALBERIO.FX.Profiles.BACnet.Documentation

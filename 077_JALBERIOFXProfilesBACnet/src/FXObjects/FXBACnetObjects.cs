@@ -7,7 +7,6 @@ using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Types;
 using System.Diagnostics;
-using JALBERIO.Common.Interfaces;
 
 namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 {
@@ -48,27 +47,27 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 							switch (p.BACnetPropertyIdentifier)
 							{
 
-								case eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
+								case (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
 									_presentValue = new PresentValue(p);
 									tmp = base.GetType().GetProperty("PresentValue", typeof(FXBACnetProperty));
 									break;
 
-								case eBACnetPropertyIdentifier.PROP_RELIABILITY:
+								case (int)eBACnetPropertyIdentifier.PROP_RELIABILITY:
 									_reliability = new Reliability(p);
 									tmp = base.GetType().GetProperty("Reliability", typeof(FXBACnetProperty));
 									break;
 
-								case eBACnetPropertyIdentifier.PROP_OUT_OF_SERVICE:
+								case (int)eBACnetPropertyIdentifier.PROP_OUT_OF_SERVICE:
 									_outOfService = new OutOfService(p);
 									tmp = base.GetType().GetProperty("OutOfService", typeof(FXBACnetProperty));
 									break;
 
-								case eBACnetPropertyIdentifier.PROP_UNITS:
+								case (int)eBACnetPropertyIdentifier.PROP_UNITS:
 									_units = new Units(p);
 									tmp = base.GetType().GetProperty("Units", typeof(FXBACnetProperty));
 									break;
 
-								case eBACnetPropertyIdentifier.PROP_COV_INCREMENT:
+								case (int)eBACnetPropertyIdentifier.PROP_COV_INCREMENT:
 									_covIncrement = new COVIncrement(p);
 									tmp = base.GetType().GetProperty("COVIncrement", typeof(FXBACnetProperty));
 									break;
@@ -339,22 +338,22 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 						switch (p.BACnetPropertyIdentifier)
 						{
 
-							case eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
+							case (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
 								_presentValue = new PresentValue(p);
 								tmp = base.GetType().GetProperty("PresentValue", typeof(FXBACnetProperty));
 								break;
 
-							case eBACnetPropertyIdentifier.PROP_OUT_OF_SERVICE:
+							case (int)eBACnetPropertyIdentifier.PROP_OUT_OF_SERVICE:
 								_outOfService = new OutOfService(p);
 								tmp = base.GetType().GetProperty("OutOfService", typeof(FXBACnetProperty));
 								break;
 
-							case eBACnetPropertyIdentifier.PROP_UNITS:
+							case (int)eBACnetPropertyIdentifier.PROP_UNITS:
 								_units = new Units(p);
 								tmp = base.GetType().GetProperty("Units", typeof(FXBACnetProperty));
 								break;
 
-							case eBACnetPropertyIdentifier.PROP_COV_INCREMENT:
+							case (int)eBACnetPropertyIdentifier.PROP_COV_INCREMENT:
 								_covIncrement = new COVIncrement(p);
 								tmp = base.GetType().GetProperty("COVIncrement", typeof(FXBACnetProperty));
 								break;
@@ -584,17 +583,17 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 						PropertyInfo tmp = null;
 						switch (p.BACnetPropertyIdentifier)
 						{
-							case eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
+							case (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
 								_presentValue = new SwPresentValue(p);
 								tmp = base.GetType().GetProperty("PresentValue", typeof(FXBACnetProperty));
 								break;
 
-							case eBACnetPropertyIdentifier.PROP_UNITS:
+							case (int)eBACnetPropertyIdentifier.PROP_UNITS:
 								_units = new Units(p);
 								tmp = base.GetType().GetProperty("Units", typeof(FXBACnetProperty));
 								break;
 
-							case eBACnetPropertyIdentifier.PROP_COV_INCREMENT:
+							case (int)eBACnetPropertyIdentifier.PROP_COV_INCREMENT:
 								_covIncrement = new COVIncrement(p);
 								tmp = base.GetType().GetProperty("COVIncrement", typeof(FXBACnetProperty));
 								break;

@@ -79,16 +79,16 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                         // read back immediately.
                         switch (bacProp.BACnetPropertyIdentifier)
                         {
-                            case eBACnetPropertyIdentifier.OBJECT_PROPERTY_REFERENCE:
+                            case (int)eBACnetPropertyIdentifier.OBJECT_PROPERTY_REFERENCE:
                                 _objectPropertyReference = new ObjectPropertyReference(bacProp);
                                 fxBacProp = this.GetType().GetProperty("ObjectPropertyReference", typeof(FXBACnetProperty));
                                 break;
 
-                            case eBACnetPropertyIdentifier.NOTIFICATION_CLASS:
+                            case (int)eBACnetPropertyIdentifier.NOTIFICATION_CLASS:
                                 _notificationClass = new NotificationClassProp(bacProp);
                                 fxBacProp = this.GetType().GetProperty("NotificationClassProperty", typeof(FXBACnetProperty));
                                 break;
-                            case eBACnetPropertyIdentifier.EVENT_PARAMETERS:
+                            case (int)eBACnetPropertyIdentifier.EVENT_PARAMETERS:
                                 _eventParameters = new EventParameters(bacProp);
                                 fxBacProp = this.GetType().GetProperty("EventParameters", typeof(FXBACnetProperty));
                                 break;
@@ -250,11 +250,11 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                 {
                     // The key lookup stays on the referenced present value item; only the target
                     // property changes.
-                    refInstanceProp = ((IFXBACnetObject)this).GetPropertyById((eBACnetPropertyIdentifier)eBACnetFXPropertyIdentifier.EVENT_ID);
+                    refInstanceProp = ((IFXBACnetObject)this).GetPropertyById((eBACnetPropertyIdentifier)Items.eFXBACnetPropertyIdentifier.EVENT_ID);
 
                     if (bacItmSup.FXBACnetEvents.ContainsKey(refedInstanceProp.Item.Key))
                     {
-                        IFXBACnetEvent evt = bacItmSup.FXBACnetEvents[refedInstanceProp.Item.Key];
+                        IFXBACnetEvent evt = (IFXBACnetEvent)bacItmSup.FXBACnetEvents[refedInstanceProp.Item.Key];
                         // Event id is stored as text.
                         refInstanceProp.Value.Value = evt.Id.ToString();
                     }
@@ -265,7 +265,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                     // states stay as they are.
                     if (bacItmSup.FXBACnetEvents.ContainsKey(refedInstanceProp.Item.Key))
                     {
-                        IFXBACnetEvent evt = bacItmSup.FXBACnetEvents[refedInstanceProp.Item.Key];
+                        IFXBACnetEvent evt = (IFXBACnetEvent)bacItmSup.FXBACnetEvents[refedInstanceProp.Item.Key];
                         ((IFXBACnetStatesProperty)refInstanceProp).States.Clear();
 
                         foreach (var state in evt.EventStates)

@@ -184,7 +184,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
         void IFXBACnetObject.UpdateProperties(IBACnetItemsSupplier bacItmSup)
         {
             // File type and object identifier are both derived from the numeric FILE_ID text.
-            FXBACnetProperty curProp = ((IFXBACnetObject)this).GetPropertyById((eBACnetPropertyIdentifier)eBACnetFXPropertyIdentifier.FILE_ID);
+            FXBACnetProperty curProp = ((IFXBACnetObject)this).GetPropertyById((eBACnetPropertyIdentifier)Items.eFXBACnetPropertyIdentifier.FILE_ID);
             string id = curProp.Value.Value;
 
             FXBACnetProperty propFileType = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.FILE_TYPE);

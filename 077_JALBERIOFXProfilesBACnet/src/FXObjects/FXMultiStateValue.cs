@@ -5,7 +5,6 @@ using System.Xml.Serialization;
 
 using JALBERIO.BACnet.Core;
 using BACnetProperty = JALBERIO.BACnet.Core.BACnetProperty;
-using JALBERIO.BACnet.Core.Services;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using System.Reflection;
 using Types = JALBERIO.Common.Types;
@@ -85,13 +84,13 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 
                         switch (bacProp.BACnetPropertyIdentifier)
                         {
-                            case eBACnetPropertyIdentifier.PRESENT_VALUE:
+                            case (int)eBACnetPropertyIdentifier.PRESENT_VALUE:
                                 // Present value and state text get their own wrappers because
                                 // UpdateProperties casts them to the item and states interfaces.
                                 _presentValue = new SwPresentValue(bacProp);
                                 fxBacProp = this.GetType().GetProperty("PresentValue", typeof(FXBACnetProperty));
                                 break;
-                            case eBACnetPropertyIdentifier.STATE_TEXT:
+                            case (int)eBACnetPropertyIdentifier.STATE_TEXT:
                                 _stateText = new StateText(bacProp);
                                 fxBacProp = this.GetType().GetProperty("StateText", typeof(FXBACnetProperty));
                                 break;

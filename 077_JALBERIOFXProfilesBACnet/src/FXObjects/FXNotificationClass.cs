@@ -52,7 +52,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                         System.Reflection.PropertyInfo f = null;
                         switch (p.BACnetPropertyIdentifier)
                         {
-                            case (int)eBACnetPropertyIdentifier.PRIORITY:
+                            case (int)eBACnetPropertyIdentifier.Priority:
                                 _priority = new Priority(p);
                                 f = this.GetType().GetProperty("Priority", typeof(FXBACnetProperty));
                                 break;

@@ -6,7 +6,6 @@ using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Types;
 using JALBERIO.FX.Profiles.BACnet.Items;
-using JALBERIO.BACnet.Core.Types;
 using JALBERIO.FX.Profiles.BACnet.Utility;
 using System.Xml.Serialization;
 
@@ -37,9 +36,8 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
         private IBACnetUnit _retriveBACnetUnit(string id, INumericType type)
         {
             IBACnetUnit tmpBACUnit = null;
-            // Casting the loop index assumes the eMeasureSystem values are 0 to Length-1 with no
-            // gaps.
-            for(int i = 0; i < Enum.GetValues(typeof(eMeasureSystem)).Length; i++)
+            // BACnet units are listed for the SI, US and UK systems.
+            for(int i = (int)eMeasureSystem.SI; i <= (int)eMeasureSystem.UK; i++)
             {
                 tmpBACUnit = _retriveBACnetUnit((eMeasureSystem) i, type);
                 if (id == tmpBACUnit.BACnetId.ToString())
@@ -305,7 +303,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
             string unitQty = string.Empty;
 
             fxItmPrpPresVal = (IFXBACnetItemProperty) _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE);
-            uomProp = (IFXBACnetUoMProperty) _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.UNITS);
+            uomProp = (IFXBACnetUoMProperty) _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.Units);
             // Nothing changes when the present value has no item.
             if (fxItmPrpPresVal.Item != null)
             {

@@ -4,7 +4,7 @@ namespace JALBERIO.FX.Profiles.BACnet.Interfaces
 	/// <summary>
 	/// Property that holds a linked item. It can be replaced through the setter.
 	/// </summary>
-	public interface IFXBACnetItemProperty
+	public interface IFXBACnetItemProperty : IFXBACnetAssociableProperty
   {
     #region Properties
 

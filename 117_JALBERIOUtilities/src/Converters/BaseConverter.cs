@@ -50,6 +50,16 @@ namespace JALBERIO.Utilities.Converters
         }
 
         /// <summary>
+        /// Hex text of a byte sequence.
+        /// </summary>
+        public static string ByteToHex(System.Collections.Generic.IEnumerable<byte> raw)
+        {
+            if (raw == null)
+                return "";
+            return ByteToHex(new System.Collections.Generic.List<byte>(raw).ToArray());
+        }
+
+        /// <summary>
         /// Hex text of the first length bytes.
         /// </summary>
         public static string ByteToHex(byte[] raw, int length)
@@ -127,7 +137,7 @@ namespace JALBERIO.Utilities.Converters
         /// <summary>
         /// Bit 0 is the least significant; only the first 8 bits count.
         /// </summary>
-        public static byte BitsToByte(BitArray bits)
+        public static byte BitsToByte(this BitArray bits)
         {
             byte result = 0;
             for (int i = 0; i < bits.Count && i < 8; i++)

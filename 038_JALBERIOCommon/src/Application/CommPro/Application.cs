@@ -158,6 +158,29 @@ namespace JALBERIO.Common.Application
         DistribNVSupply = 0x0018,
         DistribCPSupply = 0x0019,
         DistribLocalLink = 0x001A,
+
+        // Members the callers use under these names.
+        rtConstSNVT = NVISupply,
+        rtVariable = OutputSupply,
+        rtConstSCPT = CPSupply,
+        rtCallCustomObject = DistribStructSupply,
+        rtStoredReference = DistribArraySupply,
+        rtBitField = DistribNVSupply,
+        rtRelBitField = DistribCPSupply,
+        rtVariantBitField = DistribLocalLink,
+        rtNot_Available = 0x0000,
+        rtPersistantConstSNVT = 0x0004,
+        rtPersistantConstSCPT = 0x0005,
+        DISPLAY_FORMAT = NVISupply,
+        PERMANENT_DISPLAY_FORMAT = CPSupply,
+        APPOBJECT_FORMAT = OutputSupply,
+        Output = OutputSupply,
+        InputDI = NVISupply,
+        InputPI = CPSupply,
+        DISTRIBUTED_FORMAT = DistribNVSupply,
+        PERMANENT_DISTRIBUTED_FORMAT = DistribCPSupply,
+        ARRAY_FORMAT = DistribArraySupply,
+        STRUCT_FORMAT = DistribStructSupply,
     }
 
     public interface IApplicationElementsFactory
@@ -293,7 +316,11 @@ namespace JALBERIO.Common.Application
     public enum eDisplayRefType
     {
         ServiceParameter,
-        TrendParameter
+        TrendParameter,
+
+        // Members the callers use under these names.
+        APPLICATION = ServiceParameter,
+        READONLYTRENDS = TrendParameter,
     }
 
     /// <summary>
@@ -789,11 +816,11 @@ namespace JALBERIO.Common.Application.Compiler
         Common_Configuration_Parameters = 43,
         FlashGlobalArea = 44,
         GlobalVariableEeprom = 45,
-        FlashServicesArea = 46,
-        FlashHwResourcesArea = 47,
-        VariableHwResourcesEeprom = 48,
-        FlashBACnetArea = 49,
-        VariableBACnetEeprom = 50,
+        FlashServicesArea = SmsFixedDataArea,
+        FlashHwResourcesArea = HwResourcesFixed,
+        VariableHwResourcesEeprom = HwResourcesVariable,
+        FlashBACnetArea = BACnetObjects,
+        VariableBACnetEeprom = BACnetSvcList,
         FlashDisplayLocalArea = 51,
         VariableDisplayLocalEeprom = 52,
         FlashDisplayRemoteArea = 53,
@@ -868,6 +895,11 @@ namespace JALBERIO.Common.Application.Compiler
         COMMON_DESCRIPTORS_AREA = 121,
         EXPOSED_DISPLAY_AREA = 122,
         DISPLAY_AREA = 123,
+        FlashTrendsArea = TrendsFixedArea,
+        VariableTrendsEeprom = TrendsVariableArea,
+        VariableServicesEeprom = SmsVariableDataArea,
+        FlashN2ObjectsArea = 124,
+        BarcodeArea = 125,
     }
 
     /// <summary>

@@ -111,5 +111,7 @@ namespace JALBERIO.Common.Displays.Compilers
         USERTEXTS_DBV1 = 95,
         eDBUserTABLE = 96,
         IV = 97,
+        TextLibrary = TextTable,
+        Setup = VariableTablesStream,
     }
 }

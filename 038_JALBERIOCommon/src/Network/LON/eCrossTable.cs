@@ -6,6 +6,10 @@ namespace JALBERIO.Common.Network.LON
     public enum eCrossTable
     {
         Standard,
-        Extended
+        Extended,
+
+        // Members the callers use under these names.
+        CROSS_TABLE_LIMITED = Standard,
+        CROSS_TABLE_EXTENDED = Extended,
     }
 }

@@ -11,6 +11,11 @@ namespace JALBERIO.Common.Network.LON
         FX10,
         FX15_16,
         FXGeneric,
-        NotPresent
+        NotPresent,
+
+        // Members the callers use under these names.
+        INVALID,
+        MDL15 = MasterDisplay,
+        FX_GENERIC = FXGeneric,
     }
 }

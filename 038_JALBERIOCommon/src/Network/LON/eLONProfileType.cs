@@ -18,12 +18,12 @@ namespace JALBERIO.Common.Network.LON
         FIXEDMAP = FixedMap,
         Dynamic = 6,
         Fixed = 7,
-        FixedMaps = 8,
-        BackwardCompatility = 9,
+        FixedMaps = FixedMap,
+        BackwardCompatility = BackwardCompatibility,
         ACTIVE = 10,
         LONMarkDevice = 11,
-        LON = 12,
-        MNL = 13,
-        MNLOnly = 14,
+        LON = FastMap,
+        MNL = FixedMap,
+        MNLOnly = BackwardCompatibility,
     }
 }

@@ -25,6 +25,6 @@ namespace JALBERIO.Common.Network.LON
         CP_SCOP_GENERAL = 19,
         CP_SCOP_INODE = 20,
         Public = 21,
-        Global = 22,
+        Global = Standard,
     }
 }

@@ -9,7 +9,8 @@ namespace JALBERIO.Common.Network.LON
         ProfileDefined = 0x7C,  // |, Used in self documentation of NV/CP for a LON device, to build the name of the item ex: AV-2|DAT|sAV-2/Value|sAV-2/Value
 
         // Members the callers use under these names.
-        Shared = 125,
-        Private = 126,
+        Shared = Manufacturer,
+        Private = ProfileDefined,
+        U7VerticalBar = ProfileDefined,
     }
 }

@@ -18,6 +18,16 @@ namespace JALBERIO.Common.Utilities
                 {
                     return attr.Text;   // On renvoi la valeur de l'attribut "EnumAttribute" si trouvé
                 }
+
+                // An alias shares its value with the member that carries the text.
+                foreach (System.Reflection.FieldInfo alias in t.GetFields(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Static))
+                {
+                    attr = (EnumAttribute)Attribute.GetCustomAttribute(alias, typeof(EnumAttribute));
+                    if (attr != null && alias.GetValue(null).Equals(value))
+                    {
+                        return attr.Text;
+                    }
+                }
             }
 
             // Fields without EnumAttribute fall back to the plain member name.

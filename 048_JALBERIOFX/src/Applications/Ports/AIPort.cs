@@ -3,6 +3,7 @@ using JALBERIO.Common.Items;
 using JALBERIO.Common.Signals;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Devices;
+using JALBERIO.Utilities.Collections.Generics;
 
 namespace JALBERIO.FX.Applications.Ports
 {
@@ -13,8 +14,8 @@ namespace JALBERIO.FX.Applications.Ports
     public class AIPort : AnalogPort, ISimulableInput
     {
         /// <summary>
-        /// Never assigned in this class, so it stays null, HasFixedType returns true and CompList
-        /// returns null.
+        /// Null until Update meets a second, different signal type at this channel; while null,
+        /// HasFixedType returns true and CompList returns null.
         /// </summary>
         ISignalTypes moSignalTypes;
         bool mbIsExternSet;
@@ -93,6 +94,40 @@ namespace JALBERIO.FX.Applications.Ports
             set { mbIsExternSet = value; }
         }
         #endregion
+
+        /// <summary>
+        /// Collects the signal types allowed at this channel from another port built on it. The
+        /// first port with a different FwID starts the list with this port's type and then that
+        /// port's type; after that a type is added only when its FwID and direction are not listed.
+        /// </summary>
+        public void Update(SWPort port)
+        {
+            if (moSignalTypes == null)
+            {
+                if (port.SignalType.FwID == SignalType.FwID) return;
+                moSignalTypes = new CompatibleSignalTypes();
+                moSignalTypes.Add(SignalType);
+                moSignalTypes.Add(port.SignalType);
+            }
+            else if (moSignalTypes[port.SignalType.FwID, port.SignalType.Direction] == null)
+            {
+                moSignalTypes.Add(port.SignalType);
+            }
+        }
+
+        [Serializable]
+        private class CompatibleSignalTypes : ReadOnlyList<ISignalType>, ISignalTypes
+        {
+            public ISignalType this[byte signID, eChannelDirection dir]
+            {
+                get { return m_innerList.Find(s => s.FwID == signID && s.Direction == dir); }
+            }
+
+            public void Add(ISignalType signType)
+            {
+                m_innerList.Add(signType);
+            }
+        }
 
         #region IPortSim Members
 

@@ -178,9 +178,9 @@ namespace JALBERIO.FX.Applications.Ports
         #endregion
 
         /// <summary>
-        /// Internal only: the key is assigned inside this assembly and is null until then.
+        /// The key is assigned by the port builder and is null until then.
         /// </summary>
-        internal void SetKey(string key)
+        public void SetKey(string key)
         {
             msKey = key;
         }

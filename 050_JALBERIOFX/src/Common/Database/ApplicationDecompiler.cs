@@ -24,15 +24,15 @@ namespace JALBERIO.FX.Common.Database
             IFwDatabase oFwdb = DatabaseFactory.CreateDatabase(cdbFormat);
             switch (cdbFormat)
             {
-                case eCDBApplicationFormat.DISTRIBUTED:
+                case eCDBApplicationFormat.Distributed:
                     _buildDistributedFwDb(stream, oFwdb);
                     break;
 
-                case eCDBApplicationFormat.INTERMEDIATE:
+                case eCDBApplicationFormat.Intermediate:
                     _buildIntermediateFwDb(stream, oFwdb);
                     break;
 
-                case eCDBApplicationFormat.STANDALONE:
+                case eCDBApplicationFormat.Standalone:
                     _buildStandAloneFwDb(stream, oFwdb);
                     break;
 
@@ -61,17 +61,17 @@ namespace JALBERIO.FX.Common.Database
 
             switch (fwDb.DBFormat)
             {
-                case eCDBApplicationFormat.DISTRIBUTED:
+                case eCDBApplicationFormat.Distributed:
                     // The cast requires the database passed in to derive from FwDatabase, whatever
                     // its format.
                     oLinker = new DistributedLinker((FwDatabase)fwDb);
                     break;
 
-                case eCDBApplicationFormat.INTERMEDIATE:
+                case eCDBApplicationFormat.Intermediate:
                     oLinker = new IntermediateLinker((FwDatabase)fwDb);
                     break;
 
-                case eCDBApplicationFormat.STANDALONE:
+                case eCDBApplicationFormat.Standalone:
                     oLinker = new StandaloneLinker((FwDatabase)fwDb);
                     break;
 
@@ -160,7 +160,7 @@ namespace JALBERIO.FX.Common.Database
                             // are checked for an intermediate layout.
                             if (controlDbNum == 0)//Normal Control
                             {
-                                oControlDb = DatabaseFactory.CreateDatabase(eCDBApplicationFormat.STANDALONE);
+                                oControlDb = DatabaseFactory.CreateDatabase(eCDBApplicationFormat.Standalone);
                                 _buildStandAloneFwDb(area, oControlDb);
                             }
                             else//Extended Control
@@ -168,12 +168,12 @@ namespace JALBERIO.FX.Common.Database
                                 //Detect if Intermediate or Standalone + extended
                                 if (_extract2ByteValue(area, 32, 2) != 0)
                                 {
-                                    oControlDb = DatabaseFactory.CreateDatabase(eCDBApplicationFormat.INTERMEDIATE);
+                                    oControlDb = DatabaseFactory.CreateDatabase(eCDBApplicationFormat.Intermediate);
                                     _buildIntermediateFwDb(area, oControlDb);
                                 }
                                 else
                                 {
-                                    oControlDb = DatabaseFactory.CreateDatabase(eCDBApplicationFormat.STANDALONE);
+                                    oControlDb = DatabaseFactory.CreateDatabase(eCDBApplicationFormat.Standalone);
                                     _buildStandAloneFwDb(area, oControlDb);
                                 }
                             }
@@ -209,7 +209,7 @@ namespace JALBERIO.FX.Common.Database
                             // earlier in the descriptor list; otherwise the lookup finds no
                             // database and the next line fails.
                             oControlDb = ((FwDistributedDatabase)fwDb).GetControlDatabase("D"+(++controlDbNum).ToString());
-                            if (oControlDb.DBFormat != eCDBApplicationFormat.INTERMEDIATE)
+                            if (oControlDb.DBFormat != eCDBApplicationFormat.Intermediate)
                             {//In Intermediate cdb exported by UCRS the display area is wrong.
                                 // The display table goes into the control database, not the
                                 // distributed one.
@@ -423,7 +423,7 @@ namespace JALBERIO.FX.Common.Database
             // Three count bytes plus 4 bytes per entry: counts 2, 3 and 1 give 6*4+3 = 27 bytes.
             n2tableLength = (n2tableLengthPoints * 4) + 3;
             // In distributed databases the table is padded to an even length, so 27 becomes 28.
-            if (fwDb.DBFormat == eCDBApplicationFormat.DISTRIBUTED && n2tableLength % 2 == 1)
+            if (fwDb.DBFormat == eCDBApplicationFormat.Distributed && n2tableLength % 2 == 1)
             {
                 n2tableLength++;
             }

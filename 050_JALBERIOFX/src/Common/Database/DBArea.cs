@@ -7,6 +7,7 @@ namespace JALBERIO.FX.Common.Database
 	
     using JALBERIO.Utilities.Collections.Generics;
     using JALBERIO.Utilities.Converters;
+    using JALBERIO.Common.Utilities;
     using JALBERIO.Utilities.DesignByContract;
 
     /// <summary>

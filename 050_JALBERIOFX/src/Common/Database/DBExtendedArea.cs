@@ -6,6 +6,7 @@ using System.Text;
 using JALBERIO.Common.Application.Compiler;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
 using JALBERIO.Utilities.DesignByContract;
 
 namespace JALBERIO.FX.Common.Database
@@ -42,7 +43,7 @@ namespace JALBERIO.FX.Common.Database
             }
         }
 
-        public IReadOnlyList<DBArea> SubAreas
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DBArea> SubAreas
         {
             get { return new ReadOnlyList<DBArea>(m_Areas.Values); }
         }

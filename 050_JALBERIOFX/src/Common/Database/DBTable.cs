@@ -5,6 +5,7 @@ using System.Text;
 
 using JALBERIO.Common.Application.Compiler;
 using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities.DesignByContract;
 

@@ -106,13 +106,13 @@ namespace JALBERIO.FX.Common.Database
             switch (cdbFormat)
             {
 
-                case eCDBApplicationFormat.DISTRIBUTED:
+                case eCDBApplicationFormat.Distributed:
                     oFwDb = new FwDistributedDatabase(null);
                     break;
-                case eCDBApplicationFormat.INTERMEDIATE:
+                case eCDBApplicationFormat.Intermediate:
                     oFwDb = new FwIntermediateDatabase();
                     break;
-                case eCDBApplicationFormat.STANDALONE:
+                case eCDBApplicationFormat.Standalone:
                     oFwDb = new FwDatabase();
                     break;
             }
@@ -147,7 +147,7 @@ namespace JALBERIO.FX.Common.Database
             FwDatabase oDatabase = null;
             switch (app.CDBFormat)
             {
-                case eCDBApplicationFormat.DISTRIBUTED:
+                case eCDBApplicationFormat.Distributed:
 
                     // In the distributed format a free programming or preset device, or the master
                     // control application, gets its own standalone or intermediate database built
@@ -171,12 +171,12 @@ namespace JALBERIO.FX.Common.Database
                     }
                     break;
 
-                case eCDBApplicationFormat.INTERMEDIATE:
+                case eCDBApplicationFormat.Intermediate:
                     // Non-distributed formats are built with false.
                     oDatabase = new FwIntermediateDatabase(false);
                     break;
 
-                case eCDBApplicationFormat.STANDALONE:
+                case eCDBApplicationFormat.Standalone:
                     oDatabase = new FwDatabase(false);
                     break;
                 default:

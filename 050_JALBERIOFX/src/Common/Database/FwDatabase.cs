@@ -5,6 +5,7 @@ using System.Globalization;
 
 using JALBERIO.Common.Application.Compiler;
 using JALBERIO.Utilities.Converters;
+using JALBERIO.Common.Utilities;
 
 
 namespace JALBERIO.FX.Common.Database

@@ -6,7 +6,6 @@ using JALBERIO.Utilities;
 using JALBERIO.Utilities.DesignByContract;
 using JALBERIO.Utilities.Converters;
 
-using JALBERIO.FX.Common.Devices.FaceBlock;
 
 namespace JALBERIO.FX.Common.Database
 {

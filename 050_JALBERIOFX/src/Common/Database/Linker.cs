@@ -1,5 +1,4 @@
 using JALBERIO.Common.Application.Compiler;
-using JALBERIO.Common.Base;
 using JALBERIO.Utilities.Xml;
 using System.Xml;
 

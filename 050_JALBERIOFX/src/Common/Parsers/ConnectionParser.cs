@@ -13,7 +13,7 @@ namespace JALBERIO.FX.Common.Parsers
     public abstract class ConnectionParser
     {
         protected TypeBuilder m_TypeBuilder = null;
-        protected ApplicationParts m_appParts = null;
+        protected ApplicationParts m_appParts;
 
         public abstract void AddTargets(ISource srcItem, XmlNode itemNode, IContainerElement oContianer);
         public abstract void AddSource(ITarget trgItem, XmlNode itemNode, IContainerElement oContianer);

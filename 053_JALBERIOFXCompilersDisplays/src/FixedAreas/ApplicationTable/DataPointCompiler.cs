@@ -188,7 +188,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
             //And now the buttons
             ICompilableCharactersInfo compChar = _application.Display.CharactersInfo as ICompilableCharactersInfo;
-            ReadOnlyCollection<IApplicationTask> tasks;
+            System.Collections.Generic.IEnumerable<IApplicationTask> tasks;
             // Tasks are numbered after the LED conditions, press tasks before release tasks for
             // each button, so changing the order of these loops shifts the indices of every later
             // logic record.
@@ -574,8 +574,8 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             stream.Append("FFFF");
 
             stream.Append(tempSystemDP.GetOffset(eDBTableType.DisplayAreas));
-            stream.Append(chrTool.ToHex(sysDP.Min, 4));
-            stream.Append(chrTool.ToHex(sysDP.Max, 4));
+            stream.Append(chrTool.ToHex((long)sysDP.Min, 4));
+            stream.Append(chrTool.ToHex((long)sysDP.Max, 4));
 
             return stream.ToString();
         }

@@ -19,7 +19,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
         private IDisplayApplication _appl;
         private ICompilingDictionary _appItemDictionary;
-        private Common.Displays.Compilers.ApplicationTable _container;
+        private ApplicationTable _container;
         private bool _logEnabled;
 
         //======================================================================================
@@ -29,7 +29,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         /// <param name="appl">Application</param>
         /// <param name="ctrlAppDictionary">Application Dictionary</param>
         //======================================================================================
-        internal EnableConditionCompiler(IDisplayApplication appl, ICompilingDictionary ctrlAppDictionary, Common.Displays.Compilers.ApplicationTable table)
+        internal EnableConditionCompiler(IDisplayApplication appl, ICompilingDictionary ctrlAppDictionary, ApplicationTable table)
         {
             _appl = appl;
             _appItemDictionary = ctrlAppDictionary;

@@ -18,9 +18,9 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
         private IDisplayApplication _appl;
         private bool _logEnabled;
-        private Common.Displays.Compilers.ApplicationTable _container;
+        private ApplicationTable _container;
 
-        internal EventMenuAreaCompiler(IDisplayApplication appl, Common.Displays.Compilers.ApplicationTable table)
+        internal EventMenuAreaCompiler(IDisplayApplication appl, ApplicationTable table)
         {
             _appl = appl;
             _logEnabled = false;

@@ -19,9 +19,9 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         private IDisplayApplication _appl;
         private int _pageOffset;
         private bool _logEnabled;
-        private Common.Displays.Compilers.ApplicationTable _container;
+        private ApplicationTable _container;
 
-        internal FolderCompiler(IDisplayApplication appl, Common.Displays.Compilers.ApplicationTable table)
+        internal FolderCompiler(IDisplayApplication appl, ApplicationTable table)
         {
             _appl = appl;
             _container = table;

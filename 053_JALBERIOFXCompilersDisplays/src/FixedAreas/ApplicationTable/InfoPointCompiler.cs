@@ -4,7 +4,6 @@ using JALBERIO.Common.Application.Compiler;
 using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Compilers;
 using JALBERIO.Common.Displays.Folders;
-using JALBERIO.Common.Displays.Forcing;
 using JALBERIO.Common.Displays.Pages;
 using JALBERIO.Common.Displays.Points;
 
@@ -20,7 +19,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
         private IDisplayApplication _application;
         private ICompilingDictionary _ctrlAppDictionary;
-        private Common.Displays.Compilers.ApplicationTable _container;
+        private ApplicationTable _container;
         private bool _logEnabled;
 
         //======================================================================================
@@ -30,7 +29,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         /// <param name="application">Application</param>
         /// <param name="ctrlAppDisctionary">Application Dictionary</param>
         //======================================================================================
-        internal InfoPointCompiler(IDisplayApplication application, ICompilingDictionary ctrlAppDisctionary, Common.Displays.Compilers.ApplicationTable table)
+        internal InfoPointCompiler(IDisplayApplication application, ICompilingDictionary ctrlAppDisctionary, ApplicationTable table)
         {
             _application = application;
             _ctrlAppDictionary = ctrlAppDisctionary;

@@ -19,9 +19,9 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
         private IDisplayApplication _appl;
         private bool _logEnabled;
-        private Common.Displays.Compilers.ApplicationTable _container;
+        private ApplicationTable _container;
 
-        internal LedCompiler(IDisplayApplication appl, Common.Displays.Compilers.ApplicationTable table)
+        internal LedCompiler(IDisplayApplication appl, ApplicationTable table)
         {
             _appl = appl;
             _container = table;

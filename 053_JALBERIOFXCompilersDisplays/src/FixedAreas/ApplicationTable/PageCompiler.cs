@@ -2,7 +2,6 @@ using System;
 using System.Text;
 using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Compilers;
-using JALBERIO.Common.Code;
 using JALBERIO.Common.Displays.Pages;
 using JALBERIO.Common.Displays.Folders;
 using JALBERIO.Common.Application.Compiler;

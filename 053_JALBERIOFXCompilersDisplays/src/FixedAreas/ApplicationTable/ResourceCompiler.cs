@@ -1,6 +1,5 @@
 using System;
 using System.Text;
-using JALBERIO.Common.Code;
 using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Points;
 using JALBERIO.Common.Displays.Pages;

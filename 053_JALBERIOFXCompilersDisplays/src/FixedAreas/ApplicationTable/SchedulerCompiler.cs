@@ -5,7 +5,6 @@ using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Schedulers;
 using JALBERIO.Common.Displays.Compilers;
 using JALBERIO.Common.Application.Compiler;
-using JALBERIO.Common.Code;
 using JALBERIO.Common.Displays.Points;
 
 namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable

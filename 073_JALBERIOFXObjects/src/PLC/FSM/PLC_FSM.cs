@@ -4,7 +4,6 @@ using System.Text;
 using JALBERIO.Common;
 using JALBERIO.Common.Objects;
 using System.Drawing;
-using JALBERIO.Common.Core;
 using JALBERIO.Common.Drawing;
 using JALBERIO.FX.Objects.Items;
 using JALBERIO.Common.Items;

@@ -49,7 +49,7 @@ namespace JALBERIO.Common.Conditions
             mParams = new CompilerParameters();
             mParams.GenerateInMemory = true;
             mParams.GenerateExecutable = false;
-            mParams.ReferencedAssemblies.Add("system.dll");
+            mParams.ReferencedAssemblies.Add("System.dll");
         }
 
         public virtual Boolean Validate(String expression)

@@ -1,0 +1,79 @@
+Imports System.IO
+Imports System.Xml
+Imports JALBERIO.Common
+Imports JALBERIO.Common.Express
+Imports JALBERIO.FX.Applications
+Imports JALBERIO.FX.Profiles
+Imports Xunit
+
+''' <summary>
+''' The sample application of Data/Samples, loaded and saved back the way FX Builder Express does it
+''' (017 Server.LoadApplication / SaveApplication).
+''' </summary>
+Public Class ApplicationManagerTests
+
+    Private Shared ReadOnly DataPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data")
+
+    Private Shared Function Manager() As ApplicationManager
+        ' The device builder of the application files reads the Devices folder of the database.
+        DBConnections.CreateInstance(DataPath)
+        Return New ApplicationManager(Path.Combine(DataPath, "Types"), Path.Combine(DataPath, "Devices"), Path.Combine(DataPath, "Objects"))
+    End Function
+
+    Private Shared Function Item(ByVal app As IExpressApplication, ByVal name As String) As NetworkItem
+        For Each oItem As NetworkItem In app.NetworkProfile.NetworkItems
+            If oItem.Name = name Then Return oItem
+        Next
+        Return Nothing
+    End Function
+
+    Private Shared Function Names(ByVal items As IEnumerable) As String()
+        Dim result As New List(Of String)
+        For Each oItem As JALBERIO.Common.Items.IApplicationItem In items
+            result.Add(oItem.Name)
+        Next
+        Return result.ToArray()
+    End Function
+
+    <Fact()> _
+    Public Sub TheSampleApplicationLoadsAndSavesBackWithItsPointsEventsAndTrends()
+        Dim sample As String = Path.Combine(DataPath, Path.Combine("Samples", "AHUSample.apd"))
+        Dim app As IExpressApplication = Manager().LoadExpressApplication(sample)
+
+        Assert.True(app.IsNewApplication)
+        Assert.Equal(New String() {"nviSpaceTemp", "nvoSupplyTemp", "nvoValvePos", "nciSetpoint", "nciHvacMode"}, Names(app.NetworkProfile.NetworkItems))
+        Dim devApp As DeviceApplication = CType(app.DeviceApplications(0), DeviceApplication)
+        Assert.Equal("FX15", devApp.Device.Name)
+        ' The device inputs fed by network CPs became device CPs; the others stay NVs.
+        Dim profile As DeviceProfile = CType(devApp.Profile, DeviceProfile)
+        Assert.Equal(New String() {"SpaceTemp", "SupplyTemp", "ValvePos"}, Names(profile.NVs))
+        Assert.Equal(New String() {"Setpoint", "HvacMode"}, Names(profile.CPs))
+        Assert.Same(Item(app, "nciSetpoint"), CType(profile.CPs(0), DeviceCP).Source)
+        Assert.Equal(1, app.CDBAreas.Count)
+
+        ' The user changes a point, then the application is saved over a copy of its file.
+        Dim setpoint As NetworkItem = Item(app, "nciSetpoint")
+        setpoint.Value = setpoint.Type.CreateValue("23.5")
+        Dim target As String = Path.Combine(Path.Combine(Path.GetTempPath(), "apd_" & Guid.NewGuid().ToString("N")), "AHUSample.apd")
+        Directory.CreateDirectory(Path.GetDirectoryName(target))
+        Dim srcDoc As New XmlDocument()
+        srcDoc.Load(sample)
+        Manager().SaveExpressApplication(app, srcDoc, target)
+
+        Dim saved As IExpressApplication = Manager().LoadExpressApplication(target)
+        Assert.Equal(Names(app.NetworkProfile.NetworkItems), Names(saved.NetworkProfile.NetworkItems))
+        Assert.Equal("23.5", Item(saved, "nciSetpoint").Value.ToString())
+        Assert.Equal(Item(app, "nciHvacMode").Value.ToString(), Item(saved, "nciHvacMode").Value.ToString())
+        Assert.True(File.Exists(Path.ChangeExtension(target, ".txt")))
+
+        ' Events and trends travel with the file and read back through their own builders.
+        Dim savedDoc As New XmlDocument()
+        savedDoc.Load(target)
+        Dim events As JALBERIO.FX.Events.EventsCollection = New JALBERIO.FX.Events.EventMngrAttrBase().Build(CType(savedDoc.SelectSingleNode("Configuration/Events"), XmlElement))
+        Assert.Equal(3, events.Count)
+        Dim trends As JALBERIO.FX.Trends.TrendsCollection = New JALBERIO.FX.Trends.TrendMngrAttrBase().Build(CType(savedDoc.SelectSingleNode("Configuration/Trends_Area"), XmlElement))
+        Assert.Equal(2, trends.Count)
+        Assert.Equal("PGeneric_Profile\NVS\NV1", trends(1).Key)
+    End Sub
+
+End Class

@@ -1,0 +1,148 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using JALBERIO.BACnet.Core;
+using JALBERIO.Common;
+using JALBERIO.Common.Application;
+using JALBERIO.Common.Devices;
+using JALBERIO.Common.Events;
+using JALBERIO.Common.Items;
+using JALBERIO.Common.Macro;
+using JALBERIO.Common.Network;
+using JALBERIO.Common.Types;
+using JALBERIO.Common.UoM;
+using JALBERIO.FX.Applications;
+using JALBERIO.FX.Common;
+using JALBERIO.FX.Profiles.BACnet;
+using JALBERIO.FX.Profiles.BACnet.Interfaces;
+using JALBERIO.Utilities.Collections.Generics;
+using Moq;
+using Xunit;
+
+namespace BACnetProfiles.Tests
+{
+    public class BACnetProfileManagerTests
+    {
+        INetworkItem m_temp;
+        INetworkItem m_mode;
+        ILogicEvent m_event;
+
+        /// <summary>
+        /// An AHU application on an FX15: a supply temperature output, a permanent HVAC mode and
+        /// an event on the mode. No folder implements IApplication yet, so the container alone is
+        /// mocked; its parts are the program's own.
+        /// </summary>
+        IApplication Application()
+        {
+            DBConnections.CreateInstance(Path.Combine(Path.GetDirectoryName(typeof(BACnetProfileManagerTests).Assembly.Location), "Data"));
+            IProfileFactory profiles = FactoryRepository.GetFactory<IProfileFactory>();
+            INetworkProfile netProfile = profiles.CreateNetworkProfile();
+            m_temp = profiles.CreateNetworkItem(eStorageType.Volatile, "nvoSupplyTemp", TypeBuilder.GetInstance().Build("105"), eDirection.Output);
+            m_temp.Key = "I1";
+            m_mode = profiles.CreateNetworkItem(eStorageType.Permanent, "nciHvacMode", TypeBuilder.GetInstance().Build("108"), eDirection.Input);
+            m_mode.Key = "I2";
+            netProfile.AddItem(m_temp);
+            netProfile.AddItem(m_mode);
+
+            DeviceApplication devApp = new DeviceApplication(FactoryRepository.GetFactory<IDeviceFactory>().CreateDevice("FX15", "V2_0"));
+            devApp.SetKey("D1");
+            m_event = FactoryRepository.GetFactory<IEventFactory>().CreateLogicEvent("HeatingMode", m_mode, true);
+            m_event.SendUI = true;
+            m_event.AckRequired = true;
+            m_event.ExportIndex = 7;
+            devApp.LoadEvents(new List<IEvent> { m_event });
+
+            Mock<IDeviceApplications> devApps = new Mock<IDeviceApplications>();
+            devApps.Setup(d => d[0]).Returns(devApp);
+            Mock<IApplication> app = new Mock<IApplication>();
+            app.Setup(a => a.Name).Returns("AHU");
+            app.Setup(a => a.DeviceApplications).Returns(devApps.Object);
+            app.Setup(a => a.NetworkProfile).Returns(netProfile);
+            app.As<IContainerElement>().Setup(c => c.AppElements).Returns(new ReadOnlyList<IApplicationElement>(new List<IApplicationElement>()));
+            return app.Object;
+        }
+
+        static IFXBACnetObject Add(IBACnetProfileManager manager, IBACnetProfile profile, eBACnetObjectTypes type, string presentValue)
+        {
+            IFXBACnetObject obj = profile.AddObject(manager.CreateObject(type));
+            if (presentValue != null)
+                obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue).Value.Value = presentValue;
+            return obj;
+        }
+
+        static string Value(IFXBACnetObject obj, eBACnetPropertyIdentifier id)
+        {
+            return obj.GetPropertyById(id).Value.Value;
+        }
+
+        [Fact]
+        public void ManagerCreatesAProfileAndSynchronizesItWithTheApplication()
+        {
+            IApplication app = Application();
+            IBACnetProfileManager manager = new BACnetProfileManager();
+            Assert.Contains(manager.GetObjsTemplate, t => t.Type == eBACnetObjectTypes.MSV && t.Makeable);
+
+            IBACnetProfile profile = manager.Create(eMeasureSystem.SI);
+            IFXBACnetObject device = Add(manager, profile, eBACnetObjectTypes.Device, null);
+            IFXBACnetObject av = Add(manager, profile, eBACnetObjectTypes.AV, "I1");
+            IFXBACnetObject msv = Add(manager, profile, eBACnetObjectTypes.MSV, "I2");
+            // A binary value needs an item with two states at most; one on an unknown key is dropped.
+            Add(manager, profile, eBACnetObjectTypes.BV, "I2");
+            Add(manager, profile, eBACnetObjectTypes.AV, "I9");
+
+            profile.Synchronize(app);
+
+            Assert.Equal(new[] { eBACnetObjectTypes.Device, eBACnetObjectTypes.AV, eBACnetObjectTypes.MSV, eBACnetObjectTypes.File, eBACnetObjectTypes.File },
+                profile.FXBACnetObjs.Select(o => o.Type).ToArray());
+            Assert.Equal("AHU", device.Name);
+            Assert.Equal("FX15", Value(device, eBACnetPropertyIdentifier.ModelName));
+
+            Assert.Equal(m_temp.Key, ((IFXBACnetItemProperty)av.GetPropertyById(eBACnetPropertyIdentifier.PresentValue)).Item.Key);
+            Assert.Equal(float.NaN.ToString(), Value(av, eBACnetPropertyIdentifier.RelinquishDefault));
+            Assert.Equal(new[] { "-273.17", "327.66" }, new[] { av.GetPropertyById(eBACnetPropertyIdentifier.COV_Increment).Value.Min, av.GetPropertyById(eBACnetPropertyIdentifier.COV_Increment).Value.Max });
+            Assert.Equal("62", Value(av, eBACnetPropertyIdentifier.Units));
+
+            IFXBACnetStatesProperty texts = (IFXBACnetStatesProperty)msv.GetPropertyById(eBACnetPropertyIdentifier.StateText);
+            Assert.Equal(((IEnumType)m_mode.Type).States.Cast<IState>().Select(s => s.Name).ToArray(), texts.States.Select(s => s.Name).ToArray());
+            Assert.Equal("11", Value(msv, eBACnetPropertyIdentifier.NumberOfStates));
+
+            IFXBACnetObject[] files = profile.FXBACnetObjs.Where(o => o.Type == eBACnetObjectTypes.File).ToArray();
+            Assert.Equal(new[] { eBACnetFileId.Application.ToString(), eBACnetFileId.ZippedApplication.ToString() }, files.Select(f => Value(f, eBACnetPropertyIdentifier.FileType)).ToArray());
+            Assert.Equal(new[] { 2, 3 }, files.Select(f => f.Identifier).ToArray());
+
+            // The application's network profile files it as its BACnet profile.
+            app.NetworkProfile.SetProtocolProfile(profile);
+            Assert.Same(profile, app.NetworkProfile.GetProtocolProfile(eProtocolProfiles.BACnet));
+
+            // Synchronizing again keeps one pair of file objects.
+            profile.Synchronize(app);
+            Assert.Equal(5, profile.FXBACnetObjs.Count);
+        }
+
+        /// <summary>
+        /// An event enrollment on an event's multi-state value gets the notification class of the
+        /// event's acknowledgement mode, created on first need.
+        /// </summary>
+        [Fact]
+        public void EventEnrollmentGetsTheNotificationClassOfItsAcknowledgement()
+        {
+            IApplication app = Application();
+            IBACnetProfileManager manager = new BACnetProfileManager();
+            IBACnetProfile profile = manager.Create(eMeasureSystem.SI);
+            Add(manager, profile, eBACnetObjectTypes.Device, null);
+            IFXBACnetObject msv = Add(manager, profile, eBACnetObjectTypes.MSV, m_event.EventKey);
+            IFXBACnetObject ee = Add(manager, profile, eBACnetObjectTypes.EventEnrollment, null);
+            ee.GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference).Value.Value = msv.Identifier.ToString();
+
+            ((IProtocolSynchronizer<IApplication>)manager).Synchronize(profile, app);
+
+            IFXBACnetObject nc = ((IFXBACnetObjectProperty)ee.GetPropertyById(eBACnetPropertyIdentifier.NotificationClass)).BACnetObject;
+            Assert.Equal(eBACnetObjectTypes.NotificationClass, nc.Type);
+            Assert.Equal("NC_AckRequired", nc.Name);
+            Assert.Equal(((int)eBACnetAckRequired.Required).ToString(), Value(nc, eBACnetPropertyIdentifier.AckRequired));
+            Assert.Equal("7", Value(ee, eBACnetPropertyIdentifier.EventId));
+            Assert.Equal(m_event.States.Count, ((IFXBACnetStatesProperty)ee.GetPropertyById(eBACnetPropertyIdentifier.EventParameters)).States.Count);
+        }
+    }
+}

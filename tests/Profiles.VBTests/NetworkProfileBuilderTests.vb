@@ -1,0 +1,68 @@
+Imports System.IO
+Imports System.Xml
+Imports JALBERIO.Common.Items
+Imports JALBERIO.Common.Types
+Imports JALBERIO.FX.Profiles
+Imports JALBERIO.FX.Types
+Imports Xunit
+
+''' <summary>
+''' The application profile of an FX15 application, read and written back by the builders the
+''' application loader uses, and the FX15 profile shipped in Data/Profiles.
+''' </summary>
+Public Class NetworkProfileBuilderTests
+
+    Private Shared ReadOnly DataFolder As String = _
+        Path.Combine(Path.GetDirectoryName(GetType(NetworkProfileBuilderTests).Assembly.Location), "Data")
+
+    Private Shared Function Types() As TypeBuilderEx
+        Return TypeBuilderEx.GetInstance(Path.Combine(DataFolder, "Types", "SNVTs.xml"))
+    End Function
+
+    ' An .apd ApplicationProfile as the application saves it: two NVs, then a permanent CP.
+    Private Const APD_TEXT As String = _
+        "<Configuration><Name>Room1</Name><ApplicationProfile>" & _
+        "<ApPoint Key=""P1"" Name=""nviSpaceTemp"" Direction=""In"" Type=""105""><ExtendedInfo Location=""10;20"" ExportIndex=""0"" /></ApPoint>" & _
+        "<ApPoint Key=""P2"" Name=""nvoOccupancy"" Direction=""Out"" Type=""109""><ExtendedInfo Location=""10;60"" ExportIndex=""1"" /></ApPoint>" & _
+        "<ApPoint Key=""P7"" Name=""nciSetpoint"" Direction=""In"" Type=""105"" Value=""21.5"" Permanent=""1""><ExtendedInfo Location=""200;20"" ExportIndex=""2"" /></ApPoint>" & _
+        "</ApplicationProfile></Configuration>"
+
+    <Fact>
+    Public Sub ApdProfile_IsBuiltIntoNVsAndCPs_AndSavedBackAsRead()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "room1_" & Guid.NewGuid().ToString("N") & ".apd")
+        System.IO.File.WriteAllText(file, APD_TEXT)
+
+        Dim profile As NetworkProfile = New ApdNewNetworkProfileBuilder(Types()).Build(file)
+
+        Assert.Equal(New String() {"nviSpaceTemp", "nvoOccupancy"}, profile.NVs.Select(Function(i) i.Name).ToArray())
+        Assert.Equal(New String() {"P1", "P2"}, profile.NVs.Select(Function(i) i.PointKey).ToArray())
+        Assert.Equal("PGeneric_Profile\NVS\NV2", profile.NVs(1).Key)
+        Assert.Equal(eDirection.Output, profile.NVs(1).Direction)
+        Dim cp As NetworkCP = DirectCast(profile.CPs(0), NetworkCP)
+        Assert.Equal(New Object() {"nciSetpoint", "P7", "PGeneric_Profile\CPS\CP1", CShort(2), 21.5}, _
+                     New Object() {cp.Name, cp.PointKey, cp.Key, cp.ExportIndex, DirectCast(cp.Value, INumericValue).ToNumeric()})
+        Assert.Same(cp, profile.RetrieveItem("P7"))
+
+        Dim doc As New XmlDocument()
+        doc.LoadXml(APD_TEXT)
+        Dim saved As XmlNode = ApdNewNetworkProfileBuilder.Save(doc, profile)
+        Assert.Equal(doc.SelectSingleNode(ApdNewNetworkProfileBuilder.XML_APP_PROFILE).InnerXml, saved.InnerXml)
+    End Sub
+
+    <Fact>
+    Public Sub OldApdProfile_NumbersPointsAcrossNVsThenCPs_AndTakesCPValuesFromTheFile()
+        Dim profile As NetworkProfile = New ApdNetworkProfileBuilder(Types()).Build(Path.Combine(DataFolder, "Profiles", "FX15.xml"))
+
+        Assert.Equal("FX15", profile.Name)
+        Assert.Equal(New String() {"P1", "P2", "P3", "P4"}, profile.NVs.Select(Function(i) i.PointKey).ToArray())
+        Assert.Equal(New String() {"P5", "P6"}, profile.CPs.Select(Function(i) i.PointKey).ToArray())
+        Assert.Equal("PFX15\CPS\CP2", profile.CPs(1).Key)
+        Assert.Equal(New Short() {0, 1, 2, 3}, profile.NVs.Select(Function(i) i.ExportIndex).ToArray())
+        Assert.Equal(New eDirection() {eDirection.Input, eDirection.Input, eDirection.Output, eDirection.Output}, _
+                     profile.NVs.Select(Function(i) i.Direction).ToArray())
+        Assert.Equal(New String() {"value", "state"}, profile.NVs(3).Fields.Cast(Of IFieldItem)().Select(Function(f) f.Name).ToArray())
+        Assert.Equal(New Double() {21.5, 120}, profile.CPs.Select(Function(i) DirectCast(i.Value, INumericValue).ToNumeric()).ToArray())
+        Assert.Equal("nciMaxFlow", profile.RetrieveItem("P6").Name)
+    End Sub
+
+End Class
