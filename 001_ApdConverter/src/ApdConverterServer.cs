@@ -3,6 +3,7 @@ using System.IO;
 using System.Xml;
 using System.Collections.Generic;
 
+using JALBERIO.Common;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Network.N2;
 using JALBERIO.Common.Network.LON;
@@ -857,11 +858,13 @@ namespace ApdConverter
 			string	iKey	= "";
 			foreach(BaseEvent evBase in _events)
 			{
-				if(evBase is UserEvent)
+				// EventMngrNodeBase builds the user events as UserLogicEvent, of which SystemEvent
+				// is a subclass.
+				if(evBase is UserLogicEvent && !(evBase is SystemEvent))
 				{
-					UserEvent	e1	= (UserEvent)evBase;
+					UserLogicEvent	e1	= (UserLogicEvent)evBase;
 					iKey			= e1.EventKey;
-					e1.SetKey(_getNewKey(e1.EventKey));
+					e1.EventKey = _getNewKey(e1.EventKey);
 				}
 			}
 		}
@@ -873,14 +876,14 @@ namespace ApdConverter
         {
             foreach (Trend tRow in _trends)
             {
-                tRow.SetKey(_getNewKey(tRow.Key));
+                tRow.Key = _getNewKey(tRow.Key);
                 if (tRow.StartCondition != null)
                 {
-                    tRow.StartCondition.SetKey(_getNewKey(tRow.StartCondition.Key));
+                    tRow.StartCondition.LinkedItemKey = _getNewKey(tRow.StartCondition.LinkedItemKey);
                 }
                 if (tRow.StopCondition != null)
                 {
-                    tRow.StopCondition.SetKey(_getNewKey(tRow.StopCondition.Key));
+                    tRow.StopCondition.LinkedItemKey = _getNewKey(tRow.StopCondition.LinkedItemKey);
                 }
             }
         }

@@ -1,6 +1,8 @@
 using System;
 using System.Xml;
 using JALBERIO.FX.Devices.Gateway;
+using System.Linq;
+using JALBERIO.Common;
 using JALBERIO.Common.Utilities;
 
 namespace ApdGatewayConverter
@@ -26,12 +28,13 @@ namespace ApdGatewayConverter
        private const string BIND_DIR = "Direction";
        private const string BIND_MODE = "Mode";
 
-       DeviceType DTprotocol;
+       DeviceTypes DTprotocol;
        private XmlDocument MappingDoc = new XmlDocument();
        private GatewayDevice Gateway = null;
        private XmlDocument xmlDoc;
 
        private string _gwpath;
+       private string _devType;
        private string _path;
        private string _skey;
        private int _ObjIndex;
@@ -40,8 +43,8 @@ namespace ApdGatewayConverter
        {
            DBConnections DBConn = new DBConnections(path);
             _path = path;
-            // All definition files (System91, N2Open.xml, GatewayInfo.xml) are loaded relative to
-            // this folder.
+            // All definition files (DX-9100.xml, TC-9100.xml, N2Open.xml, GatewayInfo.xml) are
+            // loaded relative to this folder.
             _gwpath = DBConn.ObjectsPath + "\\O_gateway_id";
        }
 
@@ -55,12 +58,12 @@ namespace ApdGatewayConverter
            xmlDoc = new XmlDocument();
 
            // Any protocol text other than "N2Open" is taken as a SYS600 device, and the text
-           // itself becomes the device type that selects the System91 definition file.
+           // itself becomes the device type that selects its definition file.
            if (device.DeviceProtocol == "N2Open")
-               DTprotocol = DeviceType.N2Open;
+               DTprotocol = DeviceTypes.N2Open;
            else
            {
-               DTprotocol = DeviceType.SYS600;
+               DTprotocol = DeviceTypes.Sys91;
                type = device.DeviceProtocol;
            }
 
@@ -70,7 +73,9 @@ namespace ApdGatewayConverter
            Gateway.Address = device.DeviceAddr;
            if (type != null)
            {
-               Gateway.DevType = type;
+               // The database knows the device ("DX-9100") by its subtype ("DX").
+               Gateway.DevSubType = type.Substring(0, 2);
+               _devType = type;
            }
 
            //Get points info  
@@ -102,7 +107,7 @@ namespace ApdGatewayConverter
             GatewayPoint point;
             string original_key = xmlPoint.SelectSingleNode(NAME_NODE).InnerText;
 
-            point = new GatewayPoint( original_key ,original_key);
+            point = new GatewayPoint(Gateway, original_key ,original_key);
             _createAttribute(point,xmlPoint,objIndex);
             return point;
         }
@@ -133,48 +138,49 @@ namespace ApdGatewayConverter
                 // For SYS600 the item number and attribute number are each formatted as at least
                 // two hex digits and joined, e.g. 1 and 26 give "01" + "1A" = "011A". This
                 // combined address is then split back into module base and offset.
-                if (DTprotocol == DeviceType.SYS600)
+                if (DTprotocol == DeviceTypes.Sys91)
                 {
                     string bk, mp, ID;
                     bk = String.Format("{0:X2}", Int64.Parse(ItemID));
                     mp = String.Format("{0:X2}", Int64.Parse(ItemReference));
                     ID = bk + mp;
 
-                    newAtt = GetSys91Attribute(portname,moduleName,ID ,Gateway.DevType );
+                    newAtt = GetSys91Attribute(GwPoint, portname,moduleName,ID ,_devType );
                     // ItemID is replaced by the address minus the attribute offset, so the point
                     // is updated with that base rather than the raw item number.
                     ItemID = _getPointAddr(ID, newAtt.AttributeNumber);
                 }
                 else
                 {
-                    newAtt = GetN2Attribute(portname, itemtype, ItemReference, ItemID);
+                    newAtt = GetN2Attribute(GwPoint, portname, itemtype, ItemReference, ItemID);
                 }
 
 
                 // Only enabled ports get binding selections; the mode value is 1-based, so "1"
-                // selects OptionModes[0]. Direction "20" selects the Read binding and "10" the
-                // Override binding; any other direction leaves all bindings unselected.
+                // selects the first mode. Direction "20" selects the read (output) binding and "10"
+                // the override (input) binding; any other direction leaves all bindings unselected.
                 if (xmlPort.SelectSingleNode(ATT_ENABLE).InnerText == "1")
                 {
-                    newAtt.selected = true;
-                    newAtt.ReferedObjectKey = _skey;
+                    newAtt.Selected = true;
+                    // The attribute refers to the object it came from, numbered from 1 on the device.
+                    newAtt.GatewayObjectID = objIndex + 1;
 
-                    // A mode of 0 or one past the option count throws when indexing OptionModes.
+                    // A mode of 0 or one past the mode count throws when the mode is picked.
                     int index = Convert.ToInt16(mode) - 1;
                     switch (dir)
                     {
                         case "20":
-                            newAtt.Bindings.GetItem(BindingType.Read.ToString()).Selected = true;
-                            newAtt.Bindings.GetItem(BindingType.Read.ToString()).ModeValue = newAtt.Bindings.GetItem(BindingType.Read.ToString()).OptionModes[index].Name;
+                            newAtt.Bindings.GetItem(BindingTypes.Output).Selected = true;
+                            newAtt.Bindings.GetItem(BindingTypes.Output).IOMode = ReadModes.GetInstance().ElementAt(index);
                             break;
                         case "10":
-                            newAtt.Bindings.GetItem(BindingType.Override.ToString()).Selected = true;
-                            newAtt.Bindings.GetItem(BindingType.Override.ToString()).ModeValue = newAtt.Bindings.GetItem(BindingType.Override.ToString()).OptionModes[index].Name;
+                            newAtt.Bindings.GetItem(BindingTypes.Input).Selected = true;
+                            newAtt.Bindings.GetItem(BindingTypes.Input).IOMode = WriteModes.GetInstance().ElementAt(index);
                             break;
                     }
                 }
                 else
-                    newAtt.selected = false;
+                    newAtt.Selected = false;
                
                 //Aggiunge l'attributo alla collection
                 collection.Add(newAtt);
@@ -191,7 +197,7 @@ namespace ApdGatewayConverter
         /// Returns null when the module's type id has no ModuleType entry; the caller then
         /// dereferences the result, so a missing type stops the conversion.
         /// </summary>
-        private GatewayDeviceAttribute GetSys91Attribute(string attName, string moduleName, string ItemReference,string device)
+        private GatewayDeviceAttribute GetSys91Attribute(GatewayPoint GwPoint, string attName, string moduleName, string ItemReference,string device)
         {
             GatewayDeviceAttribute newatt=null;
             string binding, modAdr,attAdr;
@@ -202,7 +208,7 @@ namespace ApdGatewayConverter
 
             // Both files are reloaded on every attribute, so each call sees the current file
             // contents.
-            dev.Load(_gwpath + "\\System91\\" + device + ".xml");
+            dev.Load(_gwpath + "\\" + device + ".xml");
             MappingDoc.Load(_gwpath + "\\GatewayInfo.xml");
 
             // Selezione del device in base al mudulo selezionato. La seguente query permette di ottenere
@@ -217,9 +223,8 @@ namespace ApdGatewayConverter
 
             if (type != null)
             {
-                // Offset is the hex address minus the module base address, e.g. "011A" with base
-                // "0110" gives "0A". It is formatted with two digits to match the Offset
-                // attributes in the definition file.
+                // Offset is the address minus the module base address, e.g. "0026" (38) with base
+                // "32" gives "6", the form of the Offset attributes in the definition file.
                 attAdr = _getAttNumber(ItemReference, modAdr);
 
                 //Nuova query per la selezione dell'attributo nel Modulo di interesse
@@ -227,39 +232,39 @@ namespace ApdGatewayConverter
                 att = type.SelectSingleNode(attr);
                 AttDescr = att.Attributes["Description"].Value;
 
-                newatt = new GatewayDeviceAttribute(AttDescr, attName);
+                newatt = new GatewayDeviceAttribute(GwPoint, AttDescr, attName);
 
                 if (att.Attributes["Selected"] != null)
                 {
-                    newatt.selected = true;
+                    newatt.Selected = true;
                 }
 
                 newatt.AttributeNumber = attAdr;
 
                 //Estrae le info del mapping necessarie per proporre SNVTcompatibili
-                query = string.Format("//GatewayInfo/MappingInfo/Mapping[@ID=\"{0}\"]", att.Attributes["MappingId"].Value);
+                query = string.Format("//GatewayInfo/Mappings/Mapping[@ID=\"{0}\"]", att.Attributes["MappingID"].Value);
                 mapping = MappingDoc.SelectSingleNode(query);
-                if (mapping.Attributes["SNVTList"] != null)
+                if (mapping.Attributes["SNVTCompatibilityList"] != null)
                 {
-                    newatt.CompatibleList = mapping.Attributes["SNVTList"].Value;
+                    newatt.SNVTCompatibleList = mapping.Attributes["SNVTCompatibilityList"].Value;
                 }
                 else
                 {
-                    newatt.CompatibleList = "";
+                    newatt.SNVTCompatibleList = "";
                 }
 
-                if (mapping.Attributes["SNVT"] != null)
+                if (mapping.Attributes["SNVTType"] != null)
                 {
-                    newatt.Type = mapping.Attributes["SNVT"].Value;
+                    newatt.SNVTType = mapping.Attributes["SNVTType"].Value;
                 }
                 else
                 {
-                    newatt.Type = "";
+                    newatt.SNVTType = "";
                 }
 
                 BDescr = "";
                 // R maps to binding "1" and W to "2"; any other type leaves the first field empty,
-                // giving a reference such as ",0110,0A".
+                // giving a reference such as ",32,6".
                 switch (att.Attributes[ITEM_TYPE].Value)
                 {
                     case "R":
@@ -272,7 +277,7 @@ namespace ApdGatewayConverter
                 }
                 binding = BDescr + "," + modAdr + "," + attAdr;
 
-                newatt.Bindings = CreateBindings(att.Attributes["MappingId"].Value, binding);              
+                newatt.Bindings = CreateBindings(newatt, att.Attributes["BindingID"].Value, binding);              
             }
 
             return newatt;
@@ -281,30 +286,29 @@ namespace ApdGatewayConverter
         private string _getAttNumber(string ItemReference, string ModAdr)
         {
             int Inumber, IModAdr,AttOffset;
-            // Both inputs are parsed as hex without a prefix; a negative result would be formatted
-            // as eight hex digits rather than two.
+            // The address is hex without a prefix, the module base decimal as in the database.
             Inumber = Int32.Parse(ItemReference, System.Globalization.NumberStyles.AllowHexSpecifier);
-            IModAdr = Int32.Parse(ModAdr, System.Globalization.NumberStyles.AllowHexSpecifier);
+            IModAdr = Int32.Parse(ModAdr);
             AttOffset = Inumber - IModAdr;
-            return String.Format("{0:X2}", AttOffset);
+            return AttOffset.ToString();
         }
         private string _getPointAddr(string RefAddress, string AttOffset)
         {
             int IDAdr = Int32.Parse(RefAddress, System.Globalization.NumberStyles.AllowHexSpecifier);
             
             int IAttOffset;
-            IAttOffset = Int32.Parse(AttOffset, System.Globalization.NumberStyles.AllowHexSpecifier);
+            IAttOffset = Int32.Parse(AttOffset);
             int Ptaddr;
             Ptaddr = IDAdr - IAttOffset;
-            // Gives the module base back as four hex digits, e.g. "011A" minus offset "0A" gives
-            // "0110".
-            return String.Format("{0:X4}", Ptaddr);
+            // Gives the module base back as the database writes it, e.g. "0026" minus offset "6"
+            // gives "32".
+            return Ptaddr.ToString();
         }
         /// <summary>
         /// Returns null when the region is not found, with the same effect on the caller as the
         /// SYS600 lookup.
         /// </summary>
-        private GatewayDeviceAttribute GetN2Attribute(string moduleName,string PointId,string attNum, string objNum)
+        private GatewayDeviceAttribute GetN2Attribute(GatewayPoint GwPoint, string moduleName,string PointId,string attNum, string objNum)
         {
             GatewayDeviceAttribute newatt = null;
             string binding;
@@ -324,99 +328,58 @@ namespace ApdGatewayConverter
                 //Nuova query per la selezione dell'attributo nel Modulo di interesse
                 string attr = string.Format("Attributes/Attribute[@ID=\"{0}\"]",attNum);
                 att = region.SelectSingleNode(attr);
-                newatt = new GatewayDeviceAttribute(att.Attributes["Description"].Value, moduleName);
+                newatt = new GatewayDeviceAttribute(GwPoint, att.Attributes["Description"].Value, moduleName);
 
                 // imposta N.Attributo e il N.item+item type 
                 newatt.AttributeNumber = attNum;
                 //Estrae le info del mapping necessarie per proporre SNVTcompatibili
-                query = string.Format("//GatewayInfo/MappingInfo/Mapping[@ID=\"{0}\"]", att.Attributes["MappingInfo"].Value);
+                query = string.Format("//GatewayInfo/Mappings/Mapping[@ID=\"{0}\"]", att.Attributes["MappingID"].Value);
                 mapping = MappingDoc.SelectSingleNode(query);
-                if (mapping.Attributes["SNVTList"] != null)
+                if (mapping.Attributes["SNVTCompatibilityList"] != null)
                 {
-                    newatt.CompatibleList = mapping.Attributes["SNVTList"].Value;
+                    newatt.SNVTCompatibleList = mapping.Attributes["SNVTCompatibilityList"].Value;
                 }
                 else
                 {
-                    newatt.CompatibleList = "";
+                    newatt.SNVTCompatibleList = "";
                 }
 
-                if (mapping.Attributes["SNVT"] != null)
+                if (mapping.Attributes["SNVTType"] != null)
                 {
-                    newatt.Type = mapping.Attributes["SNVT"].Value;
+                    newatt.SNVTType = mapping.Attributes["SNVTType"].Value;
                 }
                 else
                 {
-                    newatt.Type = "";
+                    newatt.SNVTType = "";
                 }
 
                 // The binding reference for N2 is item type, object number and attribute number,
                 // joined by commas.
                 binding = PointId + "," + objNum + "," + attNum;
-                newatt.Bindings = CreateBindings(att.Attributes["MappingInfo"].Value, binding);                
+                newatt.Bindings = CreateBindings(newatt, att.Attributes["BindingID"].Value, binding);                
             }
             
             return newatt;
         }
 
-        private GwAttributeBindingCollection CreateBindings(string MappingID,string reference)
+        private GwAttributeBindingCollection CreateBindings(GatewayDeviceAttribute oGwAttribute, string BindingID,string reference)
         {
-            string[] modes;
             GwAttributeBinding binging;
             GwAttributeBindingCollection retVal = new GwAttributeBindingCollection();
-            XmlNode bind, b_modes, b_mapping;
-            BindingType type=BindingType.Override;
-            string protocol;
-            string x=""; 
 
-
-            string q = string.Format("//GatewayInfo/MappingInfo/Mapping[@ID=\"{0}\"]",MappingID);
-            b_mapping = MappingDoc.SelectSingleNode(q);
-
-            string bindcomb = b_mapping.Attributes["BindingCombination"].Value;
-
-            // At most three entries are taken; with a limit of 3 any further commas stay inside
-            // the third entry, which then matches no case.
-            foreach (string binding in bindcomb.Split(new char[] { ',' }, 3))
+            // The attribute's binding lists what it can be bound as: IN (written to the device),
+            // OUT (read from it), ATT (written once at init).
+            string x = string.Format("//GatewayInfo/Bindings/Binding[@ID=\"{0}\"]/BindType", BindingID);
+            foreach (XmlNode bind in MappingDoc.SelectNodes(x))
             {
-                // An id other than 0 to 4 keeps the type from the previous entry, or Override for
-                // the first.
-                switch (binding)
-                {
-                    case "0":type = BindingType.Override; break;
-                    case "1":type = BindingType.Read; break;
-                    case "2":type =BindingType.Write; break;
-                    case "3":type =BindingType.Override; break;
-                    case "4":type =BindingType.Override; break;
-                }
-               
-                x = string.Format("//GatewayInfo/Bindings/Binding[@Id=\"{0}\"]",binding);
-                // Each binding id must exist under GatewayInfo/Bindings or the Protocol lookup
-                // throws.
-                bind = MappingDoc.SelectSingleNode(x);
-                protocol = bind.Attributes["Protocol"].Value;
-                b_modes = bind.SelectSingleNode("Modes");
-
-                binging = new GwAttributeBinding(binding, false,_path);
+                binging = new GwAttributeBinding(oGwAttribute, bind.Attributes["ID"].Value, false, _path);
                 binging.Reference = reference;
-                
-                // Default protocol and mode labels are set here; the converter overwrites the mode
-                // for selected bindings with the option from the old file.
-                switch (type)
-                {
-                    case BindingType.Override :
-                        binging.ProtocolValue = "Override";
-                        binging.ModeValue = "Cov Writing";
-                        break;
-                    case BindingType.Read :
-                        binging.ProtocolValue = "Read";
-                        binging.ModeValue = "Fast Poll";
-                        break;
-                    case BindingType.Write :
-                        binging.ProtocolValue = "Write";
-                        binging.ModeValue = "On Init";
-                        break;
-                }
-                
+
+                // Each binding starts with its default mode and command (Read with fast poll, Write
+                // on init); the one written to the device writes by override.
+                if (binging.BindTypeEnum == BindingTypes.Input)
+                    binging.N2Cmd = N2Commands.GetInstance().GetItem(N2Commands.K_OVERRIDE_CMD_ID);
+
                 retVal.Add(binging);
             }
 

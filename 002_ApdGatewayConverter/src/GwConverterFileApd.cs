@@ -47,7 +47,8 @@ namespace ApdGatewayConverter
             XmlNode xmlGWdevs=null;
             ApplicationGatewayCollection gwCollection = new ApplicationGatewayCollection();
             GatewayConverter Convert;
-            GatewayDeviceManager DBManager = new GatewayDeviceManager(_dbPath);
+            // The APD save uses no measure system.
+            GatewayDeviceManager DBManager = new GatewayDeviceManager(_dbPath, "SI");
             XmlDocument xmlApd = new XmlDocument();
             int Indexdev = -1;
             XmlNode DevXmlNode;
@@ -166,7 +167,7 @@ namespace ApdGatewayConverter
                 // Leggi il file xml di configurazione del device
                 convDevice = Convert.ReadOldGatewayDevice(device, Indexdev);
                 // Ritorna il nodo xml di configurazione del dispositivo
-                DevXmlNode = DBManager.SaveForApd(convDevice);
+                DevXmlNode = DBManager.SaveGatewayForAPD(convDevice);
 
                 if (root.SelectSingleNode(GWDEVS) != null)
                 {

@@ -33,7 +33,7 @@ namespace JALBERIO.FX.GatewayConverter
 				string strOutputName = m_strItemKey.Substring(n + 5);
 
 				// Try to find the Gateway Object in the old Gateway
-				m_oOldGwObject = oGwDevices.GetOldGatewayObject(strObject);
+				m_oOldGwObject = (GwObject)oGwDevices.GetOldGatewayObject(strObject);
 				if (m_oOldGwObject != null)
 				{
 					// Get the new Gateway object which contains the new info point

@@ -46,7 +46,7 @@ namespace JALBERIO.FX.GatewayConverter
 
             oGwPoints = oXmlUtility.AppendNode(oRootNode, "GwPoints");
 
-            foreach (Devices.Gateway.IGwPoint oNewGwPoint in oGwDevice.GwPoints)
+            foreach (IGwPoint oNewGwPoint in oGwDevice.GwPoints)
             {
                 //  <GwPoint ID...>
                 oGwPoint = oXmlUtility.AppendNode(oGwPoints, "GwPoint");
@@ -77,7 +77,7 @@ namespace JALBERIO.FX.GatewayConverter
 
                 oGwAtts = oXmlUtility.AppendNode(oGwPoint, "GwAtts");
 
-                foreach (Devices.Gateway.IGwAttribute oNewGwAttrib in oNewGwPoint.Attributes)
+                foreach (IGwAttribute oNewGwAttrib in oNewGwPoint.Attributes)
                 {
                     // Hack to remove Analog value SyetemModeSetting from Equipment Controller device export
                     if (oGwDevice.Type == "N2Open")

@@ -1,7 +1,6 @@
 using System;
 using JALBERIO.Common.AddressBook;
 using JALBERIO.FX.Common;
-using JALBERIO.Common.Format;
 using JALBERIO.Utilities;
 using JALBERIO.Common.Application.Data;
 using JALBERIO.Common.Devices;

@@ -181,7 +181,7 @@ namespace JALBERIO.FX.Applications.Data
 
             // The newt field is NON optional for N4 and WNE projects
             //-------------------------------------------------------
-            IGatewayDevices oGateway = oUnknownBuilder.QueryInterface<IGatewayDevicesBuilder>().GetResult();
+            IList<JALBERIO.Common.Devices.Gateway.IGatewayDevice> oGateway = oUnknownBuilder.QueryInterface<IGatewayDevicesBuilder>().GetResult();
             // Passed through even when null; the newt comment states it is required for N4 and WNE
             // projects.
             oApplication.LoadGatewayDevices(oGateway);

@@ -156,7 +156,7 @@ namespace JALBERIO.FX.Applications.Data
 				{
 					// StateText also records FXId in addition to the list of states. Every other
 					// states property gets only the list.
-					if(property.BACnetPropertyIdentifier == eBACnetPropertyIdentifier.StateText)
+					if(property.BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.StateText)
 						bacnetProfileBuilder.SetPropertyValue(property, oIteratorBACnetProps.Current.GetAttribute("FXId", ""));
 
 					bacnetProfileBuilder.SetPropertyValue((IFXBACnetStatesProperty)property, _parsePropertyStates(oIteratorBACnetProps.Current, bacnetProfileBuilder));

@@ -7,8 +7,6 @@ using JALBERIO.Common.Application.Compiler;
 using JALBERIO.Common.Application.Data;
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Applications.Data;
-using JALBERIO.Utilities.Serialization;
-using Utility=JALBERIO.Utilities.Utility;
 
 namespace JALBERIO.FX.Applications.Data
 {

@@ -7,7 +7,6 @@ using JALBERIO.Common.Network.N2;
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Applications.Data;
 using JALBERIO.FX.Applications.Data.Serializers5;
-using JALBERIO.Utilities.Serialization;
 using System.IO;
 using System.Xml;
 using JALBERIO.Common.Items;
@@ -279,7 +278,7 @@ namespace JALBERIO.FX.Applications.Data
                     XmlElement XmlDevice = null;
                     XmlElement XmlDeviceNode = null;
 
-                    if (deviceApp.Device.DeviceType == eDeviceType.Device)
+                    if (deviceApp.Device.DeviceType == JALBERIO.Common.Devices.eDeviceType.Device)
                     {
                         XmlDevice = (XmlElement)root.SelectSingleNode("AppObjects/O_Macro/I_AppObject");
                         XmlDeviceNode = (XmlElement)XmlDevice.SelectSingleNode("InReferences");

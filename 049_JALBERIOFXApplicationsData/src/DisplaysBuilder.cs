@@ -51,6 +51,14 @@ namespace JALBERIO.FX.Applications.Data
       private void pInitialize()
       {
          m_oDictDisplays = new Dictionary<string, IDisplays>();
+      }
+
+      /// <summary>
+      /// The display factories are fetched when the first display is added, so files without
+      /// displays load where no display plug-in is installed.
+      /// </summary>
+      private void pInitializeFactories()
+      {
          m_oApplicationFactory = JALBERIO.FX.Common.FactoryRepository.GetFactory<JALBERIO.Common.Application.IApplicationFactory>();
          m_oDisplayApplicationFactory = JALBERIO.FX.Common.FactoryRepository.GetFactory<JALBERIO.Common.Displays.IDisplayApplicationFactory>();
          m_oDisplayProfileFactory = JALBERIO.FX.Common.FactoryRepository.GetFactory<IDisplayProfileFactory>();
@@ -167,6 +175,10 @@ namespace JALBERIO.FX.Applications.Data
 
       public void AddDisplay(string strDevAppKey, eFXDisplayMode DisplayMode, XmlNode oXmlNodeDisplay)
       {
+         if (m_oDisplayApplicationFactory == null)
+         {
+            pInitializeFactories();
+         }
          // The key must name a device application built by the device apps builder; otherwise the
          // indexer's lookup decides what happens.
          IDeviceApplication oDevApp = FxApplication.DeviceApplications[strDevAppKey];

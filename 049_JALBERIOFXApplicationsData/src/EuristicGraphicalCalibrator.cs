@@ -7,7 +7,7 @@ using JALBERIO.Common.Macro;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Drawing;
 using JALBERIO.FX.Common.Drawing;
-using Utility = JALBERIO.Utilities.Drawing;
+using GraphicPoint = JALBERIO.Utilities.Drawing.GraphicPoint;
 
 namespace JALBERIO.FX.Applications.Data
 {
@@ -61,7 +61,7 @@ namespace JALBERIO.FX.Applications.Data
 				foreach (ICanvasElement canv in m_RestoringLocations.Keys)
 				{
 					oPt = m_RestoringLocations[canv];
-					canv.Location = new Utility.GraphicPoint(oPt.X, oPt.Y);
+					canv.Location = new GraphicPoint(oPt.X, oPt.Y);
 				}
 				
 			}
@@ -155,20 +155,20 @@ namespace JALBERIO.FX.Applications.Data
 				m_RestoringLocations.Add(oCanvasElement, new System.Drawing.Point(oCanvasElement.Location.X, oCanvasElement.Location.Y));
 				
 				//Modify point
-				oCanvasElement.Location = new Utility.GraphicPoint(newX, newY);
+				oCanvasElement.Location = new GraphicPoint(newX, newY);
 
 			}
 			else
 			{
 				// Items without a location are placed at the origin and are not recorded, so
 				// restoring leaves them there.
-				oCanvasElement.Location = new Utility.GraphicPoint(0, 0);
+				oCanvasElement.Location = new GraphicPoint(0, 0);
 			}
 		}
 
 		private static void pCalibrateProfile(IApplicationElement oAppElement, bool invert)
 		{
-			Utility.GraphicPoint oLocation;
+			GraphicPoint oLocation;
 
 			int nIndex;
 			IApplicationItem oAppItem;
@@ -243,21 +243,21 @@ namespace JALBERIO.FX.Applications.Data
 				int nLast = oTarget.PathToSource.Points.Count;
 				for (int ptIndex = 0; ptIndex < nLast; ptIndex++)
 				{
-					Utility.GraphicPoint oPt = oTarget.PathToSource.Points[ptIndex];
+					GraphicPoint oPt = oTarget.PathToSource.Points[ptIndex];
 
 					// Path points are scaled but neither shifted nor clamped. Their originals are
 					// kept as a serialized string.
 					int newx = invert ? oPt.X * FACTOR : oPt.X / FACTOR;
 					int newy = invert ? oPt.Y * FACTOR : oPt.Y / FACTOR;
 
-					oTarget.PathToSource.Points[ptIndex] = new Utility.GraphicPoint(newx, newy);
+					oTarget.PathToSource.Points[ptIndex] = new GraphicPoint(newx, newy);
 				}
 			}
 		}
 
 		private static void pCalibrateContinuations(IContainerElement oContainer, bool invert)
 		{
-			Utility.GraphicPoint oLocation;
+			GraphicPoint oLocation;
 
             IList<ICanvasElement> arrSlaves = new List<ICanvasElement>();
 			foreach (IContinuation continuation in oContainer.Continuations)
@@ -280,7 +280,7 @@ namespace JALBERIO.FX.Applications.Data
 			}
 		}
 
-		private static void pAlignProxyPoints(Utility.GraphicPoint originalPoint, IList<ICanvasElement> itemList, int startIndex, int endIndex, int delta)
+		private static void pAlignProxyPoints(GraphicPoint originalPoint, IList<ICanvasElement> itemList, int startIndex, int endIndex, int delta)
 		{
 			for (int index = startIndex; index <= endIndex; index++)
 			{

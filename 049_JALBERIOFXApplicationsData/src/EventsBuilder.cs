@@ -9,7 +9,6 @@ using JALBERIO.Common.Network;
 using JALBERIO.Common.Trends;
 using JALBERIO.Utilities.Cloning;
 using JALBERIO.Common.Types;
-using JALBERIO.Common.Iterators;
 using JALBERIO.Common.Services;
 using JALBERIO.Common.Items;
 using JALBERIO.Utilities.Generics;

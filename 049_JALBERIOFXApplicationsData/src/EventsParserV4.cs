@@ -93,7 +93,7 @@ namespace JALBERIO.FX.Applications.Data
 				String strItemKeyNF = oIteratorEvent.Current.GetAttribute("ItemKey", "");
 
 				// Notification Priorities
-				XPathNodeIterator oNotifPriotIterator = oIteratorEvent.Current.Select("NotificationPriorities/NotificationPrioriti");
+				XPathNodeIterator oNotifPriotIterator = oIteratorEvent.Current.Select("NotificationPriorities/NotificationPriority");
 				IList<INameValueCouple<Int32, eServiceType>> oNotifPriotList = new List<INameValueCouple<Int32, eServiceType>>();
 				while (oNotifPriotIterator.MoveNext())
 				{

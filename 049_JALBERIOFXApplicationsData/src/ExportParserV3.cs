@@ -5,6 +5,7 @@ using JALBERIO.Common.Application.Data;
 using JALBERIO.Common.Exceptions;
 
 using JALBERIO.FX.Common.Database;
+using JALBERIO.Common.Application.Compiler;
 
 namespace JALBERIO.FX.Applications.Data
 {
@@ -84,7 +85,7 @@ namespace JALBERIO.FX.Applications.Data
             // because each of those calls depends on the builder's current database format.
             oFwDBBuilder.AddFwDatabase(strDeviceID, strFWVersion);
 
-            IDatabase oDb = oFwDBBuilder.GetResult();
+            IFwDatabase oDb = oFwDBBuilder.GetResult();
 
             String strCurrentDescription = "";
             String strCurrentStream = "";

@@ -5,7 +5,6 @@ using JALBERIO.Common.Application.Data;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Devices.Gateway;
 using JALBERIO.Common.Services;
-using JALBERIO.Common.Parameters;
 
 namespace JALBERIO.FX.Applications.Data
 {

@@ -50,8 +50,8 @@ namespace JALBERIO.FX.Applications.Data
 
 			int nExecOrderWeight = DeviceAppsParserV5.GetAppObjectExecOrderWeightFromKey(strObjectKey);
 
-			string strDeviceKey			= Utilities.Utility.GetXmlElementValue(oXPathNavigator, "DevKey");
-			string strGwObjID			= Utilities.Utility.GetXmlElementValue(oXPathNavigator, "GwObjID");
+			string strDeviceKey			= Utility.GetXmlElementValue(oXPathNavigator, "DevKey");
+			string strGwObjID			= Utility.GetXmlElementValue(oXPathNavigator, "GwObjID");
 
 			IHandle<IApplicationElement> oHandleAppElement = oDeviceAppsBuilder.AddGatewayObject(oHandleContainer,
 				nExecOrderWeight, strObjectKey, strObjectDescriptionKey, oObjectPosition, strDeviceKey,

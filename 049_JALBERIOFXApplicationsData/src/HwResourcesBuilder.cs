@@ -1,11 +1,9 @@
 using System;
 
 using JALBERIO.Common.Application.Data;
-using JALBERIO.Common.Parameters;
 using JALBERIO.Common.Resources;
 using JALBERIO.Common.Devices;
 using JALBERIO.Utilities.Cloning;
-using JALBERIO.Common.Objects.Types;
 namespace JALBERIO.FX.Applications.Data
 {
    /// <summary>

@@ -115,7 +115,7 @@ namespace JALBERIO.FX.Applications.Data
                 String strDirection = oIteratorItem.Current.GetAttribute("Direction", "");
                 // Any Direction other than exactly "Input", including a missing one, is treated as
                 // output.
-                eDirection oDataDirection = strDirection == "Input" ? eDirection.INPUT : eDirection.OUTPUT;
+                eDirection oDataDirection = strDirection == "Input" ? eDirection.Input : eDirection.Output;
                 String strRawValue = oIteratorItem.Current.GetAttribute("RawValue", "");
                 String strFuncblockKey = oIteratorItem.Current.GetAttribute("FuncBlockKey", "");
                 String strPointKey = oIteratorItem.Current.GetAttribute("PointKey", "");

@@ -16,6 +16,7 @@ namespace JALBERIO.FX.Applications.Data
 		internal enum eMode
 		{
 			KeyBased,
+			Standard = KeyBased,
 			IndexBased
 		}
 

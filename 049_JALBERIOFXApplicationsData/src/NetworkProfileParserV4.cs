@@ -3,7 +3,6 @@ using System.Xml.XPath;
 using JALBERIO.Common.Application.Data;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
-using JALBERIO.BACnet.Export;
 using JALBERIO.Utilities.Drawing;
 using JALBERIO.Utilities.Generics;
 
@@ -42,7 +41,7 @@ namespace JALBERIO.FX.Applications.Data
                 return;
 
             if (oParseEventHandler != null)
-                oParseEventHandler.HandleEvent(eParseEvent.NetworkProfilesBegin);
+                oParseEventHandler.HandleEvent(eParseEvent.NetworkProfilesBegin, 0);
 
             bool bIsFirstNetworkPoint = true;
             XPathNavigator oXPathNavigator = oXPathDocument.CreateNavigator();            

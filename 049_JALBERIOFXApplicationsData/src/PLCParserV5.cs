@@ -51,7 +51,7 @@ namespace JALBERIO.FX.Applications.Data
 			// The environment code is read from the PLC_Extensions child element.
 			XPathNavigator x3plusPLC = oXPathNavigator.SelectSingleNode("PLC_Extensions");
 			
-			string strEnvironment		= Utilities.Utility.GetXmlElementValue(x3plusPLC, "Environment");
+			string strEnvironment		= Utility.GetXmlElementValue(x3plusPLC, "Environment");
 
 			//Creating PLC Object
 			Objects.ePLCType ePlcType = pGetPLCType(strEnvironment);
@@ -59,7 +59,7 @@ namespace JALBERIO.FX.Applications.Data
 			IHandle<IApplicationElement> oHandleAppElement = oDeviceAppsBuilder.AddPLCObject(oHandleContainer, nExecOrderWeight, ePlcType, strObjectKey, strObjectDescriptionKey, oObjectPosition);
 
 			//Updating PLC object
-			XmlNode xmlPLC = Utilities.Utility.BuildXmlNodeFromXmlStream(oXPathNavigator.OuterXml);
+			XmlNode xmlPLC = Utility.BuildXmlNodeFromXmlStream(oXPathNavigator.OuterXml);
 			oDeviceAppsBuilder.UpdatePLCObject(oHandleAppElement, xmlPLC);
 
 			return oHandleAppElement;

@@ -4,9 +4,6 @@ using JALBERIO.Utilities.Generics;
 
 using JALBERIO.Common.Application;
 using JALBERIO.Common.Application.Data;
-using JALBERIO.Common.IO.Data;
-using JALBERIO.Common.IO.Ports;
-using JALBERIO.Common.IO.Ports.Data;
 using JALBERIO.Common.Services;
 
 
@@ -41,7 +38,7 @@ namespace JALBERIO.FX.Applications.Data
                 return;
 
             if (oParseEventHandler != null)
-                oParseEventHandler.HandleEvent(eParseEvent.ServicesBegin);
+                oParseEventHandler.HandleEvent(eParseEvent.ServicesBegin, 0);
 
             XPathNavigator xNav = oXPathDocument.CreateNavigator();
             XPathNavigator xConfigNav = xNav.SelectSingleNode("Configuration");

@@ -40,7 +40,7 @@ namespace JALBERIO.FX.Applications.Data
                 return;
 
             if (oParseEventHandler != null)
-                oParseEventHandler.HandleEvent(eParseEvent.DeviceApplicationsBegin);
+                oParseEventHandler.HandleEvent(eParseEvent.DeviceApplicationsBegin, 0);
 
             try
             {

@@ -5,15 +5,12 @@ using System.Xml.XPath;
 using JALBERIO.Common.Application;
 using JALBERIO.Common.Application.Data;
 using JALBERIO.Common.Events;
-using JALBERIO.Common.IO.Data;
 using JALBERIO.Common.Services;
 using JALBERIO.Common.Trends;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Items;
 
-using JALBERIO.BACnet.Export;
 using JALBERIO.Utilities.Generics;
-using JALBERIO.Utilities.Logging;
 
 
 namespace JALBERIO.FX.Applications.Data

@@ -556,6 +556,12 @@ namespace JALBERIO.FX.Devices.Gateway
          // If the XML DB environment variable is not defined, then the detection of the variable will fail
          // But the application shouldn't fail then because of #2
          string strXMLDBPath = Environment.GetEnvironmentVariable("XMLDB", EnvironmentVariableTarget.User);
+         if(String.IsNullOrEmpty(strXMLDBPath))
+         {
+            // Else the database root the rest of the program opened (DBConnections), if any.
+            try { strXMLDBPath = JALBERIO.Common.DBConnections.GetInstance().DBRootPath; }
+            catch (JALBERIO.Common.FrameworkNotInizializedException) { }
+         }
          if(!String.IsNullOrEmpty(strXMLDBPath))
          {
             string strDevObjects = System.IO.Path.Combine(strXMLDBPath, @"Objects\O_gateway_id");

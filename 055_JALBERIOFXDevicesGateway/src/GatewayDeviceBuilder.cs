@@ -5,6 +5,7 @@ using System.Collections.Generic ;
 using JALBERIO.FX.Types ;
 using JALBERIO.Common.Types ;
 using JALBERIO.Common.Items ;
+using JALBERIO.Common;
 using JALBERIO.Common.Utilities ;
 using JALBERIO.Common.Network.N2 ;
 
@@ -505,13 +506,13 @@ namespace JALBERIO.FX.Devices.Gateway
                         {
                             switch (oGwPoint.PrnDirection)
                             {
-                                case eDirection.INPUT:
+                                case eDirection.Input:
                                     if (oGwAttribute.Bindings.GetItem(BindingTypes.Input) != null)
                                     {
                                         oGwAttribute.Bindings.GetItem(BindingTypes.Input).Selected = true;
                                     }
                                     break;
-                                case eDirection.OUTPUT:
+                                case eDirection.Output:
                                     if (oGwAttribute.Bindings.GetItem(BindingTypes.Output) != null)
                                     {
                                         oGwAttribute.Bindings.GetItem(BindingTypes.Output).Selected = true;
@@ -812,12 +813,12 @@ namespace JALBERIO.FX.Devices.Gateway
                             if ( oN2CmdInfo.IsDevFwSupported(m_strDevFwType) )
                             {
                                 oSupportedN2Cmds.Add(oN2CmdInfo.N2Cmd) ;
-                                if ( oN2CmdInfo.N2Cmd.ID == eProtocolCommand.AllWrite )
+                                if ( oN2CmdInfo.N2Cmd.ID == (int)eProtocolCommand.AllWrite )
                                 {
                                     bCreateBinding = true ;
                                 }
 
-                                if ( oN2CmdInfo.N2Cmd.ID == eProtocolCommand.WriteDefault )
+                                if ( oN2CmdInfo.N2Cmd.ID == (int)eProtocolCommand.WriteDefault )
                                 {
                                     oGwBinding.N2Cmd = oN2CmdInfo.N2Cmd;
                                     bCreateBinding = true ;

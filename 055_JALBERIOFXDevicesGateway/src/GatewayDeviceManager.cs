@@ -2,6 +2,7 @@ using System;
 using System.Xml;
 
 using JALBERIO.Common.UoM;
+using JALBERIO.Common;
 using JALBERIO.Common.Utilities;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Items;

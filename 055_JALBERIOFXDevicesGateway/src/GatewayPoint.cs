@@ -1,6 +1,7 @@
 using System.Collections.ObjectModel;
 
 using JALBERIO.Common.Types;
+using JALBERIO.Common.Items;
 using JALBERIO.Common.Utilities;
 
 using JALBERIO.FX.Types;

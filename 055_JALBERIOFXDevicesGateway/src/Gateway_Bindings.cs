@@ -5,6 +5,7 @@ using System.Diagnostics;
 
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Items;
+using JALBERIO.Common;
 using JALBERIO.Common.Utilities;
 
 using JALBERIO.FX.Types;

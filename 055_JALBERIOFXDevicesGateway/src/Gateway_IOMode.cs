@@ -7,7 +7,7 @@ namespace JALBERIO.FX.Devices.Gateway
     /// <summary>
     /// A single read or write mode. ID and Description come from attributes of an XML node.
     /// </summary>
-    public abstract class IOMode
+    public abstract class IOMode : JALBERIO.Common.Devices.Gateway.IN2InOutMode
     {
         #region Protected Fields
 
@@ -60,6 +60,14 @@ namespace JALBERIO.FX.Devices.Gateway
         /// </summary>
         public abstract eMode ToEnum();
 
+        /// <summary>
+        /// eMode and eN2PollMode number the poll modes alike.
+        /// </summary>
+        eN2PollMode JALBERIO.Common.Devices.Gateway.IN2InOutMode.ToEnum()
+        {
+            return (eN2PollMode)ToEnum();
+        }
+
         #endregion Public Methods
     }
 
@@ -87,7 +95,7 @@ namespace JALBERIO.FX.Devices.Gateway
             switch (m_nID)
             {
                 case ReadModes.K_COS_READING:
-                    eReadMode = eMode.COS;
+                    eReadMode = eMode.Cos;
                     break;
                 case ReadModes.K_SLOW_POLL:
                     eReadMode = eMode.Slow;

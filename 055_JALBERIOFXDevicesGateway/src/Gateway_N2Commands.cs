@@ -130,7 +130,7 @@ namespace JALBERIO.FX.Devices.Gateway
 
     #region N2Command Class
 
-    public class N2Command
+    public class N2Command : JALBERIO.Common.Devices.Gateway.IN2ProtocolCommand
     {
         #region Protected Fields
 
@@ -199,6 +199,14 @@ namespace JALBERIO.FX.Devices.Gateway
             Debug.Assert(eSupportedN2Cmd != eProtocolCommand.Undefined, "N2Command.ToEnum() - Invalid Command ID");
 
             return eSupportedN2Cmd;
+        }
+
+        /// <summary>
+        /// The database IDs are the eN2ProtocolCommand values.
+        /// </summary>
+        eN2ProtocolCommand JALBERIO.Common.Devices.Gateway.IN2ProtocolCommand.ToEnum()
+        {
+            return (eN2ProtocolCommand)m_nID;
         }
 
         public override string ToString()

@@ -20,7 +20,7 @@ namespace JALBERIO.FX.Objects
     /// serialization; fields marked NonSerialized (icon, container) are not part of that copy.
     /// </summary>
     [Serializable]
-    public abstract class AppObject : ICloneable, IAppObjectExt, IApplicationElement, JALBERIO.Common.Drawing.ICanvasElement
+    public abstract class AppObject : ICloneable, IAppObjectExt, IApplicationElement, JALBERIO.Common.Drawing.ICanvasElement, JALBERIO.Common.ICollectableElement
     {
         #region Private fields        
         // Variable specifying a reference to the object's profile

@@ -299,8 +299,8 @@ namespace JALBERIO.FX.Objects
 					string sChannelItemName	= pGetChannelItemName(nIndex);
 
 					IAttribute	oSetup			= this.Profile.Attributes.GetItemByName(sSetupItemName);
-					IInput		oSetupInput		= this.Profile.Inputs.GetItemByName(sSetupItemName);
-					IInput		oChannelInput	= this.Profile.Inputs.GetItemByName(sChannelItemName);
+					IInput		oSetupInput		= this.Profile.Inputs == null ? null : this.Profile.Inputs.GetItemByName(sSetupItemName);
+					IInput		oChannelInput	= this.Profile.Inputs == null ? null : this.Profile.Inputs.GetItemByName(sChannelItemName);
 
 					IValue oSetupValue = null;
 

@@ -70,9 +70,9 @@ namespace JALBERIO.FX.Objects.Iom
             if (type is StructType)
             {
                 StructType st = (StructType)type;
-                _fields = new FieldItems(st.Fields.Count);
+                System.Collections.Generic.List<Item> _fields = new System.Collections.Generic.List<Item>(st.Fields.Count);
                 // Restart numbering so that field indexes begin at 0.
-                count = 0;
+                int count = 0;
                 foreach (JALBERIO.Common.Types.Type fi in st.Fields)
                 {
                     Item item = null;
@@ -88,6 +88,7 @@ namespace JALBERIO.FX.Objects.Iom
                     }
                     _fields.Add(item);
                 }
+                SetFields(_fields);
             }
         }
 

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using JALBERIO.FX;
-using JALBERIO.FX.DataTypes;
 using JALBERIO.Common.Types;
 using StdType = JALBERIO.Common.Types.Type;
 
@@ -29,11 +28,11 @@ namespace JALBERIO.FX.Objects.Iom
         /// must fit that buffer.
         /// </summary>
         public IomInput(string strName, string strLinkReference, string logicalAddress, bool bIsConnected, StdType SNVTType, bool isPermanent)
-            : base(strName, true, "", false, new FWInfo(eFWDBType.ffMAIN_DB, 3, 0), false)
+            : base(strName, true, "", false, new FWInfo(JALBERIO.Common.Objects.eFwDBType.CDB, 3, 0), false)
         {
             // Convert.ToInt32 rounds to the nearest integer with ties to even. A factor of 2.5
             // gives "2" and 3.5 gives "4".
-            _factor = Convert.ToInt32(SNVTType.Factor).ToString();
+            _factor = Convert.ToInt32(SNVTType.TypeInfo.Factor).ToString();
             _logicalAddress = logicalAddress;
             _isPermanent = isPermanent;
             _SNVTType = SNVTType;

@@ -40,7 +40,7 @@ namespace JALBERIO.FX.Objects.Iom
         /// dimension. A new module counts as the last one on its device until IsLast is set.
         /// </summary>
         public IomObject(string strAddress, string strApplicationID)
-            : base("", "", null, SWID, "Extension Modules", new FWDimension(0, 0, 0, 8), (short)FunctionBlockType.EXTMOD)
+            : base("", "", null, SWID, "Extension Modules", new JALBERIO.FX.Common.FwDimension(0, 0, 0, 8), (short)FunctionBlockType.EXTMOD)
         {
             m_strAddress = strAddress;
             m_strApplicationID = strApplicationID;

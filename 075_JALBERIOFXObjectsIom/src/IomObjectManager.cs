@@ -3,6 +3,7 @@ using System.Xml;
 using JALBERIO.FX;
 using JALBERIO.FX.Types;
 using JALBERIO.Common.Types;
+using JALBERIO.Common;
 using JALBERIO.Common.Utilities;
 using JALBERIO.FX.BALComponents;
 using JALBERIO.Common.Items;
@@ -143,7 +144,7 @@ namespace JALBERIO.FX.Objects.Iom
                     cl = input.Attributes[K_SNVT_COMPATIBLE_LIST].Value.ToString();
                     newInput.UpdateCompatibilityList(cl);
                 }
-                newIom.Inputs.Add(newInput);
+                newIom.Profile.Inputs.Add(newInput);
 
             }
             #endregion
@@ -185,7 +186,7 @@ namespace JALBERIO.FX.Objects.Iom
                 if (output.Attributes[K_DISPLAY_WRITABLE] != null)
                     newOutput.DisplayWritable = true;
 
-                newIom.Outputs.Add(newOutput);
+                newIom.Profile.Outputs.Add(newOutput);
 
             }
             #endregion
@@ -225,7 +226,7 @@ namespace JALBERIO.FX.Objects.Iom
                 if (newAttr == null)
                     throw new NullReferenceException("One error occured in IomObject Build Method during compile operation");
 
-               newIom.Attributes.Add(newAttr);
+               newIom.Profile.Attributes.Add(newAttr);
             }
             #endregion Build Attributes
             return newIom;
@@ -302,7 +303,7 @@ namespace JALBERIO.FX.Objects.Iom
                                     // The link reference is fixed to "0", so the raw firmware
                                     // bytes come from that hex string.
                                     input = new IomInput(childInput.Name, "0", logAddress, true, m_oTypeBuilder.Build(type),(permanent=="1"));
-                                    newObj.Inputs.Add(input);
+                                    newObj.Profile.Inputs.Add(input);
                                 }
                             }
 
@@ -341,7 +342,7 @@ namespace JALBERIO.FX.Objects.Iom
                                 {//create output and add to collection
                                     output = new IomOutput(childOutput.Name, m_oTypeBuilder.Build(type),
                                         logAddress, true, false, false, Convert.ToInt32(offset), Convert.ToInt32(idx));
-                                    newObj.Outputs.Add(output);
+                                    newObj.Profile.Outputs.Add(output);
                                 }
                             }
                         }
@@ -395,7 +396,7 @@ namespace JALBERIO.FX.Objects.Iom
                                     {
                                         attribute = new IomAttribute(childAttribute.Name, m_oTypeBuilder.Build(type), (permanent=="1"), logAddress, value);
                                     }
-                                    newObj.Attributes.Add(attribute);
+                                    newObj.Profile.Attributes.Add(attribute);
                                 }
                             }
                         }

@@ -30,7 +30,7 @@ namespace JALBERIO.FX.Objects.Iom
         {
             m_bIsConnected = isConnectd;
             // Convert.ToInt32 rounds to the nearest integer with ties to even, so 2.5 becomes "2".
-            _factor = Convert.ToInt32(oSnvtType.Factor).ToString();
+            _factor = Convert.ToInt32(oSnvtType.TypeInfo.Factor).ToString();
             _logicalAddress = logicalAddress;
             _isAoo = isAoo;
             _outputObjOffset = objIdx;

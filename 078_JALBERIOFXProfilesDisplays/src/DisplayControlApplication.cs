@@ -2,10 +2,8 @@ using System;
 using System.Collections.Generic;
 
 using JALBERIO.Utilities.Cloning;
-using JALBERIO.Utilities.Collections.Generics;
 
 using JALBERIO.Common.Application.Display;
-using JALBERIO.Common.Items;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Events;
@@ -16,6 +14,9 @@ using JALBERIO.Common.AddressBook;
 
 namespace JALBERIO.FX.Profiles.Displays
 {
+    using JALBERIO.Utilities.Collections.Generics;
+    using JALBERIO.Common.Items;
+
     [Serializable]
     class WritableList<T> : ReadOnlyList<T>
     {
@@ -169,7 +170,7 @@ namespace JALBERIO.FX.Profiles.Displays
         /// direction. An unknown category leaves the list null and throws on use. An unknown type
         /// returns false.
         /// </summary>
-        public bool ContainsItem(ItemCategory cat, Common.Items.ItemType type)
+        public bool ContainsItem(ItemCategory cat, ItemType type)
         {
             IReadOnlyList<IApplicationItem> searchList = null;
 
@@ -198,15 +199,15 @@ namespace JALBERIO.FX.Profiles.Displays
             bool res = false;
             switch (type)
             {
-                case Common.Items.ItemType.Enum:
+                case ItemType.Enum:
                     res = _containsItemType(searchList, "EnumType");
                     break;
 
-                case Common.Items.ItemType.Numeric:
+                case ItemType.Numeric:
                     res = _containsItemType(searchList, "NumericType");
                     break;
 
-                case Common.Items.ItemType.EnumAndNumeric:
+                case ItemType.EnumAndNumeric:
                     // The EnumAndNumeric case only checks that the list has at least one item,
                     // whatever the item types are.
                     res = searchList.Count > 0;
@@ -965,7 +966,7 @@ namespace JALBERIO.FX.Profiles.Displays
                 {
                     // An input resolves through its chain of sources down to the network or object
                     // item that drives it. An input with no source gives null.
-                    item = NavigateSources((appObject.Inputs as IObjectItemList<IInput>).GetItemByKey(objItemKey));
+                    item = NavigateSources((appObject.Inputs as IObjectItemList<IInput>).GetItemByKey(objItemKey) as ITarget);
                 }
                 else
                 {

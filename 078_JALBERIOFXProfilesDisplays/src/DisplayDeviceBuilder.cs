@@ -73,7 +73,7 @@ namespace JALBERIO.FX.Profiles.Displays
         /// <summary>
         /// The final true is passed straight to the base builder. Its meaning is decided there.
         /// </summary>
-        public override Services BuildServices(TypeBuilderEx typeBuilder, string deviceName, string fwVersion)
+        public override Devices.Services.Services BuildServices(TypeBuilderEx typeBuilder, string deviceName, string fwVersion)
         {
             //call the base generate services description
             return base.pBuildServices(typeBuilder, deviceName, fwVersion, true);

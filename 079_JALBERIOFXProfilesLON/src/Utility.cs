@@ -374,7 +374,7 @@ namespace JALBERIO.FX.Profiles.LON
                     // name; an invalid one makes the element creation throw.
                     XmlElement e = XmlUtility.AddNode(xmlDoc, nvele, pair.Value.Name);
 
-                    XmlUtility.AddNode(xmlDoc, e, "Direction", pair.Value.Direction.ToString());
+                    XmlUtility.AddNode(xmlDoc, e, "Direction", pair.Value.Direction == eDirection.Input ? "Input" : pair.Value.Direction == eDirection.Output ? "Output" : pair.Value.Direction.ToString());
                     XmlUtility.AddNode(xmlDoc, e, "SNVTType", pair.Value.Type.NumericID.ToString());
                     XmlUtility.AddNode(xmlDoc, e, "Length", pair.Value.Type.Length.ToString());
                     XmlUtility.AddNode(xmlDoc, e, "SISD", pair.Value.SelfDocumentation);

@@ -55,9 +55,10 @@ namespace JALBERIO.Common.Devices
         DEVICE_FACE_PLATE_MMI = 21,
         DEVICE_AS_INVARIANT = 22,
         DEVICE_TCCOMMISSIONER = 23,
-        DISTRIBUTED = 24,
-        FREE_PROGRAMMING = 25,
-        PRESET = 26,
+        DISTRIBUTED = FX14,
+        FREE_PROGRAMMING = FX15,
+        PRESET = FX06,
+        Device = MASTER,
     }
 
 

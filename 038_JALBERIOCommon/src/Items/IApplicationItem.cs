@@ -42,6 +42,13 @@ namespace JALBERIO.Common.Items
         NetworkInput = Input,
         ePointingToAssociate = Input,
         ePointedFromAssociate = Output,
+        eDirInput = Input,
+        eDirOutput = Output,
+        eDirAttribute = Undefined,
+        dirOutput = Output,
+        bdInput = Input,
+        I = Input,
+        O = Output,
     }
 
     /// <summary>

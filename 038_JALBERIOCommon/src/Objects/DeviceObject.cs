@@ -111,6 +111,10 @@ namespace JALBERIO.Common.Objects
         PLC_SFC = PLC_IL,
         PLC_NotDefined = PLC_NONE,
         FSM = PLC_FSM,
+        ptAssembly = PLC_Ladder,
+        ptFunction = PLC_IL,
+        ptBlock = PLC_FSM,
+        ptUnknown = PLC_NONE,
     }
 
     public enum eOptimizedCode

@@ -42,5 +42,6 @@ namespace JALBERIO.Common.Services
         RemoteAccess = Web,
         IpTel = Phone,
         Action = 13,
+        None = Unknown,
     }
 }

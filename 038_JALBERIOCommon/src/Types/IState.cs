@@ -10,5 +10,9 @@ namespace JALBERIO.Common.Types
     /// </summary>
     public interface IState : INameValueCouple<int, String>
     {
+        /// <summary>
+        /// "(value,name)" when bValueFirst, else "(name,value)", with the given separator.
+        /// </summary>
+        string Serialize(char chSeparator, bool bValueFirst);
     }
 }

@@ -20,7 +20,7 @@ namespace JALBERIO.Common.Types
         STAND_ALONE = Standalone,
         NV_RAMS = 10,
         Switch = 11,
-        FLASH_APP = 12,
+        FLASH_APP = Standalone,
         DISTRIB_2013_FORMAT = Intermediate,
         DISTRIB_2017_FORMAT = Distributed,
         Extended = 13,
@@ -37,5 +37,6 @@ namespace JALBERIO.Common.Types
         FW2 = Intermediate,
         eCDBApplicationFormat_New = Switch,
         eCDBApplicationFormat_Compact = Standalone,
+        DCM = Distributed,
     }
 }

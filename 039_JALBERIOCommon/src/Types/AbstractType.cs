@@ -37,7 +37,7 @@ namespace JALBERIO.Common.Types
             string states = "";
             if (TypeDefaultManager.IsInstantiated)
             {
-                ITypeInfo defaults = TypeDefaultManager.GetInstance().GetTypeInfo(numericID.ToString());
+                ITypeInfo defaults = TypeDefaultManager.CreateInstance().GetTypeInfo(numericID.ToString());
                 priority = defaults.Priority;
                 states = defaults.DefaultStates;
             }

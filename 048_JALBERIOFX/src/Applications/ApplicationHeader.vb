@@ -14,7 +14,7 @@ Namespace JALBERIO.FX.Applications
         Private msUser As String
         Private msCode As String
         Private msTool As String
-        Private msUnitSystem As String
+        Private meUnitSystem As JALBERIO.Common.UoM.MeasureSystem
         Private msDevice As String
         Private msFWVersion As String
 #End Region
@@ -29,7 +29,7 @@ Namespace JALBERIO.FX.Applications
             msUser = user
             msCode = code
             msTool = tool
-            msUnitSystem = unitSystem
+            meUnitSystem = CType([Enum].Parse(GetType(JALBERIO.Common.UoM.MeasureSystem), unitSystem), JALBERIO.Common.UoM.MeasureSystem)
             msDevice = device
             msFWVersion = fwVersion
         End Sub
@@ -78,9 +78,12 @@ Namespace JALBERIO.FX.Applications
             End Get
         End Property
 
-        Public ReadOnly Property UnitSystem() As String
+        ''' <summary>
+        ''' Read from the UnitSystem leaf by member name ("SI", "US").
+        ''' </summary>
+        Public ReadOnly Property UnitSystem() As JALBERIO.Common.UoM.MeasureSystem
             Get
-                Return msUnitSystem
+                Return meUnitSystem
             End Get
         End Property
 
@@ -98,12 +101,16 @@ Namespace JALBERIO.FX.Applications
 
         ''' <summary>
         ''' The version of the tool that wrote the file: the text after the last space of Tool, for
-        ''' example "FX Builder 5.0.0.0" gives 5.0.0.0. A Tool without a version text throws.
+        ''' example "FX Builder 5.0.0.0" gives 5.0.0.0. A Tool without a version text throws. Setting
+        ''' it rewrites that text, so a converted file saves as the new version.
         ''' </summary>
-        Public ReadOnly Property Version() As Version
+        Public Property Version() As Version
             Get
                 Return New Version(msTool.Substring(msTool.LastIndexOf(" "c) + 1))
             End Get
+            Set(ByVal value As Version)
+                msTool = msTool.Substring(0, msTool.LastIndexOf(" "c) + 1) & value.ToString()
+            End Set
         End Property
 
 #End Region

@@ -28,7 +28,7 @@ namespace JALBERIO.FX.Applications
     /// fields are NonSerialized and come back null after deserialization.
     /// </summary>
     [Serializable]
-    public class DeviceApplication : BaseApplication, IDeviceApplication, IContainerElement
+    public class DeviceApplication : BaseApplication, IDeviceApplication, IContainerElement, ICanvasElement, JALBERIO.Common.ICollectableElement
     {
         #region Definitions
 

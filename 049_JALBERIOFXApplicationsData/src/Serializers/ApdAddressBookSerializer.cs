@@ -1,6 +1,5 @@
 using System.Xml;
 
-using JALBERIO.FX.Common.Serializers;
 using JALBERIO.Utilities.Xml;
 
 using JALBERIO.Common;

@@ -4,7 +4,6 @@ using JALBERIO.Utilities.Xml;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common.Drawing;
 
-using JALBERIO.FX.Common.Serializers;
 
 namespace JALBERIO.FX.Applications.Data.Serializers
 {

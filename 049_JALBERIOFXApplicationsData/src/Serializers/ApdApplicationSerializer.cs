@@ -9,9 +9,7 @@ using JALBERIO.Common.Macro;
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.Common.Network.N2;
-using JALBERIO.Common.Network.JENI;
 using JALBERIO.Common.Network.LON;
-using JALBERIO.Common.Application.Usages;
 
 namespace JALBERIO.FX.Applications.Data.Serializers
 {
@@ -40,7 +38,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers
 
         public XmlElement Serialize(XmlDocument destDoc, IApplication oApplication)
         {
-            XmlElement xmlAppElement = base.Serialize(destDoc, oApplication);
+            XmlElement xmlAppElement = base.Serialize(destDoc, oApplication as IContainerElement);
 
             // Protocol profiles must be serialized before gateways, because the gateway anchor
             // lookup depends on NetworkProfiles already being in the tree.

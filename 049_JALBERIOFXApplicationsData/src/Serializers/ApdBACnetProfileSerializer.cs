@@ -8,16 +8,12 @@ using JALBERIO.Common.Types;
 using JALBERIO.Common.Application;
 using JALBERIO.Utilities;
 using JALBERIO.Utilities.Xml;
-using JALBERIO.Utilities.Graphics;
-using JALBERIO.Utilities.Printers;
 using JALBERIO.Utilities.Collections.Generics;
-using JALBERIO.FX.Common.Engines;
 using JALBERIO.Common;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.FX.Common;
 using JALBERIO.BACnet.Core;
 using JALBERIO.FX.Profiles.BACnet;
-using JALBERIO.FX.Bac.Types;
 
 namespace JALBERIO.FX.Applications.Data.Serializers
 {

@@ -5,7 +5,6 @@ namespace JALBERIO.FX.Applications.Data.Serializers
 	using JALBERIO.Common.Drawing;
 	using JALBERIO.Common.Macro;
 	using JALBERIO.Common.Items;
-	using JALBERIO.FX.Common.Serializers;
 	using JALBERIO.Utilities.Xml;
 
 	/// <summary>

@@ -4,7 +4,6 @@ namespace JALBERIO.FX.Applications.Data.Serializers
 
 	using JALBERIO.Common.Drawing;
 	using JALBERIO.Common.Items;
-	using JALBERIO.FX.Common.Serializers;
 	using JALBERIO.Utilities.Xml;
 
 	/// <summary>

@@ -25,7 +25,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers
         public XmlElement Serialize(XmlDocument destDoc, IDeviceApplication oDeviceApp)
         {
             //Header and AppObjects serialization (in base class)
-            XmlElement xmlDevApp = base.Serialize(destDoc, oDeviceApp);
+            XmlElement xmlDevApp = base.Serialize(destDoc, oDeviceApp as IContainerElement);
 
             //Device
             XmlElement xmlDevice = this.InnerSerializeDevice(destDoc, oDeviceApp.Device);
@@ -48,6 +48,10 @@ namespace JALBERIO.FX.Applications.Data.Serializers
 
         protected virtual XmlElement InnerSerializeDisplays(XmlDocument destDoc, JALBERIO.Common.Displays.IDisplays displays)
         {
+            // Without displays nothing is written, and no display plug-in is needed.
+            if (displays.Locale == null && displays.Remote == null)
+                return null;
+
             IDisplayApplicationFactory factoryDisplayApp = FactoryRepository.GetFactory<IDisplayApplicationFactory>();
             IDisplayAppSerializer serializerDisplay = factoryDisplayApp.CreateDisplayAppSerializer();
             IDisplayApplication display;

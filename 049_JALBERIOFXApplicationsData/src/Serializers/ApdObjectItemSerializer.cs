@@ -1,6 +1,5 @@
 using System.Xml;
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Protocols;
 using JALBERIO.Utilities.Converters;
 using JALBERIO.Utilities.Xml;
 
@@ -37,19 +36,19 @@ namespace JALBERIO.FX.Applications.Data.Serializers
 
             // value
             iitem = oAppItem as IInternalItem;
-            // Only input and output items get an extra attribute; other directions are written
-            // with key and name alone.
+            // Only output and attribute items get an extra attribute, the ones DeviceAppsParserV6
+            // reads back; inputs are written with key and name alone.
             if (iitem != null)
             {
                 switch (iitem.Direction)
                 {
-                    case eDirection.dirInput:
-                        // Input items store UI visibility instead of a value, as a numeric boolean
+                    case eDirection.dirOutput:
+                        // Output items store UI visibility instead of a value, as a numeric boolean
                         // string.
                         xeItem.SetAttribute(ApdInternalItemSerializer.XML_ATTR_INTERNALITEM_ISUIVISIBLE, BaseConverter.BoolToNumericString(iitem.IsUIVisible));
                         break;
 
-                    case eDirection.dirOutput:
+                    case eDirection.eDirAttribute:
                         xeItem.SetAttribute(XML_ATTR_APPLICATIONITEM_VALUE, iitem.Value.Serialize());
                         break;
                 }

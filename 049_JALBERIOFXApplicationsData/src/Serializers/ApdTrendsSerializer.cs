@@ -7,7 +7,6 @@ using JALBERIO.Common.Items;
 using JALBERIO.Common.Services;
 using JALBERIO.Common.Trends;
 using JALBERIO.Common.UoM;
-using JALBERIO.Common.Protocols;
 
 using JALBERIO.Utilities.Converters;
 using JALBERIO.Utilities.Xml;

@@ -9,8 +9,6 @@ using JALBERIO.Common.Types;
 using JALBERIO.Common.Application;
 using JALBERIO.Utilities;
 using JALBERIO.Utilities.Xml;
-using JALBERIO.Utilities.Graphics;
-using JALBERIO.Utilities.Printers;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.FX.Common;
 

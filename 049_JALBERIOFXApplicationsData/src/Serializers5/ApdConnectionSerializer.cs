@@ -95,7 +95,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
       {
         switch (sourceItem.Direction)
         {
-          case eDirection.OUTPUT:
+          case eDirection.Output:
             {
               ISource source = sourceItem as ISource;
               // Break leaves the switch and moves on to the next item, not out of the loop.
@@ -134,7 +134,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
                 foreach (ITarget target in source.Targets)
                 {
                   IApplicationItem item = target as IApplicationItem;
-                  if (item.Direction == eDirection.OUTPUT)
+                  if (item.Direction == eDirection.Output)
                   {
                     pAddItemNode(destDoc, oConsEl, oContainer, source, target);
                   }
@@ -219,7 +219,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
         case eItemCategory.CONSTANT:
           // Output-side generic, alarm and constant items share code 7 with IO, and the rest share
           // code 8 with virtual I/O.
-          itemType = (item.Direction == eDirection.OUTPUT) ? 7 : 8;
+          itemType = (item.Direction == eDirection.Output) ? 7 : 8;
           index = collectableEl.ContainerIndex;
           subIndex = collectableEl.PositionIndex;
           break;

@@ -11,13 +11,8 @@ using JALBERIO.Common.Application.Serializers;
 using JALBERIO.Utilities;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities.Xml;
-using JALBERIO.Utilities.Graphics;
-using JALBERIO.Utilities.Printers;
 using JALBERIO.Utilities.Collections;
 using JALBERIO.Common.Network;
-using JALBERIO.Fx.Controls;
-using JALBERIO.Common.Diagrams;
-using JALBERIO.Common.Menus;
 
 namespace JALBERIO.FX.Applications.Data.Serializers5
 {

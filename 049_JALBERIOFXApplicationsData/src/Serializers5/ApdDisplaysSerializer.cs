@@ -14,6 +14,10 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
   {
     public override XmlElement SerializePart(XmlDocument destDoc, IDeviceApplication oDevApplication)
     {
+      // Without displays nothing is written, and no display plug-in is needed.
+      if (oDevApplication.Displays.Locale == null && oDevApplication.Displays.Remote == null)
+        return null;
+
       IDisplayApplicationFactory factory       = FactoryRepository.GetFactory<IDisplayApplicationFactory>();
       IDisplayAppSerializer      serializer    = factory.CreateDisplayAppSerializer();
       IDisplayApplication        displayApp;

@@ -64,13 +64,13 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
         IIOMVirtualObject o = (IIOMVirtualObject)item;
         XmlElement el    = XmlUtility.AddNode(destDoc, IomVirtualObjectsEl, "IomInternalObj");
         el.SetAttribute("Key", o.ObjectKey);
-        el.SetAttribute("SwID", o.SwID);
+        el.SetAttribute("SwID", ((IApplicationElement)o).SwID);
         el.SetAttribute("Channel", o.IOMChannel.ToString());
         // These three flags are always written as "1" and are not read from the object.
         el.SetAttribute("Linked", "1");
         el.SetAttribute("IsOnCanvas", "1");
         el.SetAttribute("IsDisplayable", "1");
-        el.SetAttribute("ExtendedKey", o.Key);
+        el.SetAttribute("ExtendedKey", ((IApplicationElement)o).Key);
       }
     }
 

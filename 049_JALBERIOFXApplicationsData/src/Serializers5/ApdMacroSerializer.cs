@@ -282,7 +282,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
                 XmlUtility.AddNode(destDoc, oItemEl, "SNVTCompatibilityList", sComp);
                 if (!string.IsNullOrEmpty(sConnectedType))
                 {
-                    XmlUtility.AddNode(destDoc, oItemEl, "SNVTConnectedItem", sConnectedType);
+                    XmlUtility.AddNode(destDoc, oItemEl, "SNVTType", sConnectedType);
                 }
             }
             else
@@ -290,7 +290,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
                 XmlUtility.AddNode(destDoc, oItemEl, "DisplayWritable", (((JALBERIO.Common.Items.IInternalItem)oItem).IsUIWritable ? "1" : "0"));
                 if (((JALBERIO.Common.Items.IConnectionItem)oItem).ConnectedType != null)
                 {
-                    XmlUtility.AddNode(destDoc, oItemEl, "SNVTType", ((JALBERIO.Common.Items.IConnectionItem)oItem).ConnectedType.NumericID.ToString());
+                    XmlUtility.AddNode(destDoc, oItemEl, "SNVTConnectedItem", ((JALBERIO.Common.Items.IConnectionItem)oItem).ConnectedType.NumericID.ToString());
                 }
             }
 

@@ -13,7 +13,7 @@ namespace JALBERIO.FX.Common
     /// shared with its nested fields.
     /// </summary>
     [Serializable]
-    public abstract class BaseItem : StructItem, IConnectionItem, IApplicationItem, IStructFieldItem, ICanvasElement
+    public abstract class BaseItem : StructItem, IConnectionItem, IApplicationItem, IStructFieldItem, ICanvasElement, JALBERIO.Common.ICollectableElement
     {
         private string m_UserName;
         private bool m_IsFieldItem;

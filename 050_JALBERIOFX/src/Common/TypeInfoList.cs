@@ -133,7 +133,7 @@ namespace JALBERIO.FX.Common
         private bool pAddElement(string id)
         {
             bool bRes = false;
-            ITypeInfo ti = TypeDefaultManager.GetInstance().GetTypeInfo(id);
+            ITypeInfo ti = TypeDefaultManager.CreateInstance().GetTypeInfo(id);
 
             // Checks for duplicates with Contains on the ITypeInfo returned by the manager, so it
             // relies on that object's equality.

@@ -38,6 +38,18 @@ namespace JALBERIO.FX.Objects.Gateway
             m_oIOMode = oBinding.IOMode;
         }
 
+        /// <summary>
+        /// Attribute of a binding of 055's gateway device model (GWPlugInManager, 088).
+        /// </summary>
+        public GatewayAttribute(string strName, IType oType, JALBERIO.FX.Devices.Gateway.GwAttributeBinding oBinding) :
+            base(strName, true, eAttributeType.Configured, oType, null)
+        {
+            m_strReference = oBinding.Reference;
+            m_arrN2reference = m_strReference.Split(new char[] { ',' }, 3);
+            m_oN2Cmd = oBinding.N2Cmd;
+            m_oIOMode = oBinding.IOMode;
+        }
+
         public string Reference
         {
             get

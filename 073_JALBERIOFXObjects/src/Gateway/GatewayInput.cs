@@ -48,6 +48,18 @@ namespace JALBERIO.FX.Objects.Gateway
 				m_arrN2Reference = m_strReference.Split(new char[] { ',' }, 3);					
 			}
 		}
+
+		/// <summary>
+		/// Input of a binding of 055's gateway device model (GWPlugInManager).
+		/// </summary>
+		public GatewayInput(string strName, string strSNVTCompatibilityList, JALBERIO.FX.Devices.Gateway.GwAttributeBinding oBinding)
+			: this(strName, strSNVTCompatibilityList, (IGatewayDevAttribBinding)null)
+		{
+			m_oN2Cmd = oBinding.N2Cmd;
+			m_oIOMode = oBinding.IOMode;
+			m_strReference = oBinding.Reference;
+			m_arrN2Reference = m_strReference.Split(new char[] { ',' }, 3);
+		}
 		#endregion
 
 		#region PUBLIC Properties

@@ -41,6 +41,34 @@ namespace JALBERIO.FX.Objects.Gateway
             m_nGwObjectID = nObjNumber;
             moObjProfile = new ObjectProfile();
         }
+        /// <summary>
+        /// Object of a gateway device of 055's model (GWPlugInManager): DevType and DevSubType go to
+        /// its XML.
+        /// </summary>
+        public GatewayObject(JALBERIO.FX.Devices.Gateway.GatewayDevice oGwDevice, int nObjNumber)
+            : base("Gateway " +
+                    (oGwDevice.DeviceTypeEnum == JALBERIO.FX.Devices.Gateway.DeviceTypes.N2Open
+                        ? "N2"
+                        : oGwDevice.DevSubType),
+                string.Empty, null, SWID, "Extension Modules",
+                new FwDimension(0, 0, 0, 8), (short)1302)
+        {
+            m_strGwDeviceKey = oGwDevice.Key;
+            m_nGwObjectID = nObjNumber;
+            m_strDevType = oGwDevice.DeviceTypeEnum.ToString();
+            m_strDevSubType = oGwDevice.DevSubType;
+            moObjProfile = new ObjectProfile();
+        }
+        private string m_strDevType;
+        private string m_strDevSubType;
+        public string DevType
+        {
+            get { return m_strDevType; }
+        }
+        public string DevSubType
+        {
+            get { return m_strDevSubType; }
+        }
         public int ObjectIndex
         {
             get { return m_nGwObjectID; }

@@ -42,6 +42,18 @@ namespace JALBERIO.FX.Objects.Gateway
 			// makes the number accessors throw.
 			m_arrN2Reference = m_strReference.Split(new char[] {','}, 3);
 		}
+
+		/// <summary>
+		/// Output of a binding of 055's gateway device model (GWPlugInManager).
+		/// </summary>
+		public GatewayOutput(string strName, IType oType, JALBERIO.FX.Devices.Gateway.GwAttributeBinding oBinding)
+			: base(strName, oType, true)
+		{
+			m_strReference = oBinding.Reference;
+			m_oN2Cmd = oBinding.N2Cmd;
+			m_oIOMode = oBinding.IOMode;
+			m_arrN2Reference = m_strReference.Split(new char[] {','}, 3);
+		}
 		#endregion
 
 		#region Properties

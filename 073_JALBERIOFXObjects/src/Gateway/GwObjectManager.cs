@@ -1,9 +1,12 @@
 using System.Collections.Generic;
+using System.Xml;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Devices.Gateway;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Objects;
 using JALBERIO.Common.Types;
+using JALBERIO.Common.Utilities;
+using JALBERIO.FX.Devices.Gateway;
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Objects.Items;
 
@@ -68,10 +71,10 @@ namespace JALBERIO.FX.Objects.Gateway
 
             IGwObject oGwObj = new GatewayObject(oGwDevice, nGwObjectID);
 
-            oInput = new GatewayInput("Address", "10175", null);
+            oInput = new GatewayInput("Address", "10175", (IGatewayDevAttribBinding)null);
             oGwObj.AddItem(oInput);
 
-            oInput = new GatewayInput("Disable", "10149", null);
+            oInput = new GatewayInput("Disable", "10149", (IGatewayDevAttribBinding)null);
             oGwObj.AddItem(oInput);
 
             return oGwObj;
@@ -190,6 +193,169 @@ namespace JALBERIO.FX.Objects.Gateway
 
 			return oResult;
 		}
+
+        /// <summary>
+        /// The same split for a gateway device of 055's model (GWPlugInManager).
+        /// </summary>
+        public IList<IGwObject> CreateGatewayObjects(GatewayDevice oGwDevice)
+        {
+            IList<IGwObject> oResult = new List<IGwObject>();
+            TypeBuilder oTypeBuilder = TypeBuilder.GetInstance();
+            ObjectItem oItem = null;
+            GwObjectSimulator oSim = null;
+            IGwObject oGwObj = null;
+            bool bNewGwObject;
+
+            foreach (GatewayPoint oPoint in oGwDevice.Points)
+            {
+                foreach (GatewayDeviceAttribute oAttr in oPoint.Attributes)
+                {
+                    if (!oAttr.Selected)
+                        continue;
+
+                    bNewGwObject = false;
+                    foreach (GwAttributeBinding oBind in oAttr.Bindings)
+                    {
+                        if (!oBind.Selected)
+                            continue;
+
+                        if (oGwObj == null)
+                            bNewGwObject = true;
+                        else if (oBind.BindTypeEnum == BindingTypes.Input && !oSim.CanAddInput())
+                            bNewGwObject = true;
+                        else if (oBind.BindTypeEnum == BindingTypes.Output && !oSim.CanAddOutput())
+                            bNewGwObject = true;
+                        else if (oBind.BindTypeEnum == BindingTypes.Attribute && !oSim.CanAddAttribute())
+                            bNewGwObject = true;
+                    }
+
+                    if (bNewGwObject)
+                    {
+                        oSim = new GwObjectSimulator(m_nInputLimits, m_nOutputLimits, m_nAttributeLimits);
+                        oGwObj = new GatewayObject(oGwDevice, oResult.Count + 1);
+                        oGwObj.AddItem(new GatewayInput("Address", "10175", (IGatewayDevAttribBinding)null));
+                        oGwObj.AddItem(new GatewayInput("Disable", "10149", (IGatewayDevAttribBinding)null));
+                        oResult.Add(oGwObj);
+                    }
+
+                    foreach (GwAttributeBinding oBind in oAttr.Bindings)
+                    {
+                        if (!oBind.Selected)
+                            continue;
+
+                        switch (oBind.BindTypeEnum)
+                        {
+                            case BindingTypes.Input:
+                                oSim.IncrementInputs();
+                                oItem = new GatewayInput(oAttr.ShortName, oAttr.SNVTCompatibleList, oBind);
+                                break;
+                            case BindingTypes.Output:
+                                oSim.IncrementOutputs();
+                                oItem = new GatewayOutput(oAttr.ShortName, oTypeBuilder.Build(oAttr.SNVTType), oBind);
+                                ((Output)oItem).IsUIWritable = DBase.GetInstance().IsDisplayWritable(oAttr);
+                                break;
+                            case BindingTypes.Attribute:
+                                oSim.IncrementAttributes();
+                                oItem = new GatewayAttribute(oAttr.ShortName, oTypeBuilder.Build(oAttr.SNVTType), oBind);
+                                ((GatewayAttribute)oItem).Value = oBind.Value;
+                                break;
+                        }
+                        oGwObj.AddItem(oItem);
+                        oAttr.GatewayObjectID = oResult.Count;
+                    }
+                }
+            }
+
+            return oResult;
+        }
 		#endregion
+
+        /// <summary>
+        /// The returned root node is not appended to the document; callers must import or append it
+        /// themselves.
+        /// </summary>
+        public XmlNode GetGatewayObjectsXmlStream(IList<IGwObject> oGatewayObjectCollection)
+        {
+            XmlDocument oXmlDoc = new XmlDocument();
+            int nObjCont = 0;
+            XmlNode oRootNode = oXmlDoc.CreateNode(XmlNodeType.Element, "GatewayObjects", "");
+            XMLUtility.AddAttribute(oXmlDoc, oRootNode, "ObjectNumber", oGatewayObjectCollection.Count.ToString());
+
+            foreach (GatewayObject oGatewayObject in oGatewayObjectCollection)
+            {
+                // Objects are numbered from 1 in collection order.
+                nObjCont++;
+                XmlNode oObjNode = oXmlDoc.CreateNode(XmlNodeType.Element, "Gateway", "");
+                XMLUtility.AddNode(oXmlDoc, oObjNode, "Name", oGatewayObject.Name);
+                XMLUtility.AddNode(oXmlDoc, oObjNode, "ID", oGatewayObject.FwID.ToString());
+                XMLUtility.AddNode(oXmlDoc, oObjNode, "GwObjID", nObjCont.ToString());
+                XMLUtility.AddNode(oXmlDoc, oObjNode, K_DEV_TYPE, oGatewayObject.DevType);
+                XMLUtility.AddNode(oXmlDoc, oObjNode, K_DEV_SUBTYPE, oGatewayObject.DevSubType);
+                XMLUtility.AddNode(oXmlDoc, oObjNode, K_DEV_KEY, oGatewayObject.RelatedDeviceKey);
+                XMLUtility.AddNode(oXmlDoc, oObjNode, "CDB", oGatewayObject.FwDimension.CDB.ToString());
+                XMLUtility.AddNode(oXmlDoc, oObjNode, "DDB", oGatewayObject.FwDimension.DDB.ToString());
+
+                // "&" is replaced so item names can stand as element names.
+                if (oGatewayObject.Inputs.Count > 0)
+                {
+                    XmlNode oInpNode = XMLUtility.AddNode(oXmlDoc, oObjNode, "InReferences");
+                    foreach (GatewayInput oInput in oGatewayObject.Inputs)
+                    {
+                        XmlNode oChildNode = XMLUtility.AddNode(oXmlDoc, oInpNode, oInput.Name.Replace("&", "_"));
+                        XMLUtility.AddNode(oXmlDoc, oChildNode, K_SNVT_COMPATIBLE_LIST, oInput.CompatibleList.ToString());
+                        if (oInput.Reference != null)
+                            XMLUtility.AddNode(oXmlDoc, oChildNode, K_PROTOCOL_REFERENCE, oInput.Reference);
+                        if (oInput.N2Cmd != null)
+                            XMLUtility.AddNode(oXmlDoc, oChildNode, K_PROTOCOL, oInput.N2Cmd.ID.ToString());
+                        if (oInput.IOMode != null)
+                            XMLUtility.AddNode(oXmlDoc, oChildNode, K_IO_MODE, oInput.IOMode.ID.ToString());
+                        // A zero BitSet is left out for inputs, but outputs and attributes always
+                        // write it.
+                        if (oInput.BitSet != 0)
+                            XMLUtility.AddNode(oXmlDoc, oChildNode, K_BIT_SET, oInput.BitSet.ToString());
+                    }
+                }
+
+                if (oGatewayObject.Outputs.Count > 0)
+                {
+                    XmlNode oOutNode = XMLUtility.AddNode(oXmlDoc, oObjNode, "OutReferences");
+                    foreach (GatewayOutput oOutput in oGatewayObject.Outputs)
+                    {
+                        XmlNode oChildNode = XMLUtility.AddNode(oXmlDoc, oOutNode, oOutput.Name.Replace("&", "_"));
+                        XMLUtility.AddNode(oXmlDoc, oChildNode, K_SNVT_TYPE, oOutput.TypeID);
+                        XMLUtility.AddNode(oXmlDoc, oChildNode, K_PROTOCOL_REFERENCE, oOutput.Reference);
+                        XMLUtility.AddNode(oXmlDoc, oChildNode, K_PROTOCOL, oOutput.N2Cmd.ID.ToString());
+                        XMLUtility.AddNode(oXmlDoc, oChildNode, K_IO_MODE, oOutput.IOMode.ID.ToString());
+                        XMLUtility.AddNode(oXmlDoc, oChildNode, K_BIT_SET, oOutput.BitSet.ToString());
+                        if (oOutput.IsUIWritable)
+                            XMLUtility.AddNode(oXmlDoc, oChildNode, K_DISPLAY_WRITABLE, "1");
+                    }
+                }
+
+                if (oGatewayObject.Attributes.Count > 0)
+                {
+                    XmlNode oAttNode = XMLUtility.AddNode(oXmlDoc, oObjNode, "Attributes");
+                    foreach (GatewayAttribute oAtt in oGatewayObject.Attributes)
+                    {
+                        XmlNode oChildNode = XMLUtility.AddNode(oXmlDoc, oAttNode, oAtt.Name.Replace("&", "_"));
+                        XMLUtility.AddNode(oXmlDoc, oChildNode, K_SNVT_TYPE, oAtt.Type.NumericID.ToString());
+                        XMLUtility.AddNode(oXmlDoc, oChildNode, K_PROTOCOL_REFERENCE, oAtt.Reference);
+                        XMLUtility.AddNode(oXmlDoc, oChildNode, K_PROTOCOL, oAtt.N2Cmd.ID.ToString());
+                        XMLUtility.AddNode(oXmlDoc, oChildNode, K_IO_MODE, oAtt.IOMode.ID.ToString());
+                        // Enumerated values are written as their numeric form so they can be parsed
+                        // back.
+                        if (oAtt.Value is IEnumValue)
+                            XMLUtility.AddNode(oXmlDoc, oChildNode, K_VALUE, ((IEnumValue)oAtt.Value).ToNumeric().ToString());
+                        else
+                            XMLUtility.AddNode(oXmlDoc, oChildNode, K_VALUE, oAtt.Value.ToString());
+                        XMLUtility.AddNode(oXmlDoc, oChildNode, K_BIT_SET, oAtt.BitSet.ToString());
+                    }
+                }
+
+                oRootNode.AppendChild(oObjNode);
+            }
+
+            return oRootNode;
+        }
 	}
 }

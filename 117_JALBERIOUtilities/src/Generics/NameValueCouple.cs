@@ -38,6 +38,11 @@ namespace JALBERIO.Utilities.Generics
             return "(" + Name + "," + Value + ")";
         }
 
+        public virtual string Serialize(char chSeparator, bool bValueFirst)
+        {
+            return bValueFirst ? "(" + Value + chSeparator + Name + ")" : "(" + Name + chSeparator + Value + ")";
+        }
+
         public override string ToString()
         {
             return Serialize();

@@ -65,10 +65,12 @@ namespace JALBERIO.Utilities.Xml
         }
 
         /// <summary>
-        /// Appends node to parent, first importing it when it belongs to another document.
+        /// Appends node to parent, first importing it when it belongs to another document; a null
+        /// node (a section the file does not hold) appends nothing.
         /// </summary>
         public static void AppendNode(XmlDocument doc, XmlNode parent, XmlNode node)
         {
+            if (node == null) return;
             if (node.OwnerDocument != doc)
             {
                 node = doc.ImportNode(node, true);

@@ -11,7 +11,7 @@ namespace JALBERIO.Common.Network.LON
         BackwardCompatibility,
 
         // Members the callers use under these names.
-        COMMISSIONED = 3,
+        COMMISSIONED = BackwardCompatibility,
         BakwardWithRoomConle = 4,
         LC = 5,
         FASTMAP = FastMap,

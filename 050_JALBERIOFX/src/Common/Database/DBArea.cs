@@ -314,6 +314,17 @@ namespace JALBERIO.FX.Common.Database
 
             switch (m_AreaType)
             {
+                case eDBArea.MainDB:
+                    m_Tables.Add(new TableKey(eDBTable.Header), new DBHeaderTable(new TableKey(eDBTable.Header)));
+                    m_Tables.Add(new TableKey(eDBTable.Pointers), new DBPointersTable(false));
+                    foreach (eDBTable table in new eDBTable[] { eDBTable.Objects, eDBTable.NV, eDBTable.CP, eDBTable.N2, eDBTable.Lon, eDBTable.CPValues })
+                        m_Tables.Add(new TableKey(table), new DBTable(new TableKey(table)));
+                    break;
+
+                case eDBArea.DisplayDB:
+                    m_Tables.Add(new TableKey(eDBTable.DisplaySchneider), new DBTable(new TableKey(eDBTable.DisplaySchneider)));
+                    break;
+
                 case eDBArea.BPT:
                     
                     // BPT, Header and Pcuipr use DBHeaderTable for the header, while Honeywell and

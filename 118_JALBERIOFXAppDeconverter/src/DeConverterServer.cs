@@ -1,0 +1,37 @@
+using System.Xml;
+using JALBERIO.Common.Network.LON;
+using JALBERIO.FX.Profiles;
+using JALBERIO.FX.Profiles.LON;
+using JALBERIO.FX.Types;
+
+namespace JALBERIO.FX.AppDeconverter
+{
+    /// <summary>
+    /// Gives the LON profile of an application file in the format of the files written before
+    /// 4.0: the application points and the LON section are read as the application loader reads
+    /// them, then written as one old Profile element.
+    /// </summary>
+    public static class DeConverterServer
+    {
+        /// <summary>
+        /// The old Profile element of the application file. A file without a LON section throws.
+        /// </summary>
+        public static XmlElement DeConvert(string apdFile, string snvtFile)
+        {
+            XmlDocument doc = new XmlDocument();
+            doc.XmlResolver = null;
+            doc.Load(apdFile);
+            return DeConvert(doc, snvtFile);
+        }
+
+        internal static XmlElement DeConvert(XmlDocument doc, string snvtFile)
+        {
+            TypeBuilderEx typeBuilder = TypeBuilderEx.GetInstance(snvtFile);
+
+            NetworkProfile netProfile = new ApdNewNetworkProfileBuilder(typeBuilder).Build((XmlElement)doc.SelectSingleNode(ApdNewNetworkProfileBuilder.XML_APP_PROFILE));
+            ILONProfile lonProfile = new LONProfileBuilder(typeBuilder).Build(netProfile, (XmlElement)doc.SelectSingleNode(LONProfileBuilder.XML_LONPROFILE_FULL));
+
+            return Utility.DeConvert(lonProfile, netProfile);
+        }
+    }
+}

@@ -1,0 +1,112 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Xml;
+using JALBERIO.Common.Application;
+using JALBERIO.Common.Events;
+using JALBERIO.Common.Items;
+using JALBERIO.Common.Macro;
+using JALBERIO.FX.Applications.Data;
+using Xunit;
+
+namespace ApplicationsData.Tests
+{
+    // FactoryRepository builds its factories unsynchronized: tests that use it run one at a time.
+    [Collection("FactoryRepository")]
+    public class ApdManagerTests
+    {
+        private static IApplication Load(string file)
+        {
+            return new ApdManager().LoadApplication(file, new ParseContext(true), null);
+        }
+
+        private static IApplicationElement Object(IApplication app, string swId)
+        {
+            return ((IContainerElement)app.DeviceApplications[0]).AppElements.First(e => e.SwID == swId);
+        }
+
+        private static string Source(IApplicationItem item)
+        {
+            ISource source = ((ITarget)item).Source;
+            return (source == null) ? null : ((IApplicationItem)source).Key;
+        }
+
+        [Fact]
+        public void TheSampleLoadsWithItsLinksAndSavesInBothFormats()
+        {
+            IApplication app = Load(Sample.File);
+
+            Assert.Equal("AHU Sample", app.Header.Name);
+            Assert.Equal(5, app.NetworkProfile.NetworkItems.Count);
+            IDeviceApplication devApp = app.DeviceApplications["D1"];
+            Assert.Equal("FX15", devApp.Device.Name);
+            // The index-based connections of the file, resolved to the items they name.
+            IApplicationItem spaceTemp = ((IApplicationElement)devApp).Inputs.First(i => i.Name == "SpaceTemp");
+            Assert.Equal(@"PGeneric_Profile\NVS\NV1", Source(spaceTemp));
+            IApplicationItem feedback = Object(app, "O_PID_ID").Inputs.First(i => i.Name == "Feedback");
+            Assert.Equal(@"D1/O1\ROU\Value", Source(feedback));
+            Assert.Equal("21", Object(app, "O_PID_ID").Attributes.First(a => a.Name == "Setpoint").Value.Serialize());
+
+            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+            Directory.CreateDirectory(dir);
+            string apd5 = Path.Combine(dir, "AHU5.apd");
+            string apdX = Path.Combine(dir, "AHUX.apd");
+            ApdManager.Save(app, apd5, eFileFormat.WCIIaSsc5XP, null);
+            ApdManager.Save(app, apdX);
+
+            // The newer format keeps the links by key and the attribute values.
+            XmlDocument docX = new XmlDocument();
+            docX.Load(apdX);
+            Assert.NotNull(docX.SelectSingleNode(@"Configuration/DeviceApplications/DeviceApplication/Connections/Connection[@SourceKey='D1/O1\ROU\Value'][@TargetKey='D1/O2\RIN\Feedback']"));
+            Assert.NotNull(docX.SelectSingleNode("Configuration/DeviceApplications/DeviceApplication/AppObjects/AppObject/Profile/Attributes/Attribute[@Name='Setpoint'][@Value='21']"));
+
+            // The FX 5 file loads again into the same application.
+            IApplication reloaded = Load(apd5);
+            Assert.Equal(app.Header.Name, reloaded.Header.Name);
+            Assert.Equal(Points(app), Points(reloaded));
+            Assert.Equal(Items(app), Items(reloaded));
+            Assert.Equal(Events(app), Events(reloaded));
+            Assert.Equal(app.DeviceApplications[0].TrendContainer.Trends.Count, reloaded.DeviceApplications[0].TrendContainer.Trends.Count);
+            Directory.Delete(dir, true);
+        }
+
+        [Fact]
+        public void AConnectionOfAnUnknownItemTypeOrIndexIsLeftOut()
+        {
+            // As the FX 5 serializer writes an item it has no type code for, and an index past the
+            // device's outputs.
+            string apd = File.ReadAllText(Sample.File).Replace("</Connections>\n  <Events>",
+                "<Item><Source><Type>0</Type><Index>0</Index><SubIndex>0</SubIndex></Source><Target><Type>0</Type><Index>0</Index><SubIndex>0</SubIndex></Target></Item>" +
+                "<Item><Source><Type>8</Type><Index>0</Index><SubIndex>9</SubIndex></Source><Target><Type>2</Type><Index>0</Index><SubIndex>0</SubIndex></Target></Item>" +
+                "</Connections>\n  <Events>");
+            Assert.Contains("<SubIndex>9</SubIndex>", apd);
+
+            IApplication app = new ApdManager().LoadApplication(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(apd)), new ParseContext(true), null);
+
+            IApplicationElement devApp = (IApplicationElement)app.DeviceApplications[0];
+            Assert.Equal(@"PGeneric_Profile\NVS\NV1", Source(devApp.Inputs[0]));
+            Assert.Single(((ISource)devApp.Outputs[0]).Targets);
+        }
+
+        private static string Points(IApplication app)
+        {
+            return string.Join("|", app.NetworkProfile.NetworkItems.Select(i => i.Key + " " + i.Name + " " + i.Direction + " " + i.Type.NumericID + " " + (i.Value == null ? "" : i.Value.Serialize())));
+        }
+
+        private static string Items(IApplication app)
+        {
+            IContainerElement devApp = (IContainerElement)app.DeviceApplications[0];
+            string items = string.Join("|", devApp.Inputs.Concat(devApp.Outputs).Select(i => i.Key + " " + i.Type.NumericID));
+            foreach (IApplicationElement obj in devApp.AppElements)
+            {
+                items += "|" + obj.Key + " " + obj.SwID + " " + obj.UserName + " " + string.Join(",", obj.Attributes.Select(a => a.Name + "=" + a.Value.Serialize()));
+            }
+            return items;
+        }
+
+        private static string Events(IApplication app)
+        {
+            return string.Join("|", app.DeviceApplications[0].Events.Select(e => e.Name + " " + e.Type + " " + e.EventKey + " " + string.Join(",", ((ILogicEvent)e).States.Where(s => s.IsEnabled).Select(s => s.Value + s.DisplayName))));
+        }
+    }
+}

@@ -1,0 +1,126 @@
+using System.IO;
+using System.Linq;
+using System.Xml;
+using ApdGatewayConverter;
+using JALBERIO.Common;
+using JALBERIO.FX.GatewayConverter;
+using Xunit;
+
+// The gateway database, the type builders and DBConnections are process-wide singletons.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace Gateway.Tests
+{
+    /// <summary>
+    /// Data/Samples/GatewaySampleOld.apd: two old gateway objects, one on a DX-9100 (DX1), one on an
+    /// N2Open device (VAV1), and a link from the DX1 output to an AVERAGE object.
+    /// </summary>
+    public class GatewayConvertersTests
+    {
+        internal static string DataPath()
+        {
+            string path = Path.Combine(Path.GetDirectoryName(typeof(GatewayConvertersTests).Assembly.Location), "Data");
+            DBConnections.CreateInstance(path);
+            return path;
+        }
+
+        static string CopyOfSample()
+        {
+            string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".apd");
+            File.Copy(Path.Combine(DataPath(), "Samples", "GatewaySampleOld.apd"), file);
+            return file;
+        }
+
+        static XmlNodeList Objects(XmlDocument apd)
+        {
+            return apd.SelectNodes("Configuration/AppObjects/O_Macro/I_Configuration/AppObjects/*");
+        }
+
+        [Fact]
+        public void GwConverterReplacesTheOldGatewayObjectsByDevicesAndNewObjectsAndMovesTheLink()
+        {
+            string input = CopyOfSample(), output = input + ".new";
+            GwConverter.Init(DataPath(), "SI", "FX15", "V2_0");
+            Assert.True(new GwConverter(input, null).IsOldGatewayFormat());
+
+            GwConverter converter = new GwConverter(input, output);
+            converter.ConvertAPD();
+            Assert.True(converter.ErrorsCount == 0, converter.GetErrorsDescription());
+            converter.Save();
+
+            Assert.False(new GwConverter(output, null).IsOldGatewayFormat());
+            XmlDocument apd = new XmlDocument();
+            apd.Load(output);
+            File.Delete(input);
+            File.Delete(output);
+            // The old objects are gone; one new object per device follows the other objects.
+            Assert.Equal(new[] { "AverageTemp", "DX1", "VAV1" },
+                Objects(apd).Cast<XmlNode>().Select(n => n.SelectSingleNode("UserName").InnerText));
+            Assert.Equal("3", apd.SelectSingleNode("Configuration/AppObjects/O_Macro/NumberOfObjects").InnerText);
+            XmlNode dxObject = Objects(apd)[1];
+            Assert.Equal("1", dxObject.SelectSingleNode("GwObjID").InnerText);
+            // The output shown on a display stays displayable.
+            Assert.Equal("1", dxObject.SelectSingleNode("OutReferences/AI1_AI/IsDisplayable").InnerText);
+
+            // The devices, as the APD keeps them, with the bindings of the old objects.
+            XmlNode dx = apd.SelectSingleNode("Configuration/GatewayDevices/GwDev[@Name='DX1']");
+            Assert.Equal(new[] { "Sys91", "5", "DX" },
+                new[] { dx.Attributes["Protocol"].Value, dx.Attributes["Address"].Value, dx.Attributes["Type"].Value });
+            Assert.Equal(dxObject.SelectSingleNode("DevKey").InnerText, dx.Attributes["Key"].Value);
+            Assert.Equal("32", dx.SelectSingleNode("GwPoints/GwPoint[@Name='AI1']/@ItemNum").Value);
+            Assert.Equal(new[] { "OUT:2:3" }, Binds(dx, "AI1_AI"));
+            Assert.Equal(new[] { "ATT:0:0" }, Binds(dx, "AI1_HIL"));
+            Assert.Equal("30", dx.SelectSingleNode("GwPoints/GwPoint/GwAtts/GwAtt[@Name='AI1_HIL']/GwBinds/GwBind/@DefaultValue").Value);
+            XmlNode vav = apd.SelectSingleNode("Configuration/GatewayDevices/GwDev[@Name='VAV1']");
+            // The N2Open input writes with the default command of the FX15 V2_0 firmware (override).
+            Assert.Equal(new[] { "IN:1:1" }, Binds(vav, "ZNT_AV"));
+            Assert.Equal(new[] { "OUT:2:1" }, Binds(vav, "ZNT_STAT"));
+
+            // The link from the old DX1 output now leaves the new DX1 object (index 1) to the
+            // average (index 0).
+            XmlNode link = apd.SelectSingleNode("Configuration/AppObjects/O_Macro/I_Configuration/Connections/Item");
+            Assert.Equal(new[] { "1", "0", "0", "0" }, new[] { "Source/Index", "Source/SubIndex", "Target/Index", "Target/SubIndex" }
+                .Select(p => link.SelectSingleNode(p).InnerText));
+        }
+
+        static string[] Binds(XmlNode gwDev, string attribute)
+        {
+            return gwDev.SelectNodes("GwPoints/GwPoint/GwAtts/GwAtt[@Name='" + attribute + "']/GwBinds/GwBind").Cast<XmlNode>()
+                .Select(b => b.Attributes["BindType"].Value + ":" + b.Attributes["ProtocolCommand"].Value + ":" + b.Attributes["Mode"].Value)
+                .ToArray();
+        }
+
+        [Fact]
+        public void GwConverterServerMovesTheOldDevicesToGatewayDevicesInPlace()
+        {
+            string file = CopyOfSample();
+
+            new GwConverterServer(DataPath()).ConvertNewGWApdFormat(file);
+
+            XmlDocument apd = new XmlDocument();
+            apd.Load(file);
+            File.Delete(file);
+            XmlNodeList objects = Objects(apd);
+            Assert.Equal(new[] { "Gw0", "Gw1", null },
+                objects.Cast<XmlNode>().Select(n => n.SelectSingleNode("DevKey")?.InnerText));
+            Assert.Null(objects[0].SelectSingleNode("N2Devices"));
+            Assert.NotNull(objects[0].SelectSingleNode("Outputs/DX1_AI1_AI"));
+
+            XmlNode dx = apd.SelectSingleNode("Configuration/GatewayDevices/GwDev[@Key='Gw0']");
+            Assert.Equal(new[] { "DX1", "Sys91", "5", "DX" }, new[] { "Name", "Protocol", "Address", "Type" }.Select(a => dx.Attributes[a].Value));
+            // The old address 0x0020 is the AI1 module (base 32) at offset 0; the port was read
+            // (direction 20) in fast poll (mode 3). The attribute that was neither read nor
+            // overridden is not kept.
+            XmlNode ai = dx.SelectSingleNode("GwPoints/GwPoint[@ItemNum='32']/GwAtts/GwAtt");
+            Assert.Equal(new[] { "DX1_AI1_AI", "0", "1", "1" }, new[] { "Name", "ID", "GwObjID", "Selected" }.Select(a => ai.Attributes[a].Value));
+            Assert.Equal(new[] { "OUT:2:3" }, Binds(dx, "DX1_AI1_AI"));
+            Assert.Single(dx.SelectNodes("GwPoints/GwPoint/GwAtts/GwAtt"));
+
+            XmlNode vav = apd.SelectSingleNode("Configuration/GatewayDevices/GwDev[@Key='Gw1']");
+            Assert.Equal(new[] { "1", "0" }, new[] { "Region", "ItemNum" }.Select(a => vav.SelectSingleNode("GwPoints/GwPoint").Attributes[a].Value));
+            // Overridden (direction 10): the input binding, writing by override, on value change.
+            Assert.Equal(new[] { "IN:1:1" }, Binds(vav, "VAV1_ZNT_AV"));
+            Assert.Equal(new[] { "OUT:2:1" }, Binds(vav, "VAV1_ZNT_STAT"));
+        }
+    }
+}
