@@ -2,6 +2,11 @@ Namespace JALBERIO.FX
 Public Class CDBTable
     Inherits CDBArea
 
+    ''' <summary>
+    ''' The firmware code of a table whose length varies; such tables have no code of their own.
+    ''' </summary>
+    Public Const VARIABLE_LENGTH As Short = -1
+
     Private maArea() As Byte
 
     Public Sub New(ByVal area() As Byte, ByVal fwCode As Int16, ByVal description As String)

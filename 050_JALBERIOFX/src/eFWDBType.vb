@@ -7,5 +7,8 @@ Namespace JALBERIO.FX
     DDB
     SDB
     ADB
+
+    ' Members the callers use under these names.
+    eBlockCDB = CDB
   End Enum
 End Namespace

@@ -648,11 +648,17 @@ Namespace JALBERIO.FX.Objects
         Is_External_Connected = 1
         Is_Macro_Connected = 2
         Is_Internal_Connected = 3
+
+        ' Members the callers use under these names.
+        Trend = 4
     End Enum
 
     Public Enum eCompileType As Integer
         Simple = 0
         DebugList = 1
+
+        ' Members the callers use under these names.
+        CompileForFourT = 2
     End Enum
 
     ''' <summary>

@@ -11,7 +11,7 @@ namespace JALBERIO.FX.Profiles
     /// Class to manage a device CP (configuration property)
     /// </summary>
     [Serializable]
-    public class DeviceCP : DeviceItem, ISimulableInput
+    public class DeviceCP : DeviceItem, ISimulableInput, IDeviceCP
     {
         private IValue moDefVal;
 

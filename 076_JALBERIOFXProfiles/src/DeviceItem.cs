@@ -1,3 +1,4 @@
+extern alias vbfx;
 using System;
 using System.Linq;
 using System.Text;
@@ -10,7 +11,7 @@ using JALBERIO.Utilities.Collections.Generics;
 namespace JALBERIO.FX.Profiles
 {
     [Serializable]
-    public abstract class DeviceItem : BaseItem, IDeviceItem, IGraphicTarget, ISource
+    public abstract class DeviceItem : BaseItem, IDeviceItem, IGraphicTarget, ISource, vbfx::JALBERIO.FX.ISource, vbfx::JALBERIO.FX.ITarget
     {
         private bool mbMandatory;
         private int m_nPresentationOrder;
@@ -279,5 +280,42 @@ namespace JALBERIO.FX.Profiles
             }
         }
         #endregion ISource implementation
+
+        #region VB 050 ISource/ITarget implementation
+        // The VB object items (073) link to device items through these: the objects an input feeds,
+        // the object output that feeds an output. The network side stays on the ISource/ITarget above.
+        private vbfx::JALBERIO.FX.Targets m_ObjectTargets;
+        private vbfx::JALBERIO.FX.ISource m_ObjectSource;
+
+        vbfx::JALBERIO.FX.Targets vbfx::JALBERIO.FX.ISource.Targets
+        {
+            get
+            {
+                if (m_ObjectTargets == null)
+                    m_ObjectTargets = new vbfx::JALBERIO.FX.Targets();
+                return m_ObjectTargets;
+            }
+        }
+        vbfx::JALBERIO.FX.ISource vbfx::JALBERIO.FX.ITarget.Source
+        {
+            get { return m_ObjectSource; }
+        }
+        vbfx::JALBERIO.FX.BaseLink vbfx::JALBERIO.FX.ITarget.Link
+        {
+            get { return null; }
+        }
+        vbfx::JALBERIO.FX.Types.VariableTypeIDs vbfx::JALBERIO.FX.ITarget.CompatibleList
+        {
+            get { return null; }
+        }
+        vbfx::JALBERIO.FX.BaseLink vbfx::JALBERIO.FX.ITarget.AddSource(vbfx::JALBERIO.FX.ISource src)
+        {
+            m_ObjectSource = src;
+            return null;
+        }
+        void vbfx::JALBERIO.FX.ITarget.Clear()
+        {
+        }
+        #endregion VB 050 ISource/ITarget implementation
     }
 }

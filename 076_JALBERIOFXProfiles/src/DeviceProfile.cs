@@ -7,8 +7,16 @@ using JALBERIO.Utilities.Collections.Generics;
 namespace JALBERIO.FX.Profiles
 {
     [Serializable]
-    public class DeviceProfile : Profile<IDeviceItem>
+    public class DeviceProfile : Profile<IDeviceItem>, JALBERIO.Common.Application.IDeviceProfile
     {
+        /// <summary>
+        /// The CPs as device CPs, in a new list on each call.
+        /// </summary>
+        public List<IDeviceCP> DeviceCPs
+        {
+            get { return m_permanentList.OfType<IDeviceCP>().ToList(); }
+        }
+
         #region IProfile<T> implementation
 
         public DeviceProfile() : base()

@@ -145,8 +145,8 @@ Namespace JALBERIO.FX.Profiles
             names.Offset = 0
 
             Dim ITargetObj As ITarget
-            For Each ITargetObj In devNV.Targets
-                names.Targets.Add(ITargetObj)
+            For Each ITargetObj In CType(devNV, ISource).Targets
+                CType(names, ISource).Targets.Add(ITargetObj)
             Next
 
             Return names

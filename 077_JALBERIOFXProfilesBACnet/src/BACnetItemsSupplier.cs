@@ -59,6 +59,11 @@ namespace JALBERIO.FX.Profiles.BACnet
             _buildItems(netProfile);
             _buildEvents(events);
         }
+
+        internal BACnetItemsSupplier(INetworkProfile netProfile)
+        {
+            _buildItems(netProfile);
+        }
         #endregion //CTR
 
         #region Private methods

@@ -485,6 +485,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 		/// <param name="fileName">Name of file.</param>
 		void IBACnetProfile.GenerateDocumentation(string appName, string fileName)
 		{
+			new Documentation.DocumentationBuilder().Write(this, appName, fileName);
 		}
 
 		/// <summary>

@@ -124,10 +124,12 @@ namespace JALBERIO.FX.Profiles.BACnet
 
         private void _synchronize(IBACnetProfile profile, IApplication application)
         {
-            string appName = application.Name;
             // Requires at least one device application; otherwise indexing [0] throws.
-            string deviceName = application.DeviceApplications[0].Device.Name;
+            _synchronize(profile, application.Name, application.DeviceApplications[0].Device.Name);
+        }
 
+        private void _synchronize(IBACnetProfile profile, string appName, string deviceName)
+        {
             IFXBACnetObject newBacnetObject = null;
             FXBACnetProperty strValue = null;
             bool everyThingSynchronized = true;
@@ -789,6 +791,74 @@ namespace JALBERIO.FX.Profiles.BACnet
         {
             _buildBACnetItemsSupplier(application);
             return _bacItemsSup;
+        }
+
+        /// <summary>
+        /// The supplier of a profile without its application: the network items only, so objects
+        /// that need object info or events are dropped when the profile is updated. bacnetInfo and
+        /// typeBuilder are not read (no file shows what BACnetInfo holds).
+        /// </summary>
+        IBACnetItemsSupplier IBACnetProfileManager.BuildItemsSupplier(INetworkProfile netProfile, XmlElement bacnetInfo, object typeBuilder)
+        {
+            _bacItemsSup = new BACnetItemsSupplier(netProfile);
+            return _bacItemsSup;
+        }
+
+        /// <summary>
+        /// Reads a BACnetProfile element as ApdBACnetProfileSerializer writes it. The device object
+        /// is not saved, so it is created first, where synchronizing expects it.
+        /// </summary>
+        IBACnetProfile IBACnetProfileManager.Load(XmlElement el)
+        {
+            IBACnetProfile profile = new BACnetProfile((eMeasureSystem)Enum.Parse(typeof(eMeasureSystem), el.GetAttribute("UoM")));
+            profile.AddObject((IFXBACnetObject)_getObject(eBACnetObjectTypes.Device));
+
+            foreach (XmlElement objEl in el.SelectNodes("Objs/Obj"))
+            {
+                IFXBACnetObject obj = profile.AddObject((IFXBACnetObject)_getObject((eBACnetObjectTypes)Convert.ToInt32(objEl.GetAttribute("Id"))));
+                foreach (XmlElement propEl in objEl.SelectNodes("Props/Prop"))
+                {
+                    FXBACnetProperty property = obj.GetPropertyById((eBACnetPropertyIdentifier)Convert.ToInt32(propEl.GetAttribute("Id")));
+                    if (property is IFXBACnetItemProperty)
+                    {
+                        if (((IFXBACnetItemProperty)property).IsExplicitLink)
+                        {
+                            property.Value.Value = propEl.GetAttribute("FXItmKey");
+                            if (property is IFXSwBACnetItemProperty && propEl.HasAttribute("Commandable"))
+                                ((IFXSwBACnetItemProperty)property).Commandable = Convert.ToBoolean(propEl.GetAttribute("Commandable"));
+                        }
+                        else
+                            property.Value.Value = propEl.GetAttribute("Value");
+                    }
+                    else if (property is IFXBACnetStatesProperty)
+                    {
+                        if (property.BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.StateText)
+                            property.Value.Value = propEl.GetAttribute("FXId");
+                        ((IFXBACnetStatesProperty)property).States.Clear();
+                        foreach (XmlElement stateEl in propEl.SelectNodes("States/State"))
+                            ((IFXBACnetStatesProperty)property).States.Add(TypeBuilder.GetInstance().BuildState(stateEl.GetAttribute("Name"), Convert.ToByte(stateEl.GetAttribute("Value"))));
+                    }
+                    else if (property is IFXBACnetDeviceProperty)
+                    {
+                        property.Value.Value = propEl.GetAttribute("Value");
+                        ((IFXBACnetDeviceProperty)property).ApplicationOverride = Convert.ToBoolean(propEl.GetAttribute("AppOverride"));
+                    }
+                    else if (property is IFXBACnetObjectProperty)
+                    {
+                        property.Value.Value = propEl.GetAttribute("ObjId");
+                        ((IFXBACnetObjectProperty)property).RelatedObjType = (eBACnetObjectTypes)Convert.ToInt32(propEl.GetAttribute("ObjType"));
+                    }
+                    else
+                        property.Value.Value = propEl.GetAttribute("Value");
+                }
+            }
+
+            return profile;
+        }
+
+        void IBACnetProfileManager.Update(IBACnetProfile profile, string appName, string deviceName)
+        {
+            _synchronize(profile, appName, deviceName);
         }
 
         #endregion

@@ -126,6 +126,14 @@ namespace JALBERIO.FX.Trends
                 m_nUnitConvID = 0;
             }
         }
+
+        /// <summary>
+        /// Sets the unit conversion ID worked out by the caller (decimal text, 0 to 255).
+        /// </summary>
+        public void SetUnitConvID(string unitConvID)
+        {
+            m_nUnitConvID = Convert.ToByte(unitConvID);
+        }
         #region OBJECT TYPE METHODS
         /// <summary>
         /// The copy shares the trended item by reference, since the wrapper does not deep-clone it.

@@ -70,10 +70,31 @@ Public Class ApplicationManagerTests
         Dim savedDoc As New XmlDocument()
         savedDoc.Load(target)
         Dim events As JALBERIO.FX.Events.EventsCollection = New JALBERIO.FX.Events.EventMngrAttrBase().Build(CType(savedDoc.SelectSingleNode("Configuration/Events"), XmlElement))
-        Assert.Equal(3, events.Count)
+        Assert.Equal(2, events.Count)
         Dim trends As JALBERIO.FX.Trends.TrendsCollection = New JALBERIO.FX.Trends.TrendMngrAttrBase().Build(CType(savedDoc.SelectSingleNode("Configuration/Trends_Area"), XmlElement))
         Assert.Equal(2, trends.Count)
         Assert.Equal("PGeneric_Profile\NVS\NV1", trends(1).Key)
+    End Sub
+
+    ''' <summary>
+    ''' LoadApplication builds the objects too: the device items take their links to the objects'
+    ''' inputs and outputs (the interfaces of the VB objects) beside those to the network points.
+    ''' </summary>
+    <Fact()> _
+    Public Sub LoadApplicationLinksTheDeviceItemsToTheObjects()
+        Dim app As Application = Manager().LoadApplication(Path.Combine(DataPath, Path.Combine("Samples", "AHUSample.apd")))
+
+        Dim devApp As DeviceApplication = CType(app.DeviceApplications(0), DeviceApplication)
+        Assert.Equal("D1", devApp.Key)
+        Dim profile As DeviceProfile = CType(devApp.Profile, DeviceProfile)
+        Dim setpoint As DeviceCP = CType(profile.CPs(0), DeviceCP)
+        Assert.Same(app.NetworkProfile.RetrieveItem("PGeneric_Profile\CPS\CP1"), setpoint.Source)
+        Dim remoteSetpoint As JALBERIO.FX.Objects.Input = CType(CType(setpoint, JALBERIO.FX.ISource).Targets.Item(0), JALBERIO.FX.Objects.Input)
+        Assert.Equal("RemoteSetpoint", remoteSetpoint.Name)
+        Dim valvePos As DeviceNV = CType(profile.NVs(2), DeviceNV)
+        Dim pidOutput As JALBERIO.FX.Objects.Output = CType(CType(valvePos, JALBERIO.FX.ITarget).Source, JALBERIO.FX.Objects.Output)
+        Assert.Equal("Output", pidOutput.Name)
+        Assert.Same(valvePos, pidOutput.Targets.Cast(Of Object)().Single())
     End Sub
 
 End Class

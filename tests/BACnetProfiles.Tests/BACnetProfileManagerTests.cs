@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Xml;
 using JALBERIO.BACnet.Core;
 using JALBERIO.Common;
 using JALBERIO.Common.Application;
@@ -143,6 +144,56 @@ namespace BACnetProfiles.Tests
             Assert.Equal(((int)eBACnetAckRequired.Required).ToString(), Value(nc, eBACnetPropertyIdentifier.AckRequired));
             Assert.Equal("7", Value(ee, eBACnetPropertyIdentifier.EventId));
             Assert.Equal(m_event.States.Count, ((IFXBACnetStatesProperty)ee.GetPropertyById(eBACnetPropertyIdentifier.EventParameters)).States.Count);
+        }
+
+        /// <summary>
+        /// A profile as the .apd saves it (no device object, links by FX key) loads without its
+        /// application: Update links it to the network items and names the device.
+        /// </summary>
+        [Fact]
+        public void ManagerLoadsASavedProfileAndUpdatesItFromTheNetworkProfile()
+        {
+            IApplication app = Application();
+            IBACnetProfileManager manager = new BACnetProfileManager();
+            XmlDocument doc = new XmlDocument();
+            doc.LoadXml(string.Format("<BACnetProfile UoM=\"SI\"><Objs><Obj Id=\"{0}\"><Props><Prop Id=\"{2}\" FXItmKey=\"I1\" /></Props></Obj>" +
+                "<Obj Id=\"{1}\"><Props><Prop Id=\"{2}\" FXItmKey=\"I9\" /></Props></Obj></Objs></BACnetProfile>",
+                (int)eBACnetObjectTypes.AV, (int)eBACnetObjectTypes.MSV, (int)eBACnetPropertyIdentifier.PresentValue));
+
+            manager.BuildItemsSupplier(app.NetworkProfile, null, null);
+            IBACnetProfile profile = manager.Load(doc.DocumentElement);
+            manager.Update(profile, "AHU", "FX15");
+
+            Assert.Equal(new[] { eBACnetObjectTypes.Device, eBACnetObjectTypes.AV, eBACnetObjectTypes.File, eBACnetObjectTypes.File },
+                profile.FXBACnetObjs.Select(o => o.Type).ToArray());
+            Assert.Equal("AHU", profile.FXBACnetObjs[0].Name);
+            Assert.Equal("FX15", Value(profile.FXBACnetObjs[0], eBACnetPropertyIdentifier.ModelName));
+            Assert.Equal(m_temp.Key, ((IFXBACnetItemProperty)profile.FXBACnetObjs[1].GetPropertyById(eBACnetPropertyIdentifier.PresentValue)).Item.Key);
+        }
+
+        /// <summary>
+        /// The documentation of a synchronized profile lists each object with its type, instance
+        /// and linked FX point.
+        /// </summary>
+        [Fact]
+        public void ProfileDocumentationListsTheObjectsAndTheirPoints()
+        {
+            IApplication app = Application();
+            IBACnetProfileManager manager = new BACnetProfileManager();
+            IBACnetProfile profile = manager.Create(eMeasureSystem.SI);
+            Add(manager, profile, eBACnetObjectTypes.Device, null);
+            IFXBACnetObject av = Add(manager, profile, eBACnetObjectTypes.AV, "I1");
+            profile.Synchronize(app);
+            string file = Path.Combine(Path.GetTempPath(), "bacnetdoc_" + Guid.NewGuid().ToString("N") + ".doc");
+
+            profile.GenerateDocumentation("AHU", file);
+
+            string[] lines = System.IO.File.ReadAllLines(file);
+            System.IO.File.Delete(file);
+            Assert.Contains("AHU - BACnet Objects:", lines);
+            Assert.Contains("Object Name\tObject Type\tInstance\tFX Point", lines);
+            Assert.Contains(av.Name + "\tAnalogValue\t" + av.Identifier + "\tnvoSupplyTemp", lines);
+            Assert.Contains(lines, l => l.StartsWith("AHU\tDevice\t"));
         }
     }
 }

@@ -14,6 +14,6 @@ namespace JALBERIO.Common.Units
         ISystem = Primary,
         USSystem = Secondary,
         METRIC = Primary,
-        IMPERIAL = 2,
+        IMPERIAL = Secondary,
     }
 }

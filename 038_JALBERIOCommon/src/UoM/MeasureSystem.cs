@@ -18,7 +18,7 @@ namespace JALBERIO.Common.UoM
         Undefined = 4,
         English = 5,
         Unit = 6,
-        IMPERIAL = 7,
+        IMPERIAL = US,
         USCustomary = US,
     };
 }

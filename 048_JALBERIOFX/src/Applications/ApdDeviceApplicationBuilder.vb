@@ -286,7 +286,7 @@ Namespace JALBERIO.FX.Applications
                     ElseIf nv.Direction = eDirection.OUTPUT Then
                         If Not (nv.Type Is Nothing) Then
                             ' An output NV without a Type keeps its existing list.
-                            nv.SetNvoCompList(moTypeBuilder.BuildNVOCompatibleList(nv.Type.ID))
+                            nv.SetNvoCompList(New JALBERIO.FX.Common.TypeInfoList(moTypeBuilder.BuildNVOCompatibleList(nv.Type.ID).ToString()))
                         End If
                     End If
                 Next nv

@@ -281,7 +281,7 @@ Public MustInherit Class DeviceApplicationBuilder
                     oNv.CalculateCompList()
                 ElseIf oNv.Direction = eDirection.Out Then
                     If Not oNv.Type Is Nothing Then
-                        oNv.SetNvoCompList(moTypeBuilder.BuildNVOCompatibleList(oNv.Type.ID))
+                        oNv.SetNvoCompList(New JALBERIO.FX.Common.TypeInfoList(moTypeBuilder.BuildNVOCompatibleList(oNv.Type.ID).ToString()))
                     End If
                 End If
             Next

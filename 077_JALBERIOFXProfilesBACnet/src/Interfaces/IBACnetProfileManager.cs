@@ -27,6 +27,10 @@ namespace JALBERIO.FX.Profiles.BACnet.Interfaces
     /// Builds the item and event lookup used by objects to refresh their properties.
     /// </summary>
     IBACnetItemsSupplier BuildItemsSupplier(IApplication application);
+
+    IBACnetItemsSupplier BuildItemsSupplier(INetworkProfile netProfile, System.Xml.XmlElement bacnetInfo, object typeBuilder);
+    IBACnetProfile Load(System.Xml.XmlElement el);
+    void Update(IBACnetProfile profile, string appName, string deviceName);
     #endregion
   }
 }
