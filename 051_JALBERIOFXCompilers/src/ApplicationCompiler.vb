@@ -492,7 +492,6 @@ Namespace JALBERIO.FX.Compilers
             Dim dbServices As IntermediateDBServicesCompiler
             Dim devServices As Services.Services
             Dim smsDbArea As SmsArea = Nothing
-            Dim evManager As EventManager
             Dim trdEvent As JALBERIO.FX.Events.TrendEvent
             Dim eventNotificationTag As JALBERIO.FX.Events.NotificationTags
             Dim events As EventsCollection
@@ -526,11 +525,21 @@ Namespace JALBERIO.FX.Compilers
 
             With DeviceApp
                 dev = .Device
-                events = .Events
-                trends = .Trends
-                trdEvent = .TrendEvent
-                devServices = dev.Services
-                resources = dev.HWResources
+                If .Events.Count > 0 Then
+                    events = New EventsCollection
+                    For Each evt As BaseEvent In .Events
+                        events.Add(evt)
+                    Next
+                End If
+                If .TrendContainer.Trends.Count > 0 Then
+                    trends = New TrendsCollection
+                    For Each trd As Trend In .TrendContainer.Trends
+                        trends.Add(trd)
+                    Next
+                End If
+                trdEvent = .TrendContainer.TrendEvent
+                devServices = dev.SupportedServices
+                resources = dev.SupportedHwResources
             End With
 
             ' Intermediate DataBase Area
@@ -550,8 +559,14 @@ Namespace JALBERIO.FX.Compilers
             End If
 
             If Not sAddressBook Is Nothing Then
-                evManager = New EventMngrNodeBase
-                eventNotificationTag = evManager.BuildEventNotificationTags(dev.NotificationTagSettings)
+                ' The device parsed its NotificationTags node into DefaultNotificationTags; no node
+                ' gives no tags.
+                eventNotificationTag = New JALBERIO.FX.Events.NotificationTags
+                If dev.DefaultNotificationTags IsNot Nothing Then
+                    For Each tag As JALBERIO.FX.Events.NotificationTag In dev.DefaultNotificationTags
+                        eventNotificationTag.Add(tag)
+                    Next
+                End If
                 dbServices = New IntermediateDBServicesCompiler(devServices, events, trdEvent)
                 smsDbArea = dbServices.CompileSmsArea(sAddressBook, eventNotificationTag)
                 GlobalAreaTypes += 1

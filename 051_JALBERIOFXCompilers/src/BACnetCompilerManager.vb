@@ -31,8 +31,8 @@ Public Class BACnetCompilerManager
             'add service
             compilerInfo = New BACnetCompilerInfo(AREA_VERSION)
             Dim cs As IBACnetCompilerService = New BACnetCompilerService
-            cs.Properties.Add(New BACnetCompilerPropConst(0, 1, "16", eDataType.Bit))
-            cs.Properties.Add(New BACnetCompilerPropConst(1, 1, "0", eDataType.Bit))
+            cs.Properties.Add(New BACnetCompilerPropConst(0, 1, "16", eDataType.UInt8))
+            cs.Properties.Add(New BACnetCompilerPropConst(1, 1, "0", eDataType.UInt8))
             compilerInfo.Services.Add(cs)
 
             'create objects
@@ -169,7 +169,7 @@ Public Class BACnetCompilerManager
                                         Dim l As AbstractType = CType(propToLink.BaseType, AbstractType)
                                         ' The location is the Factor of the type built from the
                                         ' linked item's base type ID.
-                                        referencedLocation = typeBuilder.Build(l.ID).Factor
+                                        referencedLocation = typeBuilder.Build(l.ID).TypeInfo.Factor
                                     End If
 
                                     If TypeOf itemP Is IFXSwBACnetItemProperty Then
@@ -211,12 +211,12 @@ Public Class BACnetCompilerManager
         ''' </summary>
         Private Function _getPropertyValueType(ByVal valueType As BACnetTypes) As eDataType
             Select Case valueType
-                Case BACnetTypes.Bit : Return eDataType.Bit
-                Case BACnetTypes.Byte : Return eDataType.Byte
-                Case BACnetTypes.Short : Return eDataType.Short
-                Case BACnetTypes.Integer : Return eDataType.Integer
+                Case BACnetTypes.Bit : Return eDataType.UInt8
+                Case BACnetTypes.Byte : Return eDataType.UInt8
+                Case BACnetTypes.Short : Return eDataType.UInt16
+                Case BACnetTypes.Integer : Return eDataType.UInt32
                 Case BACnetTypes.Real : Return eDataType.Float
-                Case BACnetTypes.Enumerated : Return eDataType.Enumerated
+                Case BACnetTypes.Enumerated : Return eDataType.UInt8
                 Case Else
                     Throw New Exception("Property type not managed")
             End Select

@@ -130,7 +130,7 @@ Namespace JALBERIO.FX.Compilers
                             ' CByte throws OverflowException if ExportIndex or the state value is
                             ' outside 0 to 255.
                             mMessageDescriptor(0) = CByte(CType(devEvent, BaseEvent).ExportIndex)          ' message9 event index
-                            mMessageDescriptor(1) = CByte(CType(item, State).Value)                        ' message8 state value
+                            mMessageDescriptor(1) = CByte(CType(item, IState).Value)                        ' message8 state value
                             mMessageDescriptor(2) = CByte(GetDestinationIndex(itemInState, addBook))       ' message7 destination index
                             mMessageDescriptor(3) = 0
 
@@ -218,7 +218,7 @@ Namespace JALBERIO.FX.Compilers
                         If Not itemInState Is Nothing Then
                             miNoOfMessages = miNoOfMessages + 1
                             mMessageDescriptor(0) = CByte(CType(devEvent, BaseEvent).ExportIndex)          ' message9 event index
-                            mMessageDescriptor(1) = CByte(CType(item, State).Value)                        ' message8 state value
+                            mMessageDescriptor(1) = CByte(CType(item, IState).Value)                        ' message8 state value
                             mMessageDescriptor(2) = CByte(GetDestinationIndex(itemInState, addBook))       ' message7 destination index
                             Dim strCDBHeader As String = devEvent.Name & " - " & item.DisplayName
                             Dim strExpMessage As String = BuildExportedMessage(strCDBHeader, itemInState.Message, tags)
@@ -283,7 +283,7 @@ Namespace JALBERIO.FX.Compilers
                     For Each logicEvent In devEvent.States
                         miNoOfMessages = miNoOfMessages + 1
                         mMessageDescriptor(0) = CByte(CType(devEvent, BaseEvent).ExportIndex)     ' message1
-                        mMessageDescriptor(1) = CByte(CType(logicEvent, State).Value)             ' message0
+                        mMessageDescriptor(1) = CByte(CType(logicEvent, IState).Value)             ' message0
 
                         ' The display of the web area is done in this way.
                         Dim eventName As String = CType(devEvent, IEvent).Name & " - " & logicEvent.DisplayName
@@ -349,7 +349,7 @@ Namespace JALBERIO.FX.Compilers
                         If Not itemInState Is Nothing Then
                             miCalculatedMessageLenght = miCalculatedMessageLenght + 1
                             mMessageDescriptor(0) = CByte(CType(devEvent, BaseEvent).ExportIndex)          ' message9 event index
-                            mMessageDescriptor(1) = CByte(CType(item, State).Value)                        ' message8 state value
+                            mMessageDescriptor(1) = CByte(CType(item, IState).Value)                        ' message8 state value
 
                             Dim strCDBHeader As String = devEvent.Name & " - " & item.DisplayName
                             Dim strExpMessage As String = BuildExportedMessage(strCDBHeader, itemInState.Message, tags)

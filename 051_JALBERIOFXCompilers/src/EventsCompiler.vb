@@ -109,7 +109,7 @@ Namespace JALBERIO.FX.Compilers
             ' As all those events are of ILogicEvent type, they all implement the IState interface, so 
             ' it is possible cast as a Statable event.
             Dim logicEvent As ILogicEvent
-            Dim eventState As State
+            Dim eventState As IState
             Dim treatedState As LogicEventState
 
             For Each logicEvent In eCollection

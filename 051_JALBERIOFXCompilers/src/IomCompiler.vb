@@ -76,7 +76,7 @@ Namespace JALBERIO.FX.Compilers
             If bDebugOn Then
                 Try
                     msDebugOutput = New FileStream("c:\\" & _
-                    "IOMCompiledStream_" & CType(appObj, IomObject).DeviceKey & "_iomObjNum_" & CType(appObj, IomObject).IomObjNumber.ToString & ".txt", FileMode.Create, FileAccess.Write)
+                    "IOMCompiledStream_" & CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).DeviceKey & "_iomObjNum_" & CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).IomObjNumber.ToString & ".txt", FileMode.Create, FileAccess.Write)
                     swDebugOutput = New StreamWriter(msDebugOutput)
                 Catch ex As Exception
                     ' A trace file that cannot be created only turns tracing off; compilation
@@ -138,7 +138,7 @@ Namespace JALBERIO.FX.Compilers
             Dim byFlagsReset As Byte = 0
 
             ' Only the object marked last carries the reset flag.
-            If (CType(appObj, IomObject).IsLast) Then
+            If (CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).IsLast) Then
                 byFlagsReset = K_RESET_FLAG
             End If
 
@@ -268,7 +268,7 @@ Namespace JALBERIO.FX.Compilers
             m_nConnectedDevice = K_NUM_DEVICES
             m_nFixCDBLen = 5
             ' This is the only entry of m_arrFixObjItem; CompileDeviceInfo writes it as byte 2.
-            m_arrFixObjItem.Add(CType(appObj, IomObject).DeviceAddress)
+            m_arrFixObjItem.Add(CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).DeviceAddress)
 
             For Each input In appObj.Inputs
                 iomInput = CType(input, IomInput)

@@ -88,13 +88,15 @@ Public Class N2Compiler
                 If bOptimized Then
                     If nTypeDefinition = N2Types.BI Or nTypeDefinition = N2Types.AI Then
                         oRegion = New N2Region(nTypeDefinition)
-                        If CType(oProfile, IN2Profile).Regions.TryGetValue(oRegion.Name, oRegion) Then
+                        oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
+                        If oRegion IsNot Nothing Then
                             nRegionLen = pCalculatePointIntoRegion(oRegion)
                         End If
                     End If
                 Else
                     oRegion = New N2Region(nTypeDefinition)
-                    If CType(oProfile, IN2Profile).Regions.TryGetValue(oRegion.Name, oRegion) Then
+                    oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
+                    If oRegion IsNot Nothing Then
                         nRegionLen = pCalculatePointIntoRegion(oRegion)
                     End If
                 End If
@@ -117,7 +119,8 @@ Public Class N2Compiler
                 If bOptimized Then
                     If nTypeDefinition = N2Types.BI Or nTypeDefinition = N2Types.AI Then
                         oRegion = New N2Region(nTypeDefinition)
-                        If CType(oProfile, IN2Profile).Regions.TryGetValue(oRegion.Name, oRegion) Then
+                        oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
+                        If oRegion IsNot Nothing Then
                             nRegionLen = pCalculatePointIntoRegion(oRegion)
                             If nRegionLen > 0 Then
                                 ' aPoints holds one entry per object number; gaps are Nothing and
@@ -136,7 +139,8 @@ Public Class N2Compiler
                     End If
                 Else
                     oRegion = New N2Region(nTypeDefinition)
-                    If CType(oProfile, IN2Profile).Regions.TryGetValue(oRegion.Name, oRegion) Then
+                    oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
+                    If oRegion IsNot Nothing Then
                         nRegionLen = pCalculatePointIntoRegion(oRegion)
                         If nRegionLen > 0 Then
                             pSortArray(oRegion, aPoints)
@@ -194,7 +198,8 @@ Public Class N2Compiler
         If Not oProfile Is Nothing Then
             For nTypeDefinition = N2Types.CS To N2Types.BO Step -1
                 oRegion = New N2Region(nTypeDefinition)
-                If CType(oProfile, IN2Profile).Regions.TryGetValue(oRegion.Name, oRegion) Then
+                oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
+                If oRegion IsNot Nothing Then
                     nRegionLen = pCalculatePointIntoRegion(oRegion)
                     nTotPoint = nTotPoint + nRegionLen
                 Else
@@ -212,7 +217,8 @@ Public Class N2Compiler
             aWord.CopyTo(aTable, 0)
             For nTypeDefinition = N2Types.CS To N2Types.BO Step -1
                 oRegion = New N2Region(nTypeDefinition)
-                If CType(oProfile, IN2Profile).Regions.TryGetValue(oRegion.Name, oRegion) Then
+                oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
+                If oRegion IsNot Nothing Then
                     nRegionLen = pCalculatePointIntoRegion(oRegion)
                     If nRegionLen > 0 Then
                         pSortArray(oRegion, aPoints)
@@ -276,7 +282,7 @@ Public Class N2Compiler
             ' member inside it.
             nBreakExpIndex = oNetItemRoot.ExportIndex
             nOffset = CByte(CType(oNetItem, StructItem).Offset)
-            nFactor = CType(tb.GetN2Factor(CType(oNetItem, BaseItem).Type.ID), Byte)
+            nFactor = CType(tb.GetN2Factor(oNetItem.Type.ID), Byte)
         End If
 
 
@@ -309,8 +315,8 @@ Public Class N2Compiler
 
         'DESCRIPTION: Scan points inside region
         '             nExpIndex field has to be used as object number 
-        For Each kp As KeyValuePair(Of String, IN2Point) In oRegion.Points
-            oPoint = CType(kp.Value, N2Point)
+        For Each oN2Point As IN2Point In oRegion.Points
+            oPoint = CType(oN2Point, N2Point)
             If oPoint.OnTheNetwork And oPoint.ObjectNumber >= nRegionLen Then
                 nRegionLen = oPoint.ObjectNumber + 1
             End If
@@ -330,9 +336,9 @@ Public Class N2Compiler
         ' share an object number, the one enumerated last wins.
         ReDim oSortedRegion(pCalculatePointIntoRegion(oRegion) - 1)
 
-        For Each kp As KeyValuePair(Of String, IN2Point) In oRegion.Points
-            If CType(kp.Value, N2Point).OnTheNetwork Then
-                oSortedRegion(CInt(kp.Value.ObjectNumber)) = kp.Value
+        For Each oN2Point As IN2Point In oRegion.Points
+            If CType(oN2Point, N2Point).OnTheNetwork Then
+                oSortedRegion(CInt(oN2Point.ObjectNumber)) = oN2Point
             End If
 
         Next

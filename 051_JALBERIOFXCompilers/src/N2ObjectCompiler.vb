@@ -210,7 +210,7 @@ Namespace JALBERIO.FX.Compilers
                 arrDataItem(4) = bytComp
 
             ElseIf TypeOf item Is JALBERIO.FX.Objects.Attribute Then
-                If item.Type.N2Region = 5 Then
+                If item.Type.TypeInfo.N2NativeRegion = 5 Then
                     ReDim arrDataItem(7)
                     ' A region 5 value is written as a byte-swapped 4-byte Single.
                     ExportManager.SwapBytes(BitConverter.GetBytes(item.Value.ToSingle())).CopyTo(arrDataItem, 4)

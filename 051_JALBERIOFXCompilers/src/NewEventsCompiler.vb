@@ -81,7 +81,7 @@ Namespace JALBERIO.FX.Compilers
                     End If
 
                     index = 1
-                    For Each temp As JALBERIO.Common.Types.State In logicEvent.States
+                    For Each temp As JALBERIO.Common.Types.IState In logicEvent.States
                         stateOption = New BitArray(BYTE_LENGTH, False)
                         ' CByte requires the state value to be in 0-255.
                         stateDescriptor(0) = CByte(temp.Value)
@@ -93,7 +93,7 @@ Namespace JALBERIO.FX.Compilers
                         Dim times As Integer = 0
 
                         If eventState.Treatments IsNot Nothing AndAlso services IsNot Nothing Then
-                            For Each dispService As JALBERIO.FX.Devices.Service In services
+                            For Each dispService As JALBERIO.FX.Devices.Services.Service In services
                                 For treatmentIndex = 0 To eventState.Treatments.Count - 1
                                     If dispService.Type = eventState.Treatments.Item(treatmentIndex).ServiceType Then
                                         stateOption(times) = True
@@ -124,6 +124,65 @@ Namespace JALBERIO.FX.Compilers
 
         End Function
 
+
+        ''' <summary>
+        ''' One 12-byte descriptor per event, in collection order: type, mode, application
+        ''' reference of the event key, offset of the event's conditions from the area start and
+        ''' the six treatment descriptors.
+        ''' </summary>
+        Protected Function CreateEventDecriptorsTable(ByVal eCollection As EventsCollection, ByVal services As JALBERIO.FX.Devices.Services.Services) As CDBEventTable
+            Return New CDBEventTable(CreateEventDecriptors(eCollection, services, _itemDictionary), -1, "Event descriptors table", eCDBEventTable.EventDescriptors)
+        End Function
+
+        Friend Shared Function CreateEventDecriptors(ByVal eCollection As EventsCollection, ByVal services As JALBERIO.FX.Devices.Services.Services, ByVal itemDictionary As CompileDictionary) As Byte()
+            Dim eventDescTable(eCollection.Count * DIM_EVENT_DESCRIPTORS_TABLE - 1) As Byte
+            Dim eventDescRow(DIM_EVENT_DESCRIPTORS_TABLE - 1) As Byte
+            Dim reference(DIM_EVENT_REFERENCE - 1) As Byte
+            Dim endTable As Integer = 0
+            Dim conditionOffset As Integer = DIM_EVENT_HEADER + DIM_EVENT_DESCRIPTORS_TABLE * eCollection.Count
+
+            For Each logicEvent As ILogicEvent In eCollection
+                eventDescRow(0) = CByte(logicEvent.Type)
+                eventDescRow(1) = CreateEventModeDescriptor(CType(logicEvent, BaseEvent))
+                ' Manual events have no application reference and keep the previous one.
+                If logicEvent.Type <> JALBERIO.Common.Events.eEventType.Manual Then
+                    reference = ExportManager.HexToByte(itemDictionary.GetApplicationReference(logicEvent.EventKey))
+                End If
+                reference.CopyTo(eventDescRow, 2)
+                ExportManager.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(conditionOffset))).CopyTo(eventDescRow, 4)
+                CreateTreatmentDescriptor(logicEvent, services).CopyTo(eventDescRow, 6)
+
+                eventDescRow.CopyTo(eventDescTable, endTable)
+                endTable += DIM_EVENT_DESCRIPTORS_TABLE
+                conditionOffset += logicEvent.States.Count * 2 + 1
+            Next
+
+            Return eventDescTable
+        End Function
+
+        ''' <summary>
+        ''' One byte per service, at the service's position: the service type in the low nibble
+        ''' and the event's priority for it in the high nibble; zero where the event sets none.
+        ''' </summary>
+        Protected Shared Function CreateTreatmentDescriptor(ByVal logicEvent As IEvent, ByVal services As JALBERIO.FX.Devices.Services.Services) As Byte()
+            Dim treatment(DIM_TREATMENT_DESCRIPTORS - 1) As Byte
+            Dim position As Integer = 0
+
+            If services IsNot Nothing Then
+                For Each service As JALBERIO.FX.Devices.Services.Service In services
+                    If service.Type <> JALBERIO.Common.Services.eServiceType.NoService AndAlso logicEvent.NotificationPriorities IsNot Nothing Then
+                        For Each priority As INotificationPriority In logicEvent.NotificationPriorities
+                            If priority.ServiceType = service.Type Then
+                                treatment(position) = CByte(CInt(priority.ServiceType) Or (priority.Priority << 4))
+                            End If
+                        Next
+                    End If
+                    position += 1
+                Next
+            End If
+
+            Return treatment
+        End Function
 
         ''' <summary>
         ''' SendUI sets bits 3 and 4 and AckRequired sets bit 2. Bit 1 marks broadcast, otherwise

@@ -48,7 +48,7 @@ Namespace JALBERIO.FX.Compilers
                 If TypeOf att Is JALBERIO.FX.Objects.RoomSensorAttribute Then
                     m_nNumAtts += 1
                     ' Floating attributes take 8 bytes; others take 4 plus the type length.
-                    If att.Type.N2Region = eN2Region.Floating Then
+                    If att.Type.TypeInfo.N2NativeRegion = JALBERIO.Common.Types.eN2Type.Region_5 Then
                         m_nAttribsSize += 8
                     Else
                         m_nAttribsSize += 4 + att.Type.Length

@@ -101,7 +101,7 @@ Namespace JALBERIO.FX.Compilers
                             ReDim cdbEventRaw(5)
                             evnNum = evnNum + 1
                             cdbEventRaw(0) = CType(evt, BaseEvent).ExportIndex
-                            cdbEventRaw(1) = CType(evtState, JALBERIO.Common.Types.State).Value
+                            cdbEventRaw(1) = CType(evtState, JALBERIO.Common.Types.IState).Value
                             ' This is stored in one byte, so a group index above 127 does not fit.
                             cdbEventRaw(2) = Me.GetDestinationIndex(treat, addBook)
 

@@ -109,6 +109,44 @@ Namespace JALBERIO.FX.Compilers
 
 #Region "Protected Methods"
 
+        'this method compiles the trend event notification: the buffer-full and periodic-offload
+        'treatment masks (bit ServiceType - 1 for each treatment), two zero bytes, then one
+        'priority byte per service type (type in the low nibble, priority in the high nibble).
+        Protected Function CompileTreatmentsDescriptor() As Byte()
+            Dim bytTreatments(DIM_TREND_EVENT_NOTIFICATION - 1) As Byte
+            Dim bits As New BitArray(BYTE_LENGTH, False)
+
+            If Not moBufferFull Is Nothing AndAlso Not moBufferFull.Treatments Is Nothing Then
+                For i As Integer = 0 To moBufferFull.Treatments.Count - 1
+                    bits(CInt(moBufferFull.Treatments(i).ServiceType) - 1) = True
+                Next
+            End If
+            bytTreatments(0) = ExportManager.BitsToByte(bits)
+
+            bits.SetAll(False)
+            If Not moPeriodicOffload Is Nothing AndAlso Not moPeriodicOffload.Treatments Is Nothing Then
+                For i As Integer = 0 To moPeriodicOffload.Treatments.Count - 1
+                    bits(CInt(moPeriodicOffload.Treatments(i).ServiceType) - 1) = True
+                Next
+            End If
+            bytTreatments(1) = ExportManager.BitsToByte(bits)
+
+            ' Explicit priorities win; the services' default priorities serve only without them.
+            If Not moNotificationPriorities Is Nothing Then
+                For Each priority As JALBERIO.FX.Events.NotificationPriority In moNotificationPriorities
+                    bytTreatments(4 + CInt(priority.ServiceType) - 1) = CByte(CInt(priority.ServiceType) Or (priority.Priority << 4))
+                Next
+            ElseIf Not moServices Is Nothing Then
+                For Each service As JALBERIO.FX.Devices.Services.Service In moServices
+                    If service.Type <> JALBERIO.Common.Services.eServiceType.NoService Then
+                        bytTreatments(4 + CInt(service.Type) - 1) = CByte(CInt(service.Type) Or (service.DefaultPriority << 4))
+                    End If
+                Next
+            End If
+
+            Return bytTreatments
+        End Function
+
         'Specific methods to compile the CDB Tables
         'this method compiles the start and stop condition info.
         Protected Function CompileStartStopConditions() As Byte()
@@ -219,11 +257,11 @@ Namespace JALBERIO.FX.Compilers
 
             ' Byte 0 is the buffer-full percentage, and byte 1 stays zero. The Single is narrowed
             ' to Byte, so values outside 0..255 throw.
-            bytTrendEventParams(0) = CType(moBufferFull.EventParameters.Item(PARAM_PERCENTAGE), BaseItem).Value.ToSingle
+            bytTrendEventParams(0) = CType(moBufferFull.EventParameters.GetItemByKey(PARAM_PERCENTAGE), BaseItem).Value.ToSingle
 
             ' Without periodic offload, bytes 2-3 stay zero.
             If Not moPeriodicOffload Is Nothing Then
-                Dim iEndPeriodicOffload As Int32 = Convert.ToInt32(CType(moPeriodicOffload.EventParameters(PARAM_OFFLOAD_PERIOD), BaseItem).Value.ToSingle)
+                Dim iEndPeriodicOffload As Int32 = Convert.ToInt32(CType(moPeriodicOffload.EventParameters.GetItemByKey(PARAM_OFFLOAD_PERIOD), BaseItem).Value.ToSingle)
                 bytEndPeriodicOffload = ExportManager.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(iEndPeriodicOffload)))
                 bytEndPeriodicOffload.CopyTo(bytTrendEventParams, 2)
             End If
@@ -254,7 +292,7 @@ Namespace JALBERIO.FX.Compilers
             ' The offload string comes before all trend names, so the offsets passed to
             ' CompileTrendsDescriptor must start past it when offload is present.
             If Not moPeriodicOffload Is Nothing Then
-                strName = CType(moPeriodicOffload.EventParameters(PARAM_TREND_STRING), BaseItem).Value.ToString
+                strName = CType(moPeriodicOffload.EventParameters.GetItemByKey(PARAM_TREND_STRING), BaseItem).Value.ToString
                 arrNameBytes = ExportManager.StringToByte(strName)
                 iLengthString += strName.Length + 1
                 ' With no offload and no trends, arrOutput stays Nothing when the table is built.
@@ -298,7 +336,7 @@ Namespace JALBERIO.FX.Compilers
             End If
 
             'fill bits 5 and 4 which has  information about the end mode option.
-            shtEndMode = CShort(CType(moBufferFull.EventParameters.Item(PARAM_END_MODE), BaseItem).Value.ToSingle)
+            shtEndMode = CShort(CType(moBufferFull.EventParameters.GetItemByKey(PARAM_END_MODE), BaseItem).Value.ToSingle)
 
             ' Any end mode other than 1 or 2 leaves bits 4 and 5 both clear.
             Select Case shtEndMode

@@ -44,12 +44,12 @@ namespace JALBERIO.Common.Events
         State = 7,
         OutOfLimit = 8,
         LogicInputEvent = 9,
-        Boolean = 10,
-        Multistate = 11,
+        Boolean = Logic_event,
+        Multistate = Logic_event,
         LogicEvent = Logic_event,
         ValueChangeEvent = 12,
         Manual = 13,
-        Binary = 14,
+        Binary = Logic_event,
     }
 
 	/// <summary>
