@@ -31,6 +31,8 @@ namespace JALBERIO.BACnet.Core
         LifeSafetyZone,
         Accumulator,
         PulseConverter,
+        // No object type: the value a type field holds before it is set.
+        OBJECT_INVALID = -1,
         // Members the callers use under these names.
         ANALOG_INPUT = AI,
         OBJ_ANALOG_INPUT = AI,

@@ -86,6 +86,8 @@ namespace JALBERIO.BACnet.Core
         /// AckedTransition rather than as "no property".
         /// </summary>
         AckedTransition = 0,
+        // Not a BACnet property: the object instance the details grid shows apart from the identifier.
+        ObjectInstanceNumber = -1,
         EventTimeStamps = 130,
         EventId = 10005,
         DateList = 23,

@@ -12,7 +12,10 @@ namespace JALBERIO.FxCommProBACnet.Driver
         /// Selects whether SerializeData reads settings from the file or writes them to it.
         /// </summary>
         eLoad,
-        eSave
+        eSave,
+        // Members the callers use under these names.
+        IN = eLoad,
+        OUT = eSave
     }
 
     public interface ISettings: ICloneable

@@ -6,7 +6,28 @@ namespace JALBERIO.FxCommProBACnet.Driver
     /// Utility class
     /// </summary>
     public class BACnetUtility
-    {   /// <summary>
+    {
+        /// <summary>
+        /// Result of a service call that succeeded.
+        /// </summary>
+        public const int kNoError = 0;
+
+        /// <summary>
+        /// The highest device instance (2^22 - 1), which every device answers for its own device object.
+        /// </summary>
+        public const int kDEVMAXInstance = 4194303;
+
+        /// <summary>
+        /// Properties read while identifying a device.
+        /// </summary>
+        public enum eBACnetPropertyIdentifier
+        {
+            kOBJMaxAPDULength = 62,
+            kOBJIDProperty = 75,
+            kOBJSegmentation = 107
+        }
+
+        /// <summary>
         /// Get the BACnet object type from object indentifier
         /// </summary>
         public static int GetObjTypeFromObjIdentifier(int objId)

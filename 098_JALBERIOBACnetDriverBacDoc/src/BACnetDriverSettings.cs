@@ -10,10 +10,87 @@ namespace JALBERIO.BACnet.Driver.BacDoc
     /// </summary>
     public class SerializeFileIni
     {
-        [DllImport("Kernel32.dll")]
-        public static extern bool WritePrivateProfileString(string sectionName, string paramName, string value, string fileName);
-        [DllImport("Kernel32.dll")]
-        public static extern int GetPrivateProfileString(string sectionName, string paramName, string defaultValue, StringBuilder buf, int size, string fileName);
+        [DllImport("Kernel32.dll", EntryPoint = "WritePrivateProfileString")]
+        private static extern bool _writePrivateProfileString(string sectionName, string paramName, string value, string fileName);
+        [DllImport("Kernel32.dll", EntryPoint = "GetPrivateProfileString")]
+        private static extern int _getPrivateProfileString(string sectionName, string paramName, string defaultValue, StringBuilder buf, int size, string fileName);
+
+        /// <summary>
+        /// Where kernel32 is missing (Mono on Linux) the INI file is read and written here.
+        /// </summary>
+        public static bool WritePrivateProfileString(string sectionName, string paramName, string value, string fileName)
+        {
+            try
+            {
+                return _writePrivateProfileString(sectionName, paramName, value, fileName);
+            }
+            catch (DllNotFoundException)
+            {
+            }
+            catch (EntryPointNotFoundException)
+            {
+            }
+            System.Collections.Generic.List<string> lines = new System.Collections.Generic.List<string>();
+            if (System.IO.File.Exists(fileName))
+            {
+                lines.AddRange(System.IO.File.ReadAllLines(fileName));
+            }
+            int section = lines.FindIndex(delegate(string l) { return l.Trim().Equals("[" + sectionName + "]", StringComparison.OrdinalIgnoreCase); });
+            if (section < 0)
+            {
+                lines.Add("[" + sectionName + "]");
+                section = lines.Count - 1;
+            }
+            int end = section + 1;
+            while (end < lines.Count && !lines[end].Trim().StartsWith("["))
+            {
+                if (lines[end].Split('=')[0].Trim().Equals(paramName, StringComparison.OrdinalIgnoreCase))
+                {
+                    lines[end] = paramName + "=" + value;
+                    System.IO.File.WriteAllLines(fileName, lines.ToArray());
+                    return true;
+                }
+                end++;
+            }
+            lines.Insert(end, paramName + "=" + value);
+            System.IO.File.WriteAllLines(fileName, lines.ToArray());
+            return true;
+        }
+
+        public static int GetPrivateProfileString(string sectionName, string paramName, string defaultValue, StringBuilder buf, int size, string fileName)
+        {
+            try
+            {
+                return _getPrivateProfileString(sectionName, paramName, defaultValue, buf, size, fileName);
+            }
+            catch (DllNotFoundException)
+            {
+            }
+            catch (EntryPointNotFoundException)
+            {
+            }
+            string value = defaultValue;
+            bool inSection = false;
+            if (System.IO.File.Exists(fileName))
+            {
+                foreach (string line in System.IO.File.ReadAllLines(fileName))
+                {
+                    string l = line.Trim();
+                    if (l.StartsWith("["))
+                    {
+                        inSection = l.Equals("[" + sectionName + "]", StringComparison.OrdinalIgnoreCase);
+                    }
+                    else if (inSection && l.Split('=')[0].Trim().Equals(paramName, StringComparison.OrdinalIgnoreCase))
+                    {
+                        value = l.Substring(l.IndexOf('=') + 1).Trim();
+                        break;
+                    }
+                }
+            }
+            buf.Length = 0;
+            buf.Append(value.Length < size ? value : value.Substring(0, size - 1));
+            return buf.Length;
+        }
     }
 
 

@@ -1,6 +1,6 @@
 using System;
 
-using JALBERIO.FXCommProBacNet.Driver;
+using JALBERIO.FxCommProBACnet.Driver;
 
 namespace JALBERIO.FXCommProBacNet.Engine
 {

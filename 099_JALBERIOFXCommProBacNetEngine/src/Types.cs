@@ -67,7 +67,10 @@ namespace JALBERIO.FXCommProBacNet.Engine
         eSuccess,
         eError,
         eAbort,
-        eWritePropertyError
+        eWritePropertyError,
+        // Members the callers use under these names.
+        SUCCESSFUL = eSuccess,
+        Aborted = eAbort
     }
 
     public enum ReinitializeDeviceType
@@ -119,13 +122,25 @@ namespace JALBERIO.FXCommProBacNet.Engine
         eNoState,
         eError,
         eCheckFamilyIDFailed,
-        eCheckCustomerIDFailed
+        eCheckCustomerIDFailed,
+        /// <summary>
+        /// Row states of the P2P plug-in's progress list besides the ones above.
+        /// </summary>
+        Executing,
+        Completed,
+        // Members the callers use under these names.
+        NotStarted = eWaiting,
+        Stopped = eStopped,
+        Failed = eError
     }
 
     public enum NetworkStatus
     {
         Online,
-        Offline
+        Offline,
+        // Members the callers use under these names.
+        eOnLine = Online,
+        IS_CONNECTED = Online
     };
 
     public enum SessionFileVersion

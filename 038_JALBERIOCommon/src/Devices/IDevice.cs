@@ -18,7 +18,7 @@ namespace JALBERIO.Common.Devices
         Remote,
 
         // Members the callers use under these names.
-        eLocale = 2,
+        eLocale = Local,
         PC = 3,
         eFX203 = 4,
         LocaleDisplayMode = Local,

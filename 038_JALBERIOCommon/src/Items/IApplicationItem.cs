@@ -52,6 +52,8 @@ namespace JALBERIO.Common.Items
         bdInput = Input,
         I = Input,
         O = Output,
+        InputFromField = Input,
+        OutputToField = Output,
     }
 
     /// <summary>

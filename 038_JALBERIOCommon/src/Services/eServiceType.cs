@@ -43,5 +43,8 @@ namespace JALBERIO.Common.Services
         IpTel = Phone,
         Action = 13,
         None = Unknown,
+        SYSTEM_NOT_DEFINED = Unknown,
+        Clock = 14,
+        Acknowledge = 15,
     }
 }

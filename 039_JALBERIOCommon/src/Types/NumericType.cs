@@ -177,6 +177,13 @@ namespace JALBERIO.Common.Types
 
         protected internal override IValue create(object parms)
         {
+            // No value (a point whose value could not be read): an invalid value of the type.
+            if (parms == null)
+            {
+                IValue invalid = DoCreateDefaultValue();
+                invalid.IsInvalid = true;
+                return invalid;
+            }
             if (parms is string)
                 return CreateValue((string)parms);
             if (parms is double || parms is float || parms is int || parms is short || parms is long

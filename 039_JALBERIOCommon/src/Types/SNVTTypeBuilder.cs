@@ -520,11 +520,15 @@ namespace JALBERIO.Common.Types
 			string valStr;
 			States states = new States();
 
-			// Only these two kinds allow a "value:extra" form. The text before the first colon is
-			// parsed, so "3:xyz" gives 3.
+			// These kinds allow a "value:extra" form: the device's channel and setup tables (AIChannel,
+			// AISetup, ...) among them. The text before the first colon is parsed, so "3:xyz" gives 3.
 			if( 
 				hwEnumType == eHwEnumType.AnalogIn
 				|| hwEnumType == eHwEnumType.PackageType
+				|| hwEnumType == eHwEnumType.AI || hwEnumType == eHwEnumType.AISetup
+				|| hwEnumType == eHwEnumType.AIFan || hwEnumType == eHwEnumType.AO
+				|| hwEnumType == eHwEnumType.AOSetup || hwEnumType == eHwEnumType.DI
+				|| hwEnumType == eHwEnumType.DO || hwEnumType == eHwEnumType.Refrigerant
 				)
 			{
 				string stateName;

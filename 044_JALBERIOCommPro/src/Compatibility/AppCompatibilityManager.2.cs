@@ -4,12 +4,7 @@ using System.IO;
 using System.Data.OleDb;
 using System.Linq;
 using System.Windows;
-using JALBERIO.Common.Application.Zip;
-using JALBERIO.Common.Foundation.Trace;
-using JALBERIO.Common.Items.BoxFlow;
-using JALBERIO.Common.Items.BoxObjects;
 using JALBERIO.CommPro.Device.Motorola;
-using XmlNamespaces = JALBERIO.Common.Items.XmlNamespaces;
 
 namespace JALBERIO.CommPro.Compatibility
 {
@@ -52,7 +47,14 @@ namespace JALBERIO.CommPro.Compatibility
         /// <summary>
         /// The device compatibility info is invalid.
         /// </summary>
-        DeviceError
+        DeviceError,
+
+        // Members the callers use under these names.
+        FileReadingError = ApplicationError,
+        DeviceNotCommunicating = DeviceError,
+        IncompatibleFirmware = FirmwareNotCompatible,
+        DeviceMissMatch = DeviceMismatch,
+        CustomerMissMatch = CustomerMismatch
     }
 
     /// <summary>

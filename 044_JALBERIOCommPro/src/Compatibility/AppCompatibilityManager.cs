@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Xml.Serialization;
 
-using JALBERIO.Common.Compatibility.Interfaces;
 
 namespace JALBERIO.CommPro.Compatibility
 {
@@ -147,7 +146,7 @@ namespace JALBERIO.CommPro.Compatibility
             try
             {
                 // read file and get FamilyID, CustomerID and FwVersion
-                bool bResult = AppCompatibilityHelper.GetApplicationFWFamilyCustomer(appFilePath, out fwVersion, out familyID, out customerID);
+                bool bResult = AppCompatibilityHelper.GetApplicationFWFamilyCustomer(appFilePath, ref fwVersion, ref familyID, ref customerID);
                 if (bResult == true)
                     appParams = new AppParams(familyID, customerID, fwVersion);
             }

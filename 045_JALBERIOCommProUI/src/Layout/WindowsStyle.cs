@@ -9,6 +9,9 @@ namespace JALBERIO.CommPro.UI.Layout
         RibbonStyle,
         DocumentWithTab,
         PanelStyle,
+
+        // Members the callers use under these names.
+        OFFICE_2007_BLUE = PanelStyle,
     }
 
     /// <summary>
@@ -38,6 +41,24 @@ namespace JALBERIO.CommPro.UI.Layout
         Percentage_95 = 95,
 
         Percentage_Max = 100,
+
+        // Members the callers use under these names.
+        NONE = 0,
+        Five = Percentage__5,
+        Fifteen = Percentage_15,
+        Percent20 = Percentage_20,
+        eSmall = Percentage_20,
+        Percent25 = Percentage_25,
+        Forty = Percentage_40,
+        Percent40 = Percentage_40,
+        Fifty = Percentage_50,
+        eDefaultWidth = Percentage_50,
+        eDefaultHeight = Percentage_50,
+        Sixty = Percentage_60,
+        Percent60 = Percentage_60,
+        SixtyFive = Percentage_65,
+        NinetyFive = Percentage_95,
+        FILL = Percentage_Max,
     }
 
 
@@ -49,5 +70,10 @@ namespace JALBERIO.CommPro.UI.Layout
         /// 255 keeps the unassigned marker apart from the two real orientations, 0 and 1.
         /// </summary>
         NotAssigned = 0xFF,
+
+        // Members the callers use under these names.
+        LEFT = Horizontal,
+        eFloat = Vertical,
+        eWinOrientationFloating = Vertical,
     }
 }

@@ -109,9 +109,9 @@ namespace JALBERIO.CommPro.VMA.ObjectModel
 
                 // Items with any other direction go into neither list, but stay reachable through
                 // the map if their description matched.
-                if (info.Direction == eDirection.INPUT)
+                if (info.Direction == eDirection.Input)
                     _inputs.Add(fxCustomItem);
-                else if (info.Direction == eDirection.OUTPUT)
+                else if (info.Direction == eDirection.Output)
                     _outputs.Add(fxCustomItem);
                 
             }

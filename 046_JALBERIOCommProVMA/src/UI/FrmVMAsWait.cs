@@ -1,6 +1,5 @@
 using System;
 using System.Windows.Forms;
-using JALBERIO.CommPro.UC.Utility;
 using JALBERIO.CommPro.VMA.Interfaces;
 using JALBERIO.CommPro.VMA.Properties;
 

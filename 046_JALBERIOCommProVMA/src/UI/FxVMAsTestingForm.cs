@@ -1,8 +1,6 @@
 using System;
 using System.Windows.Forms;
 using JALBERIO.CommPro.VMA.Interfaces;
-using JALBERIO.SWeb.SC.Objects;
-using JALBERIO.SWeb.Objects;
 
 namespace JALBERIO.CommPro.VMA.UI
 {
@@ -172,7 +170,7 @@ namespace JALBERIO.CommPro.VMA.UI
             // the test, leaving Cancel as the only way out.
             foreach (IFxVMADeviceData _f in _wizardManager.IFxVMADeviceDatas())
             {
-                if (_f.ToBeTested && _f.NetStatusDuringTest == NetworkStatus.eOnline)
+                if (_f.ToBeTested && _f.NetStatusDuringTest == eFxVMANetworkStatus.eOnline)
                 {
                     found = true;
                     break;

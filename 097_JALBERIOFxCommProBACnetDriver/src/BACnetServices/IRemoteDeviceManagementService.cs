@@ -9,7 +9,15 @@ namespace JALBERIO.FxCommProBACnet.Driver.BACnetServices
     public enum ReinitializeType
     {
         Cold,
-        Warm
+        Warm,
+        /// <summary>
+        /// The BACnet reinitialized-state value that makes the device take new settings or firmware.
+        /// </summary>
+        Activate_Changes = 7,
+        // Members the callers use under these names.
+        COLDSTART = Cold,
+        coldstart = Cold,
+        warmstart = Warm
     }
 
     public interface IBACnetDeviceInfo

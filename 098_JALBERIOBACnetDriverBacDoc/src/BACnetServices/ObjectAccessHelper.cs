@@ -220,7 +220,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                     {
                         data.Value = 0;
                     }
-                    data.DataType = (int)BacDocDriver.BACnetDataType.BACNET_FLOAT;
+                    data.DataType = (int)BACnetDataType.BACNET_FLOAT;
                     break;
                 case (int)BACnetPropIdentifier.OUT_OF_SERVICE:
                 case (int)BACnetPropIdentifier.POLARITY:
@@ -229,7 +229,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                     // integer maps to true.
                     int i = Convert.ToInt32(valueToConvert);
                     data.Value = Convert.ToBoolean(i);
-                    data.DataType = (int)BacDocDriver.BACnetDataType.BACNET_BOOLEAN;
+                    data.DataType = (int)BACnetDataType.BACNET_BOOLEAN;
                     break;
                 case (int)BACnetPropIdentifier.PRESENT_VALUE:
 
@@ -254,7 +254,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                                 data.Value = 0;
                             }
                         }
-                        data.DataType = (int)BacDocDriver.BACnetDataType.BACNET_FLOAT;
+                        data.DataType = (int)BACnetDataType.BACNET_FLOAT;
                     }
                     else
                         if (objType == BACnetObjectTypes.BINARY_INPUT ||
@@ -269,7 +269,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                             {
                                 data.Value = 0;
                             }
-                            data.DataType = (int)BacDocDriver.BACnetDataType.BACNET_ENUMERATED;
+                            data.DataType = (int)BACnetDataType.BACNET_ENUMERATED;
                         }
                         else
                             if (objType == BACnetObjectTypes.MULTI_STATE_INPUT ||
@@ -284,7 +284,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                                 {
                                     data.Value = 0;
                                 }
-                                data.DataType = (int)BacDocDriver.BACnetDataType.BACNET_UNSIGNED_INT;
+                                data.DataType = (int)BACnetDataType.BACNET_UNSIGNED_INT;
                             }
                             else
                                 throw new NotImplementedException("ToBacDocObjectType::PresentValue");
@@ -293,16 +293,16 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                 case (int)BACnetPropIdentifier.MAX_MASTER:
                     // There is no try/catch here, so non-numeric text throws to the caller.
                     data.Value = Convert.ToUInt32(propertyData.Value);
-                    data.DataType = (int)BacDocDriver.BACnetDataType.BACNET_UNSIGNED_INT;
+                    data.DataType = (int)BACnetDataType.BACNET_UNSIGNED_INT;
                     break;
                 case (int)BACnetPropIdentifier.PULSERATE:
                     data.Value = Convert.ToUInt32(propertyData.Value);
-                    data.DataType = (int)BacDocDriver.BACnetDataType.BACNET_ENUMERATED;
+                    data.DataType = (int)BACnetDataType.BACNET_ENUMERATED;
                     break;
                 case (int)BACnetPropIdentifier.DESCRIPTION:
                 case (int)BACnetPropIdentifier.LOCATION:
                     data.Value = propertyData.Value;
-                    data.DataType = (int)BacDocDriver.BACnetDataType.BACNET_CHARACTER_STRING;
+                    data.DataType = (int)BACnetDataType.BACNET_CHARACTER_STRING;
                     break;
                 case (int)BACnetPropIdentifier.OUTPUT_UNITS:
                 case (int)BACnetPropIdentifier.EVENT_PARAMETERS:

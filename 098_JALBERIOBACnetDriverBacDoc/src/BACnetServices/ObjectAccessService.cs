@@ -71,7 +71,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
             lock (_csLockService)
             {
 
-                int result = (int)BacDocDriver.BACnetMessagingError.BACNET_GENERAL_ERROR;
+                int result = (int)BACnetMessagingError.BACNET_GENERAL_ERROR;
 
                 try
                 {
@@ -97,7 +97,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
             lock (_csLockService)
             {
 
-                int result = (int)BacDocDriver.BACnetMessagingError.BACNET_GENERAL_ERROR;
+                int result = (int)BACnetMessagingError.BACNET_GENERAL_ERROR;
 
                 try
                 {
@@ -207,7 +207,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
         /// </summary>
         public int OnCompleteMultipleRequest(int handle, out int errorCode, ref IList<IPropertyData> valueDataList)
         {
-            errorCode = (int)(int)BacDocDriver.BACnetMessagingError.BACNET_GENERAL_ERROR;
+            errorCode = (int)(int)BACnetMessagingError.BACNET_GENERAL_ERROR;
             int completed = 0;
             object pvalueA = null;
 
@@ -229,11 +229,11 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
             }
             catch (AccessViolationException e)
             {
-                completed = (int)(int)BacDocDriver.BACnetMessagingError.BACNET_GENERAL_ERROR;
+                completed = (int)(int)BACnetMessagingError.BACNET_GENERAL_ERROR;
             }
             catch (NullReferenceException e)
             {
-                completed = (int)(int)BacDocDriver.BACnetMessagingError.BACNET_GENERAL_ERROR;
+                completed = (int)(int)BACnetMessagingError.BACNET_GENERAL_ERROR;
             }
             return completed;
         }
@@ -295,8 +295,8 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                             FreePendingRequest(handle);
                             if (_elapsed)
                             {
-                                completed = (int)BacDocDriver.BACnetMessagingError.BACNET_STILL_DEVICE_OBJECT;
-                                errorCode = (int)BacDocDriver.BACnetMessagingError.BACNET_STILL_DEVICE_OBJECT;
+                                completed = (int)BACnetMessagingError.BACNET_STILL_DEVICE_OBJECT;
+                                errorCode = (int)BACnetMessagingError.BACNET_STILL_DEVICE_OBJECT;
                                 LogTracer.WriteMessage("...service Aborted");
                             }
                         }
@@ -318,14 +318,14 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
             }
             catch (AccessViolationException e)
             {
-                completed = (int)(int)BacDocDriver.BACnetMessagingError.BACNET_GENERAL_ERROR;
-                errorCode = (int)(int)BacDocDriver.BACnetMessagingError.BACNET_GENERAL_ERROR;
+                completed = (int)(int)BACnetMessagingError.BACNET_GENERAL_ERROR;
+                errorCode = (int)(int)BACnetMessagingError.BACNET_GENERAL_ERROR;
                 bResult = false;
             }
             catch (NullReferenceException e)
             {
-                completed = (int)(int)BacDocDriver.BACnetMessagingError.BACNET_GENERAL_ERROR;
-                errorCode = (int)(int)BacDocDriver.BACnetMessagingError.BACNET_GENERAL_ERROR;
+                completed = (int)(int)BACnetMessagingError.BACNET_GENERAL_ERROR;
+                errorCode = (int)(int)BACnetMessagingError.BACNET_GENERAL_ERROR;
                 bResult = false;
             }
             return bResult;

@@ -5,7 +5,6 @@ using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.FXCommProBacNet.Engine.Services;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects;
 using JALBERIO.BACnet.Core;
-using JALBERIO.FxCommProBACnet.Driver.BacnetTransactions;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.Core;
 
@@ -38,6 +37,14 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
         Completed,
         Cancelled
     };
+
+    /// <summary>
+    /// Queue priority of a request; requests made by the user and by the polling use the default.
+    /// </summary>
+    public enum WorkerRequestPriority
+    {
+        eDefault = 1
+    }
 
     public enum ProcedureResult
     {

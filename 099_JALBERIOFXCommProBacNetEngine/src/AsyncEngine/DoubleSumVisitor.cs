@@ -1,4 +1,5 @@
 using JALBERIO.Utilities.Collections.Generics;
+using JALBERIO.Common.Utilities.GenericsDataStructures.Visitors;
 
 namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
 {

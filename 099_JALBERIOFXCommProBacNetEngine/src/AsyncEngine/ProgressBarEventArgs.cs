@@ -13,12 +13,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
 		/// </summary>
 		private int _progressBarValue;
 		private ProcedureType _procedureType;
-		private Object _userState;
+		private object _userState;
 
 		/// <summary>
 		/// Constructor
 		/// </summary>
-		public ProgressBarEventArgs(int val, Object userState, ProcedureType s)
+		public ProgressBarEventArgs(int val, object userState, ProcedureType s)
 		{
 			this._progressBarValue = val;
 			this._procedureType = s;
@@ -45,7 +45,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
 				this._progressBarValue = value;
 			}
 		}
-		public Object UserState
+		public object UserState
 		{
 			get { return this._userState; }
 		}

@@ -49,7 +49,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
 		/// <summary>
 		/// Two keys are equal when their object numbers are equal
 		/// </summary>
-		public override Boolean Equals(Object obj)
+		public override Boolean Equals(object obj)
 		{
 			Boolean returnValue = false;
 			RequestKey otherKey = obj as RequestKey;

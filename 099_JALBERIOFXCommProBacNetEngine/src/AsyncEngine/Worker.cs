@@ -5,7 +5,7 @@ using JALBERIO.BACnet;
 using System.Windows.Forms;
 using System.Threading;
 using JALBERIO.Utilities.Tracer;
-using JALBERIO.FXCommProBacNet.Driver.BACnetServices;
+using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities.Threading;
@@ -302,11 +302,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
 		/// <summary>
 		/// Evènements
 		/// </summary>
-		private void _queue_QueueEmptyEvent(Object sender)
+		private void _queue_QueueEmptyEvent(object sender)
 		{
 			throw new Exception("_queue_QueueEmptyEvent");
 		}
-		private void _queue_QueueFullEvent(Object sender)
+		private void _queue_QueueFullEvent(object sender)
 		{
 			throw new Exception("_queue_QueueFullEvent");
 		}
@@ -314,7 +314,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
 		/// <summary>
 		/// Durée d'exécution du timer, ajout et suppression dans les files d'attentes.
 		/// </summary>
-		private void _timer_Tick(Object sender, EventArgs e)
+		private void _timer_Tick(object sender, EventArgs e)
 		{
 			//si la file n'est pas bloque,
 			//s'il y a quelqe chose a traite,
@@ -335,7 +335,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
 		/// <summary>
 		/// Manage the start event of the worker
 		/// </summary>
-		private void _bWorker_DoWork(Object sender, DoWorkEventArgs e)
+		private void _bWorker_DoWork(object sender, DoWorkEventArgs e)
 		{
 			//la procedure doit être immédiate pour ne pas empecher le timer d'envoyer
 			//les messages MSTP en continu.

@@ -43,7 +43,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Connection
             // Pushes the edited settings into the driver before opening, so changes made through
             // ConnectionParams take effect on each Connect.
             _iBACnetDriver.DriverSettings(_params.DriverSettings());
-            int opened  = _iBACnetDriver.Open(_params.ConnectionType);
+            int opened  = _iBACnetDriver.Open((JALBERIO.FxCommProBACnet.Driver.ConnectionType)_params.ConnectionType);
             // A nonzero result from Open is a driver error code; zero means the stack opened.
             if (opened != 0)
             {
@@ -151,7 +151,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Connection
         /// <summary>
         /// The sender is passed through unchanged; nothing happens when no handler is attached.
         /// </summary>
-        public void FireParameterChanged(Object sender)
+        public void FireParameterChanged(object sender)
         {
             if (ParameterChanged != null)
             {

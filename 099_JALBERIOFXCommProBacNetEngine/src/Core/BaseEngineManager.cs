@@ -24,7 +24,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
 		/// </summary>
 		/// <see cref="MarshalByRefObject"/>
 		/// <returns>null</returns>
-		public override Object InitializeLifetimeService()
+		public override object InitializeLifetimeService()
 		{
 			//null means no expiration date to ckeat the DLL in the main Application.
 			return null;

@@ -21,7 +21,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
         /// xml document containing the devices information
         /// </summary>
         private XPathDocument _devicesDoc;
-        private static String _snvtfilePath = "Snvts.xml";
+        private static String _snvtfilePath = "SNVTs.xml";
         /// <summary>
         /// Default constructor
         /// </summary>

@@ -188,7 +188,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
                 // The Data folder under the working directory is searched first. A missing folder
                 // there only falls through to snvtsPath.
                 string path = System.IO.Directory.GetCurrentDirectory() + @"\Data\";
-                foundFile= System.IO.Directory.GetFiles(path, @"Types\Snvts.xml");
+                foundFile= System.IO.Directory.GetFiles(path, @"Types\SNVTs.xml");
                 snvts = foundFile.Length > 0;
             }
             catch(System.IO.DirectoryNotFoundException)
@@ -199,11 +199,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
             {
                 // The fallback search has no catch, so a missing snvtsPath directory throws from
                 // here.
-                foundFile = System.IO.Directory.GetFiles(snvtsPath, @"Types\Snvts.xml");
+                foundFile = System.IO.Directory.GetFiles(snvtsPath, @"Types\SNVTs.xml");
                 snvts = foundFile.Length > 0;
             }
             if (!snvts)
-                throw new InvalidEngineInizializationException("Missing database file Types\\Snvts.xml");
+                throw new InvalidEngineInizializationException("Missing database file Types\\SNVTs.xml");
 
             //Search and load driver
             try
@@ -965,7 +965,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
             if (wea.ProcedureType == AsyncEngine.ProcedureType.LoadSession)
             {
                 SerializeOperationStatus opStatus = SerializeOperationStatus.eError;
-                if (wea.Result == FxOperationResult.sOK)
+                if (wea.Result == AsyncEngine.ProcedureResult.Success)
                 {
                     opStatus = SerializeOperationStatus.eSuccess;
                 }

@@ -9,7 +9,6 @@ using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
 using JALBERIO.FXCommProBacNet.Engine.Network;
-using BACnet = JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.FxCommProBACnet.Driver;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities.Tracer;
@@ -19,6 +18,7 @@ using JALBERIO.Utilities.Tracer;
 
 namespace JALBERIO.FXCommProBacNet.Engine.Core
 {
+    using BACnet = JALBERIO.FxCommProBACnet.Driver.BACnetServices;
     /// <summary>
     /// Keeps two timers: one pings the listed controllers one at a time, the other ticks once a
     /// second and queues reads for watched objects whose counter has reached their polling rate.

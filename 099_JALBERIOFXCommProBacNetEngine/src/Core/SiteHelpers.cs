@@ -4,6 +4,7 @@ using System.Xml;
 using IO = System.IO;
 using JALBERIO.Utilities.Tracer;
 using JALBERIO.Utilities.Collections.Generics;
+using JALBERIO.Common.Utilities.GenericsDataStructures.Visitors;
 using JALBERIO.BACnet.Core;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers;

@@ -7,19 +7,13 @@ using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
 using JALBERIO.CommPro.VMA.ObjectModel;
-using JALBERIO.FxCommProBACnet.Driver.Enum;
 using System.Threading;
-using JALBERIO.FxCommProBACnet.Driver.Model;
 using JALBERIO.FxCommProBACnet.Driver;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol;
 using System.Collections;
-using JALBERIO.FXCommProBacNet.Engine.DeviceLoader;
 using JALBERIO.FXCommProBacNet.Engine.Services;
-using JALBERIO.CommPro.VMA.FxBackup;
-using JALBERIO.FXCommProBacNet.Engine.AsyncEngineStore;
 
 
 namespace JALBERIO.FXCommProBacNet.Engine.FxVMA
@@ -499,7 +493,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.FxVMA
                 //last result
                 if (wea.ProcedureParam is BoxFlowReadLastTestResultProcedureParams)
                 {
-                    if ((int)wea.Result == eFxCommProBACnetDriverError.ERR_NONE)
+                    if ((int)wea.Result == BACnetUtility.kNoError)
                     {
                         _ = (BoxFlowReadLastTestResultProcedureParams)wea.ProcedureParam;
 
@@ -532,7 +526,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.FxVMA
                             StopTestEvent(this, new System.EventArgs());
                         return;
                     }
-                    else if ((int)wea.Result == eFxCommProBACnetDriverError.ERR_NONE && completeTestResult.IsComplete && !this._isTestCompleted)
+                    else if ((int)wea.Result == BACnetUtility.kNoError && completeTestResult.IsComplete && !this._isTestCompleted)
                     {
                         _isTestCompleted = completeTestResult.IsComplete;
 

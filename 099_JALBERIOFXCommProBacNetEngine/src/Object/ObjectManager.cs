@@ -264,11 +264,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.Object {
 
         void _worker_ResultEvent(object sender, WorkerEventArgs wea) {
             // Results that are not OK raise no event at all.
-            if (wea.Status == WorkerEventArgs._WEA_StatusCode.OK) {
+            if (wea.Status == ProcedureStatus.Completed) {
                 if (wea.ProcedureType == ProcedureType.ReadExplore
                     || wea.ProcedureType == ProcedureType.ReadExploreLight) {
                     OperationStatus status = OperationStatus.eError;
-                    if (wea.Result == ReadObjectProcedureParams._ReadObjectResult.eSuccess) {
+                    if (wea.Result == ProcedureResult.Success) {
                         status = OperationStatus.eSuccess;
                     }
                     ReadObjectProcedureParams paramz = wea.ProcedureParam as ReadObjectProcedureParams;
@@ -284,15 +284,15 @@ namespace JALBERIO.FXCommProBacNet.Engine.Object {
                     WritePropertyProcedureParams paramz = wea.ProcedureParam as WritePropertyProcedureParams;
                     Check.Ensure(paramz != null);
                     OperationStatus status = OperationStatus.eError;
-                    // The worker status is compared with the read-result enum even for writes; the
-                    // device's own write result is then checked on its own.
-                    if (wea.Result == ReadObjectProcedureParams._ReadObjectResult.eSuccess) {
-                        if (paramz.WriteResult() == WritePropertyProcedureParams._WriteResult.eSuccess) {
+                    // The procedure's result is checked first; the device's own write result is
+                    // then checked on its own.
+                    if (wea.Result == ProcedureResult.Success) {
+                        if (paramz.WriteResult() == BACnetUtility.kNoError) {
                             status = OperationStatus.eSuccess;
                         } else {
                             status = OperationStatus.eWritePropertyError;
 
-                            if (paramz.WriteResult() != WritePropertyProcedureParams._WriteResult.eSuccess) {
+                            if (paramz.WriteResult() != BACnetUtility.kNoError) {
                                 ICommProObject commProObject = paramz.Object;
                                 BACnetProperty commProperty = CommProUtility.FindBACnetPropertyById(paramz.PropertyId, commProObject.Properties);
                                 // A rejected write undoes the override mark set in

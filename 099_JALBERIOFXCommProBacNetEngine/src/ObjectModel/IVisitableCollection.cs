@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections;
 using JALBERIO.Utilities.Collections.Generics;
+using JALBERIO.Common.Utilities.GenericsDataStructures.Visitors;
 
 namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel
 {

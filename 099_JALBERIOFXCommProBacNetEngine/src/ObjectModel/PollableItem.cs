@@ -87,7 +87,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel
             set { _counter = value; }
         }
 
-        protected void _fireObjectValueChange(Object sender)
+        protected void _fireObjectValueChange(object sender)
         {
             // The null check skips firing when there are no subscribers. The field is read twice,
             // so a handler removed between the check and the call can still race.

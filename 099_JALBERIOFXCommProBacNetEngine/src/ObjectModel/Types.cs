@@ -53,6 +53,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel
     {
         eAll,
         eOnPoll,
-        eOnSelect
+        eOnSelect,
+        // Members the callers use under these names.
+        eExplore = eAll
     }
 }

@@ -2,6 +2,7 @@
 using System;
 using System.Collections.Generic;
 using JALBERIO.Utilities.Collections.Generics;
+using JALBERIO.Common.Utilities.GenericsDataStructures.Visitors;
 #endregion
 namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel
 {

@@ -4,6 +4,7 @@ using JALBERIO.BACnet.Core;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers;
 using JALBERIO.Utilities.Collections.Generics;
+using JALBERIO.Common.Utilities.GenericsDataStructures.Visitors;
 using JALBERIO.Utilities.DesignByContract;
 
 namespace JALBERIO.FXCommProBacNet.Engine.P2P

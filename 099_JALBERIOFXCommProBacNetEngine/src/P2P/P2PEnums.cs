@@ -134,7 +134,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P
     public enum eP2PDirection
     {
         Pull,
-        Push
+        Push,
+        // Members the callers use under these names.
+        eRead = Pull,
+        ServerToClient = Pull,
+        ClientToServer = Push
     }
 
     public enum eREJECT_Code

@@ -676,17 +676,17 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P
             // Analog Input
             List<eBACnetPropertyIdentifier> properties = new List<eBACnetPropertyIdentifier>();
             properties.Add(eBACnetPropertyIdentifier.PRESENT_VALUE);
-            properties.Add(eBACnetPropertyIdentifier.UNITS);
+            properties.Add(eBACnetPropertyIdentifier.Units);
             _bindingRules.Add(eBACnetObjectTypes.OBJECT_ANALOG_INPUT, properties);
             // Analog Output
             properties = new List<eBACnetPropertyIdentifier>();
             properties.Add(eBACnetPropertyIdentifier.PRESENT_VALUE);
-            properties.Add(eBACnetPropertyIdentifier.UNITS);
+            properties.Add(eBACnetPropertyIdentifier.Units);
             _bindingRules.Add(eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT, properties);
             // Analog Value
             properties = new List<eBACnetPropertyIdentifier>();
             properties.Add(eBACnetPropertyIdentifier.PRESENT_VALUE);
-            properties.Add(eBACnetPropertyIdentifier.UNITS);
+            properties.Add(eBACnetPropertyIdentifier.Units);
             _bindingRules.Add(eBACnetObjectTypes.OBJECT_ANALOG_VALUE, properties);
             // Binary Input
             properties = new List<eBACnetPropertyIdentifier>();

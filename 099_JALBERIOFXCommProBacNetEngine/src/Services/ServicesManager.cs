@@ -23,6 +23,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
     using JALBERIO.CommPro;
     using JALBERIO.BACnet.Core;
     using JALBERIO.CommPro.Compatibility;
+    using File = System.IO.File;
 
 	internal class ServicesManager : BaseEngineManager, IServicesManager
 	{
@@ -198,7 +199,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
             string password = string.Empty;
 
             int rc = _remoteDeviceService.ReinitializeDevice(controller.DeviceId,
-                                                             type, password);
+                                                             (ReinitializeType)type, password);
             // Only a return code of 0 counts as success.
             if (0 == rc)
             {
@@ -644,7 +645,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
                     // if enqueuing then fails.
                     if (RemoveProfileEvent != null)
                     {
-                        RemoveProfileEvent(this, new JALBERIO.FXCommProBacNet.Engine.ServiceEventArgs(JALBERIO.FXCommProBacNet.Engine.ServiceType.eRemovedProfile, c as IController, JALBERIO.FXCommProBacNet.Engine.OperationStatus.eSuccess));
+                        RemoveProfileEvent(this, new JALBERIO.FXCommProBacNet.Engine.Services.ServiceEventArgs(JALBERIO.FXCommProBacNet.Engine.ServiceType.eRemovedProfile, c as IController, JALBERIO.FXCommProBacNet.Engine.OperationStatus.eSuccess));
                     }
 
                     ret = _enqueueRequest(_currentRequest);

@@ -66,5 +66,7 @@ namespace JALBERIO.Common.Displays.Pages
          BACNET_STAT_PAGE = 56,
          SCHEDULE_PAGE = 57,
          EXCEPTION_PAGE = 58,
+         Menu = MENU_PAGE,
+         Standard = Normal,
     }
 } // End of namespace JALBERIO.Common.Displays.Pages

@@ -25,9 +25,9 @@ namespace JALBERIO.Common.Displays.Points
             _y = Int32.Parse(sSplit[1]);
         }
 
-        public int X { get { return _x; } }
+        public int X { get { return _x; } set { _x = value; } }
 
-        public int Y { get { return _y; } }
+        public int Y { get { return _y; } set { _y = value; } }
 
         public override string ToString()
         {

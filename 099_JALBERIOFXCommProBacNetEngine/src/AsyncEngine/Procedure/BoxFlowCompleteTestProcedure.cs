@@ -5,15 +5,9 @@ using System.Text;
 using JALBERIO.CommPro.VMA;
 using JALBERIO.CommPro.VMA.Interfaces;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
-using JALBERIO.FXCommProBacNet.Engine.Items;
 using System.Windows.Forms;
 using System.ComponentModel;
-using JALBERIO.Common.Items.Exceptions;
 using JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol;
-using JALBERIO.BACnetStack.EF.Core.Items.Types;
-using JALBERIO.BACnetStack.EF.Core.Items;
-using JALBERIO.BACnetStack.EF.Core.Services;
-using JALBERIO.BACnetStack.EF.Core.Items.Properties;
 using JALBERIO.Utilities;
 using JALBERIO.Utilities.Generics;
 using JALBERIO.Common.Items;
@@ -198,7 +192,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                     }
                     IFxCustomNetworkItem boxStatus = element.IBoxFlowTestObjects[0].Outputs[bGetIndex];
 
-                    Tracer.LogTracer.WriteMessage("VMA Device address:" + fxAddress + " Status " + boxStatus);
+                    JALBERIO.Utilities.Tracer.LogTracer.WriteMessage("VMA Device address:" + fxAddress + " Status " + boxStatus);
                     
                     try
                     {
@@ -231,9 +225,9 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         if (!value.Equals(boxStatus.Item.Value))
                         {
                             // Increments the steps counter in 90 as the test takes 90% of the overall progress completion. 
-                            if (status == (int)TestStatus.AtSetpoint ||
-                                status == (int)TestStatus.BypassedHysteresisValue ||
-                                status == (int)TestStatus.Retest)
+                            if (status == (int)BoxFlowTestStatus.eAtSetpoint ||
+                                status == (int)BoxFlowTestStatus.eBypassedHysteresisValue ||
+                                status == (int)BoxFlowTestStatus.eRetest)
                                 _stepCounters[element.Address]++;
 
 
@@ -277,20 +271,20 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                             {
                                 switch (status)
                                 {
-                                    case (int)TestStatus.Retest:
+                                    case (int)BoxFlowTestStatus.eRetest:
                                         stepMessage.AppendFormat("{0}", FxVMAUtils.GetConstFromResx(eFxVMALocalization.FxTestRetest.ToString()));
                                         // A retest adds 10 to progress, capped at 100.
                                         _updateProgressBar(10);
                                         break;
-                                    case (int)TestStatus.AtSetpoint:
+                                    case (int)BoxFlowTestStatus.eAtSetpoint:
                                         stepMessage.AppendFormat("{0}", FxVMAUtils.GetConstFromResx(eFxVMALocalization.TESTSTATUS_AtTestSetpoint.ToString()));
                                         break;
-                                    case (int)TestStatus.BypassedHysteresisValue:
+                                    case (int)BoxFlowTestStatus.eBypassedHysteresisValue:
                                         stepMessage.AppendFormat("{0}", FxVMAUtils.GetConstFromResx(eFxVMALocalization.TESTSTATUS_TestHysteresis.ToString()));
                                         break;
                                 }
 
-                                if (status == (int)TestStatus.AtSetpoint || status == (int)TestStatus.BypassedHysteresisValue)
+                                if (status == (int)BoxFlowTestStatus.eAtSetpoint || status == (int)BoxFlowTestStatus.eBypassedHysteresisValue)
                                 {
                                     maxSteps = element.IBoxFlowTestObjects[0].BoxFlowTestParams.TestSteps;
                                     // With hysteresis each step is counted twice. For example, 5
@@ -303,9 +297,9 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                     stepMessage.AppendFormat(". Step {0} - {1} ", _stepCounters[element.Address].ToString(), maxSteps.ToString());
                                 }
 
-                                if (status == (int)TestStatus.AtSetpoint ||
-                                    status == (int)TestStatus.BypassedHysteresisValue ||
-                                    status == (int)TestStatus.Retest)
+                                if (status == (int)BoxFlowTestStatus.eAtSetpoint ||
+                                    status == (int)BoxFlowTestStatus.eBypassedHysteresisValue ||
+                                    status == (int)BoxFlowTestStatus.eRetest)
                                 {
                                     // Force update the progress bar depending on the current test status.
                                     if (ProgressMessageEvent != null)

@@ -3,14 +3,8 @@ using System.Collections.Generic;
 using JALBERIO.CommPro.VMA;
 using JALBERIO.CommPro.VMA.Interfaces;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
-using JALBERIO.FXCommProBacNet.Engine.Items;
 using System.Windows.Forms;
-using JALBERIO.Common.Items.Exceptions;
 using JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol;
-using JALBERIO.BACnetStack.EF.Core.Items.Types;
-using JALBERIO.BACnetStack.EF.Core.Items;
-using JALBERIO.BACnetStack.EF.Core.Services;
-using JALBERIO.BACnetStack.EF.Core.Items.Properties;
 using JALBERIO.Utilities;
 using JALBERIO.Common.Items;
 

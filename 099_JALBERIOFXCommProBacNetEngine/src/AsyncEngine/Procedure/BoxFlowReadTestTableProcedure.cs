@@ -2,13 +2,13 @@ using System;
 using System.Linq;
 using System.Text;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
+using JALBERIO.FxCommProBACnet.Driver;
 using JALBERIO.FXCommProBacNet.Engine.FxVMA;
 using System.ComponentModel;
 using JALBERIO.CommPro.VMA;
 
 
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
-using JALBERIO.FxCommProBACnet.Driver.BACnet;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.CommPro.VMA.Interfaces;
 using JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol;
@@ -121,7 +121,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                 IController tmpController = _deviceProvider(fxVmaDev.Address);
                                 // If this read itself throws, the outer catch ends the whole loop
                                 // and the remaining devices are not read.
-                                IPropertyData data = new PropertyData(tmpController.DeviceObject().BACnetObjectIdentifier(), (uint)BACnetPropertyIdentifier.PROP_SYSTEM_STATUS);
+                                IPropertyData data = new PropertyData(tmpController.DeviceObject().BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.PROP_SYSTEM_STATUS);
                                 if (_objAccessService.ReadProperty(tmpController.DeviceId, ref data) == 0)
                                 {
                                     tmpErrorMessage.mess = eFxVMALocalization.DEVICE_OFFLINE.ToString();

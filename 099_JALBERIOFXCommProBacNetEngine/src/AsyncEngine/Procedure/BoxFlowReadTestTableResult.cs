@@ -6,7 +6,6 @@ using JALBERIO.CommPro.VMA.Interfaces;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol;
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.FXCommProBacNet.Engine.FxVMA;
 using JALBERIO.FXCommProBacNet.Engine.Services;
 

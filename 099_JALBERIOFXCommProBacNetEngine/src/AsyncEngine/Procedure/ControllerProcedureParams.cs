@@ -1,6 +1,5 @@
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
-using JALBERIO.FxCommProBACnet.Driver.BACnet;
 using JALBERIO.Common.Application.CommPro;
 using JALBERIO.Common.Application;
 

@@ -54,7 +54,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 					{
                         _removeControllerProfile(_params.Controller);
 
-						Int32 maxApduLenAccepted = Convert.ToInt32(_params.Controller.DeviceObject()[eBACnetPropertyIdentifier.MaxApduLength].Value);
+						Int32 maxApduLenAccepted = Convert.ToInt32(_params.Controller.DeviceObject()[eBACnetPropertyIdentifier.MaxAPDULength].Value);
 
 						// Example: a MaxApduLength of 480 gives 400-byte records. A value of 80 or
 						// less makes _recordLen non-positive, which fails the Check.Ensure in
@@ -96,7 +96,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
                             // The application goes to file instance 2 and the database to instance
                             // 3, which matches dictionary key 3 below.
-                            Int32 objId = BACnetUtility.MakeObjIdentifier((Int32)eBACnetObjectType.FileData, Convert.ToInt32(2));
+                            Int32 objId = BACnetUtility.MakeObjIdentifier((Int32)eBACnetObjectTypes.File, Convert.ToInt32(2));
                             resUpload = _downloadStream(_params.Controller, objId, appStream);
 
                             if (resUpload == 0 && _params.EnableApplicationDatabaseDownload)
@@ -109,7 +109,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
                                     UInt32 appId = CommProUtility.GetApplicationID(ref appStream);
 
-                                    Int32 objAppId = BACnetUtility.MakeObjIdentifier((Int32)eBACnetObjectType.FileData, Convert.ToInt32(3));
+                                    Int32 objAppId = BACnetUtility.MakeObjIdentifier((Int32)eBACnetObjectTypes.File, Convert.ToInt32(3));
 
                                     Byte[] trendStream = _buildJalberioFileSystem(appId, _trendItems);
 

@@ -2,7 +2,6 @@ using System;
 using System.Linq;
 using System.Text;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
-using JALBERIO.FxCommProBACnet.Driver.BACnetServices.Factory;
 using System.ComponentModel;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.BACnet.Core;
@@ -196,7 +195,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
          while (shouldExitLoop)
          {
             oneRetCode = _objectAccessService.ReadProperty(devId, ref ppData);
-            if (oneRetCode == (int)BACnetServiceErrorCode.ERR_OK)
+            if (oneRetCode == BACnetUtility.kNoError)
             {
                shouldExitLoop = false;
             }
@@ -226,7 +225,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
          // The firmware goes to file object instance 1, the same instance passed to
          // _performDownload.
-         int newFileObjId = BACnetUtility.MakeObjIdentifier((int)BACnetObjType.OBJECT_FILE, Convert.ToInt32(1));
+         int newFileObjId = BACnetUtility.MakeObjIdentifier((int)eBACnetObjectTypes.File, Convert.ToInt32(1));
          int ret = _sendStartDonwloadRequest(controller, newFileObjId);
 
          if (ret != 0)

@@ -72,7 +72,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                     P2PProcedureParams downloadParameters = (P2PProcedureParams)e.Argument;
                     ObjectModel.IController controller = downloadParameters.Controller;
                     DesignByContract.Check.Invariant(controller != null);
-                    if (controller != null && controller.NetworkStatus == ObjectModel.NetworkStatus.Online)
+                    if (controller != null && controller.NetworkStatus == NetworkStatus.Online)
                     {
                         
                         // One object identifier is built here and used for the start, chunked
@@ -177,7 +177,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
         /// </returns>
         protected virtual int _performDownload(Engine.ObjectModel.IController controller, int objIdP2P, byte[] byteStream)
         {
-            DesignByContract.Check.Ensure(controller.NetworkStatus == ObjectModel.NetworkStatus.Online);
+            DesignByContract.Check.Ensure(controller.NetworkStatus == NetworkStatus.Online);
             
            
             int errorCode = -1;

@@ -9,11 +9,10 @@ using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers;
 using JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
-using JALBERIO.FxCommProBACnet.Driver.BACnetServices.CommonTypes;
+using JALBERIO.FxCommProBACnet.Driver;
 using JALBERIO.Utilities;
 using JALBERIO.Utilities.DesignByContract;
 using JALBERIO.Utilities.Tracer;
-using ZetaCompressionLibrary;
 
 namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 {
@@ -276,8 +275,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                     }
                     else
                         // (errorcode == BAC_STATUS_REJECT) or DEVICE_SERVICES_TIMEOUT then WAIT AND RETRY
-                        if ((ret != (int)ErrorType.Resp_OK) && (pd.ErrorCode != BACnetStatusCodes.BAC_STATUS_REJECT) &&
-                            (pd.ErrorCode != BACnetStatusCodes.DEVICE_SERVICES_TIMEOUT))
+                        if ((ret != (int)ErrorType.Resp_OK) && (pd.ErrorCode != (int)BacNetStandardError.RejectReceived) &&
+                            (pd.ErrorCode != (int)BacNetStandardError.Service_Polling_TimeOut))
                         {
                             status = pd.ErrorCode;
                             looping = false;

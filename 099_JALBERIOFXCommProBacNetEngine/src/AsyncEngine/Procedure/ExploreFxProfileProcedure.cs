@@ -3,7 +3,6 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
     using System.Collections.Generic;
     using System.ComponentModel;
     using JALBERIO.BACnet.Core;
-    using JALBERIO.Common.Interfaces;
     using JALBERIO.Utilities;
     using JALBERIO.Utilities.DesignByContract;
     using JALBERIO.Utilities.Tracer;

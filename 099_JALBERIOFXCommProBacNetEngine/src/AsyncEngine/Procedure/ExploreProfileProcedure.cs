@@ -4,17 +4,16 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
     using System.ComponentModel;
     using System.Text.RegularExpressions;
     using JALBERIO.BACnet.Core;
-    using JALBERIO.Common.Interfaces;
     using JALBERIO.Utilities;
     using JALBERIO.Utilities.DesignByContract;
     using JALBERIO.Utilities.Tracer;
     using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
+    using JALBERIO.FxCommProBACnet.Driver;
     using JALBERIO.CommPro;
     using JALBERIO.FXCommProBacNet.Engine;
     using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
     using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers;
     using JALBERIO.FXCommProBacNet.Engine.Services;
-    using JALBERIO.FXCommProBacNet.Engine.Services.BACnet;
 
     /// <summary>
     /// Reads a controller's object list, then each object's name and, when P2P infos are enabled,

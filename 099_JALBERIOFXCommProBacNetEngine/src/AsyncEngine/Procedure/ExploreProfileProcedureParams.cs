@@ -1,10 +1,8 @@
 namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
     using JALBERIO.BACnet.Core;
-    using JALBERIO.Common.Interfaces;
     using JALBERIO.Utilities;
     using JALBERIO.FXCommProBacNet.Engine;
     using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
-    using JALBERIO.FXCommProBacNet.Engine.Services.BACnet;
 
     /// <summary>
     /// Parameters for the explore procedure. The procedure writes ExploreProfileReport back here so

@@ -7,6 +7,7 @@ using JALBERIO.Utilities.Tracer;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.Core;
+using ISite = JALBERIO.FXCommProBacNet.Engine.Core.ISite;
 using JALBERIO.FxCommProBACnet.Driver;
 using JALBERIO.BACnet.Core;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers;

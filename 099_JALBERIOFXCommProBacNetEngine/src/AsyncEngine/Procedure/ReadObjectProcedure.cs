@@ -5,6 +5,7 @@ using System.ComponentModel;
 using JALBERIO.Utilities.DesignByContract;
 using JALBERIO.Utilities.Tracer;
 using JALBERIO.Utilities.Collections.Generics;
+using JALBERIO.Common.Utilities.GenericsDataStructures.Visitors;
 
 using JALBERIO.BACnet.Core;
 
@@ -152,7 +153,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
             IController icontroller = commProObj.Owner;
             int address = commProObj.Owner.DeviceId;
 
-            eBACnetObjectType objType = commProObj.Type();
+            eBACnetObjectTypes objType = commProObj.Type();
             int objInstance = BACnetUtility.GetObjInstanceFromObjIdentifier(commProObj.BACnetObjectIdentifier());
             List<BACnetProperty> lstPropertyToBeRead = _makeReadPropertyList(commProObj);
             VisitableList<IPropertyData> readDataList = new VisitableList<IPropertyData>();
@@ -185,7 +186,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 			IController icontroller = commProObj.Owner;
 			int    address  = commProObj.Owner.DeviceId;
 			
-			eBACnetObjectType objType = commProObj.Type();
+			eBACnetObjectTypes objType = commProObj.Type();
             int objInstance = BACnetUtility.GetObjInstanceFromObjIdentifier(commProObj.BACnetObjectIdentifier());
             List<int> lstObjIdentifierToBeRead = new List<int>(1);
             lstObjIdentifierToBeRead.Add(commProObj.BACnetObjectIdentifier());
@@ -199,7 +200,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                                               ref propertyDataList);
 
 			// Timeout and device-busy are treated alike: the controller is considered offline.
-			if (error == (int)BacNetAdpuError.ADPU_Timeout || 
+			if (error == (int)BacNetStandardError.ADPU_Timeout || 
 				error == (int)BacNetStandardError.ERROR_CODE_TIMEOUT ||
                 error == (int)BacNetStandardError.ERROR_CODE_DEVICE_BUSY) 
 			{
@@ -368,7 +369,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         commProObj.Owner,
                         ref propertyData);
 
-                    if (nRpmErrorCode == (int)BacNetAdpuError.ADPU_Timeout ||
+                    if (nRpmErrorCode == (int)BacNetStandardError.ADPU_Timeout ||
 						nRpmErrorCode == (int)BacNetStandardError.ERROR_CODE_TIMEOUT ||
                         nRpmErrorCode == (int)BacNetStandardError.ERROR_CODE_DEVICE_BUSY) 
 					{
@@ -411,7 +412,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         controller,
                         ref propertyData);
 
-                    if (nRpmErrorCode == (int)BacNetAdpuError.ADPU_Timeout ||
+                    if (nRpmErrorCode == (int)BacNetStandardError.ADPU_Timeout ||
 						nRpmErrorCode == (int)BacNetStandardError.ERROR_CODE_TIMEOUT ||
                         nRpmErrorCode == (int)BacNetStandardError.ERROR_CODE_DEVICE_BUSY) 
 					{

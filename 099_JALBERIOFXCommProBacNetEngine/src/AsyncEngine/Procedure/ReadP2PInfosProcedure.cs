@@ -3,9 +3,6 @@ using System.Collections.Generic;
 using System.ComponentModel;
 
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
-using JALBERIO.CommPro.VMA.Object;
-using JALBERIO.CommPro.VMA.API;
-using JALBERIO.CommPro.VMA.PropertyEditors;
 
 using JALBERIO.BACnet.Core;
 
@@ -14,7 +11,6 @@ using JALBERIO.Utilities.Tracer;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 
 
-using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers.SE;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers;
 
 namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure

@@ -5,7 +5,6 @@ using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 
 using JALBERIO.FXCommProBacNet.Engine.P2P.Compiler;
 
-using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers.SE;
 
 namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 {

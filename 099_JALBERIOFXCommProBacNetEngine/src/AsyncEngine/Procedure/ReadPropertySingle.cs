@@ -4,7 +4,6 @@ using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.FXCommProBacNet.Engine;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers;
-using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers.SE;
 
 namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 {

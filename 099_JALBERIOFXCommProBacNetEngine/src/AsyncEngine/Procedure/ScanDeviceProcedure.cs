@@ -5,7 +5,6 @@ using System.Threading;
 
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol;
-using JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol.JOB;
 using JALBERIO.Utilities.DesignByContract;
 using JALBERIO.Utilities.Tracer;
 using JALBERIO.Utilities.Threading;
@@ -14,10 +13,9 @@ using JALBERIO.BACnet.Core;
 
 using JALBERIO.FxCommProBACnet.Driver;
 using JALBERIO.FXCommProBacNet.Engine.Core;
+using ISite = JALBERIO.FXCommProBacNet.Engine.Core.ISite;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker;
-using JALBERIO.FXCommProBacNet.Engine.ObjectModel.FXControllerObj.Objects;
-using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Data;
 using JALBERIO.FXCommProBacNet.Engine.Services;
 
 
@@ -303,7 +301,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
             {
                 // Wildcard device instance so any device answers at the address whatever its
                 // instance number; the real instance is taken from the reply.
-                int devobjid = BACnetUtility.MakeObjIdentifier((int)BACnetObjectType.eDevice, BACnetUtility.kDEVMAXInstance);
+                int devobjid = BACnetUtility.MakeObjIdentifier((int)eBACnetObjectTypes.Device, BACnetUtility.kDEVMAXInstance);
                 
                 IPropertyData data = new PropertyData(devobjid, (int)BACnetUtility.eBACnetPropertyIdentifier.kOBJIDProperty);
 
@@ -340,7 +338,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
                         // Overrides whatever segmentation was read above: secondary controllers
                         // are always treated as not supporting segmentation.
-                        controller.DeviceObject().SegmentationSupported.Value = ((int)BACnetSegmentation.eNOSEGMENTATION).ToString();
+                        controller.DeviceObject().SegmentationSupported.Value = ((int)eBACnetSegmentation.NoSegmentation).ToString();
 
 
                         _currentSite.Controllers().Add(controller);
@@ -371,7 +369,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
             }
             else
             {
-                c.DeviceObject().SegmentationSupported.Value = ((int)BACnetSegmentation.eNOSEGMENTATION).ToString();
+                c.DeviceObject().SegmentationSupported.Value = ((int)eBACnetSegmentation.NoSegmentation).ToString();
             }
 
             if (c is IFxController)
@@ -390,7 +388,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
             int property = 9000;  /* FamilyID */
 
-            int dKey = BACnetUtility.MakeObjIdentifier((int)BACnetObjectType.eDevice, deviceId);
+            int dKey = BACnetUtility.MakeObjIdentifier((int)eBACnetObjectTypes.Device, deviceId);
 
             IPropertyData data = new PropertyData(dKey, property);
 
@@ -506,7 +504,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
             }
             else
             {
-                controller.DeviceObject()[eBACnetPropertyIdentifier.kOBJSegmentation].Value = ((int)BACnetSegmentation.eSEGMENTEDNOTSUPPORTED).ToString();
+                controller.DeviceObject()[eBACnetPropertyIdentifier.kOBJSegmentation].Value = ((int)eBACnetSegmentation.NoSegmentation).ToString();
             }
 
             data.PropertyId = controller.DeviceObject()[eBACnetPropertyIdentifier.kOBJuiModel].BACnetPropertyIdentifier;

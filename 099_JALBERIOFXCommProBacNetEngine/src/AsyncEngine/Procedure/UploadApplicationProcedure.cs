@@ -10,7 +10,6 @@ using JALBERIO.FXCommProBacNet.Engine.Core;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FxCommProBACnet.Driver;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
-using JALBERIO.FXCommProBacNet.Engine.Services.DB;
 
 using JALBERIO.CommPro.Device;
 using JALBERIO.CommPro.Device.Application;
@@ -72,7 +71,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                     // Default when file 2's size cannot be read.
                     int memblksize = 100;
 
-                    int targetObjID = BACnetUtility.MakeObjIdentifier((int)BACnetObjectType.eFile, Convert.ToInt32(2));
+                    int targetObjID = BACnetUtility.MakeObjIdentifier((int)BACnet.Core.eBACnetObjectTypes.File, Convert.ToInt32(2));
 
                     IPropertyData BlkSize = new PropertyData(targetObjID, 42);
 
@@ -83,7 +82,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         memblksize = Convert.ToInt32(BlkSize.Value);
                     }
                     //NOTE: calculate total progress in a number of chunks prog of the total upload size
-                    targetObjID = BACnetUtility.MakeObjIdentifier((int)BACnetObjectType.eFile, Convert.ToInt32(3));
+                    targetObjID = BACnetUtility.MakeObjIdentifier((int)BACnet.Core.eBACnetObjectTypes.File, Convert.ToInt32(3));
 
                     BlkSize = new PropertyData(targetObjID, 42);
 
@@ -343,11 +342,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
             if ((controller != null) && (controller.NetworkStatus == NetworkStatus.Online))
             {
-                int objId = BACnetUtility.MakeObjIdentifier(Convert.ToInt32(BACnetObjectType.eFile), Convert.ToInt32(fileInstance));
+                int objId = BACnetUtility.MakeObjIdentifier(Convert.ToInt32(BACnet.Core.eBACnetObjectTypes.File), Convert.ToInt32(fileInstance));
 
                 int errorCode = _sendStartUploadRequest(controller, objId);
 
-                if (errorCode != BACnetError.NO_ERROR)
+                if (errorCode != BACnetUtility.kNoError)
                 {
                     LogTracer.WriteError("Error -> _sendStartUploadRequest " + errorCode);
 
@@ -369,7 +368,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
                 errorCode = _sendEndUploadRequest(controller, objId);
 
-                if (errorCode != BACnetError.NO_ERROR)
+                if (errorCode != BACnetUtility.kNoError)
                 {
                     LogTracer.WriteError("Error -> _sendEndDonwloadRequest " + errorCode);
 
@@ -408,7 +407,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 
                 accessMethod += actualRecordCount;
 
-                if (errorCode != BACnetError.NO_ERROR)
+                if (errorCode != BACnetUtility.kNoError)
                 {
                     break;
                 }

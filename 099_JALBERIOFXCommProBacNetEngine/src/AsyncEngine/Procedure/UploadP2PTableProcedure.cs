@@ -1,8 +1,7 @@
 using System;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
+using JALBERIO.FxCommProBACnet.Driver;
 using JALBERIO.BACnet.Core;
-using JALBERIO.FXCommProBacNet.Driver.BACnetServices;
-using JALBERIO.FXCommProBACnet.Driver.BACnetServices;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol;
 using JALBERIO.Utilities.Tracer;
@@ -125,7 +124,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 				Int32 errorCode = this._sendStartUploadRequest(controller, p2pObjId);
 				// UNDEF marks success here; any other code is an error returned by the device or
 				// the protocol.
-				if (errorCode != (Int32)ErrorCode.UNDEF)
+				if (errorCode != (Int32)BACnetUtility.kNoError)
 				{
 					LogTracer.WriteError("Error -> _sendStartUploadRequest " + errorCode);
 					pars.ErrorCode = errorCode;
@@ -138,7 +137,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 				errorCode = this._performUpload(fileInstance,controller, p2pObjId, pars);
 				// A failed transfer still falls through to the end request so that the sequence on
 				// the device is closed.
-				if (errorCode != (Int32)ErrorCode.UNDEF)
+				if (errorCode != (Int32)BACnetUtility.kNoError)
 				{
 					LogTracer.WriteError("Error -> _performUpload " + errorCode);
 					pars.ErrorCode = errorCode;
@@ -146,7 +145,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 				}
 				//3)Send end seq upload request
 				errorCode = this._sendEndUploadRequest(controller, p2pObjId);
-				if (errorCode != (Int32)ErrorCode.UNDEF)
+				if (errorCode != (Int32)BACnetUtility.kNoError)
 				{
 					LogTracer.WriteError("Error -> _sendEndDonwloadRequest " + errorCode);
 					pars.ErrorCode = errorCode;
@@ -174,8 +173,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 			Int32 errorCode = -1;
 			byte[] p2pData = null;
 			// On success p2pData holds the whole table, read in a single sequential call.
-			errorCode = FxJoBProtocol.PrivateTransfertWrapper.SequentialUpload(controller.DeviceId, objIdP2P, out p2pData);
-			if (errorCode == (Int32)ErrorCode.UNDEF)
+			errorCode = Services.FxJoBProtocol.PrivateTransfertWrapper.SequentialUpload(controller.DeviceId, objIdP2P, out p2pData);
+			if (errorCode == (Int32)BACnetUtility.kNoError)
 			{
 				if (fileInstance == FILE_INSTANCE_P2P_TABLE)
 				{
@@ -186,7 +185,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 					(pars as P2PDiagnosticParams).DiagnosticStream = p2pData;
 				}
 			}
-			if (errorCode != (Int32)ErrorCode.UNDEF)
+			if (errorCode != (Int32)BACnetUtility.kNoError)
 			{
 				LogTracer.WriteError("Error -> SequentialDownload " + errorCode);
 				return errorCode;

@@ -52,7 +52,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
             _result = PrivateTransfertWrapper.StartFileUpload(controller.DeviceId, objId);
 
-            errorCode = _result > 0 ? -1 : BACnetError.NO_ERROR;
+            errorCode = _result > 0 ? -1 : BACnetUtility.kNoError;
 
             LogTracer.WriteMessage("_sendStartUploadRequest");
 
@@ -75,7 +75,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
             _result = PrivateTransfertWrapper.EndFileUpload(controller.DeviceId, objId);
 
-            errorCode = _result > 0 ? -1 : BACnetError.NO_ERROR;
+            errorCode = _result > 0 ? -1 : BACnetUtility.kNoError;
 
             LogTracer.WriteMessage("_sendEndUploadRequest");
 

@@ -2,13 +2,10 @@ using System;
 using JALBERIO.Common.Items;
 using JALBERIO.Utilities.Tracer;
 using JALBERIO.BACnet.Core;
-using JALBERIO.BACnet.Core.BACnetApplicationLayerProtocol;
-using JALBERIO.BACnet.Core.BACnetApplicationLayerProtocol.Confirmed;
-using JALBERIO.Common.Services.Channels;
 using JALBERIO.Common.Services;
 using JALBERIO.Utilities.DesignByContract;
-using JALBERIO.FXCommProBacNet.Driver.BACnetServices;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
+using JALBERIO.FxCommProBACnet.Driver;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol;
 using System.ComponentModel;
@@ -93,9 +90,9 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 					byte[] VM_DATA = Converter.ValueToRaw(fxCustomItem.IItem, true);
 					if (VM_DATA != null)
 					{
-						Int32 codeError = FxJoBProtocol.PrivateTransfertWrapper.WriteCpData(controller.DeviceId, commProObj.BACnetObjectIdentifier(), fxCustomItem.Reference, VM_DATA);
+						Int32 codeError = Services.FxJoBProtocol.PrivateTransfertWrapper.WriteCpData(controller.DeviceId, commProObj.BACnetObjectIdentifier(), fxCustomItem.Reference, VM_DATA);
 						//2) verifie code erreur
-						returnValue = (codeError == (Int32)ErrorCode.UNDEF ? true : false);
+						returnValue = (codeError == (Int32)BACnetUtility.kNoError ? true : false);
 						if (returnValue == false)
 							LogTracer.WriteError("WriteFxCustomItemProcedure unable to WriteCpData obj" + commProObj.Name());
 					}

@@ -1,15 +1,14 @@
 using System;
 using System.Collections.Generic;
 using JALBERIO.BACnet.Core;
-using JALBERIO.BACnet.Core.BACnetApplicationLayerProtocol.Confirmed;
 using JALBERIO.Utilities.Tracer;
 using System.ComponentModel;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
+using JALBERIO.FxCommProBACnet.Driver;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol;
 using System.Runtime.Remoting.Channels;
 using JALBERIO.BACnet;
-using JALBERIO.FXCommProBacNet.Driver.BACnetServices;
 using JALBERIO.Utilities.DesignByContract;
 
 namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
@@ -157,7 +156,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 			//Request the new value to the network device
 			IPropertyData readParams = new PropertyData(commProObj.BACnetObjectIdentifier(), pars.PropertyId);
 			returnValue = ReadPropertySingle.ReadProperty(this._objectAccessService, commProObj.Owner, ref readParams);
-			if (returnValue == (Int32)ErrorCode.UNDEF)
+			if (returnValue == (Int32)BACnetUtility.kNoError)
 			{
 				BACnetProperty prop = CommProUtility.FindBACnetPropertyById(pars.PropertyId, commProObj.Properties);
 				// Assumes the property exists in the list; the caller checked it with an invariant
@@ -181,7 +180,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 						List<IPropertyData> read_params = new List<IPropertyData>();
 						read_params.Add(readParams);
 						returnValue = this._objectAccessService.ReadPropertyMultiple(commProObj.Owner.DeviceId, ref read_params);
-						if (returnValue == (Int32)ErrorCode.UNDEF)
+						if (returnValue == (Int32)BACnetUtility.kNoError)
 						{
 							commProObj.SetData(readParams.PropertyId, readParams.Value);
 						}

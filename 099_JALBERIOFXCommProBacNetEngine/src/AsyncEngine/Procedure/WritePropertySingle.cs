@@ -1,8 +1,6 @@
 using System;
 using JALBERIO.BACnet.Core;
-using JALBERIO.BACnet.Core.BACnetApplicationLayerProtocol.Confirmed;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
-using JALBERIO.FXCommProBacNet.Driver.BACnetServices;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 
 namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure

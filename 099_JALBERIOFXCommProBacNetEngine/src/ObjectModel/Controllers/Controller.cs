@@ -4,22 +4,16 @@ using System.Xml.XPath;
 using System.Collections.Generic;
 using System.Net.Sockets;
 using JALBERIO.BACnet.Core;
-using JALBERIO.BACnet.Core.Primitives;
 using JALBERIO.CommPro.VMA;
 using JALBERIO.Common.Utilities;
-using JALBERIO.Common.Utilities.Net;
 using JALBERIO.FxCommProBACnet.Driver;
-using JALBERIO.Common.Utilities.Threading;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker;
 using JALBERIO.FXCommProBacNet.Engine.Core;
-using Zeta.VmDesign.Compression;
 using JALBERIO.CommPro;
-using JALBERIO.CommPro.Core;
-using JALBERIO.CommPro.Core.Profiles;
 using System.Security.Permissions;
 namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers
 {
@@ -80,10 +74,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers
             _repository = new ObjectRepository();
             // The device object is made through the shared maker and cast to FxDevice. It is kept
             // outside _repository, so UnloadProfile never removes it.
-            _deviceObject = (FxDevice)ObjectMaker.Instance().MakeObject(eBACnetObjectTypes.DEVICE);
+            _deviceObject = (FxDevice)ObjectMaker.Instance().MakeObject(eBACnetObjectTypes.Device);
             // The identifier is built from the DEVICE type and this device instance and stored as
             // a decimal string.
-            _deviceObject.ObjectIdentifier.Value = BACnetUtility.MakeObjIdentifier((int)eBACnetObjectTypes.DEVICE, _deviceId).ToString();
+            _deviceObject.ObjectIdentifier.Value = BACnetUtility.MakeObjIdentifier((int)eBACnetObjectTypes.Device, _deviceId).ToString();
             _deviceObject.Owner = this;
         }
         #endregion
@@ -171,7 +165,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers
                     // Reads SYSTEM_STATUS from the device object. Only ApplicationException is
                     // caught here, and in that case the controller reports not operational.
                     systemstatus = CommProConverter.ToBACnetSystemStatus(_deviceObject[eBACnetPropertyIdentifier.SYSTEM_STATUS].Value);
-                    isOperational = (systemstatus == eBACnetSystemStatus.OPERATIONAL);
+                    isOperational = (systemstatus == eBACnetSystemStatus.Operational);
                 }
                 catch (ApplicationException)
                 {
@@ -483,7 +477,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers
                 
                 if(bsupported)
                 {
-                    if (bIsObjSupported && bacObjType != eBACnetObjectTypes.DEVICE)
+                    if (bIsObjSupported && bacObjType != eBACnetObjectTypes.Device)
                     {
                         ICommProObject obj = ObjectMaker.Instance().MakeObject(bacObjType);
                         obj.Owner = this;

@@ -3,23 +3,15 @@ using System.Xml.Serialization;
 using System.Xml.XPath;
 using System.Collections.Generic;
 using System.Net.Sockets;
-using JALBERIO.CommPro.Core;
-using JALBERIO.CommPro.Core.Profiles;
-using JALBERIO.CommPro.TransferObjects.Profiles;
 using JALBERIO.BACnet.Core;
 using JALBERIO.FxCommProBACnet.Driver;
-using JALBERIO.BACnet.Core.Primitives;
 using JALBERIO.Common.Utilities;
-using JALBERIO.Common.Utilities.Net;
-using JALBERIO.Common.Utilities.Threading;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
-using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Properties;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker;
 using JALBERIO.FXCommProBacNet.Engine.Core;
-using Zeta.VmDesign.Compression;
 using JALBERIO.CommPro;
 using JALBERIO.CommPro.VMA;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects;
@@ -170,7 +162,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers
             // hex is not caught here and throws.
             if (!this.DeviceObject().FailureState)
             {
-                fxStatus = Convert.ToUInt16(this.DeviceObject()[eBACnetPropertyIdentifier.FXSTATUS].Value, 16);
+                fxStatus = Convert.ToUInt16(this.DeviceObject()[eBACnetPropertyIdentifier.FXStatus].Value, 16);
             }
             return fxStatus;
         }

@@ -5,7 +5,6 @@ using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
-using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Properties;
 namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers
 {
     /// <summary>

@@ -1,6 +1,5 @@
 using JALBERIO.CommPro.VMA;
 using JALBERIO.FxCommProBACnet.Driver;
-using JALBERIO.FxCommProBACnet.Driver.BACnetMessages;
 using JALBERIO.FxCommProBACnet.Driver.BACnetServices;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;

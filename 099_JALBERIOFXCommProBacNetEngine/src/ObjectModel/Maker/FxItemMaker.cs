@@ -20,7 +20,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker
         /// <summary>
         /// Ci sono dei data type personalizzati per FX. occorre legge un ulteriore file di snvt data type.
         /// </summary>
-        public const string snvtfileName = @"Types\Snvts.xml";
+        public const string snvtfileName = @"Types\SNVTs.xml";
 
         public const string Calendar_ExceptionEvent = "40070";
         public const string OnOff_Scheduler = "40060";

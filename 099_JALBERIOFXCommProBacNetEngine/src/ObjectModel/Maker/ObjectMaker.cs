@@ -51,7 +51,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker
             Type objClass = ( Type )_table[ ( int )objType ];
             // The table stores the template's Type, so each call builds a new instance and never
             // returns a template.
-            ICommProObject rc = ( ICommProObject )Activator.CreateInstance( objClass, new Object[] { _generator.Generate( objClass.BaseType ) } );
+            ICommProObject rc = ( ICommProObject )Activator.CreateInstance( objClass, new object[] { _generator.Generate( objClass.BaseType ) } );
             Check.Ensure( rc != null );
 		    _setDefaultInvalidCommissioningValue( rc );
 			rc.PollingRate = _defaultPollRate;
@@ -93,7 +93,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker
                 // must be concrete, take one generated argument and cast to BACnetObject, or
                 // construction throws.
                 if( type.Namespace == FX_CLASSES_NAMESPACE && !type.IsInterface)
-                    _objectList.Add((BACnetObject)Activator.CreateInstance(type, new Object[] { generator.Generate(type.BaseType) }));
+                    _objectList.Add((BACnetObject)Activator.CreateInstance(type, new object[] { generator.Generate(type.BaseType) }));
             }
         }
 
@@ -103,7 +103,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker
             foreach (Type type in types)
             {
                 if (type.Namespace == Namespace)
-                    _objectList.Add((BACnetObject)Activator.CreateInstance(type, new Object[] { generator.Generate(type.BaseType) }));
+                    _objectList.Add((BACnetObject)Activator.CreateInstance(type, new object[] { generator.Generate(type.BaseType) }));
             }
         }
 
@@ -112,7 +112,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker
             foreach( BACnetProperty prop in obj.Properties )
             {
                 // Object_Type is skipped so the object keeps its kind.
-                if( prop.BACnetPropertyIdentifier != ( int )ePropertyIdentifier.Object_Type )
+                if( prop.BACnetPropertyIdentifier != ( int )eBACnetPropertyIdentifier.ObjectType )
                     prop.Value = "-";
             }
         }

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Reflection;
 
-using JALBERIO.Utilities.Logger;
 using JALBERIO.Utilities.Tracer;
 using JALBERIO.Utilities.DesignByContract;
 using JALBERIO.Utilities.Collections.Generics;
@@ -11,9 +10,7 @@ using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Items;
 
 using JALBERIO.BACnet.Core;
-using JALBERIO.BACnet.Library;
 
-using JALBERIO.FxCommProBACnet.Driver.BACnetMessages;
 
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
@@ -54,7 +51,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
                 procList.Add(ProcedureType.ReadExploreLight);
                 procList.Add(ProcedureType.ReadOnPoll);
                 procList.Add(ProcedureType.WriteProperty);
-                System.Collections.Hashtable procedures = Procedure.ObjectProcedureMaker.Instance().MakeProcedures(procList);
+                System.Collections.Hashtable procedures = AsyncEngine.Procedure.ObjectProcedureMaker.Instance().MakeProcedures(procList);
                 _privateImp = new FxObjectImp(this, procedures);
             }
         }

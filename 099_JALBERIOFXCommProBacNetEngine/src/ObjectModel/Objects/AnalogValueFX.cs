@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Reflection;
-using JALBERIO.Utilities.Logger;
 using JALBERIO.Utilities.Tracer;
 using JALBERIO.Utilities.DesignByContract;
 using JALBERIO.Utilities.Collections.Generics;
@@ -10,10 +9,8 @@ using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Items;
 
 using JALBERIO.BACnet.Core;
-using JALBERIO.BACnet.Library;
 
 using JALBERIO.FxCommProBACnet.Driver;
-using JALBERIO.FxCommProBACnet.Driver.BACnetMessages;
 
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
@@ -55,7 +52,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
                 procList.Add(ProcedureType.ReadExploreLight);
                 procList.Add(ProcedureType.WriteProperty);
                 procList.Add(ProcedureType.ReadOnPoll);
-                System.Collections.Hashtable procedures = Procedure.ObjectProcedureMaker.Instance().MakeProcedures(procList);
+                System.Collections.Hashtable procedures = AsyncEngine.Procedure.ObjectProcedureMaker.Instance().MakeProcedures(procList);
                 _privateImp = new FxObjectImp(this, procedures);
             }
         }

@@ -7,7 +7,6 @@ using System.Reflection;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
-using JALBERIO.FXCommProBacNet.ObjectModel;
 
 namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
 {

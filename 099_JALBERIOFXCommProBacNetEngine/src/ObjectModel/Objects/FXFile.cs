@@ -4,7 +4,6 @@ using System.Collections.Generic;
 
 using JALBERIO.CommPro;
 using JALBERIO.BACnet.Core;
-using JALBERIO.BACnet.Core.BACnetPrimitives;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;

@@ -4,11 +4,9 @@ using System.Collections.Generic;
 
 using JALBERIO.CommPro;
 using JALBERIO.BACnet.Core;
-using JALBERIO.BACnet.Core.BACnetPrimitives;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
-using JALBERIO.FXCommProBacNet.Engine.Utilities;
 
 namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
 {

@@ -6,7 +6,6 @@ using JALBERIO.Utilities.Collections.Generics;
 using System.Reflection;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
-using JALBERIO.FXCommProBacNet.ObjectModel;
 
 namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
 {

@@ -4,11 +4,9 @@ using System.Collections.Generic;
 
 using JALBERIO.CommPro;
 using JALBERIO.BACnet.Core;
-using JALBERIO.BACnet.Core.BACnetPrimitives;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities;
 using JALBERIO.Utilities.DesignByContract;
-using JALBERIO.FXCommProBacNet.Engine.Utilities;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
 
@@ -117,7 +115,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
             return (IProcedure)_procTable[procType];
         }
 
-        private void _dataReceivedEvent(Object sender, OperationEventArgs e)
+        private void _dataReceivedEvent(object sender, OperationEventArgs e)
         {
             _fireObjectValueChange(_owner);
         }

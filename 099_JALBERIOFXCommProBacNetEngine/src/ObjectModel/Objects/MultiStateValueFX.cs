@@ -5,12 +5,9 @@ using System.Collections.Generic;
 using JALBERIO.CommPro;
 using JALBERIO.BACnet.Core;
 using JALBERIO.Utilities.DesignByContract;
-using JALBERIO.BACnet.Core.BACnetPrimitives;
 using JALBERIO.Utilities;
-using JALBERIO.Common.Utils;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine;
 using JALBERIO.Utilities.Collections.Generics;
-using JALBERIO.FXCommProBacNet.Engine.Utilities;
 using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
 
 namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects

@@ -1,0 +1,4 @@
+namespace JALBERIO.CommPro.VMA
+{
+    public delegate void VMAPBarHandler(object sender, VMAPBarEventArgs pbea);
+}

@@ -1,0 +1,658 @@
+// Stand-in for the BacDoc BACnet stack's COM interop (JALBERIOBacDocLib): the BACnet network the driver reaches, kept in memory.
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+
+namespace JALBERIOBacDocLib
+{
+    /// <summary>
+    /// The devices on the network: two FX controllers (an FX15 and an FX07) and one third-party
+    /// device, all on network 1000. Current can be replaced to start from a fresh network.
+    /// </summary>
+    public class BacDocNetwork
+    {
+        public const int NETWORK_NUMBER = 1000;
+
+        private static BacDocNetwork _current = CreateDefault();
+        private readonly List<BacDocDevice> _devices = new List<BacDocDevice>();
+
+        public static BacDocNetwork Current
+        {
+            get { return _current; }
+            set { _current = value; }
+        }
+
+        public List<BacDocDevice> Devices
+        {
+            get { return _devices; }
+        }
+
+        public BacDocDevice FindDevice(int instance)
+        {
+            return _devices.Find(delegate(BacDocDevice d) { return d.Instance == instance; });
+        }
+
+        public BacDocDevice FindDeviceByAddress(int network, int mac)
+        {
+            return _devices.Find(delegate(BacDocDevice d) { return d.Network == network && d.Mac == mac; });
+        }
+
+        public static BacDocNetwork CreateDefault()
+        {
+            BacDocNetwork network = new BacDocNetwork();
+            network.Devices.Add(BacDocDevice.CreateFxController(1001, 1, "AHU-1", "FX15", 0x0401, 5));
+            network.Devices.Add(BacDocDevice.CreateFxController(1002, 2, "FCU-2", "FX07", 0x0900, 2));
+            network.Devices.Add(BacDocDevice.CreateThirdPartyDevice(2001, 3, "Meter-3", 99));
+            return network;
+        }
+    }
+
+    /// <summary>
+    /// One BACnet object: its properties as the tool shows them (numbers and enumerations as decimal
+    /// text, booleans "0"/"1", bit strings "0101"), with a 16-slot priority array behind the present
+    /// value of commandable objects.
+    /// </summary>
+    public class BacDocObject
+    {
+        private readonly int _type;
+        private readonly int _instance;
+        private readonly Dictionary<int, string> _properties = new Dictionary<int, string>();
+        private readonly string[] _priorityArray;
+
+        public BacDocObject(int type, int instance, string name, bool commandable)
+        {
+            _type = type;
+            _instance = instance;
+            _properties[BacDocDevice.OBJECT_NAME] = name;
+            _properties[BacDocDevice.OBJECT_TYPE] = type.ToString(CultureInfo.InvariantCulture);
+            if (commandable)
+            {
+                _priorityArray = new string[16];
+            }
+        }
+
+        public int Type
+        {
+            get { return _type; }
+        }
+
+        public int Instance
+        {
+            get { return _instance; }
+        }
+
+        public int Identifier
+        {
+            get { return (_type << 22) | _instance; }
+        }
+
+        public string Name
+        {
+            get { return _properties[BacDocDevice.OBJECT_NAME]; }
+        }
+
+        public Dictionary<int, string> Properties
+        {
+            get { return _properties; }
+        }
+
+        public string[] PriorityArray
+        {
+            get { return _priorityArray; }
+        }
+
+        /// <summary>
+        /// The present value of a commandable object is the highest priority slot in use, or the
+        /// relinquish default when all are free.
+        /// </summary>
+        internal void UpdatePresentValue()
+        {
+            string value = null;
+            foreach (string slot in _priorityArray)
+            {
+                if (slot != null)
+                {
+                    value = slot;
+                    break;
+                }
+            }
+            string relinquishDefault;
+            if (value == null && _properties.TryGetValue(BacDocDevice.RELINQUISH_DEFAULT, out relinquishDefault))
+            {
+                value = relinquishDefault;
+            }
+            if (value != null)
+            {
+                _properties[BacDocDevice.PRESENT_VALUE] = value;
+            }
+        }
+    }
+
+    /// <summary>
+    /// A device with its objects, its files (by file instance) and, for FX controllers, the vendor
+    /// private transfer service (number 9000) that reads and writes custom points and moves files.
+    /// </summary>
+    public class BacDocDevice
+    {
+        public const int JOB_SERVICE = 9000;
+        internal const uint DEVICE_TYPE = 8;
+        internal const int FILE_TYPE = 10;
+        internal const int FILE_SIZE = 42;
+        internal const int OBJECT_IDENTIFIER = 75;
+        internal const int OBJECT_LIST = 76;
+        internal const int OBJECT_NAME = 77;
+        internal const int OBJECT_TYPE = 79;
+        internal const int OUT_OF_SERVICE = 81;
+        internal const int POLARITY = 84;
+        internal const int PRESENT_VALUE = 85;
+        internal const int PRIORITY_ARRAY = 87;
+        internal const int RELINQUISH_DEFAULT = 104;
+        internal const int STATE_TEXT = 110;
+        internal const int SYSTEM_STATUS = 112;
+        internal const int LOCAL_DATE = 56;
+        internal const int LOCAL_TIME = 57;
+
+        private const int UNKNOWN_OBJECT = 31;
+        private const int UNKNOWN_PROPERTY = 32;
+        private const int WRITE_ACCESS_DENIED = 40;
+        private const int INVALID_ARRAY_INDEX = 42;
+        /// <summary>
+        /// Bytes of a file given per sequential upload reply.
+        /// </summary>
+        private const int UPLOAD_CHUNK = 200;
+
+        private static readonly int[] BIT_STRINGS = new int[] { 0, 1, 35, 96, 97, 111 };
+        private static readonly int[] WRITABLE = new int[] { 22, 28, 58, 77, 81, 84, 85, 104 };
+        private static readonly Dictionary<int, string> ABBREVIATIONS = new Dictionary<int, string>
+        {
+            { 0, "AI" }, { 1, "AO" }, { 2, "AV" }, { 3, "BI" }, { 4, "BO" }, { 5, "BV" }, { 6, "CAL" },
+            { 8, "DE" }, { 9, "EE" }, { 10, "FI" }, { 13, "MSI" }, { 14, "MSO" }, { 15, "NC" },
+            { 17, "SC" }, { 19, "MSV" }, { 20, "TR" }
+        };
+
+        private readonly int _instance;
+        private readonly int _mac;
+        private readonly int _network;
+        private readonly int _vendorId;
+        private readonly List<BacDocObject> _objects = new List<BacDocObject>();
+        private readonly Dictionary<int, byte[]> _files = new Dictionary<int, byte[]>();
+        private readonly Dictionary<string, byte[]> _customPoints = new Dictionary<string, byte[]>();
+        private readonly bool _fx;
+        private bool _online = true;
+        private int _lastReinitializeState = -1;
+
+        public BacDocDevice(int instance, int mac, int network, int vendorId, bool fx)
+        {
+            _instance = instance;
+            _mac = mac;
+            _network = network;
+            _vendorId = vendorId;
+            _fx = fx;
+        }
+
+        public int Instance { get { return _instance; } }
+        public int Mac { get { return _mac; } }
+        public int Network { get { return _network; } }
+        public int VendorId { get { return _vendorId; } }
+        public bool Online { get { return _online; } set { _online = value; } }
+        public List<BacDocObject> Objects { get { return _objects; } }
+        public Dictionary<int, byte[]> Files { get { return _files; } }
+
+        /// <summary>
+        /// FX custom point values, keyed by object identifier and the 3-byte reference in hex.
+        /// </summary>
+        public Dictionary<string, byte[]> CustomPoints { get { return _customPoints; } }
+
+        /// <summary>
+        /// The state of the last ReinitializeDevice (0 cold, 1 warm, 7 activate changes), -1 before.
+        /// </summary>
+        public int LastReinitializeState { get { return _lastReinitializeState; } }
+
+        public BacDocObject DeviceObject
+        {
+            get { return _objects[0]; }
+        }
+
+        public static BacDocDevice CreateFxController(int instance, int mac, string name, string model, int familyId, int applicationId)
+        {
+            BacDocDevice d = new BacDocDevice(instance, mac, BacDocNetwork.NETWORK_NUMBER, 5, true);
+            BacDocObject dev = d._addDevice(name, model, "2");
+            dev.Properties[9000] = familyId.ToString(CultureInfo.InvariantCulture);
+            dev.Properties[9001] = "0";
+            dev.Properties[9002] = applicationId.ToString(CultureInfo.InvariantCulture);
+            dev.Properties[9005] = "0";
+            dev.Properties[9007] = "0";
+            dev.Properties[12] = "1.0";
+
+            BacDocObject ai = d.AddObject(0, 1, "SupplyTemp", false);
+            ai.Properties[PRESENT_VALUE] = "21.5";
+            ai.Properties[117] = "62";
+            BacDocObject ao = d.AddObject(1, 1, "ValveCmd", true);
+            ao.Properties[RELINQUISH_DEFAULT] = "0";
+            ao.Properties[117] = "98";
+            ao.UpdatePresentValue();
+            BacDocObject av = d.AddObject(2, 1, "TempSetpoint", true);
+            av.Properties[RELINQUISH_DEFAULT] = "20";
+            av.Properties[117] = "62";
+            av.UpdatePresentValue();
+            BacDocObject bv = d.AddObject(5, 1, "FanEnable", true);
+            bv.Properties[RELINQUISH_DEFAULT] = "0";
+            bv.UpdatePresentValue();
+            BacDocObject msv = d.AddObject(19, 1, "HvacMode", true);
+            msv.Properties[RELINQUISH_DEFAULT] = "1";
+            msv.Properties[74] = "3";
+            msv.Properties[STATE_TEXT] = "Auto,Heat,Cool";
+            msv.UpdatePresentValue();
+            d.AddObject(FILE_TYPE, 2, "Application", false);
+            d.AddObject(FILE_TYPE, 3, "Database", false);
+            d._files[2] = new byte[0];
+            d._files[3] = new byte[0];
+            return d;
+        }
+
+        public static BacDocDevice CreateThirdPartyDevice(int instance, int mac, string name, int vendorId)
+        {
+            BacDocDevice d = new BacDocDevice(instance, mac, BacDocNetwork.NETWORK_NUMBER, vendorId, false);
+            d._addDevice(name, "EM-100", "3.1");
+            BacDocObject ai = d.AddObject(0, 1, "Energy", false);
+            ai.Properties[PRESENT_VALUE] = "1250";
+            ai.Properties[117] = "19";
+            return d;
+        }
+
+        public BacDocObject AddObject(int type, int instance, string name, bool commandable)
+        {
+            BacDocObject o = new BacDocObject(type, instance, name, commandable);
+            o.Properties[OUT_OF_SERVICE] = "0";
+            o.Properties[111] = "0000";
+            o.Properties[103] = "0";
+            o.Properties[36] = "0";
+            o.Properties[28] = string.Empty;
+            _objects.Add(o);
+            return o;
+        }
+
+        public BacDocObject FindObject(int type, int instance)
+        {
+            return _objects.Find(delegate(BacDocObject o) { return o.Type == type && o.Instance == instance; });
+        }
+
+        public BacDocObject FindObjectByName(string name)
+        {
+            return _objects.Find(delegate(BacDocObject o) { return o.Name == name; });
+        }
+
+        public byte[] GetFile(int instance)
+        {
+            byte[] file;
+            _files.TryGetValue(instance, out file);
+            return file;
+        }
+
+        #region services
+
+        /// <summary>
+        /// A value as the stack hands it for a single read: bit strings as bool arrays, booleans as
+        /// bool, identifiers as integers, lists as CRLF separated text, the rest as text.
+        /// </summary>
+        internal object ReadSingle(int type, int instance, int propId, int arrayIndex, out int error)
+        {
+            BacDocObject o = FindObject(type, instance);
+            error = 0;
+            if (o == null)
+            {
+                error = UNKNOWN_OBJECT;
+                return null;
+            }
+            switch (propId)
+            {
+                case OBJECT_IDENTIFIER:
+                    return o.Identifier;
+                case OBJECT_LIST:
+                    if (o != DeviceObject)
+                    {
+                        break;
+                    }
+                    if (arrayIndex == 0)
+                    {
+                        return _objects.Count;
+                    }
+                    if (arrayIndex > 0)
+                    {
+                        if (arrayIndex > _objects.Count)
+                        {
+                            error = INVALID_ARRAY_INDEX;
+                            return null;
+                        }
+                        return _objects[arrayIndex - 1].Identifier;
+                    }
+                    List<string> ids = new List<string>();
+                    foreach (BacDocObject item in _objects)
+                    {
+                        ids.Add(_abbreviation(item));
+                    }
+                    return string.Join("\r\n", ids.ToArray()) + "\r\n";
+                case PRIORITY_ARRAY:
+                    if (o.PriorityArray == null)
+                    {
+                        break;
+                    }
+                    return _priorityArrayText("\r\n", o) + "\r\n";
+                case STATE_TEXT:
+                    string states;
+                    if (o.Properties.TryGetValue(STATE_TEXT, out states))
+                    {
+                        return states.Replace(",", "\r\n") + "\r\n";
+                    }
+                    break;
+                case OUT_OF_SERVICE:
+                case POLARITY:
+                    string flag;
+                    if (o.Properties.TryGetValue(propId, out flag))
+                    {
+                        return flag == "1";
+                    }
+                    break;
+                case FILE_SIZE:
+                    if (type == FILE_TYPE)
+                    {
+                        return _files[instance].Length;
+                    }
+                    break;
+                default:
+                    string text;
+                    if (o.Properties.TryGetValue(propId, out text))
+                    {
+                        if (Array.IndexOf(BIT_STRINGS, propId) >= 0)
+                        {
+                            bool[] bits = new bool[text.Length];
+                            for (int i = 0; i < bits.Length; i++)
+                            {
+                                bits[i] = text[i] == '1';
+                            }
+                            return bits;
+                        }
+                        return text;
+                    }
+                    break;
+            }
+            error = UNKNOWN_PROPERTY;
+            return null;
+        }
+
+        /// <summary>
+        /// A value as one line of a ReadPropertyMultiple reply: bit strings as B0101, booleans as
+        /// True/False, identifiers as type abbreviation and instance (AI1), lists comma separated.
+        /// </summary>
+        internal string ReadMultipleText(int type, int instance, int propId, int arrayIndex, out int error)
+        {
+            object value = ReadSingle(type, instance, propId, arrayIndex, out error);
+            if (error != 0)
+            {
+                return null;
+            }
+            BacDocObject o = FindObject(type, instance);
+            switch (propId)
+            {
+                case OBJECT_IDENTIFIER:
+                    return _abbreviation(o);
+                case OBJECT_LIST:
+                    if (arrayIndex < 0)
+                    {
+                        List<string> ids = new List<string>();
+                        foreach (BacDocObject item in _objects)
+                        {
+                            ids.Add(item.Identifier.ToString(CultureInfo.InvariantCulture));
+                        }
+                        return string.Join(",", ids.ToArray());
+                    }
+                    break;
+                case PRIORITY_ARRAY:
+                    return _priorityArrayText(",", o);
+                case STATE_TEXT:
+                    return o.Properties[STATE_TEXT];
+                case OUT_OF_SERVICE:
+                    return ((bool)value) ? "True" : "False";
+                case POLARITY:
+                    return ((bool)value) ? "1" : "0";
+            }
+            if (value is bool[])
+            {
+                return "B" + o.Properties[propId];
+            }
+            return Convert.ToString(value, CultureInfo.InvariantCulture);
+        }
+
+        /// <summary>
+        /// A null value relinquishes the given priority of a commandable present value.
+        /// </summary>
+        internal int Write(int type, int instance, int propId, int priority, object value)
+        {
+            BacDocObject o = FindObject(type, instance);
+            if (o == null)
+            {
+                return UNKNOWN_OBJECT;
+            }
+            if (Array.IndexOf(WRITABLE, propId) < 0 || (propId == PRESENT_VALUE && o.PriorityArray == null && o.Properties[OUT_OF_SERVICE] != "1"))
+            {
+                return o.Properties.ContainsKey(propId) ? WRITE_ACCESS_DENIED : UNKNOWN_PROPERTY;
+            }
+            string text = null;
+            if (value is bool)
+            {
+                text = ((bool)value) ? "1" : "0";
+            }
+            else if (value != null)
+            {
+                text = Convert.ToString(value, CultureInfo.InvariantCulture);
+            }
+            if (propId == PRESENT_VALUE && o.PriorityArray != null)
+            {
+                int slot = (priority >= 1 && priority <= 16) ? priority : 16;
+                o.PriorityArray[slot - 1] = text;
+                o.UpdatePresentValue();
+            }
+            else if (text != null)
+            {
+                o.Properties[propId] = text;
+                if (propId == RELINQUISH_DEFAULT && o.PriorityArray != null)
+                {
+                    o.UpdatePresentValue();
+                }
+            }
+            return 0;
+        }
+
+        internal void Reinitialize(int state)
+        {
+            _lastReinitializeState = state;
+            DeviceObject.Properties[SYSTEM_STATUS] = "0";
+            DeviceObject.Properties[9007] = "0";
+        }
+
+        internal void SetTime(DateTime now)
+        {
+            DeviceObject.Properties[LOCAL_DATE] = now.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture);
+            DeviceObject.Properties[LOCAL_TIME] = now.ToString("HH:mm:ss", CultureInfo.InvariantCulture);
+        }
+
+        internal bool WriteFile(int instance, int start, byte[] data, int count)
+        {
+            byte[] file;
+            if (!_files.TryGetValue(instance, out file))
+            {
+                return false;
+            }
+            int end = Math.Max(file.Length, start + count);
+            if (end != file.Length)
+            {
+                Array.Resize(ref file, end);
+            }
+            Array.Copy(data, 0, file, start, count);
+            _files[instance] = file;
+            return true;
+        }
+
+        /// <summary>
+        /// Answers a vendor private transfer; the reply repeats the request's invoke id and object
+        /// id, with the service code plus 0x80. A third-party device answers nothing.
+        /// </summary>
+        internal byte[] PrivateTransfer(int serviceNumber, byte[] request)
+        {
+            if (!_fx || serviceNumber != JOB_SERVICE || request == null || request.Length < 6)
+            {
+                return null;
+            }
+            int objId = (request[2] << 24) | (request[3] << 16) | (request[4] << 8) | request[5];
+            int fileInstance = objId & 0x3FFFFF;
+            byte[] reply;
+            switch (request[0])
+            {
+                case 0: // start file download: the file is emptied before its records come
+                    if (!_files.ContainsKey(fileInstance))
+                    {
+                        return _resultReply(request, 1);
+                    }
+                    _files[fileInstance] = new byte[0];
+                    DeviceObject.Properties[SYSTEM_STATUS] = "3";
+                    return _resultReply(request, 0);
+                case 1: // end file download
+                    DeviceObject.Properties[SYSTEM_STATUS] = "0";
+                    return _resultReply(request, 0);
+                case 2: // start file upload
+                case 3: // end file upload
+                    return _resultReply(request, (byte)(_files.ContainsKey(fileInstance) ? 0 : 1));
+                case 4: // write custom point data
+                    {
+                        int size = request[9];
+                        byte[] raw = new byte[size];
+                        Array.Copy(request, 10, raw, 0, size);
+                        _customPoints[_customPointKey(objId, request)] = raw;
+                        return _resultReply(request, 0);
+                    }
+                case 5: // read custom point data, or the list of references when the reference is 0
+                    {
+                        string key = _customPointKey(objId, request);
+                        List<byte> data = new List<byte>();
+                        if (request[6] == 0 && request[7] == 0 && request[8] == 0)
+                        {
+                            string prefix = objId.ToString("X8", CultureInfo.InvariantCulture) + ":";
+                            foreach (string k in _customPoints.Keys)
+                            {
+                                if (k.StartsWith(prefix))
+                                {
+                                    string hex = k.Substring(prefix.Length);
+                                    for (int i = 0; i < 3; i++)
+                                    {
+                                        data.Add(Convert.ToByte(hex.Substring(i * 2, 2), 16));
+                                    }
+                                }
+                            }
+                        }
+                        else
+                        {
+                            byte[] raw;
+                            if (_customPoints.TryGetValue(key, out raw))
+                            {
+                                data.AddRange(raw);
+                            }
+                        }
+                        reply = new byte[10 + data.Count];
+                        Array.Copy(request, reply, 9);
+                        reply[0] = (byte)(request[0] | 0x80);
+                        reply[9] = (byte)data.Count;
+                        data.CopyTo(reply, 10);
+                        return reply;
+                    }
+                case 6: // sequential download: offset, size, data
+                    {
+                        int offset = (request[6] << 24) | (request[7] << 16) | (request[8] << 8) | request[9];
+                        int size = (request[10] << 8) | request[11];
+                        byte[] chunk = new byte[size];
+                        Array.Copy(request, 12, chunk, 0, size);
+                        return _resultReply(request, (byte)(WriteFile(fileInstance, offset, chunk, size) ? 0 : 1));
+                    }
+                case 7: // sequential upload: the chunk at the offset asked, flagged when it is the last
+                    {
+                        int offset = (request[6] << 24) | (request[7] << 16) | (request[8] << 8) | request[9];
+                        byte[] file = GetFile(fileInstance) ?? new byte[0];
+                        int size = Math.Max(0, Math.Min(UPLOAD_CHUNK, file.Length - offset));
+                        reply = new byte[14 + size];
+                        Array.Copy(request, reply, 6);
+                        reply[0] = (byte)(request[0] | 0x80);
+                        reply[6] = 0;
+                        reply[7] = (byte)((offset + size >= file.Length) ? 1 : 0);
+                        Array.Copy(request, 6, reply, 8, 4);
+                        reply[12] = (byte)(size >> 8);
+                        reply[13] = (byte)size;
+                        if (size > 0)
+                        {
+                            Array.Copy(file, offset, reply, 14, size);
+                        }
+                        return reply;
+                    }
+            }
+            return null;
+        }
+
+        #endregion
+
+        #region private
+
+        private BacDocObject _addDevice(string name, string model, string firmware)
+        {
+            BacDocObject dev = AddObject((int)DEVICE_TYPE, _instance, name, false);
+            dev.Properties[SYSTEM_STATUS] = "0";
+            dev.Properties[107] = "0";
+            dev.Properties[62] = "480";
+            dev.Properties[70] = model;
+            dev.Properties[44] = firmware;
+            dev.Properties[120] = _vendorId.ToString(CultureInfo.InvariantCulture);
+            dev.Properties[121] = (_vendorId == 5) ? "JALBERIO" : "Other";
+            dev.Properties[97] = "0000000000001100000000000000000000000000";
+            dev.Properties[LOCAL_DATE] = string.Empty;
+            dev.Properties[LOCAL_TIME] = string.Empty;
+            return dev;
+        }
+
+        private static string _abbreviation(BacDocObject o)
+        {
+            string abbreviation;
+            if (!ABBREVIATIONS.TryGetValue(o.Type, out abbreviation))
+            {
+                abbreviation = "VT";
+            }
+            return abbreviation + o.Instance.ToString(CultureInfo.InvariantCulture);
+        }
+
+        private static string _priorityArrayText(string separator, BacDocObject o)
+        {
+            string[] slots = new string[16];
+            for (int i = 0; i < 16; i++)
+            {
+                slots[i] = o.PriorityArray[i] ?? "NULL";
+            }
+            return string.Join(separator, slots);
+        }
+
+        private static string _customPointKey(int objId, byte[] request)
+        {
+            return objId.ToString("X8", CultureInfo.InvariantCulture) + ":" +
+                   request[6].ToString("X2") + request[7].ToString("X2") + request[8].ToString("X2");
+        }
+
+        /// <summary>
+        /// Reply of the single-result services: header, then the result byte at offset 7.
+        /// </summary>
+        private static byte[] _resultReply(byte[] request, byte result)
+        {
+            byte[] reply = new byte[10];
+            Array.Copy(request, reply, 6);
+            reply[0] = (byte)(request[0] | 0x80);
+            reply[7] = result;
+            return reply;
+        }
+
+        #endregion
+    }
+}

@@ -1,0 +1,80 @@
+using System.Linq;
+using JALBERIO.BACnet.Core;
+using JALBERIO.FXCommProBacNet.Engine;
+using JALBERIO.FXCommProBacNet.Engine.Object;
+using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
+using JALBERIOBacDocLib;
+using Xunit;
+
+namespace BACnetEngine.Tests
+{
+    [Collection("Engine")]
+    public class ObjectTests
+    {
+        private readonly EngineHost _host;
+
+        public ObjectTests(EngineHost host)
+        {
+            _host = host;
+        }
+
+        private ICommProObject _exploredObject(eBACnetObjectTypes type)
+        {
+            IController ahu = _host.Controllers().Single(c => c.DeviceId == 1001);
+            if (!_host.Invoke(() => ahu.IsProfileExplored))
+            {
+                _host.Invoke(() => Assert.True(_host.Engine.ServicesManager.ExploreControllerProfile(ahu, null)));
+                Assert.True(_host.WaitFor(() => ahu.IsProfileExplored, 30));
+            }
+            return _host.Invoke(() => ahu.Objects().GetObjectsByType(type).Single());
+        }
+
+        private ObjectPropertyEventArgs _write(ICommProObject obj, string value, bool relinquish)
+        {
+            ObjectPropertyEventArgs result = null;
+            _host.Invoke(() =>
+            {
+                IObjectManager objects = _host.Engine.ObjectManager;
+                objects.UpdateObjectEvent += (s, e) => result = (ObjectPropertyEventArgs)e;
+                objects.SelectObject(obj);
+                BACnetProperty presentValue = obj[eBACnetPropertyIdentifier.PresentValue];
+                Assert.True(relinquish ? objects.RelinquishObjectProperty(obj, presentValue)
+                                       : objects.WriteObjectProperty(obj, presentValue, value));
+            });
+            Assert.True(_host.WaitFor(() => result != null, 30));
+            return result;
+        }
+
+        [Fact]
+        public void AWrittenPresentValueIsReadBackAndARelinquishRestoresTheDefault()
+        {
+            ICommProObject setpoint = _exploredObject(eBACnetObjectTypes.AV);
+            BacDocObject device = BacDocNetwork.Current.FindDevice(1001).FindObject(2, 1);
+
+            ObjectPropertyEventArgs written = _write(setpoint, "23.5", false);
+
+            Assert.Equal(OperationStatus.eSuccess, written.OperationStatus);
+            // Written at the tool's write priority (8), and read back from the controller.
+            Assert.Equal("23.5", device.PriorityArray[7]);
+            Assert.Equal("23.5", _host.Invoke(() => setpoint[eBACnetPropertyIdentifier.PresentValue].Value));
+
+            ObjectPropertyEventArgs relinquished = _write(setpoint, null, true);
+
+            Assert.Equal(OperationStatus.eSuccess, relinquished.OperationStatus);
+            Assert.Null(device.PriorityArray[7]);
+            Assert.Equal("20", _host.Invoke(() => setpoint[eBACnetPropertyIdentifier.PresentValue].Value));
+        }
+
+        [Fact]
+        public void AWriteTheControllerRefusesIsReportedAndLeavesTheValue()
+        {
+            ICommProObject input = _exploredObject(eBACnetObjectTypes.AI);
+
+            ObjectPropertyEventArgs written = _write(input, "99", false);
+
+            Assert.Equal(OperationStatus.eWritePropertyError, written.OperationStatus);
+            Assert.Equal(40, written.ErrorCode);
+            Assert.Equal("21.5", BacDocNetwork.Current.FindDevice(1001).FindObject(0, 1).Properties[85]);
+        }
+    }
+}
