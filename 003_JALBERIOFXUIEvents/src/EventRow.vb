@@ -31,7 +31,7 @@ Public Class EventRow
     Const MAX_DIM As Int16 = 30
 
     Private _event As BaseEvent
-    Private _item As BaseItem
+    Private _item As IApplicationItem
     Dim _sNotify() As String = {PRI_BROAD, PRI_PRIOR}
     Dim _sPriority() As String = {PRI_HIG, PRI_SEC, PRI_TER, PRI_LOW}
 
@@ -43,17 +43,21 @@ Public Class EventRow
     ''' rowtemplate needs at least three cells, and the acknowledge and notify-way cells are filled
     ''' only if present. A cell can belong to only one row, so each row needs a fresh array.
     ''' </summary>
-    Public Sub New(ByVal oEvent As BaseEvent, ByVal item As BaseItem, ByVal rowtemplate() As DataGridViewCell)
+    Public Sub New(ByVal oEvent As BaseEvent, ByVal item As IApplicationItem, ByVal rowtemplate() As DataGridViewCell)
         MyBase.New()
-        Cells.AddRange(rowtemplate)
 
         _event = oEvent
         _item = item
 
         ' A null item marks a system event. The template's first cell is kept and shows "(System
-        ' Event)" without an icon.
+        ' Event)" without an icon. The icon cell replaces the template's before the cells are added
+        ' (Mono's cell collection inserts on an indexed set).
         If (item IsNot Nothing) Then
-            Cells(CEL_AP_NAME_IDX) = New ImgTextCell(_GetIcon(_item))
+            rowtemplate(CEL_AP_NAME_IDX) = New ImgTextCell(_GetIcon(_item))
+        End If
+        Cells.AddRange(rowtemplate)
+
+        If (item IsNot Nothing) Then
             Cells(CEL_AP_NAME_IDX).Value = item.CompleteName
         Else
             Cells(CEL_AP_NAME_IDX).Value = SYS_TYPE
@@ -98,7 +102,7 @@ Public Class EventRow
         End Get
     End Property
 
-    Friend ReadOnly Property LikedItem() As BaseItem
+    Friend ReadOnly Property LikedItem() As IApplicationItem
         Get
             Return (_item)
         End Get
@@ -109,7 +113,7 @@ Public Class EventRow
     ''' variants. A network item with neither direction returns Nothing, and a device item treats
     ''' any non-input direction as output.
     ''' </summary>
-    Private Function _GetIcon(ByVal oItem As BaseItem) As System.Drawing.Icon
+    Private Function _GetIcon(ByVal oItem As IApplicationItem) As System.Drawing.Icon
         If (TypeOf (oItem) Is INetworkItem) Then
             Dim oNetItem As INetworkItem = CType(oItem, INetworkItem)
             If (oNetItem.Direction = eDirection.InputFromField) Then

@@ -531,7 +531,7 @@ Public Class FrmMain
 
         ' For system events, the enable box of the state whose Value is 1 is locked. This pairs
         ' with the row-0 rule in dgvStates_CellValueChanged.
-        If CType(oStateRow.StateItem, JALBERIO.Common.Types.State).Value = 1 Then
+        If CType(oStateRow.StateItem, JALBERIO.Common.Types.IState).Value = 1 Then
             ' This needs a selected cell in dgvEvents. The owning row is taken as the current
             ' event.
             oEvRow = CType(dgvEvents.SelectedCells(0).OwningRow, EventRow)
@@ -773,7 +773,7 @@ Public Class FrmMain
 
         If Not _oUIPlugInManager.Services Is Nothing Then
 
-            iServicesCount = CType(_oUIPlugInManager.Services, CollectionBase).Count
+            iServicesCount = _oUIPlugInManager.Services.Count
         End If
 
         '''' services 
@@ -788,11 +788,11 @@ Public Class FrmMain
             column.ToolTipText = RIGHTCLICK
             dgvEvents.Columns.Add(column)
 
-            Dim Service As Service
+            Dim Service As Devices.Services.Service
             Dim serviceName As String
 
             ' Services with other names, including Web, get no column in the events grid.
-            For Each Service In CType(_oUIPlugInManager.Services, CollectionBase)
+            For Each Service In _oUIPlugInManager.Services
                 serviceName = Service.Name
 
                 If serviceName = SERVICE_SMS Then
@@ -891,14 +891,14 @@ Public Class FrmMain
 
             Dim myCol As DataGridViewComboBoxColumn
 
-            Dim Service As Service
+            Dim Service As Devices.Services.Service
             Dim serviceName As String
 
             Dim head As DataGridHeaderColum
 
             ' Service columns are found again later only by HeaderText through _SelectServiceType.
             ' The header text must therefore equal the SERVICE_* constants exactly.
-            For Each Service In CType(_oUIPlugInManager.Services, CollectionBase)
+            For Each Service In _oUIPlugInManager.Services
                 serviceName = Service.Name
 
               

@@ -32,7 +32,7 @@ Public Class FrmNotification
         End Get
     End Property
     Private Sub FrmNotification_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Application.EnableVisualStyles()
+        System.Windows.Forms.Application.EnableVisualStyles()
         Me.Text += _service.ToString
         Select Case _service
             Case JALBERIO.Common.Services.eServiceType.GSM_SMS

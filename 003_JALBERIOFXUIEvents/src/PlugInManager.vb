@@ -45,16 +45,16 @@ Public Class PlugInManager
 
 #Region "Data Members"
 
-    Protected _dbConn As DBConnections
+    Protected _dbConn As JALBERIO.Common.DBConnections
 
-    Private _oApplication As Application
+    Private _oApplication As Applications.Application
 
     'collection that content the events loaded from FPDt, objects, slaveConfigurationXML
     Protected _returnEvents As New EventsCollection
     'collection that content the events loaded from application xml (factory configuration) and used to fill datagrid
     Protected _events As EventsCollection
     Private _addressBook As IAddressBook
-    Private _services As Services
+    Private _services As Devices.Services.Services
     Private _eventSettings As Xml.XmlNode
     Private _bSysEventSupported As Boolean
     Private _iMaxNumEvent As Integer = 0
@@ -103,7 +103,7 @@ Public Class PlugInManager
 
 #Region "Protected Properties"
 
-    Protected ReadOnly Property Application() As Application
+    Protected ReadOnly Property Application() As Applications.Application
         Get
             Return _oApplication
         End Get
@@ -119,7 +119,7 @@ Public Class PlugInManager
 
 #Region "Friend Properties"
 
-    Friend Overloads ReadOnly Property Services() As Services
+    Friend Overloads ReadOnly Property Services() As Devices.Services.Services
         Get
             Return _services
         End Get
@@ -179,7 +179,7 @@ Public Class PlugInManager
     ''' Must run before LoadApplication, which builds its ApplicationManager from _dbConn.
     ''' </summary>
     Public Sub Init(ByVal dbPath As String)
-        _dbConn = New DBConnections(dbPath, True)
+        _dbConn = New JALBERIO.Common.DBConnections(dbPath, True)
 
         oTypeBuilder = TypeBuilderEx.GetInstance(_dbConn.SNVTFile)
     End Sub
@@ -271,6 +271,7 @@ Public Class PlugInManager
                     For nCelIdx As Integer = 5 To nCellCount
                         ' The cell Tag carries the service type. The cell text carries the
                         ' priority string.
+                        arrNotificationPriorities(nIdx) = New NotificationPriority
                         arrNotificationPriorities(nIdx).serviceType = oRow.Cells(nCelIdx).Tag
                         arrNotificationPriorities(nIdx).priority = _PriorityValue(oRow.Cells(nCelIdx).Value)
 
@@ -299,7 +300,7 @@ Public Class PlugInManager
 
                 If Not bIsFull Then
                     Dim lState As ILogicEventState = New LogicEventState("Buffer Full", "Trend Buffer Full", TREND_BUFF_FULL)
-                    oEvent.States.Add(lState)
+                    CType(oEvent, ILogicEventStatesManipulator).AddState(lState)
                 End If
 
             End If
@@ -318,20 +319,20 @@ Public Class PlugInManager
     Friend Sub AddStateToEvent(ByRef oEvent As ILogicEvent, ByVal oState As ILogicEventState)
 
         If oEvent.States.Contains(oState) Then
-            oEvent.States.Remove(oState)
+            CType(oEvent, ILogicEventStatesManipulator).RemoveState(oState)
         End If
-        oEvent.States.Add(oState)
+        CType(oEvent, ILogicEventStatesManipulator).AddState(oState)
 
     End Sub
 
     Public Sub RemoveStateToEvent(ByVal oEvent As ILogicEvent, ByVal oState As ILogicEventState)
-        If oEvent.States.Contains(oState) Then oEvent.States.Remove(oState)
+        If oEvent.States.Contains(oState) Then CType(oEvent, ILogicEventStatesManipulator).RemoveState(oState)
     End Sub
     ''' <summary>
     ''' Only a Nothing message falls back to the service's default message. An empty string is kept
     ''' as given.
     ''' </summary>
-    Protected Overridable Function CreateTreatment(ByVal oService As Service, ByVal sMessage As String, ByVal Key As String, ByVal isGroup As Boolean) As Notification
+    Protected Overridable Function CreateTreatment(ByVal oService As Devices.Services.Service, ByVal sMessage As String, ByVal Key As String, ByVal isGroup As Boolean) As Notification
         If sMessage Is Nothing Then
             Return New Notification(oService.Type, oService.DefaultMessage, Key, isGroup)
         Else
@@ -390,7 +391,7 @@ Public Class PlugInManager
         Return CUShort(strPriority)
     End Function
 
-    Friend Function SelectService(ByVal eType As eServiceType) As Service
+    Friend Function SelectService(ByVal eType As eServiceType) As Devices.Services.Service
         Return Me._services.Item(eType)
     End Function
 
@@ -422,18 +423,18 @@ Public Class PlugInManager
     ''' Reads only the first device application's device. Clock services are not counted as routable
     ''' services.
     ''' </summary>
-    Private Sub _readConfigurationSettings(ByVal app As Application)
+    Private Sub _readConfigurationSettings(ByVal app As Applications.Application)
         Dim obj As Device = app.DeviceApplications(0).Device
         Dim _sEvent As New SysEventMngrNodeBase
         Dim oSystemEvent As SystemEvent
 
         Me._addressBook = app.AddressBook
-        Me._services = obj.Services
+        Me._services = obj.SupportedServices
 
         Me.m_nMaxNumOfServices = 0
 
         If Not Me._services Is Nothing Then
-            For Each oService As Service In Me._services
+            For Each oService As Devices.Services.Service In Me._services
                 If oService.Type <> eServiceType.Clock Then
                     Me.m_nMaxNumOfServices += 1
                 End If
@@ -451,7 +452,7 @@ Public Class PlugInManager
         ' _systemEventStates is set only when system events are supported.
         If _bSysEventSupported Then
             oSystemEvent = _sEvent.BuildSystemEvent(_eventSettings)
-            Me._systemEventStates = oSystemEvent.States
+            Me._systemEventStates = New List(Of ILogicEventState)(oSystemEvent.States)
         End If
         ' MaxNum is required. Its text is converted implicitly, so a missing or non-numeric node
         ' throws.

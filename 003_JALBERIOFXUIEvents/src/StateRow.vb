@@ -32,7 +32,7 @@ Public Class StateRow
 
         Me._state = state
 
-        Me.Cells(CEL_ENABLE_IDX).Value = Me._state.Enabled
+        Me.Cells(CEL_ENABLE_IDX).Value = Me._state.IsEnabled
         ' A state with value 2 and name "Alarm" shows "2 , Alarm".
         Me.Cells(CEL_NAME_IDX).Value = Me._state.Value & " , " & Me._state.Name
         Me.Cells(CEL_DISP_IDX).Value = Me._state.DisplayName

@@ -91,14 +91,14 @@ Public Class UIPlugInManager
         Dim eventsCompiler As NewEventsCompiler = New JALBERIO.FX.Compilers.DistributedEventsCompiler(compileDictionary, builder.BuildServices(TypeBuilder, deviceName, FwVersion))
         Dim events As EventsArea = eventsCompiler.CompileEventsArea(Me.Events)
         ' Returns the compiled events area as hexadecimal text.
-        Return JALBERIO.FX.UI.Common.ExportManager.ByteToHex(events.Area)
+        Return JALBERIO.FX.ExportManager.ByteToHex(events.Area)
     End Function
 
     '-------------------- FrmMain region
 
     Friend Sub ShowEvents(ByVal eventsGrid As System.Windows.Forms.DataGridView)
 
-        Dim nItem As BaseItem = Nothing
+        Dim nItem As JALBERIO.Common.Items.IApplicationItem = Nothing
         Dim oEventRow As EventRow
 
         Dim oRetriver As New JALBERIO.FX.Applications.KeyRetriver(Me.Application)
@@ -111,7 +111,7 @@ Public Class UIPlugInManager
                 If ev.Type = JALBERIO.Common.Events.eEventType.Logic Then
                     Dim logicEv As UserLogicEvent = DirectCast(ev, UserLogicEvent)
 
-                    nItem = oRetriver.GetItemFromPointKey(logicEv.ItemKey)
+                    nItem = oRetriver.GetItemFromPointKey(logicEv.EventKey)
                 Else
                     If ev.Type = JALBERIO.Common.Events.eEventType.System Then
                         nItem = Nothing
@@ -145,12 +145,12 @@ Public Class UIPlugInManager
             ' Priority columns appear only for a non-slave application with more than one
             ' service.
             If Not Me.IsSlaveApp AndAlso Services.Count > 1 Then
-                ReDim Preserve arrCells(Services.Count + nColStartIndex)
+                ReDim Preserve arrCells(Services.Count + nColStartIndex + 1)
 
                 Dim bPriorityDisable As Boolean = False
                 Dim bPriorityError As Boolean = False
 
-                For Each oSerTyp As JALBERIO.FX.Devices.Service In Me.Services
+                For Each oSerTyp As JALBERIO.FX.Devices.Services.Service In Me.Services
                     If oSerTyp.Type = JALBERIO.Common.Services.eServiceType.Console Then
                         bPriorityDisable = True
                         Exit For
@@ -195,7 +195,7 @@ Public Class UIPlugInManager
                 DirectCast(arrCells(i), System.Windows.Forms.DataGridViewComboBoxCell).Items.AddRange(_sNotify)
                 i += 1
 
-                For Each oSer As JALBERIO.FX.Devices.Service In Me.Services
+                For Each oSer As JALBERIO.FX.Devices.Services.Service In Me.Services
                     ' LCD services get no priority column, so the cell count grows only for
                     ' the other services.
                     If Not oSer.Type = JALBERIO.Common.Services.eServiceType.LCD Then
@@ -242,7 +242,7 @@ Public Class UIPlugInManager
         Return arrCells
     End Function
 
-    Friend Sub LoadStates(ByVal oEvent As JALBERIO.Common.Events.ILogicEvent, ByVal EventItem As BaseItem)
+    Friend Sub LoadStates(ByVal oEvent As JALBERIO.Common.Events.ILogicEvent, ByVal EventItem As JALBERIO.Common.Items.IApplicationItem)
 
         Dim oListState As List(Of JALBERIO.Common.Events.ILogicEventState) = Nothing
         Dim oStateRow As StateRow = Nothing
@@ -265,7 +265,7 @@ Public Class UIPlugInManager
 
             ReDim aSer(nNumServices - 1)
 
-            For Each oSer As JALBERIO.FX.Devices.Service In Services
+            For Each oSer As JALBERIO.FX.Devices.Services.Service In Services
                 If Not oSer.Type = JALBERIO.Common.Services.eServiceType.LCD Then
                     aSer(nDPSer) = oSer.Type
                     nDPSer += 1
@@ -299,7 +299,7 @@ Public Class UIPlugInManager
                 ' from the definition itself.
                 If oSysState.Value = olog.Value Then
                     olog.Name = oSysState.Name
-                    olog.Enabled = True
+                    olog.IsEnabled = True
                     oStateRow = New StateRow(olog, aSer, _createStateRowTemplate(nNumServices))
                     bFound = True
                     Exit For
@@ -354,7 +354,7 @@ Public Class UIPlugInManager
             ReDim Preserve arrCells(iserv + nCloIndex - 1)
 
             If Services IsNot Nothing Then
-                For Each oSer As JALBERIO.FX.Devices.Service In Services
+                For Each oSer As JALBERIO.FX.Devices.Services.Service In Services
                     Select Case oSer.Type
                         Case JALBERIO.Common.Services.eServiceType.Console
                             arrCells(nCloIndex) = New CheckBoxCell
@@ -447,7 +447,7 @@ Public Class UIPlugInManager
 
         If Services IsNot Nothing Then
 
-            For Each oSer As JALBERIO.FX.Devices.Service In Services
+            For Each oSer As JALBERIO.FX.Devices.Services.Service In Services
                 If Not oSer.Type = JALBERIO.Common.Services.eServiceType.LCD Then
                     oNum += 1
                 End If
@@ -571,7 +571,7 @@ Public Class UIPlugInManager
     End Function
 
     Friend Function LoadNotification(ByRef oState As LogicEventState, ByVal eService As JALBERIO.Common.Services.eServiceType, ByVal Key As String, ByVal isGroup As Boolean) As Notification
-        Dim Serv As JALBERIO.FX.Devices.Service = Me.SelectService(eService)
+        Dim Serv As JALBERIO.FX.Devices.Services.Service = Me.SelectService(eService)
         ' Uses the message from the most recently accepted notification dialog.
         Dim oNot As Notification = MyBase.CreateTreatment(Serv, Me._NotifyMessage, Key, isGroup)
         Me.AddToTreatments(oState, oNot)
@@ -587,4 +587,7 @@ Public Enum eContactType
     Single_contact
     Group_contact
     no_contact
+    USER = Single_contact
+    ADMINISTRATOR = Group_contact
+    NONE = no_contact
 End Enum

@@ -15,14 +15,14 @@ Public Class FrmNotification
 
 #Region " Attributes "
     Private _Notification As JALBERIO.FX.Events.Notification
-    Private _Service As Service
+    Private _Service As Devices.Services.Service
     Private _AddBook As JALBERIO.Common.AddressBook.IAddressBook
     Private _Treatment As JALBERIO.FX.Events.Notification
     Private _Tags As NotificationTags
 #End Region
 
 #Region " Class constructor "
-    Public Sub New(ByVal stateName As String, ByVal notification As JALBERIO.FX.Events.Notification, ByVal service As Service,
+    Public Sub New(ByVal stateName As String, ByVal notification As JALBERIO.FX.Events.Notification, ByVal service As Devices.Services.Service,
                     ByVal addBook As JALBERIO.Common.AddressBook.IAddressBook, ByVal notificationTags As XmlElement)
         InitializeComponent()
         ' The title becomes the service name followed by the designer text, for example "SMTP
@@ -100,7 +100,7 @@ Public Class FrmNotification
                 ' A row whose first cell is not a check box can never be a destination.
                 If TypeOf contact.Cells(0) Is DataGridViewCheckBoxCell Then
                     If contact.Value Then
-                        _Treatment = New Events.Notification(_Service.Type, Me.txtMessage.Text, contact.Key, contact.IsGroup)
+                        _Treatment = New JALBERIO.FX.Events.Notification(_Service.Type, Me.txtMessage.Text, contact.Key, contact.IsGroup)
                     End If
                 End If
             Next

@@ -62,7 +62,7 @@ Public Class PlugInManager
     ''' -------------------------------------------------------------------------------------------
     Protected PO_HEADLINE_STR_KEY As String = "21"
 
-    Private _dbConnects As DBConnections
+    Private _dbConnects As JALBERIO.Common.DBConnections
     Private _apxDoc As XmlDocument
 
     Private _application As Applications.Application
@@ -139,9 +139,9 @@ Public Class PlugInManager
     ''' </summary>
     ''' <value>服務集合類別</value>
     ''' <remarks></remarks>
-    Protected ReadOnly Property Services() As Devices.Services
+    Protected ReadOnly Property Services() As Devices.Services.Services
         Get
-            Return _device.Services
+            Return _device.SupportedServices
         End Get
     End Property
     ''' <summary>
@@ -151,8 +151,8 @@ Public Class PlugInManager
     ''' <remarks></remarks>
     Protected ReadOnly Property NumOfServices() As Integer
         Get
-            If _device.Services IsNot Nothing Then
-                Return _device.Services.Count
+            If _device.SupportedServices IsNot Nothing Then
+                Return _device.SupportedServices.Count
             End If
             Return 0
         End Get
@@ -222,7 +222,7 @@ Public Class PlugInManager
     Public Overridable Sub Initialize(ByVal dbPath As String, ByVal devName As String, ByVal fwVersion As String)
         _deviceName = devName
         _fwVersion = fwVersion
-        _dbConnects = New DBConnections(dbPath)
+        _dbConnects = New JALBERIO.Common.DBConnections(dbPath)
         _typeBuilder = Types.TypeBuilderEx.GetInstance(_dbConnects.SNVTFile)
     End Sub
 
@@ -288,7 +288,7 @@ Public Class PlugInManager
         Me.LoadTrends()
         Me._SetUnitConversionID(compInfo)
         Me.LoadTrendEvent()
-        Dim trendsCompiler As TrendsCompiler = New DistributedDBTrendsCompiler(compInfo, _typeBuilder, _trends, _trendEvent, stringAreaOffset, _device.Services)
+        Dim trendsCompiler As TrendsCompiler = New DistributedDBTrendsCompiler(compInfo, _typeBuilder, _trends, _trendEvent, stringAreaOffset, _device.SupportedServices)
         Dim dbArea As CDBArea = trendsCompiler.CompileTrends()
 
         For Each table As CDBTrendsTable In dbArea.Tables
@@ -305,7 +305,7 @@ Public Class PlugInManager
     ''' its device replaces _device and _trendsConfig.
     ''' </summary>
     Protected Sub LoadApplication()
-        Dim db As DBConnections = _dbConnects
+        Dim db As JALBERIO.Common.DBConnections = _dbConnects
         Dim apm As Applications.ApplicationManager = New Applications.ApplicationManager(db.SNVTPath, db.MCTablePath, db.OEMTablePath, db.DevicesPath, db.ObjectsPath)
 
         _application = apm.LoadInteropApplication(_apxDoc.DocumentElement)
@@ -339,7 +339,7 @@ Public Class PlugInManager
     ''' and no trend is added.
     ''' </summary>
     Protected Sub SaveTrend(ByVal ind As Integer, ByVal dispName As String, _
-     ByVal mode As eTrendMode, ByVal period As Integer, ByVal startCond As JALBERIO.FX.Trends.TriggerCondition, _
+     ByVal mode As JALBERIO.Common.Trends.eTrendMode, ByVal period As Integer, ByVal startCond As JALBERIO.FX.Trends.TriggerCondition, _
      ByVal stopCond As JALBERIO.FX.Trends.TriggerCondition)
         Dim trend As JALBERIO.FX.Trends.Trend
         Dim zeroUnitID As String = "0"
@@ -347,10 +347,10 @@ Public Class PlugInManager
         trend = _trends(ind)
         With trend
             .DisplayName = dispName
-            .TrendMode = mode
+            .Mode = mode
             .SamplePeriod = period
-            .SetStartCondition(startCond)
-            .SetStopCondition(stopCond)
+            .StartCondition = startCond
+            .StopCondition = stopCond
         End With
     End Sub
 
@@ -402,7 +402,7 @@ Public Class PlugInManager
     ''' the text format it expects depends on that type.
     ''' </summary>
     Protected Sub SaveTEventStateParams(ByVal stateInd As Integer, ByVal paramKey As String, ByVal val As String)
-        Dim param As Parameter = CType(_trendEvent.States(stateInd), TrendEventState).Parameters(paramKey)
+        Dim param As Parameter = CType(_trendEvent.States(stateInd), TrendEventState).EventParameters.GetItemByKey(paramKey)
         param.Value = param.Type.CreateValue(val)
     End Sub
 
@@ -418,7 +418,7 @@ Public Class PlugInManager
     Protected Function GetTrendUoMLabel(ByVal ind As Integer, ByVal UoM As JALBERIO.Common.UoM.MeasureSystem) As String
         ' Needs BaseItem to be set, see AttachItemToTrends. Non-numeric types have no unit, so "#"
         ' is returned as the label.
-        Dim type As JALBERIO.Common.Types.Type = _trends(ind).BaseItem.Type
+        Dim type As JALBERIO.Common.Types.Type = _trends(ind).TrendedItem.Type
         If TypeOf (type) Is JALBERIO.Common.Types.INumericType Then
             Return CType(type, JALBERIO.Common.Types.INumericType).UnitsOfMeasures(UoM).Unit.Label
         End If
@@ -437,16 +437,16 @@ Public Class PlugInManager
         Dim stopCond As JALBERIO.FX.Trends.TriggerCondition
 
         For Each trend As JALBERIO.FX.Trends.Trend In _trends
-            trend.SetBaseItem(retriver.GetItemFromPointKey(trend.Key))
+            trend.TrendedItem = retriver.GetItemFromPointKey(trend.Key)
 
             ' May be Nothing
             startCond = trend.StartCondition
             stopCond = trend.StopCondition
             If startCond IsNot Nothing Then
-                startCond.SetBaseItem(retriver.GetItemFromPointKey(startCond.Key))
+                startCond.LinkedItem = retriver.GetItemFromPointKey(startCond.LinkedItemKey)
             End If
             If stopCond IsNot Nothing Then
-                stopCond.SetBaseItem(retriver.GetItemFromPointKey(stopCond.Key))
+                stopCond.LinkedItem = retriver.GetItemFromPointKey(stopCond.LinkedItemKey)
             End If
         Next
     End Sub
@@ -475,7 +475,7 @@ Public Class PlugInManager
             type = _typeBuilder.Build(compInfo.GetItemType(trend.Key))
             unitConvID = "0"
             If TypeOf (type) Is JALBERIO.Common.Types.NumericType Then
-                Dim uomProfile As JALBERIO.Common.UoM.UoMProfile = CType(type, JALBERIO.Common.Types.INumericType).UnitsOfMeasures
+                Dim uomProfile As JALBERIO.Common.UoM.IUnits = CType(type, JALBERIO.Common.Types.INumericType).UnitsOfMeasures
                 unitConvID = uomProfile(Me._trendUoM).UnitID.ToString()
             End If
             trend.SetUnitConvID(unitConvID)

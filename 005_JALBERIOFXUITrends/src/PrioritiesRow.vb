@@ -29,7 +29,7 @@ Public Class PrioritiesRow
     ''' One header cell plus one combo per non-panel service. The choices run from "1 (Highest)"
     ''' to "N (Lowest)", where N is the number of non-panel services.
     ''' </summary>
-    Public Sub BuildRow(ByVal priority() As NotificationPriority, ByVal services As Services)
+    Public Sub BuildRow(ByVal priority() As NotificationPriority, ByVal services As Devices.Services.Services)
         Dim bHasEmailService As Boolean
         Dim x As Integer
         Dim nextPriority As Integer = 1
@@ -69,8 +69,8 @@ Public Class PrioritiesRow
         ' Tag -1 marks the header. Service cells carry their eServiceType in Tag.
         dgvCells(0).Tag = -1
         x = 1
-        Dim emailService As Service = Nothing
-        For Each serv As Service In services
+        Dim emailService As Devices.Services.Service = Nothing
+        For Each serv As Devices.Services.Service In services
             If serv.Type = eServiceType.Email Then
                 emailService = serv
                 bHasEmailService = True
@@ -94,7 +94,7 @@ Public Class PrioritiesRow
             Next
         End If
 
-        For Each serv As Service In services
+        For Each serv As Devices.Services.Service In services
             If serv.Type <> eServiceType.Panel Then
                 dgvCells(x) = New DataGridViewComboBoxCell
                 dgvCells(x).Tag = serv.Type

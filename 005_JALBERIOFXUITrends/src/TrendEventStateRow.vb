@@ -25,7 +25,7 @@ Public Class TrendEventStateRow
     ''' Cell order is the state name, then the enable checkbox (state value 0 only), then one
     ''' cell per allowed service. Service cells therefore start at index 1 or 2.
     ''' </summary>
-    Public Sub Build(ByVal state As TrendEventState, ByVal services As Services, ByVal addBook As IAddressBook)
+    Public Sub Build(ByVal state As TrendEventState, ByVal services As Devices.Services.Services, ByVal addBook As IAddressBook)
         'State Cell
         Dim stateCell As New DataGridViewTextBoxCell
         stateCell.Value = state.Name
@@ -34,7 +34,7 @@ Public Class TrendEventStateRow
 
 
         'Enable Checkbox
-        If CType(state, State).Value = 0 Then
+        If CType(state, IState).Value = 0 Then
             Dim cellEnable As New DataGridViewExtendedCheckBox
             cellEnable.Value = True
             cellEnable.Enabled = False
@@ -52,7 +52,7 @@ Public Class TrendEventStateRow
         ' left at 0.
         If services Is Nothing Then Exit Sub
 
-        Dim svc As Service
+        Dim svc As Devices.Services.Service
         Dim serviceCell As DataGridViewCell
         Dim notifyInfo As NotificationInfo
         Dim style As eDgvCellStyle
@@ -62,7 +62,7 @@ Public Class TrendEventStateRow
             If svc.Type = eServiceType.Panel Then
                 Continue For
             ElseIf svc.Type = eServiceType.Printer Then
-                If CType(state, State).Value = 1 Then
+                If CType(state, IState).Value = 1 Then
                     'Printer Notification only to alarm states
                     Continue For
                 End If
@@ -116,7 +116,7 @@ Public Class TrendEventStateRow
             TrendCellStyle.SetStyle(style, serviceCell)
         Next
 
-        Me._stateIndex = CType(state, State).Value
+        Me._stateIndex = CType(state, IState).Value
     End Sub
 
     ''' <summary>

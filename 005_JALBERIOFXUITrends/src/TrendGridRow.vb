@@ -57,7 +57,7 @@ Public Class TrendGridRow
 
             ' Only enum-typed items offer a mode choice. Other items show their mode as text,
             ' and that cell is disabled below.
-            If TypeOf trend.BaseItem.Type Is EnumType Then
+            If TypeOf trend.TrendedItem.Type Is EnumType Then
                 Cell(4) = New DataGridViewComboBoxCell
                 CType(Cell(4), DataGridViewComboBoxCell).Items.AddRange(New String() {EnumStringConverter.EnumToString(eTrendMode.Polling), EnumStringConverter.EnumToString(eTrendMode.LogValueChange)})
             Else
@@ -85,17 +85,17 @@ Public Class TrendGridRow
         Cells.AddRange(Cell)
 
         With trend
-            Cell(0).Value = .BaseItem.CompleteName
-            CType(Cell(0), DataGridViewImageTextBoxCell).Icon = TrendsPlugInResManager.GetBaseItemIcon(.BaseItem)
+            Cell(0).Value = .TrendedItem.CompleteName
+            CType(Cell(0), DataGridViewImageTextBoxCell).SetImage(TrendsPlugInResManager.GetBaseItemIcon(.TrendedItem))
 
             Cell(3).Value = .DisplayName
             Cell(3).ToolTipText = "Allowed characters: " & trendsConfig.MaxUserNameLength
             CType(Cell(3), DataGridViewTextBoxCell).MaxInputLength = trendsConfig.MaxUserNameLength
 
-            Cell(1).Value = .BaseItem.Type.ToString
+            Cell(1).Value = .TrendedItem.Type.ToString
             Cell(2).Value = trendUoM
 
-            Cell(4).Value = EnumStringConverter.EnumToString(.TrendMode)
+            Cell(4).Value = EnumStringConverter.EnumToString(.Mode)
 
             Cell(5).Value = .SamplePeriod
             ' Chr(247) separates the minimum and maximum bounds in the tooltip.
@@ -103,7 +103,7 @@ Public Class TrendGridRow
 
             ' In LogValueChange mode this replaces the sample period just set with
             ' SP_NULL_VALUE. In Polling mode cell 5 is already numeric and keeps SamplePeriod.
-            If bShardSP = False Then SetTrendMode(.TrendMode)
+            If bShardSP = False Then SetTrendMode(.Mode)
 
             Dim ConditionValue As String = _GetConditionValue(.StartCondition)
             Cell(6).Value = ConditionValue
@@ -137,9 +137,11 @@ Public Class TrendGridRow
     ''' user's value. Going back to Polling resets the period to the default, not the earlier
     ''' value.
     ''' </summary>
-    Public Sub SetTrendMode(ByVal mode As eTrendMode)
+    Public Sub SetTrendMode(ByVal mode As JALBERIO.Common.Trends.eTrendMode)
         If mode = eTrendMode.Polling AndAlso TypeOf Cells(5) Is DataGridViewNumericUpDownCell = False Then
-            Cells(5) = New DataGridViewNumericUpDownCell
+            ' The cell is replaced by remove and insert (Mono's cell collection inserts on an indexed set).
+            Cells.RemoveAt(5)
+            Cells.Insert(5, New DataGridViewNumericUpDownCell)
             Cells(5).Value = _defSPValue
 
             CType(Cells(5), DataGridViewNumericUpDownCell).Maximum = _maxSPValue
@@ -150,7 +152,8 @@ Public Class TrendGridRow
             TrendCellStyle.SetStyle(eDgvCellStyle.eNormal, Cells(5))
 
         ElseIf mode = eTrendMode.LogValueChange AndAlso TypeOf Cells(5) Is DataGridViewNumericUpDownCell Then
-            Cells(5) = New DataGridViewTextBoxCell
+            Cells.RemoveAt(5)
+            Cells.Insert(5, New DataGridViewTextBoxCell)
             Cells(5).Value = SP_NULL_VALUE
 
             Cells(5).ToolTipText = "Sample period is disabled in log value change mode"
@@ -166,11 +169,11 @@ Public Class TrendGridRow
     Private Function _GetConditionValue(ByVal condition As TriggerCondition) As String
         If condition Is Nothing Then Return NO_CONDITION
 
-        Dim overrideType As EnumType = CType(CType(condition.BaseItem, Item).TypeOverride, EnumType)
+        Dim overrideType As EnumType = CType(CType(condition.LinkedItem, Item).TypeOverride, EnumType)
         If overrideType Is Nothing = False Then
             Dim enumState As State
             For Each enumState In overrideType.States
-                If enumState.Value = condition.Value Then Return condition.ToString()
+                If enumState.Value = condition.ValueAsByte Then Return condition.ToString()
             Next
             Return NO_CONDITION
         Else

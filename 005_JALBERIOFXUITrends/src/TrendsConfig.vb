@@ -104,15 +104,15 @@ Public Class TrendsConfig
             ' The entry under SAMPLE_PERIOD_KEY must be a BaseItem whose Type is a NumericType,
             ' otherwise the casts throw. CInt rounds a fractional bound half to even, so 2.5
             ' becomes 2.
-            Return CInt(CType(CType(_trendsParams.Item(SAMPLE_PERIOD_KEY), JALBERIO.FX.Common.BaseItem).Type, NumericType).Max.ToNumeric())
+            Return CInt(CType(_trendsParams.Item(SAMPLE_PERIOD_KEY).Type, NumericType).Max.ToNumeric())
         End Get
     End Property
     Public ReadOnly Property MinSPeriodValue() As Integer
         Get
-            Return CInt(CType(CType(_trendsParams.Item(SAMPLE_PERIOD_KEY), JALBERIO.FX.Common.BaseItem).Type, NumericType).Min.ToNumeric())
+            Return CInt(CType(_trendsParams.Item(SAMPLE_PERIOD_KEY).Type, NumericType).Min.ToNumeric())
         End Get
     End Property
-    Public ReadOnly Property TrendEventTemplate() As Events.TrendEvent
+    Public ReadOnly Property TrendEventTemplate() As JALBERIO.FX.Events.TrendEvent
         Get
             Return _trendEvent
         End Get

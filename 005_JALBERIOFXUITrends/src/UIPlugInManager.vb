@@ -149,9 +149,9 @@ Public Class UIPlugInManager : Inherits PlugInManager
       ' Iterate through Trends instance and enter row contents
       For Each trendItem As Trend In Trends
         ' Non-numeric items have no unit and show "#".
-        If (TypeOf trendItem.BaseItem.Type Is INumericType) Then
+        If (TypeOf trendItem.TrendedItem.Type Is INumericType) Then
           ' The label follows the unit system currently held in TrendUoM.
-          text = DirectCast(trendItem.BaseItem.Type, INumericType).UnitsOfMeasures.Item(TrendUoM).Unit.Label()
+          text = DirectCast(trendItem.TrendedItem.Type, INumericType).UnitsOfMeasures.Item(TrendUoM).Unit.Label()
         Else
           text = "#"
         End If
@@ -223,7 +223,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
 #Region "_SetTrendsMode"
   ' SUMMARY:	 Sets the trend Mode
   ' REMARKS: 
-  Private Sub _SetTrendsMode(ByVal cellPoint As Point, ByVal mode As eTrendMode)
+  Private Sub _SetTrendsMode(ByVal cellPoint As Point, ByVal mode As JALBERIO.Common.Trends.eTrendMode)
     Dim cell As DataGridViewCell
     ' Points here hold a row index in X and a column index in Y, not screen coordinates. X =
     ' COL_HEADER_INDX means the whole column.
@@ -397,18 +397,18 @@ Public Class UIPlugInManager : Inherits PlugInManager
         Select Case .Index
 
           ' Customize Text Columns
-          Case Is < eDgvTrendsColumns.UoM, eDgvTrendsColumns.Name
+          Case Is < eDgvTrendsColumns.UnitofMeausure, eDgvTrendsColumns.UserName
             ' The Case above matches every column before UoM, plus the Name column.
             .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
 
             ' Customize UoM Column
-          Case eDgvTrendsColumns.UoM
+          Case eDgvTrendsColumns.UnitofMeausure
             .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             .HeaderCell.ContextMenuStrip = BuildContextMenu(AddressOf _ToolStripMenuItemClick, eTrendMenuItem.UoMSI, eTrendMenuItem.UoMUS)
             .ToolTipText = TOOL_TIP_TEXT
 
             ' Customize Trend Mode
-          Case eDgvTrendsColumns.Mode
+          Case eDgvTrendsColumns.TrendMode
             .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             ' Add context menu to mode column when sample period is per trend (at the moment, this should always be TRUE)
             If TrendsConfig.SharedSamplePeriod = False Then
@@ -417,13 +417,13 @@ Public Class UIPlugInManager : Inherits PlugInManager
             End If
 
             ' Customize Sample Period Column
-          Case eDgvTrendsColumns.Period
+          Case eDgvTrendsColumns.SamplePeriod
             .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             .HeaderCell.ContextMenuStrip = BuildContextMenu(AddressOf _ToolStripMenuItemClick, eTrendMenuItem.EditSamplePeriod)
             .ToolTipText = TOOL_TIP_TEXT
 
             ' Customize Start Condition Column
-          Case eDgvTrendsColumns.StartCdn
+          Case eDgvTrendsColumns.StartCondition
             .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             If TrendsConfig.ConditionsSupported Then
               .HeaderCell.ContextMenuStrip = BuildContextMenu(AddressOf _ToolStripMenuItemClick, eTrendMenuItem.SetStartConditions, eTrendMenuItem.ResetStartConditions)
@@ -431,7 +431,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
             End If
 
             ' Customize Stop Condition Column
-          Case eDgvTrendsColumns.StopCdn
+          Case eDgvTrendsColumns.StopCondition
             .DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             If TrendsConfig.ConditionsSupported Then
               .HeaderCell.ContextMenuStrip = BuildContextMenu(AddressOf _ToolStripMenuItemClick, eTrendMenuItem.SetStopConditions, eTrendMenuItem.ResetStopConditions)
@@ -452,7 +452,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
     End If
 
     Select Case e.ColumnIndex
-      Case eDgvTrendsColumns.Name
+      Case eDgvTrendsColumns.UserName
         Dim cell As DataGridViewCell = _dgvTrends.Rows(e.RowIndex).Cells(e.ColumnIndex)
         ' An emptied name commits as Nothing. The name kept in Tag by _TrendCellValidating is
         ' restored.
@@ -460,7 +460,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
           cell.Value = cell.Tag
         End If
 
-      Case eDgvTrendsColumns.Mode
+      Case eDgvTrendsColumns.TrendMode
         ' set row start and stop trigger conditions type
         _SetTrendsMode(New Point(e.RowIndex, e.ColumnIndex), eTrendMode.PeriodicSample)
     End Select
@@ -477,7 +477,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
   Private Sub _TrendCellValidating(ByVal sender As Object, _
                                    ByVal e As System.Windows.Forms.DataGridViewCellValidatingEventArgs)
 
-    If Not (e.ColumnIndex = eDgvTrendsColumns.Name) Then
+    If Not (e.ColumnIndex = eDgvTrendsColumns.UserName) Then
       Return
     End If
 
@@ -509,7 +509,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
       Return
     End If
 
-    If Not (e.ColumnIndex = eDgvTrendsColumns.StartCdn Or e.ColumnIndex = eDgvTrendsColumns.StopCdn) Then
+    If Not (e.ColumnIndex = eDgvTrendsColumns.StartCondition Or e.ColumnIndex = eDgvTrendsColumns.StopCondition) Then
       Return
     End If
 
@@ -703,7 +703,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
     For Each eventState In TrendEvent.States
 
       ' First Event State must be "Buffer Full"
-      If (eventState.Value = TrendEventState.States.BufferFull) Then
+      If (eventState.Value = eTrendEventStateID.Buffer_full) Then
 
         ' Instantiate a Notifications object
         stateNotifications = New Notifications
@@ -736,7 +736,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
           SaveTEventStateParams(eventState.Value, BF_END_MODE_KEY, (_cmbBFEndMode.SelectedIndex()).ToString)
         End If
 
-      ElseIf (eventState.Value = TrendEventState.States.PeriodicOffload) Then
+      ElseIf (eventState.Value = eTrendEventStateID.Periodic_Offload) Then
 
         ' Instantiate a Notifications object
         stateNotifications = New Notifications
@@ -796,7 +796,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
     Dim index As Integer = DirectCast(cell.OwningRow, TrendEventStateRow).StateIndex
     Dim eventState As JALBERIO.FX.Events.TrendEventState = CType(TrendEvent.States(index), JALBERIO.FX.Events.TrendEventState)
     Dim notifInfo As NotificationInfo = DirectCast(cell.Tag, NotificationInfo)
-    Dim eventService As Service = Services(notifInfo.ServiceType)
+    Dim eventService As Devices.Services.Service = Services(notifInfo.ServiceType)
 
     Dim message As String
     If Not notifInfo.Notification Is Nothing Then
@@ -873,6 +873,8 @@ Public Class UIPlugInManager : Inherits PlugInManager
     For Each column As DataGridViewColumn In dgv.Columns
       With column
         .DefaultHeaderCellType = GetType(DataGridViewImageTextColumnHeaderCell)
+        ' Mono keeps the existing header cell when DefaultHeaderCellType is set; .NET replaces it.
+        If Not TypeOf .HeaderCell Is DataGridViewImageTextColumnHeaderCell Then .HeaderCell = New DataGridViewImageTextColumnHeaderCell()
         .HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleLeft
         .HeaderCell.Style.WrapMode = DataGridViewTriState.True
         .MinimumWidth = _GetColumnWidth(dgv)
@@ -1019,7 +1021,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
     _cmbCircBuffer.Enabled = circularBuffer
 
     ' End Mode
-    Dim param As Parameter = eventState.Parameters(BF_END_MODE_KEY)
+    Dim param As Parameter = eventState.EventParameters.GetItemByKey(BF_END_MODE_KEY)
     Dim states As IStates = CType(param.Type, EnumType).States
     Dim i As Integer
     ' The last state of the enumeration is left out of this list. A stored value of 2 is shown
@@ -1040,7 +1042,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
     _cmbBFEndMode.Enabled = Not circularBuffer Or _cmbCircBuffer.SelectedIndex < 1
 
     ' Percentage
-    param = eventState.Parameters(BF_PERCENTAGE_KEY)
+    param = eventState.EventParameters.GetItemByKey(BF_PERCENTAGE_KEY)
     With _updBFPercent
       .Maximum = CInt(CType(param.Type, NumericType).Max.ToNumeric)
       .Minimum = CInt(CType(param.Type, NumericType).Min.ToNumeric)
@@ -1075,7 +1077,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
     _cmbPOActivation.SelectedIndex = -CInt(eventState.IsEnabled)
 
     ' Offload Period
-    param = eventState.Parameters(PO_PERIOD_KEY)
+    param = eventState.EventParameters.GetItemByKey(PO_PERIOD_KEY)
     With _updPOPeriod
       .Maximum = CInt(CType(param.Type, NumericType).Max.ToNumeric)
       .Minimum = CInt(CType(param.Type, NumericType).Min.ToNumeric)
@@ -1091,7 +1093,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
     _cmbPONotMode.Enabled = eventState.IsEnabled
 
     ' Headline String
-    param = eventState.Parameters(PO_HEADLINE_STR_KEY)
+    param = eventState.EventParameters.GetItemByKey(PO_HEADLINE_STR_KEY)
     _txtPOHdlnString.MaxLength = CType(param.Type, TextType).Length
     _txtPOHdlnString.Text = param.Value.ToString
     _txtPOHdlnString.Enabled = eventState.IsEnabled
@@ -1192,9 +1194,9 @@ Public Class UIPlugInManager : Inherits PlugInManager
     Dim uiLayout(UBound(System.Enum.GetValues(GetType(eUILayout)))) As Boolean
 
     For Each eventState As JALBERIO.FX.Events.TrendEventState In TrendEvent.States
-      If eventState.Value = TrendEventState.States.BufferFull Then
+      If eventState.Value = eTrendEventStateID.Buffer_full Then
         uiLayout(0) = True
-      ElseIf eventState.Value = TrendEventState.States.PeriodicOffload Then
+      ElseIf eventState.Value = eTrendEventStateID.Periodic_Offload Then
         uiLayout(1) = True
       End If
     Next
@@ -1279,25 +1281,25 @@ Public Class UIPlugInManager : Inherits PlugInManager
         _SetTrendsUoMLabel(MeasureSystem.US)
 
       Case eTrendMenuItem.LVChange.ToString
-        _SetTrendsMode(New Point(COL_HEADER_INDX, eDgvTrendsColumns.Mode), eTrendMode.LogicVectorChange)
+        _SetTrendsMode(New Point(COL_HEADER_INDX, eDgvTrendsColumns.TrendMode), eTrendMode.LogicVectorChange)
 
       Case eTrendMenuItem.PSample.ToString
-        _SetTrendsMode(New Point(COL_HEADER_INDX, eDgvTrendsColumns.Mode), eTrendMode.PeriodicSample)
+        _SetTrendsMode(New Point(COL_HEADER_INDX, eDgvTrendsColumns.TrendMode), eTrendMode.PeriodicSample)
 
       Case eTrendMenuItem.EditSamplePeriod.ToString
         _SetTrendsSamplePeriod()
 
       Case eTrendMenuItem.SetStartConditions.ToString
-        _SetTrendsCondition(New Point(COL_HEADER_INDX, eDgvTrendsColumns.StartCdn))
+        _SetTrendsCondition(New Point(COL_HEADER_INDX, eDgvTrendsColumns.StartCondition))
 
       Case eTrendMenuItem.SetStopConditions.ToString
-        _SetTrendsCondition(New Point(COL_HEADER_INDX, eDgvTrendsColumns.StopCdn))
+        _SetTrendsCondition(New Point(COL_HEADER_INDX, eDgvTrendsColumns.StopCondition))
 
       Case eTrendMenuItem.ResetStartConditions.ToString
-        _ResetTrendsCondition(New Point(COL_HEADER_INDX, eDgvTrendsColumns.StartCdn))
+        _ResetTrendsCondition(New Point(COL_HEADER_INDX, eDgvTrendsColumns.StartCondition))
 
       Case eTrendMenuItem.ResetStopConditions.ToString
-        _ResetTrendsCondition(New Point(COL_HEADER_INDX, eDgvTrendsColumns.StopCdn))
+        _ResetTrendsCondition(New Point(COL_HEADER_INDX, eDgvTrendsColumns.StopCondition))
 
       Case eTrendMenuItem.EditCondition.ToString, eTrendMenuItem.SetCondition.ToString
         _SetTrendsCondition(CType(menuItem.Tag, Point))

@@ -114,9 +114,9 @@ Public Class frmCondition
         If Not initialCondition Is Nothing Then
             ' Setting the point raises SelectedIndexChanged, which reloads the states, so the
             ' state lookup below searches the new list.
-            _cmbPoint.SelectedItem = initialCondition.BaseItem
-            cmbTriggerTypes.SelectedItem = _triggerType(CInt(initialCondition.TriggerCondition))
-            _cmbStates.SelectedItem = CType(_GetType(initialCondition.BaseItem), EnumType).States.Item(initialCondition.Value, Nothing)
+            _cmbPoint.SelectedItem = initialCondition.LinkedItem
+            cmbTriggerTypes.SelectedItem = _triggerType(CInt(initialCondition.TriggerConditionType))
+            _cmbStates.SelectedItem = CType(_GetType(initialCondition.LinkedItem), EnumType).States.GetStateByValue(initialCondition.ValueAsByte)
         Else
             ' A profile with no enumerated points leaves every list empty. The guards avoid
             ' setting an index there.
@@ -182,12 +182,12 @@ Public Class frmCondition
         triggerType = CType(cmbTriggerTypes.SelectedIndex, eTriggerConditionType)
 
         ' The state is looked up by the selected entry's display text.
-        Dim states As State = CType(_GetType(item), EnumType).States.Item(_cmbStates.SelectedItem.ToString())
+        Dim states As State = CType(_GetType(item), EnumType).States.GetStateByName(_cmbStates.SelectedItem.ToString())
         ' The state value must fit in a Byte.
         Dim value As Byte = CType(states.Value, Byte)
 
-        _newCondition = New TriggerCondition(triggerType, value)
-        _newCondition.SetBaseItem(item)
+        _newCondition = New TriggerCondition(item.Key, triggerType, value)
+        _newCondition.LinkedItem = item
 
         Me.Close()
     End Sub

@@ -142,21 +142,21 @@ Public Class frmMain
     Private Sub _RelayoutUIForm(ByVal eUICntrls() As Boolean)
         ' Flow layout
 
-        If (Not eUICntrls(eUILayout.BUF_MGMT)) Then
+        If (Not eUICntrls(eUILayout.eGbxBufferFull)) Then
             SplitContainer1.Panel1.Controls.Remove(gbxBufferFull)
         End If
 
-        If (Not eUICntrls(eUILayout.PER_OFFLD_MNGMT)) Then
+        If (Not eUICntrls(eUILayout.eGbxPeriodicOffload)) Then
             SplitContainer1.Panel2.Controls.Remove(gbxPeriodicOffload)
             ' Collapsing Panel2 gives Panel1 the whole width once the offload group is gone.
             SplitContainer1.Panel2Collapsed = True
             SplitContainer1.Dock = DockStyle.Fill
         End If
 
-        If (Not eUICntrls(eUILayout.NOTIF_PRIORITY)) Then
+        If (Not eUICntrls(eUILayout.eGbxPriorities)) Then
             tpServices.Controls.Remove(gbxPriorities)
 
-            If (eUICntrls(eUILayout.BUF_MGMT)) Then
+            If (eUICntrls(eUILayout.eGbxBufferFull)) Then
                 ' The combo box needs at least two items here, or RemoveAt(1) throws.
                 cmbBFNotifMode.Items.RemoveAt(1)
                 ' The enum value is used as a position in the shortened list, so it must be
@@ -164,7 +164,7 @@ Public Class frmMain
                 cmbBFNotifMode.SelectedIndex = eBFNotifMode.NOTIF_LOSSY
             End If
 
-            If (eUICntrls(eUILayout.PER_OFFLD_MNGMT)) Then
+            If (eUICntrls(eUILayout.eGbxPeriodicOffload)) Then
                 cmbPONotifMode.Items.RemoveAt(1)
                 cmbPONotifMode.SelectedIndex = ePONotifMode.NOTIF_PER_PERIODIC_NOTIF
             End If

@@ -2,9 +2,9 @@ Imports System.Windows.Forms
 
 Public MustInherit Class BaseItemNode : Inherits TreeNode
 
-    Private moBaseItem As BaseItem
+    Private moBaseItem As Object
 
-    Public Sub New(ByVal BaseItem As JALBERIO.FX.BaseItem)
+    Public Sub New(ByVal BaseItem As Object)
         moBaseItem = BaseItem
     End Sub
     ''' <summary>
@@ -18,10 +18,10 @@ Public MustInherit Class BaseItemNode : Inherits TreeNode
 
             ' Directions other than input or output change no icon, but they still reach the
             ' struct rebuild below.
-            If (source.Direction = JALBERIO.Common.Types.eDirection.kInput) Then
-                If (source.Connected AndAlso (Not (source.Type) Is Nothing)) Then
+            If (source.Direction = JALBERIO.Common.Items.eDirection.kInput) Then
+                If (source.IsConnected AndAlso (Not (source.Type) Is Nothing)) Then
                     ' this NV has been assigned SNVT type
-                    If (source.Mandatory) Then
+                    If (source.IsMandatory) Then
                         Me.ImageIndex = 38
                         Me.SelectedImageIndex = 38
 
@@ -31,7 +31,7 @@ Public MustInherit Class BaseItemNode : Inherits TreeNode
 
                     End If
                 Else
-                    If (source.Connected AndAlso (source.Type Is Nothing)) Then
+                    If (source.IsConnected AndAlso (source.Type Is Nothing)) Then
                         ' this NV is connected, but has no SNVT type assigned yet
                         Me.ImageIndex = 30
                         Me.SelectedImageIndex = 30
@@ -44,8 +44,8 @@ Public MustInherit Class BaseItemNode : Inherits TreeNode
                     End If
                 End If
 
-            ElseIf (source.Direction = JALBERIO.Common.Types.eDirection.kOutput) Then
-                If (source.Connected) Then
+            ElseIf (source.Direction = JALBERIO.Common.Items.eDirection.kOutput) Then
+                If (source.IsConnected) Then
                     Me.ImageIndex = 13
                     Me.SelectedImageIndex = 13
                 Else
@@ -88,15 +88,15 @@ Public MustInherit Class BaseItemNode : Inherits TreeNode
             Dim source As JALBERIO.FX.Profiles.DeviceCP = CType(moBaseItem, JALBERIO.FX.Profiles.DeviceCP)
 
             ' CPs get only an icon here, with no field rebuild.
-            If (source.Connected AndAlso (Not (source.Type) Is Nothing)) Then
-                If (source.Mandatory) Then
+            If (source.IsConnected AndAlso (Not (source.Type) Is Nothing)) Then
+                If (source.IsMandatory) Then
                     Me.ImageIndex = 39
                     Me.SelectedImageIndex = 39
                 Else
                     Me.ImageIndex = 14
                     Me.SelectedImageIndex = 14
                 End If
-            ElseIf (source.Connected AndAlso (source.Type Is Nothing)) Then
+            ElseIf (source.IsConnected AndAlso (source.Type Is Nothing)) Then
                 Me.ImageIndex = 32
                 Me.SelectedImageIndex = 32
             Else
@@ -128,7 +128,7 @@ Public MustInherit Class BaseItemNode : Inherits TreeNode
         Return objFN
     End Function
 
-    Public ReadOnly Property BaseItem() As BaseItem
+    Public ReadOnly Property BaseItem() As Object
         Get
             Return moBaseItem
         End Get

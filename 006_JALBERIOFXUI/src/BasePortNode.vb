@@ -4,9 +4,9 @@ Public MustInherit Class BasePortNode
     Inherits TreeNode
 
 
-    Private moBasePort As BasePort
+    Private moBasePort As Object
 
-    Public Sub New(ByVal basePort As BasePort)
+    Public Sub New(ByVal basePort As Object)
 
         moBasePort = basePort
 

@@ -51,9 +51,9 @@ Public Class DeviceProfileNode
     Public Sub DrawConnections(ByVal connectMode As eConnectMode)
         'draw connections if any of the DeviceNVs is connected.
 
-        pConnectItems(eVarType.Volatile, JALBERIO.Common.Types.eDirection.kInput, connectMode)
-        pConnectItems(eVarType.Volatile, JALBERIO.Common.Types.eDirection.kOutput, connectMode)
-        pConnectItems(eVarType.Persistant, JALBERIO.Common.Types.eDirection.kInput, connectMode)
+        pConnectItems(eVarType.Volatile, JALBERIO.Common.Items.eDirection.kInput, connectMode)
+        pConnectItems(eVarType.Volatile, JALBERIO.Common.Items.eDirection.kOutput, connectMode)
+        pConnectItems(eVarType.Persistant, JALBERIO.Common.Items.eDirection.kInput, connectMode)
 
 
     End Sub
@@ -62,7 +62,7 @@ Public Class DeviceProfileNode
     ''' Only CPs honour the mode: internal draws targets, external draws the source, and any other
     ''' mode only refreshes icons. Volatile items draw internal connections whatever the mode.
     ''' </summary>
-    Private Sub pConnectItems(ByVal varType As eVarType, ByVal dir As JALBERIO.Common.Types.eDirection, ByVal mode As eConnectMode)
+    Private Sub pConnectItems(ByVal varType As eVarType, ByVal dir As JALBERIO.Common.Items.eDirection, ByVal mode As eConnectMode)
 
         If (varType = eVarType.Persistant) Then
             Dim cpsNode As TreeNode
@@ -99,7 +99,7 @@ Public Class DeviceProfileNode
 
             End If
         Else
-            If (dir = JALBERIO.Common.Types.eDirection.kInput) Then
+            If (dir = JALBERIO.Common.Items.eDirection.kInput) Then
 
                 Dim nviNode As TreeNode
 
@@ -120,7 +120,7 @@ Public Class DeviceProfileNode
                         End If
                     Next
                 End If
-            ElseIf (dir = JALBERIO.Common.Types.eDirection.kOutput) Then
+            ElseIf (dir = JALBERIO.Common.Items.eDirection.kOutput) Then
                 Dim nvoNode As TreeNode
 
                 nvoNode = pGetNode(DEV_NVOs_NODE_NAME)
@@ -182,9 +182,9 @@ Public Class DeviceProfileNode
                     Next
                 End If
 
-                If (nv.Direction = JALBERIO.Common.Types.eDirection.kInput) Then
+                If (nv.Direction = JALBERIO.Common.Items.eDirection.kInput) Then
                     tnNvisNode.Nodes.Add(deviceNVNode)
-                ElseIf (nv.Direction = JALBERIO.Common.Types.eDirection.kOutput) Then
+                ElseIf (nv.Direction = JALBERIO.Common.Items.eDirection.kOutput) Then
                     tnNvosNode.Nodes.Add(deviceNVNode)
                 End If
 

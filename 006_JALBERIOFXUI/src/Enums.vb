@@ -5,6 +5,9 @@ Public Enum eConnectMode
     eInternal
     eExternal
     eBoth
+
+    ' Members the callers use under these names.
+    Target = eInternal
 End Enum
 
 #Region " ENUM ImageIndex "

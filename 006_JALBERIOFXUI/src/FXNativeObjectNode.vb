@@ -248,7 +248,7 @@ Public Class FXNativeObjectNode
 	''' <param name="objItems">ObjectItem collection belonging to the tree node.</param>
 	''' <param name="objItemsNode">Tree node containing the object item.</param>
 	''' <MetaDataID>{c3424d42-7b7f-4920-bc0b-e0bfcd7c5f48}</MetaDataID>
-	Private Sub pRemoveInvisibleItem(ByVal objItems As System.Collections.CollectionBase, ByVal objItemsNode As System.Windows.Forms.TreeNode)
+	Private Sub pRemoveInvisibleItem(ByVal objItems As Object, ByVal objItemsNode As System.Windows.Forms.TreeNode)
 		Dim intCounter As Integer
 		' Stays Nothing when every item is visible, which skips the removal step.
 		Dim arrInvisibleItem() As ObjectItem = Nothing
@@ -286,7 +286,7 @@ Public Class FXNativeObjectNode
 	''' <param name="objItems">ObjectItem collection belonging to the tree node.</param>
 	''' <param name="objItemsNode">Tree node containing the object item.</param>
 	''' <MetaDataID>{ea26aaf2-01cb-4e41-9fd9-f7fe584ef034}</MetaDataID>
-	Private Sub pShowInvisibleItem(ByVal objItems As System.Collections.CollectionBase, ByVal objItemsNode As System.Windows.Forms.TreeNode, ByVal IsInternal As Boolean)
+	Private Sub pShowInvisibleItem(ByVal objItems As Object, ByVal objItemsNode As System.Windows.Forms.TreeNode, ByVal IsInternal As Boolean)
 		If objItemsNode IsNot Nothing Then
 			For Each oObjItem As ObjectItem In objItems
 				If oObjItem.IsVisible = False Then

@@ -17,7 +17,7 @@ Public Class FieldItemNode
   Private moFieldItem As IFieldItem
 
   Private Function pGetFieldIconIndex() As Integer
-    Dim oRoot As BaseItem
+    Dim oRoot As Object
     Dim eDirection As eDirection
 
     ' The field item must be a StructItem, or this cast throws InvalidCastException.

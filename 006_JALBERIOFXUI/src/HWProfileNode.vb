@@ -297,7 +297,7 @@ Public Class HWProfileNode
     Dim iNbrOfHWports As Integer
     Dim sPortName As String
 
-    iNbrOfPorts = deviceApplication.Device.HWPorts.Count
+    iNbrOfPorts = CType(deviceApplication.Device, Device).HWPorts.Count
 
     If Not ItemsNode Is Nothing Then
       For Each oPxPortNode In ItemsNode.Nodes
@@ -331,7 +331,7 @@ Public Class HWProfileNode
       For Each obj In oObjs
         If TypeOf obj Is HWObject Then
           hwObj = CType(obj, HWObject)
-          Dim numChannel As Short() = hwObj.NumChannel
+          Dim numChannel As Short() = hwObj.ChannelNumbers
           ' One object can cover several channels, and a node is added for each listed channel
           ' that matches.
           For i As Integer = 0 To numChannel.Length - 1

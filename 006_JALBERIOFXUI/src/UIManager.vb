@@ -461,7 +461,7 @@ Public Class FXTreeConnectionManager
   '<param name="sourceNode">Represents the source tree node for which we have to add the connected target node.</param>
   Public Shared Sub ConnectTargets(ByVal src As ISource, ByVal sourceNode As TreeNode)
 
-    Dim oAttribute As BaseItem
+    Dim oAttribute As Object
     Dim oNode As TreeNode = Nothing
 
     ' Each target node is inserted at index 0. Targets therefore appear above the node's

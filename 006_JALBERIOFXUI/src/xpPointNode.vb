@@ -16,11 +16,11 @@ Public Class xpPointNode
 
         ' Point types other than ANALOG and DIGITAL keep the node's default image index.
         Select Case xpPoint.PointType
-            Case Interfaces.ePointType.ANALOG
+            Case ePortType.Analog
                 ImageIndex = UI.ImageIndex.ANALOG_PORT_NODE_UNUSED
                 SelectedImageIndex = UI.ImageIndex.ANALOG_PORT_NODE_UNUSED
 
-            Case Interfaces.ePointType.DIGITAL
+            Case ePortType.Digital
                 ImageIndex = UI.ImageIndex.DIGITAL_PORT_NODE_UNUSED
                 SelectedImageIndex = UI.ImageIndex.DIGITAL_PORT_NODE_UNUSED
         End Select
@@ -35,12 +35,12 @@ Public Class xpPointNode
         moXPpoint = xpPoint
 
         Select Case xpPoint.PointType
-            Case Interfaces.ePointType.ANALOG
+            Case ePortType.Analog
 
                 ImageIndex = anaImgIndex
                 SelectedImageIndex = anaImgIndex
 
-            Case Interfaces.ePointType.DIGITAL
+            Case ePortType.Digital
 
                 ImageIndex = diglImgIndex
                 SelectedImageIndex = diglImgIndex
@@ -67,8 +67,8 @@ Public Class xpPointNode
         ' Without an assigned port the icon set at construction is kept.
         If moSWPort Is Nothing Then
         Else
-            If moSWPort.Type = Types.ePortType.ANALOG Then
-                If moSWPort.Direction = Types.eDirection.eDirInput Then
+            If moSWPort.Type = JALBERIO.Common.Devices.eChannelType.Analog Then
+                If moSWPort.Direction = JALBERIO.Common.Items.eDirection.eDirInput Then
                     ' An analog input port must be an AIPort or CType throws. An input without
                     ' a fixed type shows the alert icon.
                     If CType(moSWPort, AIPort).HasFixedType Then

@@ -9,6 +9,7 @@ using JALBERIO.FX.Profiles;
 using System.Threading;
 using System.IO;
 using JALBERIO.Common;
+using JALBERIO.FXCommProN2.Server.Interfaces;
 
 namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
 {
@@ -474,7 +475,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
             // Configuration/Tool makes SelectSingleNode return null, and this access then throws.
             if (tool.InnerText.IndexOf("FXBuilder 3") != 0) {
                 // de-convert the application 
-                System.IO.FileInfo execAssembly = new FileInfo(System.Windows.Forms.Application.ExecutablePath);
+                System.IO.FileInfo execAssembly = new System.IO.FileInfo(System.Windows.Forms.Application.ExecutablePath);
                 string execDir = execAssembly.Directory.FullName;
 
                 string tmpdir = System.IO.Path.Combine(execDir, "AppDeconverter");

@@ -22,7 +22,7 @@ Public MustInherit Class DetailManager
     ''' <summary>
     ''' This event is raised when the application is about to set the value of a port.
     ''' </summary>
-    Protected Sub OnItemValueModified(ByVal item As ISimulableInput)
+    Protected Sub OnItemValueModified(ByVal item As JALBERIO.FX.ISimulableInput)
         RaiseEvent ItemValueModified(item)
     End Sub
 End Class
@@ -46,7 +46,7 @@ Public Class UIDetailManager
     Private moWindowDetails As DevComponents.DotNetBar.Bar
     Private valueSelected As Boolean
     Private m_ShownObject As Object = Nothing
-    Private m_SwPort As JALBERIO.FX.Applications.SWPort = Nothing
+    Private m_SwPort As JALBERIO.FX.Applications.Ports.SWPort = Nothing
     Private moAppItem As JALBERIO.Common.Items.IApplicationItem
     Public Event ItemValueVisualized As ItemValueVisualizedHandler
 
@@ -72,7 +72,7 @@ Public Class UIDetailManager
         moItems.Clear()
     End Sub
 
-    Public Overrides Sub ShowDetail(ByVal obj As Object, Optional ByVal oSwPort As JALBERIO.FX.Applications.SWPort = Nothing)
+    Public Overrides Sub ShowDetail(ByVal obj As Object, Optional ByVal oSwPort As JALBERIO.FX.Applications.Ports.SWPort = Nothing)
         ' Stored before dispatch so Refresh can redraw the same object. An obj of no listed type,
         ' including Nothing, leaves the list as it was.
         m_ShownObject = obj
@@ -81,14 +81,14 @@ Public Class UIDetailManager
         If TypeOf obj Is AppObject Then
             pShowObj(CType(obj, AppObject))
         ElseIf TypeOf obj Is ObjectItem Then
-            If TypeOf (obj) Is ISimulableItem Then
+            If TypeOf (obj) Is JALBERIO.FX.ISimulableItem Then
                 ' Raised before the list is rebuilt, and only for object and device items.
-                RaiseEvent ItemValueVisualized(CType(obj, ISimulableItem))
+                RaiseEvent ItemValueVisualized(CType(obj, JALBERIO.FX.ISimulableItem))
             End If
             pShowObjectItem(CType(obj, ObjectItem))
         ElseIf TypeOf obj Is DeviceItem Then
-            If TypeOf (obj) Is ISimulableItem Then
-                RaiseEvent ItemValueVisualized(CType(obj, ISimulableItem))
+            If TypeOf (obj) Is JALBERIO.FX.ISimulableItem Then
+                RaiseEvent ItemValueVisualized(CType(obj, JALBERIO.FX.ISimulableItem))
             End If
             pShowDeviceItem(CType(obj, DeviceItem))
         ElseIf TypeOf obj Is XPPoint Then
@@ -195,12 +195,12 @@ Public Class UIDetailManager
         oItem = moItems.Add("Name:", ICON_DETAIL)
         oItem.SubItems.Add(deviceItem.Name)
 
-        If deviceItem.Direction = JALBERIO.Common.Types.eDirection.Input Then
+        If deviceItem.Direction = JALBERIO.Common.Items.eDirection.Input Then
 
             ' Shown only for inputs. When CompatibleList is Nothing the row has no value cell.
             oItem = moItems.Add("Compatible List:", ICON_DETAIL)
             If (Not deviceItem.CompatibleList Is Nothing) Then
-                If Not deviceItem.Connected Then
+                If Not deviceItem.IsConnected Then
                     oItem.SubItems.Add("Item not connected.")
                 Else
                     oItem.SubItems.Add(deviceItem.CompatibleList.ToString)

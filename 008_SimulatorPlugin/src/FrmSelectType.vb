@@ -20,7 +20,7 @@ Public Class FrmSelectType
 	Private moTypeBuilder As JALBERIO.FX.Types.TypeBuilderEx
 	Private moSignalTypes As JALBERIO.Common.Types.Signals.SignalTypes
 	Private moDeviceItem As JALBERIO.FX.Profiles.DeviceItem
-	Private moAIPort As JALBERIO.FX.Applications.AIPort
+	Private moAIPort As JALBERIO.FX.Applications.Ports.AIPort
 
 #End Region
 
@@ -46,7 +46,7 @@ Public Class FrmSelectType
 	Public Sub New(ByVal simItem As JALBERIO.FX.ISimulableItem, ByVal signalTypes As JALBERIO.Common.Types.Signals.SignalTypes)
 		Me.New()
 
-		If TypeOf simItem Is JALBERIO.FX.Applications.AIPort Then
+		If TypeOf simItem Is JALBERIO.FX.Applications.Ports.AIPort Then
 			moSignalTypes = signalTypes
 			moAIPort = simItem
 		Else

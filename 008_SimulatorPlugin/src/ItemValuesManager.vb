@@ -15,7 +15,7 @@ Imports JALBERIO.Common.Utilities
 ''' values back to the engine and to save and restore them as XML.
 ''' </summary>
 Friend Class ItemValuesManager
-    Private m_changhedItems As New Dictionary(Of String, ISimulableItem)
+    Private m_changhedItems As New Dictionary(Of String, JALBERIO.FX.ISimulableItem)
     Private m_devApp As DeviceApplication = Nothing
     Private m_unit As MeasureSystem = MeasureSystem.Metric
 
@@ -33,11 +33,11 @@ Friend Class ItemValuesManager
     End Property
 
     ' Gestione dei valori cambiati
-    Public Sub ChangeItemValue(ByVal oItem As ISimulableItem)
+    Public Sub ChangeItemValue(ByVal oItem As JALBERIO.FX.ISimulableItem)
         pRegisterChangedValue(oItem)
     End Sub
 
-    Public Function GetChangedValues() As Dictionary(Of String, ISimulableItem).Enumerator
+    Public Function GetChangedValues() As Dictionary(Of String, JALBERIO.FX.ISimulableItem).Enumerator
         Return m_changhedItems.GetEnumerator
     End Function
 
@@ -47,10 +47,10 @@ Friend Class ItemValuesManager
     ''' call.
     ''' </summary>
     Public Sub ResetAllChangedItems(ByVal moDispatcher As FXSimulatorEngine.Dispatcher)
-        Dim enuCHI As Dictionary(Of String, ISimulableItem).Enumerator = m_changhedItems.GetEnumerator
+        Dim enuCHI As Dictionary(Of String, JALBERIO.FX.ISimulableItem).Enumerator = m_changhedItems.GetEnumerator
         While enuCHI.MoveNext
-            Dim kvp As KeyValuePair(Of String, ISimulableItem) = enuCHI.Current
-            Dim item As ISimulableItem = kvp.Value
+            Dim kvp As KeyValuePair(Of String, JALBERIO.FX.ISimulableItem) = enuCHI.Current
+            Dim item As JALBERIO.FX.ISimulableItem = kvp.Value
             If TypeOf (item) Is JALBERIO.FX.ISimulableInput Then
                 moDispatcher.WriteInput(CType(item, JALBERIO.FX.ISimulableInput))
             End If
@@ -61,9 +61,9 @@ Friend Class ItemValuesManager
         ' When nothing has changed, no ChangedValues node is written.
         If m_changhedItems.Count > 0 Then
             Dim parentXMLement As XmlNode = XMLUtility.AddNode(xmlDoc, parentNode, "ChangedValues")
-            Dim enuCHI As Dictionary(Of String, ISimulableItem).Enumerator = m_changhedItems.GetEnumerator
+            Dim enuCHI As Dictionary(Of String, JALBERIO.FX.ISimulableItem).Enumerator = m_changhedItems.GetEnumerator
             While enuCHI.MoveNext
-                Dim kvp As KeyValuePair(Of String, ISimulableItem) = enuCHI.Current
+                Dim kvp As KeyValuePair(Of String, JALBERIO.FX.ISimulableItem) = enuCHI.Current
                 Dim xmlEl As XmlElement = XMLUtility.AddNode(xmlDoc, parentXMLement, "Item")
                 xmlEl.SetAttribute("Key", kvp.Key)
                 Dim oValue As Value = kvp.Value.GetValue
@@ -94,7 +94,7 @@ Friend Class ItemValuesManager
             For Each nodeChange As XmlElement In parentChangesValues.ChildNodes
                 Dim key As String = nodeChange.GetAttribute("Key")
                 Dim sValue As String = nodeChange.GetAttribute("Value")
-                Dim simItem As ISimulableItem = GetSimItem(m_devApp, key)
+                Dim simItem As JALBERIO.FX.ISimulableItem = GetSimItem(m_devApp, key)
                 If Not simItem Is Nothing AndAlso Not simItem.GetTypeInfo Is Nothing Then
                     ' Values are parsed with the current UnitsSystem, so it should match the one
                     ' in use when the file was saved.
@@ -111,7 +111,7 @@ Friend Class ItemValuesManager
     ''' application-item check runs first. A second change to the same key replaces the earlier
     ''' entry, so each key appears once.
     ''' </summary>
-    Private Sub pRegisterChangedValue(ByVal oItem As ISimulableItem)
+    Private Sub pRegisterChangedValue(ByVal oItem As JALBERIO.FX.ISimulableItem)
         Dim sKey As String = ""
         If TypeOf oItem Is Items.IApplicationItem Then
             Dim odApp As Items.IApplicationItem = CType(oItem, Items.IApplicationItem)
@@ -152,13 +152,13 @@ Friend Class ItemValuesManager
         End If
     End Sub
 
-    Public Shared Function GetItemValue(ByVal oItem As ISimulableItem) As Value
+    Public Shared Function GetItemValue(ByVal oItem As JALBERIO.FX.ISimulableItem) As Value
         Dim oVal As Value = oItem.GetValue
         ' A missing value is created on demand: a BaseItem becomes invalid and an SWPort becomes
         ' its default. Other item types still return Nothing.
         If oVal Is Nothing Then
-            If TypeOf oItem Is BaseItem Then
-                CType(oItem, BaseItem).ResetToInvalid()
+            If TypeOf oItem Is JALBERIO.Common.Items.IApplicationItem Then
+                CType(oItem, Object).ResetToInvalid()
                 oVal = oItem.GetValue
             ElseIf TypeOf oItem Is SWPort Then
                 CType(oItem, SWPort).ResetToDefault()
@@ -171,7 +171,7 @@ Friend Class ItemValuesManager
             Dim out As Output = CType(oItem, Output)
             If TypeOf out.ContainerObject Is MacroObject Then
                 '' prende il valore dell'output sorgente
-                Dim outSource As Output = JALBERIO.FX.Objects.Connector.GetOutputSource(CType(out, ITarget))
+                Dim outSource As Output = JALBERIO.FX.Objects.Connector.GetOutputSource(CType(out, JALBERIO.FX.ITarget))
                 outSource.ResetToInvalid()
                 oVal = outSource.GetValue
             End If
@@ -183,12 +183,12 @@ Friend Class ItemValuesManager
     ''' The literal string "Invalid" sets the type's invalid value. Any other text is parsed with
     ''' the item's type. Numeric values take the given measure system.
     ''' </summary>
-    Public Shared Sub SetValue(ByVal item As ISimulableItem, ByVal value As String, ByVal oUnit As MeasureSystem)
+    Public Shared Sub SetValue(ByVal item As JALBERIO.FX.ISimulableItem, ByVal value As String, ByVal oUnit As MeasureSystem)
         Dim oVal As Value = item.GetValue
         If TypeOf oVal Is NumericValue Then
             CType(oVal, NumericValue).System = oUnit
         End If
-        If TypeOf item Is BaseItem Then
+        If TypeOf item Is JALBERIO.Common.Items.IApplicationItem Then
             If TypeOf item Is Output Then
                 Dim outDevice As Output = CType(item, Output)
                 If value <> "Invalid" Then
@@ -198,12 +198,12 @@ Friend Class ItemValuesManager
                 End If
                 ' A device output also pushes its new value to its source output so the connected
                 ' side sees it. Field items keep the value only on themselves.
-                Dim outSource As Output = JALBERIO.FX.Objects.Connector.GetOutputSource(CType(outDevice, ITarget))
+                Dim outSource As Output = JALBERIO.FX.Objects.Connector.GetOutputSource(CType(outDevice, JALBERIO.FX.ITarget))
                 If Not outDevice.IsFieldItem Then
                     outSource.Value = outDevice.Value
                 End If
             Else
-                Dim itemToSet As BaseItem = CType(item, BaseItem)
+                Dim itemToSet As Object = CType(item, Object)
                 If value <> "Invalid" Then
                     itemToSet.Value = Items.Converter.GetValue(CType(itemToSet.Type, Common.Types.IType), value)
                 Else
@@ -227,12 +227,12 @@ Friend Class ItemValuesManager
     ''' then application objects. A struct-typed item never matches on its own key. Only its leaf
     ''' fields are compared, at any depth.
     ''' </summary>
-    Public Shared Function GetSimItem(ByVal devApp As DeviceApplication, ByVal key As String) As ISimulableItem
+    Public Shared Function GetSimItem(ByVal devApp As DeviceApplication, ByVal key As String) As JALBERIO.FX.ISimulableItem
         ' vede se è una variabile
         If Not devApp.Profile Is Nothing Then
-            For Each nv As Profiles.DeviceNV In devApp.Profile.NVs
+            For Each nv As Profiles.DeviceNV In CType(devApp.Profile, Profiles.DeviceProfile).NVs
                 If TypeOf nv.Type Is Common.Types.StructType Then
-                    Dim itemFind As ISimulableItem = pGetSimFieldItem(CType(nv, Items.StructItem).Fields, key)
+                    Dim itemFind As JALBERIO.FX.ISimulableItem = pGetSimFieldItem(CType(nv, Items.StructItem).Fields, key)
                     If Not itemFind Is Nothing Then
                         Return itemFind
                     End If
@@ -242,9 +242,9 @@ Friend Class ItemValuesManager
                     End If
                 End If
             Next
-            For Each cp As Profiles.DeviceCP In devApp.Profile.CPs
+            For Each cp As Profiles.DeviceCP In CType(devApp.Profile, Profiles.DeviceProfile).CPs
                 If TypeOf cp.Type Is Common.Types.StructType Then
-                    Dim itemFind As ISimulableItem = pGetSimFieldItem(CType(cp, Items.StructItem).Fields, key)
+                    Dim itemFind As JALBERIO.FX.ISimulableItem = pGetSimFieldItem(CType(cp, Items.StructItem).Fields, key)
                     If Not itemFind Is Nothing Then
                         Return itemFind
                     End If
@@ -274,9 +274,9 @@ Friend Class ItemValuesManager
                             End If
                         Next
                     End If
-                    For Each outputItem As Output In appObj.Outpus
+                    For Each outputItem As Output In appObj.Outputs
                         If TypeOf outputItem.Type Is Common.Types.StructType Then
-                            Dim itemFind As ISimulableItem = pGetSimFieldItem(CType(outputItem, Items.StructItem).Fields, key)
+                            Dim itemFind As JALBERIO.FX.ISimulableItem = pGetSimFieldItem(CType(outputItem, Items.StructItem).Fields, key)
                             If Not itemFind Is Nothing Then
                                 Return itemFind
                             End If
@@ -287,7 +287,7 @@ Friend Class ItemValuesManager
                         End If
                     Next
                 Else 'macro object
-                    Dim itemFind As ISimulableItem = pGetSimMacroItem(CType(appObj, MacroObject), key)
+                    Dim itemFind As JALBERIO.FX.ISimulableItem = pGetSimMacroItem(CType(appObj, MacroObject), key)
                     If Not itemFind Is Nothing Then
                         Return itemFind
                     End If
@@ -302,10 +302,10 @@ Friend Class ItemValuesManager
     ''' Gives the direction as seen by the simulation. Profile CPs and analog or digital input ports
     ''' are inputs. Object inputs and output ports are outputs. Writable object outputs are both.
     ''' </summary>
-    Public Shared Function RetrieveSimulDir(ByVal item As ISimulableItem) As eSimulDir
+    Public Shared Function RetrieveSimulDir(ByVal item As JALBERIO.FX.ISimulableItem) As eSimulDir
         If TypeOf item Is Profiles.DeviceNV Then
             Dim nv As Profiles.DeviceNV = CType(item, Profiles.DeviceNV)
-            If nv.Direction = Common.Types.eDirection.Input Then
+            If nv.Direction = JALBERIO.Common.Items.eDirection.Input Then
                 Return FX.eSimulDir.Input
             Else
                 Return FX.eSimulDir.Output
@@ -321,19 +321,19 @@ Friend Class ItemValuesManager
             Else
                 Return eSimulDir.Output
             End If
-        ElseIf TypeOf item Is Applications.AIPort Then
+        ElseIf TypeOf item Is Applications.Ports.AIPort Then
             Return eSimulDir.Input
-        ElseIf TypeOf item Is Applications.DIPort Then
+        ElseIf TypeOf item Is Applications.Ports.DIPort Then
             Return eSimulDir.Input
-        ElseIf TypeOf item Is Applications.AOPort Then
+        ElseIf TypeOf item Is Applications.Ports.AOPort Then
             Return eSimulDir.Output
-        ElseIf TypeOf item Is Applications.DOPort Then
+        ElseIf TypeOf item Is Applications.Ports.DOPort Then
             Return eSimulDir.Output
         ElseIf TypeOf item Is Items.IFieldItem Then
-            Dim field As BaseItem = CType(item, BaseItem)
-            Dim rootItem As BaseItem = CType(CType(field, Items.StructItem).RetrieveRoot, BaseItem)
-            If TypeOf rootItem Is ISimulableItem Then
-                Return RetrieveSimulDir(CType(rootItem, ISimulableItem))
+            Dim field As Object = CType(item, Object)
+            Dim rootItem As Object = CType(CType(field, Items.StructItem).RetrieveRoot, Object)
+            If TypeOf rootItem Is JALBERIO.FX.ISimulableItem Then
+                Return RetrieveSimulDir(CType(rootItem, JALBERIO.FX.ISimulableItem))
             Else
             End If
         Else
@@ -344,7 +344,7 @@ Friend Class ItemValuesManager
     ''' Checks the macro's own inputs and outputs before the objects inside it. Nested macros are
     ''' searched depth-first.
     ''' </summary>
-    Private Shared Function pGetSimMacroItem(ByVal macroObj As MacroObject, ByVal key As String) As ISimulableItem
+    Private Shared Function pGetSimMacroItem(ByVal macroObj As MacroObject, ByVal key As String) As JALBERIO.FX.ISimulableItem
         If CType(macroObj, AppObject).Inputs Is Nothing = False Then
             For Each inputItem As Input In CType(macroObj, AppObject).Inputs
                 If CType(inputItem, Items.StructItem).Key = key Then
@@ -352,10 +352,10 @@ Friend Class ItemValuesManager
                 End If
             Next
         End If
-        If Not CType(macroObj, AppObject).Outpus Is Nothing Then
-            For Each outputItem As Output In CType(macroObj, AppObject).Outpus
+        If Not CType(macroObj, AppObject).Outputs Is Nothing Then
+            For Each outputItem As Output In CType(macroObj, AppObject).Outputs
                 If TypeOf outputItem.Type Is Common.Types.StructType Then
-                    Dim itemFind As ISimulableItem = pGetSimFieldItem(CType(outputItem, Items.StructItem).Fields, key)
+                    Dim itemFind As JALBERIO.FX.ISimulableItem = pGetSimFieldItem(CType(outputItem, Items.StructItem).Fields, key)
                     If Not itemFind Is Nothing Then
                         Return itemFind
                     End If
@@ -375,9 +375,9 @@ Friend Class ItemValuesManager
                         End If
                     Next
                 End If
-                For Each outputItem As Output In appObj.Outpus
+                For Each outputItem As Output In appObj.Outputs
                     If TypeOf outputItem.Type Is Common.Types.StructType Then
-                        Dim itemFind As ISimulableItem = pGetSimFieldItem(CType(outputItem, Items.StructItem).Fields, key)
+                        Dim itemFind As JALBERIO.FX.ISimulableItem = pGetSimFieldItem(CType(outputItem, Items.StructItem).Fields, key)
                         If Not itemFind Is Nothing Then
                             Return itemFind
                         End If
@@ -388,7 +388,7 @@ Friend Class ItemValuesManager
                     End If
                 Next
             Else
-                Dim itemFind As ISimulableItem = pGetSimMacroItem(CType(appObj, MacroObject), key)
+                Dim itemFind As JALBERIO.FX.ISimulableItem = pGetSimMacroItem(CType(appObj, MacroObject), key)
                 If Not itemFind Is Nothing Then
                     Return itemFind
                 End If
@@ -400,16 +400,16 @@ Friend Class ItemValuesManager
     ''' <summary>
     ''' Recurses into struct-typed fields and returns the first leaf whose key matches.
     ''' </summary>
-    Private Shared Function pGetSimFieldItem(ByVal fieldItems As Items.IFieldItems, ByVal key As String) As ISimulableItem
-        For Each item As BaseItem In fieldItems
+    Private Shared Function pGetSimFieldItem(ByVal fieldItems As Items.IFieldItems, ByVal key As String) As JALBERIO.FX.ISimulableItem
+        For Each item As Object In fieldItems
             If TypeOf item.Type Is Common.Types.StructType Then
-                Dim itemFind As ISimulableItem = pGetSimFieldItem(CType(item, Items.IStructItem).Fields, key)
+                Dim itemFind As JALBERIO.FX.ISimulableItem = pGetSimFieldItem(CType(item, Items.IStructItem).Fields, key)
                 If Not itemFind Is Nothing Then
                     Return itemFind
                 End If
             Else
                 If CType(item, Items.StructItem).Key = key Then
-                    Return CType(item, ISimulableItem)
+                    Return CType(item, JALBERIO.FX.ISimulableItem)
                 End If
             End If
         Next

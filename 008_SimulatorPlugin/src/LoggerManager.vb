@@ -104,6 +104,21 @@ Public MustInherit Class LoggerManager
     Public MustOverride Sub Log(ByVal opType As eCommand)
 
     ''' <summary>
+    ''' Opens the first time frame of a run, logs the current value of each watch in it and returns
+    ''' the start time, which the dispatcher's clock starts from.
+    ''' </summary>
+    Public Overridable Function StartLogging(ByVal watches As Watches) As DateTime
+        Dim dtStart As DateTime = DateTime.Now
+
+        moCurrTimeFrame = New TimeFrameLogger.TimeFrame(dtStart)
+        moPreviousDt = dtStart
+        For Each watch As SimulatorPlugin.Watch In watches
+            Log(watch)
+        Next
+        Return dtStart
+    End Function
+
+    ''' <summary>
     ''' The finished frame is queued and its time stamp kept for Update. Later values go to the new
     ''' frame stamped dt.
     ''' </summary>

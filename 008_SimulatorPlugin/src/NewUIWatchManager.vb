@@ -43,13 +43,13 @@ Public Class NewUIWatchManager
 
 #Region "Events"
     Public Delegate Sub ReorderedBasketHandler()
-    Private Delegate Sub WatchUpdater(ByVal item As ISimulableItem)
+    Private Delegate Sub WatchUpdater(ByVal item As JALBERIO.FX.ISimulableItem)
 
     Public Event ReorderedBasket As ReorderedBasketHandler
-    Public Event SelectedWatch(ByVal item As ISimulableItem)
-    Public Event ContextMenuLaunched(ByVal item As ISimulableItem)
-    Public Event AddedItemWithNullValue(ByVal item As ISimulableItem)
-    Public Event ItemRemovedByUser(ByVal item As ISimulableItem)
+    Public Event SelectedWatch(ByVal item As JALBERIO.FX.ISimulableItem)
+    Public Event ContextMenuLaunched(ByVal item As JALBERIO.FX.ISimulableItem)
+    Public Event AddedItemWithNullValue(ByVal item As JALBERIO.FX.ISimulableItem)
+    Public Event ItemRemovedByUser(ByVal item As JALBERIO.FX.ISimulableItem)
 #End Region
 
 #End Region
@@ -258,7 +258,7 @@ Public Class NewUIWatchManager
 
 #Region "Watch"
 
-    Public Overrides Function AddWatch(ByVal item As ISimulableItem, ByVal dir As eSimulDir) As Watch
+    Public Overrides Function AddWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal dir As eSimulDir) As Watch
         'If an item with the same fullpath is already in a list box which isn't the current sheet's one Inform the user and exit function
         Dim sheetWhereLinkedItemIs As Basket = MyBase.GetBasketFromWatch(item)
         ' An item can be watched in only one sheet. If it is already in any sheet, the current one
@@ -308,7 +308,7 @@ Public Class NewUIWatchManager
     End Function
 
 
-    Public Sub RenameWatch(ByVal item As ISimulableItem, ByVal newName As String)
+    Public Sub RenameWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal newName As String)
         moListViewMutex.WaitOne()
 
         'Iterates over all tabs
@@ -319,7 +319,7 @@ Public Class NewUIWatchManager
             'Iterates over all list item
             For Each listItem As ListViewItem In lstView.Items
 
-                Dim itmOff As ISimulableItem = pGetSimulableItem(listItem)
+                Dim itmOff As JALBERIO.FX.ISimulableItem = pGetSimulableItem(listItem)
 
                 'Compares two item's references ==> less time consuming than fullpath comparison
                 If itmOff Is item Then
@@ -336,7 +336,7 @@ Public Class NewUIWatchManager
         moListViewMutex.ReleaseMutex()
     End Sub
 
-    Public Overrides Sub RemoveWatch(ByVal item As ISimulableItem, ByVal dir As JALBERIO.FX.eSimulDir)
+    Public Overrides Sub RemoveWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal dir As JALBERIO.FX.eSimulDir)
         moListViewMutex.WaitOne()
 
         'Iterates over all tabs
@@ -347,7 +347,7 @@ Public Class NewUIWatchManager
             'Iterates over all list item
             For Each listItem As ListViewItem In lstView.Items
 
-                Dim itmOff As ISimulableItem = pGetSimulableItem(listItem)
+                Dim itmOff As JALBERIO.FX.ISimulableItem = pGetSimulableItem(listItem)
 
                 'Compares two item's references ==> less time consuming than fullpath comparison
                 If itmOff Is item Then
@@ -379,7 +379,7 @@ Public Class NewUIWatchManager
         moListViewMutex.ReleaseMutex()
     End Sub
 
-    Public Sub EditItem(ByVal item As ISimulableItem)
+    Public Sub EditItem(ByVal item As JALBERIO.FX.ISimulableItem)
         If moListItem IsNot Nothing Then
             ' Picks the row at the last clicked item's vertical position, with X = 1 so the hit
             ' lands in the name column.
@@ -390,7 +390,7 @@ Public Class NewUIWatchManager
         End If
     End Sub
 
-    Public Overrides Sub UpdateWatch(ByVal item As ISimulableItem, ByVal dir As JALBERIO.FX.eSimulDir)
+    Public Overrides Sub UpdateWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal dir As JALBERIO.FX.eSimulDir)
         MyBase.UpdateWatch(item, dir)
 
         If moListView IsNot Nothing Then
@@ -635,11 +635,11 @@ Public Class NewUIWatchManager
         Return list
     End Function
 
-    Private Function pBuildListItem(ByVal item As ISimulableItem) As ListViewItem
+    Private Function pBuildListItem(ByVal item As JALBERIO.FX.ISimulableItem) As ListViewItem
         ' The field check comes first, so anything flagged IsFieldItem gets a FieldListItem
         ' whatever its class. Unlisted types give Nothing.
-        If TypeOf item Is BaseItem Then
-            Dim logicItem As BaseItem = CType(item, BaseItem)
+        If TypeOf item Is JALBERIO.Common.Items.IApplicationItem Then
+            Dim logicItem As Object = CType(item, Object)
 
             If logicItem.IsFieldItem Then
                 Return New FieldListItem(CType(item, JALBERIO.Common.Items.IFieldItem))
@@ -659,13 +659,13 @@ Public Class NewUIWatchManager
         Return Nothing
     End Function
 
-    Private Sub pFillUpListItem(ByVal listItem As ListViewItem, ByVal item As ISimulableItem)
+    Private Sub pFillUpListItem(ByVal listItem As ListViewItem, ByVal item As JALBERIO.FX.ISimulableItem)
         Dim value As JALBERIO.Common.Types.Value = Nothing, strVal As String = Nothing
         Dim unit As String = pGetSimItemUnit(item)
         If TypeOf item Is SWPort Then
             value = item.GetValue
-        ElseIf TypeOf item Is BaseItem Then
-            Dim logicItem As BaseItem = CType(item, BaseItem)
+        ElseIf TypeOf item Is JALBERIO.Common.Items.IApplicationItem Then
+            Dim logicItem As Object = CType(item, Object)
 
             If logicItem.IsFieldItem Then
                 'field 
@@ -674,10 +674,10 @@ Public Class NewUIWatchManager
                 ' same name on the connector's output source. This happens only when the field's
                 ' root is an Output inside a macro object.
                 If value Is Nothing Then
-                    Dim oob, baToRetrieve As BaseItem
+                    Dim oob, baToRetrieve As Object
 
                     'Gets the basket if it's a field (Output root)
-                    oob = CType(CType(logicItem, StructItem).RetrieveRoot, BaseItem)
+                    oob = CType(CType(logicItem, StructItem).RetrieveRoot, Object)
                     If TypeOf oob Is Output AndAlso TypeOf CType(oob, ObjectItem).ContainerObject Is IMacroObject Then
                         'gets the basket if it's an Embroiled field (get the Connector)
                         baToRetrieve = Connector.GetOutputSource(CType(oob, Output))
@@ -691,13 +691,13 @@ Public Class NewUIWatchManager
                     End If
                 End If
             ElseIf TypeOf item Is Input Then
-                Dim baToRetrieve As BaseItem
+                Dim baToRetrieve As Object
                 ' Inputs and Outputs show the value of their source through the connector, not
                 ' their own.
                 baToRetrieve = Connector.GetRootSource(CType(item, Input))
                 value = baToRetrieve.Value
             ElseIf TypeOf item Is Output Then
-                Dim baToRetrieve As BaseItem
+                Dim baToRetrieve As Object
                 baToRetrieve = Connector.GetOutputSource(CType(item, Output))
                 value = baToRetrieve.Value
             Else
@@ -728,7 +728,7 @@ Public Class NewUIWatchManager
         listItem.SubItems.Add(unit)
     End Sub
 
-    Private Sub pUpdateListItem(ByVal item As ISimulableItem)
+    Private Sub pUpdateListItem(ByVal item As JALBERIO.FX.ISimulableItem)
         ' Only rows in the current tab's list are refreshed. Other tabs are refreshed when
         ' selected or redrawn.
         If moListView Is Nothing Then Exit Sub
@@ -755,10 +755,10 @@ Public Class NewUIWatchManager
         ' Only the current tab's list is converted.
         For Each listItem As ListViewItem In moListView.Items
 
-            Dim obj As BaseItem = Nothing
+            Dim obj As Object = Nothing
             Dim sp As SWPort
             If TypeOf listItem Is FieldListItem Then
-                obj = CType(CType(listItem, FieldListItem).Field, BaseItem)
+                obj = CType(CType(listItem, FieldListItem).Field, Object)
             ElseIf TypeOf listItem Is NVListItem Then
                 obj = CType(listItem, NVListItem).NV
             ElseIf TypeOf listItem Is CPListItem Then
@@ -785,26 +785,26 @@ Public Class NewUIWatchManager
         Next
     End Sub
 
-    Private Sub pUpdateItems(ByVal lstView As ListView, ByVal item As ISimulableItem)
+    Private Sub pUpdateItems(ByVal lstView As ListView, ByVal item As JALBERIO.FX.ISimulableItem)
         Dim output As Output
-        Dim outputItem As BaseItem
+        Dim outputItem As Object
         For Each listItem As ListViewItem In lstView.Items
             If TypeOf listItem Is FieldListItem Then
                 If CType(listItem, FieldListItem).Field Is item Then
                     pUpdateListItem(listItem, item)
                 Else
                     'Verify if the item is an embroiled field
-                    Dim fli As BaseItem = CType(CType(listItem, FieldListItem).Field, BaseItem)
-                    fli = CType(CType(fli, StructItem).RetrieveRoot, BaseItem)
+                    Dim fli As Object = CType(CType(listItem, FieldListItem).Field, Object)
+                    fli = CType(CType(fli, StructItem).RetrieveRoot, Object)
                     ' This is the same embedded-field case as in pFillUpListItem. The row is
                     ' refreshed when the updated item has the same name as the field and its root
                     ' is the output's connector source.
                     If TypeOf fli Is Output AndAlso TypeOf CType(fli, ObjectItem).ContainerObject Is IMacroObject Then
                         output = CType(fli, Output)
-                        Dim outputParent As BaseItem = Connector.GetOutputSource(output)
-                        If TypeOf item Is BaseItem Then
-                            outputItem = CType(item, BaseItem)
-                            If CType(outputParent, BaseItem) Is CType(outputItem, JALBERIO.Common.Items.StructItem).RetrieveRoot Then
+                        Dim outputParent As Object = Connector.GetOutputSource(output)
+                        If TypeOf item Is JALBERIO.Common.Items.IApplicationItem Then
+                            outputItem = CType(item, Object)
+                            If CType(outputParent, Object) Is CType(outputItem, JALBERIO.Common.Items.StructItem).RetrieveRoot Then
                                 If CType(outputItem, JALBERIO.Common.Items.Item).Name = CType(CType(listItem, FieldListItem).Field, JALBERIO.Common.Items.IItem).Name Then
                                     If item.GetValue() IsNot Nothing Then
                                         'Update the suitable field
@@ -830,7 +830,7 @@ Public Class NewUIWatchManager
                 End If
             ElseIf TypeOf listItem Is OutputListItem Then
                 output = CType(listItem, OutputListItem).Output
-                Dim outputSource As BaseItem = Connector.GetOutputSource(output)
+                Dim outputSource As Object = Connector.GetOutputSource(output)
 
                 ' Output rows always show the source's value, even when the Output itself was
                 ' updated.
@@ -839,7 +839,7 @@ Public Class NewUIWatchManager
         Next
     End Sub
 
-    Private Sub pUpdateListItem(ByVal listItem As ListViewItem, ByVal item As ISimulableItem)
+    Private Sub pUpdateListItem(ByVal listItem As ListViewItem, ByVal item As JALBERIO.FX.ISimulableItem)
         Dim value As IValue = item.GetValue()
         Dim type As IType = item.GetTypeInfo()
         Dim unit As String = ""
@@ -891,53 +891,53 @@ Public Class NewUIWatchManager
     End Sub
 
     Private Sub moListView_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles moListView.DragDrop
-        Dim item As ISimulableItem
+        Dim item As JALBERIO.FX.ISimulableItem
         ' Payload types are tried in this order and the first match wins. An unmatched payload
         ' gives Nothing, which pAddItemToWatch ignores.
-        item = CType(e.Data.GetData(GetType(DeviceNV)), ISimulableItem)
+        item = CType(e.Data.GetData(GetType(DeviceNV)), JALBERIO.FX.ISimulableItem)
 
         If item Is Nothing Then
-            item = CType(e.Data.GetData(GetType(DeviceCP)), ISimulableItem)
+            item = CType(e.Data.GetData(GetType(DeviceCP)), JALBERIO.FX.ISimulableItem)
         End If
 
         If item Is Nothing Then
-            item = CType(e.Data.GetData(GetType(Output)), ISimulableItem)
+            item = CType(e.Data.GetData(GetType(Output)), JALBERIO.FX.ISimulableItem)
         End If
 
         If item Is Nothing Then
-            item = CType(e.Data.GetData(GetType(PLCOutput)), ISimulableItem)
+            item = CType(e.Data.GetData(GetType(PLCOutput)), JALBERIO.FX.ISimulableItem)
         End If
 
         If item Is Nothing Then
-            item = CType(e.Data.GetData(GetType(AIPort)), ISimulableItem)
+            item = CType(e.Data.GetData(GetType(AIPort)), JALBERIO.FX.ISimulableItem)
         End If
 
         If item Is Nothing Then
-            item = CType(e.Data.GetData(GetType(AOPort)), ISimulableItem)
+            item = CType(e.Data.GetData(GetType(AOPort)), JALBERIO.FX.ISimulableItem)
         End If
 
         If item Is Nothing Then
-            item = CType(e.Data.GetData(GetType(DIPort)), ISimulableItem)
+            item = CType(e.Data.GetData(GetType(DIPort)), JALBERIO.FX.ISimulableItem)
         End If
 
         If item Is Nothing Then
-            item = CType(e.Data.GetData(GetType(DOPort)), ISimulableItem)
+            item = CType(e.Data.GetData(GetType(DOPort)), JALBERIO.FX.ISimulableItem)
         End If
 
         pAddItemToWatch(item)
     End Sub
 
-    Private Sub pAddItemToWatch(ByVal item As ISimulableItem)
+    Private Sub pAddItemToWatch(ByVal item As JALBERIO.FX.ISimulableItem)
         Dim dir As eSimulDir = eSimulDir.NOT_DEFINED
 
         If Not item Is Nothing Then
-            If TypeOf item Is BaseItem Then
-                Dim ba As BaseItem = CType(item, BaseItem)
+            If TypeOf item Is JALBERIO.Common.Items.IApplicationItem Then
+                Dim ba As Object = CType(item, Object)
 
                 ' Structured items are expanded into their fields, one watch per field, and the
                 ' struct itself isn't watched.
                 If Not CType(ba, StructItem).Fields Is Nothing Then
-                    For Each oFI As ISimulableItem In CType(ba, StructItem).Fields
+                    For Each oFI As JALBERIO.FX.ISimulableItem In CType(ba, StructItem).Fields
                         pAddItemToWatch(oFI)
                     Next
                     Exit Sub
@@ -1050,13 +1050,13 @@ Public Class NewUIWatchManager
         ElseIf moListItem.Tag.ToString = NAME_ZONE Then
             moListView.LabelEdit = True
         Else
-            Dim si As ISimulableInput
-            Dim logicItem As BaseItem
+            Dim si As JALBERIO.FX.ISimulableInput
+            Dim logicItem As Object
 
             ' The form editor is offered only for input NVs, CPs, and fields whose root is an
             ' input NV or a CP. Other rows fall through to the SWPort input path.
             si = pGetSimulableInput(moListItem)
-            logicItem = CType(si, BaseItem)
+            logicItem = CType(si, Object)
 
             If Not logicItem Is Nothing Then
                 Dim editor As IFormEditor = FormManager.GetEditor(UnitsSystem, CType(logicItem, IItem))
@@ -1074,7 +1074,7 @@ Public Class NewUIWatchManager
                     UpdateWatch(si, eSimulDir.Input)
                 End If
             Else
-                Dim item As ISimulableItem = pGetSimulableItem(moListItem)
+                Dim item As JALBERIO.FX.ISimulableItem = pGetSimulableItem(moListItem)
 
                 If TypeOf item Is SWPort Then
                     Dim port As SWPort = CType(item, SWPort)
@@ -1087,7 +1087,7 @@ Public Class NewUIWatchManager
 
                             moSession.NeedSave = True
 
-                            OnItemValueModified(CType(item, ISimulableInput))
+                            OnItemValueModified(CType(item, JALBERIO.FX.ISimulableInput))
 
                             UpdateWatch(item, eSimulDir.Input)
                         End If
@@ -1105,7 +1105,7 @@ Public Class NewUIWatchManager
             If moListItem Is Nothing Then
                 Exit Sub
             Else
-                Dim simItem As ISimulableItem = pGetSimulableItem(moListItem)
+                Dim simItem As JALBERIO.FX.ISimulableItem = pGetSimulableItem(moListItem)
                 ' Delete does not remove the row. A listener is expected to do it, for example
                 ' through RemoveWatch.
                 RaiseEvent ItemRemovedByUser(simItem)
@@ -1168,7 +1168,7 @@ Public Class NewUIWatchManager
 
 #Region "ZoneGetter"
 
-    Private Function pGetSimulableItem(ByVal listItem As ListViewItem) As ISimulableItem
+    Private Function pGetSimulableItem(ByVal listItem As ListViewItem) As JALBERIO.FX.ISimulableItem
         If TypeOf listItem Is NVListItem Then
             Return CType(listItem, NVListItem).NV
 
@@ -1184,7 +1184,7 @@ Public Class NewUIWatchManager
         ElseIf TypeOf listItem Is FieldListItem Then
             ' A field row yields the field itself when it is one of these four classes, and
             ' Nothing otherwise.
-            Dim oob As BaseItem = CType(CType(listItem, FieldListItem).Field, BaseItem)
+            Dim oob As Object = CType(CType(listItem, FieldListItem).Field, Object)
 
             If TypeOf oob Is DeviceNV Then
                 Return CType(oob, DeviceNV)
@@ -1196,20 +1196,20 @@ Public Class NewUIWatchManager
                 Return CType(oob, Output)
             End If
         ElseIf TypeOf listItem Is SWPortListItem Then
-            Return CType(CType(listItem, SWPortListItem).SWPort, ISimulableItem)
+            Return CType(CType(listItem, SWPortListItem).SWPort, JALBERIO.FX.ISimulableItem)
         End If
         Return Nothing
     End Function
 
-    Private Function pGetSimulableInput(ByVal listItem As ListViewItem) As ISimulableInput
+    Private Function pGetSimulableInput(ByVal listItem As ListViewItem) As JALBERIO.FX.ISimulableInput
         If TypeOf listItem Is NVListItem AndAlso CType(listItem, NVListItem).NV.Direction = eDirection.INPUT Then
             Return CType(listItem, NVListItem).NV
         ElseIf TypeOf listItem Is CPListItem Then
             Return CType(listItem, CPListItem).CP
         ElseIf TypeOf listItem Is FieldListItem Then
-            Dim oob As BaseItem = CType(CType(listItem, FieldListItem).Field, BaseItem)
+            Dim oob As Object = CType(CType(listItem, FieldListItem).Field, Object)
             ' The direction is tested on the field's root, but the field itself is returned.
-            Dim oobb As BaseItem = CType(CType(oob, StructItem).RetrieveRoot, BaseItem)
+            Dim oobb As Object = CType(CType(oob, StructItem).RetrieveRoot, Object)
             If TypeOf oobb Is DeviceNV AndAlso CType(oobb, DeviceNV).Direction = eDirection.INPUT Then
                 Return CType(oob, DeviceNV)
             ElseIf TypeOf oobb Is DeviceCP Then
@@ -1220,9 +1220,9 @@ Public Class NewUIWatchManager
         Return Nothing
     End Function
 
-    Private Function pGetSimItemUnit(ByVal simulableItem As ISimulableItem) As String
-        If TypeOf simulableItem Is BaseItem Then
-            Dim bi As BaseItem = CType(simulableItem, BaseItem)
+    Private Function pGetSimItemUnit(ByVal simulableItem As JALBERIO.FX.ISimulableItem) As String
+        If TypeOf simulableItem Is JALBERIO.Common.Items.IApplicationItem Then
+            Dim bi As Object = CType(simulableItem, Object)
             If TypeOf bi.Type Is NumericType Then
                 ' The unit label comes from the item's numeric type for the current UnitsSystem.
                 ' Analog ports use their SignalType instead.

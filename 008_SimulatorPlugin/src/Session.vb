@@ -160,7 +160,7 @@ Public Class Session
    ''' mandatory connection, and False when there are no objects.
    ''' </summary>
    Public Function CheckForMandatoryItems() As Boolean
-      Dim objApps As AppObjects = Application.AppObjects
+      Dim objApps As AppObjects = CType(Application.AppObjects, AppObjects)
       If objApps IsNot Nothing Then
          For Each objApp As AppObject In objApps
             If (objApp.MandatoryConnected) Then Return True
@@ -175,17 +175,17 @@ Public Class Session
    ''' <returns>0 if all is Ok,  1 if non all the inputs are typized, 2 if at least one input is not correctly typized</returns>
    ''' <remarks></remarks>
    Public Function AreAllInputTypized() As Integer
-      Dim portList As Ports
+      Dim portList As Ports.Ports
       Dim oProfile As DeviceProfile
       Dim iReturnValue As Integer = 0
 
       ' Profile inputs are checked first, so a connected untyped input returns 1 even when a port
       ' would also give 2. Inputs that are not connected are ignored.
-      oProfile = Application.Profile
+      oProfile = CType(Application.Profile, DeviceProfile)
       If oProfile IsNot Nothing Then
          If oProfile.NVs IsNot Nothing Then
             For Each nv As DeviceNV In oProfile.NVs
-               If nv.Direction = eDirection.eInput AndAlso nv.Type Is Nothing AndAlso nv.Connected Then
+               If nv.Direction = eDirection.eInput AndAlso nv.Type Is Nothing AndAlso nv.IsConnected Then
                   Return 1
                End If
             Next
@@ -230,12 +230,12 @@ Public Class Session
    End Function
 
    Public Function CheckForUnsupportedSensors() As Boolean
-      Dim portList As Ports = Application.Ports
+      Dim portList As Ports.Ports = Application.Ports
       If Not portList Is Nothing Then
          For Each oSWPort As SWPort In portList
             If TypeOf oSWPort Is AIPort Then
                Dim oAIPort As AIPort = CType(oSWPort, AIPort)
-               Dim sigType As SignalType = oAIPort.SignalType
+               Dim sigType As JALBERIO.Common.Signals.SignalType = CType(oAIPort.SignalType, JALBERIO.Common.Signals.SignalType)
                ' Ports without a signal type are skipped. The first analog input using one of the
                ' three listed signals returns True.
                If Not IsNothing(sigType) Then
@@ -253,8 +253,8 @@ Public Class Session
       ' numNV and numCP are written only when their list exists; otherwise they keep the caller's
       ' values. Each limit is 255, so 256 NVs, or 256 CPs, returns True.
       If Application.Profile IsNot Nothing Then
-         If Application.Profile.NVs IsNot Nothing Then numNV = Application.Profile.NVs.Count
-         If Application.Profile.CPs IsNot Nothing Then numCP = Application.Profile.CPs.Count
+         If CType(Application.Profile, DeviceProfile).NVs IsNot Nothing Then numNV = CType(Application.Profile, DeviceProfile).NVs.Count
+         If CType(Application.Profile, DeviceProfile).CPs IsNot Nothing Then numCP = CType(Application.Profile, DeviceProfile).CPs.Count
          If (numNV > 255) Or (numCP > 255) Then Return True
       End If
       Return False

@@ -74,7 +74,7 @@ Public Class WatchManager
 
     Public Event ItemValueModified As ItemValueModifiedHandler Implements IItemValueModifier.ItemValueModified
 
-    Protected Sub OnItemValueModified(ByVal item As ISimulableInput)
+    Protected Sub OnItemValueModified(ByVal item As JALBERIO.FX.ISimulableInput)
         RaiseEvent ItemValueModified(item)
     End Sub
 
@@ -243,7 +243,7 @@ Public Class WatchManager
         Return moSession.WatchBaskets.IsLimitReached()
     End Function
 
-    Public Overridable Function GetBasketFromWatch(ByVal item As ISimulableItem) As Basket
+    Public Overridable Function GetBasketFromWatch(ByVal item As JALBERIO.FX.ISimulableItem) As Basket
         Return moSession.WatchBaskets.GetBasketFromWatch(item)
     End Function
 
@@ -251,10 +251,10 @@ Public Class WatchManager
     ''' Requires a current basket from AddBasket or SelectBasket; after Clear it is Nothing. The
     ''' watch is stored and AddedWatch is raised even when no dispatcher output is found.
     ''' </summary>
-    Public Overridable Function AddWatch(ByVal item As ISimulableItem, ByVal dir As eSimulDir) As Watch
+    Public Overridable Function AddWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal dir As eSimulDir) As Watch
         Dim w As New Watch(item, dir, moCurrBasket.Key)
-        Dim simIn As ISimulableInput
-        Dim simOut As ISimulableOutput
+        Dim simIn As JALBERIO.FX.ISimulableInput
+        Dim simOut As JALBERIO.FX.ISimulableOutput
 
         w.Logged = False
 
@@ -281,11 +281,11 @@ Public Class WatchManager
     ''' Adds to the named basket without changing the current basket. LoadFromXml uses this overload
     ''' to restore saved names.
     ''' </summary>
-    Public Overridable Function AddWatch(ByVal item As ISimulableItem, ByVal dir As eSimulDir, ByVal basketKey As String, ByVal sName As String) As Watch
+    Public Overridable Function AddWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal dir As eSimulDir, ByVal basketKey As String, ByVal sName As String) As Watch
         Dim basket As Basket = moSession.WatchBaskets(basketKey)
         Dim w As New Watch(item, dir, basket.Key, sName)
-        Dim simIn As ISimulableInput
-        Dim simOut As ISimulableOutput
+        Dim simIn As JALBERIO.FX.ISimulableInput
+        Dim simOut As JALBERIO.FX.ISimulableOutput
 
         w.Logged = False
 
@@ -306,7 +306,7 @@ Public Class WatchManager
         Return w
     End Function
 
-    Public Overridable Sub RemoveWatch(ByVal item As ISimulableItem, ByVal dir As eSimulDir)
+    Public Overridable Sub RemoveWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal dir As eSimulDir)
         moCurrBasket.Watches.Remove(item)
 
         ' Inputs have nothing registered as a watch in the dispatcher, so only outputs are
@@ -319,7 +319,7 @@ Public Class WatchManager
         RaiseEvent RemovedWatch(item, moCurrBasket.Key)
     End Sub
 
-    Public Overridable Sub RemoveWatch(ByVal item As ISimulableItem, ByVal dir As eSimulDir, ByVal basketKey As String)
+    Public Overridable Sub RemoveWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal dir As eSimulDir, ByVal basketKey As String)
         Dim basket As Basket = moSession.WatchBaskets(basketKey)
 
         basket.Watches.Remove(item)
@@ -341,7 +341,7 @@ Public Class WatchManager
     ''' <summary>
     ''' Searches every basket by reference, not only the current one.
     ''' </summary>
-    Public Function ExistWatch(ByVal item As ISimulableItem) As Boolean
+    Public Function ExistWatch(ByVal item As JALBERIO.FX.ISimulableItem) As Boolean
         If pGetWatch(item) Is Nothing Then
             Return False
         Else
@@ -349,7 +349,7 @@ Public Class WatchManager
         End If
     End Function
 
-    Public Function ExistWatch(ByVal item As ISimulableItem, ByVal basketKey As String) As Boolean
+    Public Function ExistWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal basketKey As String) As Boolean
         Dim basket As Basket = moSession.WatchBaskets(basketKey)
         Dim watch As Watch
 
@@ -362,12 +362,12 @@ Public Class WatchManager
         Return False
     End Function
 
-    Public Overridable Function GetWatch(ByVal item As ISimulableItem) As Watch
+    Public Overridable Function GetWatch(ByVal item As JALBERIO.FX.ISimulableItem) As Watch
         Return pGetWatch(item)
     End Function
 
-    Public Overridable Sub UpdateWatch(ByVal item As ISimulableItem, ByVal dir As eSimulDir)
-        Dim simIn As ISimulableInput
+    Public Overridable Sub UpdateWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal dir As eSimulDir)
+        Dim simIn As JALBERIO.FX.ISimulableInput
         Dim watch As Watch
 
         ' Only inputs are rewritten. UpdatedWatch is raised only if the item is watched in some
@@ -383,7 +383,7 @@ Public Class WatchManager
         End If
     End Sub
 
-    Public Overridable Sub RenameWatch(ByVal item As ISimulableItem, ByVal basketKey As String, ByVal newName As String)
+    Public Overridable Sub RenameWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal basketKey As String, ByVal newName As String)
         Dim basket As Basket = moSession.WatchBaskets(basketKey)
         Dim watch As Watch
 
@@ -441,7 +441,7 @@ Public Class WatchManager
             Next
         End If
 
-        Dim ports As Ports = moSession.Application.Ports
+        Dim ports As Ports.Ports = moSession.Application.Ports
         If Not ports Is Nothing Then
             Dim oPort As SWPort
             For Each oPort In ports
@@ -459,7 +459,9 @@ Public Class WatchManager
         End If
 
         '******* Aggingo al nodo generale il sistema muisura di questa sessione di lavoro.
-        XMLUtility.AddNode(xmlDoc, parentNode, XML_UNIT_SYSTEM, moSession.SystemOfMeasure.ToString)
+        ' MeasureSystem has aliases (US = IMPERIAL = USCustomary ...), so ToString may give any of
+        ' them; LoadFromXml takes the name "US".
+        XMLUtility.AddNode(xmlDoc, parentNode, XML_UNIT_SYSTEM, If(moSession.SystemOfMeasure = UoM.MeasureSystem.US, "US", moSession.SystemOfMeasure.ToString))
     End Sub
 
     Public Sub pSaveSingleWatch(ByVal xmlDoc As System.Xml.XmlDocument, ByVal watchesNode As System.Xml.XmlNode, ByVal oWatch As Watch, ByVal isRemovedItem As Boolean)
@@ -480,8 +482,8 @@ Public Class WatchManager
             ' CompList on load.
             If TypeOf oWatch.Item Is JALBERIO.FX.Objects.Output Then
                 XMLUtility.AddNode(xmlDoc, watchNode, XML_ELEM_WATCH_SNVT, CType(oWatch.Item, JALBERIO.FX.Objects.Output).Type.NumericID.ToString)
-            ElseIf TypeOf oWatch.Item Is BaseItem Then
-                Dim oItem As BaseItem = CType(oWatch.Item, BaseItem)
+            ElseIf TypeOf oWatch.Item Is JALBERIO.Common.Items.IApplicationItem Then
+                Dim oItem As Object = CType(oWatch.Item, Object)
                 If Not oItem.IsFieldItem Then
                     XMLUtility.AddNode(xmlDoc, watchNode, XML_ELEM_WATCH_SNVT, oWatch.Item.GetTypeInfo.NumericID.ToString)
                 Else
@@ -527,19 +529,19 @@ Public Class WatchManager
     '              between components. (IE a value on the Analog Output and
     '              connected Equipment Variables Temperature value.)
     '***************************************************************************
-    Private Function pGetSimulOut(ByVal item As ISimulableItem) As ISimulableOutput
-        Dim outVal As ISimulableOutput = Nothing
-        Dim objOutput As BaseItem
+    Private Function pGetSimulOut(ByVal item As JALBERIO.FX.ISimulableItem) As JALBERIO.FX.ISimulableOutput
+        Dim outVal As JALBERIO.FX.ISimulableOutput = Nothing
+        Dim objOutput As Object
         Dim objInput As Input
-        Dim objSource As BaseItem
-        Dim gItem As BaseItem
+        Dim objSource As Object
+        Dim gItem As Object
         If TypeOf item Is IFieldItem Then
             gItem = item
             objOutput = CType(gItem, StructItem).RetrieveRoot
             ' An output inside a macro object is replaced by its real source across the
             ' connection, so one dispatcher watch serves both views.
             If TypeOf objOutput Is Output AndAlso TypeOf CType(objOutput, Output).ContainerObject Is IMacroObject Then
-                outVal = Connector.GetOutputSource(CType(objOutput, ITarget))
+                outVal = Connector.GetOutputSource(CType(objOutput, JALBERIO.FX.ITarget))
             Else
                 outVal = objOutput
             End If
@@ -570,8 +572,8 @@ Public Class WatchManager
 
     End Function
 
-  Private Function pGetSimulInput(ByVal item As ISimulableItem) As ISimulableInput
-    Dim gItem As BaseItem
+  Private Function pGetSimulInput(ByVal item As JALBERIO.FX.ISimulableItem) As JALBERIO.FX.ISimulableInput
+    Dim gItem As Object
     ' Field items are written as their root structure, so the dispatcher receives the whole
     ' structured point.
     If TypeOf item Is IFieldItem Then
@@ -589,14 +591,14 @@ Public Class WatchManager
     Dim sType As String = appItem.SelectSingleNode(XML_APPL_ITEM_TYPE).FirstChild.Value
     Select Case appItem.Name
       Case XML_AI_PORT
-        Dim ports As Ports = moSession.Application.Ports
+        Dim ports As Ports.Ports = moSession.Application.Ports
         If Not ports Is Nothing Then
           Dim oPort As SWPort
           For Each oPort In ports
             If TypeOf oPort Is AIPort Then
               Dim oAIP As AIPort = oPort
               If oKey = oPort.Key Then
-                Dim oType As JALBERIO.Common.Types.Signals.SignalType = Nothing
+                Dim oType As JALBERIO.Common.Signals.SignalType = Nothing
                 ' An unknown type ID leaves the port unchanged. On success the port is flagged as
                 ' externally set, so the next save writes it again, and it is reset to its default
                 ' value.
@@ -614,7 +616,7 @@ Public Class WatchManager
         End If
       Case XML_APPL_ITEM
         Dim oType As JALBERIO.Common.Types.Type
-        For Each oDeviceItem As DeviceNV In moSession.Application.Profile.NVs
+        For Each oDeviceItem As DeviceNV In CType(moSession.Application.Profile, DeviceProfile).NVs
           If oKey = oDeviceItem.Key Then
             ' A type is built only when the NV has none yet. Structure types also need their field
             ' set rebuilt to match before the value is reset.
@@ -697,7 +699,7 @@ Public Class WatchManager
       End If
     Next
 
-    Dim oItem As ISimulableItem = ItemValuesManager.GetSimItem(moSession.Application, oKey)
+    Dim oItem As JALBERIO.FX.ISimulableItem = ItemValuesManager.GetSimItem(moSession.Application, oKey)
 
     ' Keys that no longer resolve to an item in the application are skipped without error.
     If Not oItem Is Nothing Then
@@ -716,12 +718,12 @@ Public Class WatchManager
         End If
       End If
       If bCanAddWatch AndAlso TypeOf oItem Is DeviceItem Then
-        Dim oDItem As BaseItem = oItem
+        Dim oDItem As Object = oItem
         If oDItem.IsFieldItem() Then
           '*** Nel caso in cui si stia creando un linked watch su di un field appartenente
           '*** ad un item di tipo struttura, effettuo un test sull'esposizione della
           '*** struttura (quindi del punto padre del field) e non sul field.
-          bCanAddWatch = CType(CType(oDItem, StructItem).RetrieveRoot, DeviceItem).Connected
+          bCanAddWatch = CType(CType(oDItem, StructItem).RetrieveRoot, DeviceItem).IsConnected
         Else
           bCanAddWatch = oDItem.Connected
         End If
@@ -755,7 +757,7 @@ Public Class WatchManager
   ''' Matches by reference across all baskets in order. If an item is in several baskets, the first
   ''' basket's watch is returned.
   ''' </summary>
-  Private Function pGetWatch(ByVal item As ISimulableItem) As Watch
+  Private Function pGetWatch(ByVal item As JALBERIO.FX.ISimulableItem) As Watch
     Dim w As Watch
 
     For Each basket As Basket In moSession.WatchBaskets

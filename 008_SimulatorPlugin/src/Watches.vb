@@ -67,7 +67,7 @@ Public Class Watch
            End Get
        End Property
 
-       Friend Property Logged() As Boolean Implements ILoggedItem.IsLogged
+       Friend Property Logged() As Boolean
            Get
                Return mbLogged
            End Get
@@ -92,13 +92,13 @@ Public Class Watch
            End Set
        End Property
 
-       Public ReadOnly Property Mode() As SpecialMode Implements ILoggedItem.Mode
+       Public ReadOnly Property Mode() As SpecialMode
            Get
                Return meMode
            End Get
        End Property
 
-       Public ReadOnly Property Tracked() As Boolean Implements ILoggedItem.Tracked
+       Public ReadOnly Property Tracked() As Boolean
            Get
                Return mbTracked
            End Get
@@ -116,7 +116,7 @@ Public Class Watch
        ''' Input and Output are tested before the field case, so they are always traced back to
        ''' their source rather than read directly.
        ''' </summary>
-       Public ReadOnly Property Value() As JALBERIO.Common.Types.Value Implements ILoggedItem.Value
+       Public ReadOnly Property Value() As JALBERIO.Common.Types.Value
            Get
                Dim item As JALBERIO.FX.BaseItem = Nothing
 
@@ -167,14 +167,14 @@ Public Class Watch
 
        Private Function pGetKey(ByVal item As ISimulableItem) As String
            Dim biItem As FX.BaseItem
-           Dim currentPort As FX.Applications.SWPort
+           Dim currentPort As FX.Applications.Ports.SWPort
 
            ' BaseItem is tested first, so an item that is also an SWPort uses the BaseItem key.
            If TypeOf (item) Is FX.BaseItem Then
                biItem = CType(item, FX.BaseItem)
                Return biItem.Key
-           ElseIf TypeOf (item) Is FX.Applications.SWPort Then
-               currentPort = CType(item, FX.Applications.SWPort)
+           ElseIf TypeOf (item) Is FX.Applications.Ports.SWPort Then
+               currentPort = CType(item, FX.Applications.Ports.SWPort)
                Return currentPort.Key
            Else
                ' Any other item type shows a message box and gives a Nothing key.
@@ -199,13 +199,13 @@ Public Class Watch
 
        Private Function pGetName(ByVal item As ISimulableItem) As String
            Dim biItem As FX.BaseItem
-           Dim currentPort As FX.Applications.SWPort
+           Dim currentPort As FX.Applications.Ports.SWPort
 
            If TypeOf (item) Is FX.BaseItem Then
                biItem = CType(item, FX.BaseItem)
                Return biItem.CompleteName
-           ElseIf TypeOf (item) Is FX.Applications.SWPort Then
-               currentPort = CType(item, FX.Applications.SWPort)
+           ElseIf TypeOf (item) Is FX.Applications.Ports.SWPort Then
+               currentPort = CType(item, FX.Applications.Ports.SWPort)
                Return currentPort.Name
            Else
                Return Nothing

@@ -223,7 +223,7 @@ Partial Public Class FrmMain : Inherits Form
 
     Private moTypeBuilder As TypeBuilderEx
 
-    Private moItem As ISimulableItem
+    Private moItem As JALBERIO.FX.ISimulableItem
     Private moFieldItem As IFieldItem
     Private moNode As TreeNode
 
@@ -350,15 +350,15 @@ Partial Public Class FrmMain : Inherits Form
 
         Select Case state
 
-            Case LOAD.Connection
+            Case eLoadingState.Connection
                 sMsg = "Connection"
-            Case LOAD.DeviceInfo
+            Case eLoadingState.DeviceInfo
                 sMsg = "Device Info"
-            Case LOAD.DeviceProfile
+            Case eLoadingState.DeviceProfile
                 sMsg = "Profile"
-            Case LOAD.ObjectAndProfileApplied
+            Case eLoadingState.ObjectAndProfileApplied
                 sMsg = "Object"
-            Case LOAD.PortsAndAllConnectionApplied
+            Case eLoadingState.PortsAndAllConnectionApplied
                 sMsg = "Ports"
             Case Else
                 sMsg = ""
@@ -487,7 +487,7 @@ Partial Public Class FrmMain : Inherits Form
         ' own watch update.
         If wmMode = eWatchMode.Add Then
             If TypeOf simOutput.GetTypeInfo Is StructType Then
-                pUpdateFieldWatch(CType(simOutput, BaseItem))
+                pUpdateFieldWatch(CType(simOutput, Object))
             Else
                 Me.moWatchMngr.UpdateWatch(simOutput, eSimulDir.Output)
             End If
@@ -535,12 +535,12 @@ Partial Public Class FrmMain : Inherits Form
     ''' The item must be a StructItem. Nested structures are walked recursively until only
     ''' non-struct fields remain, and each of those is updated as an output watch.
     ''' </summary>
-    Private Sub pUpdateFieldWatch(ByVal item As BaseItem)
+    Private Sub pUpdateFieldWatch(ByVal item As Object)
         For Each itm As IFieldItem In CType(item, StructItem).Fields
             If TypeOf itm.Type Is StructType Then
-                pUpdateFieldWatch(CType(itm, BaseItem))
+                pUpdateFieldWatch(CType(itm, Object))
             Else
-                Me.moWatchMngr.UpdateWatch(CType(itm, ISimulableOutput), eSimulDir.Output)
+                Me.moWatchMngr.UpdateWatch(CType(itm, JALBERIO.FX.ISimulableOutput), eSimulDir.Output)
             End If
         Next
     End Sub
@@ -550,7 +550,7 @@ Partial Public Class FrmMain : Inherits Form
 #Region " Basket events "
 
 
-    Private Sub moWatchMngr_ItemRemovedByUser(ByVal item As ISimulableItem) Handles moWatchMngr.ItemRemovedByUser
+    Private Sub moWatchMngr_ItemRemovedByUser(ByVal item As JALBERIO.FX.ISimulableItem) Handles moWatchMngr.ItemRemovedByUser
         moWatchMngr.RemoveWatch(item, ItemValuesManager.RetrieveSimulDir(item))
     End Sub
 
@@ -587,17 +587,17 @@ Partial Public Class FrmMain : Inherits Form
 
 #End Region
 
-    Private Sub moWatchMngr_ItemValueModified(ByVal item As ISimulableInput) Handles moWatchMngr.ItemValueModified
+    Private Sub moWatchMngr_ItemValueModified(ByVal item As JALBERIO.FX.ISimulableInput) Handles moWatchMngr.ItemValueModified
         moItemValuesManager.ChangeItemValue(item)
     End Sub
 
-    Private Sub moWatchMngr_AddedItemWithNullValue(ByVal item As ISimulableItem) Handles moWatchMngr.AddedItemWithNullValue
-        If TypeOf item Is ISimulableInput Then
-            pSetValue(CType(item, ISimulableInput), True)
+    Private Sub moWatchMngr_AddedItemWithNullValue(ByVal item As JALBERIO.FX.ISimulableItem) Handles moWatchMngr.AddedItemWithNullValue
+        If TypeOf item Is JALBERIO.FX.ISimulableInput Then
+            pSetValue(CType(item, JALBERIO.FX.ISimulableInput), True)
         End If
     End Sub
 
-    Private Sub moWatchMngr_ContextMenuLaunched(ByVal item As ISimulableItem) Handles moWatchMngr.ContextMenuLaunched
+    Private Sub moWatchMngr_ContextMenuLaunched(ByVal item As JALBERIO.FX.ISimulableItem) Handles moWatchMngr.ContextMenuLaunched
         Dim cntx As ButtonItem = CType(Me.DNetBarMngr.ContextMenus(BTN_CNTX_WATCHMENU), ButtonItem)
         Dim ctxItem As ButtonItem
 
@@ -639,20 +639,20 @@ Partial Public Class FrmMain : Inherits Form
 
     End Sub
 
-    Private Sub moWatchMngr_RenamedWatch(ByVal item As ISimulableItem, ByVal basketKey As String) Handles moWatchMngr.RenamedWatch
+    Private Sub moWatchMngr_RenamedWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal basketKey As String) Handles moWatchMngr.RenamedWatch
         moSession.NeedSave = True
     End Sub
 
-    Private Sub moWatchMngr_RemovedWatch(ByVal item As ISimulableItem, ByVal basketKey As String) Handles moWatchMngr.RemovedWatch
+    Private Sub moWatchMngr_RemovedWatch(ByVal item As JALBERIO.FX.ISimulableItem, ByVal basketKey As String) Handles moWatchMngr.RemovedWatch
         moSession.NeedSave = True
-        Dim objItm As BaseItem
+        Dim objItm As Object
         Dim oSWPort As SWPort
 
         Dim sKey As String
         ' The item must be either a BaseItem or an SWPort. Any other type fails the cast to
         ' SWPort.
-        If TypeOf item Is BaseItem Then
-            objItm = CType(item, BaseItem)
+        If TypeOf item Is JALBERIO.Common.Items.IApplicationItem Then
+            objItm = CType(item, Object)
             sKey = objItm.Key
         Else
             oSWPort = CType(item, SWPort)
@@ -662,7 +662,7 @@ Partial Public Class FrmMain : Inherits Form
         moLoggerMngr.Remove(sKey)
     End Sub
 
-    Private Sub moWatchMngr_SelectedWatch(ByVal item As ISimulableItem) Handles moWatchMngr.SelectedWatch
+    Private Sub moWatchMngr_SelectedWatch(ByVal item As JALBERIO.FX.ISimulableItem) Handles moWatchMngr.SelectedWatch
         Dim tvTree As TreeView = Nothing
         Dim oItem As Object = Nothing
         Dim oTargetNode As TreeNode
@@ -681,7 +681,7 @@ Partial Public Class FrmMain : Inherits Form
             moDetailMngr.ShowDetail(item, Nothing)
         ElseIf TypeOf (item) Is NetworkItem Or TypeOf (item) Is DeviceItem Then
 
-            Dim oSubNodeItem As BaseItem = CType(item, BaseItem)
+            Dim oSubNodeItem As Object = CType(item, Object)
 
             If TypeOf oSubNodeItem.RetrieveRoot Is DeviceItem Then
                 tvTree = Me.tvProfile
@@ -759,7 +759,7 @@ Partial Public Class FrmMain : Inherits Form
     ''' </summary>
     Private Sub DNetBarMngr_ItemClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles DNetBarMngr.ItemClick
         Dim bButtonChecked As Boolean
-        Dim oButton As BaseItem = CType(sender, BaseItem)
+        Dim oButton As DevComponents.DotNetBar.BaseItem = CType(sender, DevComponents.DotNetBar.BaseItem)
         Dim oBar As DevComponents.DotNetBar.Bar
 
         Select Case oButton.Name     'Session
@@ -860,18 +860,18 @@ Partial Public Class FrmMain : Inherits Form
         Dim bSetValueOnly As Boolean = (Not (oButton.Tag Is Nothing) AndAlso oButton.Tag.ToString() = BTN_SET_VALUEONLY)
 
         If bUpdateDetailsWindow Then
-            pSetValue(CType(moItem, ISimulableInput), True)
+            pSetValue(CType(moItem, JALBERIO.FX.ISimulableInput), True)
             moDetailMngr.ShowDetail(moItem, Nothing)
         ElseIf bSetValueOnly Then
-            pSetValue(CType(moItem, ISimulableInput), False)
+            pSetValue(CType(moItem, JALBERIO.FX.ISimulableInput), False)
             moDetailMngr.ShowDetail(moItem, Nothing)
         ElseIf oButton.Name = BTN_EDIT_WATCHITEM Then
-            pSetValue(CType(moItem, ISimulableInput), False)
+            pSetValue(CType(moItem, JALBERIO.FX.ISimulableInput), False)
         ElseIf oButton.Name = BTN_ADD_WATCH Then
-            pAddWatch(CType(moItem, ISimulableOutput))
+            pAddWatch(CType(moItem, JALBERIO.FX.ISimulableOutput))
             moDetailMngr.ShowDetail(moItem, Nothing)
         ElseIf oButton.Name = BTN_INSTANT_WATCH Then
-            pAddInstantWatch(CType(moItem, ISimulableOutput))
+            pAddInstantWatch(CType(moItem, JALBERIO.FX.ISimulableOutput))
             moDetailMngr.ShowDetail(moItem, Nothing)
         ElseIf oButton.Name = BTN_REMOVE_WATCH Or oButton.Name = BTN_REMOVE_WATCHITEM Then
             moWatchMngr.RemoveWatch(moItem, ItemValuesManager.RetrieveSimulDir(moItem))
@@ -885,7 +885,7 @@ Partial Public Class FrmMain : Inherits Form
 
     Private Sub DNetBarMngr_BarClosing(ByVal sender As System.Object, ByVal e As DevComponents.DotNetBar.BarClosingEventArgs) Handles DNetBarMngr.BarClosing
 
-        Dim oMenuButton As BaseItem = DNetBarMngr.Bars(MENU_NAME).Items(VIEW_BUTTON_NAME)
+        Dim oMenuButton As DevComponents.DotNetBar.BaseItem = DNetBarMngr.Bars(MENU_NAME).Items(VIEW_BUTTON_NAME)
         Dim oBar As Bar = CType(sender, Bar)
 
         ' Closing a docked window by its own close button must keep the View menu check and the
@@ -902,7 +902,7 @@ Partial Public Class FrmMain : Inherits Form
     End Sub
 
     Private Sub SetMenuChecked(ByVal sMenuItem As String, ByVal bChecked As Boolean)
-        Dim oMenuButton As BaseItem = Me.DNetBarMngr.Bars(MENU_NAME).Items(VIEW_BUTTON_NAME)
+        Dim oMenuButton As DevComponents.DotNetBar.BaseItem = Me.DNetBarMngr.Bars(MENU_NAME).Items(VIEW_BUTTON_NAME)
 
         CType(oMenuButton.SubItems(sMenuItem), ButtonItem).Checked = bChecked
     End Sub
@@ -986,7 +986,7 @@ Partial Public Class FrmMain : Inherits Form
         Return bStop
     End Function
 
-    Private Sub pShowHideBars(ByVal oBaseItem As BaseItem, ByVal oBar As Bar)
+    Private Sub pShowHideBars(ByVal oBaseItem As DevComponents.DotNetBar.BaseItem, ByVal oBar As Bar)
         Dim oButItem As ButtonItem = CType(oBaseItem, ButtonItem)
 
         If oButItem.Checked Then
@@ -1071,7 +1071,7 @@ Partial Public Class FrmMain : Inherits Form
             moWatchMngr.SetSession(moSession)
             moWatchMngr.LoadBaskets(moSession.WatchBaskets)
 
-            moDispatcher.InitApplication(oApp.Device, oApp.UsesFailRelayChannel)
+            moDispatcher.InitApplication(oApp.Device, CType(oApp.AppObjects, AppObjects).ContainsFailRel)
 
             pShowApplication(oApp)
             pEnableUI(True)
@@ -1269,7 +1269,7 @@ Partial Public Class FrmMain : Inherits Form
 
         moWatchMngr.LoadBaskets(moSession.WatchBaskets)
 
-        moDispatcher.InitApplication(oApp.Device, oApp.UsesFailRelayChannel)
+        moDispatcher.InitApplication(oApp.Device, CType(oApp.AppObjects, AppObjects).ContainsFailRel)
 
         pShowApplication(oApp)
 
@@ -1409,7 +1409,7 @@ Partial Public Class FrmMain : Inherits Form
 
         ' Pending messages are processed before the trees are locked with BeginUpdate, so the
         ' window repaints after the long build.
-        Application.DoEvents()
+        System.Windows.Forms.Application.DoEvents()
 
         tvApplication.BeginUpdate()
         tvProfile.BeginUpdate()
@@ -1423,7 +1423,7 @@ Partial Public Class FrmMain : Inherits Form
         oProfileNode.Expand()
         tvProfile.Nodes.Add(oProfileNode)
 
-        Dim oHWtreeNode As HWProfileNode = New HWProfileNode(devApp.Device, TAB_DEV_HW_NAME)
+        Dim oHWtreeNode As HWProfileNode = New HWProfileNode(CType(devApp.Device, Device), TAB_DEV_HW_NAME)
         oHWtreeNode.DrawConnection(devApp)
         oHWtreeNode.Expand()
         tvHardware.Nodes.Add(oHWtreeNode)
@@ -1451,7 +1451,7 @@ Partial Public Class FrmMain : Inherits Form
 
     End Sub
 
-    Private Sub pConfiguration(ByVal oBaseItm As BaseItem)
+    Private Sub pConfiguration(ByVal oBaseItm As DevComponents.DotNetBar.BaseItem)
         Dim cbxTimeSlice As ComboBoxItem = DirectCast(oBaseItm, ComboBoxItem)
 
         If moDispatcher IsNot Nothing Then
@@ -1585,13 +1585,13 @@ Partial Public Class FrmMain : Inherits Form
 
         If Not oProf Is Nothing Then
             For Each oDeviceNV As DeviceNV In oProf.NVs
-                If oDeviceNV.Direction = JALBERIO.Common.Types.eDirection.In AndAlso oDeviceNV.Exported Then
+                If oDeviceNV.Direction = JALBERIO.Common.Items.eDirection.In AndAlso oDeviceNV.IsExported Then
                     moDispatcher.WriteInput(oDeviceNV)
                 End If
             Next
 
             For Each oDeviceCP As DeviceCP In oProf.CPs
-                If oDeviceCP.Exported Then
+                If oDeviceCP.IsExported Then
                     moDispatcher.WriteInput(oDeviceCP)
                 End If
             Next
@@ -1615,7 +1615,7 @@ Partial Public Class FrmMain : Inherits Form
         End If
     End Sub
 
-    Private Sub pSetType(ByVal item As ISimulableItem)
+    Private Sub pSetType(ByVal item As JALBERIO.FX.ISimulableItem)
         Dim bIsFromProfile As Boolean
         Dim oTypeForm As FrmSelectType = Nothing
 
@@ -1636,7 +1636,7 @@ Partial Public Class FrmMain : Inherits Form
             ' longer matches the new type.
             Dim watch2Rem As Watch = moWatchMngr.GetWatch(item)
 
-            moDispatcher.WriteInput(CType(item, ISimulableInput))
+            moDispatcher.WriteInput(CType(item, JALBERIO.FX.ISimulableInput))
             moItemValuesManager.ResetAllChangedItems(moDispatcher)
 
             If watch2Rem IsNot Nothing Then
@@ -1659,7 +1659,7 @@ Partial Public Class FrmMain : Inherits Form
         End If
     End Sub
 
-    Private Sub pSetValue(ByVal item As ISimulableInput, ByVal addToWatch As Boolean)
+    Private Sub pSetValue(ByVal item As JALBERIO.FX.ISimulableInput, ByVal addToWatch As Boolean)
         Dim oFrm As New Form
         Dim uft As IFormEditor
 
@@ -1688,7 +1688,7 @@ Partial Public Class FrmMain : Inherits Form
         moSession.NeedSave = True
     End Sub
 
-    Private Sub pAddWatch(ByVal item As ISimulableOutput)
+    Private Sub pAddWatch(ByVal item As JALBERIO.FX.ISimulableOutput)
 
         ' An output that is not a structure field goes through the type dialog first. Analog and
         ' digital output ports are reset to their defaults before being watched.
@@ -1718,7 +1718,7 @@ Partial Public Class FrmMain : Inherits Form
         moWatchMngr.AddWatch(item, eSimulDir.Output)
     End Sub
 
-    Private Sub pAddInstantWatch(ByVal item As ISimulableOutput)
+    Private Sub pAddInstantWatch(ByVal item As JALBERIO.FX.ISimulableOutput)
         ' The mutex keeps one query in flight at a time. It is released after the result is shown.
         delMutex.WaitOne()
 
@@ -1827,7 +1827,7 @@ Partial Public Class FrmMain : Inherits Form
 #End Region
 
 #Region " Details Events "
-    Private Sub moDetailMngr_ItemValueModified(ByVal item As ISimulableInput) Handles moDetailMngr.ItemValueModified
+    Private Sub moDetailMngr_ItemValueModified(ByVal item As JALBERIO.FX.ISimulableInput) Handles moDetailMngr.ItemValueModified
         moDispatcher.WriteInput(item)
         moWatchMngr.UpdateWatch(item, eSimulDir.Input)
         moSession.NeedSave = True
@@ -1835,7 +1835,7 @@ Partial Public Class FrmMain : Inherits Form
         moItemValuesManager.ChangeItemValue(item)
     End Sub
 
-    Private Sub moDetailMngr_ItemValueVisualized(ByVal item As ISimulableItem) Handles moDetailMngr.ItemValueVisualized
+    Private Sub moDetailMngr_ItemValueVisualized(ByVal item As JALBERIO.FX.ISimulableItem) Handles moDetailMngr.ItemValueVisualized
         If TypeOf item Is IApplicationItem Then
             Dim ItmTmp As IApplicationItem = CType(item, IApplicationItem)
             If (ItmTmp.Direction = eDirection.Out) Then
@@ -1870,13 +1870,13 @@ Partial Public Class FrmMain : Inherits Form
                 ' A structure field is draggable only when its root item is connected. Items of
                 ' Custom special type, or with no type, are never dragged.
                 If oDevItem.IsFieldItem Then
-                    bIsMasterConnected = CType(oDevItem.RetrieveRoot(), JALBERIO.FX.Profiles.DeviceItem).Connected
+                    bIsMasterConnected = CType(oDevItem.RetrieveRoot(), JALBERIO.FX.Profiles.DeviceItem).IsConnected
                 Else
-                    bIsMasterConnected = oDevItem.Connected
+                    bIsMasterConnected = oDevItem.IsConnected
                 End If
 
                 If bIsMasterConnected Then
-                    moItem = CType(oDevItem, ISimulableItem)
+                    moItem = CType(oDevItem, JALBERIO.FX.ISimulableItem)
 
                     If moItem.GetTypeInfo IsNot Nothing AndAlso JALBERIO.Common.Types.SNVTTypeBuilder.GetSpecialType(moItem.GetTypeInfo) <> eSpecialType.Custom Then
                         tvProfile.DoDragDrop(moItem, DragDropEffects.Copy)
@@ -1914,15 +1914,15 @@ Partial Public Class FrmMain : Inherits Form
                     End If
 
                     If oDeviceItem.IsFieldItem Then
-                        bIsMasterConnected = CType(oDeviceItem.RetrieveRoot(), JALBERIO.FX.Profiles.DeviceItem).Connected
+                        bIsMasterConnected = CType(oDeviceItem.RetrieveRoot(), JALBERIO.FX.Profiles.DeviceItem).IsConnected
                     Else
-                        bIsMasterConnected = oDeviceItem.Connected
+                        bIsMasterConnected = oDeviceItem.IsConnected
                     End If
 
                     ' Only connected items, or fields of a connected root, get a context menu.
                     ' Left click shows details for any profile item.
                     If bIsMasterConnected Then     'Aggiunta caricamento solo degli oggetti aventi il master
-                        moItem = CType(oDeviceItem, ISimulableItem)
+                        moItem = CType(oDeviceItem, JALBERIO.FX.ISimulableItem)
                         pEnableContextMenu(moItem, ItemValuesManager.RetrieveSimulDir(moItem))
                     End If
                 End If
@@ -2049,8 +2049,8 @@ Partial Public Class FrmMain : Inherits Form
             Me.tvApplication.SelectedNode = mynode
 
             Dim oItem As Object = pRetrieveItem(mynode)
-            If TypeOf oItem Is BaseItem Then
-                Dim oBaseItem As BaseItem = CType(oItem, BaseItem)
+            If TypeOf oItem Is JALBERIO.Common.Items.IApplicationItem Then
+                Dim oBaseItem As Object = CType(oItem, Object)
 
                 If TypeOf oBaseItem.Value Is NumericValue Then
                     Dim tmpVal As NumericValue = DirectCast(oBaseItem.Value, NumericValue)
@@ -2058,11 +2058,11 @@ Partial Public Class FrmMain : Inherits Form
                     tmpVal.System = moUnitsSystem
                 End If
 
-                If TypeOf oBaseItem Is ISimulableItem Then
+                If TypeOf oBaseItem Is JALBERIO.FX.ISimulableItem Then
                     ' Application inputs cannot be dragged or given a context menu. Only outputs
                     ' and other simulable items can.
                     If TypeOf oBaseItem Is Input Then Return
-                    moItem = CType(oBaseItem, ISimulableItem)
+                    moItem = CType(oBaseItem, JALBERIO.FX.ISimulableItem)
 
                     Dim tInf As AbstractType = moItem.GetTypeInfo()
 
@@ -2098,16 +2098,16 @@ Partial Public Class FrmMain : Inherits Form
             End If
 
             If (e.Button = MouseButtons.Right) Then
-                If TypeOf oItem Is BaseItem Then
-                    Dim bTemp As BaseItem = CType(oItem, BaseItem)
+                If TypeOf oItem Is JALBERIO.Common.Items.IApplicationItem Then
+                    Dim bTemp As Object = CType(oItem, Object)
 
                     If TypeOf bTemp.Value Is NumericValue Then
                         DirectCast(bTemp.Value, NumericValue).System = moUnitsSystem
                     End If
 
-                    If TypeOf bTemp Is ISimulableItem Then
+                    If TypeOf bTemp Is JALBERIO.FX.ISimulableItem Then
                         If TypeOf bTemp Is Input Then Exit Sub
-                        moItem = CType(bTemp, ISimulableItem)
+                        moItem = CType(bTemp, JALBERIO.FX.ISimulableItem)
 
                         pEnableContextMenu(moItem, ItemValuesManager.RetrieveSimulDir(moItem))
                     End If
@@ -2133,7 +2133,7 @@ Partial Public Class FrmMain : Inherits Form
         End If
     End Sub
 
-    Private Sub pSelectTargets(ByVal oSource As ISource, ByVal oTreeView As TreeView)
+    Private Sub pSelectTargets(ByVal oSource As JALBERIO.FX.ISource, ByVal oTreeView As TreeView)
         Dim oNode As TreeNode
 
         For Each oNode In oTreeView.Nodes
@@ -2141,8 +2141,8 @@ Partial Public Class FrmMain : Inherits Form
         Next
     End Sub
 
-    Private Sub pFindTargetNodes(ByVal oSource As ISource, ByVal oRootNode As TreeNode)
-        Dim oTarget As ITarget
+    Private Sub pFindTargetNodes(ByVal oSource As JALBERIO.FX.ISource, ByVal oRootNode As TreeNode)
+        Dim oTarget As JALBERIO.FX.ITarget
         Dim oNode As TreeNode
 
         For Each oTarget In oSource.Targets
@@ -2161,7 +2161,7 @@ Partial Public Class FrmMain : Inherits Form
         Next
     End Sub
 
-    Private Sub pSelectSource(ByVal oTarget As ITarget, ByVal oTreeView As TreeView)
+    Private Sub pSelectSource(ByVal oTarget As JALBERIO.FX.ITarget, ByVal oTreeView As TreeView)
         Dim oNode As TreeNode
 
         For Each oNode In oTreeView.Nodes
@@ -2169,7 +2169,7 @@ Partial Public Class FrmMain : Inherits Form
         Next
     End Sub
 
-    Private Sub pFindSourceNode(ByVal oTarget As ITarget, ByVal oRootNode As TreeNode)
+    Private Sub pFindSourceNode(ByVal oTarget As JALBERIO.FX.ITarget, ByVal oRootNode As TreeNode)
         Dim oNode As TreeNode
 
         For Each oNode In oRootNode.Nodes
@@ -2212,7 +2212,7 @@ Partial Public Class FrmMain : Inherits Form
 #End Region
 
 #Region " Context Menu "
-    Private Sub pEnableContextMenu(ByVal item As ISimulableItem, ByVal simulDir As eSimulDir)
+    Private Sub pEnableContextMenu(ByVal item As JALBERIO.FX.ISimulableItem, ByVal simulDir As eSimulDir)
         Dim oEnableMenu As Boolean = False
         Dim hasWatch As Boolean
         Dim isWritable As Boolean = True
@@ -2441,6 +2441,9 @@ Partial Public Class FrmMain : Inherits Form
 
         End If
 
+        ' The framework database also serves the loaders' type defaults (DBConnections).
+        JALBERIO.Common.DBConnections.CreateInstance(fxframeworkdbFolder)
+
         ReDim maPaths(4)
 
         'get Paths for TypeBuilder, AppBuilder and Deviceconfig
@@ -2448,15 +2451,15 @@ Partial Public Class FrmMain : Inherits Form
             maPaths(TYPES_PATH_INDEX) = fxframeworkdbFolder & "\Types"
             maPaths(OBJECTS_PATH_INDEX) = fxframeworkdbFolder & "\Objects"
             maPaths(DEVICES_PATH_INDEX) = fxframeworkdbFolder & "\Devices"
-            maPaths(OEM_TABLE_TYPES_PATH_INDEX) = fxframeworkdbFolder & " \Types"
-            maPaths(MC_TABLE_TYPES_PATH_INDEX) = fxframeworkdbFolder & " \Types"
+            maPaths(OEM_TABLE_TYPES_PATH_INDEX) = fxframeworkdbFolder & "\Types"
+            maPaths(MC_TABLE_TYPES_PATH_INDEX) = fxframeworkdbFolder & "\Types"
         Else
             If (startupPath Is Nothing Or (startupPath = "")) Then
                 maPaths(TYPES_PATH_INDEX) = fxframeworkdbFolder & "\Types"
                 maPaths(OBJECTS_PATH_INDEX) = fxframeworkdbFolder & "\Objects"
                 maPaths(DEVICES_PATH_INDEX) = fxframeworkdbFolder & "\Devices"
-                maPaths(OEM_TABLE_TYPES_PATH_INDEX) = fxframeworkdbFolder & " \Types"
-                maPaths(MC_TABLE_TYPES_PATH_INDEX) = fxframeworkdbFolder & " \Types"
+                maPaths(OEM_TABLE_TYPES_PATH_INDEX) = fxframeworkdbFolder & "\Types"
+                maPaths(MC_TABLE_TYPES_PATH_INDEX) = fxframeworkdbFolder & "\Types"
             Else
                 ' A plug-in started with a path reads types from Profiles and the two NV tables
                 ' from Devices\Bin\Oem and Devices\Bin\Mc.

@@ -181,6 +181,7 @@ Public Class FrmMain
 
         'Server initialization
         moServer = New ExpressServer.Server(_sMainDBPath)
+        AddHandler moServer.ApplicationLoaded, AddressOf _applicationLoadedHandler
 
         'Perform modification on form
         _layoutForm()

@@ -75,13 +75,13 @@ Public Class CompilersInterop
 	Private Const GLOBAL_FIXED_AREA_ID As Short = 62
 	Private Const GLOBAL_VARIABLE_AREA_ID As Short = 63
 
-	Private moDBConnects As DBConnections
+	Private moDBConnects As JALBERIO.Common.DBConnections
 
 #End Region
 
 	<System.Runtime.InteropServices.ComVisible(True)> _
 	Public Sub SetDBPath(ByVal dbPath As String)
-		moDBConnects = New DBConnections(dbPath)
+		moDBConnects = New JALBERIO.Common.DBConnections(dbPath)
 	End Sub
 
 	''' <summary>
@@ -113,7 +113,7 @@ Public Class CompilersInterop
 		Dim NVOExtAp As ExtendedArea
 		Dim newRoot As Xml.XmlElement
 		Dim compilerCon As Xml.XmlDocument
-		Dim targetApp As Application
+		Dim targetApp As Applications.Application
 		Dim dapp As DeviceApplication
 		Dim dev As Device
 
@@ -124,7 +124,7 @@ Public Class CompilersInterop
 		newRoot = xmlAppDoc.DocumentElement
 
 		With moDBConnects
-			AppMngr = New ApplicationManager(.ProfilesPath, .MCTablePath, .OEMTablePath, .DevicesPath, .ObjectsPath)
+			AppMngr = New ApplicationManager(.SnvtPath, .MCTablePath, .OEMTablePath, .DevicesPath, .ObjectsPath)
 		End With
 
 		targetApp = AppMngr.LoadInteropApplication(newRoot)
@@ -145,17 +145,17 @@ Public Class CompilersInterop
 		' events.
 		If Not eventElem Is Nothing AndAlso dev.SupportsEvents Then
 			'create the event broadcasting and build event
-			sysEvent = sysEventManager.BuildSystemEvent(dapp.Device.EventSettings)
+			sysEvent = sysEventManager.BuildSystemEvent(dev.EventSettings)
 			eventMngr = New EventMngrAttrBase
 			eventsColl = eventMngr.Build(eventElem)
-			dapp.LoadEvents(eventsColl)
+			dapp.LoadEvents(New List(Of JALBERIO.Common.Events.IEvent)(eventsColl.Cast(Of JALBERIO.Common.Events.IEvent)()))
 		End If
 
 		'find the TrendEvent element and check if the device supports Trends
 		trendElem = CType(newRoot.SelectSingleNode(XML_TRENDS_AREA_ELEM), Xml.XmlElement)
 		If Not trendElem Is Nothing AndAlso dev.SupportsTrends Then
 			'build the trendEvent out of trendEvent grand node and the devConfig
-			trdEvent = sysEventManager.BuildTrendEvent(dapp.Device.TrendSettings, typeEx)
+			trdEvent = sysEventManager.BuildTrendEvent(dev.TrendSettings, typeEx)
 			trendEventElem = CType(trendElem.SelectSingleNode(XML_TREND_EVENT_ELEM), Xml.XmlElement)
 			'build trendEventManager (contains method to update the trendEvent
 			'trend event is writable only when the grand node exists.
@@ -166,7 +166,7 @@ Public Class CompilersInterop
 				'update the trendEvent object
 				trendEventManager.UpdateTrendEvent(trdEvent, trendEventElem)
 			End If
-			dapp.LoadTrendEvent(trdEvent)
+			dapp.TrendContainer.LoadTrendEvent(trdEvent)
 
 			trendMngr = New TrendMngrAttrBase
 			trends = trendMngr.Build(trendElem)
@@ -176,7 +176,7 @@ Public Class CompilersInterop
 
 			' Unit conversion IDs are set before the trends are loaded into the application.
 			pSetUnitConversionID(compInfo, trendUoM, typeEx, trends)
-			dapp.LoadTrends(trends)
+			dapp.TrendContainer.LoadTrends(New List(Of JALBERIO.Common.Trends.ITrend)(trends.Cast(Of JALBERIO.Common.Trends.ITrend)()))
 		End If
 
 		tstElem = CType(newRoot.SelectSingleNode(XML_TESTING_TABLE_ELEM), Xml.XmlElement)
@@ -196,7 +196,7 @@ Public Class CompilersInterop
 		End If
 
 		If Not targetApp.AddressBook Is Nothing Then
-			pCreateAddBookNode(compilerCon, targetApp.DeviceApplications(0).Device.Services, targetApp.AddressBook)
+			pCreateAddBookNode(compilerCon, dev.SupportedServices, targetApp.AddressBook)
 		End If
 
 		CompileExtendedArea = compilerCon.OuterXml
@@ -516,6 +516,7 @@ Public Class CompilersInterop
 		Dim gwMngr As GwObjectManager
 		Dim gwNode As AppObject
 		Dim compiler As ObjectCompiler = Nothing
+		Dim gwCompiler As JALBERIO.FX.Compilers.Objetcs.ObjectCompiler = Nothing
 
 		Dim objXmlDoc As New Xml.XmlDocument
 		Dim typeEx As TypeBuilderEx
@@ -561,15 +562,16 @@ Public Class CompilersInterop
 			If Not objNode.Attributes("DevSubType") Is Nothing Then _
 			  devSubtype = objNode.Attributes("DevSubType").Value()
 
-			gwMngr = New GwObjectManager(typeEx)
-			gwNode = gwMngr.Build(objStream)
+			gwMngr = New GwObjectManager()
+			gwNode = CType(gwMngr.Build(objStream), AppObject)
 
 			Select Case devType
 				Case "N2Open"
-					compiler = New N2GatewayCompiler()
+					gwCompiler = New JALBERIO.FX.Compilers.Objetcs.N2GatewayCompiler()
 
 				Case "Sys91"
-					compiler = New Sys91Compiler(devSubtype)
+					' The Sys91 compiler is written on the other gateway model (074), which is not built.
+					Throw New NotSupportedException("Sys91 gateway objects are not supported.")
 
 				' Debug.Assert has no effect in release builds. compiler then stays Nothing
 				' and the export call below throws NullReferenceException.
@@ -585,7 +587,11 @@ Public Class CompilersInterop
 			compiler = New RoomSensorCompiler()
 		End If
 
-		objStream = compiler.ExportObject(gwNode)
+		If Not gwCompiler Is Nothing Then
+			objStream = gwCompiler.GetHexStream(gwNode)
+		Else
+			objStream = compiler.ExportObject(gwNode)
+		End If
 	End Sub
 
 	''' <summary>
@@ -674,7 +680,7 @@ Public Class CompilersInterop
 		End If
 	End Sub
 
-	Private Sub pCreateAddBookNode(ByVal extAppDoc As Xml.XmlDocument, ByVal devServices As Services, ByVal addrBook As AddressBook)
+	Private Sub pCreateAddBookNode(ByVal extAppDoc As Xml.XmlDocument, ByVal devServices As Devices.Services.Services, ByVal addrBook As AddressBook)
 		Dim addBookNode As Xml.XmlNode
 		Dim ContactsNode As Xml.XmlNode
 		Dim contactNode As Xml.XmlNode
@@ -691,7 +697,7 @@ Public Class CompilersInterop
 			For Each c As Contact In g.Contacts
 				' Only exported contacts are written. Each must have an SMS property, since
 				' its reference is read without a check.
-				If c.Exported Then
+				If c.IsExported Then
 					contactNode = XMLUtility.AddNode(extAppDoc, ContactsNode, XML_CONTACT_ELEM)
 
 					XMLUtility.AddNode(extAppDoc, contactNode, XML_CONTACT_KEY_ELEM, c.Key)
@@ -707,12 +713,12 @@ Public Class CompilersInterop
 		parametersNode = XMLUtility.AddNode(extAppDoc, addBookNode, XML_PARAMETERS_ELEM)
 		' The device's services must include an SMS service. Only parameters that can be
 		' changed from the display are listed.
-		Dim smsservice As SmsService = CType(devServices(eServiceType.Sms), SmsService)
+		Dim smsservice As Devices.Services.SmsService = CType(devServices(eServiceType.Sms), Devices.Services.SmsService)
 		For Each p As Parameter In smsservice.Parameters
 			If p.DisplayChangeable Then
 				parameterNode = XMLUtility.AddNode(extAppDoc, parametersNode, XML_PARAMETER_ELEM)
 				XMLUtility.AddNode(extAppDoc, parameterNode, XML_PARAM_KEY_ELEM, p.Key)
-				XMLUtility.AddNode(extAppDoc, parameterNode, XML_PARAM_REF_ELEM, p.DisplayReference)
+				XMLUtility.AddNode(extAppDoc, parameterNode, XML_PARAM_REF_ELEM, p.DisplayReference(ExportManager.eDisplayRefType.ServiceParameter))
 			End If
 		Next
 	End Sub

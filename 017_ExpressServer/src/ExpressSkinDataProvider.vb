@@ -101,7 +101,7 @@ Public Class ExpressSkinDataProvider
             If varType = JALBERIO.FX.eVarType.NETWORK_ITEM Then
                 For Each netItem In netProfile.NetworkItems
                     ' Only permanent items count, and the first one at this position wins.
-                    If netItem.IsPermanent AndAlso netItem.PositionIndex = index Then
+                    If netItem.IsPermanent AndAlso netItem.Index = index Then
                         If subIndexes Is Nothing Then
                             Return netItem
                         Else
@@ -125,7 +125,7 @@ Public Class ExpressSkinDataProvider
         Dim devIndex As Int16
         For Each devApp In devApps
             If devIndex = index Then
-                Return devApp.DevProfile
+                Return CType(devApp.Profile, IDeviceProfile)
             End If
             devIndex += 1
         Next
@@ -266,7 +266,7 @@ Public Class ExpressSkinDataProvider
     '-------------------------------------------------------------------------------
     ' UnitsOfMeasure
     '-------------------------------------------------------------------------------
-    Public Property UnitsOfMeasure() As JALBERIO.Common.Units.MeasurementSystem Implements JALBERIO.Common.Items.Providers.IDataProvider.UnitsOfMeasure
+    Public Property UnitsOfMeasure() As JALBERIO.Common.UoM.eMeasureSystem Implements JALBERIO.Common.Items.Providers.IDataProvider.UnitsOfMeasure
         Get
             ' Any other stored value falls through and returns the default of MeasurementSystem.
             Select Case _eUoMSet
@@ -276,7 +276,7 @@ Public Class ExpressSkinDataProvider
                     Return JALBERIO.Common.Units.MeasurementSystem.IMPERIAL
             End Select
         End Get
-        Set(ByVal Value As JALBERIO.Common.Units.MeasurementSystem)
+        Set(ByVal Value As JALBERIO.Common.UoM.eMeasureSystem)
 
             Select Case Value
                 Case JALBERIO.Common.Units.MeasurementSystem.METRIC

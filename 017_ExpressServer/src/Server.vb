@@ -59,6 +59,8 @@ Public Class Server
 
     Public Sub New(ByVal dbPath As String)
         msDatabasePath = dbPath
+        ' The type, device and object builders find the database through DBConnections.
+        DBConnections.CreateInstance(dbPath)
         _skinDataProvider = New ExpressSkinDataProvider()
     End Sub
 
@@ -251,8 +253,8 @@ Public Class Server
             net = _app.NetworkProfile
             For Each item As INetworkItem In net.NetworkItems
                 'Just for static items we update value (it it's a static structure, it fails)
-                If CType(item, IApplicationItem).IsPermanent AndAlso CType(item, IConnectionItem).InternalConnected Then
-                    For Each mTarget As ITarget In CType(item, ISource).Targets
+                If CType(item, IApplicationItem).IsPermanent AndAlso CType(item, JALBERIO.Common.Items.IConnectionItem).InternalConnected Then
+                    For Each mTarget As JALBERIO.Common.Items.ITarget In CType(item, JALBERIO.Common.Items.ISource).Targets
                         dev = CType(mTarget, IDeviceCP)
                         If Not CType(item, IItem).Value.IsInvalid Then
                             CType(dev, IItem).Value = CType(item, IItem).Value
@@ -284,7 +286,7 @@ Public Class Server
         ' Sized to the device application count. A count of zero gives an empty array.
         ReDim tableArray(_app.DeviceApplications.Count - 1)
         For Each devApp As IDeviceApplication In _app.DeviceApplications
-            tableArray(i) = ApplicationCompiler.CompileCPValues(devApp.DevProfile)
+            tableArray(i) = ApplicationCompiler.CompileCPValues(CType(devApp.Profile, IDeviceProfile))
             i += 1
         Next
 

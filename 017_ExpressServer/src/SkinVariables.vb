@@ -148,10 +148,13 @@ Public Class ItemSkinVariable
 
     Public Event ValueChanged As ValueChangedHandler Implements IItem.ValueChanged
 
-    Public ReadOnly Property [ReadOnly]() As Boolean Implements IItem.ReadOnly
+    Public Property [ReadOnly]() As Boolean Implements IItem.ReadOnly
         Get
             Return _item.ReadOnly
         End Get
+        Set(ByVal value As Boolean)
+            _item.ReadOnly = value
+        End Set
     End Property
 
     Public Sub ResetToDefault() Implements IItem.ResetToDefault

@@ -429,7 +429,7 @@ namespace JALBERIO.PlugIns
 		private String[] getPlugInDllFileName(String plugInDir)
 		{
 			//plugInDir= ".\plug-ins\aPlugIn"
-			int lastSlash = plugInDir.LastIndexOf('\\');
+			int lastSlash = plugInDir.LastIndexOf(Path.DirectorySeparatorChar);
 			String plugInName;
 			if(lastSlash != -1)
 			{

@@ -1,6 +1,5 @@
 using System;
 using JALBERIO.Common;
-using JALBERIO.Security;
 
 namespace JALBERIO.PlugIns
 {

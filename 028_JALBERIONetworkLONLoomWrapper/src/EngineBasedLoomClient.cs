@@ -1,5 +1,5 @@
 using System;
-using NLX = Echelon.Xif;
+
 using JALBERIO.Common.AsynchEngine;
 using JALBERIO.Network;
 
@@ -26,6 +26,8 @@ namespace JALBERIO.Network.LON.LoomWrapper
 
         //exclusive mode support
         protected int _exclusiveModeKey = -1;
+        // The enqueueing mode of the requests the client makes for itself.
+        protected const int ENQUEUEING_MODE_ORIGINAL = 0;
         /// <summary>
         /// Next exclusive-mode key to hand out. It counts from 0 and wraps, so a handed-out key is
         /// never the -1 "not exclusive" marker.

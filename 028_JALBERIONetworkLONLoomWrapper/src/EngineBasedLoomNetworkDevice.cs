@@ -4,7 +4,6 @@ namespace JALBERIO.Network.LON.LoomWrapper
 	using JALBERIO.Common.AsynchEngine;
 	using JALBERIO.Common;
 	using JALBERIO.Network;
-	using JALBERIO.Common.Catalog;
 	using System.Windows.Forms;
 	
 	/// <summary>

@@ -1,5 +1,5 @@
 using System;
-using Echelon.Xif.Converter; // FieldType
+using static NLX.Converter; // FieldType
 using JALBERIO.Common;
 using JALBERIO.Common.AsynchEngine;
 using JALBERIO.Network;

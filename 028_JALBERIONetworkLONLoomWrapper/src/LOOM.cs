@@ -3,6 +3,7 @@ using System.Collections;
 using JALBERIO.Common;
 using JALBERIO.Network;
 using NLX;
+using JALBERIO.FXCommProN2.Server.Interfaces;
 namespace JALBERIO.Network.LON.LoomWrapper
 {
 	#region [NLXSynchroValue]
@@ -198,7 +199,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                     // The three string and character network-variable types are MUTABLE whatever
                     // the converter decoded, even in reduced mode. Their raw bytes are built by
                     // MakeRawDataForTextual instead of by the converter.
-                    if (_fieldType == NLX.Converter.FieldType.NV && 
+                    if (_fieldType == NLX.Converter.FieldType.Nv && 
                         (_typeIndex == SNVT_str_asc ||
                          _typeIndex == SNVT_str_int ||
                          _typeIndex == SNVT_char_asc))
@@ -245,7 +246,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 				{
 					case (NLX.Converter.FieldType.CP):
 						return NetworkVarType.CONFIGURATION_PROPERTY;
-					case (NLX.Converter.FieldType.NV):
+					case (NLX.Converter.FieldType.Nv):
 						return NetworkVarType.NETWORK_VARIABLE;
 					default:
 						throw new Exception ("CODE ERROR");

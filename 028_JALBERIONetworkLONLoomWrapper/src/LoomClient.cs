@@ -151,7 +151,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                     proj = projs[i];
                     if (proj.Name == projectName)
                         break;
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(proj);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(proj)) System.Runtime.InteropServices.Marshal.ReleaseComObject(proj);
                     proj = null;
                 }
                 if (proj != null)
@@ -165,14 +165,14 @@ namespace JALBERIO.Network.LON.LoomWrapper
                         _createProject(networkInterface, projectName);
                     }
                     // The matched reference is released here; _attachProject fetches its own.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(proj);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(proj)) System.Runtime.InteropServices.Marshal.ReleaseComObject(proj);
                     proj = null;
                 }
                 else
                     _createProject(networkInterface, projectName);
 
                 _attachProject(projectName);
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(projs);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(projs)) System.Runtime.InteropServices.Marshal.ReleaseComObject(projs);
                 projs = null;
             }
             catch (Exception ex)
@@ -213,7 +213,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                 if (dev != null)
                 {
                     id = dev.id;
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(dev);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(dev)) System.Runtime.InteropServices.Marshal.ReleaseComObject(dev);
                     devs.RemoveById(id);
                 }
             }
@@ -222,7 +222,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                 Trace.WriteLine("ex " + ex.Message);
                 if (dev != null)
                 {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(dev);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(dev)) System.Runtime.InteropServices.Marshal.ReleaseComObject(dev);
                     dev = null;
                 }
             }
@@ -237,7 +237,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                     if (dev != null)
                     {
                         id = dev.id;
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(dev);
+                        if (System.Runtime.InteropServices.Marshal.IsComObject(dev)) System.Runtime.InteropServices.Marshal.ReleaseComObject(dev);
                         devs.RemoveById(id);
                     }
                 }
@@ -246,7 +246,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                     Trace.WriteLine("ex " + ex.Message);
                     if (dev != null)
                     {
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(dev);
+                        if (System.Runtime.InteropServices.Marshal.IsComObject(dev)) System.Runtime.InteropServices.Marshal.ReleaseComObject(dev);
                         dev = null;
                     }
                 }
@@ -391,6 +391,15 @@ namespace JALBERIO.Network.LON.LoomWrapper
             }
         }
 
+        /// <summary>
+        /// Progress of the long operations (explore, downloads, file transfers) of this client.
+        /// </summary>
+        public event LongOperationProgressUpdate progress
+        {
+            add { _progrListener += value; }
+            remove { _progrListener -= value; }
+        }
+
         public int MeasurementSystemIndex
         {
             get { return measurementIndex; }
@@ -445,7 +454,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                     {
                         if (_directMessaging != null)
                         {
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(_directMessaging);
+                            if (System.Runtime.InteropServices.Marshal.IsComObject(_directMessaging)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_directMessaging);
                             _directMessaging = null;
                         }
                         CloseNetwork();
@@ -454,7 +463,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                         // so the project reference is released here as well.
                         if (_proj != null)
                         {
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(_proj);
+                            if (System.Runtime.InteropServices.Marshal.IsComObject(_proj)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_proj);
                             _proj = null;
                         }
 
@@ -467,7 +476,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                             _loomServer.Free();
                         }
 
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(_loomServer);
+                        if (System.Runtime.InteropServices.Marshal.IsComObject(_loomServer)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_loomServer);
                         _loomServer = null;
 
                         if (_bClone)
@@ -530,7 +539,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
         {
             if (_directMessaging != null)
             {
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(_directMessaging);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(_directMessaging)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_directMessaging);
                 _directMessaging = null;
             }
         }
@@ -592,9 +601,9 @@ namespace JALBERIO.Network.LON.LoomWrapper
                     bSuccess = true;
                     break;
                 }
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(proj);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(proj)) System.Runtime.InteropServices.Marshal.ReleaseComObject(proj);
             }
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(projs);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(projs)) System.Runtime.InteropServices.Marshal.ReleaseComObject(projs);
             if (!bSuccess)
                 throw new JALBERIOLoomException("Project not found name=" + projectName);
         }
@@ -609,7 +618,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
             {
                 if (_directMessaging != null)
                 {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(_directMessaging);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(_directMessaging)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_directMessaging);
                     _directMessaging = null;
                 }
 
@@ -619,7 +628,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                     _bCloseProjectRequired = false;
                 }
 
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(_proj);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(_proj)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_proj);
                 _proj = null;
             }
         }
@@ -670,10 +679,10 @@ namespace JALBERIO.Network.LON.LoomWrapper
             BelraVexFolders fldrs = proj.folders;
             BelraVexFolder fldr = fldrs.Add(DEF_FOLDERNAME);
             (proj as _BelraVexProject).CloseProject();
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(fldr);
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(fldrs);
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(proj);
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(projs);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(fldr)) System.Runtime.InteropServices.Marshal.ReleaseComObject(fldr);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(fldrs)) System.Runtime.InteropServices.Marshal.ReleaseComObject(fldrs);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(proj)) System.Runtime.InteropServices.Marshal.ReleaseComObject(proj);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(projs)) System.Runtime.InteropServices.Marshal.ReleaseComObject(projs);
         }
 
         /// <summary>
@@ -749,7 +758,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                 else
                     if (obj is BelraVexConfiguration) rawNet = (byte[])(obj as BelraVexConfiguration).rawNetworkValue;
                     else throw new Exception("Unexpected network item: we handle only CP or NV");
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(obj);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(obj)) System.Runtime.InteropServices.Marshal.ReleaseComObject(obj);
 
                 IJCIValue value = networkItem.VarType.createInstance(rawNet);
                 value.Units = measurementIndex;
@@ -774,7 +783,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                     if (obj is BelraVexConfiguration) (obj as BelraVexConfiguration).rawNetworkValue = newValue.rawData;
                     else throw new Exception("Unexpected network item: we handle onle CP or NV");
 
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(obj);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(obj)) System.Runtime.InteropServices.Marshal.ReleaseComObject(obj);
             }
         }
         #endregion

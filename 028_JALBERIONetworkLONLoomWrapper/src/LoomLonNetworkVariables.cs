@@ -1,6 +1,6 @@
 using System;
 
-using NLX = Echelon.Xif;
+
 using JALBERIO.Network;
 using WelviLia;
 using System.Runtime.InteropServices;
@@ -81,7 +81,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 
             // The COM wrapper is released once the CPs are built. After this, cfg must not be
             // used.
-            Marshal.ReleaseComObject(cfg);
+            if (Marshal.IsComObject(cfg)) Marshal.ReleaseComObject(cfg);
             return result;
         }
 

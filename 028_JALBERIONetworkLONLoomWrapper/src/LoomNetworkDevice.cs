@@ -5,13 +5,14 @@ using System.Windows.Forms;
 using Wrap = WelviLia;
 using JALBERIO.Common;
 
+using JALBERIO.FXCommProN2.Server.Interfaces;
 namespace JALBERIO.Network.LON.LoomWrapper
 {
 	/******************************************** LoomNetworkDevice *********************************/
 	/// <summary>
 	/// This class is made up for the single device use case (downloading firmware for a single device)
 	/// </summary>
-	public partial class LoomNetworkDevice : LoomClient,ILonNetworkDevice
+	public partial class LoomNetworkDevice : LoomClient,ILonNetworkDevice,ILongOperation
 	{
 		bool _bDirectMessaginIsBoundToDevice=false;
 		private class SharedDeviceInfo
@@ -596,7 +597,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                 // The file is closed after run returns, whether the write succeeded or not.
                 // _blockingOperationInProgress lets abort() reach the locker while it runs.
                 FTPRandomWriteBlocker locker = new FTPRandomWriteBlocker(this, fileID, offset, buffer);
-                locker.MaxExecutionTime = _computeTimeout(buffer.Length);
+                locker.MaxExecutionTime = (int)_computeTimeout(buffer.Length);
                 _blockingOperationInProgress = locker;
                 locker.FireDoEvents = this._bFireEventsDuringBlockingOperation;
                 LongOperationResult ret = locker.run();
@@ -613,7 +614,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 		public LongOperationResult blockingSequentialFTPWrite(int fileID,byte[] buffer)
 		{
                 FTPSequentialWriteBlocker locker = new FTPSequentialWriteBlocker(this, fileID, buffer);
-                locker.MaxExecutionTime = _computeTimeout(buffer.Length);
+                locker.MaxExecutionTime = (int)_computeTimeout(buffer.Length);
                 _blockingOperationInProgress = locker;
                 locker.FireDoEvents = this._bFireEventsDuringBlockingOperation;
                 LongOperationResult ret = locker.run();
@@ -634,7 +635,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                 // buffer is whatever the read completion returned; it is null when the read
                 // failed.
                 FTPRandomReadBlocker locker = new FTPRandomReadBlocker(this, fileID, offset, nBytes);
-                locker.MaxExecutionTime = _computeTimeout(nBytes);
+                locker.MaxExecutionTime = (int)_computeTimeout(nBytes);
                 _blockingOperationInProgress = locker;
                 locker.FireDoEvents = this._bFireEventsDuringBlockingOperation;
                 object retData;
@@ -835,12 +836,12 @@ namespace JALBERIO.Network.LON.LoomWrapper
             // and direct messaging to the current neuron ID.
             if (_device != null)
             {
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(_device);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(_device)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_device);
                 _device = null;
             }
             if (_ftp != null)
             {
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(_ftp);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(_ftp)) System.Runtime.InteropServices.Marshal.ReleaseComObject(_ftp);
                 _ftp = null;
             }
 			_filesCount=-1;			
@@ -1119,7 +1120,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 			for(int block=0;block<chunks;++block)
 			{
 				for(int i=0;i<BYTES_WRITTEN_EACH_TIME;++i)
-					pdu[i]=data[i+BYTES_WRITTEN_EACH_TIME*block];
+					pdu[(byte)i]=data[i+BYTES_WRITTEN_EACH_TIME*block];
 				pdu.length=BYTES_WRITTEN_EACH_TIME;
 				//try 3 times
 				bool retry=true;
@@ -1151,7 +1152,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 			{
 				pdu.length=lastBlockLen;
 				for(int i=0;i<lastBlockLen;++i)
-					pdu[i]=data[i+BYTES_WRITTEN_EACH_TIME*chunks];
+					pdu[(byte)i]=data[i+BYTES_WRITTEN_EACH_TIME*chunks];
 				//try 3 times
 				bool retry=true;
 				int retriesLeft=MAX_WRITE_RETRIES;

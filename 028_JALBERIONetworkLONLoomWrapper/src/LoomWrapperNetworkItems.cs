@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using JALBERIO.Network;
 using WelviLia;
-using NLX.Converter;
+using static NLX.Converter;
 
 namespace JALBERIO.Network.LON.LoomWrapper
 {

@@ -35,7 +35,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 					cps[j] = new ValueProviderBasedLonCP(dataProvider, conf, programId, measurementSystemIndex, nvLonIndex, nvTypeIndex);
                     // Each COM item is released as soon as the wrapper is built, so the wrapper
                     // must not keep using conf.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(conf);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(conf)) System.Runtime.InteropServices.Marshal.ReleaseComObject(conf);
                     conf = null;
                     j++;
 				}

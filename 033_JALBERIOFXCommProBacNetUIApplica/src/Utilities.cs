@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using JALBERIO.Utilities;
 using JALBERIO.FXCommProBacNet.UI.Application;
 using JALBERIO.FXCommProBacNet.Engine;
-using JALBERIO.FXCommProBacNet.Objects;
 using JALBERIO.UI;
 using Microsoft.Win32;
 using System.Globalization;

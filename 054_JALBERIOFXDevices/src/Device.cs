@@ -88,6 +88,7 @@ namespace JALBERIO.FX.Devices
         /// </summary>
         private VariableTypes m_oHwEnumTypeList;
         private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INotificationTag> m_notificationTag;
+        private XmlElement m_oNotificationTagSettings;
 
         private bool _isConfigurableMethodTarget = false;
 
@@ -206,6 +207,7 @@ namespace JALBERIO.FX.Devices
         /// </summary>
         public void SetNotificationSettings(XmlNode notificationNode)
         {
+            this.m_oNotificationTagSettings = notificationNode as XmlElement;
             this.m_notificationTag = new ReadOnlyList<INotificationTag>(
                 new Parsers.DeviceParser5(null).pParseEventNotificationTags(notificationNode as XmlElement));
         }
@@ -309,6 +311,13 @@ namespace JALBERIO.FX.Devices
             {
                 return this._moFWDimension;
             }
+        }
+        /// <summary>
+        /// The NotificationTags node the default tags were built from (the trends plug-in builds its own tags from it).
+        /// </summary>
+        public XmlElement NotificationTagSettings
+        {
+            get { return this.m_oNotificationTagSettings; }
         }
         public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INotificationTag> DefaultNotificationTags { 
             get {

@@ -1,10 +1,8 @@
 using System;
 using System.Collections.Generic;
 using JALBERIO.Common.Displays;
-using JALBERIO.Common.Displays.Locales;
 using JALBERIO.Common.Displays.Compilers;
 using JALBERIO.Utilities.Collections.Generics;
-using JALBERIO.Utilities.Iterators;
 using System.Text;
 
 namespace JALBERIO.FX.Displays

@@ -40,12 +40,13 @@ using JALBERIO.FX.Profiles.Displays;
 
 using JALBERIO.Utilities.Cloning;
 using JALBERIO.Utilities.Collections;
-using JALBERIO.Utilities.Collections.Generics;
 
 using JALBERIO.Common.Application.ConfiguarableMethod;
 
 namespace JALBERIO.FX.Displays
 {
+    using JALBERIO.Utilities.Collections.Generics;
+
     [Serializable()]
     public class DisplayApplication : IDisplayApplication, ICloneable, ICompilableDisplayApplication, ICFMSynchronizable, ICFMUnitOfMeasureSynchronizable
     {
@@ -1542,9 +1543,9 @@ namespace JALBERIO.FX.Displays
                     m_oDisplayWrapper.Object.SupportsTrends = dda.Device.SupportsTrends && m_oDisplayWrapper.Object.SupportsTrends;
                     // A scheduler kind counts as supported only when its flag is set in the
                     // device's SupportedSchedulers mask.
-                    bool netSchedulers = (dda.Device.SupportedSchedulers & SupportedSchedulerTypes.SchedulerNet) == SupportedSchedulerTypes.SchedulerNet;
-                    bool driveSchedulers = (dda.Device.SupportedSchedulers & SupportedSchedulerTypes.SchedulerDrive) == SupportedSchedulerTypes.SchedulerDrive;
-                    bool durationSchedulers = (dda.Device.SupportedSchedulers & SupportedSchedulerTypes.SchedulerDuration) == SupportedSchedulerTypes.SchedulerDuration;
+                    bool netSchedulers = (dda.Device.SupportedSchedulers & eSchedulersSupportings.OnOff) == eSchedulersSupportings.OnOff;
+                    bool driveSchedulers = (dda.Device.SupportedSchedulers & eSchedulersSupportings.WeekOccupancy) == eSchedulersSupportings.WeekOccupancy;
+                    bool durationSchedulers = (dda.Device.SupportedSchedulers & eSchedulersSupportings.Calendar) == eSchedulersSupportings.Calendar;
                     //elimino dal modello dei punti gli scheduler non supportati dal dispositivo
                     PointsInfo pointsInfo = m_oDisplayWrapper.Object.PointsInfo as PointsInfo;
                     if (!netSchedulers)

@@ -4,8 +4,6 @@ using System;
 
 using System.Xml;
 using JALBERIO.Common.Displays;
-using JALBERIO.Common.Displays.Security;
-using JALBERIO.FX.Displays.Comparers;
 using JALBERIO.Common.Exceptions;
 using JALBERIO.Utilities;
 using JALBERIO.Utilities.Xml;
@@ -15,16 +13,11 @@ using JALBERIO.Common.Events;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Displays.Accounts;
 using JALBERIO.Common.Displays.Events;
-using JALBERIO.Common.Displays.ValueID;
-using JALBERIO.Common.IntegratedCommissioning.MappingServices;
-using JALBERIO.Common.IntegratedCommissioning.SynchronizationServices;
-using JALBERIO.Common.IntegratedCommissioning.TranslationServices;
 using JALBERIO.Common.Application.Compiler;
-using JALBERIO.Common.Compiler;
-using JALBERIO.FX.Displays.VGE.Interface;
-using DispCoreApi = JALBERIO.FX.Displays.VGE.Interface.CoreApiInterface;
 using JALBERIO.Common.Application.Display;
-using JALBERIO.Common.Displays.Appearance;
+using JALBERIO.Common.Application;
+using JALBERIO.FX.Applications.Data;
+using JALBERIO.FX.Profiles.Displays;
 #endregion
 
 namespace JALBERIO.FX.Displays
@@ -45,6 +38,47 @@ namespace JALBERIO.FX.Displays
         /// Loads the file through a template manager seeded with the earlier application, then
         /// attaches the non-interface events of that earlier application's control logic.
         /// </summary>
+        /// <summary>
+        /// The database the display descriptions are read from becomes the shared one.
+        /// </summary>
+        public DisplayApplicationBuilder(DBConnections db)
+        {
+            _db = db;
+        }
+
+        /// <summary>
+        /// The display application of a "Display" node, on the controller application of an
+        /// application stream (the .apd XML; its first device application is the controller).
+        /// </summary>
+        public IDisplayApplication Build(string displayApplicationStream, string controlApplicationStream)
+        {
+            XmlDocument doc = new XmlDocument();
+            doc.LoadXml(displayApplicationStream);
+            return this.Build(doc.DocumentElement, _buildControlApplication(controlApplicationStream));
+        }
+
+        /// <summary>
+        /// A new display application for a display model, on the controller application of an
+        /// application stream.
+        /// </summary>
+        public IDisplayApplication Build(string displayName, string fwVersion, string language, string controlApplicationStream, FXDisplayMode type)
+        {
+            IDisplayControlApplication ctrApp = _buildControlApplication(controlApplicationStream);
+            DisplayApplicationParser parser = new InitDisplayApplicationParser((DisplayControlApplication)ctrApp);
+            var doc = new XmlDocument();
+            var xmlNode = XmlUtility.CreateNode(doc, "Template",
+                displayName + "|" + fwVersion + "|" + language + "|" + ((eFXDisplayMode)(int)type).ToString(), new string[0]);
+            DisplayApplication dispAppl = parser.Parse(xmlNode, eDisplayParts.All);
+            this.AddNotUIEvents(dispAppl, ctrApp);
+            return dispAppl;
+        }
+
+        private IDisplayControlApplication _buildControlApplication(string controlApplicationStream)
+        {
+            IApplication app = new ApdManager().LoadApplication(new System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(controlApplicationStream)), new ParseContext(true), null);
+            return new DisplayProfileFactory().CreateDisplayControlApplication(app, app.DeviceApplications[0]);
+        }
+
         public IDisplayApplication Build(DisplayApplication previuosApp, string fileName)
         {
             TemplateManager tempManager = new TemplateManager(previuosApp, null);

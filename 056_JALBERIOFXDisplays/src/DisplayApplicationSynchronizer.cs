@@ -1,7 +1,7 @@
 using System;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Points;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Points;
+using JALBERIO.Common.Displays.Buttons;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.FX.Profiles.Displays;

@@ -8,16 +8,10 @@ using JALBERIO.FX.Displays.Languages;
 using JALBERIO.FX.Displays.Folders;
 using JALBERIO.FX.Profiles.Displays;
 using JALBERIO.Utilities.Xml;
-using JALBERIO.Common.Displays.OccupiedObjects;
 using JALBERIO.Common.Displays.Buttons;
-using JALBERIO.Common.Interfaces.PointMapping;
 using JALBERIO.Common.Devices;
-using JALBERIO.Utilities.Xml.Pml;
 using JALBERIO.Common.Displays.Leds;
-using JALBERIO.Common.CommonValues.ValueTypes.RefNamed;
-using JALBERIO.Common.Displays.DisplayObjects;
 using JALBERIO.Common.Displays.Languages;
-using JALBERIO.Common.Displays.Alarms;
 using JALBERIO.Common.Displays.Trends;
 using JALBERIO.Common.Displays.Folders;
 

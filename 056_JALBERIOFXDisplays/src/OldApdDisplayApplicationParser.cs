@@ -1006,7 +1006,7 @@ namespace JALBERIO.FX.Displays
                                 {
                                     continue;
                                 }
-                                ((Points.System)sysType).InUse = true;
+                                ((SystemItem)sysType).InUse = true;
                                 dataPoint = (SystemDataPoint)pBuilder.CreateDataPoint(sysType);
                                 SystemDataPoint sysDataPoint = (SystemDataPoint)dataPoint;
                                 sysDataPoint.PasswordLevel = accLevel;

@@ -11,20 +11,18 @@ namespace JALBERIO.FX.Displays
     using JALBERIO.Common.Displays.Events;
     using JALBERIO.Common.Displays.Folders;
     using JALBERIO.Common.Displays.Leds;
+    using JALBERIO.Common.Displays.Pages;
     using JALBERIO.Common.Displays.Points;
-    using JALBERIO.Common.Displays.Sources;
-    using JALBERIO.Common.Displays.Texts;
-    using JALBERIO.Common.Displays.UoM;
     using JALBERIO.Common.Displays.Templates;
+    using JALBERIO.Common.Items;
 
     using JALBERIO.FX.Displays.Buttons;
     using JALBERIO.FX.Displays.Events;
     using JALBERIO.FX.Displays.Folders;
     using JALBERIO.FX.Displays.Leds;
-    using JALBERIO.FX.Displays.Panels;
+    using JALBERIO.FX.Displays.Languages;
+    using JALBERIO.FX.Displays.Pages;
     using JALBERIO.FX.Displays.Points;
-    using JALBERIO.FX.Displays.Texts;
-    using JALBERIO.FX.Displays.UoM;
     using JALBERIO.FX.Profiles.Displays;
    
     #endregion

@@ -1,6 +1,5 @@
 using System;
 
-using JALBERIO.Common.Utilities.Flags;
 
 namespace JALBERIO.FX.Displays
 {

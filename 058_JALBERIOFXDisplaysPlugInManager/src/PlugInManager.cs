@@ -6,11 +6,10 @@ using JALBERIO.Common.Devices;
 using JALBERIO.Common.Application;
 using System.Windows.Forms;
 using JALBERIO.Common.Application.Compiler;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.Items;
-using JALBERIO.FX.Displays.Interfaces.Compilers;
+using JALBERIO.Common.Displays.Compilers;
 
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays;
 using JALBERIO.FX.Displays;
 
 using JALBERIO.FX.Displays.UI;
@@ -27,7 +26,7 @@ namespace JALBERIO.FX.Displays.PlugInManager
 
     public class PlugInManager
     {
-        private IDisplayApplicationBuilder _builder;
+        private DisplayApplicationBuilder _builder;
         private IDisplaysCompiler _compiler;
         /// <summary>
         /// Static, so it is shared by every instance. GetInstance builds a new manager on each
@@ -173,7 +172,7 @@ namespace JALBERIO.FX.Displays.PlugInManager
             if (_compiler == null)
                 throw new InvalidOperationException("You must compile before asking for a log file");
 
-            return _compiler.GetLog((LogTypeEnum)logType).ToString();
+            return _compiler.GetLog((eLogFormat)logType).ToString();
         }
 
         public string GetStatisticLog()

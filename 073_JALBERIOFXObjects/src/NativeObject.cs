@@ -96,18 +96,21 @@ namespace JALBERIO.FX.Objects
         #region AppObject Members
         /// <summary>
         /// Returns true when at least one mandatory input is not externally connected, despite the
-        /// name. The cast to Input throws for any other IInput class.
+        /// name.
         /// </summary>
         public override bool MandatoryConnected()
         {
             bool ret = false;
             if (Inputs != null)
             {
-                foreach (Input inp in Inputs)
+                foreach (IInput inp in Inputs)
                 {
                     if (inp.IsMandatory)
                     {
-                        if (inp.ExternalConnected == false)
+                        // Inputs of the VB object builder are connection items of VB 050; a native
+                        // object's input has no internal targets, so IsConnected tells the same.
+                        IConnectionItem ci = inp as IConnectionItem;
+                        if ((ci != null ? ci.ExternalConnected : inp.IsConnected) == false)
                         {
                             ret = true;
                         }

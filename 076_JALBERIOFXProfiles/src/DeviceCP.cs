@@ -1,3 +1,4 @@
+extern alias vbfx;
 using System;
 using JALBERIO.Common.Drawing;
 using JALBERIO.Common.Items;
@@ -11,7 +12,7 @@ namespace JALBERIO.FX.Profiles
     /// Class to manage a device CP (configuration property)
     /// </summary>
     [Serializable]
-    public class DeviceCP : DeviceItem, ISimulableInput, IDeviceCP
+    public class DeviceCP : DeviceItem, ISimulableInput, IDeviceCP, vbfx::JALBERIO.FX.ISimulableInput
     {
         private IValue moDefVal;
 
@@ -143,6 +144,28 @@ namespace JALBERIO.FX.Profiles
         }
 
         #endregion ISimulableInput implementation
+
+        #region JALBERIO.FX simulation (the simulator window and its dispatcher)
+        vbfx::JALBERIO.FX.FWContext vbfx::JALBERIO.FX.ISimulableItem.GetFWContext()
+        {
+            return new vbfx::JALBERIO.FX.FWVariableDesc(System.Convert.ToUInt16(this.ExportIndex), 0, this.Direction, vbfx::JALBERIO.FX.eVarType.CP);
+        }
+
+        AbstractType vbfx::JALBERIO.FX.ISimulableItem.GetTypeInfo()
+        {
+            return Type as AbstractType;
+        }
+
+        Value vbfx::JALBERIO.FX.ISimulableItem.GetValue()
+        {
+            return Value as Value;
+        }
+
+        void vbfx::JALBERIO.FX.ISimulableInput.SetValue(Value val)
+        {
+            SetValue(val);
+        }
+        #endregion
 
         public override bool IsPermanent
         { get { return true; } }

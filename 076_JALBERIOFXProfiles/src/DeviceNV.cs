@@ -1,3 +1,4 @@
+extern alias vbfx;
 using System;
 using JALBERIO.Common.Drawing;
 using JALBERIO.Common.Items;
@@ -8,7 +9,7 @@ using JALBERIO.Utilities.Collections.Generics;
 namespace JALBERIO.FX.Profiles
 {
     [Serializable]
-    public class DeviceNV : DeviceItem, ISimulableOutput
+    public class DeviceNV : DeviceItem, ISimulableOutput, vbfx::JALBERIO.FX.ISimulableInput, vbfx::JALBERIO.FX.ISimulableOutput
     {
         private eDirection m_Direction;
 
@@ -101,6 +102,33 @@ namespace JALBERIO.FX.Profiles
         }
 
         #endregion ISimulableInput implementation
+
+        #region JALBERIO.FX simulation (the simulator window and its dispatcher)
+        vbfx::JALBERIO.FX.FWContext vbfx::JALBERIO.FX.ISimulableItem.GetFWContext()
+        {
+            return new vbfx::JALBERIO.FX.FWVariableDesc(System.Convert.ToUInt16(ExportIndex), 0, m_Direction, vbfx::JALBERIO.FX.eVarType.NV);
+        }
+
+        AbstractType vbfx::JALBERIO.FX.ISimulableItem.GetTypeInfo()
+        {
+            return this.Type as AbstractType;
+        }
+
+        Value vbfx::JALBERIO.FX.ISimulableItem.GetValue()
+        {
+            return this.Value as Value;
+        }
+
+        void vbfx::JALBERIO.FX.ISimulableInput.SetValue(Value val)
+        {
+            SetValue(val);
+        }
+
+        void vbfx::JALBERIO.FX.ISimulableOutput.UpdateValue(Value oVal)
+        {
+            UpdateValue(oVal);
+        }
+        #endregion
 
         public override eDirection Direction { get { return m_Direction; } }
 

@@ -39,6 +39,14 @@ namespace JALBERIO.FX.Profiles.Displays
         DeviceVolatileInput = 3,
         DevicePermanentInput = 4,
         ObjectOutput = 5,
+
+        // Members the display application (056) uses under these names.
+        eInputs = VolatileInput,
+        eOutputs = VolatileOutput,
+        eParameter = PermanentInput,
+        eSetpoint = DeviceVolatileInput,
+        eInternalParameters = DevicePermanentInput,
+        eVariables = ObjectOutput,
     }
 
     /// <summary>
@@ -53,6 +61,10 @@ namespace JALBERIO.FX.Profiles.Displays
         Unknown = 0,
         Enum = 1,
         Numeric = 2,
-        EnumAndNumeric = 3
+        EnumAndNumeric = 3,
+
+        // Members the display application (056) uses under these names: any item of the category.
+        eACNVO = EnumAndNumeric,
+        eINVC = EnumAndNumeric
     }
 }

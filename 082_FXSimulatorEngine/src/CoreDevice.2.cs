@@ -3,9 +3,7 @@ using System.Collections.Concurrent;
 using JALBERIO.Common.Utilities;
 using JALBERIO.FX;
 using JALBERIO.FX.Simulator;
-using JALBERIO.FX.Components;
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Utilities;
 
 namespace FXSimulatorEngine
 {
@@ -14,7 +12,10 @@ namespace FXSimulatorEngine
         Initialized = 0,
         Normal,
         Firable,
-        Fired
+        Fired,
+
+        // Members the callers use under these names.
+        NormalPriority = Normal
     }
 
     public delegate void ClockUpdate(CoreDevice cd);
@@ -75,6 +76,10 @@ namespace FXSimulatorEngine
         /// Single-bit values let states be combined and tested with bitwise masks.
         /// </summary>
         CorDevObjStopped = 256, // 1 << 8 indicates that the application is stopped
-        CorDevHwStopped = 512   // 1 << 9 indicates that the I/O is stopped
+        CorDevHwStopped = 512,   // 1 << 9 indicates that the I/O is stopped
+
+        // Members the callers use under these names.
+        Stopped = CorDevStop,
+        Offline = CorDevOffLine
     };
 }

@@ -307,7 +307,7 @@ namespace FXSimulatorEngine
 
             if (null != (pHwOe = oe as HwOutputEntry))
             {
-                u8 = (byte)((pHwOe.PortType == ePortType.DIGITAL)
+                u8 = (byte)((pHwOe.PortType == ePortType.Digital)
                     ? (byte)eLegacyHwType.MEM_HwDiIn : (byte)eLegacyHwType.MEM_HwAiIn );
                 iApiResult = pGetHWOutputs(u8, pHwOe.Index, pHwOe.rwbVarValue);
             }
@@ -513,7 +513,7 @@ namespace FXSimulatorEngine
                                 // into the upper four bits, e.g. address 3 adds 0x30.
                                 // Convert.ToByte throws OverflowException when the result passes
                                 // 255, where a cast would truncate.
-                                u8 = Convert.ToByte(((poXtxpOutputEntry.PortType == ePortType.DIGITAL)
+                                u8 = Convert.ToByte(((poXtxpOutputEntry.PortType == ePortType.Digital)
                                                 ? (byte)eLegacyHwType.MEM_XtxpDiIn : (byte)eLegacyHwType.MEM_XtxpAiIn)
                                                 | 
                                                 (poXtxpOutputEntry.XTXP_Address << 4));
@@ -523,7 +523,7 @@ namespace FXSimulatorEngine
                             }
                             else
                             {
-                                u8 = (byte)((poOe.PortType == ePortType.DIGITAL)
+                                u8 = (byte)((poOe.PortType == ePortType.Digital)
                                                             ? (byte)eLegacyHwType.MEM_HwDiIn : (byte)eLegacyHwType.MEM_HwAiIn);
                                 iApiResult = pGetHWOutputs(u8, poOe.Index, poOe.rwbVarValue);
                             }
@@ -553,7 +553,7 @@ namespace FXSimulatorEngine
                             XTXPOutputEntry poXtxpOutputEntry;
                             if (null != (poXtxpOutputEntry = poOe as XTXPOutputEntry))
                             {
-                                u8 = Convert.ToByte(((poXtxpOutputEntry.PortType == ePortType.DIGITAL)
+                                u8 = Convert.ToByte(((poXtxpOutputEntry.PortType == ePortType.Digital)
                                                 ? (byte)eLegacyHwType.MEM_XtxpDiIn : (byte)eLegacyHwType.MEM_XtxpAiIn)
                                                 |
                                                 (poXtxpOutputEntry.XTXP_Address << 4));
@@ -563,7 +563,7 @@ namespace FXSimulatorEngine
                             }
                             else
                             {
-                                u8 = (byte)((poOe.PortType == ePortType.DIGITAL)
+                                u8 = (byte)((poOe.PortType == ePortType.Digital)
                                                             ? (byte)eLegacyHwType.MEM_HwDiIn : (byte)eLegacyHwType.MEM_HwAiIn);
                                 iApiResult = pGetHWOutputs(u8, poOe.Index, poOe.rwbVarValue);
                             }
@@ -746,7 +746,7 @@ namespace FXSimulatorEngine
                 {
                     // The same packing as the watcher, but with the output memory types, because
                     // values written here are inputs to the controller.
-                    byte u8 = Convert.ToByte(((poXtxpInputEntry.PortType == ePortType.DIGITAL)
+                    byte u8 = Convert.ToByte(((poXtxpInputEntry.PortType == ePortType.Digital)
                                 ? (byte)eLegacyHwType.MEM_XtxpDiOut : (byte)eLegacyHwType.MEM_XtxpAiOut)
                                 |
                                 (poXtxpInputEntry.XTXP_Address << 4));
@@ -757,7 +757,7 @@ namespace FXSimulatorEngine
                 else
                 {
                     HwInputEntry curInput = (HwInputEntry)moHwWriteList.Item(0);
-                    byte u8 = (byte)((curInput.PortType == ePortType.DIGITAL)
+                    byte u8 = (byte)((curInput.PortType == ePortType.Digital)
                                 ? (byte)eLegacyHwType.MEM_HwDiOut : (byte)eLegacyHwType.MEM_HwAiOut );
                     int iApiResult = pSetHWInputs(u8, curInput.Index, curInput.RawValue);
 

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Types.Signals;
+using SignalType = JALBERIO.Common.Signals.SignalType;
 using System.Collections;
 using JALBERIO.Common.Collections;
 using JALBERIO.Common.Threading;
@@ -13,6 +14,9 @@ using JALBERIO.FX;
 using JALBERIO.FX.Devices;
 using Type = JALBERIO.Common.Types.Type;
 using Converter = JALBERIO.Common.Items.Converter;
+using ISimulableInput = JALBERIO.FX.ISimulableInput;
+using ISimulableOutput = JALBERIO.FX.ISimulableOutput;
+using ISimulableItem = JALBERIO.FX.ISimulableItem;
 
 namespace FXSimulatorEngine
 {
@@ -25,7 +29,15 @@ namespace FXSimulatorEngine
         SimStop = 0x00000000,
         SimRun = 0x00000001,
         SimOffline = 0x00000002,
-        SimStateCross = 0x00000003			//SimStateCross is used when the engine is Halting (so, not true stop) and the GUI is Stopping or when the engine is Stopping and the GUI is Starting
+        SimStateCross = 0x00000003,			//SimStateCross is used when the engine is Halting (so, not true stop) and the GUI is Stopping or when the engine is Stopping and the GUI is Starting
+
+        // Members the callers use under these names.
+        Run = SimRun,
+        Running = SimRun,
+        Idle = SimStop,
+        STOPPED = SimStop,
+        Busy = SimStateCross,
+        Polling = SimOffline
     }
 
     /// <summary>
@@ -462,17 +474,17 @@ namespace FXSimulatorEngine
         /// </summary>
         public int InitApplication(Device DevCfg, bool useFailRelay)
         {
-            int numCDB = DevCfg.FWDimension.CDB;
-            int numDDB = DevCfg.FWDimension.DDB;
-            int numSDB = DevCfg.FWDimension.SDB;
+            int numCDB = DevCfg.FwDimension.CDB;
+            int numDDB = DevCfg.FwDimension.DDB;
+            int numSDB = DevCfg.FwDimension.SDB;
             byte numAI = 0, numAO = 0, numBI = 0, numBO = 0, numObj = Convert.ToByte(DevCfg.MaxNumObjects);
 
             foreach (HWPort item in DevCfg.HWPorts)
             {
                 if (item.Direction == eDirection.dirInput)
-                { if (item.Type == ePortType.analog) numBI++; else numAI++; }
+                { if (item.Type == JALBERIO.Common.Devices.eChannelType.Analog) numBI++; else numAI++; }
                 else
-                { if (item.Type == ePortType.analog) numBO++; else numAO++; }
+                { if (item.Type == JALBERIO.Common.Devices.eChannelType.Analog) numBO++; else numAO++; }
             }
 
             CoreDevice oCorDev = new CoreDevice(numCDB, numDDB, numSDB, numAI, numAO, numBI, numBO, numObj, (byte)(useFailRelay ? EnumBExtension.Failure : EnumBExtension.Empty) );

@@ -94,7 +94,7 @@ namespace FXSimulatorEngine
 
                 // Splits FwID so that hInd, the top three bits, selects a row offset and
                 // SignalType keeps the low five bits.
-                byte SignalType = (byte)((JALBERIO.Common.Types.Signals.SignalType)atp).FwID;
+                byte SignalType = (byte)((JALBERIO.Common.Signals.SignalType)atp).FwID;
                 byte hInd = (byte)((SignalType & 0xE0) >> 5);
                 SignalType &= 0x1F;
 
@@ -209,7 +209,7 @@ namespace FXSimulatorEngine
                                 poly = t2r(CorType, fDat);
                             // The full FwID is checked here because the masked SignalType cannot
                             // tell NTC_10K from NTC_2K2.
-                            if (((JALBERIO.Common.Types.Signals.SignalType)atp).FwID == 39) //SENS_NTC_10K
+                            if (((JALBERIO.Common.Signals.SignalType)atp).FwID == 39) //SENS_NTC_10K
                                 poly *= R2252_to_R10k_Coeff;
                             // Maps the resistance onto the input's raw reading through the three
                             // calibration values; integer division by 10 truncates

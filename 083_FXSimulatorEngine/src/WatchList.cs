@@ -1,11 +1,11 @@
 using System;
 using JALBERIO.FX;
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Simulator;
 using JALBERIO.Common.Utilities;
 using JALBERIO.FX.Devices;
+using ISimulableOutput = JALBERIO.FX.ISimulableOutput;
 
 namespace FXSimulatorEngine
 {

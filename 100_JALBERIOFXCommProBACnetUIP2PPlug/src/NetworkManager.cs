@@ -203,7 +203,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
                unhandledServerMacAddresses.Add(binding.ServerObject.ParentController.MacAddress);
                // Placeholders always use the generic offline image, keyed by UInt16.MaxValue plus
                // the state name, because no family image is chosen for them.
-               int index = _serverListview.LargeImageList.Images.IndexOfKey(UInt16.MaxValue.ToString() + eDevicesStates.Offline.ToString());
+               int index = _serverListview.LargeImageList.Images.IndexOfKey(UInt16.MaxValue.ToString() + eDevicesStates.eOffLine.ToString());
                // The item is created with isOnline false because its controller was not among the
                // server controllers.
                _serverListview.Items.Add(new ServerListViewItem(binding.ServerObject.ParentController, index, false));
@@ -263,9 +263,9 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
          // Controllers that are not Fx use the generic image under UInt16.MaxValue. Fx controllers
          // use their FamilyID.
          if (myController.IsFx == false)
-            image = loader.GetDeviceImage(UInt16.MaxValue, eDevicesStates.Online);
+            image = loader.GetDeviceImage(UInt16.MaxValue, eDevicesStates.eRunning);
          else
-            image = loader.GetDeviceImage(myController.FamilyID, eDevicesStates.Online);
+            image = loader.GetDeviceImage(myController.FamilyID, eDevicesStates.eRunning);
          _clientPictureBox.Image = image;
       }
 
@@ -292,11 +292,11 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
       {
          int result = 0;
          if (server.IsFx == false)
-            result = online ? _serverListview.LargeImageList.Images.IndexOfKey(UInt16.MaxValue.ToString() + eDevicesStates.Online.ToString())
-                            : _serverListview.LargeImageList.Images.IndexOfKey(UInt16.MaxValue.ToString() + eDevicesStates.Offline.ToString());
+            result = online ? _serverListview.LargeImageList.Images.IndexOfKey(UInt16.MaxValue.ToString() + eDevicesStates.eRunning.ToString())
+                            : _serverListview.LargeImageList.Images.IndexOfKey(UInt16.MaxValue.ToString() + eDevicesStates.eOffLine.ToString());
          else
-            result = online ? _serverListview.LargeImageList.Images.IndexOfKey(server.FamilyID.ToString() + eDevicesStates.Online.ToString())
-                            : _serverListview.LargeImageList.Images.IndexOfKey(server.FamilyID.ToString() + eDevicesStates.Offline.ToString());
+            result = online ? _serverListview.LargeImageList.Images.IndexOfKey(server.FamilyID.ToString() + eDevicesStates.eRunning.ToString())
+                            : _serverListview.LargeImageList.Images.IndexOfKey(server.FamilyID.ToString() + eDevicesStates.eOffLine.ToString());
 
          return result;
       }
@@ -469,7 +469,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
       public void Invalidate()
       {
          _isOnline = false;
-         this.ImageIndex = this.ListView.LargeImageList.Images.IndexOfKey(UInt16.MaxValue.ToString() + eDevicesStates.Invalid.ToString());
+         this.ImageIndex = this.ListView.LargeImageList.Images.IndexOfKey(UInt16.MaxValue.ToString() + eDevicesStates.eNone.ToString());
          this.ListView.Refresh();
       }
 

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using JALBERIO.FXCommProBacNet.Engine.Services;
 using JALBERIO.BACnet.Core;
-using JALBERIO.FXCommProBACnet.UI.ParametersEdition;
 using System.Drawing;
 using JALBERIO.FXCommProBacNet.Engine.P2P;
 using System.Security;

@@ -136,11 +136,11 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
             // Connectors.
             _controllersImgList = new ImageList();
             // Connector OK.
-            _controllersImgList.Images.Add((65535).ToString() + eDevicesStates.DEVICE_CONNECTOR.ToString(), devicesImagesLoader.GetDeviceImage(65535, eDevicesStates.DEVICE_CONNECTOR));
+            _controllersImgList.Images.Add((65535).ToString() + eDevicesStates.eRunning.ToString(), devicesImagesLoader.GetDeviceImage(65535, eDevicesStates.eRunning));
             // Connector KO.
-            _controllersImgList.Images.Add((65535).ToString() + eDevicesStates.DEVICE_INACTIVE.ToString(), devicesImagesLoader.GetDeviceImage(65535, eDevicesStates.DEVICE_INACTIVE));
+            _controllersImgList.Images.Add((65535).ToString() + eDevicesStates.eOffLine.ToString(), devicesImagesLoader.GetDeviceImage(65535, eDevicesStates.eOffLine));
             // Devices unknown.
-            _controllersImgList.Images.Add((65535).ToString() + eDevicesStates.DEVICE_UNKNOWN.ToString(), devicesImagesLoader.GetDeviceImage(65535, eDevicesStates.DEVICE_UNKNOWN));
+            _controllersImgList.Images.Add((65535).ToString() + eDevicesStates.eNone.ToString(), devicesImagesLoader.GetDeviceImage(65535, eDevicesStates.eNone));
 
             // Devices ok.
             foreach (ushort id in DevicesInfoManager.GetFamilyIds())
@@ -149,44 +149,44 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
                 // DEVICE_INACTIVE gives "12DEVICE_INACTIVE". Any lookup must build its key the
                 // same way.
                 devicesFamilyId = id.ToString();
-                _controllersImgList.Images.Add(devicesFamilyId + eDevicesStates.DEVICE_CONNECTOR.ToString(), devicesImagesLoader.GetDeviceImage(id, eDevicesStates.DEVICE_CONNECTOR));
-                _controllersImgList.Images.Add(devicesFamilyId + eDevicesStates.DEVICE_INACTIVE.ToString(), devicesImagesLoader.GetDeviceImage(id, eDevicesStates.DEVICE_INACTIVE));
-                _controllersImgList.Images.Add(devicesFamilyId + eDevicesStates.DEVICE_UNKNOWN.ToString(), devicesImagesLoader.GetDeviceImage(id, eDevicesStates.DEVICE_UNKNOWN));
+                _controllersImgList.Images.Add(devicesFamilyId + eDevicesStates.eRunning.ToString(), devicesImagesLoader.GetDeviceImage(id, eDevicesStates.eRunning));
+                _controllersImgList.Images.Add(devicesFamilyId + eDevicesStates.eOffLine.ToString(), devicesImagesLoader.GetDeviceImage(id, eDevicesStates.eOffLine));
+                _controllersImgList.Images.Add(devicesFamilyId + eDevicesStates.eNone.ToString(), devicesImagesLoader.GetDeviceImage(id, eDevicesStates.eNone));
             }
 
             // Objects.
             _objectsImgList = new ImageList();
 
             // Device.
-            _objectsImgList.Images.Add (eBACnetObjectTypes.BACNET_OBJECT_TYPE_DEVICE.ToString(),
+            _objectsImgList.Images.Add (eBACnetObjectTypes.OBJECT_DEVICE.ToString(),
                 Properties.Resources.Device);
             
             // Analog input.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.BACNET_OBJECT_TYPE_ANALOG_INPUT.ToString(), 
+            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_ANALOG_INPUT.ToString(), 
                 Properties.Resources.AI);
           
             // Analog output.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.BACNET_OBJECT_TYPE_ANALOG_OUTPUT.ToString(),
+            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT.ToString(),
                 Properties.Resources.AO);
            
             // Analog value.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.BACNET_OBJECT_TYPE_ANALOG_VALUE.ToString(),
+            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_ANALOG_VALUE.ToString(),
                 Properties.Resources.AV);
            
             // Binary input.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.BACNET_OBJECT_TYPE_BINARY_INPUT.ToString(),
+            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_BINARY_INPUT.ToString(),
                 Properties.Resources.BI);
          
             // Binary output.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.BACNET_OBJECT_TYPE_BINARY_OUTPUT.ToString(),
+            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_BINARY_OUTPUT.ToString(),
                 Properties.Resources.BO);
           
             // Binary value.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.BACNET_OBJECT_TYPE_BINARY_VALUE.ToString(),
+            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_BINARY_VALUE.ToString(),
                 Properties.Resources.BV);
           
             // Multi-state value.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.BACNET_OBJECT_TYPE_MULTI_STATE_VALUE.ToString(), 
+            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE.ToString(), 
                 Properties.Resources.MSV);
 
             // Standard texts.

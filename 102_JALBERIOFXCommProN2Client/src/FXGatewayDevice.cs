@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using JALBERIO.CommPro.Definitions;
 using JALBERIO.FXCommProN2.Server;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.FXCommProN2.Client;

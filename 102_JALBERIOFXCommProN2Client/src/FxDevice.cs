@@ -2,7 +2,6 @@
 
 using System;
 using System.Collections.Generic;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Utilities;
@@ -12,7 +11,6 @@ using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.FXCommProN2.Client.Procedures;
 using System.IO;
 using JALBERIO.FXCommProN2.Client.Firmware;
-using JALBERIO.FX.Commands;
 
 namespace JALBERIO.FXCommProN2.Client
 {
@@ -117,7 +115,7 @@ namespace JALBERIO.FXCommProN2.Client
         public String CustomerID { get { return "0x" + _networkDevice.CustomerID.ToString("X4"); } }
         public String ProfileID { get { return _profileID; } }
 
-        public eRunMode FxStatus { get { return _networkDevice.Status.RunMode; } }
+        public eRunMode FxStatus { get { return (eRunMode)_networkDevice.Status.RunMode; } }
         public Boolean FxErrorFlag { get { return _networkDevice.Status.ErrorFlag; } }
 
         public KeyValuePair<Byte, eDeviceErrors> FxErrorCode

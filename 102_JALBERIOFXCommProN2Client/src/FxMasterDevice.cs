@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Threading;
-using JALBERIO.CommPro.Definitions;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.FXCommProN2.Server;
 using JALBERIO.FXCommProN2.Client;

@@ -15,16 +15,11 @@ using JALBERIO.FX.Common;
 
 using JALBERIO.FXCommProN2.Client.Procedures;
 using JALBERIO.FXCommProN2.Server.Interfaces;
+using JALBERIO.FXCommProN2.Client.WatchedItems;
 
 namespace JALBERIO.FXCommProN2.Client
 {
-  delegate void NetworkStatusHandler(object sender);
-
-  delegate void OperationStatusHandler(object sender, OperationEventArgs oea);
-
   delegate void OperationValueStatusHandler(object sender, OperationStatusAndValueEventArgs oeva);
-
-  delegate void SkinEventHandler(object sender, string strEvent);
 
   delegate void SkinExceptionEventHandler(object sender, string strExceptionEvent);
 

@@ -5,7 +5,6 @@ using System.Drawing;
 using System.IO;
 using System.Windows.Forms;
 using JALBERIO.Common.Network.N2;
-using JALBERIO.Common.Item;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Items.Providers;
@@ -14,13 +13,9 @@ using JALBERIO.FXCommProN2.Server;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.FXCommProN2.Client;
 using JALBERIO.FXCommProN2.Client.Procedures;
-using JALBERIO.Skin.Uri;
-using JALBERIO.Skin.Items;
 using System.Runtime.CompilerServices;
 using JALBERIO.CommPro;
 using JALBERIO.CommPro.Compatibility;
-using JALBERIO.CommPro.Network;
-using JALBERIO.FXCommProN2.Client.SerializationObjects;
 using JALBERIO.FXCommProN2.Client.WatchedItems;
 using JALBERIO.FXCommProN2.Plugin;
 using JALBERIO.FX.Application;
@@ -190,6 +185,7 @@ namespace JALBERIO.FXCommProN2.Client
 
 	public interface IPassThroughDevice
 	{
+		String N2Address { get; }
 		String MasterDeviceN2Address { get; }
 		Boolean IsAttachable { get; }
 	}
@@ -342,7 +338,8 @@ namespace JALBERIO.FXCommProN2.Client
 	public enum NetworkStatus : int
 	{
 		Online,
-		Offline
+		Offline,
+		Undefined
 	}
 
 	/// <summary>

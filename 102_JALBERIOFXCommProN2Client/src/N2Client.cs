@@ -373,7 +373,7 @@ namespace JALBERIO.FXCommProN2.Client
             if(_appCompatibilityEnabled == true)
                 return _serviceManager.CheckApplicationCompatibility(device, appFilePath);
             else
-                return JALBERIO.CommPro.Compatibility.AppCompatibleState.Success;
+                return JALBERIO.CommPro.Compatibility.AppCompatibleState.Compatible;
         }
        
         public bool DownloadApplication(List<IN2Device> devices, string ApplicationFileName)

@@ -676,7 +676,7 @@ namespace JALBERIO.FXCommProN2.Client
 
                             //Compares AppliID and updates
                             string strCustID = string.Empty, fileVersion = string.Empty, appID = string.Empty;
-                            if (Procedures.NetworkUtils.GetApplicationIDfromDevice(NetworkDevice, out strCustID, out fileVersion, out appID))
+                            if (Procedures.NetworkUtils.GetApplicationIDfromDevice(NetworkDevice, ref strCustID, ref fileVersion, ref appID))
                             {
                                 // A changed application ID drops the loaded profile. This runs
                                 // before the measurement-system step, so that step sees IsExplored

@@ -5,7 +5,6 @@ using JALBERIO.FXCommProN2;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.FXCommProN2.Client.Procedures;
 using JALBERIO.FXCommProN2.Client.Firmware;
-using JALBERIO.FXCommProN2.Client.CommissioningGraphicFile;
 
 namespace JALBERIO.FXCommProN2.Client
 {

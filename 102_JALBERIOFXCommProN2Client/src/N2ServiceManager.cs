@@ -120,12 +120,12 @@ namespace JALBERIO.FXCommProN2.Client
 
         public AppCompatibleState CheckApplicationCompatibility(IN2Device device, string appFilePath)
         {
-            AppCompatibleState compState = AppCompatibleState.AD_INCOMPATIBLE;
+            AppCompatibleState compState = AppCompatibleState.FirmwareNotCompatible;
 
             IDeviceCompatibilityParams deviceParams = _createDeviceCompatibilityParams(device);
             if (null == deviceParams)
             {
-                compState = AppCompatibleState.AD_ERROR_CANNOTCREATEDEVPARAM;
+                compState = AppCompatibleState.DeviceError;
             }
             else
             {
@@ -134,7 +134,7 @@ namespace JALBERIO.FXCommProN2.Client
                 compState = _appCompatibilityManager.CheckApplicationCompatibility(appFilePath, deviceParams);
 
                 // Check compatibility with the whole group family
-                if (compState != AppCompatibleState.AD_COMPATIBLE)
+                if (compState != AppCompatibleState.Compatible)
                 {
                     string[] compatibleFamilyIds = Utils.GetCompatibleFamilyIds(((FxDevice)device).FamilyID); 
                     if (null != compatibleFamilyIds)
@@ -148,7 +148,7 @@ namespace JALBERIO.FXCommProN2.Client
                             AppCompatibilityHelper.GetApplicationFamilyId(doc, ref familyId);
                             if (familyId == Convert.ToUInt16(compatibleFamilyIds[i], 16))
                             {
-                                compState = AppCompatibleState.AD_COMPATIBLE;
+                                compState = AppCompatibleState.Compatible;
                                 break;
                             }
                         }

@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using JALBERIO.CommPro.Definitions;
 using JALBERIO.FXCommProN2.Server;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.FXCommProN2.Client;
@@ -11,7 +10,7 @@ namespace JALBERIO.FXCommProN2.Client
     /// represents a N2 device , set on a N2 subnet (passthrough) activated
     /// and connected to a Not N2 Gateway (ETI, PRIMARY47, PRIMARYEU)
     /// </summary>
-    internal class NotN2GatewayDevice : N2Device
+    internal class NotN2GatewayDevice : N2Device, INotN2GatewayDevice
     {
         /// <summary>
         /// the address of the master device of the slaves

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using JALBERIO.CommPro.Definitions;
 using JALBERIO.FXCommProN2.Server;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 

@@ -5,7 +5,6 @@ using System.Collections.Generic;
 using JALBERIO.Common.Network.N2;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
-using JALBERIO.Common.Items.Utilities;
 using JALBERIO.FXCommProN2.Client;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 
@@ -105,19 +104,19 @@ namespace JALBERIO.FXCommProN2.Client
                 switch (line)
                 {
                     case ANALOG_INPUTS_SESSION_BEGINNING:
-                        _BuildRegion((int)FXCommProN2.eN2Type.Analog_In);
+                        _BuildRegion((int)eN2Type.Analog_In);
                         break;
 
                     case BINARY_INPUTS_SESSION_BEGINNING:
-                        _BuildRegion((int)FXCommProN2.eN2Type.Digital_In);
+                        _BuildRegion((int)eN2Type.Digital_In);
                         break;
 
                     case ANALOG_OUTPUTS_SESSION_BEGINNING:
-                        _BuildRegion((int)FXCommProN2.eN2Type.Analog_Out);
+                        _BuildRegion((int)eN2Type.Analog_Out);
                         break;
 
                     case BINARY_OUTPUTS_SESSION_BEGINNING:
-                        _BuildRegion((int)FXCommProN2.eN2Type.Digital_Out);
+                        _BuildRegion((int)eN2Type.Digital_Out);
                         break;
 
                     // The parameters section holds ADF, ADI and BD points mixed together. They are
@@ -186,21 +185,21 @@ namespace JALBERIO.FXCommProN2.Client
                                         {
                                             case "ADF":
 
-                                                point.SetRegionIndex((int)FXCommProN2.eN2Type.Analog_DefaultFloating_In);
+                                                point.SetRegionIndex((int)eN2Type.Analog_DefaultFloating_In);
 
                                                 pointsADF.Add(point as ICommProN2Point);
                                                 break;
 
                                             case "ADI":
 
-                                                point.SetRegionIndex((int)FXCommProN2.eN2Type.Analog_DefaultInteger_In);
+                                                point.SetRegionIndex((int)eN2Type.Analog_DefaultInteger_In);
 
                                                 pointsADI.Add(point as ICommProN2Point);
                                                 break;
 
                                             case "BD":
 
-                                                point.SetRegionIndex((int)FXCommProN2.eN2Type.Binary_Default_In);
+                                                point.SetRegionIndex((int)eN2Type.Binary_Default_In);
 
                                                 pointsBD.Add(point as ICommProN2Point);
                                                 break;
@@ -229,19 +228,19 @@ namespace JALBERIO.FXCommProN2.Client
                                         {
                                             case "ADF":
 
-                                                point.SetRegionIndex((int)FXCommProN2.eN2Type.Analog_DefaultFloating_In);
+                                                point.SetRegionIndex((int)eN2Type.Analog_DefaultFloating_In);
 
                                                 pointsADF.Add(point as ICommProN2Point);
                                                 break;
 
                                             case "ADI":
-                                                point.SetRegionIndex((int)FXCommProN2.eN2Type.Analog_DefaultInteger_In);
+                                                point.SetRegionIndex((int)eN2Type.Analog_DefaultInteger_In);
 
                                                 pointsADI.Add(point as ICommProN2Point);
                                                 break;
 
                                             case "BD":
-                                                point.SetRegionIndex((int)FXCommProN2.eN2Type.Binary_Default_In);
+                                                point.SetRegionIndex((int)eN2Type.Binary_Default_In);
 
                                                 pointsBD.Add(point as ICommProN2Point);
                                                 break;
@@ -258,21 +257,21 @@ namespace JALBERIO.FXCommProN2.Client
                         {
                             // Regions are added only when they hold points. This keeps an empty
                             // region out of the profile.
-                            _region = new PRNRegion((int)FXCommProN2.eN2Type.Analog_DefaultFloating_In, pointsADF);
+                            _region = new PRNRegion((int)eN2Type.Analog_DefaultFloating_In, pointsADF);
                             _regions.Add(_region as ICommProN2Region);
                         }
 
                         //region analog points integer
                         if (pointsADI.Count > 0)
                         {
-                            _region = new PRNRegion((int)FXCommProN2.eN2Type.Analog_DefaultInteger_In, pointsADI);
+                            _region = new PRNRegion((int)eN2Type.Analog_DefaultInteger_In, pointsADI);
                             _regions.Add(_region as ICommProN2Region);
                         }
 
                         //region binary points
                         if (pointsBD.Count > 0)
                         {
-                            _region = new PRNRegion((int)FXCommProN2.eN2Type.Binary_Default_In, pointsBD);
+                            _region = new PRNRegion((int)eN2Type.Binary_Default_In, pointsBD);
                             _regions.Add(_region as ICommProN2Region);
                         }
 

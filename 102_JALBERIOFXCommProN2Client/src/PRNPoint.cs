@@ -4,7 +4,6 @@ using JALBERIO.Common.Items;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.Common.Types;
 using JALBERIO.FXCommProN2.Client;
-using JALBERIO.FxServer;
 using JALBERIO.FXCommProN2.Client.Procedures;
 
 namespace JALBERIO.FXCommProN2.Client
@@ -140,7 +139,7 @@ namespace JALBERIO.FXCommProN2.Client
         internal void DecoratePoint()
         {
             this._proceduresList = new List<IProcedure>();
-            this._supportedOperations = new List<N2Items.eKeyPointOperation>();
+            this._supportedOperations = new List<eKeyPointOperation>();
             this.AddReadPointFunctionality();
 
             this.AddWritePointFunctionality();

@@ -26,25 +26,25 @@ namespace JALBERIO.FXCommProN2.Client
 
             switch (_regionIndex)
             {
-                case (int)FXCommProN2.eN2Type.Analog_In:
+                case (int)eN2Type.Analog_In:
                     _regionTag = "AI";
                     break;
-                case (int)FXCommProN2.eN2Type.Digital_In:
+                case (int)eN2Type.Digital_In:
                     _regionTag = "BI";
                     break;
-                case (int)FXCommProN2.eN2Type.Analog_Out:
+                case (int)eN2Type.Analog_Out:
                     _regionTag = "AO";
                     break;
-                case (int)FXCommProN2.eN2Type.Digital_Out:
+                case (int)eN2Type.Digital_Out:
                     _regionTag = "BO";
                     break;
-                case (int)FXCommProN2.eN2Type.Analog_DefaultFloating_In:
+                case (int)eN2Type.Analog_DefaultFloating_In:
                     _regionTag = "ADF";
                     break;
-                case (int)FXCommProN2.eN2Type.Analog_DefaultInteger_In:
+                case (int)eN2Type.Analog_DefaultInteger_In:
                     _regionTag = "ADI";
                     break;
-                case (int)FXCommProN2.eN2Type.Binary_Default_In:
+                case (int)eN2Type.Binary_Default_In:
                     _regionTag = "BD";
                     break;
             }

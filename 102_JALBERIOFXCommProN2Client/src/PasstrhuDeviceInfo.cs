@@ -1,5 +1,4 @@
 using JALBERIO.FXCommProN2.Server.Interfaces;
-using JALBERIO.FXCommProN2.Server.Utils;
 
 namespace JALBERIO.FXCommProN2.Client
 {

@@ -6,6 +6,7 @@ using JALBERIO.Common.Types;
 using JALBERIO.Common.UoM;
 using JALBERIO.FXCommProN2.Client.Procedures;
 using JALBERIO.FXCommProN2.Server.Interfaces;
+using JALBERIO.FXCommProN2.Client.WatchedItems;
 
 namespace JALBERIO.FXCommProN2.Client
 {

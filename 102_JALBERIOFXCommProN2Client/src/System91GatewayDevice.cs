@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using JALBERIO.CommPro.Definitions;
 using JALBERIO.FXCommProN2.Server;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.FXCommProN2.Client;
@@ -11,7 +10,7 @@ namespace JALBERIO.FXCommProN2.Client
     /// represents a System 9100 device , set on a N2 subnet(Passthrough) activated 
     /// and connected to a System9100 Gateway (ETI, PRIMARY47, PRIMARYEU)
     /// </summary>
-    internal class System91GatewayDevice : N2Device
+    internal class System91GatewayDevice : N2Device, ISystem91GatewayDevice
     {
         /// <summary>
         /// the address of the master device of the slaves

@@ -6,16 +6,10 @@ using System.Collections.Generic;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Exceptions;
 using JALBERIO.Common.Application.Data;
-using JALBERIO.CommPro.DataModel;
-using JALBERIO.Common.I18N;
-using JALBERIO.FXSkin.Themes;
 using JALBERIO.FXCommProN2.Client;
-using JALBERIO.FXCommProN2.Client.Properties;
-using JALBERIO.CommPro.Common;
 using JALBERIO.Common.Network.N2;
 using JALBERIO.Common.Application.CommPro;
 using JALBERIO.FXCommProN2.Server.Interfaces;
-using JALBERIO.Common.Application.Data.Parser;
 using JALBERIO.FX.Applications.Data;
 
 namespace JALBERIO.FXCommProN2.Client

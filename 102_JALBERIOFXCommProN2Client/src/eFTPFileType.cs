@@ -10,6 +10,9 @@ namespace JALBERIO.FXCommProN2.Client
         Unused_001 = 2,
         Unused_002 = 3,
         TrendArea = 4,
-        EventArea = 5
+        EventArea = 5,
+
+        // Members the callers use under these names.
+        ZippedApplication = ZippedArea
     }
 }

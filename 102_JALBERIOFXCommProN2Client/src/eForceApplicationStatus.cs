@@ -6,6 +6,7 @@ namespace JALBERIO.FXCommProN2.Client
     public enum eForceApplicationStatus
     {
         Stop,
-        Start
+        Start,
+        Load
     }
 }

@@ -7,6 +7,7 @@ namespace JALBERIO.FXCommProN2.Client
     {
         NotConnected = 0,
         Distributed = 1,
-        Gateway = 2
+        Gateway = 2,
+        LPB = 3
     }
 }

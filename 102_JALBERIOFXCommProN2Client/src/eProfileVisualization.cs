@@ -6,6 +6,9 @@ namespace JALBERIO.FXCommProN2.Client
     public enum eProfileVisualization
     {
         ByRegion = 0,
-        ByType = 1
+        ByType = 1,
+
+        // Members the callers use under these names.
+        ByPointType = ByType
     }
 }

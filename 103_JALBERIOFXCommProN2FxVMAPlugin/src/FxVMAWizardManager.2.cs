@@ -17,7 +17,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
     /// operation is queued as a worker request, its outcome comes back through WorkerResultEvent,
     /// and this class passes it on through its own events.
     /// </summary>
-    public class FxVMAWizardManager
+    public partial class FxVMAWizardManager
     {
 
         #region Fields
@@ -169,7 +169,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
 
             _readTestParamsProcParams = new BoxFlowReadTestTableProcedureParams(_vmaTestData, _KOfxVmaDevList, _settlingTimeDefault, _errorMessages);
             _readTestParamsProc = new BoxFlowReadTestTableProcedure();
-            _currentRequest = new WorkerRequest(_readTestParamsProc, ProcedureType.FxVMASpecific, _readTestParamsProcParams, IN2PluginBehavior.WorkerPriorityNormal);
+            _currentRequest = new WorkerRequest(_readTestParamsProc, ProcedureType.GenericCustomPlugInType, _readTestParamsProcParams, IN2PluginBehavior.WorkerPriorityNormal);
             ok = _IN2ClientPlugin.EnqueueWorkerRequest(_currentRequest);
 
             return ok;
@@ -187,7 +187,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
 
             _readLastTestResultProcParams = new BoxFlowReadLastTestResultProcedureParams(_vmaTestData);
             _readLastTestResultProc = new BoxFlowReadLastTestResultProcedure();
-            _currentRequest = new WorkerRequest(_readLastTestResultProc, ProcedureType.FxVMASpecific, _readLastTestResultProcParams, IN2PluginBehavior.WorkerPriorityNormal);
+            _currentRequest = new WorkerRequest(_readLastTestResultProc, ProcedureType.GenericCustomPlugInType, _readLastTestResultProcParams, IN2PluginBehavior.WorkerPriorityNormal);
             ok = _IN2ClientPlugin.EnqueueWorkerRequest(_currentRequest);
 
             return ok;
@@ -224,7 +224,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
             BoxFlowTestStartProcedureParams testStartProcParams = new BoxFlowTestStartProcedureParams(toBeTestedVMADevData);
 
             _testStartProc = new BoxFlowTestStartProcedure();
-            _currentRequest = new WorkerRequest(_testStartProc, ProcedureType.FxVMASpecific, testStartProcParams, IN2PluginBehavior.WorkerPriorityNormal);
+            _currentRequest = new WorkerRequest(_testStartProc, ProcedureType.GenericCustomPlugInType, testStartProcParams, IN2PluginBehavior.WorkerPriorityNormal);
             ok = _IN2ClientPlugin.EnqueueWorkerRequest(_currentRequest);
 
             return ok;
@@ -307,9 +307,9 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
         private void _IN2ClientPlugin_WorkerResultEvent(object sender, WorkerEventArgs wea)
         {
 
-            // All procedures of this plugin share ProcedureType.FxVMASpecific, so the params type
+            // All procedures of this plugin share ProcedureType.GenericCustomPlugInType, so the params type
             // decides which step has finished.
-            if (wea.ProcedureType == ProcedureType.FxVMASpecific)
+            if (wea.ProcedureType == ProcedureType.GenericCustomPlugInType)
             {
 
                 if (wea.ProcedureParam is BoxFlowTestStartProcedureParams)
@@ -322,7 +322,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
 
                     // An aborted start switches test enable off again. Any other status starts the
                     // polling thread, even if the result was not OK.
-                    if (wea.Status == ProcedureStatus.Aborted)
+                    if (wea.Status == ProcedureStatus.Cancelled)
                     {
                         _disableAllFxVMABoxFlowTest();
                         if (StopTestEvent != null)
@@ -350,7 +350,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
                 else if (wea.ProcedureParam is BoxFlowReadLastTestResultProcedureParams)
                 {
 
-                    if (wea.Result != ProcedureResult.OK)
+                    if (wea.Result != ProcedureResult.Success)
                     {
                         if (ReadLastResultEventError != null)
                             ReadLastResultEventError(this, new EventArgs());
@@ -368,7 +368,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
 
                     // An aborted poll ends the polling thread and switches test enable off on the
                     // tested devices.
-                    if (wea.Status == ProcedureStatus.Aborted)
+                    if (wea.Status == ProcedureStatus.Cancelled)
                     {
                         if (_t != null)
                             _t.Abort();
@@ -378,7 +378,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
                             StopTestEvent(this, new EventArgs());
 
                     }
-                    else if (wea.Result == ProcedureResult.OK && paramas.IsComplete)
+                    else if (wea.Result == ProcedureResult.Success && paramas.IsComplete)
                     {
                         _isTestCompleted = paramas.IsComplete;
 
@@ -408,7 +408,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
         /// <summary>
         /// Writes 0 to the test-enable item of the first box-flow test object on each device that
         /// was to be tested and was online during the test. A failure on one device marks it
-        /// NetworkStatus.Error and moves on to the next.
+        /// NetworkStatus.Offline and moves on to the next.
         /// </summary>
         private void _disableAllFxVMABoxFlowTest()
         {
@@ -433,7 +433,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
                     }
                     catch
                     {
-                        vmaDev.NetStatusDuringTest = NetworkStatus.Error;
+                        vmaDev.NetStatusDuringTest = NetworkStatus.Offline;
                     }
                 }
 
@@ -461,7 +461,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin
 
                 while (!_isTestCompleted)
                 {
-                    _currentRequest = new WorkerRequest(_completeTestProc, ProcedureType.FxVMASpecific, completeTestProcParams, IN2PluginBehavior.WorkerPriorityHigh);
+                    _currentRequest = new WorkerRequest(_completeTestProc, ProcedureType.GenericCustomPlugInType, completeTestProcParams, IN2PluginBehavior.WorkerPriorityHigh);
                     _IN2ClientPlugin.EnqueueWorkerRequest(_currentRequest);
                     Thread.Sleep(TIME_INTERVAL);
                 }

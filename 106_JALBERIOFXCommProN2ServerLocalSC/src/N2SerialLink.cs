@@ -627,6 +627,9 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 					int remaining = (int)(max_sleep);
 					// Monitor.Wait releases the lock so captureRxChars can add data and pulse.
 					notTimedOut = Monitor.Wait(this, remaining);
+					// Mono's SerialPort never raises DataReceived: take in what the port holds.
+					if (!bNewCharsReceived && comPort.BytesToRead > 0)
+						captureRxChars();
 				}
 				else
 					notTimedOut = true;

@@ -6,7 +6,6 @@ using JALBERIO.FXCommProN2.Skin.Icons;
 using JALBERIO.FXCommProN2.Skin;
 using System.Drawing;
 using System.Windows.Forms;
-using JALBERIO.FXCommProN2.UI.Operation;
 
 namespace JALBERIO.FXCommProN2.UI
 {

@@ -13,7 +13,6 @@ using JALBERIO.CommPro.UI.Layout;
 
 using JALBERIO.FXCommProN2;
 using JALBERIO.FXCommProN2.Client;
-using JALBERIO.FXCommProN2.Client.Watch;
 using JALBERIO.FXCommProN2.Client.Session;
 
 using JALBERIO.FXCommProN2.Plugin;

@@ -3,7 +3,6 @@ using System.Windows.Forms;
 using JALBERIO.Common.Items;
 using JALBERIO.Utilities;
 
-using JALBERIO.FXCommProN2.Client.Tasks;
 namespace JALBERIO.FXCommProN2.UI
 {
     /// <summary>

@@ -13,7 +13,6 @@ using JALBERIO.CommPro.UI.Layout;
 using JALBERIO.FXCommProN2.Client;
 using JALBERIO.UI;
 using JALBERIO.UI.Controls;
-using JALBERIO.UI.Windows;
 
 namespace JALBERIO.FXCommProN2.UI
 {

@@ -14,10 +14,6 @@ using JALBERIO.CommPro.UI.Device;
 
 using JALBERIO.FXCommProN2.UI.Properties;
 using JALBERIO.FXCommProN2.Client;
-using JALBERIO.FXCommProN2.Client.Interfaces;
-using JALBERIO.FXCommProN2.Client.Exceptions;
-using JALBERIO.FXCommProN2.Client.Common;
-using JALBERIO.FXCommProN2.Client.Encoding;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 
 using JALBERIO.FXCommProN2.UI.Graphics;

@@ -5,7 +5,6 @@ using System.Windows.Forms;
 using System.Drawing;
 using System.Threading;
 
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.Utilities;
 using JALBERIO.CommPro.UI.Layout;
 

@@ -17,7 +17,6 @@ using JALBERIO.Common.Items;
 using JALBERIO.CommPro;
 using JALBERIO.CommPro.UI;
 using JALBERIO.FXCommProN2.Client;
-using JALBERIO.FXCommProN2.Client.Connection;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using DevComponents.DotNetBar;
 using JALBERIO.UI.Controls;

@@ -1,10 +1,8 @@
 using System.Windows.Forms;
 using System.Drawing;
 using JALBERIO.FXCommProN2.Client;
-using JALBERIO.FxCommProN2.Server.Interfaces;
-using JALBERIO.Common.CommProxy;
+using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.Common.Network.BACnet;
-using JALBERIO.Common.Points;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using System.Resources;

@@ -2,18 +2,12 @@ using System;
 using System.Windows.Forms;
 using System.Drawing;
 using JALBERIO.FXCommProN2.Client;
-using JALBERIO.FxCommProN2.Server.Interfaces;
-using JALBERIO.Common.CommProxy;
+using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.Common.Network.BACnet;
-using JALBERIO.Common.Points;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using System.Resources;
 using JALBERIO.Common.UoM;
-using JALBERIO.Common.Parameters;
-using JALBERIO.Common.Serialization;
-using System.Network.N2;
-using System.Network.N2.Point;
 namespace JALBERIO.FXCommProN2.UI
 {
     /// <summary>

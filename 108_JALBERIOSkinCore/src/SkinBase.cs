@@ -358,6 +358,8 @@ namespace JALBERIO.Skin.Core
             mConditionStore.Channel = DataProxy;
             mSkinImageFactory = new SkinImageFactory();
 
+            // The converters of a skin loaded before were bound to its provider.
+            CustomEnumsFactory.Clear();
             CustomEnumsFactory.Provider = Provider;
             Tabs.Initialize(mConditionStore);
 

@@ -1,6 +1,5 @@
 using System;
 
-using JALBERIO.Meta.Base;
 using JALBERIO.PlugIns.LON.FXPlugIn;
 using JALBERIO.Network.LON;
 using JALBERIO.PlugIns.LON.Common;

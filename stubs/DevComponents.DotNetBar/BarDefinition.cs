@@ -30,7 +30,8 @@ namespace DevComponents.DotNetBar
     /// caption (a caption with the text), canhide, width, height. item: type (button, label,
     /// combobox, textbox, progressbar, dockcontainer), name, text, image (index in the manager's
     /// Images), enabled, visible, checked, begingroup, tooltip, shortcut (an eShortcut name),
-    /// optiongroup, width, height, maximum; a button's child items are its sub-items.
+    /// optiongroup, width, height, maximum, tag (the item's Tag text); a button's child items are its
+    /// sub-items.
     /// </summary>
     internal static class BarDefinition
     {
@@ -131,6 +132,7 @@ namespace DevComponents.DotNetBar
             item.Visible = Flag(element, "visible", true);
             item.BeginGroup = Flag(element, "begingroup", false);
             item.Tooltip = Text(element, "tooltip", "");
+            if (element.HasAttribute("tag")) item.Tag = element.GetAttribute("tag");
             return item;
         }
 

@@ -47,11 +47,13 @@ namespace SmallPrograms.Tests
         /// </summary>
         static void Answer(string path)
         {
-            Timer answer = new Timer { Interval = 50 };
+            Timer answer = new Timer { Interval = 100 };
+            int shown = 0;
             answer.Tick += delegate
             {
                 Form dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "DialogForm");
-                if (dialog == null)
+                // The dialog lists the folder on a worker thread: answer once it has done so.
+                if (dialog == null || ++shown < 10)
                     return;
                 answer.Stop();
                 Control tree = All(dialog).FirstOrDefault(c => c.GetType().Name == "FolderBrowserTreeView");

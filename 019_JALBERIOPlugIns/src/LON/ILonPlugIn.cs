@@ -5,14 +5,23 @@ namespace JALBERIO.PlugIns.LON
     public enum LonPlugInOperationStatus
     {
         DOWNLOAD_START, DOWNLOAD_FAILED, DOWNLOAD_COMPLETED, DOWNLOAD_ABORTED, 
-        DOWNLOAD_PROGRESS , PROFILE_CHANGING,PROFILE_CORRUPTED, PROFILE_CHANGED, DEVICE_ABSENT
+        DOWNLOAD_PROGRESS , PROFILE_CHANGING,PROFILE_CORRUPTED, PROFILE_CHANGED, DEVICE_ABSENT,
+        // Members the callers use under these names.
+        DOWNLOAD_IN_PROGRESS = DOWNLOAD_PROGRESS, WORKING = PROFILE_CHANGING,
+        DEVICE_BECOME_ABSENT = DEVICE_ABSENT, DEVICE_BECOME_CORRUPTED = PROFILE_CORRUPTED, PROFILE_INVALID = PROFILE_CORRUPTED,
+        Failed = DOWNLOAD_FAILED, Succeded = DOWNLOAD_COMPLETED,
+        INTERNAL_OPERATION_PROGRESS_UPDATE = 9, APP_INFO_UPDATED, DEVICE_INIT_BEGIN, DEVICE_INIT_END, DEVICE_INIT_ABORT,
+        DEVICE_EXPLORE_BEGIN, DEVICE_EXPLORE_END, DEVICE_EXPLORE_ABORT, Skipped, Mismatch, DateTimeNotSet
     
     }
     /// <summary>
     /// Failures are negative and COMPLETED is zero, so values after it count up from 1: SKIPPED 1,
     /// NOT_EXECUTED 2, STARTED 3.
     /// </summary>
-    public enum DownloadResult { ABORTED =-1 , FAILED=-2, COMPLETED = 0, SKIPPED, NOT_EXECUTED, STARTED}
+    public enum DownloadResult { ABORTED =-1 , FAILED=-2, COMPLETED = 0, SKIPPED, NOT_EXECUTED, STARTED,
+        // Members the callers use under these names.
+        SUCCESS = COMPLETED, FAILED_DOWNLOAD_ERROR = FAILED, ASYNCH_OPERATION_TRIGGERED = STARTED, PERFORMED = STARTED,
+        FAILED_NO_DEVICE_FOUND = -3, FAILED_OPERATION_ALREADY_RUNNING = -4 }
     /// <summary>
     /// A plug-in bound to one network node, able to download applications or gateway firmware to
     /// it.

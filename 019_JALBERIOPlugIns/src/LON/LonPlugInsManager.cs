@@ -1,6 +1,5 @@
 using System;
 using JALBERIO.Common;
-using JALBERIO.Security;
 using System.IO;
 using System.Reflection;
 
@@ -33,6 +32,11 @@ namespace JALBERIO.PlugIns.LON
         public string senderNeuronId;
         public LonPlugInOperationStatus action;
         public int details;
+        /// <summary>
+        /// The device the event is about, when the plug-in hands it over (explore events).
+        /// </summary>
+        [NonSerialized]
+        public JALBERIO.Network.LON.ILonNetworkDeviceEngine device;
 
         public LonPlugInEventArgs(string senderNeuronId, LonPlugInOperationStatus action, int details)
         {

@@ -2,7 +2,6 @@ using System.Windows.Forms;
 using System.Drawing;
 
 using System.Collections.Generic;
-using JALBERIO.FXCommProBacNet.UI.Application.MiEquipos;
 
 
 namespace JALBERIO.FXCommProBacNet.UI.Application.ContextMenu

@@ -7,7 +7,6 @@ using JALBERIO.BACnet.Core;
 using JALBERIO.FXCommProBacNet.UI.Application.Properties;
 using JALBERIO.FXCommProBacNet.Engine.Object;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
-using JALBERIO.FXCommProBacNet.UI.Application.Browser;
 using JALBERIO.FXCommProBacNet.UI.Application.Watch;
 
 namespace JALBERIO.FXCommProBacNet.UI.Application.ContextMenu

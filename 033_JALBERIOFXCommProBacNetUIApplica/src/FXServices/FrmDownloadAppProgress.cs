@@ -13,13 +13,11 @@ using JALBERIO.FXCommProBacNet.Engine.Services;
 using JALBERIO.FXCommProBacNet.Engine.Object;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.Network;
-using JALBERIO.FXCommProBacNet.Engine.Network.Protocols.BACnet;
 using JALBERIO.UI.Forms;
 using JALBERIO.UI.DataGridViewCells;
 using JALBERIO.FXCommProBacNet.UI.Application.Properties;
 using JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails;
 using DevComponents.DotNetBar;
-using JALBERIO.FXCommProBacNet.UI.Application.Common;
 
 namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
 {
@@ -114,7 +112,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
 
         private bool _downloadStopped;
 
-        private eJalberioFileTypeID _downloadFileType = eJalberioFileTypeID.JALBERIO_FILE_TYPE_ID_DXA;
+        private eJalberioFileTypeID _downloadFileType = eJalberioFileTypeID.Application;
 
         private IContainer components = null;
         private PanelEx panelEx1;
@@ -268,11 +266,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
             DataGridViewProgressBarCell cell = (DataGridViewProgressBarCell)dgDeviceList.Rows[RowIndex].Cells[3];
             switch (State)
             {
-                case ProcedureProgressState.PROC_STATE_WAITING:
+                case ProcedureProgressState.eWaiting:
                     cell.StringColor = Color.Blue;
                     cell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_WAITING.ToString());
                     break;
-                case ProcedureProgressState.PROC_STATE_RUNNING:
+                case ProcedureProgressState.eDownloading:
                     // The cell is assigned only when it holds text or a different number. Repeated
                     // progress values then leave the cell as it is.
                     if ((cell.Value is Int32) == false || (cell.Value is Int32 && (int)cell.Value != ProgressValue))
@@ -280,38 +278,38 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
                         cell.Value = ProgressValue;
                     }
                     break;
-                case ProcedureProgressState.PROC_STATE_PING_WAIT_RESPONSE:
+                case ProcedureProgressState.eRestarting:
                     dgDeviceList.Rows[RowIndex].Cells[4].Value = "";
                     cell.StringColor = Color.Black;
                     cell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_INITIALIZING.ToString());
                     break;
-                case ProcedureProgressState.PROC_STATE_DOWNLOAD_COMPLETED:
+                case ProcedureProgressState.eDownloadOK:
                     cell.StringColor = Color.Green;
                     cell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_DOWNLOAD_COMPLETED.ToString());
                     break;
-                case ProcedureProgressState.PROC_STATE_STOPPED_BY_USER:
+                case ProcedureProgressState.eStopped:
                     cell.StringColor = Color.Red;
                     cell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_STOPPED_BY_USER.ToString());
                     break;
-                case ProcedureProgressState.PROC_STATE_DOWNLOAD_ERROR:
+                case ProcedureProgressState.eError:
                     cell.StringColor = Color.Red;
                     cell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_DOWNLOAD_ERROR.ToString());
                     break;
-                case ProcedureProgressState.PROC_STATE_DOWNLOAD_FAMILYID_MISMATCH:
+                case ProcedureProgressState.eCheckFamilyIDFailed:
                     cell.StringColor = Color.Red;
                     cell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_DOWNLOAD_FAMILYID_MISMATCH.ToString());
                     break;
-                case ProcedureProgressState.PROC_STATE_DOWNLOAD_CUSTOMERID_MISMATCH:
+                case ProcedureProgressState.eCheckCustomerIDFailed:
                     cell.StringColor = Color.Red;
                     cell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_DOWNLOAD_CUSTOMERID_MISMATCH.ToString());
                     break;
 
                 // One state shows different text per file type. A DXA file gets the flash-erase
                 // text; other types get the file-system text.
-                case ProcedureProgressState.PROC_STATE_SERVICE_ERASING_FLASH:
+                case ProcedureProgressState.eWaitErasingFlash:
                     cell.StringColor = Color.Black;
                     string strValue = string.Empty;
-                    if (_downloadFileType == eJalberioFileTypeID.JALBERIO_FILE_TYPE_ID_DXA)
+                    if (_downloadFileType == eJalberioFileTypeID.Application)
                     {
                         strValue = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_WAIT_ERASING_FLASH.ToString());
                     }
@@ -322,15 +320,15 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
 
                     cell.Value = strValue;
                     break;
-                case ProcedureProgressState.PROC_STATE_DOWNLOAD_STARTING:
+                case ProcedureProgressState.eDownloadStarting:
                     cell.StringColor = Color.Black;
                     cell.Value = _rsM.GetTextFromKey(eLocalization.KEY_DOWNLOAD_STARTING);
                     break;
                 // This state also depends on the file type. DXA shows file-system arranging; other
                 // types show the internal firmware update text.
-                case ProcedureProgressState.PROC_STATE_SERVICE_ARRANGING_FILE_SYSTEM:
+                case ProcedureProgressState.eWaitForFileSystem:
                     cell.StringColor = Color.Black;
-                    if (_downloadFileType == eJalberioFileTypeID.JALBERIO_FILE_TYPE_ID_DXA)
+                    if (_downloadFileType == eJalberioFileTypeID.Application)
                     {
                         cell.Value = _rsM.GetTextFromKey(eLocalization.KEY_ARRANGING_FILE_SYSTEM);
                     }
@@ -380,7 +378,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
         {
             foreach (IController controller in _controllerList)
             {
-                DataGridRowSetProgress(controller, ProcedureProgressState.PROC_STATE_WAITING, 0);
+                DataGridRowSetProgress(controller, ProcedureProgressState.eWaiting, 0);
             }
 
             // Refresh repaints the grid now, before the download call below, so the waiting state
@@ -395,7 +393,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
             btOk.Tag = eKeyBtText.KEY_PROGRESS_BT_OK.ToString();
             btOk.ForeColor = SystemColors.ControlText;
 
-            if (_downloadFileType == eJalberioFileTypeID.JALBERIO_FILE_TYPE_ID_DXA)
+            if (_downloadFileType == eJalberioFileTypeID.Application)
             {
                 _serviceManager.DownloadApplication(_controllerList, _FileName, _OperationServiceProgressCallBack);
             }
@@ -455,7 +453,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
                 // DataGridRowSetProgress writes to the row at _DeviceIdxInDownloading, so the
                 // index is moved to each row and restored after the loop.
                 _DeviceIdxInDownloading = i;
-                DataGridRowSetProgress(_controllerList[i], ProcedureProgressState.PROC_STATE_STOPPED_BY_USER, 0);
+                DataGridRowSetProgress(_controllerList[i], ProcedureProgressState.eStopped, 0);
             }
 
             _DeviceIdxInDownloading = saveIndex;
@@ -570,7 +568,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
 
                 // Firmware files skip the network-profile check; only application files are parsed
                 // as XML.
-                if (_downloadFileType == eJalberioFileTypeID.JALBERIO_FILE_TYPE_ID_FWR)
+                if (_downloadFileType == eJalberioFileTypeID.MotorolaFw)
                 {
                     bStartDownloading = true;
                 }
@@ -627,11 +625,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
         /// </summary>
         private void _serviceCompletedEvent(object sender, ServiceEventArgs e)
         {
-            if (e.OperationStatus == OperationStatus.OP_SUCCESS)
+            if (e.OperationStatus == OperationStatus.eSuccess)
             {
                 _DownloadOkFlags[_DeviceIdxInDownloading] = true;
                 IController currentController = _controllerList[_DeviceIdxInDownloading];
-                DataGridRowSetProgress(currentController, ProcedureProgressState.PROC_STATE_DOWNLOAD_COMPLETED, 0);
+                DataGridRowSetProgress(currentController, ProcedureProgressState.eDownloadOK, 0);
                 _objectManager.SelectObject(currentController.DeviceObject());
             }
             else

@@ -11,14 +11,13 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using System.Xml;
+using JALBERIO.UI.DataGridViewCells;
 using JALBERIO.Utilities.Tracer;
 using JALBERIO.Common.Utilities;
-using JALBERIO.CommPro.UI.Forms;
 using JALBERIO.UI.Forms;
 using JALBERIO.UI.Editors;
 using JALBERIO.FXCommProBacNet.UI.Application.Properties;
 using JALBERIO.CommPro.Compatibility;
-using JALBERIO.FXCommProBacNet.UI.Application.FxServices;
 
 namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
 {
@@ -98,7 +97,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
         private bool[] _DownloadOkFlags;
         private int _DeviceIdxInDownloading;
         private int _DeviceDownloadCount;
-        private eJalberioFileTypeID _downloadFileType = eJalberioFileTypeID.APP;
+        private eJalberioFileTypeID _downloadFileType = eJalberioFileTypeID.Application;
         /// <summary>
         /// Initial column widths in pixels.
         /// </summary>
@@ -126,7 +125,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
             _controllerList = controllerList;
             _serviceManager = engineManager.ServicesManager;
             _objectManager = engineManager.ObjectManager;
-            _downloadFileType = eJalberioFileTypeID.APP;
+            _downloadFileType = eJalberioFileTypeID.Application;
             _Init();
         }
 
@@ -164,7 +163,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
 
             switch (_downloadFileType)
             {
-                case eJalberioFileTypeID.APP:
+                case eJalberioFileTypeID.Application:
                     Text = Utilities.GetTextFromKey(_rsM, "KEY_DWNFRMSTATUS_APP_HEADER");
                     break;
                 default:
@@ -424,47 +423,47 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
 
             switch (State)
             {
-                case ProcedureProgressState.Waiting:
+                case ProcedureProgressState.eWaiting:
                     progressCell.StringColor = Color.Blue;
                     progressCell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_WAITING.ToString());
                     break;
-                case ProcedureProgressState.InProgress:
+                case ProcedureProgressState.eDownloading:
                     // The value is written only when the percentage changes, so repeated callbacks
                     // with the same number leave the cell alone.
                     if (!(progressCell.Value is Int32) || ((int)progressCell.Value != ProgressValue))
                         progressCell.Value = ProgressValue;
 
                     break;
-                case ProcedureProgressState.Aborted:
+                case ProcedureProgressState.eRestarting:
                     _clearDataGridRowNotes(row);
                     progressCell.StringColor = Color.Black;
                     progressCell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_INITIALIZING.ToString());
                     break;
-                case ProcedureProgressState.Successful:
+                case ProcedureProgressState.eDownloadOK:
                     progressCell.StringColor = Color.Green;
                     progressCell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_DOWNLOAD_COMPLETED.ToString());
                     break;
-                case ProcedureProgressState.NotExecuted:
+                case ProcedureProgressState.eNoState:
                     progressCell.StringColor = Color.Red;
                     progressCell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_DOWNLOAD_NOT_EXECUTED.ToString());
                     break;
-                case ProcedureProgressState.Terminated:
+                case ProcedureProgressState.eError:
                     progressCell.StringColor = Color.Red;
                     progressCell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_DOWNLOAD_ERROR.ToString());
                     break;
-                case ProcedureProgressState.DownloadErrorFamilyIDMissmatch:
+                case ProcedureProgressState.eCheckFamilyIDFailed:
                     progressCell.StringColor = Color.Red;
                     progressCell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_DOWNLOAD_FAMILYID_MISMATCH.ToString());
                     break;
-                case ProcedureProgressState.DownloadErrorCustomerIDMissmatch:
+                case ProcedureProgressState.eCheckCustomerIDFailed:
                     progressCell.StringColor = Color.Red;
                     progressCell.Value = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_DOWNLOAD_CUSTOMERID_MISMATCH.ToString());
                     break;
-                case ProcedureProgressState.PreparingForDownload:
+                case ProcedureProgressState.eWaitErasingFlash:
                     progressCell.StringColor = Color.Black;
                     // The same service state gets different text for application and firmware
                     // files.
-                    if (_downloadFileType == eJalberioFileTypeID.APP)
+                    if (_downloadFileType == eJalberioFileTypeID.Application)
                     {
                         s = Utilities.GetTextFromKey(_rsM, eKeyProgressState.KEY_WAIT_ERASING_FLASH.ToString());
                     }
@@ -474,13 +473,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
                     }
                     progressCell.Value = s;
                     break;
-                case ProcedureProgressState.StartingDownload:
+                case ProcedureProgressState.eDownloadStarting:
                     progressCell.StringColor = Color.Black;
                     progressCell.Value = _rsM.GetTextFromKey(eLocalization.KEY_DOWNLOAD_STARTING);
                     break;
-                case ProcedureProgressState.Finalizing:
+                case ProcedureProgressState.eWaitForFileSystem:
                     progressCell.StringColor = Color.Black;
-                    if (_downloadFileType == eJalberioFileTypeID.APP)
+                    if (_downloadFileType == eJalberioFileTypeID.Application)
                     {
                         progressCell.Value = _rsM.GetTextFromKey(eLocalization.KEY_ARRANGING_FILE_SYSTEM);
                     }
@@ -548,7 +547,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
             _setDownloadingButtons();
 
             //Set progress Download Execute
-            _dataGridRowSetProgress(downloadRows, ProcedureProgressState.Waiting, 0);
+            _dataGridRowSetProgress(downloadRows, ProcedureProgressState.eWaiting, 0);
             // Repaints the grid so the waiting state is visible before the service call.
             dgDeviceList.Refresh();
 
@@ -659,7 +658,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
                     string cellString = _rsM.GetTextFromKey(eLocalization.KEY_STOPPED_BY_USER);
 
                     _dataGridRowSetNotes(row, cellIcon, cellColor, cellString);
-                    _dataGridRowSetProgress(row, ProcedureProgressState.NotExecuted, 0);
+                    _dataGridRowSetProgress(row, ProcedureProgressState.eNoState, 0);
                 }
             }
             catch (Exception ex)
@@ -939,8 +938,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
         /// </summary>
         private FileDialog _getFileDialog(eFileDialogType dialogType, string title, eFileDialogFilterType filterType)
         {
-            string szAppFilter = eJalberioFileTypeID.APP.ToString() + " (*.apd)|*.apd";
-            string szFWFilter = eJalberioFileTypeID.FRM.ToString() + " (*.a37)|*.a37";
+            string szAppFilter = eJalberioFileTypeID.Application.ToString() + " (*.apd)|*.apd";
+            string szFWFilter = eJalberioFileTypeID.MotorolaFw.ToString() + " (*.a37)|*.a37";
 
             FileDialog fileDialog = null;
 
@@ -1036,7 +1035,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
 
             bool isCompatibilityCheckable = false;
 
-            if (_downloadFileType == eJalberioFileTypeID.FRM)
+            if (_downloadFileType == eJalberioFileTypeID.MotorolaFw)
                 isCompatibilityCheckable = true;
             else
                 isCompatibilityCheckable = _checkApplicationBACnetNetworkProfile(fileNamePath);
@@ -1286,13 +1285,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
             {
                 DataGridViewRow SelectedRow = _DownloadDeviceRows[_DeviceIdxInDownloading];
 
-                if (e.OperationStatus == OperationStatus.Successful)
+                if (e.OperationStatus == OperationStatus.eSuccess)
                 {
                     _DownloadOkFlags[_DeviceIdxInDownloading] = true;
 
                     try
                     {
-                        _dataGridRowSetProgress(SelectedRow, ProcedureProgressState.Successful, 0);
+                        _dataGridRowSetProgress(SelectedRow, ProcedureProgressState.eDownloadOK, 0);
                     }
                     catch (Exception ex)
                     {

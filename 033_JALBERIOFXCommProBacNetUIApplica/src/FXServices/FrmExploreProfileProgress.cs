@@ -198,8 +198,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
             dgDeviceList.Rows[nRow].Cells[0].Style.Alignment = DataGridViewContentAlignment.MiddleCenter;
             dgDeviceList.Rows[nRow].Cells[0].ReadOnly = true;
             ((DataGridViewCheckBoxCell)(dgDeviceList.Rows[nRow].Cells[0])).ThreeState = true;
-            ((DataGridViewCheckBoxCell)(dgDeviceList.Rows[nRow].Cells[0])).IndeterminateValue = (int)CheckState.CheckedIndeterminate;
-            ((DataGridViewCheckBoxCell)(dgDeviceList.Rows[nRow].Cells[0])).Value = (int)CheckState.CheckedIndeterminate;
+            ((DataGridViewCheckBoxCell)(dgDeviceList.Rows[nRow].Cells[0])).IndeterminateValue = (int)CheckState.Indeterminate;
+            ((DataGridViewCheckBoxCell)(dgDeviceList.Rows[nRow].Cells[0])).Value = (int)CheckState.Indeterminate;
 
             dgDeviceList.Rows[nRow].Cells[1].Value = controller.Name;
             dgDeviceList.Rows[nRow].Cells[1].ReadOnly = true;
@@ -221,7 +221,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
 
             switch (State)
             {
-                case ProcedureProgressState.PROCEDURE_PROGRESS_ACTIVE:
+                case ProcedureProgressState.eNoState:
                     // The first value may be empty or a status string, so the type is checked
                     // before comparing.
                     if (!(progressCell.Value is int) ||
@@ -230,15 +230,15 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
                         progressCell.Value = ProgressValue; //prevent refresh for each call
                     }
                     break;
-                case ProcedureProgressState.PROCEDURE_PROGRESS_ERROR:
+                case ProcedureProgressState.eStopped:
                     progressCell.StringColor = System.Drawing.Color.Red;
                     progressCell.Value = _rsM.GetTextFromKey(eKeyProgressState.KEY_STOPPED_BY_USER.ToString());
                     break;
-                case ProcedureProgressState.PROCEDURE_PROGRESS_TERMINATED_WITHOUT_ERRORS:
+                case ProcedureProgressState.eError:
                     progressCell.StringColor = System.Drawing.Color.Red;
                     progressCell.Value = "Error";
                     break;
-                case ProcedureProgressState.PROCEDURE_PROGRESS_COMPLETED:
+                case ProcedureProgressState.eDownloadOK:
                     progressCell.StringColor = System.Drawing.Color.Green;
                     progressCell.Value = _rsM.GetTextFromKey(eKeyProgressState.KEY_DOWNLOAD_COMPLETED.ToString());
                     break;
@@ -271,7 +271,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
         {
             foreach (IController controller in _controllerList)
             {
-                if (controller != null && controller.NetworkStatus == NetworkStatus.ONLINE)
+                if (controller != null && controller.NetworkStatus == NetworkStatus.Online)
                 {
                     _dataGridAddRow(controller);
                 }
@@ -294,7 +294,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
             //init progress bars
             foreach (IController controller in _controllerList)
             {
-                DataGridRowSetProgress(controller, ProcedureProgressState.PROCEDURE_PROGRESS_IDLE, 0);
+                DataGridRowSetProgress(controller, ProcedureProgressState.eWaiting, 0);
             }
             dgDeviceList.Refresh();
             // progress bars...
@@ -369,7 +369,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
             {
                 _setErrorNotes(i, _rsM.GetTextFromKey(eLocalization.KEY_NOT_UPDATE));
                 _DeviceIdxInExploring = i;
-                DataGridRowSetProgress(_controllerList[i], ProcedureProgressState.PROCEDURE_PROGRESS_ERROR, 0);
+                DataGridRowSetProgress(_controllerList[i], ProcedureProgressState.eStopped, 0);
             }
             _DeviceIdxInExploring = devIdxInExploring;
         }
@@ -443,18 +443,18 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
         {
             // Only Success sets the flag; any other status clears it, and only Error also writes
             // the report into the notes.
-            if (e.OperationStatus == OperationStatus.Success)
+            if (e.OperationStatus == OperationStatus.eSuccess)
             {
                 _ExploreOkFlags[_DeviceIdxInExploring] = true;
 
                 IController controller = _controllerList[_DeviceIdxInExploring];
-                DataGridRowSetProgress(controller, ProcedureProgressState.PROCEDURE_PROGRESS_COMPLETED, 0);
+                DataGridRowSetProgress(controller, ProcedureProgressState.eDownloadOK, 0);
             }
             else
             {
                 _ExploreOkFlags[_DeviceIdxInExploring] = false;
 
-                if (e.OperationStatus == OperationStatus.Error)
+                if (e.OperationStatus == OperationStatus.eError)
                 {
                     string errorReport = string.Empty;
                     try
@@ -470,7 +470,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
                     }
 
                     IController controller = _controllerList[_DeviceIdxInExploring];
-                    DataGridRowSetProgress(controller, ProcedureProgressState.PROCEDURE_PROGRESS_TERMINATED_WITHOUT_ERRORS, 0);
+                    DataGridRowSetProgress(controller, ProcedureProgressState.eError, 0);
                     _setErrorNotes(_DeviceIdxInExploring, errorReport);
                 }
             }

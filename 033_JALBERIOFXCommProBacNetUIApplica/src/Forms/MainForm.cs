@@ -18,7 +18,6 @@ using System.Security.Permissions;
 using DevComponents.DotNetBar;
 
 using JALBERIO.CommPro.UI;
-using JALBERIO.CommPro.UI.Session;
 using JALBERIO.CommPro.UI.Layout;
 using JALBERIO.CommPro.Compatibility;
 using JALBERIO.UI;

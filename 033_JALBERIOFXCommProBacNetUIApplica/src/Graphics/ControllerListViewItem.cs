@@ -57,19 +57,19 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Graphics
 			IDevicesImagesLoaderBACnet loader = new DevicesImagesLoaderBACnet();
 			// the initial value need to be unsigned 
 			ushort familyID = _controller.IsFx()?((IFxController)_controller).FamilyID:ushort.MaxValue;
-			eDevicesStates  state = eDevicesStates.Unknown;
+			eDevicesStates  state = eDevicesStates.eNone;
 			// Despite its name, this is true for every view except List; reading ListView throws
 			// if the item has not been added to a list yet.
 			bool bIsListView = !(ListView.View == View.List); 
 			// Slave controllers use the third-party slave image set, which ignores the family ID.
 			if(_controller is ISlaveController)
 			{
-				if(_controller.NetworkStatus == NetworkStatus.Error)
+				if(_controller.NetworkStatus == NetworkStatus.Offline)
 				{
 					ForeColor = Color.Red;
 					if(bIsListView)
 					{
-						Animation(loader.GetIndexOfImageStateThirdPartySlave(ImageList, eDevicesStates.Communicating)); 
+						Animation(loader.GetIndexOfImageStateThirdPartySlave(ImageList, eDevicesStates.eError)); 
 					}
 				}
 				else
@@ -77,11 +77,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Graphics
 					ForeColor = Color.Black;
 					if(_controller.IsOperational())
 					{
-						state = eDevicesStates.Connected ; 
+						state = eDevicesStates.eRunning ; 
 					}
 					else 
 					{
-						state = eDevicesStates.Disconnected;
+						state = eDevicesStates.eOffLine;
 					}
 					if(bIsListView)
 					{
@@ -91,12 +91,12 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Graphics
 			}
 			else
 			{
-				if(_controller.NetworkStatus == NetworkStatus.Error)
+				if(_controller.NetworkStatus == NetworkStatus.Offline)
 				{
 					ForeColor = Color.Red;
 					if(bIsListView)
 					{
-						Animation(loader.GetIndexOfImageState(familyID,ImageList, eDevicesStates.Communicating)); 
+						Animation(loader.GetIndexOfImageState(familyID,ImageList, eDevicesStates.eError)); 
 					}
 				}
 				else
@@ -104,11 +104,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Graphics
 					ForeColor = Color.Black;
 					if(_controller.IsOperational())
 					{
-						state = eDevicesStates.Connected ; 
+						state = eDevicesStates.eRunning ; 
 					}
 					else 
 					{
-						state = eDevicesStates.Disconnected;
+						state = eDevicesStates.eOffLine;
 					}
 					if(bIsListView)
 					{

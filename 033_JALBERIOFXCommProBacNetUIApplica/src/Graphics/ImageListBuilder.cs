@@ -125,7 +125,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Graphics
             _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_BINARY_VALUE).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.BV);
 
             // Multistate Binary Object
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_MULTI_STATE_VALUE).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.MSV);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.MSV);
 
             // Other Objects
             _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_CALENDAR).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.calendar);
@@ -135,7 +135,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Graphics
             _objectImageList.Images.Add("10", global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.File);
             _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_EVENT_ENROLLMENT).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Event_Enrollment);
             _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_NOTIFICATION_CLASS).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Event_Notification);
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_DEVICE).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Device);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OBJECT_DEVICE).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Device);
 
             // Not reachable through GetObjectImage, which only builds numeric keys; callers use
             // this key on the list from GetTotalObjectImageList.

@@ -254,7 +254,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Logger
 			//our context menu ...
 			if (e.Button == System.Windows.Forms.MouseButtons.Right)
 			{
-				LoggerContextMenu ContextMenu = new LoggerContextMenu();
+				LoggerContextMenu ContextMenu = new LoggerContextMenu(this);
 				ContextMenu.Show();
 			}
 		}

@@ -169,13 +169,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
             List<eControllerCapability> capabilities = _selectedControllerList[0].SupportedCapability;
             bool bAddSeparator = false;
 
-            if (capabilities.Contains(eControllerCapability.Application))
+            if (capabilities.Contains(eControllerCapability.DOWNLOAD_APPLICATION))
             {
                 _addApplicationItem();
                 bAddSeparator = true;
             }
 
-            if (capabilities.Contains(eControllerCapability.Firmware))
+            if (capabilities.Contains(eControllerCapability.DOWNLOAD_FIRMWARE))
             {
                 _addFirmwareItem();
                 bAddSeparator = true;
@@ -198,7 +198,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
 
             // Peer-to-peer editing needs exactly one selected controller that supports the
             // PeerToPeer capability.
-            if ((_selectedControllerList.Count == 1) && (capabilities.Contains(eControllerCapability.PeerToPeer)) && _bOneDeviceSelected)                   //P2P (only for FX)
+            if ((_selectedControllerList.Count == 1) && (capabilities.Contains(eControllerCapability.P2P)) && _bOneDeviceSelected)                   //P2P (only for FX)
             {
                 _addP2PItem();
                 bAddSeparator = true;
@@ -221,13 +221,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
                 bAddSeparator = false;
             }
 
-            if (capabilities.Contains(eControllerCapability.Time))
+            if (capabilities.Contains(eControllerCapability.TIME_SYNC))
             {
                 _addTimeSynchItem();
                 bAddSeparator = true;
             }
 
-            if (capabilities.Contains(eControllerCapability.Reinitialize))
+            if (capabilities.Contains(eControllerCapability.REINITIALIZE))
             {
                 _addReinitializeItem();
                 bAddSeparator = true;
@@ -565,7 +565,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
             List<eControllerCtxMenuOperation> operationList = new List<eControllerCtxMenuOperation>(2);
             operationList.Add(eControllerCtxMenuOperation.KEY_APPLICATION_DOWNLOAD);
             // Upload is listed only when the first controller supports the Upload capability.
-            if (_selectedControllerList[0].SupportedCapability.Contains(eControllerCapability.Upload))
+            if (_selectedControllerList[0].SupportedCapability.Contains(eControllerCapability.UPLOAD_APPLICATION))
             {
                 operationList.Add(eControllerCtxMenuOperation.KEY_APPLICATION_UPLOAD);
             }
@@ -772,7 +772,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
                     System.Windows.Forms.Application.DoEvents();
                     // The same progress form serves both application and firmware. The file type
                     // ID tells it which kind of file to send to all selected controllers.
-                    using (FrmDownloadAppProgress dwnFrm = new FrmDownloadAppProgress(_UINetworkManager, _engineManager, path, _selectedControllerList, eJalberioFileTypeID.AplicationFileID))
+                    using (FrmDownloadAppProgress dwnFrm = new FrmDownloadAppProgress(_UINetworkManager, _engineManager, path, _selectedControllerList, eJalberioFileTypeID.Application))
                     {
                         dwnFrm.Owner = (System.Windows.Forms.Form)_UINetworkManager.Owner;
                         dwnFrm.ShowDialog();
@@ -833,7 +833,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
                     System.Windows.Forms.Application.DoEvents();
                     // The firmware file is sent to every selected controller. The menu has already
                     // made sure they share one family.
-                    using (FrmDownloadAppProgress dwnFrm = new FrmDownloadAppProgress(_UINetworkManager, _engineManager, path, _selectedControllerList, eJalberioFileTypeID.FirmwareFileID))
+                    using (FrmDownloadAppProgress dwnFrm = new FrmDownloadAppProgress(_UINetworkManager, _engineManager, path, _selectedControllerList, eJalberioFileTypeID.MotorolaFw))
                     {
                         dwnFrm.Owner = (System.Windows.Forms.Form)_UINetworkManager.Owner;
                         dwnFrm.ShowDialog();
@@ -977,7 +977,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
                 // Reinitialize is sent to each selected controller in turn, not only the first.
                 foreach (IController controller in _selectedControllerList)
                 {
-                    _UINetworkManager.ServicesManager.ReinitializeDevice(controller, ReinitializeDeviceType.WARMSTART);
+                    _UINetworkManager.ServicesManager.ReinitializeDevice(controller, ReinitializeDeviceType.Warm);
                 }
             }
             else
@@ -1002,7 +1002,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
                 }
                 foreach (IController controller in _selectedControllerList)
                 {
-                    _UINetworkManager.ServicesManager.ReinitializeDevice(controller, ReinitializeDeviceType.COLDSTART);
+                    _UINetworkManager.ServicesManager.ReinitializeDevice(controller, ReinitializeDeviceType.Cold);
                 }
             }
             else
@@ -1034,9 +1034,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
         {
             // Application files use the .apd extension, and the enum name serves as the filter
             // label.
-            string appFilter = eJalberioFileTypeID.AplicationFileID.ToString() + " (*.apd)|*.apd";
+            string appFilter = eJalberioFileTypeID.Application.ToString() + " (*.apd)|*.apd";
             // Firmware files use the .a37 extension.
-            string fwFilter = eJalberioFileTypeID.FirmwareFileID.ToString() + " (*.a37)|*.a37";
+            string fwFilter = eJalberioFileTypeID.MotorolaFw.ToString() + " (*.a37)|*.a37";
 
             FileDialog fileDialog = null;
 

@@ -29,7 +29,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
         {
             // Only a succeeded report raises AbortCompletedEvent; any other status is ignored, so
             // listeners hear nothing in those cases.
-            if (e.OperationStatus == OperationStatus.Succeeded)
+            if (e.OperationStatus == OperationStatus.eSuccess)
             {
                 if (AbortCompletedEvent != null)
                     AbortCompletedEvent(this, new EventArgs());

@@ -2,12 +2,8 @@ using System;
 using System.Windows.Forms;
 using System.Drawing;
 
-using JALBERIO.CommPro.UI.Resizable;
-using JALBERIO.BACnet.Base;
 using JALBERIO.FXCommProBacNet.UI.Application.Properties;
 using JALBERIO.FXCommProBacNet.Engine.Network;
-using JALBERIO.Common.Interfaces;
-using JALBERIO.Common.Interfaces.Interfaces;
 
 namespace JALBERIO.FXCommProBacNet.UI.Application.Network
 {

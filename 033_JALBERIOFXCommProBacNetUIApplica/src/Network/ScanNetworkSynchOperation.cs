@@ -30,7 +30,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
         {
             // Listeners are told only when the scan reports success; every other status raises
             // nothing.
-            if (e.OperationStatus == OperationStatus.Succeeded)
+            if (e.OperationStatus == OperationStatus.eSuccess)
             {
                 if (AbortCompletedEvent != null)
                     AbortCompletedEvent(this, new EventArgs());

@@ -28,7 +28,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
         {
             // Only a completion with Aborted status is announced; completions with any other
             // status raise nothing, and nothing is raised when no handler is attached.
-            if( e.OperationStatus == OperationStatus.Aborted&& AbortCompletedEvent != null )
+            if( e.OperationStatus == OperationStatus.eAbort&& AbortCompletedEvent != null )
             {
                 AbortCompletedEvent(this, new EventArgs());
             }

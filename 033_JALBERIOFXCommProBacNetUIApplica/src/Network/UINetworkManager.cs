@@ -256,7 +256,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
             _frmWaitForScan = new frmScanning(message, synchOperation, true);
 
             // Starts a scan.
-            if (scanForm.ScanType == NetworkManager.NetworkScanType.eMasterOnly)
+            if (scanForm.ScanType == ScanForm.eScanFor.Master)
             {
                serviceStarted = _networkManager.ScanNetworkForMaster(scanForm.StartAddress, scanForm.StopAddress, _frmWaitForScan.OperationServiceProgressCallBack);
             }
@@ -290,7 +290,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
          }
          // Unknown modes are still stored but leave the control's View unchanged.
          _currentListViewMode = mode;
-         if (NetworkListViewMode.eLargeIcon == mode)
+         if (NetworkListViewMode.eLargeImage == mode)
          {
             _networkListView.View = View.LargeIcon;
             _networkListView.Sort();
@@ -612,14 +612,14 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
          _owner.Cursor = Cursors.Default;
          // The wait form is closed only on success; on a failed status it stays visible and the
          // cursor is still reset.
-         if (_frmWaitForScan != null && _frmWaitForScan.Visible && e.OperationStatus == OperationStatus.eSuccessStatus)
+         if (_frmWaitForScan != null && _frmWaitForScan.Visible && e.OperationStatus == OperationStatus.eSuccess)
          {
             _frmWaitForScan.Close();
             _frmWaitForScan = null;
             // Assumes the scan event is always a NetworkEventArgs; any other subtype would make
             // networkEvent null.
             NetworkEventArgs networkEvent = e as NetworkEventArgs;
-            if (networkEvent.NetworkOperation == NetworkOperation.eScanNetworkSuccess)
+            if (networkEvent.NetworkOperation == NetworkOperation.eControllerScanCompletedDevicesFound)
             {
                _makeUIControllerItems();
                _networkListView.PerformLayout();
@@ -646,7 +646,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
          {
             _frmWaitForScan.Close();
             _frmWaitForScan = null;
-            if (e.OperationStatus == OperationStatus.eFailureStatus)
+            if (e.OperationStatus == OperationStatus.eError)
             {
                String reportHeader = _resourcesManager.GetTextFromKey(eLocalization.KEY_BACNET_EXPLORE_PROFILE_REPORT);
                // The failure report names the network manager's current controller, not
@@ -681,7 +681,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
       {
          // P2P completions are ignored once the plugin is already open, which prevents a second
          // load.
-         if (e.type == ServiceType.eRetrieveP2PInfo && !_p2pPlugin)
+         if (e.type == ServiceType.eReadP2PInfos && !_p2pPlugin)
          {
             // Closes the wait form.
             if (_frmWaitForScan != null && _frmWaitForScan.Visible)
@@ -689,7 +689,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
                _frmWaitForScan.Close();
                _frmWaitForScan = null;
             }
-            if (e.OperationStatus == OperationStatus.eSuccessStatus)
+            if (e.OperationStatus == OperationStatus.eSuccess)
             {
                _lanchAndShowP2Pplugin();
             }
@@ -720,7 +720,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
       /// <param name="e">The event.</param>
       private void _SerializeSessionEvent(Object sender, SerializeEventArgs e)
       {
-         if (e.SerializeOperationStatus == SerializeOperationStatus.eSessionLoaded)
+         if (e.SerializeOperationStatus == SerializeOperationStatus.eSuccess)
          {
             _makeUIControllerItems();
          }
@@ -885,7 +885,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
          _currentControllerListViewItem.ChangeControllerName(e.Label);
          if (ControllerNameChangedEvent != null)
          {
-            ControllerNameChangedEvent(this, new NetworkEventArgs(_currentControllerListViewItem.Controller, NetworkOperation.eEditControllerName, OperationStatus.eSuccessStatus));
+            ControllerNameChangedEvent(this, new NetworkEventArgs(_currentControllerListViewItem.Controller, NetworkOperation.eControllerSelection, OperationStatus.eSuccess));
          }
       }
 

@@ -7,7 +7,6 @@ using JALBERIO.Utilities.DesignByContract;
 using JALBERIO.BACnet.Core;
 
 using JALBERIO.FXCommProBacNet.Engine;
-using JALBERIO.FXCommProBacNet.Engine.Assemblers.UIBAS;
 using JALBERIO.FXCommProBacNet.Engine.Connection;
 using JALBERIO.FXCommProBacNet.Engine.Network;
 using JALBERIO.FXCommProBacNet.Engine.Object;
@@ -129,7 +128,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
             // status disables it.
             if (e.controllerList[0] == _objectManager.CurrentController())
             {
-                if (_objectManager.CurrentController().NetworkStatus == NetworkStatus.NS_REACHABLE)
+                if (_objectManager.CurrentController().NetworkStatus == NetworkStatus.Online)
                 {
                     _objectDataGridView.EnableGridView(true);
                 }
@@ -148,7 +147,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
         {
             _layoutManager.AddWindow(
                     eWindowIDs.KEY_WIN_DETAILS_VIEW.ToString(),
-                    eWindowPanels.Right,
+                    (int)eWindowPanels.Right,
                     _objectDataGridView.GridControl(),
                     0,
                     eWindowOrientation.eWinOrientationFloating,
@@ -161,7 +160,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
         #region Write reply UI
         private void _updateObjectEvent(object sender, ObjectEventArgs e)
         {
-            if (e.ObjectOperation == ObjectOperation.WRITE)
+            if (e.ObjectOperation == ObjectOperation.eObjectPropertyUpdated)
             {
                 ObjectPropertyEventArgs pe = e as ObjectPropertyEventArgs;
 
@@ -169,7 +168,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
 
                 // Failed writes open the report window first, then log. Successful writes are
                 // ignored here.
-                if (pe.OperationStatus != OperationStatus.OK)
+                if (pe.OperationStatus != OperationStatus.eSuccess)
                 {
                     _showReportForm(pe);                    
 
@@ -187,7 +186,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
                     _owner.AddMessageToLogger("WriteProperty Failed: " + secErrorStr + "Object: " + e.Object.Name () + " Property: " + (eBACnetPropertyIdentifier)pe.PropertyId);
                 }
             }
-            else if (e.ObjectOperation == ObjectOperation.READ)
+            else if (e.ObjectOperation == ObjectOperation.eObjectUpdated)
             {
                 UpdateObject(e);
             }

@@ -49,47 +49,47 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
         /// </summary>
         protected void _registerCallback()
         {
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_OBJECT_IDENTIFIER,
+            _locRegistry.Add(eBACnetPropertyIdentifier.ObjectIdentifier,
                 _objectIdentifierCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_OBJECT_TYPE,
+            _locRegistry.Add(eBACnetPropertyIdentifier.ObjectType,
                 _objectTypeCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_SYSTEM_STATUS,
+            _locRegistry.Add(eBACnetPropertyIdentifier.SystemStatus,
                 _systemStatusCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_SEGMENTATION_SUPPORTED,
+            _locRegistry.Add(eBACnetPropertyIdentifier.SegmentationSupported,
                 _segmentationSupportedCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_PROTOCOL_SERVICES_SUPPORTED,
+            _locRegistry.Add(eBACnetPropertyIdentifier.ProtocolServicesSupported,
                 _servicesSupportedCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_PROTOCOL_OBJECT_TYPES_SUPPORTED,
+            _locRegistry.Add(eBACnetPropertyIdentifier.ProtocolObjectTypesSupported,
                 _objectsSupportedCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_FX_CONFIG_STATUS,
+            _locRegistry.Add(eBACnetPropertyIdentifier.FXStatus,
                 _fxStatusCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_FX_SUPPORTED_SERVICE,
+            _locRegistry.Add(eBACnetPropertyIdentifier.SupportedServices,
                 _supportedServiceCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_FX_CHARACTERSET,
+            _locRegistry.Add(eBACnetPropertyIdentifier.CharSet,
                 _charSetCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_UNITS,
+            _locRegistry.Add(eBACnetPropertyIdentifier.Units,
                 _unitsCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_STATUS_FLAGS,
+            _locRegistry.Add(eBACnetPropertyIdentifier.StatusFlags,
                 _bitStringCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_RELINQUISH_DEFAULT,
+            _locRegistry.Add(eBACnetPropertyIdentifier.RelinquishDefault,
                 _invalidFloatValueCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_EVENT_STATE,
+            _locRegistry.Add(eBACnetPropertyIdentifier.EventState,
                 _eventStateCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_PRESENT_VALUE,
+            _locRegistry.Add(eBACnetPropertyIdentifier.PresentValue,
                 _invalidFloatValueCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_RELIABILITY,
+            _locRegistry.Add(eBACnetPropertyIdentifier.Reliability,
                 _reliabilityValueCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_PRIORITY_ARRAY,
+            _locRegistry.Add(eBACnetPropertyIdentifier.PriorityArray,
                 _priorityArrayValueCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_FX_FAMILY_ID,
+            _locRegistry.Add(eBACnetPropertyIdentifier.FamilyID,
                 _familyIDValueCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_ACK_REQUIRED,
+            _locRegistry.Add(eBACnetPropertyIdentifier.AckRequired,
                _bitStringCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_ACKED_TRANSITIONS,
+            _locRegistry.Add(eBACnetPropertyIdentifier.AckedTransition,
                 _bitStringCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_EVENT_ENABLE,
+            _locRegistry.Add(eBACnetPropertyIdentifier.EventEnable,
                 _bitStringCallBack);
-            _locRegistry.Add(eBACnetPropertyIdentifier.BAC_PROP_EVENT_TIME_STAMPS,
+            _locRegistry.Add(eBACnetPropertyIdentifier.EventTimeStamps,
                 _eventTimeStampCallBack);
         }
 
@@ -432,7 +432,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
                     }
                 }
             }
-            catch (FormatException)
+            catch (System.FormatException)
             {
                 // parsing float error, possibly, we cant parse #QNAN
                 if (value.CompareTo(BACnetInvalidFloatValue) == 0)
@@ -525,16 +525,16 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
             string ret = null;
             switch (propId)
             {
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_DESCRIPTION:
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_LOCATION:
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_MAX_INFO_FRAMES:
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_MAX_MASTER:
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_PRESENT_VALUE:
+                case (int)eBACnetPropertyIdentifier.Description:
+                case (int)eBACnetPropertyIdentifier.Location:
+                case (int)eBACnetPropertyIdentifier.MaxInfoFrames:
+                case (int)eBACnetPropertyIdentifier.MaxMasters:
+                case (int)eBACnetPropertyIdentifier.PresentValue:
                     {
                         ret = value;
                     }
                     break;
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_FX_CHARACTERSET:
+                case (int)eBACnetPropertyIdentifier.CharSet:
                     {
                         eBACnetFxCharSet charSet = CommProConverter.ToBACnetFxCharSet(value);
                         ret = ((int)charSet).ToString();
@@ -560,10 +560,10 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
             {
                 // Event transitions share one fixed three-entry list, in the order to-offnormal,
                 // to-fault, to-normal.
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_ACKED_TRANSITIONS:
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_ACK_REQUIRED:
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_EVENT_ENABLE:
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_EVENT_TIME_STAMPS:
+                case (int)eBACnetPropertyIdentifier.AckedTransition:
+                case (int)eBACnetPropertyIdentifier.AckRequired:
+                case (int)eBACnetPropertyIdentifier.EventEnable:
+                case (int)eBACnetPropertyIdentifier.EventTimeStamps:
                     {
                         // transition enum
                         ret = new string[3];
@@ -572,19 +572,19 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
                         ret[2] = "To-Normal";
                     }
                     break;
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_OUT_OF_SERVICE:
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_POLARITY:
+                case (int)eBACnetPropertyIdentifier.OutOfService:
+                case (int)eBACnetPropertyIdentifier.Polarity:
                     {
                         ret = new string[2];
                         ret[0] = "0";
                         ret[1] = "1";
                     }
                     break;
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_PRESENT_VALUE:
+                case (int)eBACnetPropertyIdentifier.PresentValue:
                     {
                         if (obj.Type() == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE)
                         {
-                            string tmp = obj[eBACnetPropertyIdentifier.BAC_PROP_STATE_TEXT].Value;
+                            string tmp = obj[eBACnetPropertyIdentifier.StateText].Value;
                             // State texts are comma-separated. An empty entry is shown as its
                             // 1-based position, e.g. "Off,,Auto" becomes "Off", "2", "Auto".
                             ret = tmp.Split(',');
@@ -606,16 +606,16 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
                             ret = new string[2];
 
                             // set inactive text
-                            string tmpString = obj[eBACnetPropertyIdentifier.BAC_PROP_INACTIVE_TEXT].Value;
+                            string tmpString = obj[eBACnetPropertyIdentifier.InactiveText].Value;
                             ret[0] = (tmpString.Length > 0) ? tmpString : "0";
 
                             // set active text
-                            tmpString = obj[eBACnetPropertyIdentifier.BAC_PROP_ACTIVE_TEXT].Value;
+                            tmpString = obj[eBACnetPropertyIdentifier.ActiveText].Value;
                             ret[1] = (tmpString.Length > 0) ? tmpString : "1";
                         }
                     }
                     break;
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_PRIORITY:
+                case (int)eBACnetPropertyIdentifier.Priority:
                     {
                         ret = new string[3];
                         for(int i = 0; i < ret.Length ; ++i)
@@ -624,7 +624,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
                         }
                     }
                     break;
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_PRIORITY_ARRAY:
+                case (int)eBACnetPropertyIdentifier.PriorityArray:
                     {
                         BACnetResourcesManager locManager = BACnetResourcesManager.Instance();
                         // One localized label per priority level, with level 1 at index 0 through
@@ -648,13 +648,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
                         ret[15] = locManager.GetTextFromKey(eLocalization.KEY_PRIORITY_CHILD_16);
                     }
                     break;
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_FX_CHARACTERSET:
+                case (int)eBACnetPropertyIdentifier.CharSet:
                     {
                         // states
                         ret = System.Enum.GetNames(typeof(eBACnetFxCharSet));
                     }
                     break;
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_STATUS_FLAGS:
+                case (int)eBACnetPropertyIdentifier.StatusFlags:
                     {
                         // Order follows the status flags bit string shown by the bit-string
                         // formatter, from In Alarm first to Out of Service last.
@@ -665,20 +665,20 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
                         ret[3] = "Out of Service";
                     }
                     break;
-                case (int)eBACnetPropertyIdentifier.BAC_PROP_STATE_TEXT:
+                case (int)eBACnetPropertyIdentifier.StateText:
                     {
                         // Named states are offered only when the number of states is supported and
                         // the object is not failed. The count must also equal the number of state
                         // texts. For example, a count of "3" with "a,b,c" gives "State 0" to
                         // "State 2".
-                        if (obj[eBACnetPropertyIdentifier.BAC_PROP_NUMBER_OF_STATES].CommissioningQualifiers.IsSupported
+                        if (obj[eBACnetPropertyIdentifier.NumberOfStates].CommissioningQualifiers.IsSupported
                             && !obj.FailureState)
                         {
                             string tmp = property.Value;
                             int length = tmp.Split(',').Length;
                             // Convert.ToInt32 throws FormatException on non-numeric text, and
                             // nothing catches it here.
-                            int numOfState = Convert.ToInt32(obj[eBACnetPropertyIdentifier.BAC_PROP_NUMBER_OF_STATES].Value);
+                            int numOfState = Convert.ToInt32(obj[eBACnetPropertyIdentifier.NumberOfStates].Value);
                             if (numOfState == length)
                             {
                                 ret = new string[numOfState];

@@ -194,7 +194,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
                 // Adding needs the current controller on a normal network. In device-watch view
                 // the controller itself must also be under device watch, and the object not yet
                 // watched.
-                item.Enabled = (_UIProfileManager.CurrentController().NetworkStatus == NetworkStatus.Normal);
+                item.Enabled = (_UIProfileManager.CurrentController().NetworkStatus == NetworkStatus.Online);
 
                 if (_watchManager.DeviceWatchView)
                 {
@@ -283,7 +283,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
             ToolStripMenuItem item = new ToolStripMenuItem(text);
             item.Image = JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.remove;
 
-            item.Enabled = (_UIProfileManager.CurrentController().NetworkStatus == NetworkStatus.Normal);
+            item.Enabled = (_UIProfileManager.CurrentController().NetworkStatus == NetworkStatus.Online);
 
             if (_watchManager.DeviceWatchView)
             {

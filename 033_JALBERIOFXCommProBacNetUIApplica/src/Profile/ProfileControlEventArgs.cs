@@ -7,7 +7,6 @@ using JALBERIO.FXCommProBacNet.UI.Application.Graphics;
 using JALBERIO.FXCommProBacNet.UI.Application.Watch;
 using JALBERIO.FXCommProBacNet.UI.Application.Forms;
 using JALBERIO.FXCommProBacNet.Engine;
-using DevComponents.AdvTree;
 using JALBERIO.Utilities.Tracer;
 using JALBERIO.Utilities.DesignByContract;
 

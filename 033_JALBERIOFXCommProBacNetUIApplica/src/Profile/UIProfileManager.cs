@@ -18,36 +18,22 @@ using JALBERIO.Utilities.Tracer;
 using JALBERIO.Utilities.DesignByContract;
 
 using JALBERIO.UI.Controls;
-using JALBERIO.UI.Panels;
 
 using JALBERIO.CommPro.UI.Layout;
-using JALBERIO.CommPro.UI.Workspace;
 
 using JALBERIO.FXCommProBacNet.Engine;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
-using JALBERIO.FXCommProBacNet.Engine.Alarm;
-using JALBERIO.FXCommProBacNet.Engine.Logger;
-using JALBERIO.FXCommProBacNet.Engine.Schedule;
 using JALBERIO.FXCommProBacNet.Engine.Connection;
 using JALBERIO.FXCommProBacNet.Engine.Network;
 using JALBERIO.FXCommProBacNet.Engine.Object;
 using JALBERIO.FXCommProBacNet.Engine.Services;
-using JALBERIO.FXCommProBacNet.Engine.Scan;
-using JALBERIO.FXCommProBacNet.Engine.Data;
 
-using JALBERIO.FXCommProBacNet.UI.Application.Common;
 using JALBERIO.FXCommProBacNet.UI.Application.Properties;
 using JALBERIO.FXCommProBacNet.UI.Application.Forms;
-using JALBERIO.FXCommProBacNet.UI.Application.AutoUpdate;
 using JALBERIO.FXCommProBacNet.UI.Application.Profile;
 using JALBERIO.FXCommProBacNet.UI.Application.Network;
-using JALBERIO.FXCommProBacNet.UI.Application.Plugin;
 using JALBERIO.FXCommProBacNet.UI.Application.Watch;
-using JALBERIO.FXCommProBacNet.UI.Application.Login;
-using JALBERIO.FXCommProBacNet.UI.Application.Data;
 
-using WindowsApplication3;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.UI.Editors;
 using DevComponents.DotNetBar;
 #endregion
@@ -90,7 +76,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 		private SortingMode _currentSortingMode; // current sorting mode
 		
 		private Hashtable _objectGroupsMap = new Hashtable();	// mapping of object for creating tree
-		private TabControl _tabProfileView = null;
+		private DevComponents.DotNetBar.TabControl _tabProfileView = null;
 		private TabCreatorHepler _tabCreator;
 		private frmScanning _frmWaitForScan = null;
         private eMeasureSystem _currentMeasureSystem;
@@ -151,7 +137,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
                 string text = _resourcesManager.GetTextFromKey(eLocalization.KEY_READ_FX_CUSTOM_DATA);
 
                 // creates the sincro object
-                ManageFxCustomPointSynchOperation sycro = new ManageFxCustomPointSynchOperation(_servicesManager);
+                ServiceManagerSynchOperation sycro = new ServiceManagerSynchOperation(_servicesManager);
 
                 // creates the form
                 _frmWaitForScan = new frmScanning(text, sycro);
@@ -198,7 +184,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 			// add request to add watch
 			if (this.DoubleClickedObjectEvent != null)
 			{
-				this.DoubleClickedObjectEvent(this, new ObjectBaseEventArgs(o, OperationStatus.OS_SUCCEDED));
+				this.DoubleClickedObjectEvent(this, new ObjectBaseEventArgs(o, OperationStatus.eSuccess));
 			}
 		}
 
@@ -290,7 +276,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 		#region EngineEventsHandlers
 		public void ExploreProfileHandler(object sender, ExploreProfileArgs e)
 		{
-			if (e.OperationStatus == OperationStatus.OS_SUCCEDED)
+			if (e.OperationStatus == OperationStatus.eSuccess)
 			{
 				//	make items of profile view
 				_makeAllProfileItems(_objectManager.CurrentController());
@@ -372,7 +358,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 				_frmWaitForScan.Dispose();
 				_frmWaitForScan = null;
 
-				if (e.type == ServiceType.SERVICE_READ_FXCUSTOM && e.OperationStatus == OperationStatus.OS_SUCCEDED)
+				if (e.type == ServiceType.eReadFxCustomItem && e.OperationStatus == OperationStatus.eSuccess)
 				{
 					// creates editor factory
 					IEditorfactory factory = new EditorFactory();
@@ -394,7 +380,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 						_servicesManager.WriteFxCustomItem(fx.FxCustomItem);
 					}
 				}
-				else if (e.OperationStatus == OperationStatus.OS_FAILED)
+				else if (e.OperationStatus == OperationStatus.eError)
 				{
 					// build messages
 					string Title_col1 = _resourcesManager.GetTextFromKey(eLocalization.KEY_OBJECT_NAME);
@@ -476,13 +462,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 			Check.Require(o != null);
 			if (_objectManager.CurrentController() == null)
 				return;
-			if (_objectManager.CurrentController().NetworkStatus == NetworkStatus.NS_ONLINE)
+			if (_objectManager.CurrentController().NetworkStatus == NetworkStatus.Online)
 			{
 				_objectManager.SelectObject(o);
 
 				if (this.HighlightObjectEvent != null)
 				{
-					this.HighlightObjectEvent(this, new ObjectBaseEventArgs(o, OperationStatus.OS_SUCCEDED));
+					this.HighlightObjectEvent(this, new ObjectBaseEventArgs(o, OperationStatus.eSuccess));
 				}
 				
 				// The wait form is called only for objects that have not been explored yet.
@@ -555,13 +541,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 
 			Check.Require(o != null);
 			// Watches are added only for objects whose controller is online.
-			if (o.Owner.NetworkStatus != NetworkStatus.NS_ONLINE)
+			if (o.Owner.NetworkStatus != NetworkStatus.Online)
 				return;
 
 			// add the object to the watch manager
 			if (this.DoubleClickedObjectEvent != null)
 			{
-				this.DoubleClickedObjectEvent(this, new ObjectBaseEventArgs(o, OperationStatus.OS_SUCCEDED));
+				this.DoubleClickedObjectEvent(this, new ObjectBaseEventArgs(o, OperationStatus.eSuccess));
 			}
 		}
 		#endregion

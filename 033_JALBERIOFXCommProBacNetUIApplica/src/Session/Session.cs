@@ -9,9 +9,7 @@ using System.IO;
 
 using JALBERIO.FXCommProBacNet.UI.Application.Session.Settings;
 
-using JALBERIO.Utilities.Localization;
 
-using JALBERIO.CommPro.UI.PropertyGridPro;
 using JALBERIO.Utilities.Tracer;
 using JALBERIO.FXCommProBacNet.Engine;
 

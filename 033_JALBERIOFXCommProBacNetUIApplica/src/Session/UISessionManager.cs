@@ -96,7 +96,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
         {
             // Only a completed data load refreshes the settings; other serialize statuses are
             // ignored.
-            if (e.SerializeOperationStatus == SerializeOperationStatus.DATA_LOADED)
+            if (e.SerializeOperationStatus == SerializeOperationStatus.eSuccess)
             {
                 _updateSettings();
             }

@@ -154,7 +154,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
             switch (e.SerializeOperationStatus)
             {
                 // Only after success are the layout and view modes read from the remaining XML.
-                case SerializeOperationStatus.eSessionLoadSuccessful:
+                case SerializeOperationStatus.eSuccess:
                     _loadUIInfos();
 
                     txt = _rsm.GetTextFromKey(eLocalization.KEY_SESSION_LOADED);
@@ -162,27 +162,27 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
                     showButton = true;
                     break;
 
-                case SerializeOperationStatus.eSessionLoadFailed:
+                case SerializeOperationStatus.eError:
                     _setProgressBarValue(_OperationProgressBar, 100);
                     txt = _rsm.GetTextFromKey(eLocalization.KEY_LOAD_SESSION_ERROR);
                     txtClr = System.Drawing.Color.Red;
                     showButton = true;
                     break;
 
-                case SerializeOperationStatus.eSessionLoadAborted:
+                case SerializeOperationStatus.eAbort:
                     _setProgressBarValue(_OperationProgressBar, 100);
                     txt = _rsm.GetTextFromKey(eLocalization.KEY_LOAD_SESSION_ABORTED);
                     txtClr = System.Drawing.Color.Red;
                     showButton = true;
                     break;
 
-                case SerializeOperationStatus.eSessionConnectionOpening:
+                case SerializeOperationStatus.eConnectionLoading:
                     txt = _rsm.GetTextFromKey(eLocalization.KEY_SESSION_CONNECTION_OPENING);
                     break;
 
                 // Fills the description of the row added by eSessionConnectionOpening, which must
                 // arrive first.
-                case SerializeOperationStatus.eSessionConnectionInit:
+                case SerializeOperationStatus.eConnectionSettings:
                     txt = "IP: " + _engineManager.ConnectionManager.ConnectionParams.IPAddress +
                           ", UDP Port: " + _engineManager.ConnectionManager.ConnectionParams.UDPPort +
                           ", Net Number: " + _engineManager.NetworkManager.NetworkParams.NetworkNumber;
@@ -190,13 +190,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
                     txtType = eReportTextType.eDescription;
                     break;
 
-                case SerializeOperationStatus.eSessionConnectionFailed:
+                case SerializeOperationStatus.eOperationFailed:
                     txt = _rsm.GetTextFromKey(eLocalization.KEY_SESSION_OPERATION_FAILED);
                     txtClr = Color.Red;
                     txtType = eReportTextType.eStatus;
                     break;
 
-                case SerializeOperationStatus.eSessionConnectionDone:
+                case SerializeOperationStatus.eOperationDone:
                     txt = _rsm.GetTextFromKey(eLocalization.KEY_SESSION_OPERATION_DONE);
                     txtClr = Color.Green;
                     txtType = eReportTextType.eStatus;
@@ -450,7 +450,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
 
             switch (devInfo.ReportCodes[0])
             {
-                case SerializationResult.eOperationDone:
+                case SerializationResult.eDeviceSuccessLoaded:
                     txtVal = eLocalization.KEY_SESSION_OPERATION_DONE;
                     txtColor = Color.Green;
                     break;
@@ -459,19 +459,19 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
                     txtVal = eLocalization.KEY_SESSION_DEVICE_NOT_FOUND;
                     break;
 
-                case SerializationResult.eDeviceInstanceIdMismatch:
+                case SerializationResult.eDeviceIdMismatch:
                     txtVal = eLocalization.KEY_SESSION_DEVICE_ID_MISMATCH;
                     break;
 
-                case SerializationResult.eApplicationNameMismatch:
+                case SerializationResult.eApplicationIdMismatch:
                     txtVal = eLocalization.KEY_SESSION_APPLICATION_ID_MISMATCH;
                     break;
 
-                case SerializationResult.eFamilyNameMismatch:
+                case SerializationResult.eFamilyIdMismatch:
                     txtVal = eLocalization.KEY_SESSION_FAMILY_ID_MISMATCH;
                     break;
 
-                case SerializationResult.eTemplateInconsistent:
+                case SerializationResult.eDeviceInconsistent:
                     txtVal = eLocalization.KEY_SESSION_DEVICE_INCONSISTENT;
                     break;
             }

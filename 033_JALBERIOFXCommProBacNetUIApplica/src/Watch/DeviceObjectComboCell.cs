@@ -140,7 +140,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 					DataGridViewComboBoxCell cB	= this;
 
                     // Rebuild the states when the inactive text no longer matches the first item
-                    string newStateText = this._obj[eBACnetPropertyIdentifier.PROP_INACTIVE_TEXT].Value.ToLower();
+                    string newStateText = this._obj[eBACnetPropertyIdentifier.InactiveText].Value.ToLower();
                     string iText = string.Empty;
                     if (cB.Items.Count > 0)
                     {
@@ -205,7 +205,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
             // A network error on the owning device takes precedence over the object's own status
             // flags.
-            if (_obj.Owner.NetworkStatus == NetworkStatus.NetworkErrorState)
+            if (_obj.Owner.NetworkStatus == NetworkStatus.Offline)
             {
                 // If the device is not operational, display the not operational icon
                 result = _imageList.GetStateImage(JALBERIO.FXCommProBacNet.UI.Application.Graphics.ImageListBuilder.eStatusIconKey.NotOperational);
@@ -215,7 +215,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                 // Event enrollment objects get no icon, and the image is set to null.
                 if (_obj.Type() != eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT)
                 {
-                    string val = _obj[eBACnetPropertyIdentifier.PROP_STATUS_FLAGS].Value;
+                    string val = _obj[eBACnetPropertyIdentifier.StatusFlags].Value;
                     result = _imageList.StatusImage(val);
                 }
             }
@@ -242,13 +242,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 				case eBACnetObjectTypes.OBJECT_BINARY_VALUE :
 				{
 					bool isSupported = true;
-					isSupported &= this._obj[eBACnetPropertyIdentifier.PROP_INACTIVE_TEXT].CommissioningQualifiers.IsSupported;
-					isSupported &= this._obj[eBACnetPropertyIdentifier.PROP_ACTIVE_TEXT].CommissioningQualifiers.IsSupported;
+					isSupported &= this._obj[eBACnetPropertyIdentifier.InactiveText].CommissioningQualifiers.IsSupported;
+					isSupported &= this._obj[eBACnetPropertyIdentifier.ActiveText].CommissioningQualifiers.IsSupported;
 
 					if (isSupported)
 					{
-						string inActiveText			= this._obj[eBACnetPropertyIdentifier.PROP_INACTIVE_TEXT].Value;
-						string activeText			= this._obj[eBACnetPropertyIdentifier.PROP_ACTIVE_TEXT].Value;
+						string inActiveText			= this._obj[eBACnetPropertyIdentifier.InactiveText].Value;
+						string activeText			= this._obj[eBACnetPropertyIdentifier.ActiveText].Value;
 
 						result		= new string[2];
                         
@@ -274,11 +274,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 				
 				case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE :
 				{
-                    bool hasStateArray = this._obj[eBACnetPropertyIdentifier.PROP_STATE_TEXT].CommissioningQualifiers.IsSupported;
+                    bool hasStateArray = this._obj[eBACnetPropertyIdentifier.StateText].CommissioningQualifiers.IsSupported;
                     if (hasStateArray == true)
                     {
                         // If we support state array
-                        string valueString	=  this._obj[eBACnetPropertyIdentifier.PROP_STATE_TEXT].Value;
+                        string valueString	=  this._obj[eBACnetPropertyIdentifier.StateText].Value;
                         result		= valueString.Split(',');
                         for (int i = 0; i < result.Length; ++i )
                         {

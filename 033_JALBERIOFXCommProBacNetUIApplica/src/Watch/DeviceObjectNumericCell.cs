@@ -119,7 +119,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
             // A network error on the owning device takes precedence over the status flags. Event
             // enrollment objects get a null image.
-            if (_obj.Owner.NetworkStatus == NetworkStatus.NetworkErrorState)
+            if (_obj.Owner.NetworkStatus == NetworkStatus.Offline)
             {
                 // If the device is not operational, display the not operational icon
                 result = _imageList.GetStateImage(JALBERIO.FXCommProBacNet.UI.Application.Graphics.ImageListBuilder.eStatusIconKey.NotOperational);
@@ -128,7 +128,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             {
                 if (_obj.Type() != eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT)
                 {
-                    string val = _obj[eBACnetPropertyIdentifier.PROP_STATUS_FLAGS].Value;
+                    string val = _obj[eBACnetPropertyIdentifier.StatusFlags].Value;
                     result = _imageList.StatusImage(val);
                 }
             }

@@ -3,8 +3,6 @@ using System.Collections.Generic;
 
 using JALBERIO.CommPro.UI;
 using JALBERIO.CommPro.UI.Device;
-using JALBERIO.FXCommProBacNet.Engine.BacNet.Bacnet;
-using JALBERIO.FXCommProBacNet.Engine.Jalberio.Jalberio;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.UI.Graphics;
 namespace JALBERIO.FXCommProBacNet.UI.Application.Watch

@@ -1,4 +1,5 @@
 using System;
+using JALBERIO.Utilities.Tracer;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Windows.Forms;
@@ -7,9 +8,7 @@ using System.Resources;
 using System.Xml;
 using JALBERIO.BACnet.Core;
 using JALBERIO.CommPro.UI.Layout;
-using JALBERIO.FXCommProBacNet.UI.Application.Utilities;
 using JALBERIO.FXCommProBacNet.Engine;
-using JALBERIO.FXCommProBacNet.Engine.Context;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers;
 using JALBERIO.FXCommProBacNet.Engine.Network;
@@ -168,7 +167,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
         private void _serializeSessionEvent(object sender, SerializeEventArgs e)
         {
-            if (e.SerializeOperationStatus == SerializeOperationStatus.LOAD)
+            if (e.SerializeOperationStatus == SerializeOperationStatus.eSuccess)
             {
                 // Session restore runs only when the watch manager already holds objects after
                 // loading. The grids are rebuilt by matching the saved entries against those
@@ -603,14 +602,14 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
             string tabText;
 
-            tabText = Utilities.Utilities.GetTextFromKey(_resourcesManager, eTabView.KEY_OBJECT_WATCH.ToString());
+            tabText = Utilities.GetTextFromKey(_resourcesManager, eTabView.KEY_OBJECT_WATCH.ToString());
             _tabCreator.AddTabPage(tabText,
                                  eTabView.KEY_OBJECT_WATCH.ToString(),
                                  Resources.Ashrae,
                                  _tabViewPanelList[0],
                                  true);
 
-            tabText = Utilities.Utilities.GetTextFromKey(_resourcesManager, eTabView.KEY_DEVICE_WATCH.ToString());
+            tabText = Utilities.GetTextFromKey(_resourcesManager, eTabView.KEY_DEVICE_WATCH.ToString());
             _tabCreator.AddTabPage(tabText,
                                  eTabView.KEY_DEVICE_WATCH.ToString(),
                                  Resources.WatchTemplate,
@@ -708,7 +707,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             _dgvWatchView.RemoveWatchRow(obj);
             RemoveWatchManagerObject(obj);
             // Clears the highlight of the removed object for listeners of HighlightObjectEvent.
-            OnHighlightObject(obj, OperationStatus.NONE);
+            OnHighlightObject(obj, OperationStatus.eSuccess);
         }
 
         private bool _addObjectWatch(ICommProObject obj)
@@ -763,7 +762,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             }
             catch (Exception exc)
             {
-                Tracer.LogTracer.WriteException("SerializeWatchedObjects Error: ", exc);
+                LogTracer.WriteException("SerializeWatchedObjects Error: ", exc);
                 // Rethrowing with "throw exc" resets the stack trace to this frame. The original
                 // trace survives only in the log entry written above.
                 throw exc;
@@ -780,7 +779,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             }
             catch (Exception exc)
             {
-                Tracer.LogTracer.WriteException("LoadWatchedObjects Error: ", exc);
+                LogTracer.WriteException("LoadWatchedObjects Error: ", exc);
                 throw exc;
             }
         }
@@ -902,7 +901,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             _clearDeviceTemplate();
             _dgvDeviceView.RemoveDeviceColumns();
             _deviceTemplate.Clear();
-            string tabTitle = Utilities.Utilities.GetTextFromKey(_resourcesManager, eTabView.KEY_DEVICE_WATCH.ToString());
+            string tabTitle = Utilities.GetTextFromKey(_resourcesManager, eTabView.KEY_DEVICE_WATCH.ToString());
             _tabView.Tabs[(int)WatchViewMode.eDevice].Text = tabTitle;
         }
 
@@ -1162,7 +1161,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
         private FileDialog _getTemplateDialog(eFileDialogType dialogType)
         {
-            string filter = Utilities.Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_DEVICE_TEMPLATE_FILTER.ToString()) +
+            string filter = Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_DEVICE_TEMPLATE_FILTER.ToString()) +
                             " (*.bcntem)|*.bcnttem";
             eLocalization msgKey;
             FileDialog dlg = null;
@@ -1184,7 +1183,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                     // Only Open and Save dialogs are supported. Any other type throws.
                     throw new ApplicationException("");
             }
-            dlg.Title = Utilities.Utilities.GetTextFromKey(_resourcesManager, msgKey.ToString());
+            dlg.Title = Utilities.GetTextFromKey(_resourcesManager, msgKey.ToString());
             return dlg;
         }
 
@@ -1195,8 +1194,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             try
             {
                 FileDialog dlgSaveAs = new SaveFileDialog();
-                string filter = Utilities.Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_EXPORT_WATCH_DEVICE_FILTER.ToString()) + " (*.xls)|*.xls";
-                string title = Utilities.Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_DEVICE_WATCH_EXPORT_TITLE.ToString());
+                string filter = Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_EXPORT_WATCH_DEVICE_FILTER.ToString()) + " (*.xls)|*.xls";
+                string title = Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_DEVICE_WATCH_EXPORT_TITLE.ToString());
                 dlgSaveAs.Title = title;
                 dlgSaveAs.Filter = filter;
 
@@ -1223,8 +1222,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             }
             catch (Exception ex)
             {
-                MessageBox.Show(Utilities.Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_EXPORT_ERROR.ToString()) + ex.Message,
-                                Utilities.Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_EXPORT_ERROR_TITLE.ToString()),
+                MessageBox.Show(Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_EXPORT_ERROR.ToString()) + ex.Message,
+                                Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_EXPORT_ERROR_TITLE.ToString()),
                                 MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
 
@@ -1276,8 +1275,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             }
             catch (Exception ex)
             {
-                MessageBox.Show(Utilities.Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_TEMPLATE_LOAD_ERROR.ToString()) + ex.Message,
-                    Utilities.Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_TEMPLATE_LOAD_ERROR_TITLE.ToString()),
+                MessageBox.Show(Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_TEMPLATE_LOAD_ERROR.ToString()) + ex.Message,
+                    Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_TEMPLATE_LOAD_ERROR_TITLE.ToString()),
                     MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
         }
@@ -1323,8 +1322,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             }
             catch (Exception ex)
             {
-                MessageBox.Show(Utilities.Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_TEMPLATE_SAVE_ERROR.ToString()) + ex.Message,
-                    Utilities.Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_TEMPLATE_SAVE_ERROR_TITLE.ToString()),
+                MessageBox.Show(Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_TEMPLATE_SAVE_ERROR.ToString()) + ex.Message,
+                    Utilities.GetTextFromKey(_resourcesManager, eLocalization.KEY_TEMPLATE_SAVE_ERROR_TITLE.ToString()),
                     MessageBoxButtons.OK, MessageBoxIcon.Error);
             }
         }
@@ -1359,7 +1358,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             }
             catch (Exception exc)
             {
-                Tracer.LogTracer.WriteException("SerializeWatchDevices Error: ", exc);
+                LogTracer.WriteException("SerializeWatchDevices Error: ", exc);
                 throw exc;
             }
         }
@@ -1372,7 +1371,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             }
             catch (Exception exc)
             {
-                Tracer.LogTracer.WriteException("LoadWatchedDevices Error: ", exc);
+                LogTracer.WriteException("LoadWatchedDevices Error: ", exc);
                 throw exc;
             }
         }

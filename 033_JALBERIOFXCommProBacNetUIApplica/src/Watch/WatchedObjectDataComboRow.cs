@@ -71,7 +71,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                     {
                         DataGridViewComboBoxCell cell = (DataGridViewComboBoxCell)_valueCell;
                         
-                        string iuString = _obj[eBACnetPropertyIdentifier.PROP_INACTIVE_TEXT].Value.ToLower();
+                        string iuString = _obj[eBACnetPropertyIdentifier.InactiveText].Value.ToLower();
                         string iuString2 = string.Empty;
                         if (cell.Items.Count > 0)
                         {
@@ -139,13 +139,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                 case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT:
                 case eBACnetObjectTypes.OBJECT_BINARY_VALUE:
                     {
-                        bool isSupported = _obj[eBACnetPropertyIdentifier.PROP_INACTIVE_TEXT].CommissioningQualifiers.IsSupported;
-                        isSupported &= _obj[eBACnetPropertyIdentifier.PROP_ACTIVE_TEXT].CommissioningQualifiers.IsSupported;
+                        bool isSupported = _obj[eBACnetPropertyIdentifier.InactiveText].CommissioningQualifiers.IsSupported;
+                        isSupported &= _obj[eBACnetPropertyIdentifier.ActiveText].CommissioningQualifiers.IsSupported;
 
                         if (isSupported)
                         {
-                            string text0 = _obj[eBACnetPropertyIdentifier.PROP_INACTIVE_TEXT].Value;
-                            string text1 = _obj[eBACnetPropertyIdentifier.PROP_ACTIVE_TEXT].Value;
+                            string text0 = _obj[eBACnetPropertyIdentifier.InactiveText].Value;
+                            string text1 = _obj[eBACnetPropertyIdentifier.ActiveText].Value;
                             // Index 0 is the inactive text and index 1 the active text, matching
                             // the zero-based binary present value.
                             states = new string[2] { text0, text1 };
@@ -169,12 +169,12 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
                 case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE:
                     {
-                        bool isSupported = _obj[eBACnetPropertyIdentifier.PROP_STATE_TEXT].CommissioningQualifiers.IsSupported;
+                        bool isSupported = _obj[eBACnetPropertyIdentifier.StateText].CommissioningQualifiers.IsSupported;
 
                         if (isSupported)
                         {
                             // Get the state text
-                            string stateText = _obj[eBACnetPropertyIdentifier.PROP_STATE_TEXT].Value;
+                            string stateText = _obj[eBACnetPropertyIdentifier.StateText].Value;
                             char[] delimiters = { ',' };
 
                             // Parse the state text into an array

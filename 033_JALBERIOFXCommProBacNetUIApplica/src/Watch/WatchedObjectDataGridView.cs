@@ -12,11 +12,8 @@ using JALBERIO.UI.Controls;
 
 using JALBERIO.FXCommProBacNet.Engine;
 using JALBERIO.FXCommProBacNet.Engine.Object;
-using JALBERIO.FXCommProBacNet.Engine.DataEntry;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 
-using JALBERIO.FXCommProBacNet.UI.Base;
-using JALBERIO.FXCommProBacNet.UI.Application.Object;
 using JALBERIO.FXCommProBacNet.UI.Application.ContextMenu; 
 
 namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
@@ -612,7 +609,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
             if (obj != null)
             {
-                _UIWatchManager.OnHighlightObject(obj, OperationStatus.NOERROR);
+                _UIWatchManager.OnHighlightObject(obj, OperationStatus.eSuccess);
             }
             
         }
@@ -700,7 +697,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
             row.Validate();
 
-            _UIWatchManager.OnHighlightObject(row.Object, OperationStatus.NOERROR);
+            _UIWatchManager.OnHighlightObject(row.Object, OperationStatus.eSuccess);
 
         }
 

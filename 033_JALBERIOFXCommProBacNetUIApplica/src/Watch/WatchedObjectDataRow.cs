@@ -1,6 +1,7 @@
 using System;
 using System.Windows.Forms;
 using JALBERIO.BACnet.Core;
+using JALBERIO.FXCommProBacNet.Engine;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using System.Drawing;
 using JALBERIO.UI.DataGridViewCells;
@@ -336,7 +337,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             // cleared for them.
             Image statusIcon = null;
             //Update the Status Property and Icon
-            if (_obj.Owner.NetworkStatus == NetworkStatus.DiscoveryFailed)
+            if (_obj.Owner.NetworkStatus == NetworkStatus.Offline)
             {
                 statusIcon = _imageBuilder.GetStateImage(ImageListBuilder.eStatusIconKey.NotOperational); 
             }
@@ -344,7 +345,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             {
                 // Get the status flags
 
-                string stateFlag = _obj[eBACnetPropertyIdentifier.PROP_STATUS_FLAGS].Value;
+                string stateFlag = _obj[eBACnetPropertyIdentifier.StatusFlags].Value;
 
                 // Set the state image based on the first flag, this is interated though to get the highest priority.
                 bool defaultHighFlag = false;

@@ -41,7 +41,7 @@ namespace JALBERIO.Common.Events
         UserEvent = Logic_event,
         TrendEvent = Trend_system_event,
         SystemEvent = System_event,
-        State = 7,
+        State = System_event,
         OutOfLimit = 8,
         LogicInputEvent = 9,
         Boolean = Logic_event,

@@ -46,5 +46,9 @@ namespace JALBERIO.Common.Services
         SYSTEM_NOT_DEFINED = Unknown,
         Clock = 14,
         Acknowledge = 15,
+        Panel = LCD,
+        HVAC = 16,
+        Lighting = 17,
+        Window = 18,
     }
 }

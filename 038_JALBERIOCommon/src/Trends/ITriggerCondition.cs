@@ -27,6 +27,8 @@ namespace JALBERIO.Common.Trends
         DifferentFromValue = Different,
         EqualToValue = Equal,
         DifferentTrue = 4,
+        OnSet = Different,
+        OnReset = Equal,
     }
 
     public interface ITriggerCondition

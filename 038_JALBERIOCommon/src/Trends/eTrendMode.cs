@@ -18,5 +18,9 @@ namespace JALBERIO.Common.Trends
         EQUALTIMED = Periodic_Sample,
         Sample = Periodic_Sample,
         Change = On_Change,
+        Polling = Periodic_Sample,
+        PeriodicSample = Periodic_Sample,
+        LogValueChange = On_Change,
+        LogicVectorChange = On_Change,
     }
 }

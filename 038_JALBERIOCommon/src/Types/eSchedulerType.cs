@@ -26,16 +26,16 @@ namespace JALBERIO.Common.Types
         // Members the callers use under these names.
         GENERAL = NoScheduler,
         ND = NoScheduler,
-        None = 40073,
-        EventSchedulerFull = 40074,
-        WeekSchedulerNotOverride = 40075,
-        WeekSchedulerOverride = 40076,
-        OnOffSchedulerNotOverride = 40077,
-        OnOffSchedulerOverride = 40078,
+        None = NoScheduler,
+        EventSchedulerFull = Calendar,
+        WeekSchedulerNotOverride = WeekOccupancy,
+        WeekSchedulerOverride = WeekOccupancyAlternate,
+        OnOffSchedulerNotOverride = OnOff,
+        OnOffSchedulerOverride = OnOffAlternate,
         xDate_yTime_byDay = 40079,
         xDate_yTime_bySet = 40080,
         xDate_yTime_byWeek = 40081,
         BoolSelect = 40082,
-        SNVT = 40083,
+        SNVT = NoScheduler,
     }
 }

@@ -49,6 +49,8 @@ namespace JALBERIO.CommPro.UI.Layout
         Percent20 = Percentage_20,
         eSmall = Percentage_20,
         Percent25 = Percentage_25,
+        Level_25 = Percentage_25,
+        Level_35 = Percentage_35,
         Forty = Percentage_40,
         Percent40 = Percentage_40,
         Fifty = Percentage_50,

@@ -45,5 +45,12 @@ Namespace JALBERIO.FX.Applications
         LoadingPorts
         StopLoadingPorts
         StopLoading
+
+        ' Members the callers use under these names.
+        Connection = StartLoadingConnections
+        DeviceInfo = StartLoadingDeviceInfo
+        DeviceProfile = StartLoadingDeviceProfile
+        ObjectAndProfileApplied = StopLoadingDeviceProfile
+        PortsAndAllConnectionApplied = StopLoadingPorts
     End Enum
 End Namespace

@@ -30,7 +30,7 @@ Namespace JALBERIO.FX.Applications
 
         End Sub
 
-        Public Function GetItemFromPointKey(ByVal key As String) As BaseItem
+        Public Function GetItemFromPointKey(ByVal key As String) As JALBERIO.Common.Items.IApplicationItem
 
             ' Keys starting with "P" go straight to the network profile. All others go through
             ' GetItemFromKey.

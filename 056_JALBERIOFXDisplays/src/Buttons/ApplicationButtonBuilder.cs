@@ -1,6 +1,5 @@
 using System;
 using JALBERIO.Utilities.Collections.Generics;
-using JALBERIO.Utilities.XMLUtilities;
 
 using JALBERIO.Common;
 using JALBERIO.Common.Displays;

@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Displays.Buttons;
-using JALBERIO.Utilities.XMLUtilities;
 
 namespace JALBERIO.FX.Displays.Buttons
 {

@@ -16,7 +16,7 @@ namespace JALBERIO.FX.Displays.Events
   /// offset. The event state's Value serves as Id.
   /// </summary>
   [Serializable]
-  class ApplicationEventStatus : IApplicationEventStatus
+  class ApplicationEventStatus : IApplicationEventStatus, ICompile
   {
     #region Attributes
 

@@ -75,7 +75,7 @@ namespace JALBERIO.FX.Displays.Folders
         /// Picks the page class for the display family. Direct and unknown families throw
         /// DisplayException, so no page is returned for them.
         /// </summary>
-        internal Page CreatePage(string name, IPageType pType, Common.Types.IState iState, ITimeout iTimeout)
+        internal Page CreatePage(string name, IPageType pType, JALBERIO.Common.Types.IState iState, ITimeout iTimeout)
         {
             Page page = null;
 
@@ -810,7 +810,7 @@ namespace JALBERIO.FX.Displays.Folders
                                 fax.Location, FAX_CODE, fax.Location.DisplayChangeable);
             
             DisplayControlApplication dispCtrl = _dispApp.ControlApplication as DisplayControlApplication;
-            _createPhoneNumbersPages(folder, dispCtrl, PageTypeEnum.FAXComm, eServiceType.FAX);
+            _createPhoneNumbersPages(folder, dispCtrl, PageTypeEnum.FAXComm, eServiceType.Fax);
 
             
 

@@ -5,7 +5,6 @@ using JALBERIO.Utilities.Collections.Generics;
 
 using JALBERIO.Utilities.Xml;
 using System.Diagnostics.CodeAnalysis;
-using JALBERIO.Utilities.Xml.Pml;
 
 namespace JALBERIO.FX.Displays.Folders
 {

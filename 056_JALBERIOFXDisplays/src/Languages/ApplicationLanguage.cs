@@ -4,17 +4,18 @@ using System.Collections.Generic;
 using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Compilers;
 using JALBERIO.Common.Displays.Languages;
-using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities.Threading;
 
 namespace JALBERIO.FX.Displays.Languages
 {
+    using JALBERIO.Utilities.Collections.Generics;
+
     /// <summary>
     /// Access from language collection to applicative texts, to system texts
     /// and to current offset.
     /// </summary>
     [Serializable]
-    internal class ApplicationLanguage : IApplicationLanguage
+    internal class ApplicationLanguage : IApplicationLanguage, ICompile
     {
         /// <summary>
         /// Event raised when a user text change.

@@ -3,7 +3,6 @@ namespace JALBERIO.FX.Displays.Languages
     using System;
     using System.Collections.Generic;
     using System.Collections;
-    using JALBERIO.Common.Utilities.Xml;
     using JALBERIO.Common.Displays;
     using JALBERIO.Common.Displays.Languages;
 

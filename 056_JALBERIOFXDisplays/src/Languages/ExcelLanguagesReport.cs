@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Collections.Generic;
+using JALBERIO.Common;
 using JALBERIO.Common.Displays;
 using System.Xml;
 using JALBERIO.FX.Profiles.Displays;
@@ -278,9 +279,9 @@ namespace JALBERIO.FX.Displays.Languages
                         // duplicate is created.
                         if (theId.Equals("-1"))
                         {                            
-                            foreach (IApplicationLanguage lang in displayAppl.Languages)
+                            foreach (IApplicationLanguage language in displayAppl.Languages)
                             {
-                                if (lang.Description.ToLower().Equals(theDesc.ToLower()))
+                                if (language.Description.ToLower().Equals(theDesc.ToLower()))
                                 {
                                     bIgnoreSystemTexts = true;
                                     break;

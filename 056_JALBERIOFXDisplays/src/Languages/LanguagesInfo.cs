@@ -3,7 +3,6 @@ namespace JALBERIO.FX.Displays.Languages
     using System;
     using System.Collections.Generic;
     using JALBERIO.Common.Displays;
-    using JALBERIO.Common.Displays.Documents;
     using JALBERIO.Common.Displays.Languages;
     using JALBERIO.Utilities.Collections.Generics;
 

@@ -1,10 +1,10 @@
 using System;
+using JALBERIO.Common;
 using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Leds;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Displays.Pages;
 using JALBERIO.Common.Types;
-using JALBERIO.Utilities.Xml.Serialization;
 
 namespace JALBERIO.FX.Displays.Leds
 {

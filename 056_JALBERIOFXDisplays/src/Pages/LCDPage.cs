@@ -57,8 +57,8 @@ namespace JALBERIO.FX.Displays.Pages
 
         protected override IPoint IsPointOverlapped(IPoint ip)
         {
-            ILabel lbl = ip.PointLabel;
-            ILabel valLbl = ip.PointValueLabel;
+            ILocalizedLabel lbl = ip.PointLabel;
+            ILocalizedLabel valLbl = ip.PointValueLabel;
 
             IPoint p = null;
             foreach (InfoPoint ipoint in _points)

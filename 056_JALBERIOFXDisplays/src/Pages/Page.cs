@@ -861,7 +861,7 @@ namespace JALBERIO.FX.Displays.Pages
                 case PointTypeEnum.SYSTEM_POINT:
                     {
                         SystemDataPoint pref = _dPt as SystemDataPoint;
-                        (pref.ReferencedItem as JALBERIO.FX.Displays.Points.System).InUse = false;
+                        (pref.ReferencedItem as JALBERIO.FX.Displays.Points.SystemItem).InUse = false;
                         return;
                     }
                 case PointTypeEnum.ENUM_POINT:
@@ -924,7 +924,7 @@ namespace JALBERIO.FX.Displays.Pages
                     }
                 case PointTypeEnum.SYSTEM_POINT:
                     {
-                        ((ip.DataPoint as SystemDataPoint).ReferencedItem as JALBERIO.FX.Displays.Points.System).InUse = true;
+                        ((ip.DataPoint as SystemDataPoint).ReferencedItem as JALBERIO.FX.Displays.Points.SystemItem).InUse = true;
                         return;
                     }
                 case PointTypeEnum.ENUM_POINT:

@@ -1,7 +1,6 @@
 using System;
 using System.Xml;
 using JALBERIO.Common.Exceptions;
-using JALBERIO.Common.Accounts;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Accounts;

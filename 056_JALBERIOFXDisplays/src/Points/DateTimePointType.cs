@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Exceptions;
-using JALBERIO.Utilities.Globalization;
 using JALBERIO.Common.Displays.Points;
 using JALBERIO.Common.Displays;
 

@@ -1,8 +1,6 @@
 using System;
 using JALBERIO.FX.Displays.Accounts;
 using JALBERIO.FX.Displays.Languages;
-using JALBERIO.FX.Displays.Points.Configuration;
-using JALBERIO.FX.Displays.Utilities;
 using JALBERIO.Utilities.Xml;
 
 namespace JALBERIO.FX.Displays.Points
@@ -55,8 +53,7 @@ namespace JALBERIO.FX.Displays.Points
 				if(selChg == true && _appl != null) {
 					ChangeOccurences(_selected);
 				}
-				if(PointStatusChanged != null)
-					PointStatusChanged(this, new EventArgs());
+				OnPointStatusChanged();
 			}
 		}
 		/// <summary>
@@ -84,9 +81,7 @@ namespace JALBERIO.FX.Displays.Points
 						((ApplicationLanguageSet)_appl.Languages).RemoveTextByIndex(this._nameUTId, value);
 						_nameUTId = ((ApplicationLanguageSet)_appl.Languages).AddTextAndGetIndex(value, this._appl, this._selected);
 					}
-					if(PointStatusChanged != null) {
-						PointStatusChanged(this, new EventArgs());
-					}
+					OnPointStatusChanged();
 				}
 			}
 		}

@@ -10,7 +10,7 @@ namespace JALBERIO.FX.Displays.Points
 {
     [Serializable]
     public class InfoPoint
-        : IPoint
+        : IPoint, JALBERIO.Common.Displays.IActivableItem, IDisplayCompilableItem
     {
         public event EventHandler<NotifyCollectionEventArgs> PointReplaced;
         public event EventHandler<NotifyCollectionEventArgs> PointChanged;

@@ -140,6 +140,12 @@ namespace JALBERIO.FX.Displays.Points
         }
 
         public event EventHandler PointStatusChanged;
+
+        protected void OnPointStatusChanged()
+        {
+            if (PointStatusChanged != null)
+                PointStatusChanged(this, new EventArgs());
+        }
         #endregion
 
         #region Languages

@@ -20,7 +20,7 @@ namespace JALBERIO.FX.Displays.Points
 	/// <see cref="IDisplayApplication"/>
 	/// </summary>
     [Serializable]
-    public class NumericDataPoint : ControlDataPoint, JALBERIO.Common.Displays.Points.INumericDataPoint
+    public class NumericDataPoint : ControlDataPoint, JALBERIO.Common.Displays.Points.INumericDataPoint, ICompilableNumericDataPoint
 	{
 		#region Fields
 
@@ -115,7 +115,7 @@ namespace JALBERIO.FX.Displays.Points
         /// related item's Min and Max are read from its numeric type in that type's own internal
         /// units, and the cast requires refItem.Type to be an INumericType.
         /// </summary>
-        internal NumericDataPoint(string name, Common.Items.IApplicationItem refItem, ILevel pwdLevel, bool sendInvalid, string invalidLabel, int maxDataSize, int maxDecimals, double max, double min, DisplayApplication appl)
+        internal NumericDataPoint(string name, JALBERIO.Common.Items.IApplicationItem refItem, ILevel pwdLevel, bool sendInvalid, string invalidLabel, int maxDataSize, int maxDecimals, double max, double min, DisplayApplication appl)
             : base(name, refItem, pwdLevel, appl)
 		{            
 			_invalidLabel = invalidLabel;			
@@ -127,8 +127,8 @@ namespace JALBERIO.FX.Displays.Points
             _validityRangeMin = min;
             _validityRangeMax = max;
 
-			_relatedItemMin = ((Common.Types.INumericType)refItem.Type).Min.InternalValue;
-			_relatedItemMax = ((Common.Types.INumericType)refItem.Type).Max.InternalValue;
+			_relatedItemMin = ((JALBERIO.Common.Types.INumericType)refItem.Type).Min.InternalValue;
+			_relatedItemMax = ((JALBERIO.Common.Types.INumericType)refItem.Type).Max.InternalValue;
 		}
 		#endregion
 
@@ -347,10 +347,10 @@ namespace JALBERIO.FX.Displays.Points
         /// type supports. The point type follows the item's byte length: 1 maps to a byte point, 2
         /// to a numeric point, and any other length to a long integer point.
         /// </summary>
-        public List<Common.UoM.ISystemUoM> GetUoMs(JALBERIO.Common.UoM.eMeasureSystem sys, Common.Displays.IDisplay display)
+        public List<JALBERIO.Common.UoM.ISystemUoM> GetUoMs(JALBERIO.Common.UoM.eMeasureSystem sys, JALBERIO.Common.Displays.IDisplay display)
         {
-            Common.Types.INumericType iType = ReferencedItem.Type as Common.Types.INumericType;
-            List<Common.UoM.ISystemUoM> systemUoMs = iType.CompatibleUnits[sys];
+            JALBERIO.Common.Types.INumericType iType = ReferencedItem.Type as JALBERIO.Common.Types.INumericType;
+            List<JALBERIO.Common.UoM.ISystemUoM> systemUoMs = iType.CompatibleUnits[sys];
             INumericPointType pointType;
             PointsInfo pi = (PointsInfo)display.PointsInfo;
             switch (iType.Length)
@@ -366,8 +366,8 @@ namespace JALBERIO.FX.Displays.Points
                     break;
             }
 
-            List<Common.UoM.ISystemUoM> ret = new List<Common.UoM.ISystemUoM>();
-            foreach (Common.UoM.ISystemUoM suom1 in systemUoMs)
+            List<JALBERIO.Common.UoM.ISystemUoM> ret = new List<JALBERIO.Common.UoM.ISystemUoM>();
+            foreach (JALBERIO.Common.UoM.ISystemUoM suom1 in systemUoMs)
             {  
                 if (pointType.IsSupported(suom1.UnitID))
                     ret.Add(suom1);
@@ -382,10 +382,10 @@ namespace JALBERIO.FX.Displays.Points
         /// Converts the related item's maximum from the SI unit into the given unit and stores it
         /// as the validity maximum. The call's side effect is intended, not only its return value.
         /// </summary>
-        public double GetValidityRangeMax(Common.UoM.ISystemUoM uom)
+        public double GetValidityRangeMax(JALBERIO.Common.UoM.ISystemUoM uom)
         {
-            Common.Types.INumericType myType = this.ReferencedItem.Type as Common.Types.INumericType;            
-            double ret = Common.UoM.UoMManager.GetInstance().Convert(_relatedItemMax, myType.UnitsOfMeasures[Common.UoM.eMeasureSystem.SI].Unit, uom.Unit);
+            JALBERIO.Common.Types.INumericType myType = this.ReferencedItem.Type as JALBERIO.Common.Types.INumericType;            
+            double ret = JALBERIO.Common.UoM.UoMManager.GetInstance().Convert(_relatedItemMax, myType.UnitsOfMeasures[JALBERIO.Common.UoM.eMeasureSystem.SI].Unit, uom.Unit);
             _validityRangeMax = ret;
             ((PointsInfo)_appl.Display.PointsInfo).GetMaxDecimals(myType);
             return ret;
@@ -395,25 +395,25 @@ namespace JALBERIO.FX.Displays.Points
         /// <summary>
         /// Same as GetValidityRangeMax, but for the related item's minimum.
         /// </summary>
-        public double GetValidityRangeMin(Common.UoM.ISystemUoM uom)
+        public double GetValidityRangeMin(JALBERIO.Common.UoM.ISystemUoM uom)
         {
-            Common.Types.INumericType myType = this.ReferencedItem.Type as Common.Types.INumericType;            
-            double ret = Common.UoM.UoMManager.GetInstance().Convert(_relatedItemMin, myType.UnitsOfMeasures[Common.UoM.eMeasureSystem.SI].Unit, uom.Unit);
+            JALBERIO.Common.Types.INumericType myType = this.ReferencedItem.Type as JALBERIO.Common.Types.INumericType;            
+            double ret = JALBERIO.Common.UoM.UoMManager.GetInstance().Convert(_relatedItemMin, myType.UnitsOfMeasures[JALBERIO.Common.UoM.eMeasureSystem.SI].Unit, uom.Unit);
             _validityRangeMin = ret;
             ((PointsInfo)_appl.Display.PointsInfo).GetMaxDecimals(myType);
             return ret;
         }
 
-        public double ConvertValue(double originalvalue, Common.UoM.IBaseUnit startingUom, Common.UoM.IBaseUnit endingUom)
+        public double ConvertValue(double originalvalue, JALBERIO.Common.UoM.IBaseUnit startingUom, JALBERIO.Common.UoM.IBaseUnit endingUom)
         {
-            double ret = Common.UoM.UoMManager.GetInstance().Convert(originalvalue, startingUom, endingUom);
+            double ret = JALBERIO.Common.UoM.UoMManager.GetInstance().Convert(originalvalue, startingUom, endingUom);
             return ret;
         }
 
         /// <summary>
         /// dataSize and decimals are not used here. The result is the same as the plain conversion.
         /// </summary>
-        public double ConvertValue(double originalvalue, Common.UoM.IBaseUnit startingUom, Common.UoM.IBaseUnit endingUom, int dataSize, int decimals)
+        public double ConvertValue(double originalvalue, JALBERIO.Common.UoM.IBaseUnit startingUom, JALBERIO.Common.UoM.IBaseUnit endingUom, int dataSize, int decimals)
         {            
             double ret = ConvertValue(originalvalue, startingUom, endingUom);
 

@@ -2,8 +2,6 @@ using System;
 using JALBERIO.Common.Displays.Points;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Types;
-using JALBERIO.Common.DataValidation;
-using JALBERIO.Common.Event;
 using JALBERIO.Common.Displays.Compilers;
 
 namespace JALBERIO.FX.Displays.Points

@@ -3,9 +3,7 @@ using System.Text;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Displays.Points;
 using JALBERIO.Common.Displays.Compilers;
-using JALBERIO.FX.Displays.Compilers;
 using JALBERIO.FX.Displays.Languages;
-using JALBERIO.Common.Definitions;
 using JALBERIO.Common.Displays;
 using JALBERIO.Common.Types;
 

@@ -1,5 +1,4 @@
 using JALBERIO.Common.Displays.Points;
-using JALBERIO.Common.Event;
 using JALBERIO.Common.Types;
 using JALBERIO.Utilities.Collections.Generics;
 using System;

@@ -1,9 +1,7 @@
 using System;
 using System.Collections.Generic;
 using JALBERIO.Common.Displays;
-using JALBERIO.Common.IO;
 using JALBERIO.Common.Displays.Points;
-using JALBERIO.Utilities.Collections.IndexedBst;
 using JALBERIO.Utilities.Collections.Generics;
 
 namespace JALBERIO.FX.Displays.Points

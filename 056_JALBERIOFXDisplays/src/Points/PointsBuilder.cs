@@ -13,7 +13,6 @@ using JALBERIO.Common.UoM;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.FX.Displays.Defaults;
 using JALBERIO.FX.Displays.Languages;
-using JALBERIO.FX.Displays.Elements;
 
 namespace JALBERIO.FX.Displays.Points
 {
@@ -417,7 +416,7 @@ namespace JALBERIO.FX.Displays.Points
 
             else if (obj is ISystem)
             {
-                System attribute = obj as System;
+                SystemItem attribute = obj as SystemItem;
                 string tmpString = (this._displayAppl.Display.LanguagesInfo as LanguagesInfo).GetApplicationTextString(this._displayAppl.MasterLanguage, 8, (int)attribute.TextId);
 
                 tmpDataPoint = new SystemDataPoint(tmpString,

@@ -2,19 +2,13 @@ using System;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Points;
-using JALBERIO.Utilities.Collections.IndexedBst;
 using JALBERIO.Utilities.Collections;
 using JALBERIO.Common.Displays.Accounts;
 using System.Xml;
 using JALBERIO.Utilities.Xml;
 using JALBERIO.Common.Types;
 using JALBERIO.Utilities;
-using JALBERIO.Utilities.ExtensionMethods.String;
-using JALBERIO.Common.Utilities.Cloning;
-using JALBERIO.FX.Profiles.Displays.Types;
 using JALBERIO.Common.UoM;
-using JALBERIO.Common.IO;
-using JALBERIO.Common.Displays.AlarmDistribution;
 using JALBERIO.FX.Profiles.Displays;
 
 namespace JALBERIO.FX.Displays.Points
@@ -749,10 +743,10 @@ namespace JALBERIO.FX.Displays.Points
             int decimals = 99;
             if (numType != null)
             {
-                // Only the unit entry for eMeasureSystem_P is used, so the decimals of other
+                // Only the unit entry for the primary system is used, so the decimals of other
                 // measure systems never count here. The indexer may fail when the type has no such
                 // entry.
-                decimals = numType.UnitsOfMeasures[eMeasureSystem.eMeasureSystem_P].Decimals;
+                decimals = numType.UnitsOfMeasures[eMeasureSystem.Primary].Decimals;
             }
 
             // Never more than the display allows: a type with 3 decimals on a display with

@@ -3,7 +3,6 @@ using System.Xml;
 using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Accounts;
 using JALBERIO.Common.Displays.Points;
-using JALBERIO.FX.Displays.Profiles;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Utilities.Cloning;
 using JALBERIO.Utilities.Xml;

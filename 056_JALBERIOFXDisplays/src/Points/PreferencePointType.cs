@@ -1,7 +1,6 @@
 using System;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Displays.Points;
-using JALBERIO.Utilities.Collections.IndexedBst;
 
 namespace JALBERIO.FX.Displays.Points
 {

@@ -7,10 +7,9 @@ namespace JALBERIO.FX.Displays.Points
 {
     /// <summary>
     /// A system item with an out-of-range min and max, a text id, and a menu category and order.
-    /// Note that this class name hides the System namespace inside this namespace.
     /// </summary>
     [Serializable()]
-    public class System : ISystem
+    public class SystemItem : ISystem
     {
         /// <summary>
         /// Id of the system item
@@ -68,7 +67,7 @@ namespace JALBERIO.FX.Displays.Points
         /// <param name="max">Out of range max of the system item</param>
         /// <param name="categId">Category ID of the system item</param>
         /// <param name="orderId">Order of the system item in the System category</param>
-        internal System(int id, int FirmwareCode, string name, int textId, double min, double max, DisplayItemCategory categId, int orderId)
+        internal SystemItem(int id, int FirmwareCode, string name, int textId, double min, double max, DisplayItemCategory categId, int orderId)
         {
             _id = id;
             _FirmwareCode = FirmwareCode;

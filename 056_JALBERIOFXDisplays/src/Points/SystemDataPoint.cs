@@ -1,9 +1,7 @@
 using System;
 using System.Xml;
 using JALBERIO.Common.Displays.Points;
-using JALBERIO.Common.IO;
 using JALBERIO.Common.Displays.Accounts;
-using JALBERIO.Utilities.ExtensionMethods.String;
 using JALBERIO.Utilities.Xml;
 
 namespace JALBERIO.FX.Displays.Points

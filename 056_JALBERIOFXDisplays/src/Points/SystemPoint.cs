@@ -3,8 +3,6 @@ using JALBERIO.Utilities;
 using JALBERIO.Common.Displays.Accounts;
 using JALBERIO.Common.Displays.Points;
 using JALBERIO.Utilities.Xml;
-using JALBERIO.Common.IO;
-using JALBERIO.Common.Translations;
 using JALBERIO.Common.Displays;
 
 namespace JALBERIO.FX.Displays.Points

@@ -1,5 +1,4 @@
 using System;
-using JALBERIO.Common.Displays.Profiles;
 using JALBERIO.Common.Displays.Points;
 using JALBERIO.Common.Items;
 using System.Xml;

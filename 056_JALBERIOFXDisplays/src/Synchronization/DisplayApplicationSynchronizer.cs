@@ -3,9 +3,6 @@ namespace JALBERIO.FX.Displays.Synchronization
     #region USING DIRECTIVES
 
     using System;
-    using JALBERIO.Common.Application.Files.Full;
-    using JALBERIO.Common.Application.ProtocolObjects;
-    using JALBERIO.Common.Devices.FxDisplays;
     using JALBERIO.Common.Displays;
     using JALBERIO.Common.Displays.Buttons;
     using JALBERIO.Common.Displays.Events;
@@ -64,7 +61,7 @@ namespace JALBERIO.FX.Displays.Synchronization
         /// <summary>
         /// This method is used to update the application logic events maintaining old text information.
         /// </summary>
-        private IDisplayApplication pSynchronizeEvents(IDisplayApplication synchronizedAppl, IDisplayApplication appl, Common.Application.Display.IDisplayControlApplication ctrlAppl)
+        private IDisplayApplication pSynchronizeEvents(IDisplayApplication synchronizedAppl, IDisplayApplication appl, JALBERIO.Common.Application.Display.IDisplayControlApplication ctrlAppl)
         {
             EventsBuilder eventsBuilder = new JALBERIO.FX.Displays.Events.EventsBuilder(synchronizedAppl, ctrlAppl);
             eventsBuilder.BuildEvents();
@@ -228,6 +225,8 @@ namespace JALBERIO.FX.Displays.Synchronization
 
 namespace JALBERIO.FX.Displays.Synchronization
 {
+    using JALBERIO.Common.Displays.Synchronization;
+
     public class DisplayApplicationSynchronizerFactory : IDisplayApplicationSynchronizerFactory
     {
         #region IDisplayApplicationSynchronizerFactory Members

@@ -3,9 +3,7 @@ using System.Runtime;
 using System.Runtime.CompilerServices;
 
 using d = JALBERIO.FX.Displays;
-using JALBERIO.Common.Displays.Screens;
 using JALBERIO.Common.Displays.Trends;
-using JALBERIO.Common.Displays.ScreenFields;
 using p = JALBERIO.FX.Profiles.Displays;
 using JALBERIO.Common.Utilities;
 

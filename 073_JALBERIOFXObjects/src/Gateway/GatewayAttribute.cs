@@ -50,6 +50,20 @@ namespace JALBERIO.FX.Objects.Gateway
             m_oIOMode = oBinding.IOMode;
         }
 
+        /// <summary>
+        /// Attribute of a gateway object rebuilt from its XML (GwObjectManager.Build): write mode 0,
+        /// value parsed by its type.
+        /// </summary>
+        public GatewayAttribute(string strName, IType oType, string strReference, string strN2CmdID, string strValue) :
+            base(strName, true, eAttributeType.Configured, oType, null)
+        {
+            m_strReference = strReference;
+            m_arrN2reference = m_strReference.Split(new char[] { ',' }, 3);
+            m_oN2Cmd = JALBERIO.FX.Devices.Gateway.N2Commands.GetInstance().GetItem(strN2CmdID);
+            m_oIOMode = JALBERIO.FX.Devices.Gateway.WriteModes.GetInstance().GetItem(0);
+            Value = oType.CreateValue(strValue);
+        }
+
         public string Reference
         {
             get

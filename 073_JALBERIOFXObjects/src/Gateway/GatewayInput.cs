@@ -27,6 +27,7 @@ namespace JALBERIO.FX.Objects.Gateway
 		/// </summary>
 		[NonSerialized]
 		IGatewayDevAttribBinding m_oGwBinding;
+		bool						m_bIsConnected;		// connection flag of an input rebuilt from XML
 
 		#region Constructors
 
@@ -60,9 +61,36 @@ namespace JALBERIO.FX.Objects.Gateway
 			m_strReference = oBinding.Reference;
 			m_arrN2Reference = m_strReference.Split(new char[] { ',' }, 3);
 		}
+
+		/// <summary>
+		/// Input of a gateway object rebuilt from its XML (GwObjectManager.Build): the command and
+		/// mode are looked up by ID; an empty ID or reference leaves them unset.
+		/// </summary>
+		public GatewayInput(string strName, string strReference, string strN2CmdID, string strIOModeID, bool bIsConnected)
+			: this(strName, "", (IGatewayDevAttribBinding)null)
+		{
+			if (strN2CmdID != "")
+				m_oN2Cmd = JALBERIO.FX.Devices.Gateway.N2Commands.GetInstance().GetItem(strN2CmdID);
+			if (strIOModeID != "")
+				m_oIOMode = JALBERIO.FX.Devices.Gateway.WriteModes.GetInstance().GetItem(strIOModeID);
+			if (strReference != "")
+			{
+				m_strReference = strReference;
+				m_arrN2Reference = m_strReference.Split(new char[] { ',' }, 3);
+			}
+			m_bIsConnected = bIsConnected;
+		}
 		#endregion
 
 		#region PUBLIC Properties
+
+		/// <summary>
+		/// Connected in the application, or marked connected in the XML it was rebuilt from.
+		/// </summary>
+		public new bool IsConnected
+		{
+			get { return m_bIsConnected || base.IsConnected; }
+		}
 
 		/// <summary>
 		/// Get string definition of the N2 mapping bit reference
@@ -74,7 +102,12 @@ namespace JALBERIO.FX.Objects.Gateway
 		public string LinkReference
 		{
 			get { return m_strLinkRef; }
-			set { m_strLinkRef = value; throw new Exception("SOS by TB"); }
+			set
+			{
+				m_strLinkRef = value;
+				// The hex text is decoded into the start of the raw FW buffer.
+				JALBERIO.Utilities.Converters.BaseConverter.HexToByte(value).CopyTo(FWInfo.Raw, 0);
+			}
 		}
 		/// <summary>
 		/// Get and Set the N2 phisical byte mapping reference. It's used just during the simulation.

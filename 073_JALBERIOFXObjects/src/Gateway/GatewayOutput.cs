@@ -54,6 +54,19 @@ namespace JALBERIO.FX.Objects.Gateway
 			m_oIOMode = oBinding.IOMode;
 			m_arrN2Reference = m_strReference.Split(new char[] {','}, 3);
 		}
+
+		/// <summary>
+		/// Output of a gateway object rebuilt from its XML (GwObjectManager.Build): read mode by ID,
+		/// always read with READ_MULTIPLE.
+		/// </summary>
+		public GatewayOutput(string strName, IType oType, string strReference, string strIOMode)
+			: base(strName, oType, true)
+		{
+			m_strReference = strReference;
+			m_oIOMode = JALBERIO.FX.Devices.Gateway.ReadModes.GetInstance().GetItem(strIOMode);
+			m_arrN2Reference = m_strReference.Split(new char[] {','}, 3);
+			m_oN2Cmd = JALBERIO.FX.Devices.Gateway.N2Commands.GetInstance().GetItem(eProtocolCommand.READ_MULTIPLE);
+		}
 		#endregion
 
 		#region Properties

@@ -60,6 +60,75 @@ namespace JALBERIO.FX.Objects.Gateway
         }
         #endregion
 
+        #region Build from XML
+        /// <summary>
+        /// Rebuilds a gateway object from the XML the host sends (root attributes DevType, DevAddr,
+        /// DevSubType, DevKey; Inputs, Outputs and Attributes sections, one element per item with its
+        /// N2 data as attributes). The gateway device comes from the device factory, with the bus
+        /// address of DevAddr. BitSet, SNVTCompatibleList and DisplayWritable are optional.
+        /// </summary>
+        public IGwObject Build(string strXmlStream)
+        {
+            XmlDocument oXmlDoc = new XmlDocument();
+            oXmlDoc.LoadXml(strXmlStream);
+            XmlNode oDevNode = oXmlDoc.DocumentElement;
+            TypeBuilder oTypeBuilder = TypeBuilder.GetInstance();
+
+            string strDevKey = oDevNode.Attributes[K_DEV_KEY] != null ? oDevNode.Attributes[K_DEV_KEY].Value : "";
+            IGatewayDevice oGwDevice;
+            if (oDevNode.Attributes[K_DEV_TYPE].Value == "Sys91")
+                oGwDevice = m_oDeviceFactory.CreateSys91GatewayDevice(oDevNode.Attributes[K_DEV_SUBTYPE].Value, strDevKey, "");
+            else
+                oGwDevice = m_oDeviceFactory.CreateN2GatewayDevice(strDevKey, "", "", "");
+            ((ILocalBusDevice)oGwDevice).Address = int.Parse(oDevNode.Attributes[K_DEV_ADDR].Value);
+
+            GatewayObject oGwObject = new GatewayObject(oGwDevice, 0);
+
+            foreach (XmlNode oChildNode in oDevNode.SelectSingleNode("Inputs").ChildNodes)
+            {
+                GatewayInput oInput = new GatewayInput(oChildNode.Name,
+                                                       oChildNode.Attributes[K_PROTOCOL_REFERENCE].Value,
+                                                       oChildNode.Attributes[K_PROTOCOL].Value,
+                                                       oChildNode.Attributes[K_IO_MODE].Value,
+                                                       oChildNode.Attributes[K_IS_CONNECTED].Value == "1");
+                oInput.LinkReference = oChildNode.Attributes[K_LINK_REFERENCE].Value;
+                if (oChildNode.Attributes[K_BIT_SET] != null)
+                    oInput.BitSet = System.Convert.ToInt16(oChildNode.Attributes[K_BIT_SET].Value);
+                if (oChildNode.Attributes[K_SNVT_COMPATIBLE_LIST] != null)
+                    oInput.UpdateCompatibilityList(oChildNode.Attributes[K_SNVT_COMPATIBLE_LIST].Value);
+                oGwObject.AddItem(oInput);
+            }
+
+            foreach (XmlNode oChildNode in oDevNode.SelectSingleNode("Outputs").ChildNodes)
+            {
+                GatewayOutput oOutput = new GatewayOutput(oChildNode.Name,
+                                                          oTypeBuilder.Build(oChildNode.Attributes[K_SNVT_TYPE].Value),
+                                                          oChildNode.Attributes[K_PROTOCOL_REFERENCE].Value,
+                                                          oChildNode.Attributes[K_IO_MODE].Value);
+                if (oChildNode.Attributes[K_BIT_SET] != null)
+                    oOutput.BitSet = System.Convert.ToInt16(oChildNode.Attributes[K_BIT_SET].Value);
+                // The attribute's presence alone turns this on; its value is ignored.
+                if (oChildNode.Attributes[K_DISPLAY_WRITABLE] != null)
+                    oOutput.IsUIWritable = true;
+                oGwObject.AddItem(oOutput);
+            }
+
+            foreach (XmlNode oChildNode in oDevNode.SelectSingleNode("Attributes").ChildNodes)
+            {
+                GatewayAttribute oAtt = new GatewayAttribute(oChildNode.Name,
+                                                             oTypeBuilder.Build(oChildNode.Attributes[K_SNVT_TYPE].Value),
+                                                             oChildNode.Attributes[K_PROTOCOL_REFERENCE].Value,
+                                                             oChildNode.Attributes[K_PROTOCOL].Value,
+                                                             oChildNode.Attributes[K_VALUE].Value);
+                if (oChildNode.Attributes[K_BIT_SET] != null)
+                    oAtt.BitSet = System.Convert.ToInt16(oChildNode.Attributes[K_BIT_SET].Value);
+                oGwObject.AddItem(oAtt);
+            }
+
+            return oGwObject;
+        }
+        #endregion
+
         #region Empty Objects Creation
         /// <summary>
         /// Every gateway object starts with the fixed Address and Disable inputs. GwObjectSimulator

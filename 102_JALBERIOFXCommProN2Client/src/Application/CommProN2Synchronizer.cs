@@ -13,7 +13,6 @@ using JALBERIO.Common.Types;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Application;
 using JALBERIO.Common.Application.Compiler;
-using JALBERIO.CommPro.Interfaces;
 using JALBERIO.CommPro.Device.Application;
 using JALBERIO.FX.Common.Database;
 using JALBERIO.Common.Application.CommPro;

@@ -2,11 +2,9 @@ namespace JALBERIO.FXCommProN2.Client.Firmware
 {
 	using JALBERIO.FXCommProN2.Client.Procedures;
     using JALBERIO.FXCommProN2.Server.Interfaces;
-	using JALBERIO.FXCommProN2.Client.Fx;
     using System;
     using JALBERIO.FXCommProN2.Server;
     using System.ComponentModel;
-    using JALBERIO.FXCommProN2.Client.DevicePolling;
     using System.Threading;
 
     /// <summary>
@@ -88,7 +86,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware
 
                 // The download is attempted only while the device is not being polled, to avoid
                 // two conversations on the serial bus at once.
-                if (_CurrentDevice.NetworkStatus == JALBERIO_FX_Connectivity_DevicePolling_NetworkStatus.Idle)
+                if (_CurrentDevice.NetworkStatus == NetworkStatus.Online)
                 {
 			        SendOperationStatusEvent(eFirmwareDownloadingResult.DownloadFirmwareFileRequest);
                     result = _DwnHelper.FirmwareDownload(_CurrentDevice.N2NetworkDevice, Params.FwDwnDeviceInfo.FileFirmware, Params.FwDwnDeviceInfo.BootProtected,

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 
 using JALBERIO.FXCommProN2.Server.Interfaces;
-using JALBERIO.FXCommProN2.Server.Utilities;
 using System.Xml;
 using JALBERIO.FXCommProN2.Client.Firmware.SubCommands;
 
@@ -75,7 +74,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware
             bool bIsAllowedToFW = true;
             // The cast throws InvalidCastException if dev is not an N2Device. Reading the family
             // also talks to the device, because it identifies it and uploads the board record.
-            eFwDeviceFamily Fam = ReadDeviceFamily(((JALBERIO.FXCommProN2.Client.Procedures.N2Device)dev).N2NetworkDevice);
+            eFwDeviceFamily Fam = ReadDeviceFamily(((JALBERIO.FXCommProN2.Client.N2Device)dev).N2NetworkDevice);
             // Only FX05 and FX10 are limited to address 1. Every other family, including unknown
             // ones, is allowed.
             switch (Fam)

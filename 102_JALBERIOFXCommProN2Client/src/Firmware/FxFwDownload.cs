@@ -6,7 +6,6 @@ namespace JALBERIO.FXCommProN2.Client.Firmware
     using JALBERIO.FXCommProN2.Server;
 	using System.Collections.Generic;
     using System.Threading;
-    using JALBERIO.FXCommProN2.Client.DevicePolling;
 
 	public class FxFwDownload : IFxFwDownload
 	{

@@ -14,6 +14,13 @@ namespace JALBERIO.FXCommProN2.Client.Firmware
         MissingDispalyCalibrationFile,
         MissingDownloadSpeedFile,
         MissingBootProtected,
+        ProcedureNotAvailable,
+        GenericError,
+
+        // Members the callers use under these names.
+        KernelMissing = MissingKernelFile,
+        DisplayCalMissing = MissingDispalyCalibrationFile,
+        ProcedureMissing = ProcedureNotAvailable,
     }
 
     #endregion

@@ -94,7 +94,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
 
                     // A device that is not on the network is never contacted. ExitCode then stays
                     // DeviceHasNoReplied, which raises the offline event below.
-                    if (_CurrentDevice.NetworkStatus == NetworkStatusEnum.eOnNetwork)
+                    if (_CurrentDevice.NetworkStatus == NetworkStatus.Online)
                     {
                         // Notify the process start
                         SendOperationStatusEvent(eDownloadingResult.DownloadAppByteStreamRequest);
@@ -124,7 +124,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
 
                     // Same rule as the older path: when the device is off the network, nothing is
                     // sent and the result is DeviceHasNoReplied.
-                    if (_CurrentDevice.NetworkStatus == NetworkStatusEnum.eOnNetwork)
+                    if (_CurrentDevice.NetworkStatus == NetworkStatus.Online)
                     {
                         // Notify the process start
                         SendOperationStatusEvent(eDownloadingResult.DownloadAppByteStreamRequest);

@@ -2,10 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using JALBERIO.FXCommProN2.Server.Interfaces;
-using JALBERIO.FXCommProN2.Server.Utils;
 using JALBERIO.FXCommProN2.Server;
 using System.Threading;
-using JALBERIO.JC.CommPro;
 
 namespace JALBERIO.FXCommProN2.Client.Procedures
 {
@@ -354,7 +352,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                         // Per this code, a set bit 7 or a NONE connection type both mean not
                         // attached.
                         if (((RecordDataList[Offset] & MASK_DEVICE_ATTACHED) == MASK_DEVICE_ATTACHED) ||
-                            (Conn == ePassthruConnectionType.NONE))
+                            (Conn == ePassthruConnectionType.NotConnected))
                         {
                             Attached = false;
                         }

@@ -2,12 +2,9 @@ using System;
 using JALBERIO.Common.Network.N2;
 using JALBERIO.Common.Utilities;
 using JALBERIO.Common.Types;
-using JALBERIO.Common.Items.Utilities;
-using JALBERIO.FXCommProN2.Client.BACNetModels;
 using JALBERIO.FXCommProN2.Client;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using System.ComponentModel;
-using IBaseNetworkPoint = JALBERIO.Common.Items.Interfaces.IBaseNetworkPoint;
 
 namespace JALBERIO.FXCommProN2.Client.Procedures
 {

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Threading;
-using JALBERIO.FX.Applications.Resources;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.FXCommProN2.Server;
 using System.ComponentModel;
@@ -65,18 +64,18 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                                 {
                                     // Family ID is formatted as four upper-case hex digits with a
                                     // 0x prefix, e.g. 0x0012, to look up the resource name.
-                                    dev.Name = FX.Applications.Data.Utils.GetResxDeviceName("0x"+((IN2NetworkDevice)dev).FamilyID.ToString("X4"));
+                                    dev.Name = Utils.GetResxDeviceName("0x"+((IN2NetworkDevice)dev).FamilyID.ToString("X4"));
                                     dev.Name = dev.Name  + " (" + address.ToString() + ")";
 
                                     // Pass-through is switched off only on devices that list the
                                     // PassThru service.
-                                    if (Utilities.Utils.IsServiceSupported(((IN2NetworkDevice)dev).SupportedOperation, eServicesList.PassThru))
+                                    if (Utils.IsServiceSupported(((IN2NetworkDevice)dev).SupportedOperation, eServicesList.PassThru))
                                     {
                                         NetworkUtils.SendChangeOperationMode(((IN2NetworkDevice)dev), eOperationMode.PassThroughMode_OFF);
                                     }
                                     
 
-                                    dev.ChangedStatus();
+                                    ((IN2NetworkDevice)dev).ChangedStatus();
                                     break;
                                 }
                                 catch

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Threading;
-using JALBERIO.FX.Applications.Resources;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.FXCommProN2.Server;
 using System.ComponentModel;
@@ -71,9 +70,9 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                                     {
                                         try
                                         {
-                                            dev.Name = FX.Applications.Data.Utils.GetResxDeviceName("0x" + ((IN2NetworkDevice)dev).FamilyID.ToString("X4"));
+                                            dev.Name = Utils.GetResxDeviceName("0x" + ((IN2NetworkDevice)dev).FamilyID.ToString("X4"));
                                             dev.Name = dev.Name + " (" + _addresses2scan[i].Key.ToString() + ")";
-                                            dev.ChangedStatus();
+                                            ((IN2NetworkDevice)dev).ChangedStatus();
                                             break;
                                         }
                                         catch

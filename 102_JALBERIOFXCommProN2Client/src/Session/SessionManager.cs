@@ -16,7 +16,6 @@ namespace JALBERIO.FXCommProN2.Client.Session {
 
     using JALBERIO.Utilities.Generics;
 	using JALBERIO.FXCommProN2.Client.Procedures;
-	using JALBERIO.Common.FX.Network.N2;
 
     /// <summary>
     /// Restores a commissioning session from XML and writes it back. Loading reopens the serial
@@ -444,7 +443,7 @@ namespace JALBERIO.FXCommProN2.Client.Session {
             	}
 
 
-            	profVis = (nodes.Current.GetAttribute(_PROFILE_VISUALIZATION, "").Equals(eProfileVisualization.ByRegion.ToString()) ? eProfileVisualization.ByRegion : eProfileVisualization.ByEU);
+            	profVis = (nodes.Current.GetAttribute(_PROFILE_VISUALIZATION, "").Equals(eProfileVisualization.ByRegion.ToString()) ? eProfileVisualization.ByRegion : eProfileVisualization.ByType);
             	// The N2 address must parse as a byte, 0 to 255, or Convert.ToByte throws.
             	netDev = n2NetInt.AddDeviceByData(Convert.ToByte(strDevN2Addr), strDevName, 3, famID, this._UInt16ToByteArray(fwVersion), virtualAddr, bIsFx, false, this._UInt16ToByteArray(suppOperation));
 

@@ -44,7 +44,7 @@ namespace JALBERIO.FXCommProN2.FxVMAPlugin.Export
 
             foreach (IFxVMADeviceData item in _deviceData)
             {
-                if (item.NetStatusDuringTest == NetworkStatus.eNetworkOK && item.ToBeTested)
+                if (item.NetStatusDuringTest == NetworkStatus.Online && item.ToBeTested)
                 {
                     // The name is the export time plus the device name. Opening with append false
                     // overwrites, so two same-named devices exported in the same second end up in

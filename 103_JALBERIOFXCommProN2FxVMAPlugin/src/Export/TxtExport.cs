@@ -53,7 +53,7 @@ namespace JALBERIO.FXCommProN2.FxVMAPlugin.Export
 
                 foreach (IFxVMADeviceData devData in this._deviceData)
                 {
-                    if (devData.ToBeTested && devData.NetStatusDuringTest == NetworkStatus.eNetworkOK)
+                    if (devData.ToBeTested && devData.NetStatusDuringTest == NetworkStatus.Online)
                     {
                         // The builder is reused across devices, so it is cleared before each row.
                         line.Remove(0, line.Length);
@@ -199,7 +199,7 @@ namespace JALBERIO.FXCommProN2.FxVMAPlugin.Export
 
             foreach (IFxVMADeviceData devData in this._deviceData)
             {
-                if (devData.ToBeTested && devData.NetStatusDuringTest == NetworkStatus.eNetworkOK)
+                if (devData.ToBeTested && devData.NetStatusDuringTest == NetworkStatus.Online)
                 {
                     _ = devData.IBoxFlowTestObjects[0].BoxFlowTestResult.TestSamples;
                     nTestSteps = devData.IBoxFlowTestObjects[0].BoxFlowTestResult.TestParams.TestSteps;

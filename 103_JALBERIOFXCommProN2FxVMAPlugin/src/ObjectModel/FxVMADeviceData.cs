@@ -21,7 +21,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.ObjectModel
             _IN2Device = IN2Device;
             _toBeTested = true;
             _BoxFlowTestObjects = new List<IBoxFlowTestObject>();
-            _netStatusDuringTest = NetworkStatus.NetworkOnline;
+            _netStatusDuringTest = NetworkStatus.Online;
         }
 
         /// <summary>

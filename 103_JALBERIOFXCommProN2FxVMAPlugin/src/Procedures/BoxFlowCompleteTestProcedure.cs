@@ -137,7 +137,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.Procedures
                     // remaining devices keep test enable on.
                     foreach (IFxVMADeviceData dev in _params.FxVmaDevs)
                     {
-                        if (dev.ToBeTested && dev.NetStatusDuringTest == NetworkStatus.NetworkOnline)
+                        if (dev.ToBeTested && dev.NetStatusDuringTest == NetworkStatus.Online)
                         {
                             // Convert.ToByte throws if the address is not numeric or is above 255,
                             // and that lands in the catch below.
@@ -194,7 +194,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.Procedures
             // legge stato test effettuato
             foreach (IFxVMADeviceData fxVma in _params.FxVmaDevs)
             {
-                if (fxVma.ToBeTested && fxVma.NetStatusDuringTest == NetworkStatus.NetworkOnline)
+                if (fxVma.ToBeTested && fxVma.NetStatusDuringTest == NetworkStatus.Online)
                 {
                     // Starts at -1 so the first change into state 1, 3 or 4 brings the counter to
                     // 0.
@@ -252,7 +252,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.Procedures
                             // on the same step.
                             foreach (IFxVMADeviceData fv in _params.FxVmaDevs)
                             {
-                                if (fv.NetStatusDuringTest == NetworkStatus.NetworkOnline && fv.ToBeTested)
+                                if (fv.NetStatusDuringTest == NetworkStatus.Online && fv.ToBeTested)
                                 {
                                     counterOfflineVMA++;
                                 }
@@ -325,7 +325,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.Procedures
                                     if (DataReceivedEvent != null)
                                     {
                                         int stepCounterp = _stepCounters[((IN2Device)fxVma.IN2Device).N2Address];
-                                        DataReceivedEvent(this, new ProgressMessageEventArgs(ProcedureType.ReadValue, messageBuilder.ToString(), stepCounterp, false));
+                                        DataReceivedEvent(this, new ProgressMessageEventArgs(ProcedureType.PointRead, messageBuilder.ToString(), stepCounterp, false));
                                         if (_params.ProgressValue < necessaryProgressValue)
                                         {
                                             _updateProgressBar(necessaryProgressValue - _params.ProgressValue);
@@ -351,12 +351,12 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.Procedures
                         // result download and out of test-enable clearing.
                         r = false;
                         // device offline
-                        fxVma.NetStatusDuringTest = NetworkStatus.NetworkOffline;
+                        fxVma.NetStatusDuringTest = NetworkStatus.Offline;
                         _stepCounters.Remove(((IN2Device)fxVma.IN2Device).N2Address);
 
                         if (DataReceivedEvent != null)
                         {
-                            DataReceivedEvent(this, new ProgressMessageEventArgs(ProcedureType.ReadValue,
+                            DataReceivedEvent(this, new ProgressMessageEventArgs(ProcedureType.PointRead,
                                 ((IN2Device)(fxVma.IN2Device)).Name + " OFFLINE"));
 
                         }
@@ -390,12 +390,12 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.Procedures
             message = FxVMAUtils.GetGenericConstFromResx(rsm, "MESS_DOWNLOAD_RESULT_DEVICE");
             if (DataReceivedEvent != null)
             {
-                DataReceivedEvent(this, new ProgressMessageEventArgs(ProcedureType.ReadValue, message, 0, true));
+                DataReceivedEvent(this, new ProgressMessageEventArgs(ProcedureType.PointRead, message, 0, true));
             }
 
             foreach (IFxVMADeviceData fxVma in _params.FxVmaDevs)
             {
-                if (fxVma.ToBeTested && fxVma.NetStatusDuringTest == NetworkStatus.NetworkOnline)
+                if (fxVma.ToBeTested && fxVma.NetStatusDuringTest == NetworkStatus.Online)
                 {
                     boxFlowTestObj = fxVma.IBoxFlowTestObjects[0];
                     try

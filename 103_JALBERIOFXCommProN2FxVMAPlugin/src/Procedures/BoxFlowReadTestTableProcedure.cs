@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using JALBERIO.FXCommProN2.Client.Procedures;
 using JALBERIO.FXCommProN2.Client;
-using JALBERIO.Common.Types.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.Utilities.Generics;
 using JALBERIO.FxCommProN2.FxVMAPlugin.Data;

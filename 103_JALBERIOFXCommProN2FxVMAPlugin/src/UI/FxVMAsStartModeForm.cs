@@ -11,7 +11,6 @@ using System.Resources;
 using JALBERIO.FXCommProN2.Client;
 using JALBERIO.FXCommProN2.FxVMAPlugin;
 using JALBERIO.FxCommProN2.FxVMAPlugin.ObjectModel;
-using JALBERIO.Common.Interfaces;
 
 #endregion
 

@@ -150,7 +150,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.UI {
             // is enough to enable Next.
             foreach (IFxVMADeviceData data in _wizardManager.IFxVMADeviceDatas()) {
                 if (data.ToBeTested) {
-                    if (data.NetStatusDuringTest == NetworkStatus.NotAvailable) {
+                    if (data.NetStatusDuringTest == NetworkStatus.Offline) {
                         bRet = true;
                         break;
                     }

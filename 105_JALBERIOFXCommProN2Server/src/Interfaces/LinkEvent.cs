@@ -6,6 +6,8 @@ namespace JALBERIO.FXCommProN2.Server.Interfaces
     public enum LinkEvent
     {
         LINK_DROPPED     = 0,
-        DATA_AVAILABLE   = 1
+        DATA_AVAILABLE   = 1,
+        INT_DCD          = LINK_DROPPED,
+        INT_CHAR_RECEIVED = DATA_AVAILABLE
     }
 }

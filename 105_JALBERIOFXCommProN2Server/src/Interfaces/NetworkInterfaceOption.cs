@@ -9,6 +9,7 @@ namespace JALBERIO.FXCommProN2.Server.Interfaces
 	public enum NetworkInterfaceOption
 	{	
 		DIAL_UP          = 1,
-		IS_CONNECTED     = 2
+		IS_CONNECTED     = 2,
+		N2InterfaceConnected = IS_CONNECTED
 	}
 }

@@ -8,10 +8,7 @@ using JALBERIO.UI.Forms;
 using JALBERIO.FXCommProN2.Server;
 using JALBERIO.FXCommProN2.Client;
 using JALBERIO.FXCommProN2.Client.Firmware;
-using JALBERIO.FXCommProN2.Client.MUI;
 using JALBERIO.FXCommProN2.Server.Interfaces;
-using JALBERIO.FXCommProN2.Server.Network.MuiProtocol;
-using JALBERIO.FXCommProN2.Server.Network.Serial;
 using System.IO.Ports;
 using System.Threading;
 

@@ -1,5 +1,6 @@
 using System;
 using JALBERIO.Common;
+using JALBERIO.FXCommProN2.Server.Interfaces;
 
 namespace JALBERIO.FX.LONFileInfo
 {

@@ -1,10 +1,8 @@
-using JALBERIO.FXCommProBacNet.UI.General;
 using JALBERIO.UI.UserControls.TableDataGridView;
 using JALBERIO.Utilities.DesignByContract;
 using System.Drawing;
 using System.Windows.Forms;
 using JALBERIO.Utilities;
-using JALBERIO.FXCommProBacNet.Resources.Strings;
 
 namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
 {

@@ -10,7 +10,6 @@ using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 
 namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView 
 {
-    using DataType = eBACnetApplicationTags;
     /// <summary>
     /// One shared instance. Each build stores its owner and target list in fields that every
     /// builder reads, so builds must not overlap. A parent row is always added before its children,
@@ -446,14 +445,14 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
             // Both texts must be supported, else the choices are "0" and "1". Inactive always
             // comes first, so index 0 is inactive. An empty text falls back to "0" or "1" on its
             // own.
-            bool txtAvailable = _commProObj[eBACnetPropertyIdentifier.ACTIVE_TEXT].CommissioningQualifiers.IsSupported;
-            txtAvailable = txtAvailable & _commProObj[eBACnetPropertyIdentifier.INACTIVE_TEXT].CommissioningQualifiers.IsSupported;
+            bool txtAvailable = _commProObj[eBACnetPropertyIdentifier.ActiveText].CommissioningQualifiers.IsSupported;
+            txtAvailable = txtAvailable & _commProObj[eBACnetPropertyIdentifier.InactiveText].CommissioningQualifiers.IsSupported;
             string txtBV = string.Empty;
             if (txtAvailable) {
-                txtBV = _commProObj[eBACnetPropertyIdentifier.INACTIVE_TEXT].Value;
+                txtBV = _commProObj[eBACnetPropertyIdentifier.InactiveText].Value;
                 txtBV = txtBV.Length > 0 ? txtBV : "0";
                 listBV.Add(txtBV);
-                txtBV = _commProObj[eBACnetPropertyIdentifier.ACTIVE_TEXT].Value;
+                txtBV = _commProObj[eBACnetPropertyIdentifier.ActiveText].Value;
                 txtBV = txtBV.Length > 0 ? txtBV : "1";
                 listBV.Add(txtBV);
             } else {

@@ -6,12 +6,10 @@ using JALBERIO.BACnet.Core;
 using System.Drawing;
 using System.Resources;
 using JALBERIO.FXCommProBacNet.UI.Application.ContextMenu;
-using JALBERIO.FXCommProBacNet.UI.Application.ContextMenu.DetailContextMenu;
 using JALBERIO.FXCommProBacNet.UI.Application;
 using JALBERIO.Utilities.DesignByContract;
 using JALBERIO.UI.UserControls.TableDataGridView;
 using JALBERIO.UI.DataGridViewCells;
-using JALBERIO.Utilities.Logging;
 
 namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
 {
@@ -214,12 +212,12 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
                 // false.
                 switch (_selectedBacNetObejct.Type())
                 {
-                    case eBACnetObjectTypes.BACnet_Analog_Input_Object_Type:
-                    case eBACnetObjectTypes.BACnet_Analog_Output_Object_Type:
-                    case eBACnetObjectTypes.BACnet_Analog_Value_Object:
-                    case eBACnetObjectTypes.BACnet_Binary_Output_Object_Type:
-                    case eBACnetObjectTypes.BACnet_Binary_Value_Object_Type:
-                    case eBACnetObjectTypes.BACnet_Multi_State_Value_Object_Type:
+                    case eBACnetObjectTypes.OBJECT_ANALOG_INPUT:
+                    case eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT:
+                    case eBACnetObjectTypes.OBJECT_ANALOG_VALUE:
+                    case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT:
+                    case eBACnetObjectTypes.OBJECT_BINARY_VALUE:
+                    case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE:
                         showMenu = true;
                         break;
 
@@ -230,7 +228,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
                 {
                     // Of those types, only the PresentValue and ConstantIncrement rows open the
                     // property menu.
-                    if ((id == (int)eBACnetPropertyIdentifier.PresentValue || id == (int)eBACnetPropertyIdentifier.ConstantIncrement))
+                    if ((id == (int)eBACnetPropertyIdentifier.PresentValue || id == (int)eBACnetPropertyIdentifier.COV_Increment))
                     {
                         CommProContextMenu menu = null;
 

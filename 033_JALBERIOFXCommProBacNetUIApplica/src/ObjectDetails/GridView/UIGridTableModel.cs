@@ -7,7 +7,6 @@ using System.Resources;
 using System.Drawing;
 using JALBERIO.BACnet.Core;
 using JALBERIO.UI.DataGridViewCells;
-using JALBERIO.FXCommProBacNet.UI.Objects.Limits;
 using JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails;
 
 namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
@@ -215,7 +214,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
                     // the value
                     switch (type)
                     {
-                        case BACnetPropertyUIType.ENUM:
+                        case BACnetPropertyUIType.LIST:
                             BACnetProperty bacnetProperty = data.BACnetProperty;
                             UIPropertyTableConverter converter = UIPropertyTableConverter.Instance();
 
@@ -240,10 +239,10 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
 
                             cell = combobox;
                             break;
-                        case BACnetPropertyUIType.BOOL:
+                        case BACnetPropertyUIType.CHECK:
                             cell = new JALBERIOCheckBoxCell();
                             break;
-                        case BACnetPropertyUIType.INT:
+                        case BACnetPropertyUIType.NUMERICBOX:
                             // The break inside the if keeps a registered bounded editor; otherwise
                             // an unbounded uint editor is used.
                             DataGridViewNumericCell cellValue = _makeNumericCell(_UICommProObjectView.GetCommProObject(), data.BACnetProperty);
@@ -255,8 +254,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
 
                             cell = new DataGridViewNumericCell(typeof(uint));
                             break;
-                        case BACnetPropertyUIType.ARRAY:
-                        case BACnetPropertyUIType.TEXT:
+                        case BACnetPropertyUIType.BUTTON:
+                        case BACnetPropertyUIType.TEXTBOX:
                         default:
                             cell = new DataGridViewTextBoxCell();
                             break;
@@ -293,17 +292,17 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
         /// </summary>
         private void _registerCallback()
         {
-            _limitsRegistry.Add(eBACnetPropertyIdentifier.MaximumMasterAddress, 
+            _limitsRegistry.Add(eBACnetPropertyIdentifier.MaxMasters, 
                                                                                           new MakeNumericCellCallBack(_makeMaxMasterCell) );
-           _limitsRegistry.Add(eBACnetPropertyIdentifier.MaximumInfoFrames, 
+           _limitsRegistry.Add(eBACnetPropertyIdentifier.MaxInfoFrames, 
                                                                                           new MakeNumericCellCallBack(_makeMaxInfoFrameCell) );
             _limitsRegistry.Add(eBACnetPropertyIdentifier.PresentValue, 
                                                                                           new MakeNumericCellCallBack(_makePresentValueCell) );
-            _limitsRegistry.Add(eBACnetPropertyIdentifier.ConstantIncrement, 
+            _limitsRegistry.Add(eBACnetPropertyIdentifier.COV_Increment, 
                                                                                             new MakeNumericCellCallBack(_makeConIncrementCell) );
             _treeViewPropertySupported.Add(eBACnetPropertyIdentifier.StatusFlags);
             _treeViewPropertySupported.Add(eBACnetPropertyIdentifier.AckRequired);
-            _treeViewPropertySupported.Add(eBACnetPropertyIdentifier.AckedTransitions);
+            _treeViewPropertySupported.Add(eBACnetPropertyIdentifier.AckedTransition);
             _treeViewPropertySupported.Add(eBACnetPropertyIdentifier.EventEnable);
             _treeViewPropertySupported.Add(eBACnetPropertyIdentifier.EventTimeStamps);
             _treeViewPropertySupported.Add(eBACnetPropertyIdentifier.Priority);
@@ -329,15 +328,15 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
         private DataGridViewNumericCell _makePresentValueCell(ICommProObject obj)
         {
             DataGridViewNumericCell cell = null;
-            if (obj.Type() == eBACnetObjectTypes.BACnet_Analog_Input_Object_Type ||
-                obj.Type() == eBACnetObjectTypes.BACnet_Analog_Output_Object_Type ||
-                obj.Type() == eBACnetObjectTypes.BACnet_Analog_Value_Object)
+            if (obj.Type() == eBACnetObjectTypes.OBJECT_ANALOG_INPUT ||
+                obj.Type() == eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT ||
+                obj.Type() == eBACnetObjectTypes.OBJECT_ANALOG_VALUE)
             {
                 cell = new DataGridViewNumericCell(typeof(float));
                 cell.MinimumValue = float.MinValue;
                 cell.MaximumValue = float.MaxValue;
             }
-            else if (obj.Type() == eBACnetObjectTypes.BACnet_Multi_State_Value_Object_Type)
+            else if (obj.Type() == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE)
             {
                 cell = new DataGridViewNumericCell(typeof(uint));
                 cell.MinimumValue = 0;
@@ -345,7 +344,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
                 // number throws here.
                 cell.MaximumValue = Convert.ToUInt32(obj[eBACnetPropertyIdentifier.NumberOfStates].Value)  ;
             }
-            else if (obj.Type() == eBACnetObjectTypes.BACnet_Binary_Value_Object_Type)
+            else if (obj.Type() == eBACnetObjectTypes.OBJECT_BINARY_VALUE)
             {
                 cell = new DataGridViewNumericCell(typeof(uint));
                 cell.MinimumValue = 0;

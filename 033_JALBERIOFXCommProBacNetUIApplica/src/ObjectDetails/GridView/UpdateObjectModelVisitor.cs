@@ -9,7 +9,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
     /// <summary>
     /// 
     /// </summary>
-    internal class UpdateObjectModelVisitor : JALBERIO.Utilities.Collections.Generics.IVisitor<BACnetGridRow>
+    internal class UpdateObjectModelVisitor : JALBERIO.Common.Utilities.GenericsDataStructures.Visitors.IVisitor<BACnetGridRow>
     {
         /// <summary>
         /// 

@@ -28,7 +28,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session.Settings
         /// </summary>
         private Engine.Network.INetworkParameters _networkParameters;
 
-        private ConnectionType _ConnectionType = ConnectionType.NI;
+        private ConnectionType _ConnectionType = ConnectionType.IPConnection;
         private string _IPAddress;
         private string _IPSubnet;
         private int _UDPPort;
@@ -148,7 +148,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session.Settings
             base._ResetDefaultValues();
             // Must mirror the constructor defaults, otherwise a reset and a fresh object would
             // disagree.
-            _ConnectionType = ConnectionType.NI;
+            _ConnectionType = ConnectionType.IPConnection;
             _IPAddress = DEFAULT_IP_ADDRESS;
             _IPSubnet = DEFAULT_IP_SUBNET;
             _UDPPort = DEFAULT_UDP_PORT;

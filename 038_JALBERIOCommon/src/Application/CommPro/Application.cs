@@ -614,12 +614,12 @@ namespace JALBERIO.Common.Application.Compiler
         Xml,
 
         // Members the callers use under these names.
-        TEXT = 3,
+        TEXT = Txt,
         XML = Xml,
-        Textual = 4,
-        TEXTUAL_FORMAT = 5,
-        Text = 6,
-        TEXTUAL = 7,
+        Textual = Txt,
+        TEXTUAL_FORMAT = Txt,
+        Text = Txt,
+        TEXTUAL = Txt,
         TXT = Txt,
         eXML = Xml,
     }

@@ -48,7 +48,7 @@ namespace JALBERIO.Common.Displays.Folders
         MODBUS_CLIENT = 37,
         BACNET_CLIENT = 38,
         Menu = 39,
-        Standard = 40,
+        Standard = Normal,
         eError = 41,
         eInstaller = 42,
         eAlarms = 43,

@@ -11,9 +11,9 @@ namespace JALBERIO.Common.Displays.Leds
         On    = 0x04,
 
         // Members the callers use under these names.
-        STATIC = 5,
-        NO_BLINKING = 6,
+        STATIC = On,
+        NO_BLINKING = Off,
         ON = On,
-        BLINKFAST = 7,
+        BLINKFAST = Fast,
     }
 }

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Text;
 
 using JALBERIO.FXCommProN2.Server.Interfaces;
-using JALBERIO.FXCommProN2.Server.Utilities;
 
 
 namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands
@@ -36,6 +35,11 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands
         private   string _name;
         protected eFirmwareDownloadingResult _resultType;
         protected static int _originalBaudRate;
+
+        /// <summary>
+        /// Pause in ms after a kernel-mode step, before the next command is sent.
+        /// </summary>
+        internal const int _kWaitTime = 500;
 
         public abstract eFirmwareDownloadingResult ResultType();
         public abstract bool Execute();

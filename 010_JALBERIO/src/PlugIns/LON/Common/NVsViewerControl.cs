@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using JALBERIO.FX.Profiles;
-using JALBERIO.FX.FormUtility.Editors;
 using JALBERIO.Network;
 using JALBERIO.Network.LON;
 using System.Diagnostics;

@@ -6,7 +6,6 @@ using System.Threading;
 using System.Windows.Forms;
 using System.Resources;
 
-using Common;
 using JALBERIO.PlugIns.LON.FXPlugIn;
 using JALBERIO.Network.LON;
 using JALBERIO.PlugIns.LON.Common;
@@ -15,7 +14,6 @@ using JALBERIO.Common;
 using JALBERIO.Common.AsynchEngine;
 using JALBERIO.UI;
 using JALBERIO.FX.Common;
-using JALBERIO.FX.Profiles.Obix;
 
 using DevComponents.DotNetBar;
 
@@ -898,7 +896,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
         /// </summary>
         private void dotNetBarManager_ItemClick(object sender, EventArgs e)
         {
-            BaseItem item = (BaseItem)sender;
+            DevComponents.DotNetBar.BaseItem item = (DevComponents.DotNetBar.BaseItem)sender;
 
             switch (item.Name)
             {
@@ -1114,8 +1112,9 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                 _nodeStatusWaitTicksRemaining--;
             }
 
-            // Assigning deviceStatus refreshes the status label, and the change is logged.
-            if ( retrievedStatus != deviceStatus )
+            // Assigning deviceStatus refreshes the status label, and the change is logged; a tick
+            // without a reply keeps the last status.
+            if ( retrievedStatus != null && retrievedStatus != deviceStatus )
             {
                 deviceStatus = retrievedStatus;
                 plugInLog.addEvent(EVENT_LOG_LEVEL.LEVEL_ERRORS,STR_DEV_STATUS_CHANGED + retrievedStatus.ToString());

@@ -12,7 +12,10 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
         /// </summary>
         RUNNING_SHORT_COMMAND,
         RUNNING_LONG_COMMAND,
-        IDLE
+        IDLE,
+        // Members the callers use under these names.
+        BUSY = RUNNING_SHORT_COMMAND,
+        ENGINE_IDLE = IDLE
     }
 
     #endregion enums

@@ -7,9 +7,9 @@ using System.Runtime.CompilerServices;
 using JALBERIO.Network.LON.LoomWrapper;
 using JALBERIO.PlugIns.LON.Common;
 using JALBERIO.FX.Profiles;
-using JALBERIO.FX.Types;
 using JALBERIO.FX.Common;
 using JALBERIO.Common;
+using JALBERIO.FX.Types;
 
 namespace JALBERIO.PlugIns.LON.FXPlugIn
 {
@@ -63,6 +63,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
         protected const String XML_EXPORT_SECTION = "Export";
         protected const String XML_EXPORT_DISPLAY = "Display";
         protected const String DB_TYPE_PATH_DATABASE_RELATIVE = "DataBase\\Types";
+        protected const String SNVT_FILE = "SNVTs.xml";
         private LongOperationExecutionResult _executionResult;
         protected LongOperationProgressUpdate _progress;
         private Boolean _bSynchronous;
@@ -117,10 +118,10 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
         {
             // Resolved against the application base directory, not the working directory. For
             // example, a base of C:\App\ gives C:\App\DataBase\Types.
-            TypeBuilder typeBuilder = new TypeBuilder(
-                System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, DB_TYPE_PATH_DATABASE_RELATIVE));
+            TypeBuilderEx typeBuilder = TypeBuilderEx.GetInstance(System.IO.Path.Combine(
+                System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, DB_TYPE_PATH_DATABASE_RELATIVE), SNVT_FILE));
 
-            APDNetworkProfileBuilder withExplicitLinkAssoc = new APDNetworkProfileBuilder(typeBuilder);
+            ApdNetworkProfileBuilder withExplicitLinkAssoc = new ApdNetworkProfileBuilder(typeBuilder);
             XmlElement networkProfileElem = null;
             // Every child of rootEl must be an element. A text or comment node fails the
             // XmlElement cast with InvalidCastException.

@@ -4,7 +4,6 @@ using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.FXCommProN2.Server;
 using System;
 using System.Threading;
-using JALBERIO.FXCommProN2.Client.Firmware.DataStructs;
 using System.Collections.Generic;
 
 namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.DirectModeCommands

@@ -1,4 +1,3 @@
-using JALBERIO.FXCommProN2.Client.Firmware.DataStructs;
 using JALBERIO.FXCommProN2.Server;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using System;

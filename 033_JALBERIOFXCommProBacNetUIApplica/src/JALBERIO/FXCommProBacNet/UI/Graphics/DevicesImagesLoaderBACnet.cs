@@ -25,7 +25,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Graphics
 			
 			if(FamilyIDToString(familyID).ToUpper().Equals("FFFF"))
 			{
-				key = string.Format("_3rdslave_{0}",eDevicesStates.Disconnected);
+				key = string.Format("_3rdslave_{0}",eDevicesStates.eOffLine);
 				if (!myImageList.Images.ContainsKey(key))
 				{
 					myImageList.Images.Add(key, LoadImage(key));
@@ -34,20 +34,20 @@ namespace JALBERIO.FXCommProBacNet.UI.Graphics
 					// this count and naming.
 					for(int i=0; i<5; i++)
 					{
-						key = string.Format("_3rdslave_{0}_{1}", eDevicesStates.Connecting, i);
+						key = string.Format("_3rdslave_{0}_{1}", eDevicesStates.eError, i);
 						myImageList.Images.Add(key, LoadImage(key));
 					}
 
 					for(int i=0; i<5; i++)
 					{
-						key = string.Format("_3rdslave_{0}_{1}", eDevicesStates.Communicating, i);
+						key = string.Format("_3rdslave_{0}_{1}", eDevicesStates.eError, i);
 						myImageList.Images.Add(key, LoadImage(key));
 					}
 
-					key = string.Format("_3rdslave_{0}", eDevicesStates.Connected);
+					key = string.Format("_3rdslave_{0}", eDevicesStates.eRunning);
 					myImageList.Images.Add(key, LoadImage(key));
 
-					key = string.Format("_3rdslave_{0}", eDevicesStates.Unknown);
+					key = string.Format("_3rdslave_{0}", eDevicesStates.eNone);
 					myImageList.Images.Add(key, LoadImage(key));
 				}
 			}
@@ -64,9 +64,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Graphics
 
 			switch (eState)
 			{
-				case eDevicesStates.Disconnected :
-				case eDevicesStates.Unknown :
-				case eDevicesStates.Connected :
+				case eDevicesStates.eOffLine :
+				case eDevicesStates.eNone :
+				case eDevicesStates.eRunning :
 					key = string.Format("_3rdslave_{0}", eState);
 					break;
 				default:
@@ -90,9 +90,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Graphics
             string key = string.Empty;
             switch (eState)
             {
-                case eDevicesStates.Disconnected:
-                case eDevicesStates.Unknown:
-                case eDevicesStates.Connected:
+                case eDevicesStates.eOffLine:
+                case eDevicesStates.eNone:
+                case eDevicesStates.eRunning:
                     key = string.Format("_3rdslave_{0}", eState);
                     break;
                 default:
@@ -114,9 +114,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Graphics
 			string key = string.Empty;
 			switch (eState)
 			{
-				case eDevicesStates.Disconnected :
-				case eDevicesStates.Unknown :
-				case eDevicesStates.Connected :
+				case eDevicesStates.eOffLine :
+				case eDevicesStates.eNone :
+				case eDevicesStates.eRunning :
 					key = string.Format("_3rdslave_{0}", eState);
 					oImgLst.Images.Add(LoadImage(key));
 					break;

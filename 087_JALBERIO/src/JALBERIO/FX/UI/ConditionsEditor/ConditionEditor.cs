@@ -1,4 +1,5 @@
 using System;
+using JALBERIO.Common.Conditions;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
@@ -184,7 +185,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
         {
             // The condition is created with the current name before validation; it is discarded if
             // validation throws.
-            ICondition _newC = ConditionFactory.CreateCondition(txtConditionName.Text);
+            ICondition _newC = new ConditionFactory().CreateCondition(txtConditionName.Text);
 
             Cursor.Current = Cursors.WaitCursor;
             lvErrors.Items.Clear();
@@ -477,7 +478,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
             lvErrors.SmallImageList = ilSmall;
 
             chError.ImageIndex = (int)Icons.Warning;
-            _conditionHelper = new ConditionEvaluator();
+            _conditionHelper = new ConditionFactory().CreateEvaluator();
         }
         #endregion
 
@@ -494,7 +495,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
         /// Initializes the editor with the condition area.
         /// </summary>
         /// <param name="conditionArea">The condition area.</param>
-        public void Init(IConditionArea conditionArea)
+        public void Init(IConditionContainer conditionArea)
         {
             this._conditionArea = conditionArea;
         }
@@ -600,9 +601,9 @@ namespace JALBERIO.FX.UI.ConditionsEditor
         /// <summary>
         /// The intenal instance of the Condition area
         /// </summary>
-        private IConditionArea _conditionArea;
+        private IConditionContainer _conditionArea;
         
-        private IConditionHelper _conditionHelper;
+        private IConditionEvaluator _conditionHelper;
        
         #endregion
 

@@ -1,5 +1,6 @@
 using JALBERIO.FX.Application.Data;
 using System;
+using JALBERIO.Common.Conditions;
 
 namespace JALBERIO.FX.UI.ConditionsEditor
 {

@@ -1,4 +1,5 @@
 using System;
+using JALBERIO.Common.Conditions;
 using System.Collections.Generic;
 using JALBERIO.Common.Items;
 using System.Xml;
@@ -23,7 +24,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
 
         #endregion
         #region Fields
-        private IConditionArea _conditionArea;
+        private IConditionContainer _conditionArea;
         private JALBERIO.Common.Network.INetworkProfile _networkProfile;
         private bool _inizialized = false;
         #endregion
@@ -34,7 +35,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
         {
         }
 
-        public void Init(IConditionArea conditionArea, JALBERIO.Common.Network.INetworkProfile networkProfile)
+        public void Init(IConditionContainer conditionArea, JALBERIO.Common.Network.INetworkProfile networkProfile)
         {
             _conditionArea = conditionArea;
             _networkProfile = networkProfile;
@@ -61,7 +62,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
         #endregion
 
         #region Properties
-        public IConditionArea conditionArea
+        public IConditionContainer conditionArea
         {
             get
             {
@@ -104,7 +105,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
         {
             IList<ICondition> errorConds = new List<ICondition>();
             List<EvaluationError> errorPointers = null;
-            IConditionEvaluator conditionEvaluator = new ConditionEvaluator();
+            IConditionEvaluator conditionEvaluator = new ConditionFactory().CreateEvaluator();
 
             // Names are collected in step with expressions but are not used in the result.
             string[] expArray = new string[_conditionArea.Conditions.Count];
@@ -113,7 +114,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
             foreach (ICondition cond in _conditionArea.Conditions)
             {
                 expNames[i] = cond.Name;
-                expArray[i++] = ((IConditionHelper)conditionEvaluator).ConvertExpression(cond.Expression, (List<INetworkItem>)cond.Variables);
+                expArray[i++] = ((IConditionEvaluator)conditionEvaluator).ConvertExpression(cond.Expression, (List<INetworkItem>)cond.Variables);
             }
 
             Intellisense.VBEvaluator evaluator = new Intellisense.VBEvaluator();

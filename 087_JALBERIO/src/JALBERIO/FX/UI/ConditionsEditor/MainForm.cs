@@ -1,5 +1,6 @@
 #region NamespaceDirective
 using System;
+using JALBERIO.Common.Conditions;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using JALBERIO.Common.Network;
@@ -21,7 +22,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
         private const string kDEFAULT_NAME = "C";
         private ConditionsManager _conditionsManager = new ConditionsManager();
 
-        private DBConnections _dbConnection;
+        private JALBERIO.Common.DBConnections _dbConnection;
         private bool _userRequestCloseFromButtons;
         #endregion
 
@@ -35,7 +36,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
             // NetworkProfile, whose getters throw ApplicationException otherwise.
             InitializeComponent();
             _conditionsManager = conditionsManager;
-            _dbConnection = new DBConnections(snvtpath);
+            _dbConnection = new JALBERIO.Common.DBConnections(snvtpath);
 
             _initControls();
             _conditionEditor.Init(_conditionsManager.conditionArea);
@@ -45,7 +46,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
             _conditionEditor.ConditionAdded += new EventHandler<ConditionEventArgs>(_conditionEditor_ConditionAdded);
             _conditionEditor.ConditionUpdated += new EventHandler<ConditionEventArgs>(_conditionEditor_ConditionUpdated);
 
-            _conditionEditor.Variables = _conditionsManager.NetworkProfile.NetworkItems;
+            _conditionEditor.Variables = new List<INetworkItem>(_conditionsManager.NetworkProfile.NetworkItems);
             _ConditionsTreeView.AfterLabelEdit += new NodeLabelEditEventHandler(_conditionsTreeView_AfterLabelEdit);
 
             _conditionsMenuStrip.Opening += new CancelEventHandler(_conditionsMenuStrip_Opening);
@@ -155,7 +156,7 @@ namespace JALBERIO.FX.UI.ConditionsEditor
         /// </summary>
         private void addToolStripMenuItem_Click(object sender, EventArgs e)
         {
-            ICondition c = ConditionFactory.CreateCondition();
+            ICondition c = new ConditionFactory().CreateCondition();
             _conditionEditor.SelectedCondition = c;
         }
 

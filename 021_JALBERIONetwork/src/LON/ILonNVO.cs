@@ -1,0 +1,9 @@
+namespace JALBERIO.Network.LON
+{
+    /// <summary>
+    /// A network variable of type output.
+    /// </summary>
+    public interface ILonNVO : ILonNV
+    {
+    }
+}

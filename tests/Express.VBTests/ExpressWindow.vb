@@ -1,0 +1,162 @@
+Imports System.Configuration
+Imports System.Reflection
+Imports DevComponents.DotNetBar
+Imports JALBERIO.Skin.Core
+Imports JALBERIO.Skin.Core.UI.Controls
+Imports Xunit
+
+''' <summary>
+''' FX Builder Express's main window as the user drives it: menu items clicked through the bar
+''' manager, the dialogs they open answered as the user would (Mono's dialogs).
+''' </summary>
+Friend Class ExpressWindow
+    Implements IDisposable
+
+    Public Shared ReadOnly Bin As String = AppDomain.CurrentDomain.BaseDirectory
+    Public ReadOnly Form As FXBuilderExpress.FrmMain
+
+    Public Sub New()
+        Form = New FXBuilderExpress.FrmMain()
+        Form.Show()
+        Application.DoEvents()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Form.Close()
+        Form.Dispose()
+    End Sub
+
+    Public ReadOnly Property Bars() As DotNetBarManager
+        Get
+            Return CType(GetType(FXBuilderExpress.FrmMain).GetProperty("NetBarManager", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Form, Nothing), DotNetBarManager)
+        End Get
+    End Property
+
+    Public Function Item(ByVal name As String) As BaseItem
+        Return Bars.GetItem(name)
+    End Function
+
+    ''' <summary>
+    ''' Clicks an enabled menu item; the handlers run before this returns (dialogs are modal).
+    ''' </summary>
+    Public Sub Click(ByVal name As String)
+        Assert.True(Item(name).Enabled, name & " is disabled")
+        Item(name).RaiseClick()
+        Application.DoEvents()
+    End Sub
+
+    Public ReadOnly Property Skins() As SkinManager
+        Get
+            Return Form.Controls.OfType(Of SkinManager)().First()
+        End Get
+    End Property
+
+    Public Function TabNames() As String()
+        Return Skins.Skin.Tabs.Cast(Of Tab)().Select(Function(t) t.Name).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' A variable of a skin tab as its grid reads and writes it.
+    ''' </summary>
+    Public Property Value(ByVal tabName As String, ByVal name As String) As Object
+        Get
+            Dim unit As EditableUnit = Skins.Skin.Tabs.Cast(Of Tab)().First(Function(t) t.Name = tabName).EditableUnit
+            Return unit.GetType().GetProperty(name).GetValue(unit, Nothing)
+        End Get
+        Set(ByVal value As Object)
+            Dim unit As EditableUnit = Skins.Skin.Tabs.Cast(Of Tab)().First(Function(t) t.Name = tabName).EditableUnit
+            unit.GetType().GetProperty(name).SetValue(unit, value, Nothing)
+        End Set
+    End Property
+
+#Region " Dialogs "
+
+    Public Shared Function Controls(ByVal parent As Control) As IEnumerable(Of Control)
+        Dim result As New List(Of Control)
+        For Each c As Control In parent.Controls
+            result.Add(c)
+            result.AddRange(Controls(c))
+        Next
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Answers the next shown window that pick chooses (the modal dialog a click opens).
+    ''' </summary>
+    Public Shared Sub Answer(ByVal pick As Func(Of Form, Boolean), ByVal reply As Action(Of Form))
+        Dim timer As New Timer()
+        timer.Interval = 50
+        AddHandler timer.Tick, Sub(sender As Object, e As EventArgs)
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                       If f.Visible AndAlso pick(f) Then
+                                           timer.Stop()
+                                           timer.Dispose()
+                                           reply(f)
+                                           Exit For
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Types the file name into the next open or save dialog and presses its button.
+    ''' </summary>
+    Public Shared Sub AnswerFile(ByVal path As String)
+        ' Mono's dialog lists the folder on a worker thread that calls back into the dialog: it is
+        ' answered once it has been shown for a while, not closed under the worker.
+        Dim shown As Diagnostics.Stopwatch = Nothing
+        Answer(Function(f)
+                   If f.GetType().Name <> "DialogForm" Then Return False
+                   If shown Is Nothing Then shown = Diagnostics.Stopwatch.StartNew()
+                   Return shown.ElapsedMilliseconds > 800
+               End Function,
+               Sub(f)
+                   Dim name As ComboBox = Controls(f).OfType(Of ComboBox)().Last(Function(c) c.GetType() Is GetType(ComboBox))
+                   Dim button As Button = Controls(f).OfType(Of Button)().First(Function(b) b.Text = "Open" OrElse b.Text = "Save")
+                   name.Text = path
+                   button.PerformClick()
+               End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Presses OK on the next message box; the list receives its text (Mono's message box form).
+    ''' </summary>
+    Public Shared Function AnswerMessage() As List(Of String)
+        Dim captions As New List(Of String)
+        Answer(Function(f) f.GetType().Name = "MessageBoxForm",
+               Sub(f)
+                   captions.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f)))
+                   Controls(f).OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+               End Sub)
+        Return captions
+    End Function
+
+    ''' <summary>
+    ''' In the catalogue dialog: opens the category, clicks the template (its first skin is
+    ''' chosen) and presses OK.
+    ''' </summary>
+    Public Shared Sub AnswerSelector(ByVal category As String, ByVal template As String)
+        Answer(Function(f) f.Text = "Select an application",
+               Sub(f)
+                   Dim panel As BaseItem = Controls(f).OfType(Of SideBar)().First().Panels.Cast(Of BaseItem)().First(Function(p) p.Text = category)
+                   panel.RaiseClick()
+                   panel.SubItems.Cast(Of BaseItem)().First(Function(b) b.Text = template).RaiseClick()
+                   Controls(f).OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+               End Sub)
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' Points the program's catalogue settings at root (the settings FrmMain and CatalogueUpdater read).
+    ''' </summary>
+    Public Shared Sub UseCatalogue(ByVal root As String)
+        Dim config As Configuration = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None)
+        config.AppSettings.Settings("StdApplicationDB").Value = root
+        config.AppSettings.Settings("CatalogueDir").Value = root
+        config.Save()
+        ConfigurationManager.RefreshSection("appSettings")
+    End Sub
+
+End Class

@@ -1,0 +1,255 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using CommGalvoZoExpress;
+using DevComponents.DotNetBar;
+using JALBERIO.Network;
+using JALBERIO.Network.LON;
+using WelviLia;
+using Xunit;
+
+namespace LON.Tests
+{
+    /// <summary>
+    /// The program as Main runs it: the engine started once (one per process, as the program is), its main
+    /// window's message loop on its own thread, over the LON network stand-in in a fresh state file.
+    /// </summary>
+    public class LoaderFixture : IDisposable
+    {
+        public readonly string State = Path.Combine(Path.GetTempPath(), "LonTests_" + Guid.NewGuid().ToString("N") + ".xml");
+        public Engine Engine;
+        public Form Form;
+        readonly Thread m_UiThread;
+        readonly ManualResetEvent m_Ready = new ManualResetEvent(false);
+        Exception m_StartError;
+
+        public LoaderFixture()
+        {
+            Environment.SetEnvironmentVariable("LON_NETWORK_STATE", State);
+            // the program runs in its own folder: plug-ins and the plug-in manager DLL are found there
+            Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory;
+            m_UiThread = new Thread(() =>
+            {
+                try
+                {
+                    // the user's settings name the type catalog shipped with the program
+                    AppSetting settings = new AppSetting();
+                    settings.Update("CatalogPath", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "LON", "Types"), true);
+                    settings.Save();
+                    Engine = new Engine();
+                    Engine.Start();
+                    Form = (Form)LonLoaderTests.Field(Engine, "MainForm");
+                    Form.Load += delegate { m_Ready.Set(); };
+                    Application.Run(Form);
+                }
+                catch (Exception ex) { m_StartError = ex; m_Ready.Set(); }
+            });
+            m_UiThread.SetApartmentState(ApartmentState.STA);
+            m_UiThread.Start();
+            m_Ready.WaitOne(60000);
+            if (m_StartError != null) throw m_StartError;
+        }
+
+        public T Ui<T>(Func<T> f) { return (T)Form.Invoke(f); }
+        public void Ui(Action a) { Form.Invoke(a); }
+        /// <summary>Runs a user action without waiting for it: an action may open a dialog.</summary>
+        public void Post(Action a) { Form.BeginInvoke(a); }
+
+        public void Dispose()
+        {
+            Ui(() => { Engine.Stop(); Application.ExitThread(); });
+            AppSetting settings = new AppSetting();
+            settings.Update("CatalogPath", "", true);
+            settings.Save();
+            m_UiThread.Join(10000);
+            File.Delete(State);
+        }
+    }
+
+    /// <summary>
+    /// The MD20 LON Loader against the LON network stand-in, through the main window's own menu handlers.
+    /// </summary>
+    public class LonLoaderTests : IClassFixture<LoaderFixture>
+    {
+        const string MD20 = "04a1b2c3d401", NODE = "05f0e1d2c3b4";
+        readonly LoaderFixture m_App;
+        readonly Engine m_Engine;
+
+        public LonLoaderTests(LoaderFixture app)
+        {
+            m_App = app;
+            m_Engine = app.Engine;
+        }
+
+        internal static object Field(object o, string name)
+        {
+            for (Type t = o.GetType(); ; t = t.BaseType)
+            {
+                FieldInfo f = t.GetField(name, BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Public);
+                if (f != null) return f.GetValue(o);
+            }
+        }
+
+        bool Wait(Func<bool> done, int ms = 10000)
+        {
+            DateTime end = DateTime.Now.AddMilliseconds(ms);
+            while (DateTime.Now < end)
+            {
+                if (m_App.Ui(done)) return true;
+                Thread.Sleep(50);
+            }
+            return m_App.Ui(done);
+        }
+
+        BaseItem Item(string name) { return ((DotNetBarManager)Field(m_App.Form, "dnbManager")).GetItem(name); }
+        void Click(string name) { m_App.Post(() => Item(name).RaiseClick()); }
+        ListView Devices { get { return (ListView)Field(m_App.Form, "devicesLV"); } }
+        ListView Details { get { return (ListView)Field(m_App.Form, "detailsViewLV"); } }
+
+        void OpenInterface()
+        {
+            m_App.Ui(() =>
+            {
+                if ((bool)Field(m_App.Form, "bInterfaceOpened")) Item("mnuInterfaceClose").RaiseClick();
+                ComboBoxItem list = (ComboBoxItem)Item("mnuInterfaceList");
+                list.SelectedIndex = list.Items.IndexOf("LON1");
+                Item("mnuInterfaceList").RaiseClick();
+                Item("mnuInterfaceOpen").RaiseClick();
+            });
+        }
+
+        void Scan()
+        {
+            Click("mnuNetworkFindScan");
+            Assert.True(Wait(() => Devices.Items.Count == 2), "the scan lists both nodes");
+        }
+
+        ListViewItem Row(string neuronId)
+        {
+            return Devices.Items.Cast<ListViewItem>().FirstOrDefault(i => ((INetworkDevice)i.Tag).PhysicalAddress == neuronId);
+        }
+
+        [Fact]
+        public void StartListsTheInterfacesAndPlugIns()
+        {
+            Assert.Contains("LON1", m_App.Ui(() => ((ComboBoxItem)Item("mnuInterfaceList")).Items.Cast<object>().Select(o => o.ToString()).ToArray()));
+            Assert.Equal("Generic loom plug-in", m_Engine.AvailablePlugIns.Last().getShortDescription());
+        }
+
+        [Fact]
+        public void OpenScanDetailsAndClose()
+        {
+            OpenInterface();
+            Scan();
+            Assert.True(m_App.Ui(() => Row(MD20) != null && Row(NODE) != null));
+
+            // D7: the details pane of the selected device
+            m_App.Post(() => Row(NODE).Selected = true);
+            Assert.True(Wait(() => Details.Items.Cast<ListViewItem>().Any(i => i.SubItems.Cast<ListViewItem.ListViewSubItem>().Any(s => s.Text == NODE))));
+
+            Click("mnuInterfaceClose");
+            Assert.True(Wait(() => Devices.Items.Count == 0));
+            Assert.False(m_Engine.networkInterface.CloseNetwork());
+        }
+
+        [Fact]
+        public void ServicePinWritesItsFile()
+        {
+            string file = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "CommGalvoZoExpress", "ServicePin_" + MD20 + ".txt");
+            File.Delete(file);
+            OpenInterface();
+            Assert.True(Wait(() => (bool)Field(m_App.Form, "bServicePinEnabled")));
+
+            BelraVexNetwork.PressServicePin(MD20);
+            Assert.True(Wait(() => File.Exists(file) && Row(MD20) != null), "the service pin writes its file and lists the node");
+            DateTime pressed = DateTime.Parse(File.ReadAllLines(file)[0]);
+            Assert.True((DateTime.Now - pressed).TotalSeconds < 30);
+        }
+
+        [Fact]
+        public void AddByNeuronIdThenRemoveAll()
+        {
+            OpenInterface();
+            Assert.True(m_Engine.networkInterface.addDeviceByNeuronID(NODE));
+            Assert.True(Wait(() => Row(NODE) != null));
+            Assert.False(m_Engine.networkInterface.addDeviceByNeuronID("not-a-nid"));
+
+            Click("mnuNetworkRemoveAll");
+            Assert.True(Wait(() => Devices.Items.Count == 0));
+            Assert.Empty(m_Engine.networkInterface.DevicesDiscovered);
+        }
+
+        [Fact]
+        public void LaunchGenericPlugInAndWriteAnNV()
+        {
+            OpenInterface();
+            Scan();
+            m_App.Post(() => { Row(NODE).Selected = true; Item("cmDevPlugIn").RaiseClick(); });
+            ManagedDevice managed = null;
+            Assert.True(Wait(() => (managed = ((System.Collections.ArrayList)Field(m_Engine, "_managedDevices")).Cast<ManagedDevice>()
+                .FirstOrDefault(d => d.device.PhysicalAddress == NODE && d.plugIn != null)) != null, 30000), "the generic plug-in opens for the node");
+            Assert.Equal("Generic loom plug-in", managed.plugInInfo.getShortDescription());
+
+            // D14: an NV written through the plug-in's device engine is read back from the node
+            ILonProfile profile = ((ISynchLonNetworkDeviceEngine)((JALBERIO.PlugIns.LON.FXPlugIn.CommGalvoZoPlugIn)managed.plugIn).networkEngine).getProfile(true);
+            ILonNV setpoint = profile.NVs.Cast<ILonNV>().First(nv => nv.Name == "nviSetpoint");
+            Assert.IsAssignableFrom<ILonNVI>(setpoint);
+            setpoint.Value = setpoint.VarType.createInstance("22.5");
+            Assert.Equal(22.5, setpoint.Value.ToNumeric(), 2);
+            Assert.Equal(new byte[] { 0x08, 0xCA }, BelraVexNetwork.Use(m => m.Find(NODE).Nvs.First(n => n.Name == "nviSetpoint").Value, false));
+            Assert.Equal(1, setpoint.CPs.Count);
+            // D13: the plug-in window's Wink command reaches the node
+            Form plugInWindow = managed.plugIn.getMainForm();
+            int winks = BelraVexNetwork.Use(m => m.Find(NODE).Winks, false);
+            DotNetBarManager bars = (DotNetBarManager)Field(plugInWindow, "dotNetBarManager");
+            plugInWindow.BeginInvoke(new Action(() => bars.GetItem("mnuWinkDevice", true).RaiseClick()));
+            Assert.True(Wait(() => BelraVexNetwork.Use(m => m.Find(NODE).Winks, false) > winks));
+
+            // the user closes the plug-in window
+            plugInWindow.Invoke(new Action(plugInWindow.Close));
+            Assert.True(Wait(() => m_Engine.PlugInsOpenCount == 0));
+        }
+
+        [Fact]
+        public void ConfigurationDialogSavesTheLocalAddress()
+        {
+            Click("mnuFileCfg");
+            Form dialog = null;
+            Assert.True(Wait(() => (dialog = Application.OpenForms.OfType<ConfigForm>().FirstOrDefault()) != null));
+            try
+            {
+                m_App.Ui(() =>
+                {
+                    dialog.Controls.OfType<CheckBox>().First(c => c.Text == "Use this local address").Checked = true;
+                    NumericUpDown[] address = dialog.Controls.OfType<NumericUpDown>().OrderBy(n => n.Top).ToArray();
+                    address[0].Value = 3;
+                    address[1].Value = 7;
+                    dialog.Controls.OfType<Button>().First(b => b.Text == "OK").PerformClick();
+                });
+                Assert.True(Wait(() => m_Engine.HostAddress == "3.7"), "the saved settings are reloaded");
+                Assert.Equal("1", new AppSetting().Retrieve("LocalAddressMode").ToString());
+            }
+            finally
+            {
+                AppSetting settings = new AppSetting();
+                settings.Update("LocalAddressMode", 0, true);
+                settings.Save();
+                m_App.Ui(() => m_Engine.loadConfiguration());
+            }
+        }
+
+        [Fact]
+        public void PlugInsListShowsTheGenericPlugIn()
+        {
+            Click("mnuAvailablePlugIns");
+            Form dialog = null;
+            Assert.True(Wait(() => (dialog = Application.OpenForms.OfType<AvailablePlugInsForm>().FirstOrDefault()) != null));
+            string[] listed = m_App.Ui(() => dialog.Controls.OfType<ListView>().Single().Items.Cast<ListViewItem>().Select(i => i.Text).ToArray());
+            m_App.Ui(() => dialog.Close());
+            Assert.Contains("Generic loom plug-in", listed);
+        }
+    }
+}
