@@ -402,7 +402,7 @@ Public Class PlugInManager
     ''' the text format it expects depends on that type.
     ''' </summary>
     Protected Sub SaveTEventStateParams(ByVal stateInd As Integer, ByVal paramKey As String, ByVal val As String)
-        Dim param As Parameter = CType(_trendEvent.States(stateInd), TrendEventState).EventParameters.GetItemByKey(paramKey)
+        Dim param As JALBERIO.Common.Services.IParameter = CType(_trendEvent.States(stateInd), TrendEventState).EventParameters.GetItemByKey(paramKey)
         param.Value = param.Type.CreateValue(val)
     End Sub
 

@@ -186,6 +186,9 @@ Public Class UIPlugInManager : Inherits PlugInManager
         ' This uses the same index mapping as _SetTrendsMode. Item order must follow eTrendMode,
         ' and text not in the list gives -1.
         trendMode = DirectCast(row.Cells(4), DataGridViewComboBoxCell).Items.IndexOf(row.Cells(4).Value)
+      Else
+        ' A mode shown as text cannot be edited: the trend keeps its own.
+        trendMode = Trends(row.Index).Mode
       End If
       Dim samplePeriod As Integer = 0
       If trendMode = eTrendMode.PeriodicSample Then
@@ -771,11 +774,13 @@ Public Class UIPlugInManager : Inherits PlugInManager
       ' ReDim takes the upper bound, so Count - 2 yields Count - 1 elements. With 5 services
       ' that is indices 0 to 3. The loop below writes one element per priority column, at index
       ' i - 1.
-      availableServices = Services.Count - 2
+      ' One element per priority column of the grid (a device without a Panel service has a column per service).
+      availableServices = _dgvPriorities.Rows(0).Cells.Count - 2
       ReDim prioritiesArray(availableServices)
 
       'Load Priorities
       For i = 1 To _dgvPriorities.Rows(0).Cells.Count - 1
+        prioritiesArray(i - 1) = New NotificationPriority
         With prioritiesArray(i - 1)
           ' Lets assume that the priorities go up no higher than 9
           .priority = Val(GetChar(_dgvPriorities.Rows(0).Cells(i).Value.ToString, 1))
@@ -1021,7 +1026,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
     _cmbCircBuffer.Enabled = circularBuffer
 
     ' End Mode
-    Dim param As Parameter = eventState.EventParameters.GetItemByKey(BF_END_MODE_KEY)
+    Dim param As JALBERIO.Common.Services.IParameter = eventState.EventParameters.GetItemByKey(BF_END_MODE_KEY)
     Dim states As IStates = CType(param.Type, EnumType).States
     Dim i As Integer
     ' The last state of the enumeration is left out of this list. A stored value of 2 is shown
@@ -1067,7 +1072,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
   ' REMARKS: 
   Private Sub LoadPeriodicOffloadParams()
 
-    Dim param As Parameter
+    Dim param As JALBERIO.Common.Services.IParameter
     Dim eventState As JALBERIO.FX.Events.TrendEventState = CType(TrendEvent.States(1), JALBERIO.FX.Events.TrendEventState)
 
     ' Activation

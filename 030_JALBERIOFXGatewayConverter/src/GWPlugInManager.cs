@@ -1,5 +1,8 @@
+using System.IO;
 using System.Xml;
+using JALBERIO.Common.Network.N2;
 using JALBERIO.Common.Utilities;
+using JALBERIO.FX.Common;
 using JALBERIO.FX.Devices.Gateway;
 using JALBERIO.FX.Objects.Gateway;
 
@@ -35,6 +38,28 @@ namespace JALBERIO.FX.UI.Gateway
         public void LoadGatewayDevice(XmlNode oXmlNodeGwDev)
         {
             m_oGwDevice = m_oGwDeviceBuilder.BuildGatewayDeviceFromFxBuilderXmlStream(oXmlNodeGwDev);
+        }
+
+        /// <summary>
+        /// A new N2Open device with a point per point of the PRN file; false when the file holds
+        /// no point.
+        /// </summary>
+        public bool CreateN2DeviceFromTemplate(string strDeviceKey, string strPRNFile)
+        {
+            IPRNProfile oPRNProfile = FactoryRepository.GetFactory<IN2Factory>().CreatePRNParser(strPRNFile).GetPRNProfile();
+            if (oPRNProfile == null)
+                return false;
+            m_oGwDevice = m_oGwDeviceBuilder.CreateN2DeviceFromTemplate(strDeviceKey, Path.GetFileNameWithoutExtension(strPRNFile), oPRNProfile);
+            return true;
+        }
+
+        /// <summary>
+        /// A new Sys91 device with a point per I/O module of the subtype's template.
+        /// </summary>
+        public void CreateSys91DeviceFromTemplate(string strDeviceKey, string strSubType)
+        {
+            m_oGwDevice = m_oGwDeviceBuilder.CreateSys91DeviceFromTemplate(strDeviceKey, strSubType, strSubType);
+            m_oGwDevice.DevSubType = strSubType;
         }
 
         public XmlNode SaveGatewayDeviceForFxBuilder()

@@ -71,6 +71,7 @@ namespace JALBERIO.BACnet.Core
         OBJ_DEVICE = Device,
         OBJECT_DEVICE = Device,
         kDevice = Device,
+        emBacnetDevice = Device,
         EVENT_ENROLLMENT = EventEnrollment,
         OBJ_EVENT_ENROLLMENT = EventEnrollment,
         OT_EVENT_ENROLLMENT = EventEnrollment,

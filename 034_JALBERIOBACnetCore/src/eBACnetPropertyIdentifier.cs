@@ -114,6 +114,8 @@ namespace JALBERIO.BACnet.Core
         FakePresentValue = 9101,
         WeeklySchedule = 123,
         ExceptionSchedule = 38,
+        // The time program of a scheduler (086 shows it as a state of the present value); no object has it yet.
+        TimeProgram = 9114,
         // Members the callers use under these names.
         OBJECT_IDENTIFIER = ObjectIdentifier,
         PROP_OBJECT_IDENTIFIER = ObjectIdentifier,

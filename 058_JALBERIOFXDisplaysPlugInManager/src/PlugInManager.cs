@@ -2,6 +2,7 @@ using System;
 using System.Linq;
 using System.Text;
 using JALBERIO.Common.Utilities;
+using JALBERIO.Common;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Application;
 using System.Windows.Forms;
@@ -172,7 +173,8 @@ namespace JALBERIO.FX.Displays.PlugInManager
             if (_compiler == null)
                 throw new InvalidOperationException("You must compile before asking for a log file");
 
-            return _compiler.GetLog((eLogFormat)logType).ToString();
+            // The host's log types are Text = 0 and XML = 1; eLogFormat counts None first.
+            return _compiler.GetLog((eLogFormat)(logType + 1)).ToString();
         }
 
         public string GetStatisticLog()

@@ -1,5 +1,5 @@
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Pages;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Pages;
 using System.Collections.ObjectModel;
 
 namespace JALBERIO.FX.Displays.UI

@@ -1,7 +1,6 @@
 using System;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays;
 using System.Windows.Forms;
-using JALBERIO.Common.Interfaces.Plugins;
 
 namespace JALBERIO.FX.Displays.UI
 {
@@ -20,8 +19,9 @@ namespace JALBERIO.FX.Displays.UI
         /// <param name="application">IDisplayApplication object</param>
         public DisplayPlugIn( IDisplayApplication application )
         {
-            //Setting STA for clipboard operations performance
-            System.Threading.Thread.CurrentThread.SetApartmentState( System.Threading.ApartmentState.STA );
+            //Setting STA for clipboard operations performance (a thread already STA, as the COM host's, stays as it is)
+            if( System.Threading.Thread.CurrentThread.GetApartmentState() != System.Threading.ApartmentState.STA )
+                System.Threading.Thread.CurrentThread.SetApartmentState( System.Threading.ApartmentState.STA );
 
             // The apartment state is set before this check, so it changes even when the argument
             // is null.
@@ -67,7 +67,7 @@ namespace JALBERIO.FX.Displays.UI
             }
             catch ( Exception ex )
             {
-                Common.UI.Forms.ExceptionDialog ed = new Common.UI.Forms.ExceptionDialog();
+                JALBERIO.UI.Controls.ExceptionDialog ed = new JALBERIO.UI.Controls.ExceptionDialog();
                 ed.Exception = ex;
                 ed.ShowDialog();
                 // Any exception while building or showing the form is shown in a dialog and

@@ -4,10 +4,9 @@ using System.Linq;
 using JALBERIO.Common.Utilities;
 using JALBERIO.FX.Displays.UI.Controls;
 using JALBERIO.Common.Items;
-using JALBERIO.FX.Displays.Configuration;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Points;
-using JALBERIO.FX.Displays.Interfaces.Folders;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Points;
+using JALBERIO.Common.Displays.Folders;
 using System.Windows.Forms;
 
 

@@ -1,16 +1,15 @@
 using System;
+using JALBERIO.Utilities.Cloning;
 using System.Collections.Generic;
 using System.Text;
 using System.Drawing;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Folders;
-using JALBERIO.FX.Displays.Interfaces.Pages;
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Folders;
+using JALBERIO.Common.Displays.Pages;
+using JALBERIO.Common.Displays.Points;
 using JALBERIO.FX.Displays.UI.Controls;
-using JALBERIO.FX.Displays.Interfaces.Characters;
 using System.Windows.Forms;
 using DevComponents.DotNetBar;
-using JALBERIO.FX.Displays.Interfaces.Common;
 using System.ComponentModel;
 using JALBERIO.Common.Utilities;
 using JALBERIO.Common.Collections;
@@ -290,7 +289,7 @@ namespace JALBERIO.FX.Displays.UI
                     break;
                 case CommandType.MenuPageAdd:
                     // A menu page can be added only from a base page or a base folder.
-                    e.CanExecute = ((e.Page != null && e.Page.Type.Id == PageTypeEnum.BASE) || (e.Folder != null && e.Folder.Type.Id == FolderTypeEnum.BASE));
+                    e.CanExecute = ((e.Page != null && e.Page.Type.Id == PageTypeEnum.Standard) || (e.Folder != null && e.Folder.Type.Id == FolderTypeEnum.Standard));
                     break;
 
             }
@@ -374,7 +373,7 @@ namespace JALBERIO.FX.Displays.UI
                 else if (mCopyItem.Source is IPage)
                 {
                     if (e.Folder != null)
-                        e.CanExecute = (e.Folder.Type.Id == FolderTypeEnum.MENU) ? false : CanAddPage(e.Folder);
+                        e.CanExecute = (e.Folder.Type.Id == FolderTypeEnum.Menu) ? false : CanAddPage(e.Folder);
                     e.EventMessage = "Page";
                 }
                 else if (mCopyItem.Source is IPoint)
@@ -402,7 +401,7 @@ namespace JALBERIO.FX.Displays.UI
             if (e.Folder != null)
             {
                 //Only base folder should be copied
-                if ((e.Folder.Type.Id == FolderTypeEnum.BASE) && (e.CommandType == CommandType.Copy))
+                if ((e.Folder.Type.Id == FolderTypeEnum.Standard) && (e.CommandType == CommandType.Copy))
                     e.CanExecute = true;
                 else
                     e.CanExecute = false;
@@ -413,7 +412,7 @@ namespace JALBERIO.FX.Displays.UI
             if (e.Page != null)
             {
                 //menu page should not be copied
-                if (e.Page.Type.Id == PageTypeEnum.MENU)
+                if (e.Page.Type.Id == PageTypeEnum.Menu)
                     e.CanExecute = false;                
                 else
                 {
@@ -464,7 +463,7 @@ namespace JALBERIO.FX.Displays.UI
             {
                 e.CanExecute = e.Folder.Type.CanBeRemoved;               
             }
-            else if (e.Page != null && e.Page.Type.Id != PageTypeEnum.MENU)
+            else if (e.Page != null && e.Page.Type.Id != PageTypeEnum.Menu)
             {
                 IFolder folder = FindFolder(e.Page);
                 if (folder == null)
@@ -601,10 +600,10 @@ namespace JALBERIO.FX.Displays.UI
             mPageEditor.Designer.Page = page;
             mPageEditor.Enabled = true;
             // [FX 45084] Prevent Timeout/Delay controls from showing up for pages which campatibility doesn't support it
-            bool visible = (page.Type.Id == PageTypeEnum.MENU) ? 
+            bool visible = (page.Type.Id == PageTypeEnum.Menu) ? 
                 mApplication.Display.SupportsMenus : mApplication.Display.PagesInfo.SupportedTimeouts.Count > 0;
             mPageEditor.SetTimoutVisible(visible);
-            String caption = (page.Type.Id == PageTypeEnum.MENU) ? 
+            String caption = (page.Type.Id == PageTypeEnum.Menu) ? 
                         "Main Menu Timeout" : 
                         "Timeout";            
             mPageEditor.SetMenuCaption(caption);
@@ -674,8 +673,8 @@ namespace JALBERIO.FX.Displays.UI
             // original page is removed from that folder only after the copy has been added
             // elsewhere.
             IFolder folder = FindFolder(page);
-            CloningMode mode = CloningMode.WithChildren;
-            if (mCopyItem.CutMode) mode = CloningMode.CutChildren;
+            eCloningMode mode = eCloningMode.Deep;
+            if (mCopyItem.CutMode) mode = eCloningMode.ReferenceCloning;
             IPage newPage = null;
             if (page != null)
                 newPage = (IPage)page.Copy(mode);
@@ -724,8 +723,8 @@ namespace JALBERIO.FX.Displays.UI
         private void PasteFolder(FolderPageEventArgs e)
         {
             IFolder folder = mCopyItem.Source as IFolder;
-            CloningMode mode = CloningMode.WithChildren;
-            if (mCopyItem.CutMode) mode = CloningMode.CutChildren;
+            eCloningMode mode = eCloningMode.Deep;
+            if (mCopyItem.CutMode) mode = eCloningMode.ReferenceCloning;
             IFolder newFolder = (IFolder)folder.Copy(mode);
             mApplication.Folders.Add(newFolder);
             e.SetTargetFolder(newFolder);
@@ -828,7 +827,7 @@ namespace JALBERIO.FX.Displays.UI
             if (e.Source is IFolder && e.Destination == null)
             {
                 // Dropping a folder on no target is allowed for every folder except a menu folder.
-                e.CanExecute = (e.Source as IFolder).Type.Id != FolderTypeEnum.MENU;
+                e.CanExecute = (e.Source as IFolder).Type.Id != FolderTypeEnum.Menu;
             }
             else if (e.Destination == null)
             {
@@ -845,7 +844,7 @@ namespace JALBERIO.FX.Displays.UI
             }
             else if (e.Source is IFolder && e.Destination is IFolder)
             {
-                e.CanExecute = (e.Destination as IFolder).Type.Id != FolderTypeEnum.MENU;
+                e.CanExecute = (e.Destination as IFolder).Type.Id != FolderTypeEnum.Menu;
             }
             else
                 e.CanExecute = e.Source.GetType() == e.Destination.GetType();
@@ -1170,15 +1169,15 @@ namespace JALBERIO.FX.Displays.UI
             INumericPoint numericPoint;
             switch (point.Type.Id)
             {
-                case PointTypeEnum.CHARACTER_STRING:
-                case PointTypeEnum.CONSTANT_STRING:
-                case PointTypeEnum.TIMED_STRING:
-                case PointTypeEnum.ALARM_STATUS:
-                case PointTypeEnum.UNDEFINED_NUMERIC:
-                case PointTypeEnum.UNDEFINED_DIGITAL:
-                case PointTypeEnum.DIGITAL_ARRAY:
-                case PointTypeEnum.DIGITAL_INPUT:
-                case PointTypeEnum.DIGITAL_VARIABLE:
+                case PointTypeEnum.N1:
+                case PointTypeEnum.N2:
+                case PointTypeEnum.N4:
+                case PointTypeEnum.Float:
+                case PointTypeEnum.Enum:
+                case PointTypeEnum.System:
+                case PointTypeEnum.Preference:
+                case PointTypeEnum.Date:
+                case PointTypeEnum.Time:
                     {
                         point.PointLabel.Move(pLocation.X, pLocation.Y);
                         point.PointValueLabel.Move(point.PointValueLabel.CurrentLocation.X + x, point.PointValueLabel.CurrentLocation.Y + y);
@@ -1190,7 +1189,7 @@ namespace JALBERIO.FX.Displays.UI
                         break;
                     }
                 // Lines are moved as a whole to the shifted position of their point label.
-                case PointTypeEnum.LINE:
+                case PointTypeEnum.Text:
                     {
                         point.MoveTo(pLocation);
                         break;
@@ -1228,7 +1227,7 @@ namespace JALBERIO.FX.Displays.UI
                 // Editor errors are checked first, then folders whose data is not embedded.
                 bool errors = mFolderEditor.HasErrors;
                 if (errors) return true;
-                IListEnumerable<IFolder> errorFolders=mApplication.CheckFoldersConsistency(FoldersErrors.DataNotEmbedded);
+                JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IFolder> errorFolders=mApplication.CheckFoldersConsistency(FoldersErrors.FolderWithNoPage);
                 return errorFolders.Count > 0;
                 }
         }
@@ -1246,7 +1245,7 @@ namespace JALBERIO.FX.Displays.UI
             get
             {
                 StringBuilder builder = new StringBuilder();
-                IListEnumerable<IFolder> foldersInErrors = mApplication.CheckFoldersConsistency(FoldersErrors.DataNotEmbedded);
+                JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IFolder> foldersInErrors = mApplication.CheckFoldersConsistency(FoldersErrors.FolderWithNoPage);
                 // With no inconsistent folders the plain title is returned. Otherwise it lists
                 // them, as "A, B are empty." or "A is empty."
                 if (foldersInErrors.Count == 0) return "Folders and Pages";

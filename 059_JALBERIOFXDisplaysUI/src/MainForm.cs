@@ -1,8 +1,8 @@
 using System;
 using System.Windows.Forms;
 using DevComponents.DotNetBar;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Folders;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Folders;
 using JALBERIO.FX.Displays.UI.Controls;
 using JALBERIO.FX.Displays.UI.Properties;
 

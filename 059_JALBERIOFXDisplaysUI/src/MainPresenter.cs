@@ -1,13 +1,14 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Templates;
 using System.ComponentModel;
-using JALBERIO.Common.Interfaces;
 using System.Collections.ObjectModel;
-using JALBERIO.Common.UI.Forms;
+using JALBERIO.UI.Controls;
+using JALBERIO.UI.Forms;
 using System.Windows.Forms;
-using JALBERIO.FX.Displays.Interfaces.Languages;
+using JALBERIO.Common.Displays.Languages;
 using System.IO;
 
 namespace JALBERIO.FX.Displays.UI

@@ -1,5 +1,5 @@
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Schedulers;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Schedulers;
 using JALBERIO.FX.Displays.UI.Controls;
 using System;
 using System.ComponentModel;

@@ -1,6 +1,8 @@
 using System.Collections.Generic;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.Common.UI.Forms;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Templates;
+using JALBERIO.UI.Controls;
+using JALBERIO.UI.Forms;
 
 namespace JALBERIO.FX.Displays.UI
 {

@@ -1,7 +1,6 @@
 using System;
 using JALBERIO.FX.Displays.UI.Controls;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.Common.Interfaces;
+using JALBERIO.Common.Displays;
 
 namespace JALBERIO.FX.Displays.UI
 {

@@ -3,8 +3,8 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using System.ComponentModel.Design;
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays.Accounts;
+using JALBERIO.Common.Displays;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

@@ -1,5 +1,5 @@
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Accounts;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

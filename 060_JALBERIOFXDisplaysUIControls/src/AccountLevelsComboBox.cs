@@ -1,7 +1,6 @@
 using JALBERIO.Common.Collections;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.Utilities;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
+using JALBERIO.Common.Displays.Accounts;
 using System;
 using System.ComponentModel;
 using System.Drawing.Design;

@@ -6,8 +6,8 @@ namespace JALBERIO.FX.Displays.UI.Controls
     using System.Data;
     using System.Drawing;
     using System.Windows.Forms;
-    using JALBERIO.FX.Displays.Interfaces.Accounts;
-    using JALBERIO.FX.Displays.Interfaces;
+    using JALBERIO.Common.Displays.Accounts;
+    using JALBERIO.Common.Displays;
     using JALBERIO.FX.Displays.UI.Controls.TreeNodes;
 
     /// <summary>

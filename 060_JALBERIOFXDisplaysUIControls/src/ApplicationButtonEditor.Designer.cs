@@ -141,7 +141,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
             this.buttonsSelector.Anchor = ((System.Windows.Forms.AnchorStyles)(((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Left)
                         | System.Windows.Forms.AnchorStyles.Right)));
             this.buttonsSelector.IsEditable = false;
-            this.buttonsSelector.SelectedButtons = ((JALBERIO.Common.Collections.GenericSet<JALBERIO.FX.Displays.Interfaces.Buttons.IButton>)(resources.GetObject("buttonsSelector.SelectedButtons")));
+            this.buttonsSelector.SelectedButtons = ((JALBERIO.Common.Collections.GenericSet<JALBERIO.Common.Displays.Buttons.IButton>)(resources.GetObject("buttonsSelector.SelectedButtons")));
             this.buttonsSelector.Location = new System.Drawing.Point(19, 387);
             this.buttonsSelector.Name = "buttonsSelector";
             this.buttonsSelector.Size = new System.Drawing.Size(455, 101);

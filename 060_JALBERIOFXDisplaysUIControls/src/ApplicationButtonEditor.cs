@@ -3,9 +3,9 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using System.ComponentModel;
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays.Accounts;
+using JALBERIO.Common.Displays.Buttons;
+using JALBERIO.Common.Displays;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

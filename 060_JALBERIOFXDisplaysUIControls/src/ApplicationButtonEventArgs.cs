@@ -2,9 +2,9 @@ namespace JALBERIO.FX.Displays.UI.Controls
 {
     #region Using Directives
     using System.Linq;
-    using JALBERIO.FX.Displays.Interfaces;
+    using JALBERIO.Common.Displays;
     using JALBERIO.Common.Collections;
-    using JALBERIO.FX.Displays.Interfaces.Buttons;
+    using JALBERIO.Common.Displays.Buttons;
     #endregion
     #region ApplicationButtonEventArgs
     /// <summary>

@@ -3,8 +3,8 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Threading;
 using System.Windows.Forms;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Buttons;
 using JALBERIO.FX.Displays.UI.Controls.Resources.Buttons;
 using JALBERIO.FX.Displays.UI.Controls.TreeNodes;
 
@@ -573,7 +573,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
                 {
                     // Each resource matched here must be an Icon or the cast throws
                     // InvalidCastException.
-                    ilMain.Images.Add(key, (Icon)resourceEnum.Value);
+                    ilMain.Images.Add(key, (System.Drawing.Icon)resourceEnum.Value);
                 }
                 else
                 {
@@ -582,7 +582,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
                         case "application":
                         case "task":
                         case "folder":
-                            ilMain.Images.Add(key, (Icon)resourceEnum.Value);
+                            ilMain.Images.Add(key, (System.Drawing.Icon)resourceEnum.Value);
                             break;
                     }
                 }

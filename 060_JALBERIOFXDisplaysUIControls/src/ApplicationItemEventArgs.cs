@@ -1,8 +1,8 @@
 using System.Windows.Forms;
 
 using JALBERIO.Common.Items;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Points;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

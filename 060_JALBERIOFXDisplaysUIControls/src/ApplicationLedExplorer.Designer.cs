@@ -3,9 +3,9 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using JALBERIO.FX.Displays.UI.Controls.TreeNodes;
-using JALBERIO.FX.Displays.Interfaces.Leds;
+using JALBERIO.Common.Displays.Leds;
 using System.Threading;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays;
 using System.Resources;
 
 namespace JALBERIO.FX.Displays.UI.Controls
@@ -107,7 +107,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
         {
             foreach (IApplicationLed led in mApplication.ApplicationLeds)
             {
-                led.LedConditions.Removed -= new EventHandler(LedConditions_Removed);
+                led.LedConditions.Removed -= new EventHandler<JALBERIO.Utilities.Collections.NotifyCollectionEventArgs>(LedConditions_Removed);
             }
         }
 
@@ -115,7 +115,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
         {
             foreach (IApplicationLed led in mApplication.ApplicationLeds)
             {
-                led.LedConditions.Removed += new EventHandler(LedConditions_Removed);
+                led.LedConditions.Removed += new EventHandler<JALBERIO.Utilities.Collections.NotifyCollectionEventArgs>(LedConditions_Removed);
             }
         }
 
@@ -230,8 +230,8 @@ namespace JALBERIO.FX.Displays.UI.Controls
             foreach (IApplicationLed led in mApplication.ApplicationLeds)
             {
                 TreeNode ledNode = mNodeFactory.CreateTreeNode(mApplication.Display, led);
-                led.LedConditions.Removed -= new EventHandler(LedConditions_Removed);
-                led.LedConditions.Removed += new EventHandler(LedConditions_Removed);
+                led.LedConditions.Removed -= new EventHandler<JALBERIO.Utilities.Collections.NotifyCollectionEventArgs>(LedConditions_Removed);
+                led.LedConditions.Removed += new EventHandler<JALBERIO.Utilities.Collections.NotifyCollectionEventArgs>(LedConditions_Removed);
                 button.Nodes.Add(ledNode);
             }
 

@@ -6,7 +6,7 @@ using System.Windows.Forms;
 using JALBERIO.Common.Collections;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays;
 using JALBERIO.FX.Displays.UI.Controls.TreeNodes;
 using JALBERIO.Common.Application.Display;
 
@@ -265,7 +265,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
         /// T only selects the element type of the set. Each entry is still cast to
         /// IApplicationItem, so a set whose entries don't implement it throws InvalidCastException.
         /// </summary>
-        private void AddPermanentItems<T>(TreeNode permanentInputsNode, TreeNode outputsNode, GenericSet<T> permanentItems)
+        private void AddPermanentItems<T>(TreeNode permanentInputsNode, TreeNode outputsNode, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<T> permanentItems)
         {
             if (permanentItems.Count > 0)
             {
@@ -303,7 +303,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
             }
         }
 
-        private void AddVolatileItems<T>(TreeNode volatileInputsNode, TreeNode outputsNode, GenericSet<T> volatileItems)
+        private void AddVolatileItems<T>(TreeNode volatileInputsNode, TreeNode outputsNode, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<T> volatileItems)
         {
             if (volatileItems.Count > 0)
             {
@@ -334,7 +334,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
         /// Object items appear only in the device view. Only outputs are listed, labelled with the
         /// assembly name the control application reports for each object.
         /// </summary>
-        private void AddObjectOutputsItems(TreeNode objectOutputsNode, GenericSet<IObjectItem> objectItems)
+        private void AddObjectOutputsItems(TreeNode objectOutputsNode, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IObjectItem> objectItems)
         {
             if (objectItems.Count > 0)
             {

@@ -2,11 +2,8 @@ namespace JALBERIO.FX.Displays.UI.Controls
 {
     using System.Windows.Forms;
 
-    using JALBERIO.Common.UI.Controls.Graphics;
-    using JALBERIO.FX.Displays.Interfaces;
-    using JALBERIO.Common.UI.Controls.Graphics.Specialized;
+    using JALBERIO.Common.Displays;
     using JALBERIO.Common.UI.Controls;
-    using JALBERIO.Common.UI.Controls.Graphics.MimicSource;
 
     namespace Designer
     {

@@ -2,10 +2,9 @@ using System;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
+using JALBERIO.Common.Displays.Buttons;
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Devices;
+using JALBERIO.Common.Displays;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {
@@ -88,7 +87,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
         {
             get
             {
-                GenericSet<IButton> set = new GenericSet<IButton>();
+                GenericSet<IButton> set = new JALBERIO.Utilities.Collections.Generics.ObservableSet<IButton>();
 
                 foreach (IButton b in clbButtons.CheckedItems)
                 {
@@ -239,9 +238,9 @@ namespace JALBERIO.FX.Displays.UI.Controls
                     // CheckButtonsCombination returning true means the combination is taken, so
                     // its result is negated. An existing button is passed when set.
                     if (mAssociatedButton == null)
-                        return (!mApplication.CheckButtonsCombination(this.SelectedButtons));
+                        return (!mApplication.CheckButtonsCombination((JALBERIO.Utilities.Collections.Generics.ObservableSet<IButton>)this.SelectedButtons));
                     else
-                        return (!mApplication.CheckButtonsCombination(mAssociatedButton, this.SelectedButtons));
+                        return (!mApplication.CheckButtonsCombination(mAssociatedButton, (JALBERIO.Utilities.Collections.Generics.ObservableSet<IButton>)this.SelectedButtons));
                 }
 
                 return true;

@@ -1,4 +1,4 @@
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays.Points;
 using System;
 using System.Windows.Forms;
 

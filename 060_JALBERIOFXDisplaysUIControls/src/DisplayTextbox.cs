@@ -4,8 +4,8 @@ namespace JALBERIO.FX.Displays.UI.Controls
     using System.Runtime.InteropServices;
     using System.Windows.Forms;
     using System.ComponentModel;
-    using JALBERIO.FX.Displays.Interfaces;
-    using JALBERIO.FX.Displays.Interfaces.Accounts;
+    using JALBERIO.Common.Displays;
+    using JALBERIO.Common.Displays.Accounts;
 
     /// <summary>
     /// Text box that blocks characters the display cannot show, and can act as a DataGridView

@@ -1,4 +1,4 @@
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

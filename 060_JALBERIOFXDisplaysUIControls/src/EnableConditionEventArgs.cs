@@ -1,4 +1,4 @@
-using JALBERIO.FX.Displays.Interfaces.Folders;
+using JALBERIO.Common.Displays.Folders;
 using System;
 
 namespace JALBERIO.FX.Displays.UI.Controls
@@ -8,15 +8,15 @@ namespace JALBERIO.FX.Displays.UI.Controls
     /// </summary>
     public class EnableConditionEventArgs : CommandEventArgs
     {
-        private Interfaces.Folders.IEnableCondition mItem;
-        private Interfaces.Folders.IEnableCondition mTargetItem;
+        private JALBERIO.Common.Displays.Folders.IEnableCondition mItem;
+        private JALBERIO.Common.Displays.Folders.IEnableCondition mTargetItem;
         private String mNewItemName;
         /// <summary>
         /// Cancel starts out false. Handlers may set it for the raiser to read back.
         /// </summary>
         private bool _Cancel = false;
         
-        public EnableConditionEventArgs(CommandType commandType, JALBERIO.FX.Displays.Interfaces.Folders.IEnableCondition enableCondition)
+        public EnableConditionEventArgs(CommandType commandType, JALBERIO.Common.Displays.Folders.IEnableCondition enableCondition)
             : base(commandType)
         {
             mItem = enableCondition;
@@ -26,13 +26,13 @@ namespace JALBERIO.FX.Displays.UI.Controls
         /// This chains to the two-argument constructor, so the command and condition are stored the
         /// same way in both.
         /// </summary>
-        public EnableConditionEventArgs(CommandType commandType, JALBERIO.FX.Displays.Interfaces.Folders.IEnableCondition enableCondition, String newItemName)
+        public EnableConditionEventArgs(CommandType commandType, JALBERIO.Common.Displays.Folders.IEnableCondition enableCondition, String newItemName)
             : this(commandType, enableCondition)
         {
             mNewItemName = newItemName;
         }
 
-        public Interfaces.Folders.IEnableCondition AssociatedEnabledCondition
+        public JALBERIO.Common.Displays.Folders.IEnableCondition AssociatedEnabledCondition
         {
             get { return mItem; }
         }
@@ -45,7 +45,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
             mTargetItem = enableCondition;
         }
         
-        public Interfaces.Folders.IEnableCondition TargetCondition
+        public JALBERIO.Common.Displays.Folders.IEnableCondition TargetCondition
         {
 			get{ return mTargetItem; }
         }

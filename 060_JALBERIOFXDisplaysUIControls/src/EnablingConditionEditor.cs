@@ -1,16 +1,14 @@
 using JALBERIO.Common.Collections;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.UI;
-using JALBERIO.FX.Displays.Interfaces.Dashboard;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Data;
 using System.Drawing;
 using System.Windows.Forms;
-using D = JALBERIO.FX.Displays.Interfaces;
-using F = JALBERIO.FX.Displays.Interfaces.Folders;
+using D = JALBERIO.Common.Displays;
+using F = JALBERIO.Common.Displays.Folders;
 #pragma warning disable 1591
 
 namespace JALBERIO.FX.Displays.UI.Controls

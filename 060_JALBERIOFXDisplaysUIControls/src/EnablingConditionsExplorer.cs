@@ -3,9 +3,8 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Editing;
-using JALBERIO.FX.Displays.Interfaces.Folders;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Folders;
 using JALBERIO.FX.Displays.UI.Controls.TreeNodes;
 
 namespace JALBERIO.FX.Displays.UI.Controls

@@ -1,9 +1,9 @@
 using System;
 using System.Windows.Forms;
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays.Points;
 using JALBERIO.Common.UI;
 using JALBERIO.Common.Utilities;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Resources;

@@ -6,10 +6,10 @@ using System.Drawing;
 using System.Windows.Forms;
 using JALBERIO.Common.Collections;
 using JALBERIO.Common.Types;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
-using JALBERIO.FX.Displays.Interfaces.Points;
-using JALBERIO.FX.Displays.Interfaces.Languages;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Accounts;
+using JALBERIO.Common.Displays.Points;
+using JALBERIO.Common.Displays.Languages;
 #endregion
 
 namespace  JALBERIO.FX.Displays.UI.Controls
@@ -769,7 +769,7 @@ namespace  JALBERIO.FX.Displays.UI.Controls
 
 		public class DatagridViewDisplayTextCell2 : DataGridViewTextBoxCell
 		{
-			public override Type EditType
+			public override System.Type EditType
 			{
 				get { return typeof(DisplayTextbox); }
 			}
@@ -830,6 +830,10 @@ namespace  JALBERIO.FX.Displays.UI.Controls
 		/// </summary>
 		internal class FakeLanguage : IApplicationLanguage
 		{
+			public object Clone()
+			{
+				return new FakeLanguage();
+			}
 
 			#region IApplicationLanguage Members
 
@@ -887,7 +891,7 @@ namespace  JALBERIO.FX.Displays.UI.Controls
 				get { throw new Exception("The method or operation is not implemented."); }
 			}
 
-			public IListEnumerable<IApplicationSystemText> ApplicationSystemTexts
+			public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IApplicationSystemText> ApplicationSystemTexts
 			{
 				get { throw new Exception("The method or operation is not implemented."); }
 			}

@@ -4,9 +4,9 @@ using System.Diagnostics.CodeAnalysis;
 using System.Windows.Forms;
 using JALBERIO.Common.Collections;
 using JALBERIO.Common.Events;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
-using JALBERIO.FX.Displays.Interfaces.Events;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Accounts;
+using JALBERIO.Common.Displays.Events;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

@@ -1,9 +1,9 @@
 using JALBERIO.Common.Collections;
 using JALBERIO.Common.UI.Forms;
 using JALBERIO.Common.Utilities;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
-using JALBERIO.FX.Displays.Interfaces.Events;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Accounts;
+using JALBERIO.Common.Displays.Events;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -74,7 +74,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
                 set
                 {
                     // This is an unchecked cast, so any int is stored as an EventsDisplayMode.
-                    mEvent.VisualizationModality = (Interfaces.Events.EventsDisplayMode)value;
+                    mEvent.VisualizationModality = (JALBERIO.Common.Displays.Events.EventsDisplayMode)value;
                     OnPropertyChanged("DisplayMode");
                 }
             }
@@ -478,12 +478,12 @@ namespace JALBERIO.FX.Displays.UI.Controls
         {
             // There is one entry for each enum member, in enum order, with the member's int value
             // as the combo's ValueMember.
-            Array enumValues = Enum.GetValues(typeof(Interfaces.Events.EventsDisplayMode));
+            Array enumValues = Enum.GetValues(typeof(JALBERIO.Common.Displays.Events.EventsDisplayMode));
             mDisplayModes.Clear();
             String name;
             foreach (int value in enumValues)
             {
-                name = EnumStringConverter.EnumToString<JALBERIO.FX.Displays.Interfaces.Events.EventsDisplayMode>((JALBERIO.FX.Displays.Interfaces.Events.EventsDisplayMode)value);
+                name = EnumStringConverter.EnumToString<JALBERIO.Common.Displays.Events.EventsDisplayMode>((JALBERIO.Common.Displays.Events.EventsDisplayMode)value);
                 mDisplayModes.Add(new DisplayMode(name, value));
             }
         }
@@ -553,7 +553,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
             dgvMain.Columns[1].Visible = mDisplay.EventsInfo.AllowsVisualizationModes;
             DataGridViewComboBoxColumn visualizationMode = dgvMain.Columns[2] as DataGridViewComboBoxColumn;
             visualizationMode.Visible = mDisplay.EventsInfo.AllowsVisualizationModes;
-            visualizationMode.ValueType = typeof(Interfaces.Events.EventsDisplayMode);
+            visualizationMode.ValueType = typeof(JALBERIO.Common.Displays.Events.EventsDisplayMode);
             visualizationMode.DataPropertyName = "DisplayMode";
             visualizationMode.ValueMember = "Value";
             visualizationMode.DisplayMember = "Name";

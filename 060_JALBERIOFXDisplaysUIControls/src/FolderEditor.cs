@@ -2,10 +2,10 @@ using System;
 using System.Linq;
 using System.Windows.Forms;
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
-using JALBERIO.FX.Displays.Interfaces.Folders;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays.Accounts;
+using JALBERIO.Common.Displays.Buttons;
+using JALBERIO.Common.Displays.Folders;
+using JALBERIO.Common.Displays;
 using System.ComponentModel;
 
 namespace JALBERIO.FX.Displays.UI.Controls

@@ -1,10 +1,10 @@
 using System;
-using JALBERIO.FX.Displays.Interfaces.Folders;
-using JALBERIO.FX.Displays.Interfaces.Pages;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays.Folders;
+using JALBERIO.Common.Displays.Pages;
+using JALBERIO.Common.Displays;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Events;
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays.Points;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

@@ -5,11 +5,10 @@ using System.Diagnostics;
 using System.Drawing;
 using System.Windows.Forms;
 using JALBERIO.Common.UI;
-using JALBERIO.Common.UI.ResourceHandler;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Folders;
-using JALBERIO.FX.Displays.Interfaces.Pages;
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Folders;
+using JALBERIO.Common.Displays.Pages;
+using JALBERIO.Common.Displays.Points;
 using JALBERIO.FX.Displays.UI.Controls.Properties;
 using JALBERIO.FX.Displays.UI.Controls.TreeNodes;
 

@@ -1,8 +1,8 @@
 using System;
 using System.ComponentModel;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
+using JALBERIO.Common.Displays.Accounts;
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

@@ -1,9 +1,9 @@
 using System;
 using System.ComponentModel;
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Accounts;
+using JALBERIO.Common.Displays.Buttons;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

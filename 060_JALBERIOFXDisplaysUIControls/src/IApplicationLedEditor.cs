@@ -1,6 +1,6 @@
 using System;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Leds;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Leds;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

@@ -1,5 +1,5 @@
 using System;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

@@ -1,5 +1,5 @@
 using System.Collections.Generic;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 

@@ -1,7 +1,7 @@
 using System;
 using JALBERIO.Common.Collections;
 using JALBERIO.Common.Types;
-using JALBERIO.FX.Displays.Interfaces.Folders;
+using JALBERIO.Common.Displays.Folders;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

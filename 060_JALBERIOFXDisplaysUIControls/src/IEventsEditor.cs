@@ -1,7 +1,7 @@
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
-using JALBERIO.FX.Displays.Interfaces.Events;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Accounts;
+using JALBERIO.Common.Displays.Events;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

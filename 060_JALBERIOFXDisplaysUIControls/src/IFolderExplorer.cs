@@ -1,9 +1,9 @@
 using System;
 using System.ComponentModel;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Folders;
-using JALBERIO.FX.Displays.Interfaces.Pages;
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Folders;
+using JALBERIO.Common.Displays.Pages;
+using JALBERIO.Common.Displays.Points;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {
@@ -53,13 +53,13 @@ namespace JALBERIO.FX.Displays.UI.Controls
         /// This method is used to update pages.
         /// </summary>
         /// <param name="page">The page to update.</param>
-        void UpdatePage(JALBERIO.FX.Displays.Interfaces.Pages.IPage page);
+        void UpdatePage(JALBERIO.Common.Displays.Pages.IPage page);
 
         /// <summary>
         /// This method is used to update folders.
         /// </summary>
         /// <param name="folder">The folder to update.</param>
-        void UpdateFolderNodeIcon(JALBERIO.FX.Displays.Interfaces.Folders.IFolder folder);
+        void UpdateFolderNodeIcon(JALBERIO.Common.Displays.Folders.IFolder folder);
 			
         #endregion
 			

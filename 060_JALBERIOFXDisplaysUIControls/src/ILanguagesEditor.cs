@@ -1,6 +1,6 @@
 using System;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Languages;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Languages;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

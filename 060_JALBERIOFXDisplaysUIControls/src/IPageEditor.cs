@@ -1,7 +1,7 @@
 using System;
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Pages;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Pages;
 using JALBERIO.Common.Types;
 namespace JALBERIO.FX.Displays.UI.Controls
 {

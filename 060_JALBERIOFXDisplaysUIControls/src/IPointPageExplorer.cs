@@ -1,6 +1,6 @@
 using System.Collections.Generic;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Buttons;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 

@@ -1,5 +1,5 @@
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Points;
 using System.Windows.Forms;
 
 namespace JALBERIO.FX.Displays.UI.Controls

@@ -1,8 +1,8 @@
 using System;
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
-using JALBERIO.FX.Displays.Interfaces.Schedulers;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Accounts;
+using JALBERIO.Common.Displays.Schedulers;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

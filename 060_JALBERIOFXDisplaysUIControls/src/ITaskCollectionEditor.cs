@@ -1,8 +1,8 @@
 using System;
 using System.Collections.Generic;
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Buttons;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

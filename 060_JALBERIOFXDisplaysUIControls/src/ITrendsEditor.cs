@@ -1,7 +1,7 @@
 using System;
 using JALBERIO.Common.Collections;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Trends;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Trends;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

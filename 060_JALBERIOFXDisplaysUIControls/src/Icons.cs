@@ -137,5 +137,26 @@ namespace JALBERIO.FX.Displays.UI.Controls
         Rename,
         Expand,
         Collapse,
+
+        // Members the callers use under these names.
+        CreateFolder,
+        Delete,
+        Down,
+        Duplicate,
+        EditPoint,
+        Export,
+        Load,
+        MUIClick,
+        MenuPageAdd,
+        New,
+        Preferences,
+        Properties,
+        RGBClick,
+        Refresh,
+        ReplacePoint,
+        Save,
+        SelectAllRGBButtons,
+        SelectionChanged,
+        Up,
     }
 }

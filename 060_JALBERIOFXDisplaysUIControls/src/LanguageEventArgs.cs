@@ -1,4 +1,4 @@
-using D = JALBERIO.FX.Displays.Interfaces.Languages;
+using D = JALBERIO.Common.Displays.Languages;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

@@ -1,12 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Parameters;
-using JALBERIO.FX.Displays.Interfaces.Drawings;
-using JALBERIO.Common.Interfaces;
-using JALBERIO.Common.Utilities.Formatters;
-using JALBERIO.FX.Displays.Interfaces.Languages;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Languages;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {
@@ -57,10 +53,10 @@ namespace JALBERIO.FX.Displays.UI.Controls
         public event EventHandler<LanguageEventArgs> UserCommand;
 
         [System.ComponentModel.Category("Custom")]
-        public event EventHandler<Drawings.MoveCommandEventArgs> PreviewMoveCommand;
+        public event EventHandler<MoveCommandEventArgs> PreviewMoveCommand;
 
         [System.ComponentModel.Category("Custom")]
-        public event EventHandler<Drawings.MoveCommandEventArgs> MoveCommand;
+        public event EventHandler<MoveCommandEventArgs> MoveCommand;
 
         private void FillTree()
         {

@@ -1,7 +1,7 @@
 #pragma warning disable 108
 
-using JALBERIO.FX.Displays.Interfaces.Points;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays.Points;
+using JALBERIO.Common.Displays;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.UoM;
@@ -123,7 +123,7 @@ namespace JALBERIO.FX.Displays.UI.Controls {
 
 			editor.SetConversionUnit(numericRepresentation.ConversionFunction.Unit);
 			editor.SetTypeBaseUnit((mPoint.ReferencedItem.Type as INumericType)
-				.UnitsOfMeasures[MeasureSystem.SI].Unit);
+				.UnitsOfMeasures[eMeasureSystem.SI].Unit);
 			
 			List<ISystemUoM> conversionUnits = mPoint.GetUoMs(
 				numericRepresentation.UoMSystem, this.Display);

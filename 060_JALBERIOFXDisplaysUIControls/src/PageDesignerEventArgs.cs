@@ -1,9 +1,9 @@
 using System;
 using System.Collections.ObjectModel;
 using System.Drawing;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Pages;
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Pages;
+using JALBERIO.Common.Displays.Points;
 using JALBERIO.FX.Displays.UI.Controls.Designer;
 
 namespace JALBERIO.FX.Displays.UI.Controls

@@ -1,5 +1,5 @@
 using JALBERIO.Common.Utilities;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
+using JALBERIO.Common.Displays.Accounts;
 using System;
 
 namespace JALBERIO.FX.Displays.UI.Controls

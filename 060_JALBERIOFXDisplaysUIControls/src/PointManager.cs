@@ -1,7 +1,8 @@
 using System;
 using System.Collections.Generic;
-using JALBERIO.FX.Displays.Interfaces.Points;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays.Pages;
+using JALBERIO.Common.Displays.Points;
+using JALBERIO.Common.Displays;
 using System.Windows.Forms;
 using JALBERIO.Common.Items;
 
@@ -86,10 +87,10 @@ namespace JALBERIO.FX.Displays.UI.Controls
 
                 case PointTypeEnum.Frame: break;
 
-                case PointTypeEnum.Command:
-                case PointTypeEnum.Statistic:
-                case PointTypeEnum.Memory:
-                case PointTypeEnum.Hysteresis:
+                case PointTypeEnum.N1:
+                case PointTypeEnum.N2:
+                case PointTypeEnum.N4:
+                case PointTypeEnum.Float:
                 case PointTypeEnum.Numeric:
                     {
                         return EditNumericPoint(pointToEdit);
@@ -317,9 +318,9 @@ namespace JALBERIO.FX.Displays.UI.Controls
 
                 // Memory is not listed, so a Memory type alone does not enable Control.
                 if (pointType.Id == PointTypeEnum.Enumeration
-                    || pointType.Id == PointTypeEnum.Command
-                    || pointType.Id == PointTypeEnum.Statistic
-                    || pointType.Id == PointTypeEnum.Hysteresis
+                    || pointType.Id == PointTypeEnum.N1
+                    || pointType.Id == PointTypeEnum.N2
+                    || pointType.Id == PointTypeEnum.Float
                     || pointType.Id == PointTypeEnum.Numeric)
                     mSupportedPointMask |= PointTypes.Control;
             }

@@ -2,8 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using JALBERIO.Common.Items;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Buttons;
 using JALBERIO.Common.Types;
 
 namespace JALBERIO.FX.Displays.UI.Controls

@@ -1,20 +1,14 @@
 using System;
 using System.Collections.Generic;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Accounts;
 using System.Windows.Forms;
-using JALBERIO.FX.Displays.Interfaces.Pages;
+using JALBERIO.Common.Displays.Pages;
 using JALBERIO.Common.Types;
 using JALBERIO.FX.Displays.UI.Controls.TreeNodes;
-using JALBERIO.FX.Displays.Interfaces.Applications.BacnetObjects;
-using JALBERIO.FX.Displays.UI.Controls.Base;
 using JALBERIO.Common.Items;
-using JALBERIO.FX.Displays.UI.Controls.Services;
-using JALBERIO.FX.Displays.Interfaces.Applications;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
-using JALBERIO.FX.Displays.Interfaces.Points;
-using JALBERIO.FX.Displays.Interfaces.Points.NumericPoints;
-using JALBERIO.FX.Displays.Data;
+using JALBERIO.Common.Displays.Buttons;
+using JALBERIO.Common.Displays.Points;
 
 namespace JALBERIO.FX.Displays.UI.Controls
 {

@@ -1,4 +1,4 @@
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays.Points;
 using System.Collections.ObjectModel;
 
 namespace JALBERIO.FX.Displays.UI.Controls

@@ -33,6 +33,7 @@ namespace JALBERIO.FX.Profiles.BACnet
         private CoreGenerator _generator = new CoreGenerator();
         private Hashtable _ObjsModel = new Hashtable();
         private BACnetItemsSupplier _bacItemsSup;
+        private MeasureSystem _measureSystem;
 
         public BACnetProfileManager()
         {
@@ -762,6 +763,12 @@ namespace JALBERIO.FX.Profiles.BACnet
         #endregion
 
         #region IBACnetProfileManager Implementation
+
+        MeasureSystem IBACnetProfileManager.MeasureSystem
+        {
+            get { return _measureSystem; }
+            set { _measureSystem = value; }
+        }
 
         IBACnetProfile IBACnetProfileManager.Create(eMeasureSystem ms)
         {

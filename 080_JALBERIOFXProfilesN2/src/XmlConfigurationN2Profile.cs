@@ -223,7 +223,7 @@ namespace JALBERIO.FX.Profiles.N2
         /// members below answer for it. A device or firmware the file does not list gets the
         /// defaults: no region besides the item's own, 255 points per region.
         /// </summary>
-        internal static XmlConfigurationN2Profile GetInstance(string strDeviceName, string strFirmware)
+        public static XmlConfigurationN2Profile GetInstance(string strDeviceName, string strFirmware)
         {
             XmlConfigurationN2Profile oConfiguration = (XmlConfigurationN2Profile)GetInstance();
             oConfiguration.m_strDeviceName = strDeviceName;

@@ -250,13 +250,13 @@ namespace FXSimulatorEngine
                         }
                         else
                         {
-                            // Resume is needed only after a stop. Otherwise the threads are
-                            // already cycling.
-                            if ((CorDevState & eCoreDeviceState.CorDevStop)!=0)
-                            {
+                            // Resume is needed only after a stop, and only for a thread that has
+                            // parked (or is parking): the other is still cycling, and a resume it
+                            // does not wait for would let its next stop pass.
+                            if ((CorDevState & eCoreDeviceState.CorDevObjStopped) != 0)
                                 suspenderObjProc.Resume();
+                            if ((CorDevState & eCoreDeviceState.CorDevHwStopped) != 0)
                                 suspenderHwIo.Resume();
-                            }
                         }
                         // Assigning Run replaces all flags, clearing Stop, ObjStopped and
                         // HwStopped.

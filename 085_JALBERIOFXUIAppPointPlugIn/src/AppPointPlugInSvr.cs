@@ -1,6 +1,5 @@
 namespace JALBERIO.FX.UI.AppPointPlugIn
 {
-    using JALBERIO.FX.Interface;
     using JALBERIO.FX.Application.Data;
     using JALBERIO.FX.Objects;
     using JALBERIO.FX.Trends;
@@ -22,10 +21,10 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
     using System.Collections;
     using JALBERIO.Common.Types;
     using JALBERIO.Common.Items;
+	using JALBERIO.Common.Conditions;
 	using System.Runtime.Serialization;
 	using System.Runtime.Serialization.Formatters.Binary;
 	using JALBERIO.Common.UoM;
-	using JALBERIO.FX.Utilities;
 	using JALBERIO.Common.Utilities;
 	using System.Windows.Forms;
 	using Application = JALBERIO.FX.Applications.Application;
@@ -73,8 +72,8 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 		private DeviceApplication m_oSelectedDevApp = null;
 		private Application m_oTempFxApp = null;
 		private Application m_oFxApp = null;
-		private IConditionArea m_TempConditions = null;
-		private IConditionArea m_Conditions = null;
+		private IConditionContainer m_TempConditions = null;
+		private IConditionContainer m_Conditions = null;
 		private string m_strSelectedDevAppKey = null;
 		private ApxEventMngrAttrBase m_oEventManager = new ApxEventMngrAttrBase();
 		private TrendMngrAttrBase m_oTrendManager = new TrendMngrAttrBase();
@@ -129,7 +128,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			if (!string.IsNullOrEmpty(strXmlConditions)) {
 				m_TempConditions = pCreateConditionArea(strXmlConditions, m_oTempFxApp.NetworkProfile);
 			} else
-				m_TempConditions = ConditionFactory.CreateConditionArea();
+				m_TempConditions = new ConditionFactory().CreateConditionContainer();
 			oTrendsXmlDocument = new XmlDocument();
 			oTrendsXmlDocument.XmlResolver = null;
 			bFound = false;
@@ -558,7 +557,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 		/// Loads the conditions into the plug-in manager.
 		/// </summary>
 		/// <param name="iConditionArea">The condition area that has to be loaded.</param>
-		public void LoadConditions(IConditionArea iConditionArea)
+		public void LoadConditions(IConditionContainer iConditionArea)
 		{
 			if (iConditionArea == null) return;
 			m_TempConditions = iConditionArea;
@@ -1018,9 +1017,9 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			return m_oPluginForm.DialogResult == DialogResult.OK || m_bApplyPressed;
 		}
 
-		private IConditionArea pCreateConditionArea(string ConditionListStream, INetworkProfile p)
+		private IConditionContainer pCreateConditionArea(string ConditionListStream, INetworkProfile p)
 		{
-			IConditionArea conArea;
+			IConditionContainer conArea;
 			if (!String.IsNullOrEmpty(ConditionListStream)) {
 				XmlDocument conXmlDocument = new XmlDocument();
 				conXmlDocument.XmlResolver = null;
@@ -1030,7 +1029,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				conArea = conAreaBuilder.Build(conXmlDocument.DocumentElement, p);
 
 			} else
-				conArea = ConditionFactory.CreateConditionArea();
+				conArea = new ConditionFactory().CreateConditionContainer();
 			return conArea;
 		}
 
@@ -1309,9 +1308,9 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			return (TrendsCollection)pCloneObject(oTrends);
 		}
 
-		private IConditionArea pCloneConditions(IConditionArea oTempConditions)
+		private IConditionContainer pCloneConditions(IConditionContainer oTempConditions)
 		{
-			return (IConditionArea)pCloneObject(oTempConditions);
+			return (IConditionContainer)pCloneObject(oTempConditions);
 		}
 
 		private AppObjects pCloneAppObjects(AppObjects oAppObjects)

@@ -12,7 +12,6 @@ using JALBERIO.FX.Application.Data;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Utilities;
-using JALBERIO.Common.Interfaces;
 
 namespace JALBERIO.FX.UI.AppPointPlugIn
 {

@@ -2,7 +2,7 @@ using System.Windows.Forms;
 
 using DevComponents.DotNetBar;
 
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
 
 namespace JALBERIO.FX.UI.BACnet
 {
@@ -70,8 +70,8 @@ namespace JALBERIO.FX.UI.BACnet
             this.btnApply = new System.Windows.Forms.Button();
             this.btnOk = new System.Windows.Forms.Button();
             this.splitMain = new System.Windows.Forms.SplitContainer();
-            this.grdBACnetProfile = new JALBERIO.Common.UI.UserControls.TableDataGridView.JALBERIOGrid();
-            this.grdBACnetProperties = new JALBERIO.Common.UI.UserControls.TableDataGridView.JALBERIOGrid();
+            this.grdBACnetProfile = new JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid();
+            this.grdBACnetProperties = new JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid();
             this.mnubrBACnet = new DevComponents.DotNetBar.Bar();
             this.mnuFile = new DevComponents.DotNetBar.ButtonItem();
             this.mnuDocumentation = new DevComponents.DotNetBar.ButtonItem();

@@ -5,7 +5,7 @@ using System.Windows.Forms;
 using DevComponents.DotNetBar;
 
 using JALBERIO.BACnet.Core;
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
 using JALBERIO.Common.Utilities;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 
@@ -42,7 +42,7 @@ namespace JALBERIO.FX.UI.BACnet
         {
             // InitializeComponent must run before _initControls, which binds the grids it creates,
             // and before handlers are attached to its controls.
-            Application.EnableVisualStyles();
+            System.Windows.Forms.Application.EnableVisualStyles();
             InitializeComponent();
             _initControls(appName, devName);
             _associateEvents();
@@ -195,7 +195,7 @@ namespace JALBERIO.FX.UI.BACnet
                 {
                     // Pending messages are processed so the closed dialog is repainted before
                     // generation runs on the UI thread.
-                    Application.DoEvents();
+                    System.Windows.Forms.Application.DoEvents();
                     try
                     {
                         GenerateDocumentation(dlg.FileName);

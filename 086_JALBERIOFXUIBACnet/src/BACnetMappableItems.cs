@@ -1,5 +1,4 @@
 using JALBERIO.BACnet.Core;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Utilities;
@@ -8,7 +7,7 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using JALBERIO.Common.UI;
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
 
 
 namespace JALBERIO.FX.UI.BACnet
@@ -55,7 +54,7 @@ namespace JALBERIO.FX.UI.BACnet
             // Any type not listed below throws, so callers must only pass types handled here.
             switch (type)
             {
-                case eBACnetObjectTypes.OB_TYPE_ANALOG_INPUT:
+                case eBACnetObjectTypes.OBJ_ANALOG_INPUT:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         // Only extended items carry ObjectInfo; a plain item is skipped here
@@ -68,7 +67,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OB_TYPE_ANALOG_OUTPUT:
+                case eBACnetObjectTypes.OBJ_ANALOG_OUTPUT:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         if (nmvItem is IFXBACnetItemExt && ((IFXBACnetItemExt)nmvItem).ObjectInfo is IFXAOObjectInfo)
@@ -79,7 +78,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OB_TYPE_BINARY_INPUT:
+                case eBACnetObjectTypes.OBJ_BINARY_INPUT:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         if (nmvItem is IFXBACnetItemExt && ((IFXBACnetItemExt)nmvItem).ObjectInfo is IFXBIObjectInfo)
@@ -90,7 +89,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OB_TYPE_BINARY_OUTPUT:
+                case eBACnetObjectTypes.OBJ_BINARY_OUTPUT:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         if (nmvItem is IFXBACnetItemExt && ((IFXBACnetItemExt)nmvItem).ObjectInfo is IFXBOObjectInfo)
@@ -101,7 +100,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OB_TYPE_ANALOG_VALUE:
+                case eBACnetObjectTypes.OBJ_ANALOG_VALUE:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         // This cast assumes every entry in FXBACnetItems is a network item; an
@@ -117,7 +116,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OB_TYPE_BINARY_VALUE:
+                case eBACnetObjectTypes.OBJ_BINARY_VALUE:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         IFXBACnetNetworkItem netItem = (IFXBACnetNetworkItem)nmvItem;
@@ -131,7 +130,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OB_TYPE_MULTI_STATE_VALUE:
+                case eBACnetObjectTypes.OBJ_MULTI_STATE_VALUE:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         IFXBACnetNetworkItem netItem = (IFXBACnetNetworkItem)nmvItem;
@@ -145,7 +144,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OB_TYPE_EVENT_ENROLLMENT:
+                case eBACnetObjectTypes.OBJ_EVENT_ENROLLMENT:
                     // Events come from their own collection and have no type filter, so every
                     // event is compatible.
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetEvents.Values)
@@ -156,7 +155,7 @@ namespace JALBERIO.FX.UI.BACnet
                             lstIdxItems.Add((IFXBACnetItem)evtItem);
                     }
                     break;
-                case eBACnetObjectTypes.OB_TYPE_CALENDAR:
+                case eBACnetObjectTypes.OBJ_CALENDAR:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         // Calendars never add to numTot, so when no calendar is free the message
@@ -170,7 +169,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OB_TYPE_SCHEDULE:
+                case eBACnetObjectTypes.OBJ_SCHEDULE:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         if (nmvItem is IFXBACnetItemExt && ((IFXBACnetItemExt)nmvItem).ObjectInfo is IFXSchedulerObjectInfo)
@@ -223,11 +222,11 @@ namespace JALBERIO.FX.UI.BACnet
             // and throws.
             switch (type)
             {
-                case eBACnetObjectTypes.OB_TYPE_ANALOG_INPUT:
-                case eBACnetObjectTypes.OB_TYPE_ANALOG_OUTPUT:
-                case eBACnetObjectTypes.OB_TYPE_BINARY_INPUT:
-                case eBACnetObjectTypes.OB_TYPE_BINARY_OUTPUT:
-                case eBACnetObjectTypes.OB_TYPE_SCHEDULE:
+                case eBACnetObjectTypes.OBJ_ANALOG_INPUT:
+                case eBACnetObjectTypes.OBJ_ANALOG_OUTPUT:
+                case eBACnetObjectTypes.OBJ_BINARY_INPUT:
+                case eBACnetObjectTypes.OBJ_BINARY_OUTPUT:
+                case eBACnetObjectTypes.OBJ_SCHEDULE:
                     #region Default Object properties
                     // Builds a two-level list: one header row per parent device name, each
                     // directly followed by its items.
@@ -273,9 +272,9 @@ namespace JALBERIO.FX.UI.BACnet
                     }
                     #endregion
                     break;
-                case eBACnetObjectTypes.OB_TYPE_ANALOG_VALUE:
-                case eBACnetObjectTypes.OB_TYPE_BINARY_VALUE:
-                case eBACnetObjectTypes.OB_TYPE_MULTI_STATE_VALUE:
+                case eBACnetObjectTypes.OBJ_ANALOG_VALUE:
+                case eBACnetObjectTypes.OBJ_BINARY_VALUE:
+                case eBACnetObjectTypes.OBJ_MULTI_STATE_VALUE:
                     #region Network object properties
                     // The three group headers are created up front in this order and pruned later
                     // if they stay empty.
@@ -342,7 +341,7 @@ namespace JALBERIO.FX.UI.BACnet
                     } while (bEr);
                     #endregion
                     break;
-                case eBACnetObjectTypes.OB_TYPE_EVENT_ENROLLMENT:
+                case eBACnetObjectTypes.OBJ_EVENT_ENROLLMENT:
                     foreach (IFXBACnetItem iObjI in lstIdxItems)
                     {
                         // Events are listed flat, with no grouping row.

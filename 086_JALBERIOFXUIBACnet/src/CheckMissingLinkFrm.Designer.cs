@@ -32,7 +32,7 @@ namespace JALBERIO.FX.UI.BACnet
             this.picWarning = new System.Windows.Forms.PictureBox();
             this.lblWarning = new System.Windows.Forms.Label();
             this.btnOK = new System.Windows.Forms.Button();
-            this.grdMissingLink = new JALBERIO.Common.UI.UserControls.TableDataGridView.JALBERIOGrid();
+            this.grdMissingLink = new JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid();
             this.pnlBackgrnd.SuspendLayout();
             ((System.ComponentModel.ISupportInitialize)(this.picWarning)).BeginInit();
             this.SuspendLayout();
@@ -126,7 +126,7 @@ namespace JALBERIO.FX.UI.BACnet
         #endregion
 
         private DevComponents.DotNetBar.PanelEx pnlBackgrnd;
-        private JALBERIO.Common.UI.UserControls.TableDataGridView.JALBERIOGrid grdMissingLink;
+        private JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid grdMissingLink;
         private System.Windows.Forms.Button btnOK;
         private System.Windows.Forms.Label lblWarning;
         private System.Windows.Forms.PictureBox picWarning;

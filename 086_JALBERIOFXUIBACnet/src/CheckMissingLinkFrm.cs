@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
 using System.Drawing;
 using JALBERIO.Common.Utilities;
 

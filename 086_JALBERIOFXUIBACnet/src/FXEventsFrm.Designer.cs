@@ -30,10 +30,10 @@ namespace JALBERIO.FX.UI.BACnet
         {
             this.btnCancel = new System.Windows.Forms.Button();
             this.btnOK = new System.Windows.Forms.Button();
-            this.grdFXEvent = new JALBERIO.Common.UI.UserControls.TableDataGridView.JALBERIOGrid();
+            this.grdFXEvent = new JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid();
             this.pnlBackgrnd = new DevComponents.DotNetBar.PanelEx();
             this.grpMultistateValue = new System.Windows.Forms.GroupBox();
-            this.grdMultistateValue = new JALBERIO.Common.UI.UserControls.TableDataGridView.JALBERIOGrid();
+            this.grdMultistateValue = new JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid();
             this.pnlBackgrnd.SuspendLayout();
             this.grpMultistateValue.SuspendLayout();
             this.SuspendLayout();
@@ -144,9 +144,9 @@ namespace JALBERIO.FX.UI.BACnet
 
         private System.Windows.Forms.Button btnCancel;
         private System.Windows.Forms.Button btnOK;
-        private JALBERIO.Common.UI.UserControls.TableDataGridView.JALBERIOGrid grdFXEvent;
+        private JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid grdFXEvent;
         private DevComponents.DotNetBar.PanelEx pnlBackgrnd;
         private System.Windows.Forms.GroupBox grpMultistateValue;
-        private JALBERIO.Common.UI.UserControls.TableDataGridView.JALBERIOGrid grdMultistateValue;
+        private JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid grdMultistateValue;
     }
 }

@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 
 using JALBERIO.Common.UI.UserControls;
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
 using System.Drawing;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.Common.Utilities;

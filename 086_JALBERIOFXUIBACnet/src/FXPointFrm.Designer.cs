@@ -21,7 +21,7 @@ namespace JALBERIO.FX.UI.BACnet
 		{
 			this.btnOK = new System.Windows.Forms.Button();
 			this.btnCancel = new System.Windows.Forms.Button();
-			this.grdFXPoint = new JALBERIO.Common.UI.UserControls.TableDataGridView.JALBERIOGrid();
+			this.grdFXPoint = new JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid();
 			this.pnlBackgrnd = new DevComponents.DotNetBar.PanelEx();
 			this.pnlBackgrnd.SuspendLayout();
 			this.SuspendLayout();
@@ -105,7 +105,7 @@ namespace JALBERIO.FX.UI.BACnet
 
 		private System.Windows.Forms.Button btnOK;
 		private System.Windows.Forms.Button btnCancel;
-		private JALBERIO.Common.UI.UserControls.TableDataGridView.JALBERIOGrid grdFXPoint;
+		private JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid grdFXPoint;
 		private DevComponents.DotNetBar.PanelEx pnlBackgrnd;
 		private JALBERIO.Common.UoM.MeasureSystem _measureSystem;
 	}

@@ -3,7 +3,7 @@ using System.Windows.Forms;
 using System.Collections.Generic;
 using System.Drawing;
 
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Utilities;
@@ -288,7 +288,7 @@ namespace JALBERIO.FX.UI.BACnet
 			// In point mode with an enumerated type in the second row, the last column (UoM) is
 			// dropped; this requires at least two rows, with the second bound to an
 			// IFXBACnetNetworkItem.
-			if (_isSwPoint && (((IFXBACnetNetworkItem)_rows[1].BoundItem).Type is Common.Types.EnumType))
+			if (_isSwPoint && (((IFXBACnetNetworkItem)_rows[1].BoundItem).Type is JALBERIO.Common.Types.EnumType))
 			{
 				count--;
 			}
@@ -344,7 +344,7 @@ namespace JALBERIO.FX.UI.BACnet
 
 				case eUIFXPointsColumns.DataType:
 
-					if (_isSwPoint && (((IFXBACnetNetworkItem)_rows[1].BoundItem).Type is Common.Types.EnumType))
+					if (_isSwPoint && (((IFXBACnetNetworkItem)_rows[1].BoundItem).Type is JALBERIO.Common.Types.EnumType))
 					{
 						// With an enumerated type the UoM column is not counted, so the data type
 						// column takes the wider share.
@@ -456,9 +456,9 @@ namespace JALBERIO.FX.UI.BACnet
 							IFXObjectInfo objInfo = ((IFXBACnetItemExt)iBacNetItem).ObjectInfo;
 
 							if (objInfo is IFXAIObjectInfo)
-								retVal = ((IFXAIObjectInfo)objInfo).UnitType.UnitsOfMeasures[_measureSystem].Unit.Label;
+								retVal = ((IFXAIObjectInfo)objInfo).UnitType.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
 							else if (objInfo is IFXAOObjectInfo)
-								retVal = ((IFXAOObjectInfo)objInfo).UnitType.UnitsOfMeasures[_measureSystem].Unit.Label;
+								retVal = ((IFXAOObjectInfo)objInfo).UnitType.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
 						}
 					}
 					return retVal;
@@ -472,10 +472,10 @@ namespace JALBERIO.FX.UI.BACnet
 							// "#" marks non-numeric types, which have no unit.
 							retVal = "#";
 
-							if (iBacNetItem.Type is Common.Types.INumericType)
+							if (iBacNetItem.Type is JALBERIO.Common.Types.INumericType)
 							{
-								Common.Types.INumericType nType = (Common.Types.INumericType)iBacNetItem.Type;
-								return nType.UnitsOfMeasures[_measureSystem].Unit.Label;
+								JALBERIO.Common.Types.INumericType nType = (JALBERIO.Common.Types.INumericType)iBacNetItem.Type;
+								return nType.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
 							}
 						}
 						else

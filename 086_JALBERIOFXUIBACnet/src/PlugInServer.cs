@@ -8,6 +8,7 @@ using JALBERIO.FX.Profiles.BACnet;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.FX.Profiles.BACnet.Configuration;
 using JALBERIO.FX.Profiles;
+using JALBERIO.FX.Applications.Data.Serializers;
 using JALBERIO.FX.Types;
 using JALBERIO.BACnet.Core;
 using System.Windows.Forms;
@@ -15,6 +16,7 @@ using JALBERIO.Common.Network;
 using System.Xml;
 using JALBERIO.Common.UoM;
 using JALBERIO.FX.Common;
+using JALBERIO.Common;
 using JALBERIO.Common.Utilities;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
@@ -52,7 +54,7 @@ namespace JALBERIO.FX.UI.BACnet
 
 
             //BUILD LIMIT OBJECTS
-            BACnetConfiguration.BuildObjectsLimit(_devName);
+            BACnetConfiguration.GetInstance().BuildObjectsLimit(_devName);
 
         }
 
@@ -102,7 +104,7 @@ namespace JALBERIO.FX.UI.BACnet
         }
         public string DeviceSupported(string deviceName)
         {
-            return BACnetConfiguration.GetSupportedDevice(deviceName);
+            return BACnetConfiguration.GetInstance().GetSupportedDevice(deviceName);
         }
         
         #endregion
@@ -166,10 +168,10 @@ namespace JALBERIO.FX.UI.BACnet
             IFXBACnetObject fatherObj = null;
             foreach(IFXBACnetObject _obj in this.BACnetObjects) 
             {
-                if (_obj.Type == eBACnetObjectTypes.OBJECT_SCALAR_ANALOG_INPUT_LINEAR_SCALE)
+                if (_obj.Type == eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT)
                     fatherObj = ((IFXBACnetObjectProperty)_obj.GetPropertyById(eBACnetPropertyIdentifier.PROP_OBJECT_PROPERTY_REFERENCE)).BACnetObject;
-                else if (_obj.Type == eBACnetObjectTypes.OBJECT_SCHEDULER_NORMAL)
-                    fatherObj = ((IFXBACnetObjectProperty)_obj.GetPropertyById(eBACnetPropertyIdentifier.PROP_LIST_OF_OBJECT_PROPERTY_REFERENCES)).BACnetObject;
+                else if (_obj.Type == eBACnetObjectTypes.OBJECT_SCHEDULE)
+                    fatherObj = ((IFXBACnetObjectProperty)_obj.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES)).BACnetObject;
 
                 if (fatherObj == obj)
                 {
@@ -187,10 +189,10 @@ namespace JALBERIO.FX.UI.BACnet
             IFXBACnetItemProperty itemProp;
             bool result = false;
 
-            if (obj.Type == eBACnetObjectTypes.OBJECT_SCHEDULER_NORMAL && obj.IsMapped)
+            if (obj.Type == eBACnetObjectTypes.OBJECT_SCHEDULE && obj.IsMapped)
             {
                 //Main Schedule Key
-                itemProp = (IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PROP_WEEKLY_SCHEDULE);
+                itemProp = (IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE);
                 if (itemProp.Item != null)
                     mainKey = itemProp.Item.Key;
 
@@ -233,7 +235,7 @@ namespace JALBERIO.FX.UI.BACnet
             }
             else
             {
-                _BACnetProfile = _profMan.Create();
+                _BACnetProfile = _profMan.Create((eMeasureSystem)_profMan.MeasureSystem);
                 // Cloned before the device object is added, so the snapshot of a new profile has
                 // no objects while the working profile has one.
                 _clonon = _BACnetProfile.Clone;
@@ -258,7 +260,7 @@ namespace JALBERIO.FX.UI.BACnet
         {
             // Saves the network profile's snapshot, not the working profile, so unapplied edits
             // are not written.
-            XmlElement _el = _profMan.Save((IBACnetProfile)_netProfile.ProtocolProfile);
+            XmlElement _el = (XmlElement)new ApdBACnetProfileSerializer().Serialize((IBACnetProfile)_netProfile.ProtocolProfile);
             if (_el != null)
             {
                 return _el.OuterXml;
@@ -338,7 +340,7 @@ namespace JALBERIO.FX.UI.BACnet
                 parentObj.UpdateProperties(_itemsSupplier);
                 if (parentObj is IUoMDependentObject)
                 {
-                    ((IUoMDependentObject)parentObj).SetUnitOfMeausure(_profMan.MeasureSystem);
+                    ((IUoMDependentObject)parentObj).SetUnitOfMeausure((eMeasureSystem)_profMan.MeasureSystem);
                 }
             }
             this.EnabledApplyButton(true);
@@ -370,7 +372,7 @@ namespace JALBERIO.FX.UI.BACnet
             {
                 if (obj is IUoMDependentObject)
                 {
-                    ((IUoMDependentObject)obj).SetUnitOfMeausure(measureSystem);
+                    ((IUoMDependentObject)obj).SetUnitOfMeausure((eMeasureSystem)measureSystem);
                 }
             }
         }
@@ -437,7 +439,7 @@ namespace JALBERIO.FX.UI.BACnet
             } 
 
             // Getting limit
-            limit = BACnetConfiguration.GetObjectLimit(type);
+            limit = BACnetConfiguration.GetInstance().GetObjectLimit(type);
             // The type counts as over its limit once the count reaches the limit. For example, a
             // limit of 4 with 4 existing objects returns true, and a limit of 0 always returns
             // true.

@@ -1,5 +1,5 @@
 using System;
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
 
 namespace JALBERIO.FX.UI.BACnet
 {

@@ -1,4 +1,4 @@
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
 
 namespace JALBERIO.FX.UI.BACnet
 {

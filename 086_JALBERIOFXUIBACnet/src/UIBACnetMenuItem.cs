@@ -1,6 +1,6 @@
 using System;
 using System.Windows.Forms;
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
 using System.Drawing;
 
 namespace JALBERIO.FX.UI.BACnet

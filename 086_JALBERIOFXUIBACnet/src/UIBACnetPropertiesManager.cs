@@ -1,9 +1,9 @@
 using System;
 using System.Collections.Generic;
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.DataGridViewCells;
 using JALBERIO.Common.Utilities;
 using JALBERIO.FX.Profiles.BACnet;
-using JALBERIO.FX.Profiles.Interfaces;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using System.Drawing;
 using System.Windows.Forms;
@@ -11,6 +11,7 @@ using JALBERIO.Common.UI.Controls;
 using JALBERIO.BACnet.Core;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Types;
+using JALBERIO.Common.Items;
 using JALBERIO.FX.Profiles;
 namespace JALBERIO.FX.UI.BACnet
 {
@@ -264,7 +265,7 @@ namespace JALBERIO.FX.UI.BACnet
                         {
                             // The COV increment gets an "Enabled" child row; every other device
                             // property gets an "Application override" child for the same flag.
-                            if (bacProp.BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.CovIncrement)
+                            if (bacProp.BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.COV_Increment)
                                 oStateRow = new JALBERIOGridRow(oBACRow, LABEL_ENABLED);
                             else
                                 oStateRow = new JALBERIOGridRow(oBACRow, LABEL_APP_OVERRIDE);
@@ -299,7 +300,7 @@ namespace JALBERIO.FX.UI.BACnet
                                     List<IState> states = ((IFXBACnetStatesProperty)bacProp).States;
                                     // States shown in a combo box are chosen from its drop-down,
                                     // so they get no child rows. A null state list also adds none.
-                                    if (states != null && bacProp.DesignQualifiers.UIType != BACnetPropertyUIType.Combobox)
+                                    if (states != null && bacProp.DesignQualifiers.UIType != BACnetPropertyUIType.LIST)
                                     {
                                         foreach (IState bacState in states)
                                             lstRow.Add(new JALBERIOGridRow(oBACRow, bacState));
@@ -466,8 +467,8 @@ namespace JALBERIO.FX.UI.BACnet
                         else
                             sValue = fxBacProp.Value.Value;
                         break;
-                    case eBACnetPropertyIdentifier.DaylightSavingsStatus:
-                    case eBACnetPropertyIdentifier.UtcOffset:
+                    case eBACnetPropertyIdentifier.DaylightSavingStatus:
+                    case eBACnetPropertyIdentifier.UTCOffset:
                         // Shows 1 when an item is linked and 0 when none is, whatever the stored
                         // value.
                         sValue = Convert.ToString(Convert.ToInt32((((IFXBACnetItemProperty)fxBacProp).Item != null)));
@@ -524,7 +525,7 @@ namespace JALBERIO.FX.UI.BACnet
                             sValue = ((EnumType)((IFXBACnetNetworkItem)bacProp.Item).Type).States[1].ToString();
                         break;
 
-                    case eBACnetPropertyIdentifier.CovIncrement:
+                    case eBACnetPropertyIdentifier.COV_Increment:
                         // The COV increment value is only meaningful with application override;
                         // otherwise "Invalid" is shown.
                         if (!((IFXBACnetDeviceProperty)fxBacProp).ApplicationOverride)
@@ -953,7 +954,7 @@ namespace JALBERIO.FX.UI.BACnet
                     {
                         switch (bacProp.DesignQualifiers.UIType)
                         {
-                            case BACnetPropertyUIType.Selection:
+                            case BACnetPropertyUIType.BUTTON:
                                 // Racine seulement
                                 if (oJALBERIOGridRow.IsRootNode())
                                 {
@@ -996,7 +997,7 @@ namespace JALBERIO.FX.UI.BACnet
                                     ((JALBERIOCheckBoxCell)oCell).Enabled = bEnabled;
                                 }
                                 break;
-                            case BACnetPropertyUIType.Checkbox:
+                            case BACnetPropertyUIType.CHECK:
                                 oCell = new JALBERIOCheckBoxCell();
                                 ((JALBERIOCheckBoxCell)oCell).CheckBoxVisible = true;
                                 bEnabled = bacProp.DesignQualifiers.IsEditable;
@@ -1009,11 +1010,11 @@ namespace JALBERIO.FX.UI.BACnet
                                 }
                                 ((JALBERIOCheckBoxCell)oCell).Enabled = bEnabled;
                                 break;
-                            case BACnetPropertyUIType.Combobox:
+                            case BACnetPropertyUIType.LIST:
                                 oCell = new DataGridViewComboBoxCell();
                                 ((DataGridViewComboBoxCell)oCell).Items.AddRange((object[])_getValuesToDisplay(bacProp));
                                 break;
-                            case BACnetPropertyUIType.Numeric:
+                            case BACnetPropertyUIType.NUMERICBOX:
                                 if (oJALBERIOGridRow.IsRootNode())
                                 {
                                     oCell = new DataGridViewNumericCell(bacProp.Value.Type);
@@ -1041,7 +1042,7 @@ namespace JALBERIO.FX.UI.BACnet
                                         ((DataGridViewTextBoxCell)(DataGridViewNumericCell)oCell).MaxInputLength = bacProp.Value.Max.Length;
                                     }
                                 break;
-                            case BACnetPropertyUIType.Textbox:
+                            case BACnetPropertyUIType.TEXTBOX:
                                 // State rows are edited as text even though they are children.
                                 if (oJALBERIOGridRow.IsRootNode() || bacProp is IFXBACnetStatesProperty)
                                 {
@@ -1118,7 +1119,7 @@ namespace JALBERIO.FX.UI.BACnet
                 case eUIBACnetPropertiesColumns.Value:
                     switch (bacProp.DesignQualifiers.UIType)
                     {
-                        case BACnetPropertyUIType.Selection:
+                        case BACnetPropertyUIType.BUTTON:
                             // Si racine
                             if (oJALBERIOGridRow.IsRootNode())
                             {
@@ -1150,15 +1151,15 @@ namespace JALBERIO.FX.UI.BACnet
                                 oValue = System.Convert.ToInt32(((IFXSwBACnetItemProperty)bacProp).Commandable);
                             }
                             break;
-                        case BACnetPropertyUIType.Checkbox:
+                        case BACnetPropertyUIType.CHECK:
                             // The display text must be an integer such as "0" or "1", or
                             // Convert.ToInt32 throws.
                             oValue = System.Convert.ToInt32(_getValueToDisplay(bacProp));
                             break;
-                        // BACnetPropertyUIType.Textbox / BACnetPropertyUIType.Combobox
-                        case BACnetPropertyUIType.Textbox:
-                        case BACnetPropertyUIType.Combobox:
-                        case BACnetPropertyUIType.Numeric:
+                        // BACnetPropertyUIType.TEXTBOX / BACnetPropertyUIType.LIST
+                        case BACnetPropertyUIType.TEXTBOX:
+                        case BACnetPropertyUIType.LIST:
+                        case BACnetPropertyUIType.NUMERICBOX:
                             if (oJALBERIOGridRow.IsRootNode())
                             {
                                 oValue = _getValueToDisplay(bacProp);

@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
 using JALBERIO.Common.Types;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.FX.Profiles.BACnet;
@@ -156,7 +156,7 @@ namespace JALBERIO.FX.UI.BACnet
                     {
                         // The property is made writable only when the network item is received by
                         // the controller.
-                        Boolean @value = (((IFXBACnetNetworkItem)item).Direction == eDirection.Receive);
+                        Boolean @value = (((IFXBACnetNetworkItem)item).Direction == eDirection.FromNetwork);
                         _changePropertyValue(bacProp, item, @value);
                     }
                 }
@@ -180,12 +180,12 @@ namespace JALBERIO.FX.UI.BACnet
             FXBACnetProperty bacProp = null;
             IFXBACnetObjectProperty msvPropRef = null;
             IFXBACnetObjectProperty nClassPropRef = null;
-            eBACnetAckRequired ackReq = eBACnetAckRequired.NONE;
+            eBACnetAckRequired ackReq = eBACnetAckRequired.NotRequired;
             Boolean needCreateNClass = true;
             Boolean exceed = false;
 
             msvPropRef = (IFXBACnetObjectProperty)eeObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_OBJECT_PROPERTY_REFERENCE);
-            nClassPropRef = (IFXBACnetObjectProperty)eeObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_NOTIFICATION_CLASS);
+            nClassPropRef = (IFXBACnetObjectProperty)eeObject.GetPropertyById(eBACnetPropertyIdentifier.NOTIFICATION_CLASS);
 
             if (msvPropRef.BACnetObject != null)
                 msvObject = msvPropRef.BACnetObject;
@@ -212,7 +212,7 @@ namespace JALBERIO.FX.UI.BACnet
                 {
                     // Ack stays NONE unless the event needs acknowledgement. Event enrollments
                     // with the same ack setting share one notification class.
-                    ackReq = eBACnetAckRequired.TO_OFFNORMAL;
+                    ackReq = eBACnetAckRequired.Required;
                 }
 
                 // The old notification class link is cleared before the search, so a class that is
@@ -222,11 +222,11 @@ namespace JALBERIO.FX.UI.BACnet
 
                 foreach (IFXBACnetObject boundObject in BACnetObjects)
                 {
-                    if (boundObject.Type == eBACnetObjectTypes.OBJECT_NOTIFICATION_CLASS)
+                    if (boundObject.Type == eBACnetObjectTypes.OBJ_NOTIFICATION_CLASS)
                     {
                         // The stored ACK_REQUIRED value is compared as an integer with the enum
                         // value, so it must be the numeric string written at line 225.
-                        if (Convert.ToInt32(boundObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_ACK_REQUIRED).Value.Value) == (Int32)ackReq)
+                        if (Convert.ToInt32(boundObject.GetPropertyById(eBACnetPropertyIdentifier.ACK_REQUIRED).Value.Value) == (Int32)ackReq)
                         {
                             nClassPropRef.BACnetObject = boundObject;
                             needCreateNClass = false;
@@ -241,8 +241,8 @@ namespace JALBERIO.FX.UI.BACnet
 
                 if (needCreateNClass)
                 {
-                    nClassObject = _createBACnetObject(eBACnetObjectTypes.OBJECT_NOTIFICATION_CLASS);
-                    _changePropertyValue(nClassObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_ACK_REQUIRED), Convert.ToString((Int32)ackReq));
+                    nClassObject = _createBACnetObject(eBACnetObjectTypes.OBJ_NOTIFICATION_CLASS);
+                    _changePropertyValue(nClassObject.GetPropertyById(eBACnetPropertyIdentifier.ACK_REQUIRED), Convert.ToString((Int32)ackReq));
                     _changePropertyValue((FXBACnetProperty)nClassPropRef, nClassObject);
                     _updateMappedObject(nClassObject);
                 }
@@ -294,7 +294,7 @@ namespace JALBERIO.FX.UI.BACnet
 
             if (!exceed)
             {
-                fxEMProp = fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_LIST_OF_OBJECT_PROPERTY_REFERENCES);
+                fxEMProp = fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES);
                 emObject = _getScheduleRelatedObject(fxBacItem, fxEMProp);
 
                 // Without the BV/MSV related object the mapping is abandoned, and an alternate
@@ -309,7 +309,7 @@ namespace JALBERIO.FX.UI.BACnet
                 else
                 {
                     _changePropertyValue((FXBACnetProperty)fxBacItmProp, fxBacItem);
-                    asProp = fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_WEEKLY_SCHEDULE);
+                    asProp = fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE);
                     _changePropertyValue(asProp, _getItemByKey(objInfo.RefInputKey));
                     _changePropertyValue(fxEMProp, emObject);
                     _updateMappedObject(emObject);
@@ -321,9 +321,9 @@ namespace JALBERIO.FX.UI.BACnet
                     {
                         asProp = asObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
                         _changePropertyValue(asProp, fxBacItem);
-                        asProp = asObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_WEEKLY_SCHEDULE);
+                        asProp = asObject.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE);
                         _changePropertyValue(asProp, _getItemByKey(objInfo.RefAlternateEventKey));
-                        fxEMProp = asObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_LIST_OF_OBJECT_PROPERTY_REFERENCES);
+                        fxEMProp = asObject.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES);
                         _changePropertyValue(fxEMProp, emObject);
                         _updateMappedObject(asObject);                        
                     }
@@ -341,22 +341,22 @@ namespace JALBERIO.FX.UI.BACnet
                         {
                             if (item.Type == eBACnetObjectTypes.OBJECT_CALENDAR)
                             {
-                                if (item.GetPropertyById(eBACnetPropertyIdentifier.PROP_CALENDAR_TYPE).Value.Value == ((Int32)eBACnetCalendarType.EXCEPTION_DAY).ToString())
+                                if (item.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE).Value.Value == ((Int32)eBACnetCalendarType.EXCEPTION_DAY).ToString())
                                     fxASObject = item;
-                                else if (item.GetPropertyById(eBACnetPropertyIdentifier.PROP_CALENDAR_TYPE).Value.Value == ((Int32)eBACnetCalendarType.ALTERNATE_EVENT).ToString())
+                                else if (item.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE).Value.Value == ((Int32)eBACnetCalendarType.ALTERNATIVE_DAY).ToString())
                                     fxEMObject = item;
                             }
                         }
                       
                         // The main schedule references the exception-day calendar. The alternate
                         // schedule, when present, references the alternate-event calendar.
-                        fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_SCHEDULE_REFERENCES).Value.Value = fxASObject.Identifier.ToString();
-                        ((IFXBACnetObjectProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_SCHEDULE_REFERENCES)).BACnetObject = fxASObject;
+                        fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.HolidayCalendar).Value.Value = fxASObject.Identifier.ToString();
+                        ((IFXBACnetObjectProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.HolidayCalendar)).BACnetObject = fxASObject;
 
                         if (asObject != null)
                         {
-                            asObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_ALTERNATE_SCHEDULE_REFERENCES).Value.Value = fxEMObject.Identifier.ToString();
-                            ((IFXBACnetObjectProperty)asObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_ALTERNATE_SCHEDULE_REFERENCES)).BACnetObject = fxEMObject;
+                            asObject.GetPropertyById(eBACnetPropertyIdentifier.AlternateCalendar).Value.Value = fxEMObject.Identifier.ToString();
+                            ((IFXBACnetObjectProperty)asObject.GetPropertyById(eBACnetPropertyIdentifier.AlternateCalendar)).BACnetObject = fxEMObject;
                         }
                     }
                 }
@@ -380,7 +380,7 @@ namespace JALBERIO.FX.UI.BACnet
                     {
                         if (boundObj.Type == eBACnetObjectTypes.OBJECT_SCHEDULE && boundObj.IsMapped)
                         {
-                            IFXBACnetItemProperty fxBacItmProp = (IFXBACnetItemProperty)boundObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_WEEKLY_SCHEDULE);
+                            IFXBACnetItemProperty fxBacItmProp = (IFXBACnetItemProperty)boundObj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE);
                             IFXBACnetItem fxBacItem = fxBacItmProp.Item;
 
                             if (fxBacItem.Key == objInfo.RefAlternateEventKey)
@@ -405,7 +405,7 @@ namespace JALBERIO.FX.UI.BACnet
 
             // A SCHEDULE_ALIAS scheduler drives a binary value. Every other scheduler type drives
             // a multi-state value.
-            type = ((IFXSchedulerObjectInfo)((IFXBACnetItemExt)fxBacItem).ObjectInfo).Type == eBACnetSchedulerType.SCHEDULE_ALIAS ?  
+            type = ((IFXSchedulerObjectInfo)((IFXBACnetItemExt)fxBacItem).ObjectInfo).Type == eBACnetSchedulerType.OnOff ?  
                 eBACnetObjectTypes.OBJECT_BINARY_VALUE : eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE;
 
             emObject = ((IFXBACnetObjectProperty)listOfObjPropRefs).BACnetObject;
@@ -455,14 +455,14 @@ namespace JALBERIO.FX.UI.BACnet
 
                 foreach (IFXBACnetObject boundObj in BACnetObjects)
                 {
-                    if (boundObj.Type == eBACnetObjectTypes.OBJECT_NOTIFICATION_CLASS)
+                    if (boundObj.Type == eBACnetObjectTypes.OBJ_NOTIFICATION_CLASS)
                     {
                         tmpObj = boundObj;
                         orphanNC = true;
 
                         foreach (IFXBACnetObject boundObj2 in BACnetObjects)
                         {
-                            if (boundObj2.Type == eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT && ((IFXBACnetObjectProperty)boundObj2.GetPropertyById(eBACnetPropertyIdentifier.PROP_NOTIFICATION_CLASS)).BACnetObject == tmpObj)
+                            if (boundObj2.Type == eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT && ((IFXBACnetObjectProperty)boundObj2.GetPropertyById(eBACnetPropertyIdentifier.NOTIFICATION_CLASS)).BACnetObject == tmpObj)
                             {
                                 orphanNC = false;
                                 break;
@@ -508,7 +508,7 @@ namespace JALBERIO.FX.UI.BACnet
                 // remove with it.
                 if (fxBacObj.IsMapped)
                 {
-                    tmpObj = ((IFXBACnetObjectProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_LIST_OF_OBJECT_PROPERTY_REFERENCES)).BACnetObject;
+                    tmpObj = ((IFXBACnetObjectProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES)).BACnetObject;
                     _removeBACnetObject(tmpObj);
                     schedProp = (IFXBACnetItemProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
                     schedule = (IFXBACnetItemExt)schedProp.Item;
@@ -517,7 +517,7 @@ namespace JALBERIO.FX.UI.BACnet
                     {
                         if (boundObj.Type == eBACnetObjectTypes.OBJECT_SCHEDULE && boundObj.IsMapped)
                         {
-                            fxAsProp = (IFXBACnetItemProperty)boundObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_WEEKLY_SCHEDULE);
+                            fxAsProp = (IFXBACnetItemProperty)boundObj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE);
 
                             // This uses the same key match as _retriveAlternateSchedule. At most
                             // one alternate schedule is removed.
@@ -622,15 +622,15 @@ namespace JALBERIO.FX.UI.BACnet
                         String value = String.Empty;
 
                         bacObj = _createBACnetObject(eBACnetObjectTypes.OBJECT_CALENDAR);
-                        calType = bacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_CALENDAR_TYPE);
-                        value = Convert.ToInt32(eBACnetCalendarType.ALTERNATE_EVENT).ToString();
+                        calType = bacObj.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE);
+                        value = Convert.ToInt32(eBACnetCalendarType.ALTERNATIVE_DAY).ToString();
                         _changePropertyValue(calType, value);
                         bacProp = bacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
                         _changePropertyValue(bacProp, _getItemByKey(key));
                         _updateMappedObject(bacObj);
 
                         bacObj = _createBACnetObject(eBACnetObjectTypes.OBJECT_CALENDAR);
-                        calType = bacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_CALENDAR_TYPE);
+                        calType = bacObj.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE);
                         value = Convert.ToInt32(eBACnetCalendarType.EXCEPTION_DAY).ToString();
                         _changePropertyValue(calType, value);
                         bacProp = bacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
@@ -740,7 +740,7 @@ namespace JALBERIO.FX.UI.BACnet
             List<MissingLink> missingLinkList = null;
             List<JALBERIOGridRow> rows = new List<JALBERIOGridRow>();
 
-            if (!JALBERIO.FX.Profiles.BACnet.Configuration.BACnetConfiguration.CheckMissingLink) 
+            if (!JALBERIO.FX.Profiles.BACnet.Configuration.BACnetConfiguration.GetInstance().CheckMissingLink) 
             {
                 return missingLinks;
             }

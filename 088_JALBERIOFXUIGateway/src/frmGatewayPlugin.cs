@@ -8,19 +8,18 @@ using System.Drawing.Drawing2D;
 using System.ComponentModel;
 using System.Xml;
 
-using JALBERIO.Common.UI.UserControls.TableDataGridView;
+using JALBERIO.UI.UserControls.TableDataGridView;
 using JALBERIO.Common.Devices.Gateway;
 
 using JALBERIO.FX.Devices.Gateway;
-using JALBERIO.FX.Devices.Gateway.Impl;
 using JALBERIO.FX.Objects.Gateway;
 using JALBERIO.FX.Objects;
-using JALBERIO.FX.Blocks;
 using JALBERIO.FX.Compilers;
 using JALBERIO.FX.Types;
 using JALBERIO.FX.Devices;
 using JALBERIO.FX.Profiles.N2;
 
+using JALBERIO.Common;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.UoM;
@@ -32,7 +31,7 @@ using JALBERIO.Common.Utilities;
 
 namespace JALBERIO.FX.UI.Gateway
 {
-    public class frmGatewayPlugin : Form, IFormGateway, JALBERIO.Common.UI.UserControls.TableDataGridView.ITableModel
+    public class frmGatewayPlugin : Form, IFormGateway, JALBERIO.UI.UserControls.TableDataGridView.ITableModel
     {
         #region "Constants"
         private const string K_FONT_NAME = "Microsoft Sans Serif";
@@ -286,13 +285,9 @@ namespace JALBERIO.FX.UI.Gateway
                     if (bNotEnoughSpace)
                     {
                         nGwObjCount++;
-                        // Each object starts empty, with the input, output and attribute limits
-                        // read from the database in the constructor.
+                        // Each object starts with its fixed Address and Disable inputs counted, with
+                        // the input, output and attribute limits read from the database in the constructor.
                         oGwSim = new GwObjectSimulator(m_nInputsLimit, m_nOutputsLimit, m_nAttributesLimit);
-
-                        // fby values
-                        oGwSim.IncrementInputs();
-                        oGwSim.IncrementInputs();
 
                         oGwGridObjectRow = jalberioGridObjPV.AddRow(null, new GwObjectPV("Object", nGwObjCount));
                         oInputsGridRow = jalberioGridObjPV.AddRow(oGwGridObjectRow, new GWObjectPVItems(BindingTypes.Input));
@@ -373,7 +368,7 @@ namespace JALBERIO.FX.UI.Gateway
             { 
                 if (oBinding.Selected)
                 {
-                    BaseItem anItem = new GatewayAttribute(oGwAttribute.ShortName,
+                    JALBERIO.FX.Common.BaseItem anItem = new GatewayAttribute(oGwAttribute.ShortName,
                          m_oTypeBuilder.Build(oGwAttribute.SNVTType), oBinding);
                     anItem.Value = (JALBERIO.Common.Types.Value)oBinding.Value;
 

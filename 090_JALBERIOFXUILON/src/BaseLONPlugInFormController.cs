@@ -43,7 +43,7 @@ namespace JALBERIO.FX.UI.LON
         /// <summary>
         /// Loads the profile.
         /// </summary>
-        public abstract void Load(LONPlugInForm theForm, JALBERIO.Common.Utilities.DBConnections connections);
+        public abstract void Load(LONPlugInForm theForm, JALBERIO.Common.DBConnections connections);
         /// <summary>
         /// Save the profile created.
         /// </summary>

@@ -2,11 +2,9 @@ using JALBERIO.Common.Items;
 using JALBERIO.Common.Utilities;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Network;
-using JALBERIO.Common.CustomEventArgs;
 using JALBERIO.Common.Network.LON;
 
 using JALBERIO.FX.Profiles.LON;
-using JALBERIO.FX.Compilers.LON;
 
 namespace JALBERIO.FX.UI.LON
 {

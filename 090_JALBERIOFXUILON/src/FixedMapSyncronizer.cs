@@ -1,15 +1,12 @@
 using System.Windows.Forms;
 
 using JALBERIO.Common.Network;
-using JALBERIO.Common.Utilities.XML;
-using JALBERIO.Common.Utilities.Logging;
 using JALBERIO.Common.UoM;
 
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Profiles;
 using JALBERIO.FX.Profiles.LON;
 
-using Logger = JALBERIO.Common.Utilities.Logging.Logger;
 
 namespace JALBERIO.FX.UI.LON
 {

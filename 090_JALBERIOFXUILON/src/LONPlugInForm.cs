@@ -2,10 +2,10 @@ using System;
 using System.Windows.Forms;
 
 using JALBERIO.FX.Profiles;
-using JALBERIO.FX.Utilities.LON;
 using JALBERIO.FX.Profiles.LON;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Network.LON;
+using JALBERIO.Common;
 using JALBERIO.Common.Utilities;
 
 namespace JALBERIO.FX.UI.LON

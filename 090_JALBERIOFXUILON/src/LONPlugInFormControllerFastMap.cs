@@ -5,16 +5,14 @@ using System.Windows.Forms;
 using JALBERIO.FX.Profiles.LON;
 using JALBERIO.Common.Types;
 using JALBERIO.FX.Types;
-using JALBERIO.Common.DataStructure;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Network.LON;
 using JALBERIO.Common.UoM;
+using JALBERIO.Common;
 using JALBERIO.Common.Utilities;
 using JALBERIO.FX.UI.LON.Control;
 using JALBERIO.FX.UI.LON.Exception;
-using JALBERIO.FX.UI.LON.Utilities;
-using JALBERIO.FX.UI.LON.TabPages;
 
 namespace JALBERIO.FX.UI.LON
 {

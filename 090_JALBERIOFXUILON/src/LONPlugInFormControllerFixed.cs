@@ -3,18 +3,14 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Network;
-using JALBERIO.Common.Network.Logic.Command;
 using JALBERIO.Common.Network.LON;
 using JALBERIO.Common.UoM;
 using JALBERIO.FX.Profiles.LON;
-using JALBERIO.FX.Profiles.LON.NetworkChecker;
-using JALBERIO.FX.Profiles.Logic.Command;
 using JALBERIO.FX.UI.LON.Control;
 using JALBERIO.FX.UI.LON.Exception;
-using JALBERIO.FX.UI.LON.Panel;
-using JALBERIO.FX.Common.Controller;
 using JALBERIO.FX.Profiles;
 using JALBERIO.FX.Types;
+using JALBERIO.Common;
 using JALBERIO.Common.Utilities;
 
 

@@ -18,7 +18,7 @@ namespace JALBERIO.FX.UI.LON
 
         string _deviceName = "";
         JALBERIO.Common.UoM.MeasureSystem _measureSystem;
-        JALBERIO.Common.Utilities.DBConnections _connections;
+        JALBERIO.Common.DBConnections _connections;
 
         public LONPlugInServer()
         {
@@ -39,7 +39,7 @@ namespace JALBERIO.FX.UI.LON
             // Any value other than exactly "SI" selects IP units, including null and a different
             // case such as "si".
             _measureSystem = (measureSystem == "SI" ? JALBERIO.Common.UoM.MeasureSystem.SI : JALBERIO.Common.UoM.MeasureSystem.IP);
-            _connections = new JALBERIO.Common.Utilities.DBConnections(pathnameSVNTS);
+            _connections = new JALBERIO.Common.DBConnections(pathnameSVNTS);
         }
 
         /// <summary>
@@ -50,7 +50,7 @@ namespace JALBERIO.FX.UI.LON
         public bool LaunchPlugIn(string networkProfileStream, ref string LONProfileStream)
         {
             JALBERIO.FX.Profiles.LON.LONProfileBuilder theLONProfileBuilder = new JALBERIO.FX.Profiles.LON.LONProfileBuilder(JALBERIO.FX.Types.TypeBuilderEx.GetInstance(_connections.SNVTFile), _measureSystem);
-            JALBERIO.Common.Network.INetworkProfile iNetProfile = pCreateNetworkProfile(networkProfileStream);
+            JALBERIO.FX.Profiles.NetworkProfile iNetProfile = pCreateNetworkProfile(networkProfileStream);
             if (LONProfileStream != "") iNetProfile.ProtocolProfile = pCreateLONProfile(iNetProfile, LONProfileStream);
             Syncronizer theSyncronizer = null;
             if (iNetProfile.ProtocolProfile != null)
@@ -91,7 +91,7 @@ namespace JALBERIO.FX.UI.LON
         {
             string combStream = "";
 
-            JALBERIO.Common.Network.INetworkProfile iNetProfile = pCreateNetworkProfile(networkProfileStream);
+            JALBERIO.FX.Profiles.NetworkProfile iNetProfile = pCreateNetworkProfile(networkProfileStream);
             if (lonNProfileStream != "")
             {
                 JALBERIO.FX.Profiles.LON.LONProfileBuilder theLONProfileBuilder = new JALBERIO.FX.Profiles.LON.LONProfileBuilder(JALBERIO.FX.Types.TypeBuilderEx.GetInstance(_connections.SNVTFile), _measureSystem);
@@ -119,14 +119,14 @@ namespace JALBERIO.FX.UI.LON
         /// </summary>
         public void CompilePlugIn(string networkProfileStream, string LONProfileStream, ref string compiledStream)
         {
-            JALBERIO.Common.Network.INetworkProfile iNetProfile = pCreateNetworkProfile(networkProfileStream);
+            JALBERIO.FX.Profiles.NetworkProfile iNetProfile = pCreateNetworkProfile(networkProfileStream);
             if (LONProfileStream != "") iNetProfile.ProtocolProfile = pCreateLONProfile(iNetProfile, LONProfileStream);
             JALBERIO.FX.Compilers.LONCompiler compiler = new JALBERIO.FX.Compilers.LONCompiler(_deviceName);
             CDBApplicationTable table = compiler.CompileLONTable((JALBERIO.Common.Network.LON.ILONProfile)iNetProfile.ProtocolProfile);
             compiledStream = ExportManager.ByteToHex(table.Area);
         }
 
-        private JALBERIO.Common.Network.INetworkProfile pCreateNetworkProfile(string networkProfileStream)
+        private JALBERIO.FX.Profiles.NetworkProfile pCreateNetworkProfile(string networkProfileStream)
         {
             JALBERIO.FX.Profiles.ApdNewNetworkProfileBuilder netBuilder = new JALBERIO.FX.Profiles.ApdNewNetworkProfileBuilder(JALBERIO.FX.Types.TypeBuilderEx.GetInstance(_connections.SNVTFile));
             XmlDocument xmlDoc = new XmlDocument();
@@ -319,7 +319,7 @@ namespace JALBERIO.FX.UI.LON
             bool boResp = true;
 
                 JALBERIO.FX.Profiles.LON.LONProfileBuilder theLONProfileBuilder = new JALBERIO.FX.Profiles.LON.LONProfileBuilder(JALBERIO.FX.Types.TypeBuilderEx.GetInstance(_connections.SNVTFile), _measureSystem);
-                JALBERIO.Common.Network.INetworkProfile iNetProfile = this.pCreateNetworkProfile(networkProfileStream);
+                JALBERIO.FX.Profiles.NetworkProfile iNetProfile = this.pCreateNetworkProfile(networkProfileStream);
                 JALBERIO.FX.Profiles.LON.LONProfile theLONProfile = null;
                 if (LONProfileStream != "")
                 {
@@ -529,7 +529,7 @@ namespace JALBERIO.FX.UI.LON
         /// </summary>
         public void GenerateDocumentation(string networkProfileStream, string LONProfileStream, string fileName)
         {
-            JALBERIO.Common.Network.INetworkProfile iNetProfile = pLoadProfile(networkProfileStream, LONProfileStream);
+            JALBERIO.FX.Profiles.NetworkProfile iNetProfile = pLoadProfile(networkProfileStream, LONProfileStream);
             JALBERIO.FX.Profiles.LON.LONProfile llProfile = iNetProfile.ProtocolProfile as JALBERIO.FX.Profiles.LON.LONProfile;
 
             if (llProfile != null)
@@ -550,7 +550,7 @@ namespace JALBERIO.FX.UI.LON
         public void GenerateXIF(string networkProfileStream, ref string LONProfileStream, string fileName)
         {
             string xifFile = fileName;
-            JALBERIO.Common.Network.INetworkProfile iNetProfile = pLoadProfile(networkProfileStream, LONProfileStream);
+            JALBERIO.FX.Profiles.NetworkProfile iNetProfile = pLoadProfile(networkProfileStream, LONProfileStream);
             JALBERIO.FX.Profiles.LON.LONProfile theLONProfile = iNetProfile.ProtocolProfile as JALBERIO.FX.Profiles.LON.LONProfile;
 
             if (theLONProfile != null)
@@ -583,10 +583,10 @@ namespace JALBERIO.FX.UI.LON
         /// Builds the network profile and, when a LON stream is present, attaches it fully
         /// synchronized.
         /// </summary>
-        private JALBERIO.Common.Network.INetworkProfile pLoadProfile(string networkProfileStream, string LONProfileStream)
+        private JALBERIO.FX.Profiles.NetworkProfile pLoadProfile(string networkProfileStream, string LONProfileStream)
         {
             JALBERIO.FX.Profiles.LON.LONProfileBuilder theLONProfileBuilder = new JALBERIO.FX.Profiles.LON.LONProfileBuilder(JALBERIO.FX.Types.TypeBuilderEx.GetInstance(_connections.SNVTFile), _measureSystem);
-            JALBERIO.Common.Network.INetworkProfile iNetProfile = null;
+            JALBERIO.FX.Profiles.NetworkProfile iNetProfile = null;
             iNetProfile = pCreateNetworkProfile(networkProfileStream);
 
             if (LONProfileStream != "")

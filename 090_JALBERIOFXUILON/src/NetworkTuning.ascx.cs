@@ -4,7 +4,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using JALBERIO.Common.Types;
-using JALBERIO.Common.UI.Helper;
 using JALBERIO.FX.Profiles.LON;
 using System.Xml;
 

@@ -9,7 +9,6 @@ using JALBERIO.Common.Items;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Network.LON;
 using JALBERIO.FX.Common;
-using JALBERIO.FX.Utilities.LON;
 using JALBERIO.FX.Profiles.LON;
 using JALBERIO.FX.Profiles;
 using JALBERIO.FX.UI.LON.Exception;

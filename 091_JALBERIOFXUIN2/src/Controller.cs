@@ -58,6 +58,47 @@ namespace JALBERIO.FX.UI.N2
             get { return _measureSystem; }
         }
 
+        /// <summary>
+        /// Opens the editor on the application's N2 profile, or on one fast-mapped from the network
+        /// profile when the application has none: one standard row per point and per item without
+        /// one, one custom row per structured item. The edited profile comes back when the editor
+        /// is closed with OK, null otherwise.
+        /// </summary>
+        public IN2FXProfile Execute()
+        {
+            _profile = ((NetworkProfile)_networkProfile).ProtocolProfile as IN2FXProfile;
+            if (_profile == null)
+                _profile = new N2FXProfileBuilder(_deviceName, _firmware).Build(_networkProfile);
+
+            N2PlugInForm form = new N2PlugInForm(this);
+            _gridStandardPoint = form.GridStandardPoint;
+            _gridCustomPoint = form.GridCustomPoint;
+
+            foreach (IN2Region region in _profile.Regions)
+            {
+                foreach (IN2Point point in region.Points)
+                {
+                    _gridStandardPoint.Rows.Add(new DataGridViewRowN2Point(point, _measureSystem, _deviceName, _firmware));
+                }
+            }
+            foreach (INetworkItem item in _networkProfile.NetworkItems)
+            {
+                if (pIsCustomPoint(item))
+                {
+                    ICustomPoint customPoint = _profile.CustomPoints[item.Key];
+                    if (customPoint != null)
+                        _gridCustomPoint.Rows.Add(new DataGridViewRowCustomPoint(customPoint, _measureSystem));
+                    else
+                        _gridCustomPoint.Rows.Add(new DataGridViewRowCustomPoint(item, _measureSystem));
+                }
+                pAddPoint(_profile, item, _measureSystem);
+            }
+
+            if (form.ShowDialog() != DialogResult.OK)
+                return null;
+            return _profile;
+        }
+
         public void RecalculateNumber()
         {
             // Every number is reset first so that pGetPointsOnTheNetwork starts from zero. It then
@@ -67,29 +108,29 @@ namespace JALBERIO.FX.UI.N2
             UInt16 number;
             UInt32 maxPoints;
             UInt32 onTheNetwork;
-            foreach (KeyValuePair<string, IN2Region> region in _profile.Regions)
+            foreach (IN2Region region in _profile.Regions)
             {
                 // Numbering restarts at 0 for every region. The counter still advances when a
                 // point is refused, so later points keep their position-based number. For example,
                 // with MaxPointsSupported 3, the fourth and later enabled points of that region
                 // get POINT_NOT_VALID and a blank cell.
                 number = 0;
-                foreach (KeyValuePair<string, IN2Point> point in region.Value.Points)
+                foreach (IN2Point point in region.Points)
                 {
-                    if (point.Value.OnTheNetwork)
+                    if (point.OnTheNetwork)
                     {
-                        DataGridViewRowN2Point row = pGetRow(point.Key);
-                        maxPoints = point.Value.Region.RegionCapabilities.MaxValueSupported;
-                        onTheNetwork = pGetPointsOnTheNetwork(point.Value.Region);
+                        DataGridViewRowN2Point row = pGetRow(point.Item.PointKey);
+                        maxPoints = (UInt32)point.Region.RegionCapabilities.MaxValueSupported;
+                        onTheNetwork = pGetPointsOnTheNetwork(point.Region);
                         if ((number <= maxPoints) &&
-                            (onTheNetwork < point.Value.Region.RegionCapabilities.MaxPointsSupported))
+                            (onTheNetwork < point.Region.RegionCapabilities.MaxPointsSupported))
                         {
-                            point.Value.ObjectNumber = number;
-                            row.Cells[8].Value = point.Value.PRNNumber;
+                            point.ObjectNumber = number;
+                            row.Cells[8].Value = point.PRNNumber;
                         }
                         else
                         {
-                            point.Value.ObjectNumber = POINT_NOT_VALID;
+                            point.ObjectNumber = POINT_NOT_VALID;
                             row.Cells[8].Value = "";
                         }
                         number++;
@@ -100,12 +141,12 @@ namespace JALBERIO.FX.UI.N2
 
         public void ClearShortName()
         {
-            foreach (KeyValuePair<string, IN2Region> region in _profile.Regions)
+            foreach (IN2Region region in _profile.Regions)
             {
-                foreach (KeyValuePair<string, IN2Point> point in region.Value.Points)
+                foreach (IN2Point point in region.Points)
                 {
-                    point.Value.ShortName = "";
-                    DataGridViewRowN2Point row = pGetRow(point.Key);
+                    point.ShortName = "";
+                    DataGridViewRowN2Point row = pGetRow(point.Item.PointKey);
                     row.Cells[5].Value = "";
                 }
             }
@@ -113,12 +154,12 @@ namespace JALBERIO.FX.UI.N2
 
         public void ClearLongName()
         {
-            foreach (KeyValuePair<string, IN2Region> region in _profile.Regions)
+            foreach (IN2Region region in _profile.Regions)
             {
-                foreach (KeyValuePair<string, IN2Point> point in region.Value.Points)
+                foreach (IN2Point point in region.Points)
                 {
-                    point.Value.LongName = "";
-                    DataGridViewRowN2Point row = pGetRow(point.Key);
+                    point.LongName = "";
+                    DataGridViewRowN2Point row = pGetRow(point.Item.PointKey);
                     row.Cells[6].Value = "";
                 }
             }
@@ -126,12 +167,12 @@ namespace JALBERIO.FX.UI.N2
 
         public void ClearNumber()
         {
-            foreach (KeyValuePair<string, IN2Region> region in _profile.Regions)
+            foreach (IN2Region region in _profile.Regions)
             {
-                foreach (KeyValuePair<string, IN2Point> point in region.Value.Points)
+                foreach (IN2Point point in region.Points)
                 {
-                    point.Value.ObjectNumber = POINT_NOT_VALID;
-                    DataGridViewRowN2Point row = pGetRow(point.Key);
+                    point.ObjectNumber = POINT_NOT_VALID;
+                    DataGridViewRowN2Point row = pGetRow(point.Item.PointKey);
                     row.Cells[8].Value = "";
                 }
             }
@@ -140,7 +181,7 @@ namespace JALBERIO.FX.UI.N2
         public bool IsCustomPointsTabVisible()
         {
             XmlConfigurationN2Profile n2Profile = XmlConfigurationN2Profile.GetInstance(_deviceName, _firmware);
-            return n2Profile.GetCustomPointsVisibility();
+            return n2Profile.IsCustomPointsTabVisible;
         }
         /// <summary>
         /// This returns true only if every on-network point has a short name, a long name and a
@@ -148,15 +189,15 @@ namespace JALBERIO.FX.UI.N2
         /// </summary>
         public bool IsValidProfile()
         {
-            foreach (KeyValuePair<string, IN2Region> region in _profile.Regions)
+            foreach (IN2Region region in _profile.Regions)
             {
-                foreach (KeyValuePair<string, IN2Point> point in region.Value.Points)
+                foreach (IN2Point point in region.Points)
                 {
-                    if (point.Value.OnTheNetwork)
+                    if (point.OnTheNetwork)
                     {
-                        if (point.Value.LongName == "" ||
-                            point.Value.ShortName == "" ||
-                            point.Value.ObjectNumber == POINT_NOT_VALID)
+                        if (point.LongName == "" ||
+                            point.ShortName == "" ||
+                            point.ObjectNumber == POINT_NOT_VALID)
                         {
                             return false;
                         }
@@ -176,7 +217,7 @@ namespace JALBERIO.FX.UI.N2
                 {
                     if (row.Point.ShortName == "")
                     {
-                        row.Point.ShortName = Utility.CalculateShortNameUnique(_profile, row.Point.Item, row.Point.PointKey);
+                        row.Point.ShortName = Utility.CalculateShortNameUnique(_profile, row.Point.Item, row.Point.Item.PointKey);
                     }
                     else
                     {
@@ -194,7 +235,7 @@ namespace JALBERIO.FX.UI.N2
 
                     if (row.Point.LongName == "")
                     {
-                        row.Point.LongName = Utility.CalculateLongNameUnique(_profile, row.Point.Item.CompleteName, row.Point.PointKey);
+                        row.Point.LongName = Utility.CalculateLongNameUnique(_profile, row.Point.Item.CompleteName, row.Point.Item.PointKey);
                     }
                     else
                     {
@@ -248,7 +289,7 @@ namespace JALBERIO.FX.UI.N2
                 pEnableCell(row.Cells[5], true);
                 pEnableCell(row.Cells[6], true);
 
-                if(row.Point.Item.Direction == eDirection.OUTPUT)
+                if(row.Point.Item.Direction == eDirection.Output)
                 {
                     XmlConfigurationN2Profile n2Profile = XmlConfigurationN2Profile.GetInstance(_deviceName, _firmware);
                     regions = n2Profile.GetRegionSupportedByItem(row.Point.Item);
@@ -302,7 +343,7 @@ namespace JALBERIO.FX.UI.N2
                         // Forcing the change takes the value away from the other point and leaves
                         // it blank. Its row is refreshed only if that row is in the standard grid.
                         duplicatePoint.ShortName = "";
-                        DataGridViewRowN2Point rowDuplicate = pGetRow(duplicatePoint.PointKey);
+                        DataGridViewRowN2Point rowDuplicate = pGetRow(duplicatePoint.Item.PointKey);
                         if (rowDuplicate != null)
                         {
                             rowDuplicate.Cells[5].Value = duplicatePoint.ShortName;
@@ -328,7 +369,7 @@ namespace JALBERIO.FX.UI.N2
                     if (pForceOperation() == DialogResult.Yes)
                     {
                         duplicatePoint.LongName = "";
-                        DataGridViewRowN2Point rowDuplicate = pGetRow(duplicatePoint.PointKey);
+                        DataGridViewRowN2Point rowDuplicate = pGetRow(duplicatePoint.Item.PointKey);
                         if (rowDuplicate != null)
                         {
                             rowDuplicate.Cells[6].Value = duplicatePoint.LongName;
@@ -350,7 +391,7 @@ namespace JALBERIO.FX.UI.N2
             // number. For example, 1 becomes 0 and 255 becomes 254, but 0 becomes 65535. That is
             // why the range check below excludes newValue 0 explicitly.
             UInt16 value = (UInt16)(newValue - 1);                      // Convert the values from 1 <-> 255, into 0 <-> 254
-            UInt32 maxPoints = row.Point.Region.RegionCapabilities.MaxPointsSupported;
+            UInt32 maxPoints = (UInt32)row.Point.Region.RegionCapabilities.MaxPointsSupported;
             UInt32 onTheNetwork = pGetPointsOnTheNetwork(row.Point.Region);
             // This rejects addresses above the region's MaxValueSupported. The cell is then put
             // back to the point's current address, or left blank if it has none, and nothing in
@@ -367,7 +408,7 @@ namespace JALBERIO.FX.UI.N2
 
             // The duplicate search uses the 1-based value the user typed, not the shifted one. It
             // compares it against PRNNumber of the other points in the same region.
-            IN2Point duplicatePoint = pGetDuplicateNumberForRegion(row.Point, ((IRegion)row.Point.Region).Index, newValue);
+            IN2Point duplicatePoint = pGetDuplicateNumberForRegion(row.Point, row.Point.Region.Index, newValue);
 
             if (duplicatePoint != null)
             {
@@ -376,7 +417,7 @@ namespace JALBERIO.FX.UI.N2
                     if (pForceOperation() == DialogResult.Yes)
                     {
                         duplicatePoint.ObjectNumber = POINT_NOT_VALID;
-                        DataGridViewRowN2Point rowDuplicate = pGetRow(duplicatePoint.PointKey);
+                        DataGridViewRowN2Point rowDuplicate = pGetRow(duplicatePoint.Item.PointKey);
                         if (rowDuplicate != null)
                         {
                             rowDuplicate.Cells[8].Value = "";
@@ -396,11 +437,11 @@ namespace JALBERIO.FX.UI.N2
                 row.Cells[8].Value = "";
                 return;
             }
-            row.Point.PRNNumber = newValue;
+            row.Point.ObjectNumber = newValue;
             row.Cells[8].Value = (newValue == 0) ? "" : Convert.ToString(row.Point.PRNNumber);
         }
 
-        public void UpdateRegion(DataGridViewRowN2Point row, N2Types region, UInt16 objectNumber)
+        public void UpdateRegion(DataGridViewRowN2Point row, eN2Type region, UInt16 objectNumber)
         {
             IN2Region oldRegion, newRegion;
 
@@ -446,7 +487,7 @@ namespace JALBERIO.FX.UI.N2
                     if (pForceOperation() == DialogResult.Yes)
                     {
                         duplicatePoint.ObjectNumber = POINT_NOT_VALID;
-                        DataGridViewRowN2Point rowDuplicate = pGetRow(duplicatePoint.PointKey);
+                        DataGridViewRowN2Point rowDuplicate = pGetRow(duplicatePoint.Item.PointKey);
                         if (rowDuplicate != null)
                         {
                             rowDuplicate.Cells[8].Value = "";
@@ -464,8 +505,8 @@ namespace JALBERIO.FX.UI.N2
             // throws if the new region already holds that key.
             row.Point.Region = newRegion;
             row.Cells[7].Value = newRegion.Name;
-            oldRegion.Points.Remove(row.Point.PointKey);
-            _profile.Regions[newRegion.Name].Points.Add(row.Point.PointKey, row.Point);
+            oldRegion.RemovePoint(row.Point);
+            _profile.GetN2Region(newRegion.Name).AddPoint(row.Point);
         }
         
         /// <summary>
@@ -480,10 +521,9 @@ namespace JALBERIO.FX.UI.N2
             }
             else
             {
-                row.CustomPoint = new CustomPoint();
-                row.CustomPoint.Item = (INetworkItem)row.Tag;
+                row.CustomPoint = new N2Factory().CreateCustomPoint((INetworkItem)row.Tag);
                 row.CustomPoint.OnTheNetwork = enable;
-                _profile.CustomPoints.Add(row.CustomPoint.Item.PointKey, row.CustomPoint);
+                _profile.CustomPoints.Add(row.CustomPoint);
             }
         }
 
@@ -512,14 +552,14 @@ namespace JALBERIO.FX.UI.N2
         private IN2Point pBuildPoint(INetworkItem item)
         {
             IN2Point point = null;
-            IN2Region region = ((JALBERIO.FX.Profiles.N2.N2Profile)_profile).GetRegionFromIndex((N2Types)item.Type.N2Region);
+            IN2Region region = ((JALBERIO.FX.Profiles.N2.N2Profile)_profile).GetRegionFromIndex((N2Types)item.Type.TypeInfo.N2NativeRegion);
             try
             {
                 UInt16 nextNumber = pGetFirstFreeNumber(region);
                 UInt32 maxPoints = 0;
 
                 IN2RegionCapabilities regionCapabilities = region.RegionCapabilities;
-                maxPoints = regionCapabilities.MaxPointsSupported;
+                maxPoints = (UInt32)regionCapabilities.MaxPointsSupported;
                 // The decrement is guarded because MaxPointsSupported is unsigned, and
                 // decrementing 0 would wrap to UInt32.MaxValue.
                 if (maxPoints != 0)
@@ -527,18 +567,17 @@ namespace JALBERIO.FX.UI.N2
                     maxPoints--;
                 }
 
-                point = new N2Point();
+                point = new N2Point(item);
                 point.OnTheNetwork = true;
                 point.Region = region;
-                point.Item = item;
                 // The free number must be strictly below MaxPointsSupported minus one. For
                 // example, with MaxPointsSupported 10, numbers 0 to 8 are assigned and anything
                 // higher leaves the point without a number.
                 point.ObjectNumber = nextNumber < maxPoints ? nextNumber : POINT_NOT_VALID;
                 // The point is registered in its region before the unique names are computed.
-                region.Points.Add(item.PointKey, point);
-                point.ShortName = Utility.CalculateShortNameUnique(_profile, point.Item, point.PointKey);
-                point.LongName = Utility.CalculateLongNameUnique(_profile, point.Item.CompleteName, point.PointKey);
+                region.AddPoint(point);
+                point.ShortName = Utility.CalculateShortNameUnique(_profile, point.Item, point.Item.PointKey);
+                point.LongName = Utility.CalculateLongNameUnique(_profile, point.Item.CompleteName, point.Item.PointKey);
             }
             catch (OverflowException) { }
             return point;
@@ -557,7 +596,7 @@ namespace JALBERIO.FX.UI.N2
                 IN2Point point = ((DataGridViewRowN2Point)_gridStandardPoint.Rows[i]).Point;
                 if (point != null)
                 {
-                    if (point.PointKey == pointKey)
+                    if (point.Item.PointKey == pointKey)
                     {
                         return ((DataGridViewRowN2Point)_gridStandardPoint.Rows[i]);
                     }
@@ -566,13 +605,13 @@ namespace JALBERIO.FX.UI.N2
             return null;
         }
 
-        private IN2Region pGetRegion(N2Types eRegion)
+        private IN2Region pGetRegion(eN2Type eRegion)
         {
-            foreach (KeyValuePair<string, IN2Region> region in _profile.Regions)
+            foreach (IN2Region region in _profile.Regions)
             {
-                if (region.Value.Index == eRegion)
+                if (region.Index == eRegion)
                 {
-                    return region.Value;
+                    return region;
                 }
             }
             return null;
@@ -611,13 +650,13 @@ namespace JALBERIO.FX.UI.N2
             // An empty name is never treated as a duplicate, so any number of points may be blank.
             if (shortName != "")
             {
-                foreach (KeyValuePair<string, IN2Region> region in _profile.Regions)
+                foreach (IN2Region region in _profile.Regions)
                 {
-                    foreach (KeyValuePair<string, IN2Point> point in region.Value.Points)
+                    foreach (IN2Point point in region.Points)
                     {
-                        if (point.Value.ShortName == shortName && !point.Value.Equals(n2Point))
+                        if (point.ShortName == shortName && !point.Equals(n2Point))
                         {
-                            return point.Value;
+                            return point;
                         }
                     }
                 }
@@ -629,13 +668,13 @@ namespace JALBERIO.FX.UI.N2
         {
             if (longName != "")
             {
-                foreach (KeyValuePair<string, IN2Region> region in _profile.Regions)
+                foreach (IN2Region region in _profile.Regions)
                 {
-                    foreach (KeyValuePair<string, IN2Point> point in region.Value.Points)
+                    foreach (IN2Point point in region.Points)
                     {
-                        if (point.Value.LongName == longName && !point.Value.Equals(n2Point))
+                        if (point.LongName == longName && !point.Equals(n2Point))
                         {
-                            return point.Value;
+                            return point;
                         }
                     }
                 }
@@ -643,21 +682,21 @@ namespace JALBERIO.FX.UI.N2
             return null;
         }
 
-        private IN2Point pGetDuplicateNumberForRegion(IN2Point n2Point, N2Types region, UInt16 number)
+        private IN2Point pGetDuplicateNumberForRegion(IN2Point n2Point, eN2Type region, UInt16 number)
         {
             // POINT_NOT_VALID never counts as a duplicate. The search is limited to the region
             // with the given index.
             if (number != POINT_NOT_VALID)
             {
-                foreach (KeyValuePair<string, IN2Region> n2Region in _profile.Regions)
+                foreach (IN2Region n2Region in _profile.Regions)
                 {
-                    if (n2Region.Value.Index == region)
+                    if (n2Region.Index == region)
                     {
-                        foreach (KeyValuePair<string, IN2Point> point in n2Region.Value.Points)
+                        foreach (IN2Point point in n2Region.Points)
                         {
-                            if (point.Value.PRNNumber == number && !point.Value.Equals(n2Point))
+                            if (point.PRNNumber == number && !point.Equals(n2Point))
                             {
-                                return point.Value;
+                                return point;
                             }
                         }
                     }
@@ -696,11 +735,11 @@ namespace JALBERIO.FX.UI.N2
             // ObjectNumber can index it directly.
             IN2Point[] ptUsedIndex = new IN2Point[nMaxUsedIndex + 1];
 
-            foreach (KeyValuePair<string, IN2Point> point in region.Points)
+            foreach (IN2Point point in region.Points)
             {
-                if (point.Value.OnTheNetwork)
+                if (point.OnTheNetwork)
                 {
-                    ptUsedIndex[point.Value.ObjectNumber] = point.Value;
+                    ptUsedIndex[point.ObjectNumber] = point;
                 }
             }
 
@@ -715,12 +754,12 @@ namespace JALBERIO.FX.UI.N2
         private int pGetHighPointIntoRegion(IN2Region region)
         {
             int nMaxUsedIndex = 0;
-            foreach (KeyValuePair<string, IN2Point> point in region.Points)
+            foreach (IN2Point point in region.Points)
             {
                 // Only on-network points count, and the result is 0 for an empty region.
-                if (point.Value.OnTheNetwork && point.Value.ObjectNumber > nMaxUsedIndex)
+                if (point.OnTheNetwork && point.ObjectNumber > nMaxUsedIndex)
                 {
-                    nMaxUsedIndex = point.Value.ObjectNumber;
+                    nMaxUsedIndex = point.ObjectNumber;
                 }
             }
             return nMaxUsedIndex;
@@ -729,11 +768,11 @@ namespace JALBERIO.FX.UI.N2
         private UInt32 pGetPointsOnTheNetwork(IN2Region region)
         {
             UInt32 cntOnTheNetwork = 0;
-            foreach (KeyValuePair<string, IN2Point> point in region.Points)
+            foreach (IN2Point point in region.Points)
             {
                 // This counts only points that are on the network and hold a valid number, which
                 // is how regional capacity is measured everywhere in this class.
-                if (point.Value.OnTheNetwork && point.Value.ObjectNumber != POINT_NOT_VALID)
+                if (point.OnTheNetwork && point.ObjectNumber != POINT_NOT_VALID)
                 {
                     cntOnTheNetwork++;
                 }

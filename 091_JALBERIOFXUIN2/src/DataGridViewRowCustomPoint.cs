@@ -124,7 +124,7 @@ namespace JALBERIO.FX.UI.N2 {
       // Only numeric types have a unit; the label follows the chosen measure system.
       if (((NetworkItem)item).Type is INumericType) {
         INumericType aux = (INumericType)((NetworkItem)item).Type;
-        dgvCell.Value = aux.UnitsOfMeasures[measureSystem].Unit.Label;
+        dgvCell.Value = aux.UnitsOfMeasures[(eMeasureSystem)measureSystem].Unit.Label;
       } else {
         dgvCell.Value = "";
       }

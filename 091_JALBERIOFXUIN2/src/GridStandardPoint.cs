@@ -495,7 +495,7 @@ namespace JALBERIO.FX.UI.N2
 				else if (e.ColumnIndex == System.Convert.ToInt32(eColumnType.Region))
 				{
 					stringRegion = (string)dataGridRow.Cells[e.ColumnIndex].Value;
-					dataRegion = new N2Region(stringRegion);
+					dataRegion = (N2Region)Profile.GetN2Region(stringRegion);
 					// Number is read from the column after Region. This depends on Region and
 					// Number staying adjacent at 7 and 8.
 					stringNumber = System.Convert.ToString(dataGridRow.Cells[e.ColumnIndex + 1].Value);

@@ -12,6 +12,7 @@ using JALBERIO.FX.Types;
 using JALBERIO.FX.Profiles;
 using JALBERIO.FX.Profiles.N2;
 using JALBERIO.FX.Compilers;
+using JALBERIO.FX.Devices;
 
 namespace JALBERIO.FX.UI.N2
 {
@@ -30,6 +31,8 @@ namespace JALBERIO.FX.UI.N2
           _deviceName = deviceName;
           _firmwareVersion = firmwareVersion;
           _pathnameSVNTS = pathnameSVNTS;
+          // The N2 configuration is read from the database the SNVT file belongs to (<db>\Types\SNVTs.xml).
+          JALBERIO.Common.DBConnections.CreateInstance(Path.GetDirectoryName(Path.GetDirectoryName(Path.GetFullPath(pathnameSVNTS))));
           // Any value other than exactly "SI", including null or a different case, selects IP
           // units.
           _measureSystem = (measureSystem == "SI" ? MeasureSystem.SI : MeasureSystem.IP);                
@@ -41,7 +44,7 @@ namespace JALBERIO.FX.UI.N2
 	      //
 	      public void LaunchPlugIn (string networkProfileStream, ref string n2ProfileStream)
 	      {
-		      INetworkProfile networkProfile;		
+		      NetworkProfile networkProfile;		
 		      N2FXProfileBuilder n2fxProfileBuilder;
     		  
 		      IN2FXProfile n2fxProfile;
@@ -82,7 +85,7 @@ namespace JALBERIO.FX.UI.N2
         public void SynchronizePlugIn(string networkProfileStream, ref string n2ProfileStream, ref bool bSynchronized)
         {
             string oldN2ProfileStream = "";
-            INetworkProfile networkProfile = pCreateNetworkProfile(networkProfileStream);
+            NetworkProfile networkProfile = pCreateNetworkProfile(networkProfileStream);
 
             if (n2ProfileStream != "")
             {
@@ -114,15 +117,15 @@ namespace JALBERIO.FX.UI.N2
 									ref	string compiledStream, 
 									ref	string compiledStreamExt )
         {
-            INetworkProfile networkProfile		= pCreateNetworkProfile(networkProfileStream);	// Step 1. - Generate a network profile instance
+            NetworkProfile networkProfile		= pCreateNetworkProfile(networkProfileStream);	// Step 1. - Generate a network profile instance
 
             XmlConfigurationN2Profile n2Profile = XmlConfigurationN2Profile.GetInstance(_deviceName, _firmwareVersion);
             
 
             // The export mode comes from the device configuration for this name and firmware, not
             // from the profile streams, so None skips all parsing of the stored profile.
-            eCompileTableMode exportMode = n2Profile.GetExportMode();
-            if(exportMode != eCompileTableMode.None)
+            eCompileTableMode exportMode = n2Profile.GetExportMode(new DeviceFactory().CreateDeviceEmpty(_deviceName, _firmwareVersion));
+            if(exportMode != eCompileTableMode.NotSupported)
             {
               // With an empty stored profile, the network profile keeps whatever ProtocolProfile
               // its builder gave it, and the compiler receives that value cast to IN2FXProfile.
@@ -137,7 +140,7 @@ namespace JALBERIO.FX.UI.N2
 
               switch (exportMode)
               {
-                case (eCompileTableMode.Normal):
+                case (eCompileTableMode.Standard):
                   appTblStandard = n2Compiler.CompileN2TableStandard((IN2FXProfile)networkProfile.ProtocolProfile);
                   break;
                 case (eCompileTableMode.Extended):
@@ -145,11 +148,11 @@ namespace JALBERIO.FX.UI.N2
                   // passes true while also building the standard table.
                   appTblExtended = n2Compiler.CompileN2TableExtended((IN2FXProfile)networkProfile.ProtocolProfile, false);
                   break;
-                case(eCompileTableMode.Combined):
+                case(eCompileTableMode.ExtendedOptimized):
                   appTblStandard = n2Compiler.CompileN2TableStandard((IN2FXProfile)networkProfile.ProtocolProfile);
                   appTblExtended = n2Compiler.CompileN2TableExtended((IN2FXProfile)networkProfile.ProtocolProfile, true);
                   break;
-                case(eCompileTableMode.CombinedReverse):
+                case(eCompileTableMode.Full):
               appTblStandard = n2Compiler.CompileN2TableStandard((IN2FXProfile)networkProfile.ProtocolProfile);
               appTblExtended = n2Compiler.CompileN2TableExtended((IN2FXProfile)networkProfile.ProtocolProfile, false);
                   break;
@@ -177,7 +180,7 @@ namespace JALBERIO.FX.UI.N2
 	      public void GeneratePRN (string networkProfileStream, string n2ProfileStream, 
                                   string fileName)
 	      {
-		      INetworkProfile networkProfile = pCreateNetworkProfile(networkProfileStream);		// Step 1. - Generate a network profile instance
+		      NetworkProfile networkProfile = pCreateNetworkProfile(networkProfileStream);		// Step 1. - Generate a network profile instance
 		      N2FXProfileBuilder n2FxProfileBuilder = new N2FXProfileBuilder(_deviceName, _firmwareVersion);
 		      
 		      if (n2ProfileStream != "")
@@ -185,18 +188,17 @@ namespace JALBERIO.FX.UI.N2
 	          	IN2FXProfile n2Profile = pCreateN2Profile(networkProfile, n2ProfileStream);			// Step 3. - Generate an N2 profile instance
 	            
 
-	          	PRNBuilder prnBuilder = new PRNBuilder();							// Instantiate a PRNBuilder
+	          	PRNBuilder prnBuilder = (PRNBuilder)new N2Factory().CreatePRNBuilder(n2Profile);							// Instantiate a PRNBuilder
 
 				prnBuilder.FileName		= fileName;
 	            prnBuilder.OperatorName	= "" ;
 	            prnBuilder.JobName		= "";
-	            prnBuilder.MeasureSystem	= _measureSystem;
+	            prnBuilder.MeasureSystem	= (eMeasureSystem)_measureSystem;
 	            prnBuilder.DeviceGroup		= "VND";
 	            prnBuilder.DeviceName		= _deviceName;
 	            prnBuilder.ApplicationGroup	= "none";
 	            prnBuilder.ApplicationName	= "none";
 	            
-	            prnBuilder.Profile		= n2Profile;
 	            
 	            try
 				{
@@ -222,7 +224,7 @@ namespace JALBERIO.FX.UI.N2
 	      public void GenerateDocumentation (string networkProfileStream, string n2ProfileStream,
 	                                     string fileName)
 	      {
-		      INetworkProfile networkProfile = pCreateNetworkProfile(networkProfileStream);		// Step 1. - Generate a network profile instance
+		      NetworkProfile networkProfile = pCreateNetworkProfile(networkProfileStream);		// Step 1. - Generate a network profile instance
 		      N2FXProfileBuilder n2FxProfileBuilder = new N2FXProfileBuilder(_deviceName, _firmwareVersion);
 		      
 		      if (n2ProfileStream != "")
@@ -246,7 +248,7 @@ namespace JALBERIO.FX.UI.N2
         
         //-------------------------------------------------------------------------
         //
-        private INetworkProfile pCreateNetworkProfile (string networkProfileStream)
+        private NetworkProfile pCreateNetworkProfile (string networkProfileStream)
         {
           TypeBuilderEx typeBuilder = TypeBuilderEx.GetInstance(_pathnameSVNTS);
           ApdNewNetworkProfileBuilder apdProfileBuilder	= new ApdNewNetworkProfileBuilder(typeBuilder);
@@ -263,7 +265,7 @@ namespace JALBERIO.FX.UI.N2
 
         //-------------------------------------------------------------------------
         //
-        private IN2FXProfile pCreateN2Profile ( INetworkProfile networkProfile,
+        private IN2FXProfile pCreateN2Profile ( NetworkProfile networkProfile,
 	      	                                      string n2ProfileStream )
         {
           N2FXProfileBuilder n2fxProfileBuilder = new N2FXProfileBuilder(_deviceName, _firmwareVersion);
@@ -278,7 +280,7 @@ namespace JALBERIO.FX.UI.N2
 
         //-------------------------------------------------------------------------
         //
-        private IN2FXProfile pShowDialog(INetworkProfile networkProfile)
+        private IN2FXProfile pShowDialog(NetworkProfile networkProfile)
         {
           // Repeats the check in LaunchPlugIn so the dialog is never built without a device name.
           if (_deviceName == "") throw new N2Exception("Device Name attribute cannot be an empty string");
@@ -295,7 +297,7 @@ namespace JALBERIO.FX.UI.N2
             // Empty name and firmware are passed because only the supported-device lookup is
             // needed, which takes the name as its own argument.
             XmlConfigurationN2Profile n2Profile = XmlConfigurationN2Profile.GetInstance("", "");
-            return n2Profile.IsDeviceSupported(strDeviceName);
+            return n2Profile.IsDeviceSupported(new DeviceFactory().CreateDeviceEmpty(strDeviceName, ""));
         }
 
 	#endregion

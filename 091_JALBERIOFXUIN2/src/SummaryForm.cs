@@ -30,20 +30,20 @@ namespace JALBERIO.FX.UI.N2 {
       ListViewItem item;
       uint limit = 0;
 
-      foreach (KeyValuePair<string, IN2Region> aux in _profile.Regions) {
+      foreach (IN2Region aux in _profile.Regions) {
         // Reset per region so each row counts only its own points.
         qtt = 0;
-        limit = profile.GetMaxPointIntoRegion(aux.Value.Name);
-        foreach (KeyValuePair<string, IN2Point> p in aux.Value.Points) {
+        limit = (uint)profile.GetMaxPointIntoRegion(aux.Name);
+        foreach (IN2Point p in aux.Points) {
           // Assumes every point in a region is an N2Point; any other IN2Point implementation
           // throws InvalidCastException here.
-          if (((N2Point)p.Value).OnTheNetwork) {
+          if (((N2Point)p).OnTheNetwork) {
             qtt++;
           }
         }
 
         item = new ListViewItem();
-        item.Text = aux.Value.Name;
+        item.Text = aux.Name;
         item.SubItems.Add(Convert.ToString(qtt));
         item.SubItems.Add(Convert.ToString(limit));
         listView.Items.Add(item);

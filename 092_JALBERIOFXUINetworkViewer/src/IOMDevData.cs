@@ -1,6 +1,5 @@
 using System;
 using System.Xml.XPath;
-using JALBERIO.FX.UI.Gateway;
 
 namespace JALBERIO.FX.UI.NetworkViewer
 {

@@ -1,5 +1,4 @@
 using System;
-using JALBERIO.FX.UI.Gateway;
 using System.Drawing;
 using System.Collections.Generic;
 using System.Windows.Forms;

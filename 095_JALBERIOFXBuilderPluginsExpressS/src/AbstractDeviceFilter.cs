@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
 using JALBERIO.Common.Application;
 using JALBERIO.Utilities.Collections.Generics;
-using JALBERIO.FX.Common.Devices;
 using JALBERIO.Common.Macro;
 
 namespace JALBERIO.FXBuilder.Plugins.Express.Server
@@ -27,7 +26,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// Keeps, in input order, only the devices that pass CheckDevice, stopping each check at
         /// its first failure.
         /// </summary>
-        public virtual IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication)
+        public virtual JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication)
         {
             List<DeviceIOMCouple> lstDevices = new List<DeviceIOMCouple>();
             foreach (DeviceIOMCouple devIOM in inputList)
@@ -40,7 +39,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             return new ReadOnlyList<DeviceIOMCouple>(lstDevices);
         }
 
-        public IReadOnlyList<JALBERIO.FXBuilder.Plugins.Express.Server.Filters.IExclusionInfo> GetExclusionList()
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<JALBERIO.FXBuilder.Plugins.Express.Server.Filters.IExclusionInfo> GetExclusionList()
         {
             // Wraps the live list, so reasons added later show up through this list as well.
             return new ReadOnlyList<JALBERIO.FXBuilder.Plugins.Express.Server.Filters.IExclusionInfo>(_exlusionInfo);
@@ -53,7 +52,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 
         protected void ExcludeDevice(DeviceIOMCouple device, String reason)
         {
-            Filters.ExclusionInfo ei = new Filters.ExclusionInfo(device, reason);
+            ExclusionInfo ei = new ExclusionInfo(device, reason);
             _exlusionInfo.Add(ei);
         }
 

@@ -24,7 +24,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             m_DimensionsMap = new Dictionary<DimensionMappingItem, Int32>();
         }
 
-        public override IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication)
+        public override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication)
         {
             // Resets the cache on every run, so sizes are reused only within a single filtering
             // pass.

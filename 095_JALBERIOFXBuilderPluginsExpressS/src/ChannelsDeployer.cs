@@ -55,7 +55,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 			{
 				eObjectLocalization lastLocalization;
 				int lastExternalIndex;
-				IReadOnlyList<IChannel> hwChannels;
+				JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> hwChannels;
 
 				foreach ( BaseHwObj obj in objList )
 				{
@@ -177,7 +177,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 			return ret;
 		}
 
-		private void pDeploy(eObjectType objectType , int numberOfExternalObj , List<HwConfigurationFilter.ExternalSetupInfo> externalSetup , System.Collections.IEnumerable oHwObjList , IReadOnlyList<IOMApplicationModel> usableIOMs)
+		private void pDeploy(eObjectType objectType , int numberOfExternalObj , List<HwConfigurationFilter.ExternalSetupInfo> externalSetup , System.Collections.IEnumerable oHwObjList , JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IOMApplicationModel> usableIOMs)
 		{
 			int moved = 0;
 			int currIndex = 0;
@@ -342,9 +342,9 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 		/// Device objects pick channels by object type; module objects pick by destination channel,
 		/// where every analog or universal input uses AnalogInvalid channels.
 		/// </summary>
-		public IReadOnlyList<IChannel> GetScanningChannels( BaseHwObj oHwObj )
+		public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> GetScanningChannels( BaseHwObj oHwObj )
 		{
-			IReadOnlyList<IChannel> ret = null;
+			JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> ret = null;
 			IDevice device;
 			IOMApplicationModel iom;
 
@@ -516,7 +516,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 
 			bool freeChannels;
 
-			IReadOnlyList<IChannel> scanningChannels = GetScanningChannels( oObj );
+			JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> scanningChannels = GetScanningChannels( oObj );
 
 			candidatesCount = scanningChannels.Count;
 
@@ -602,7 +602,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 			return model;
 		}
 
-		private bool pIsValidChannel( BaseHwObj oObj , System.Collections.IEnumerable oHwObjList , IReadOnlyList<IChannel> scanningChannels , int num )
+		private bool pIsValidChannel( BaseHwObj oObj , System.Collections.IEnumerable oHwObjList , JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> scanningChannels , int num )
 		{
 			// A channel held by a fixed DO or already in use counts as not valid.
 			bool valid = IsUsableChannel( oHwObjList , num );
@@ -649,7 +649,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 			IHwObject hwObj;
 			int currChannel;
 			int originalChannel;
-			IReadOnlyList<IChannel> scanningChannels;
+			JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> scanningChannels;
 			string original;
 			IChannel restoredChannel;
 

@@ -1,4 +1,3 @@
-using JALBERIO.Utilities.Collections.Generics.ReadOnly;
 using JALBERIO.Common.Events;
 using JALBERIO.FX.Applications.Data;
 

@@ -2,13 +2,10 @@ using System.Collections.Generic;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Macro;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
-using JALBERIO.FX.Common.Devices;
-using JALBERIO.FX.GraphicConvertions;
 using JALBERIO.Common.Displays;
 using JALBERIO.Common.Application;
 using JALBERIO.Utilities.Workflows;
 using JALBERIO.FX.Common;
-using JALBERIO.Common.NetworkElement;
 using JALBERIO.FXBuilder.Plugins.Express.Server.Filters;
 
 namespace JALBERIO.FXBuilder.Plugins.Express.Server
@@ -45,9 +42,9 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             
         }
 
-        public override IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication)
+        public override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication)
         {
-            IReadOnlyList<DeviceIOMCouple> outputList = inputList;
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> outputList = inputList;
 
             int tc = _cascadeFilters.Count;
             int i = 0;

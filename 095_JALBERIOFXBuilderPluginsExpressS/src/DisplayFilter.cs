@@ -4,9 +4,7 @@ using JALBERIO.Common.Displays;
 using JALBERIO.Common.Devices;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
 using JALBERIO.Common.Macro;
-using JALBERIO.Common.Displays.Graphics;
 using JALBERIO.Utilities.Collections.Generics;
-using JALBERIO.FX.GraphicConvertions;
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Applications;
 

@@ -1,12 +1,10 @@
 using JALBERIO.Common.Application;
-using JALBERIO.Common.Configuration;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common.Network;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
 using JALBERIO.FXBuilder.Plugins.Express.Server.Filters;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.FX.Profiles.BACnet;
-using JALBERIO.FX.Profiles.BACnet.Enums;
 using JALBERIO.BACnet.Core;
 using JALBERIO.Utilities.Collections.Generics;
 
@@ -20,7 +18,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
     {
         public override bool CheckDevice(DeviceIOMCouple oDevIOM, IApplication oApplication, bool stopAtFirstError)
         {
-            IApplicationStatistics info = (IApplicationStatistics)oApplication.Statistics;
+            IApplicationStatistics info = (IApplicationStatistics)((IContainerElement)oApplication).Statistics;
             return _filterEvents(oDevIOM, info);
         }
 

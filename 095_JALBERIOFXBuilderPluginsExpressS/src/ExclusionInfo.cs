@@ -1,4 +1,3 @@
-using JALBERIO.Common.Configuration;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
 using JALBERIO.FXBuilder.Plugins.Express.Server.Filters;
 

@@ -22,10 +22,7 @@ using JALBERIO.Utilities.Generics;
 using JALBERIO.Common.Application.Data;
 using JALBERIO.FXBuilder.Express.Server.HwObjects;
 using JALBERIO.FXBuilder.Plugins.Express.Server.Filters;
-using JALBERIO.FXBuilder.Plugins.Express.Server.FunctionalUnits;
-using JALBERIO.FXBuilder.Plugins.Express.Server.Devices;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
-using JALBERIO.FXBuilder.Common;
 using JALBERIO.Common.Conditions;
 
 namespace JALBERIO.FXBuilder.Plugins.Express.Server
@@ -107,9 +104,9 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         // Objects contexts
         private IApplicationTemplate            m_ApplicationTemplate;
 
-        private IReadOnlyList<DeviceIOMCouple>  m_PlatformIOM_DeviceCouples;
-        private IReadOnlyList<DeviceIOMCouple>  m_ApprovedDevices;
-        private IReadOnlyList<IExclusionInfo>   m_RejectedDevices;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple>  m_PlatformIOM_DeviceCouples;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple>  m_ApprovedDevices;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IExclusionInfo>   m_RejectedDevices;
 
         private HwObjectsContainer              m_hwObjectContainer;
 
@@ -161,7 +158,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         private ChannelsDeployer.Memento        m_ChannelMemento;
 
 
-        private Dictionary<Type, object> m_StoredElements;
+        private Dictionary<System.Type, object> m_StoredElements;
 
         /// <summary>
         /// Hack for taking track of Virtual Device.
@@ -171,7 +168,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// </summary>
         private DeviceIOMCouple                 m_PlatformGenericDevice;
 
-        private IReadOnlyList<INetworkItem>     m_OriginalPermanentItems;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INetworkItem>     m_OriginalPermanentItems;
 
         private IConditionContainer             m_OriginalConditions;
 
@@ -234,7 +231,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             m_CandidateDestinationPath = outputPath;
             // Initialize resets stored elements and messages but keeps the static device list
             // built by the constructor.
-            m_StoredElements = new Dictionary<Type, object>();
+            m_StoredElements = new Dictionary<System.Type, object>();
 
             m_DistillMessages = new List<Distillers.DistillingMessages>();
 
@@ -267,7 +264,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// <summary>
         /// Exposure of original permanent items cllection for detecting changings.
         /// </summary>
-        public IReadOnlyList<INetworkItem> OriginalPermanentItems
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INetworkItem> OriginalPermanentItems
         {
             get
             {
@@ -499,7 +496,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// Exposes the IOM capables models with Virtual Device as a unique FxDevice capable to support it,
         /// and its corresponding IOMobjects the couple supports.
         /// </summary>
-        public IReadOnlyList<DeviceIOMCouple> Platform_IOM_Device_Couples
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> Platform_IOM_Device_Couples
         {
             get
             {
@@ -510,7 +507,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// <summary>
         /// Exposes the capable Fx Devices couples with IOMs after FxFilter pruning.
         /// </summary>
-        public IReadOnlyList<DeviceIOMCouple> Approved_IOM_Device_Couples
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> Approved_IOM_Device_Couples
         {
             get
             {
@@ -525,7 +522,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// <summary>
         /// Exposes the rejected Fx devices FxFilters.
         /// </summary>
-        public IReadOnlyList<IExclusionInfo> RejectedDevices
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IExclusionInfo> RejectedDevices
         {
             get
             {
@@ -860,7 +857,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// oDevice.MaxNumberOfExternalIOChannels, one depth at a time. Devices with a maximum of
         /// zero or less get no combinations, only the bare couple added by the caller.
         /// </summary>
-        private void pAddIOMCobinations(List<DeviceIOMCouple> oDevList, IDevice oDevice, IReadOnlyList<IIOMModel> oSupportedIOMs)
+        private void pAddIOMCobinations(List<DeviceIOMCouple> oDevList, IDevice oDevice, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IIOMModel> oSupportedIOMs)
         {
             int nMaxCh = oDevice.MaxNumberOfExternalIOChannels;
             int addedChannels = 0;
@@ -903,7 +900,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// </summary>
         private void pRecursiveAdding(int level, int deepness, 
                                       IDevice oDevice,
-                                      IReadOnlyList<IIOMModel> oSupportedIOMs,
+                                      JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IIOMModel> oSupportedIOMs,
                                       List<DeviceIOMCouple> oDevList,
                                       List<IIOMModel> oIOMs,
                                       IIOMModel oIOMModel,
@@ -973,7 +970,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// Returns the first supported IOM that fits in the remaining channels, in list order, not
         /// the best fit.
         /// </summary>
-        private bool pGetNextIOM(ref IIOMModel oOtherIOMModel, IReadOnlyList<IIOMModel> oSupportedIOMs, int maxChannels, int addedChannels)
+        private bool pGetNextIOM(ref IIOMModel oOtherIOMModel, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IIOMModel> oSupportedIOMs, int maxChannels, int addedChannels)
         {
             int remainingChannels = maxChannels - addedChannels;
             bool bflag = false;
@@ -1006,7 +1003,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             if (channelType == eChannelType.Analog)
             {
                 IDevice oDev = m_SelectedDeviceIOM.FxDevice;
-                IReadOnlyList<IChannel> filtered = oDev.SupportedChannels.FindAll(delegate(IChannel ch) { return ch.ChannelType == channelType && ch.ChannelDirection == channelDirection; });
+                JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> filtered = oDev.SupportedChannels.FindAll(delegate(IChannel ch) { return ch.ChannelType == channelType && ch.ChannelDirection == channelDirection; });
                 foreach (IChannel ch in filtered)
                 {
                     foreach (IAnalogExternalDeviceType analogBacnet in ch.SupportedExternalDeviceTypes)
@@ -1072,7 +1069,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// Clears the stored object of the given type
         /// </summary>
         /// <param name="type"></param>
-        public void ClearStoredElement(Type type)
+        public void ClearStoredElement(System.Type type)
         {
             if ( m_StoredElements.ContainsKey(type) )
             {
@@ -1090,7 +1087,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         {
             if ( oObjToStore != null )
             {
-                Type oType = oObjToStore.GetType();
+                System.Type oType = oObjToStore.GetType();
                 if ( m_StoredElements.ContainsKey(oType) )
                 {
                     // Elements are keyed by their runtime type, so storing a second object of the
@@ -1111,7 +1108,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// <returns>
         /// A stored object result is null if type does not exist.
         /// </returns>
-        public Object RestoreElement(Type type)
+        public Object RestoreElement(System.Type type)
         {
             Object oRetVal = null;
             m_StoredElements.TryGetValue(type, out oRetVal);

@@ -5,17 +5,12 @@ using System.Collections.Generic;
 
 using JALBERIO.Utilities.Workflows;
 using JALBERIO.Common.Macro;
-using JALBERIO.GraphicEditor;
 using JALBERIO.FX.Common;
 using JALBERIO.FX.Applications;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
-using JALBERIO.FX.Common.Devices;
 using JALBERIO.Common.Displays;
-using JALBERIO.FX.GraphicConvertions;
 
-using JALBERIO.FXBuilder.Config;
 using JALBERIO.Common.Devices;
-using JALBERIO.Common.Displays.Graphics;
 using System.Windows.Forms;
 
 using JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers;
@@ -204,7 +199,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             IConditionContainer ct = appTemplate.Conditions;
 
             List<INetworkItem> mechSelectorList = new List<INetworkItem>();
-            IReadOnlyList<INetworkItem> permanentItems = ((IApplication)appTemplate).NetworkProfile.PermanentItems;
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INetworkItem> permanentItems = ((IApplication)appTemplate).NetworkProfile.PermanentItems;
             foreach (INetworkItem item in permanentItems)
             {
                 if (ct.FindConditionByKey(item))

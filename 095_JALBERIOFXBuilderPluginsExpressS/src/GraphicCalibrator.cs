@@ -109,7 +109,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             }
         }
         
-        private void pAlignInputs(int gap, IContainerElement oParentContainer, IContainerElement oContainerElement, IReadOnlyList<IApplicationItem> oInputs)
+        private void pAlignInputs(int gap, IContainerElement oParentContainer, IContainerElement oContainerElement, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IApplicationItem> oInputs)
         {
             // gestisce gli input del container
             int iInputCount = oInputs.Count;
@@ -134,7 +134,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                         IContinuation oContinuation = oParentContainer.Continuations.GetContinuation(oSource, oTarget);
                         if (oContinuation != null)
                         {
-                            IReadOnlyList<IContinuationSlave> oContinuationSlaves = oContinuation.Slaves;
+                            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IContinuationSlave> oContinuationSlaves = oContinuation.Slaves;
                             oCntSlave = oContinuationSlaves.Find((cntSl) =>
                             {
                                 return cntSl.Targets.Contains(oTarget);
@@ -158,7 +158,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                 }
             }            
         }
-        private void pAlignOutputs(int gap, int elementWidth, IContainerElement oParentContainer, IContainerElement oContainerElement, IReadOnlyList<IApplicationItem> oOutputs)
+        private void pAlignOutputs(int gap, int elementWidth, IContainerElement oParentContainer, IContainerElement oContainerElement, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IApplicationItem> oOutputs)
         {
             // gestisce gli output del container
             int iOutputCount = oOutputs.Count;

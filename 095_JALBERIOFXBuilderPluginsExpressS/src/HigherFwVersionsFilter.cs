@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using JALBERIO.Common.Application;
-using JALBERIO.Common.Configuration;
 using JALBERIO.Common.Network;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
 using JALBERIO.FXBuilder.Plugins.Express.Server.Filters;
@@ -18,7 +17,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
     {
         private List<DeviceIOMCouple> m_exclusionList;
 
-        public override IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication)
+        public override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication)
         {
             List<DeviceIOMCouple> outList = new List<DeviceIOMCouple>();
             m_exclusionList = new List<DeviceIOMCouple>();
@@ -31,7 +30,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                 // IOMs is compared by reference, so two couples count as the same setup only if
                 // they share the module list instance. Versions compare as strings, so "10" sorts
                 // before "9".
-                IReadOnlyList<DeviceIOMCouple> oExclusionList = inputList.FindAll(d => d.FxDevice.Name == sDevName && d.FxDevice.FWVersion.CompareTo(oDevIom.FxDevice.FWVersion) > 0 && d.IOMs==oDevIom.IOMs);
+                JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> oExclusionList = inputList.FindAll(d => d.FxDevice.Name == sDevName && d.FxDevice.FWVersion.CompareTo(oDevIom.FxDevice.FWVersion) > 0 && d.IOMs==oDevIom.IOMs);
 
                 if (oExclusionList.Count > 0)
                     m_exclusionList.AddRange(oExclusionList);

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using JALBERIO.Common.Application;
-using JALBERIO.Common.Configuration;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common.Objects;
@@ -36,12 +35,12 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             m_higherCostSet = new ObservableSet<DeviceIOMCouple>();
         }
 
-        public override IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication)
+        public override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication)
         {
 
             // Only the first device application is inspected; an empty list throws.
             IDeviceApplication app = oApplication.DeviceApplications[0];
-            IContainerElementStatistics oInfo = app.Statistics as IContainerElementStatistics;
+            IContainerElementStatistics oInfo = ((IContainerElement)app).Statistics as IContainerElementStatistics;
             List<DeviceIOMCouple> outList = new List<DeviceIOMCouple>();
             
             // Reset on each run so higher-cost couples from an earlier input list do not remove
@@ -82,7 +81,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         {
             bool result = false;
             IDeviceApplication app = oApplication.DeviceApplications[0];
-            IContainerElementStatistics oInfo = app.Statistics as IContainerElementStatistics;
+            IContainerElementStatistics oInfo = ((IContainerElement)app).Statistics as IContainerElementStatistics;
 
             List<ExternalSetupInfo> setupToIOMSet = new List<ExternalSetupInfo>();
 
@@ -110,7 +109,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 		/// controller's own channels nor any module channel in this direction. Setups that fit only
 		/// a module are added to setupToIOMSet.
 		/// </summary>
-		private bool pValidateChannelsSetup(DeviceIOMCouple oDevIOM, IReadOnlyList<IHwObjectSetupInfo> appSetupList, eChannelDirection direction, 
+		private bool pValidateChannelsSetup(DeviceIOMCouple oDevIOM, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IHwObjectSetupInfo> appSetupList, eChannelDirection direction, 
 			List<ExternalSetupInfo> setupToIOMSet, ref string sErrMessage)
 		{
 			
@@ -222,7 +221,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// True when some channel of the given direction and type lists an analog external device
         /// type whose FwId equals the setup's SetupID.
         /// </summary>
-        private bool pCheckSetupSupporting(IHwObjectSetupInfo hwObjSetup, IReadOnlyList<IChannel> oChannels, eChannelDirection direction, eChannelType channelType)
+        private bool pCheckSetupSupporting(IHwObjectSetupInfo hwObjSetup, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oChannels, eChannelDirection direction, eChannelType channelType)
         {
             bool result = false;
             foreach (IChannel channel in oChannels)
@@ -247,9 +246,9 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// Marks couples with the same controller instance and more modules that include every
         /// module of the current couple. The current couple already passes, so these only add cost.
         /// </summary>
-        private void pAddHigherCostDevicesIOM(ObservableSet<DeviceIOMCouple> higherCostList, IReadOnlyList<DeviceIOMCouple> inputList, DeviceIOMCouple currentDeviceIOM)
+        private void pAddHigherCostDevicesIOM(ObservableSet<DeviceIOMCouple> higherCostList, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> inputList, DeviceIOMCouple currentDeviceIOM)
         {
-         IReadOnlyList<DeviceIOMCouple> higherCost = inputList.FindAll(d => d.FxDevice == currentDeviceIOM.FxDevice && d.NumberOfIOM > currentDeviceIOM.NumberOfIOM);
+         JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> higherCost = inputList.FindAll(d => d.FxDevice == currentDeviceIOM.FxDevice && d.NumberOfIOM > currentDeviceIOM.NumberOfIOM);
 
          List<DeviceIOMCouple> matchList = new List<DeviceIOMCouple>(higherCost);
 

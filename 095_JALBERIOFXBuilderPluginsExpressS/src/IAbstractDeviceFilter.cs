@@ -17,12 +17,12 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// <param name="inputList">A list of couples device-IoM</param>
         /// <param name="oApplication">The current application</param>
         /// <returns>A filtered list</returns>
-        IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication);
+        JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> ExecuteFiltering(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DeviceIOMCouple> inputList, IApplication oApplication);
 
         /// <summary>
         /// This method returns a list of devices that didn't pass the filtering process and the relative reason
         /// </summary>
         /// <returns>A list containing the devices the were excluded by the filtering process</returns>
-        IReadOnlyList<IExclusionInfo> GetExclusionList();
+        JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IExclusionInfo> GetExclusionList();
     }
 }

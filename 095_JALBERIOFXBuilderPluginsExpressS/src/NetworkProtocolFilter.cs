@@ -1,9 +1,7 @@
 using System;
 using System.Collections.Generic;
-using JALBERIO.Common.Configuration;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Application;
-using JALBERIO.Utilities.Definitions;
 using JALBERIO.Common.Network;
 using JALBERIO.FX.Common;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
@@ -11,7 +9,6 @@ using JALBERIO.FXBuilder.Plugins.Express.Server.Filters;
 using JALBERIO.Common.Network.BACnet;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.FX.Profiles.BACnet;
-using JALBERIO.FX.Profiles.BACnet.Enums;
 using JALBERIO.Common.Network.LON;
 using JALBERIO.Common.Network.N2;
 using JALBERIO.BACnet.Core;
@@ -89,7 +86,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                 // called below.
                 oBACnetCfg.BuildObjectsLimit(oDevIOM.FxDevice.Name);
 
-                IBACnetProfile oBACnetProfile = oNetworkProfile.GetProtocolProfile(eProtocolProfiles.BACNET) as IBACnetProfile;
+                JALBERIO.FX.Profiles.BACnet.Interfaces.IBACnetProfile oBACnetProfile = oNetworkProfile.GetProtocolProfile(eProtocolProfiles.BACNET) as JALBERIO.FX.Profiles.BACnet.Interfaces.IBACnetProfile;
                 // Counts the application's objects per BACnet type. For example, three analog
                 // inputs and one device object give {AI: 3, Device: 1}.
                 Dictionary<eBACnetObjectTypes, Int32> appBACnetObjectsCount = new Dictionary<eBACnetObjectTypes, Int32>();

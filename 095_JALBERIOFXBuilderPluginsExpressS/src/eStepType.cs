@@ -33,5 +33,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// </summary>
         HwConfiguration = 50,
         GenerateApplication = 60,
+        InterfaceBlocks = Interface,
+        Step4_IO = HwConfiguration,
     }       
 }

@@ -274,7 +274,14 @@ namespace JALBERIO.FXCommProN2.Client
 		ScanSubNet,
 		FirmwareDownload,
 		GenericCustomPlugInType,
-		LoadSession
+		LoadSession,
+
+		// Members the callers use under these names.
+		ApllicationReadFromDevice = 100,
+		ApplicationReadFromFile,
+		DeviceConfig,
+		DeviceConfigED2,
+		DeviceTrailblize
 	}
 
 	#region Session
@@ -303,7 +310,15 @@ namespace JALBERIO.FXCommProN2.Client
 		eDeviceIdMismatch,
 		eApplicationIdMismatch,
 		eFamilyIdMismatch,
-		eDeviceInconsistent
+		eDeviceInconsistent,
+
+		// Members the callers use under these names.
+		Success = eDeviceSuccessLoaded,
+		DeviceNotFound = eDeviceNotFound,
+		DeviceIdMismatch = eDeviceIdMismatch,
+		ApplicationIdMismatch = eApplicationIdMismatch,
+		FamilyIdMismatch = eFamilyIdMismatch,
+		DeviceInconsistent = eDeviceInconsistent
 	}
 	#endregion
 
@@ -332,7 +347,20 @@ namespace JALBERIO.FXCommProN2.Client
 		N2Connection,
 		DirectConnection,
 		DisplayRemoteConnection,
-		DialUpConnection
+		DialUpConnection,
+
+		// Members the callers use under these names.
+		NullValue = N2Connection,
+		N2Ethernet = N2Connection,
+		N2Direct = DirectConnection,
+		DirectIP = DirectConnection,
+		DISPLAY = DisplayRemoteConnection,
+		N2NetDisplay = DisplayRemoteConnection,
+		Usb = DisplayRemoteConnection,
+		Modem = DialUpConnection,
+		N2Modem = DialUpConnection,
+		ConnectionType_Modem = DialUpConnection,
+		Ethernet = 4
 	}
 
 	public enum NetworkStatus : int
@@ -354,6 +382,14 @@ namespace JALBERIO.FXCommProN2.Client
 		DirectConnection = 8,
 		DialUp = 10,
 		PassThrough = 12,
+
+		// Members the callers use under these names.
+		N2OPEN = Fast,
+		Default = Fast,
+		OpenNormal = Medium,
+		OpenMedium = DialUp,
+		Long = Slow,
+		NetworkTimeout_10_LowTo = DialUp
 	}
 
 	/// <summary>
@@ -390,7 +426,10 @@ namespace JALBERIO.FXCommProN2.Client
 	public enum eConnectionStatusChanged : int
 	{
 		Closed,
-		Opened
+		Opened,
+
+		// Members the callers use under these names.
+		ConnectionAttemptFailed = 2
 	}
 
 	/// <summary>

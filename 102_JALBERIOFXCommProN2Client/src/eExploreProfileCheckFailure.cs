@@ -6,6 +6,10 @@ namespace JALBERIO.FXCommProN2.Client
     public enum eExploreProfileCheckFailure
     {
         ApplicationID_Mismatch,
-        NoProfile
+        NoProfile,
+
+        // Members the callers use under these names.
+        ProfileMismatch = ApplicationID_Mismatch,
+        MismatchedFamilyTypeAndId = 2
     }
 }

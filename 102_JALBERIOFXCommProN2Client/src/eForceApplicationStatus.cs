@@ -7,6 +7,10 @@ namespace JALBERIO.FXCommProN2.Client
     {
         Stop,
         Start,
-        Load
+        Load,
+
+        // Members the callers use under these names.
+        Application = Start,
+        Bootstrap = Stop
     }
 }

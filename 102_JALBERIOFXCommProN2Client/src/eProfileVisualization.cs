@@ -9,6 +9,8 @@ namespace JALBERIO.FXCommProN2.Client
         ByType = 1,
 
         // Members the callers use under these names.
-        ByPointType = ByType
+        ByPointType = ByType,
+        GroupByRegion = ByRegion,
+        GroupByType = ByType
     }
 }

@@ -8,6 +8,13 @@ namespace JALBERIO.FXCommProN2.Client
         IDLE = 0,
         BUSY,
         INIT,
-        WORKING
+        WORKING,
+
+        // Members the callers use under these names.
+        Offline = IDLE,
+        Hold = IDLE,
+        Run = WORKING,
+        R = WORKING,
+        Application = WORKING
     }
 }

@@ -8,6 +8,10 @@ namespace JALBERIO.FXCommProN2.Client
         None = 0,
         Standard = 1,
         Template = 2,
-        Both = 3
+        Both = 3,
+
+        // Members the callers use under these names.
+        Std = Standard,
+        StandardAndTemplate = Both
     }
 }

@@ -2,7 +2,6 @@ using System.Collections.Generic;
 using JALBERIO.FXCommProN2.Client;
 using JALBERIO.FXCommProN2.UI.Graphics;
 using JALBERIO.CommPro.UI.Device;
-using JALBERIO.FXCommProN2.Skin.Icons;
 using JALBERIO.FXCommProN2.Skin;
 using System.Drawing;
 using System.Windows.Forms;
@@ -54,7 +53,7 @@ namespace JALBERIO.FXCommProN2.UI
         {
             switch (oea.OperationType)
             {
-                case ProcedureType.Firmware:
+                case ProcedureType.FirmwareDownload:
                     _netStatus = ((Client.Firmware.eFirmwareDownloadingResult)((OperationStatusEventArgs)oea).OperationStatus).ToString();
                     setImagesOnLine();
                     break;

@@ -403,12 +403,12 @@ namespace JALBERIO.FXCommProN2.UI
                 _processingLastDevice = true;
             }
             if (_isFirmwareDownload)
-                _client.FinalizeOperations(ProcedureType.DOWNLOAD_FIRMWARE);
+                _client.FinalizeOperations(ProcedureType.FirmwareDownload);
             else
             {
                 if (rightAway)
-                    _client.AbortOperations(ProcedureType.DISKDOWNLOAD);
-                _client.FinalizeOperations(ProcedureType.DISKDOWNLOAD);
+                    _client.AbortOperations(ProcedureType.ApplicationDownload);
+                _client.FinalizeOperations(ProcedureType.ApplicationDownload);
             }
             // Firmware only: the rows after the device currently downloading are shown as stopped.
             // The current device keeps reporting until it finishes.
@@ -835,7 +835,7 @@ namespace JALBERIO.FXCommProN2.UI
             // _devices without a row.
             foreach (IFxDevice dev in _devices)
             {
-                if (dev != null && dev.NetworkStatus == NetworkStatus.ONLINE) //can't dwn an offline device
+                if (dev != null && dev.NetworkStatus == NetworkStatus.Online) //can't dwn an offline device
                 {
                     _dataGridAddRow(dev);
                     // Three slots: the main file, the commissioning skin and the design skin. A
@@ -924,25 +924,25 @@ namespace JALBERIO.FXCommProN2.UI
             {
                 switch (status)
                 {
-                    case AppCompatibleState.AC_UNKNOWN:
+                    case AppCompatibleState.Unknown:
                         result = Utils.GetTextFromKey(_rsM, APP_COMP_UNKNOWN);
                         break;
-                    case AppCompatibleState.AC_COMPATIBLE:
+                    case AppCompatibleState.Compatible:
                         result = Utils.GetTextFromKey(_rsM, APP_COMP_COMPATIBLE);
                         break;
-                    case AppCompatibleState.AC_ERR_INCOMPATIBLE_FIRMWARE:
+                    case AppCompatibleState.FirmwareNotCompatible:
                         result = Utils.GetTextFromKey(_rsM, APP_COMP_INCOMPATIBLE_FIRMWARE);
                         break;
-                    case AppCompatibleState.AC_ERR_DEVICE_MISSMATCH:
+                    case AppCompatibleState.DeviceMismatch:
                         result = Utils.GetTextFromKey(_rsM, APP_COMP_DEVICE_MISSMATCH);
                         break;
-                    case AppCompatibleState.AC_ERR_CUSTOMER_MISSMATCH:
+                    case AppCompatibleState.CustomerMismatch:
                         result = Utils.GetTextFromKey(_rsM, APP_COMP_CUSTOMER_MISSMATCH);
                         break;
-                    case AppCompatibleState.AC_ERR_APP_ERROR:
+                    case AppCompatibleState.ApplicationError:
                         result = Utils.GetTextFromKey(_rsM, APP_COMP_APPLICATION_ERROR);
                         break;
-                    case AppCompatibleState.AC_ERR_DEVICE_ERROR:
+                    case AppCompatibleState.DeviceError:
                         result = Utils.GetTextFromKey(_rsM, APP_COMP_DEVICE_ERROR);
                         break;
                     default:
@@ -1161,7 +1161,7 @@ namespace JALBERIO.FXCommProN2.UI
 
             // For a firmware download, the CellMouseDown handler leaves State at AC_UNKNOWN. So
             // this method is false for firmware files, and firmware start does not depend on it.
-            if (fi[0].FileName != null && fi[0].State == AppCompatibleState.AC_COMPATIBLE)
+            if (fi[0].FileName != null && fi[0].State == AppCompatibleState.Compatible)
                 result = true;
 
             return result;
@@ -1343,7 +1343,7 @@ namespace JALBERIO.FXCommProN2.UI
                 dev = _getDeviceByIndex(row.Index);
                 _filesToDownload.TryGetValue(dev.N2Address, out fi);
                 fi[0].FileName = null;
-                fi[0].State = AppCompatibleState.AC_UNKNOWN;
+                fi[0].State = AppCompatibleState.Unknown;
             }
         }
 
@@ -1491,7 +1491,7 @@ namespace JALBERIO.FXCommProN2.UI
         private void dgDeviceList_CellMouseDown(object sender, DataGridViewCellMouseEventArgs e)
         {
             string fileName = string.Empty;
-            AppCompatibleState state = AppCompatibleState.AC_UNKNOWN;
+            AppCompatibleState state = AppCompatibleState.Unknown;
             eJalberioFileTypeID fileType = eJalberioFileTypeID.APPLICATION;        
             if (e.RowIndex > -1)
             {
@@ -1552,7 +1552,7 @@ namespace JALBERIO.FXCommProN2.UI
                                 row.Cells[6].Value = _appCompatibleStateToString(state);//diferenciates between apd & skc
                                 // When checking is disabled, even a compatible file gets the red
                                 // icon, which matches the disabled text.
-                                if (state != AppCompatibleState.AC_COMPATIBLE ||
+                                if (state != AppCompatibleState.Compatible ||
                                     !_client.AppCompatibilityCheckEnabled)
                                 {
                                     ((DataGridViewImageTextBoxCell)row.Cells[6]).SetImage(JALBERIO.FXCommProN2.UI.Properties.Resources.AppNotCompatible);
@@ -1623,13 +1623,13 @@ namespace JALBERIO.FXCommProN2.UI
         private void _client_OperationResultEvent(object sender, WorkerEventArgs wea)
         {
             // The firmware path does not catch exceptions, unlike the disk-download path below.
-            if (wea.ProcedureType == ProcedureType.DOWNLOAD_FIRMWARE)
+            if (wea.ProcedureType == ProcedureType.FirmwareDownload)
             {
                 // Each DONE or failed result fills the flag of the device at
                 // _deviceIdxInDownloading and then moves to the next device. This holds only if
                 // results arrive in the order of _rowDeviceCrossTable, one per device. If a result
                 // arrives after the count is reached, the array index goes out of range.
-                if (wea.Result == ProcedureResult.DONE)
+                if (wea.Result == ProcedureResult.Success)
                     _DownloadOkFlags[_deviceIdxInDownloading] = true;
                 else
                     _DownloadOkFlags[_deviceIdxInDownloading] = false;
@@ -1647,14 +1647,14 @@ namespace JALBERIO.FXCommProN2.UI
                     btOk.Focus();
                 }
             }
-            else if (wea.ProcedureType == ProcedureType.DISKDOWNLOAD)
+            else if (wea.ProcedureType == ProcedureType.ApplicationDownload)
             {
                 // On the disk-download path any exception from the indexing above is swallowed
                 // here. The finally block still re-enables the buttons once the download is
                 // terminated.
                 try
                 {
-                    if (wea.Result == ProcedureResult.DONE)
+                    if (wea.Result == ProcedureResult.Success)
                         _DownloadOkFlags[_deviceIdxInDownloading] = true;
                     else
                         _DownloadOkFlags[_deviceIdxInDownloading] = false;
@@ -1686,7 +1686,7 @@ namespace JALBERIO.FXCommProN2.UI
                     // After an abort, every device whose flag is still false causes the rows from
                     // the current index onward to be marked as stopped. The same rows can be
                     // marked more than once, and the end result is the same each time.
-                    if (_isDownloadTerminated() &&  wea.Status == ProcedureStatus.ABORTED)
+                    if (_isDownloadTerminated() &&  wea.Status == ProcedureStatus.Cancelled)
                     {
                         for (int i = 0; i < _DownloadOkFlags.Length; i++)
                         {
@@ -1703,7 +1703,7 @@ namespace JALBERIO.FXCommProN2.UI
                     }
                 }
             }
-            else if (wea.ProcedureType == ProcedureType.WATCH && wea.Result == ProcedureResult.DONE)
+            else if (wea.ProcedureType == ProcedureType.PointPolling && wea.Result == ProcedureResult.Success)
             {
                 // A WATCH result applies to the device that finished last, which is index - 1. The
                 // profile is checked only when that device's download succeeded. At index 0 there
@@ -1714,7 +1714,7 @@ namespace JALBERIO.FXCommProN2.UI
                     // The profile is explored only when the device is online and in run mode R.
                     // Otherwise the note shows either the device's error code or a generic
                     // after-download error.
-                    if (dev.NetworkStatus == NetworkStatus.ONLINE && ((IFxDevice)dev).FxStatus == eRunMode.R)
+                    if (dev.NetworkStatus == NetworkStatus.Online && ((IFxDevice)dev).FxStatus == eRunMode.R)
                     {
                         try
                         {
@@ -1744,7 +1744,7 @@ namespace JALBERIO.FXCommProN2.UI
                     else
                     {
                         IFxDevice fxDev = dev as IFxDevice;
-                        if (fxDev != null && fxDev.NetworkStatus == NetworkStatus.ONLINE && fxDev.FxStatus == eRunMode.R)
+                        if (fxDev != null && fxDev.NetworkStatus == NetworkStatus.Online && fxDev.FxStatus == eRunMode.R)
                         {
                             // The device is online and in run mode R here, yet it did not pass the
                             // first branch. The note shows its raw error code.
@@ -1818,7 +1818,7 @@ namespace JALBERIO.FXCommProN2.UI
 
             switch (oea.OperationType)
             {
-                case ProcedureType.DISKDOWNLOAD:
+                case ProcedureType.ApplicationDownload:
                     appDwnErrCode = (eDownloadingResult)((OperationStatusEventArgs)oea).OperationStatus;
                     switch (appDwnErrCode)
                     {
@@ -1860,7 +1860,7 @@ namespace JALBERIO.FXCommProN2.UI
                         #endregion
                     }
                     break;
-                case ProcedureType.DOWNLOAD_FIRMWARE:
+                case ProcedureType.FirmwareDownload:
                     fwDwnErrCode = (eFirmwareDownloadingResult)((OperationStatusEventArgs)oea).OperationStatus;
                     switch (fwDwnErrCode)
                     {

@@ -8,27 +8,6 @@ using System.Drawing;
 
 namespace JALBERIO.FXCommProN2.UI
 {
-	#region (Enumeration) eN2PointsImages
-
-	enum eN2PointsImages
-	{
-		Input = 0,
-		Output = 1,
-		Attribute = 2
-	}
-
-	#endregion
-
-	#region (Enumeration) eCustomPointsImages
-
-	enum eCustomPointsImages
-	{
-		Struct,
-		Scheduler
-	}
-
-	#endregion
-
 	#region (Class) ImageListBuilder
 
 	/// <summary>

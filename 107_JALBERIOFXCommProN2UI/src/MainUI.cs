@@ -564,7 +564,7 @@ namespace JALBERIO.FXCommProN2.UI
                         {
                             if (_connType == ConnectionType.Usb)
                             {
-                                RemoteDisplayConnection.FrmMUIFwUpgrade fwUpgrade = new RemoteDisplayConnection.FrmMUIFwUpgrade(_client.CurrentN2NetworkInterface, this._rsM, _client);
+                                RemoteDisplayConnection.FrmMUIFwUpgrading fwUpgrade = new RemoteDisplayConnection.FrmMUIFwUpgrading(_client.CurrentN2NetworkInterface, this._rsM, _client);
                                 fwUpgrade.ShowDialog(this);
                                 bCloseConn_Click(false);
                                 this.btShowConn_Click();
@@ -1306,9 +1306,9 @@ namespace JALBERIO.FXCommProN2.UI
                         }
                     }
                     break;
-                case ProcedureType.TimeSync:
+                case ProcedureType.TimeSynch:
                     string msg = "";
-                    if (wea.Result == ProcedureResult.Executed)
+                    if (wea.Result == ProcedureResult.Success)
                     {
                         msg = Utils.GetTextFromKey(this._rsM, KEY_LOGGER_TIMESYNCH_OK);
                     }

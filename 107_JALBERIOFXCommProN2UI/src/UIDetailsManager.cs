@@ -328,7 +328,7 @@ namespace JALBERIO.FXCommProN2.UI
 			{
 				IFxDevice device = (IFxDevice)_dev;
 
-				if (device.NetworkStatus == NetworkStatus.On)
+				if (device.NetworkStatus == NetworkStatus.Online)
 				{
 					string file			= "";
 					CreateFXDetails();

@@ -116,7 +116,7 @@ namespace JALBERIO.FXCommProN2.UI
             CreateTabControl();
 
             //add windows to the layout manager
-            layMan.AddWindow(eWindowIDs.KEY_WIN_PROFILE_VIEW.ToString(), 1, _TabProfileView, 0, eWindowOrientation.Left, eDimension.PERCENTAGE25, eDimension.PERCENTAGE75);
+            layMan.AddWindow(eWindowIDs.KEY_WIN_PROFILE_VIEW.ToString(), 1, _TabProfileView, 0, eWindowOrientation.LEFT, eDimension.PERCENTAGE25, eDimension.PERCENTAGE75);
 
             //initialize the context menu class
             this._ctxMenu = new ProfileCommProContextMenu(_rsM, new CommProContextMenu.SelectedOperationCallBack(HandleCtxMenuSelectedOperation));
@@ -649,7 +649,7 @@ namespace JALBERIO.FXCommProN2.UI
             _currentNode = ((TreeView)sender).SelectedNode = CurrentNode;
 
             //check if the user has clicked on the left or top part of the treeview and handle this separately by showing the checking menu
-            if (e.Button == MouseButtons.Right && _Profile != null && _Profile is IProfile)
+            if (e.Button == MouseButtons.Right && _Profile != null && _Profile is ICommProN2Profile)
             {
                 bool ShowCheckingMenu = false;
                 if (CurrentNode == null)

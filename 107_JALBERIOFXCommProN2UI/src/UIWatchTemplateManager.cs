@@ -323,7 +323,7 @@ namespace JALBERIO.FXCommProN2.UI
                             {
                                 // Enum values are exported as their serialized state, not through
                                 // the unreliable check below.
-                                attrNode.InnerText = (value as IEnumValue).ToState().Serialize();
+                                attrNode.InnerText = (value as IEnumValue).ToState().Serialize(',', true);
                             }
                             else
                             {

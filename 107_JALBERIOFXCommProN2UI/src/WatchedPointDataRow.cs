@@ -141,7 +141,7 @@ namespace JALBERIO.FXCommProN2.UI
             _imageList = imageList;
 
             
-                if (_point.Direction == eDirection.INPUT)
+                if (_point.Direction == eDirection.Input)
                 {
                     _type = eType.Input;
 

@@ -59,6 +59,21 @@ namespace DevComponents.DotNetBar
         }
 
         public int NavigationBarHeight { get; set; }
+        /// <summary>
+        /// Lets the panels of the pane scroll their content.
+        /// </summary>
+        public bool AutoScroll
+        {
+            get { return m_AutoScroll; }
+            set
+            {
+                m_AutoScroll = value;
+                foreach (Control c in Controls)
+                    if (c is ScrollableControl) ((ScrollableControl)c).AutoScroll = value;
+            }
+        }
+        private bool m_AutoScroll;
+
         public bool ConfigureAddRemoveVisible { get; set; }
         public bool ConfigureItemVisible { get; set; }
         public bool ConfigureNavOptionsVisible { get; set; }

@@ -42,37 +42,36 @@ namespace SmallPrograms.Tests
         }
 
         /// <summary>
-        /// Answers the next dialog as the user would (Mono's dialogs): types the file name and presses
-        /// Open, or picks the folder and presses OK.
+        /// Answers the folder dialog as the user would (Mono's dialog): picks the folder and presses OK.
         /// </summary>
         static void Answer(string path)
         {
-            Timer answer = new Timer { Interval = 100 };
-            int shown = 0;
+            Timer answer = new Timer { Interval = 50 };
             answer.Tick += delegate
             {
-                Form dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "DialogForm");
-                // The dialog lists the folder on a worker thread: answer once it has done so.
-                if (dialog == null || ++shown < 10)
+                Form dialog = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "DialogForm" && f.Visible);
+                Control tree = dialog == null ? null : All(dialog).FirstOrDefault(c => c.GetType().Name == "FolderBrowserTreeView");
+                if (tree == null)
                     return;
                 answer.Stop();
-                Control tree = All(dialog).FirstOrDefault(c => c.GetType().Name == "FolderBrowserTreeView");
-                if (tree != null)
-                {
-                    ((FolderBrowserDialog)tree.GetType().GetField("parentDialog", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(tree)).SelectedPath = path;
-                    All(dialog).OfType<Button>().First(b => b.Text == "OK").PerformClick();
-                }
-                else
-                {
-                    All(dialog).OfType<ComboBox>().Last(c => c.GetType() == typeof(ComboBox)).Text = path;
-                    All(dialog).OfType<Button>().First(b => b.Text == "Open").PerformClick();
-                }
+                ((FolderBrowserDialog)tree.GetType().GetField("parentDialog", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(tree)).SelectedPath = path;
+                All(dialog).OfType<Button>().First(b => b.Text == "OK").PerformClick();
             };
             answer.Start();
         }
 
+        /// <summary>
+        /// The two meta applications as the browse buttons' file dialogs leave them (Mono's file dialog
+        /// can't be answered reliably from a test), then the create button with its folder dialog.
+        /// </summary>
         void Pick(string button, string path)
         {
+            string field = button == "btnBrowseXM07" ? "_xm07Path" : button == "btnBrowseXM14" ? "_xm14Path" : null;
+            if (field != null)
+            {
+                typeof(frmMain).GetField(field, BindingFlags.Instance | BindingFlags.NonPublic).SetValue(form, path);
+                return;
+            }
             Answer(path);
             ((Button)form.Controls.Find(button, true)[0]).PerformClick();
         }

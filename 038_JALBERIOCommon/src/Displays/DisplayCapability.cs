@@ -25,5 +25,8 @@ namespace JALBERIO.Common.Displays
         eAccounts = Accounts,
         eEvents = Events,
         eTrends = Trends,
+        Navigation = Pages,
+        Button = Buttons,
+        Led = Leds,
     }
 }

@@ -11,5 +11,6 @@ namespace JALBERIO.Common.Displays
 
         // Members the callers use under these names.
         ACV = 4,
+        Dashboard = 5,
     }
 }

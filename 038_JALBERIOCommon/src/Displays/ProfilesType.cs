@@ -17,6 +17,8 @@ namespace JALBERIO.Common.Displays
         None = 4,
         Logic = 8,
         Numeric = 16,
+        ApplicationPoint = ApplicationProfile,
+        DevicePoint = DeviceProfile,
     }
 
     /// <summary>
@@ -30,5 +32,7 @@ namespace JALBERIO.Common.Displays
         // Members the callers use under these names.
         eApplication = Application,
         eMemory = Memory,
+        Tree = Application,
+        Display = Memory,
     }
 }

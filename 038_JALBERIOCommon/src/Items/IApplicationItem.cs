@@ -54,6 +54,7 @@ namespace JALBERIO.Common.Items
         O = Output,
         InputFromField = Input,
         OutputToField = Output,
+        Read = 5,
     }
 
     /// <summary>

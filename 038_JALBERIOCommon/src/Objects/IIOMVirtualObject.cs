@@ -7,7 +7,7 @@ using JALBERIO.Common.Application;
 namespace JALBERIO.Common.Objects
 {
     // Base interface for objects inner a native I/O Module composite object
-    public interface IIOMVirtualObject : IVirtualObject, IExternalDeviceLinkedObject
+    public interface IIOMVirtualObject : IVirtualObject, IExternalDeviceLinkedObject, IAppObject
     {
         /// <summary>
         /// Key of the I/O module object that holds this inner object.

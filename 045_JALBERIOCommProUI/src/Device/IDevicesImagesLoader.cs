@@ -14,6 +14,19 @@ namespace JALBERIO.CommPro.UI.Device
         eOffLine,
         eRunning,
         eNone,
+
+        // Members the callers use under these names.
+        Normal = eNone,
+        OffLine = eOffLine,
+        OnLine = eRunning,
+        OnLineError = eError,
+        OnLineNotConfigured = eAppLess,
+        // States of a pass-through device; their names are part of its image names.
+        DEFAULT = 5,
+        CAB_PASS_THRU_MODE,
+        CAB_PASS_THRU_STATE,
+        ENGINEER_PASS_THRU_MODE,
+        ENGINEER_PASS_THRU_STATE,
     }
     public interface IDevicesImagesLoader
     {

@@ -12,6 +12,7 @@ namespace JALBERIO.CommPro.UI.Layout
 
         // Members the callers use under these names.
         OFFICE_2007_BLUE = PanelStyle,
+        CaptionOnly = PanelStyle,
     }
 
     /// <summary>
@@ -61,6 +62,15 @@ namespace JALBERIO.CommPro.UI.Layout
         SixtyFive = Percentage_65,
         NinetyFive = Percentage_95,
         FILL = Percentage_Max,
+        Percent75 = Percentage_75,
+        PERCENTAGE25 = Percentage_25,
+        PERCENTAGE75 = Percentage_75,
+        KEY_WIDTH_50 = Percentage__5,
+        KEY_WIDTH_250 = Percentage_25,
+        KEY_WIDTH_400 = Percentage_40,
+        KEY_WIDTH_450 = Percentage_45,
+        KEY_WIDTH_600 = Percentage_60,
+        KEY_WIDTH_950 = Percentage_95,
     }
 
 

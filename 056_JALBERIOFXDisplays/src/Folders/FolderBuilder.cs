@@ -180,6 +180,13 @@ namespace JALBERIO.FX.Displays.Folders
 
 		        switch (fType)
 		        {
+			        case FolderTypeEnum.Home:
+				        // The home folder holds the home page only and is named after its folder type.
+				        name = folderType.DefaultName;
+				        folder = new Folder(name, name, folderType, addToMenu, level, _dispApp);
+				        page = _createSystemPage(folder, PageTypeEnum.HOME, name);
+				        folder.Pages.Add(page);
+				        break;
 			        case FolderTypeEnum.Alarm:
                         name = ((LanguagesInfo)_dispApp.Display.LanguagesInfo).GetApplicationTextString(_dispApp.MasterLanguage, 3, 1);               
 				        folder = new Folder(name, name, folderType, addToMenu, level, _dispApp);

@@ -1,6 +1,6 @@
 using System.Drawing;
 using System.Collections.Generic;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays;
 using JALBERIO.FX.Displays.UI.Controls;
 
 namespace JALBERIO.FX.Displays.UI.Controls.Designer

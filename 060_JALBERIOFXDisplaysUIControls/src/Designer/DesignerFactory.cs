@@ -12,18 +12,18 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
         /// Create a surface for the displayer
         /// </summary>
         /// <param name="display">The display.</param>
-        public static IPageSurface CreateSurface(Interfaces.IDisplay display)
+        public static IPageSurface CreateSurface(JALBERIO.Common.Displays.IDisplay display)
         {
             // Only these three categories get a surface. Any other category throws
             // ArgumentOutOfRangeException carrying the category as the actual value.
             switch (display.Category)
             {
                 // SegmentI gets the same dot-matrix surface as DotMatrix.
-                case Interfaces.DisplayCategoryEnum.SegmentI:
+                case JALBERIO.Common.Displays.DisplayCategoryEnum.Graphic:
                     return CreateDotMatrixSurface(display);
-                case Interfaces.DisplayCategoryEnum.DotMatrix:
+                case JALBERIO.Common.Displays.DisplayCategoryEnum.Matrix:
                     return CreateDotMatrixSurface(display);
-                case Interfaces.DisplayCategoryEnum.Segment10S:
+                case JALBERIO.Common.Displays.DisplayCategoryEnum.Segment:
                     return CreateSegmentSurface(display);
                 default:
                     throw new ArgumentOutOfRangeException("display", display.Category, "Category not yet supported.");
@@ -34,7 +34,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
         /// Create a dotmatrix surface for non-Segment displayer
         /// </summary>
         /// <param name="display">The display.</param>
-        private static IPageSurface CreateDotMatrixSurface(Interfaces.IDisplay display)
+        private static IPageSurface CreateDotMatrixSurface(JALBERIO.Common.Displays.IDisplay display)
         {
             // Create surface
             MUI surface = new MUI();
@@ -126,7 +126,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
         /// Create a segment surface for segment displayer
         /// </summary>
         /// <param name="display">The display.</param>
-        private static IPageSurface CreateSegmentSurface(Interfaces.IDisplay display)
+        private static IPageSurface CreateSegmentSurface(JALBERIO.Common.Displays.IDisplay display)
         {
 
             // Create surface

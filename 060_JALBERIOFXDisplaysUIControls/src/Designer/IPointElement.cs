@@ -1,5 +1,5 @@
 using System;
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays.Points;
 
 namespace JALBERIO.FX.Displays.UI.Controls.Designer
 {

@@ -8,9 +8,9 @@ using System.Windows.Forms;
 
 using JALBERIO.Common.Items;
 using JALBERIO.Common.UI;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Pages;
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Pages;
+using JALBERIO.Common.Displays.Points;
 
 namespace JALBERIO.FX.Displays.UI.Controls.Designer
 {
@@ -249,9 +249,9 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
         /// </summary>
         private UIElement CreateContainerPointElement(IPoint point)
         {
-            if (mApplication.Display.Category == DisplayCategoryEnum.Panel)
+            if (mApplication.Display.Category == DisplayCategoryEnum.Segment)
             {
-                bool isHorizontal = (mApplication.Display.Family == DisplayFamily.Horizontal);
+                bool isHorizontal = (mApplication.Display.Family == DisplayFamily.LCD);
                 return new ContainerSegmentPointElement(point, isHorizontal, false);
             }
             else
@@ -267,13 +267,13 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
         {
             switch (point.Type.Id)
             {
-                case PointTypeEnum.Control:
-                case PointTypeEnum.Button:
-                case PointTypeEnum.Status:
-                case PointTypeEnum.Bargraph:
-                case PointTypeEnum.Setpoint:
-                case PointTypeEnum.StringData:
-                case PointTypeEnum.Logic:
+                case PointTypeEnum.N1:
+                case PointTypeEnum.N2:
+                case PointTypeEnum.N4:
+                case PointTypeEnum.Float:
+                case PointTypeEnum.Enum:
+                case PointTypeEnum.System:
+                case PointTypeEnum.Preference:
                 case PointTypeEnum.Time:
                 case PointTypeEnum.Date:
                     mPageDesigner.UIElements.Add(CreateContainerPointElement(point));
@@ -483,7 +483,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
                 {
                     // CheckAdding may fill adderrors and return an existing point that has to be
                     // removed; the host is sent Remove for that point before Add for the new one.
-                    IPoint associatedPointRemoved = mPage.CheckAdding(point, ref adderrors);
+                    IPoint associatedPointRemoved = mPage.CheckAdding(point, out adderrors);
                     if (adderrors == PointAddingErrors.RowError || associatedPointRemoved != null)
                     {
                         pageRemoved = true;
@@ -607,9 +607,9 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
         {
             mnuAlign.Enabled = e.MultipleSelection;
             mnuEdit.Enabled = !e.MultipleSelection;
-            mnuFit.Visible = !(mApplication.Display.Category == DisplayCategoryEnum.Panel);
-            mnuAlign.Visible = !(mApplication.Display.Category == DisplayCategoryEnum.Panel);
-            if (mApplication.Display.Category == DisplayCategoryEnum.Panel)
+            mnuFit.Visible = !(mApplication.Display.Category == DisplayCategoryEnum.Segment);
+            mnuAlign.Visible = !(mApplication.Display.Category == DisplayCategoryEnum.Segment);
+            if (mApplication.Display.Category == DisplayCategoryEnum.Segment)
             {
                 toolStripSeparator2.Visible = false;
             }

@@ -1,7 +1,7 @@
 using System;
 using System.Windows.Forms;
-using JALBERIO.FX.Displays.Interfaces.Accounts;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays.Accounts;
+using JALBERIO.Common.Displays;
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
 {

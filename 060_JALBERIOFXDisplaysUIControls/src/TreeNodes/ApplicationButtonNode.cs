@@ -1,5 +1,5 @@
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Buttons;
 using System.IO;
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes

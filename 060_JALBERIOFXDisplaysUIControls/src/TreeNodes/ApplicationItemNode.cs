@@ -46,7 +46,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
 
             if (applicationItem.IsFieldItem.GetType() is IFieldItem)
             {
-                if (applicationItem.Direction == JALBERIO.Common.Types.eDirection.Input)
+                if (applicationItem.Direction == eDirection.Input)
                     base.ImageIndex = 5;
                 else
                 {
@@ -66,13 +66,13 @@ namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
                     // the default image.
                     switch (applicationItem.Direction)
                     {
-                        case JALBERIO.Common.Types.eDirection.Read:
+                        case eDirection.Read:
                             base.ImageIndex = 2;
                             break;
-                        case JALBERIO.Common.Types.eDirection.Input:
+                        case eDirection.Input:
                             base.ImageIndex = 3;
                             break;
-                        case JALBERIO.Common.Types.eDirection.Output:
+                        case eDirection.Output:
                             throw new InvalidProgramException("Unsupported direction.");
                     }
                 }

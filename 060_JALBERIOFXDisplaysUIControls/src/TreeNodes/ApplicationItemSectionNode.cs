@@ -1,6 +1,5 @@
 using System;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Applications.BacnetObjects;
+using JALBERIO.Common.Displays;
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
 {

@@ -1,4 +1,4 @@
-using JALBERIO.FX.Displays.Interfaces.Leds;
+using JALBERIO.Common.Displays.Leds;
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
 {

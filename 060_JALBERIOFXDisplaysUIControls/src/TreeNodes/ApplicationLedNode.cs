@@ -1,5 +1,5 @@
-using JALBERIO.FX.Displays.Interfaces.Leds;
-using JALBERIO.FX.Displays.Interfaces;
+using JALBERIO.Common.Displays.Leds;
+using JALBERIO.Common.Displays;
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes {
 	internal class ApplicationLedNode : CustomTreeNode<IApplicationLed> {

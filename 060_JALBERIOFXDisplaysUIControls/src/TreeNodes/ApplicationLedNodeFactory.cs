@@ -1,7 +1,7 @@
 using System;
 using System.Windows.Forms;
-using JALBERIO.FX.Displays.Interfaces; 
-using JALBERIO.FX.Displays.Interfaces.Leds;
+using JALBERIO.Common.Displays; 
+using JALBERIO.Common.Displays.Leds;
 
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes

@@ -1,4 +1,4 @@
-using JALBERIO.FX.Displays.Interfaces.Folders;
+using JALBERIO.Common.Displays.Folders;
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
 {

@@ -2,7 +2,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
 {
     using System;
 
-    using JALBERIO.FX.Displays.Interfaces.Folders;
+    using JALBERIO.Common.Displays.Folders;
 
     /// <summary>
     /// Tree node for a folder, with an icon chosen by folder type; indexes refer to the image list

@@ -1,4 +1,4 @@
-using JALBERIO.FX.Displays.Interfaces.Languages;
+using JALBERIO.Common.Displays.Languages;
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
 {

@@ -1,7 +1,7 @@
 using System;
 using System.Windows.Forms;
-using JALBERIO.FX.Displays.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Languages;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Languages;
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
 {

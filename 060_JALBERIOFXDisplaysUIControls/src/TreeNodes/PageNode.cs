@@ -1,5 +1,5 @@
 using System;
-using JALBERIO.FX.Displays.Interfaces.Pages;
+using JALBERIO.Common.Displays.Pages;
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
 {

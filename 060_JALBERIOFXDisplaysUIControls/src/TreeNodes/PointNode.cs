@@ -1,6 +1,6 @@
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays.Points;
 
-using JALBERIO.FX.Displays.Interfaces.Pages;
+using JALBERIO.Common.Displays.Pages;
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
 {

@@ -5,14 +5,14 @@ namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
     /// <summary>
     /// Task collection node used to group tasks exposed by an <see cref="IApplicationButton"/> .
     /// </summary>
-    class TaskContainerNode : CustomTreeNode<Common.Collections.GenericSet<Interfaces.Buttons.IApplicationTask>>
+    class TaskContainerNode : CustomTreeNode<Common.Collections.GenericSet<JALBERIO.Common.Displays.Buttons.IApplicationTask>>
     {
         #region Private members
         /// <summary>
         /// This records whether the node groups the on-press or the on-release tasks of the button.
         /// </summary>
         private TaskType mTaskType ;
-        private Interfaces.Buttons.IApplicationButton mAssociatedButton = null;
+        private JALBERIO.Common.Displays.Buttons.IApplicationButton mAssociatedButton = null;
         #endregion
 
         #region Constructor
@@ -24,7 +24,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
         /// <param name="taskType">Used to detect collection type, On press or On release.</param>
         /// <param name="taskCollection">The task collection to be displayed.</param>
         /// <param name="text">The node Text.</param>
-        public TaskContainerNode(Interfaces.Buttons.IApplicationButton associatedButton, TaskType taskType, Common.Collections.GenericSet<Interfaces.Buttons.IApplicationTask> taskCollection, string text)
+        public TaskContainerNode(JALBERIO.Common.Displays.Buttons.IApplicationButton associatedButton, TaskType taskType, Common.Collections.GenericSet<JALBERIO.Common.Displays.Buttons.IApplicationTask> taskCollection, string text)
             : base(taskCollection)
         {
             this.Text = text;
@@ -46,7 +46,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
         /// <summary>
         /// Gets the button on whose <see cref="ITask"/> Sub_node is related.
         /// </summary>
-        public Interfaces.Buttons.IApplicationButton AssociatedButton
+        public JALBERIO.Common.Displays.Buttons.IApplicationButton AssociatedButton
         {
             get{return mAssociatedButton;}
         }

@@ -1,8 +1,6 @@
-using JALBERIO.Common.Interfaces;
-using JALBERIO.FX.Displays.Interfaces.Buttons;
-using F = JALBERIO.FX.Displays.Interfaces.Folders;
-using JALBERIO.FX.Displays.Interfaces.Pages;
-using JALBERIO.FX.Displays.Interfaces.Dashboard.Recipe;
+using JALBERIO.Common.Displays.Buttons;
+using F = JALBERIO.Common.Displays.Folders;
+using JALBERIO.Common.Displays.Pages;
 
 namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
 {

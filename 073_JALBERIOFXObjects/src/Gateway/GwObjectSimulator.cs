@@ -4,7 +4,7 @@ namespace JALBERIO.FX.Objects.Gateway
     /// Tracks how many inputs, outputs and attributes a gateway object holds against its limits
     /// while objects are being built.
     /// </summary>
-    internal class GwObjectSimulator
+    public class GwObjectSimulator
     {
         int m_nNumOutputs;
         int m_nNumAttribs;
@@ -16,22 +16,22 @@ namespace JALBERIO.FX.Objects.Gateway
         /// leaves 8 inputs for points.
         /// </summary>
         int m_nNumInputs = 2;
-        internal GwObjectSimulator(int nMaxNumInputs, int nMaxNumOutputs, int nMaxNumAttribs)
+        public GwObjectSimulator(int nMaxNumInputs, int nMaxNumOutputs, int nMaxNumAttribs)
         {
             m_nMaxNumInputs = nMaxNumInputs;
             m_nMaxNumOutputs = nMaxNumOutputs;
             m_nMaxNumAttribs = nMaxNumAttribs;
         }
 
-        internal bool CanAddInput()
+        public bool CanAddInput()
         {
             return m_nNumInputs < m_nMaxNumInputs;
         }
-        internal bool CanAddOutput()
+        public bool CanAddOutput()
         {
             return m_nNumOutputs < m_nMaxNumOutputs;
         }
-        internal bool CanAddAttribute()
+        public bool CanAddAttribute()
         {
             return m_nNumAttribs < m_nMaxNumAttribs;
         }
@@ -40,7 +40,7 @@ namespace JALBERIO.FX.Objects.Gateway
         /// When the count is already at the limit this returns false and leaves the count
         /// unchanged. The same holds for outputs and attributes.
         /// </summary>
-        internal bool IncrementInputs()
+        public bool IncrementInputs()
         {
             if (m_nNumInputs < m_nMaxNumInputs)
             {
@@ -50,7 +50,7 @@ namespace JALBERIO.FX.Objects.Gateway
             else
                 return false;
         }
-        internal bool IncrementOutputs()
+        public bool IncrementOutputs()
         {
             if (m_nNumOutputs < m_nMaxNumOutputs)
             {
@@ -60,7 +60,7 @@ namespace JALBERIO.FX.Objects.Gateway
             else
                 return false;
         }
-        internal bool IncrementAttributes()
+        public bool IncrementAttributes()
         {
             if (m_nNumAttribs < m_nMaxNumAttribs)
             {

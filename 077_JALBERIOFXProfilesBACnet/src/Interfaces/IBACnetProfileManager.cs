@@ -13,7 +13,10 @@ namespace JALBERIO.FX.Profiles.BACnet.Interfaces
 	public interface IBACnetProfileManager
 	{
     #region Properties
-
+    /// <summary>
+    /// The unit system of the profiles the manager's user creates and shows.
+    /// </summary>
+    MeasureSystem MeasureSystem { get; set; }
     #endregion
 
     #region Methods

@@ -1,10 +1,7 @@
 using System;
 using System.Windows.Forms;
-using JALBERIO.Common.Designers;
-using JALBERIO.Common.Items.LON.LNSClientPlugIn;
 using JALBERIO.Common.Network.LON;
 using JALBERIO.Common.Types;
-using JALBERIO.Common.UI.Helper;
 using JALBERIO.FX.Compilers;
 using JALBERIO.FX.Profiles.LON;
 using JALBERIO.FX.UI.LON;

@@ -154,7 +154,7 @@ namespace JALBERIO.FX.UI.LON.Control
                 return oRow.AppPoint.IsPermanent;
         }
 
-        protected JALBERIO.Common.Types.eDirection GetDirection(DataGridViewRowPoint oRow)
+        protected JALBERIO.Common.Items.eDirection GetDirection(DataGridViewRowPoint oRow)
         {
             LONNetworkItem oLONItem =
                 (LONNetworkItem)oRow.LONNetworkItem;

@@ -1,5 +1,4 @@
 using JALBERIO.Common;
-using JALBERIO.Common.Expert;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Network.LON;

@@ -5,10 +5,7 @@ using JALBERIO.Common.Application.ConfiguarableMethod;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Network;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
-using BACnetCore.Messages;
-using JALBERIO.FX.Profiles.BACnet.Structure;
 using JALBERIO.Common.Objects;
-using BACnetCore.Interfaces;
 
 namespace JALBERIO.FXBuilder.Plugins.Express.Server.Distillers
 {

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common.Application;
 using JALBERIO.FXBuilder.Express.Server.HwObjects;
@@ -18,7 +17,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.IOM
     public class DeviceIOMCouple
     {
         private IDevice m_Device;
-        private IReadOnlyList<IOMApplicationModel> m_IOMs;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IOMApplicationModel> m_IOMs;
         private IOMChannelRequest m_IOMChannelRequest;
         /// <summary>
         /// Estimated number of module interface objects, set only by CalculateIOMChannels and zero
@@ -30,6 +29,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.IOM
         public enum eValidationIOError
         {
             None = 0x0,
+            Ok = None,
             AI = 0x1,
             AO = 0x2,
             DI = 0x4,
@@ -218,7 +218,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.IOM
             get { return m_Device; }
         }
 
-        public IReadOnlyList<IOMApplicationModel> IOMs
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IOMApplicationModel> IOMs
         {
             get { return m_IOMs; }
         }
@@ -494,10 +494,10 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.IOM
             return result;
         }
 
-        private int GetNotUniversalDI(IReadOnlyList<DI> oDIs)
+        private int GetNotUniversalDI(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DI> oDIs)
         {
             int numberOfNotUniversalDI = 0;
-            IReadOnlyList<DI> nonUniversalDI = oDIs.FindAll(delegate(DI oDI) { return oDI.HasFixedChannel; });
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DI> nonUniversalDI = oDIs.FindAll(delegate(DI oDI) { return oDI.HasFixedChannel; });
             if (nonUniversalDI != null)
             {
                 numberOfNotUniversalDI = nonUniversalDI.Count;

@@ -6,8 +6,6 @@ using JALBERIO.FXBuilder.Express.Server.HwObjects;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Translation;
-using JALBERIO.NFX.Profiles.BACnet;
 
 namespace JALBERIO.FXBuilder.Plugins.Express.Server.IOM
 {
@@ -28,7 +26,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.IOM
         int m_FreeAO = 0;
         int m_FreeDO = 0;
 
-        IReadOnlyList<IChannel> m_supportedIOMChannels;
+        JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> m_supportedIOMChannels;
         /// <summary>
         /// The channel list is cloned, so changes made here do not reach the module model's list.
         /// </summary>
@@ -42,7 +40,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.IOM
             m_currtentIOMObjects = new List<BaseHwObj>();
         }
 
-        public IReadOnlyList<IChannel> SupportedIOMChannels
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> SupportedIOMChannels
         {
             get { return m_supportedIOMChannels; }
         }
@@ -198,7 +196,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.IOM
         }
         #endregion
 
-        private IReadOnlyList<IChannel> pInitilizeChannels(IIOMModel oIOM)
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> pInitilizeChannels(IIOMModel oIOM)
         {
             return oIOM.SupportedChannels.Clone();
         }

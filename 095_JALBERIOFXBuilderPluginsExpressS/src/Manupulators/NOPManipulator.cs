@@ -1,5 +1,4 @@
 using System.Xml.XPath;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.FX.Applications.Data;
 using JALBERIO.FXBuilder.Plugins.Express.Server.Distillers;
 using JALBERIO.Common.Items;

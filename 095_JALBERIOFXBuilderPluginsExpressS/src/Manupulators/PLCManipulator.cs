@@ -105,7 +105,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Manupulators
                 }
                 oCP.Key = pSearchFreeKey( m_Application.NetworkProfile.NetworkItems );
                 oCP.Value = defaultValue;
-                pSetItemLocation( m_Application, oCP );
+                pSetItemLocation( (IContainerElement)m_Application, (ICanvasElement)oCP );
                 // Marking the point read-only lets a later input with the same value find and
                 // reuse it.
                 oCP.ReadOnly = true;

@@ -3,6 +3,7 @@ using System.Linq;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common.Objects;
+using JALBERIO.Common.Types;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.FXBuilder.Plugins.Express.Server.Distillers;
 using JALBERIO.FX.Common;

@@ -1,9 +1,7 @@
 using System.Windows.Forms;
 
 using JALBERIO.FXBuilder.Plugins.Express.Server.Distillers;
-using JALBERIO.FXBuilder.Plugins.Express.Server.Configurations;
 
-using JALBERIO.Common.Interfaces;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Utilities;
 

@@ -1,8 +1,6 @@
 using JALBERIO.FXBuilder.Plugins;
 using System.Windows.Forms;
-using JALBERIO.FXBuilder.Plugins.Express.Server.Configurations;
 using JALBERIO.Common.Items;
-using JALBERIO.Common.Interfaces;
 using JALBERIO.FXBuilder.Plugins.Express.Server.Distillers;
 using JALBERIO.Common.Utilities;
 

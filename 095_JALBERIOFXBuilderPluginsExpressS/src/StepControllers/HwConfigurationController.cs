@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using JALBERIO.FX.Applications.Data;
 using JALBERIO.FXBuilder.Express.Server.HwObjects;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
-using JALBERIO.Utilities.Safe;
 
 namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
 {
@@ -28,7 +27,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
 
         #region STEP CONTROLLER ====================================================================
 
-        protected override bool DoRollBack(JALBERIO.Utilities.Workflows.CfmEventArgs e)
+        protected override bool DoRollBack(CfmEventArgs e)
         {
             bool flag = false;
 
@@ -49,7 +48,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
             return flag;
         }
 
-        protected override bool DoCommit(JALBERIO.Utilities.Workflows.CfmEventArgs e)
+        protected override bool DoCommit(CfmEventArgs e)
         {
             bool flag = false;
             if (m_Context.SelectedDeviceIOM.NumberOfIOM > 0)
@@ -66,7 +65,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
 
         #region MEMBERS ============================================================================
 
-        public JALBERIO.Utilities.Safe.Memento<JALBERIO.Utilities.Collections.Generics.IReadOnlyList<HwConfigurationController.HwObjConfiguration>> SaveMemento()
+        public Memento<JALBERIO.Utilities.Collections.Generics.IReadOnlyList<HwConfigurationController.HwObjConfiguration>> SaveMemento()
         {
             Memento<JALBERIO.Utilities.Collections.Generics.IReadOnlyList<HwObjConfiguration>> memento =
                 new Memento<JALBERIO.Utilities.Collections.Generics.IReadOnlyList<HwObjConfiguration>>();
@@ -99,7 +98,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
             return memento;
         }
 
-        public void RestoreMemento(JALBERIO.Utilities.Safe.Memento<JALBERIO.Utilities.Collections.Generics.IReadOnlyList<HwConfigurationController.HwObjConfiguration>> memento)
+        public void RestoreMemento(Memento<JALBERIO.Utilities.Collections.Generics.IReadOnlyList<HwConfigurationController.HwObjConfiguration>> memento)
         {
             HwObjConfiguration config;
             foreach (BaseHwObj hwobj in m_Context.HwObjectContainer.AllHwObjects)
@@ -163,7 +162,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
             if (objInfo.Localization == eObjectLocalization.Standard ||
                 m_Context.SelectedDeviceIOM.NumberOfIOM > 0)
             {
-                oHwObj.SetLocalization(objInfo.Localization);
+                oHwObj.SetLocalization(objInfo.Localization, null);
             }
         }
 

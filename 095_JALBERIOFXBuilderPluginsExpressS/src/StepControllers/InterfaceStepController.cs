@@ -5,7 +5,6 @@ using JALBERIO.Common.Displays;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common.Network;
 using JALBERIO.FXBuilder.Plugins.Express.Server.Distillers;
-using JALBERIO.Utilities.Safe;
 
 namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
 {
@@ -63,15 +62,15 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
             {
                 _profiles = new List<IProtocolProfile>();
                 // A profile is stored only when its bit is set in UsedProtocolsFlag.
-                if ((oProfile.UsedProtocolsFlag & (int)eProtocolProfiles.BacNET) == (int)eProtocolProfiles.BacNET)
+                if (((int)oProfile.UsedProtocolsFlag & (int)eProtocolProfiles.BacNET) == (int)eProtocolProfiles.BacNET)
                 {
                     _profiles.Add(oProfile.GetProtocolProfile(eProtocolProfiles.BacNET));
                 }
-                if ((oProfile.UsedProtocolsFlag & (int)eProtocolProfiles.Modbus_RTU) == (int)eProtocolProfiles.Modbus_RTU)
+                if (((int)oProfile.UsedProtocolsFlag & (int)eProtocolProfiles.Modbus_RTU) == (int)eProtocolProfiles.Modbus_RTU)
                 {
                     _profiles.Add(oProfile.GetProtocolProfile(eProtocolProfiles.Modbus_RTU));
                 }
-                if ((oProfile.UsedProtocolsFlag & (int)eProtocolProfiles.N2_SA) == (int)eProtocolProfiles.N2_SA)
+                if (((int)oProfile.UsedProtocolsFlag & (int)eProtocolProfiles.N2_SA) == (int)eProtocolProfiles.N2_SA)
                 {
                     _profiles.Add(oProfile.GetProtocolProfile(eProtocolProfiles.N2_SA));
                 }
@@ -93,7 +92,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
 
         #region STEP CONTROLLER ====================================================================
 
-        protected override bool DoRollBack(JALBERIO.Utilities.Workflows.CfmEventArgs e)
+        protected override bool DoRollBack(CfmEventArgs e)
         {
             bool flag = false;
 
@@ -103,7 +102,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
             return flag;
         }
 
-        protected override bool DoCommit(JALBERIO.Utilities.Workflows.CfmEventArgs e)
+        protected override bool DoCommit(CfmEventArgs e)
         {
             bool flag = false;
 

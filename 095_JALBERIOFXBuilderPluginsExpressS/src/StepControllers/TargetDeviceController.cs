@@ -37,7 +37,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
 
         #region STEP CONTROLLER ====================================================================
 
-        protected override bool DoRollBack(JALBERIO.Utilities.Workflows.CfmEventArgs e)
+        protected override bool DoRollBack(CfmEventArgs e)
         {
             bool flag = false;
             CfmTargetDeviceStepEventArgs eOld = e as CfmTargetDeviceStepEventArgs;
@@ -55,7 +55,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
             flag = true;
             return flag;
         }
-        protected override bool DoCommit(JALBERIO.Utilities.Workflows.CfmEventArgs e)
+        protected override bool DoCommit(CfmEventArgs e)
         {
             CfmTargetDeviceStepEventArgs eNew = e as CfmTargetDeviceStepEventArgs;
             bool flag = false;
@@ -97,7 +97,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
             }
             else
             {
-                throw new JALBERIO.Utilities.Safe.CfmException("Chose a Device!", null, true);
+                throw new CfmException("Chose a Device!", null, true);
             }
 
             return flag;

@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Types;
-using JALBERIO.FXBuilder.Express.Server.Constants;
 using JALBERIO.FXBuilder.Express.Server.HwObjects;
 using JALBERIO.FXBuilder.Plugins.Express.Server;
 using JALBERIO.UI.UserControls.TableDataGridView;
@@ -128,7 +127,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
         public override object GetValue(JALBERIOGridRow oJALBERIOGridRow, int column)
         {
             AI oAi = oJALBERIOGridRow.BoundItem as AI;
-            IReadOnlyList<IChannel> scanningChannels = m_ChannelDeployer.GetScanningChannels(oAi);
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> scanningChannels = m_ChannelDeployer.GetScanningChannels(oAi);
             List<IExternalDeviceType> validSetups = GetValidSetups(oAi, scanningChannels);
             object val = null;
             switch (column)

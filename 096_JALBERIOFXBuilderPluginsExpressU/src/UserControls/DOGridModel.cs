@@ -2,10 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using JALBERIO.Common.Devices;
-using JALBERIO.FXBuilder.Express.Server.HwObjects;
 using JALBERIO.FXBuilder.Plugins.Express.Server;
 using JALBERIO.FXBuilder.Plugins.Express.Server.Filters;
-using JALBERIO.FXBuilder.Plugins.Express.Server.HwObjects;
+using JALBERIO.FXBuilder.Express.Server.HwObjects;
 using JALBERIO.UI.UserControls.TableDataGridView;
 using JALBERIO.Utilities.Collections.Generics;
 

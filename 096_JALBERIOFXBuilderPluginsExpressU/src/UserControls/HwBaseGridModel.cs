@@ -10,9 +10,7 @@ using JALBERIO.Common.Types;
 using JALBERIO.FXBuilder.Express.Server.HwObjects;
 using JALBERIO.FXBuilder.Plugins.Express.Server;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
-using JALBERIO.FXBuilder.Plugins.Express.UI.Dialogs;
 using JALBERIO.FXBuilder.Plugins.Express.UI.UserControls;
-using JALBERIO.FXBuilder.Plugins.Express.UI.UserControls.FwPanel;
 using JALBERIO.UI.UserControls.TableDataGridView;
 using JALBERIO.Utilities.Collections.Generics;
 
@@ -62,7 +60,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
         /// <summary>
         /// All iom that are made for the same device
         /// </summary>
-        protected IReadOnlyList<IOMApplicationModel> m_UsableIOMs = null;
+        protected JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IOMApplicationModel> m_UsableIOMs = null;
 
         /// <summary>
         /// Selects the scanning channels of an object
@@ -91,7 +89,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
 
             m_warningColumn = warningColumn;
 
-            IReadOnlyList<IDeviceApplication> devAppls = oContext.ApplicationTemplate.DeviceApplications;
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IDeviceApplication> devAppls = oContext.ApplicationTemplate.DeviceApplications;
             IDevice device = devAppls[0].Device;
 
             // Every object with ExternalIndex >= 0 indexes into this list, so its order must match
@@ -121,7 +119,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
         }
         #region Grid Management Methods
 
-        protected object GetUIChannel(IReadOnlyList<IChannel> scanningChannels, int numCh)
+        protected object GetUIChannel(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> scanningChannels, int numCh)
         {
             // Find returns null when numCh is not among the scanning channels, so the UIChannel
             // may wrap null and its members would then throw.
@@ -204,7 +202,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
                 connextionType.UseChannel(oHwObj.IOMDestinationChannel);
             }
 
-            IReadOnlyList<IChannel> scanningChannels = m_ChannelDeployer.GetScanningChannels(oHwObj);
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> scanningChannels = m_ChannelDeployer.GetScanningChannels(oHwObj);
             // If every scanning channel is in use, the last one is taken; if the list is empty,
             // channel 0 is set.
             int newChannelValue = 0;
@@ -307,7 +305,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
             {
                 if (ch.ChannelNumber == oHwObj.GetChannel(oHwObj.MappedChannelIndex))
                 {
-                    IReadOnlyList<IExternalDeviceType> externals = new ReadOnlyList<IExternalDeviceType>(ch.SupportedExternalDeviceTypes);
+                    JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IExternalDeviceType> externals = new ReadOnlyList<IExternalDeviceType>(ch.SupportedExternalDeviceTypes);
                     AI oAi = oHwObj as AI;
                     // When the AI has an intersection map, only sensor types whose firmware id
                     // appears in it are offered.
@@ -530,7 +528,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
                     int xChannelIndex = x.GetChannel(x.MappedChannelIndex);
                     int yChannelIndex = y.GetChannel(y.MappedChannelIndex);
 
-                    IReadOnlyList<IChannel> lretls = m_chDeployer.GetScanningChannels(x);
+                    JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> lretls = m_chDeployer.GetScanningChannels(x);
                     // Find returns null if an object's channel is not among its scanning channels,
                     // and Description below would then throw.
                     IChannel xChannelIndexMp = lretls.Find(delegate(IChannel ch) { return ch.ChannelNumber == xChannelIndex; });

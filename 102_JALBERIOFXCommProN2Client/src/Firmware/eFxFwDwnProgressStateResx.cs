@@ -22,6 +22,40 @@ namespace JALBERIO.FXCommProN2.Client.Firmware
         FW_EXECUTING_UPLOAD_DEVICE_CAL,
         FW_EXECUTING_DWN_DEVICE_CAL,
         
-        FW_ERROR
+        FW_ERROR,
+
+        // Texts of the firmware progress, named as the resource keys GENERIC.<NAME> read by the UI.
+        Init,
+        OpeningDevice,
+        ReadBootFwVersion,
+        ReadTargetCfgVersion,
+        ReadCfg,
+        ReadFw,
+        CreateFwDwn,
+        StartingDevice,
+        AcknowledgingSave,
+        SavingConfigBackup,
+        CreatingRestartCheck,
+        Download,
+        DownloadCheck,
+        Ready,
+        Completed,
+        Restarting,
+        Terminating,
+        fwStart,
+        fwNone,
+        fwReboot,
+        fwDwnKernel,
+        fwDwnDisplayCal,
+        fwErase524K,
+        fwEraseSpecial,
+        fwDwnRestart,
+        fwBackupDevCal,
+        fwDwnDevCal,
+        fwDwnok,
+        fwDwnFinished,
+        fwDwnError,
+        fwErrorDwnKrn,
+        fwErrorUlDoCal
     }
 }

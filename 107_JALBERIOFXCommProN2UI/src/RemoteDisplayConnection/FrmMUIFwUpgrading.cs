@@ -91,6 +91,27 @@ namespace JALBERIO.FXCommProN2.UI.RemoteDisplayConnection
         {
             _FrmMUIFwUpgrading(frmIcon, Caption, rsm, netInterface, client, deviceFamily, FileFw, DeviceAddress, upgradeMode, bootProtected);
         }
+        /// <summary>
+        /// The display reached through its own connection: the device is probed in MUI mode, and its
+        /// family gives the display firmware file.
+        /// </summary>
+        public FrmMUIFwUpgrading(IN2NetworkInterface netInterface,
+            System.Resources.ResourceManager rsm,
+            IN2Client client)
+        {
+            InitializeComponent();
+            _rsm = rsm;
+            _networkInterface = netInterface;
+            _client = client;
+            _upgradeMode = eFwUpgradingMode.FwMuiMode;
+            _InitializeNetworkDevice();
+            _deviceFamily = _networkDevice != null ? FwUtils.ReadDeviceFamily(_networkDevice) : eFwDeviceFamily.eFX_Family_Unknown;
+            _fileFw = FwUtils.FwDisplayKernelAllFile(_deviceFamily);
+            Utils.SetFormTextFromResx(_rsm, this);
+            _InitializeControls();
+            _InitializeMultilanguageConsts();
+            this.StartPosition = FormStartPosition.CenterScreen;
+        }
         private void _FrmMUIFwUpgrading(System.Drawing.Icon frmIcon, 
             string Caption,
             System.Resources.ResourceManager rsm,            

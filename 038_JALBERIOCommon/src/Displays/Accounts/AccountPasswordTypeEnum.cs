@@ -10,7 +10,12 @@ namespace JALBERIO.Common.Displays.Accounts
         /// Alphanumeric = 0 is the default; IAccountsInfo.PasswordType reports which kind applies.
         /// </summary>
         Alphanumeric = 0,
-        Numeric      = 1
+        Numeric      = 1,
+
+        // Members the callers use under these names.
+        NotVisible = 2,
+        Visible = 3,
+        Keypad = 4,
     }
 
 } // End of namespace JALBERIO.Common.Displays.Accounts

@@ -11,6 +11,6 @@ namespace JALBERIO.Common.Displays.Compilers
 
         // Members the callers use under these names.
         ASCII = Ascii,
-        AzBCDText = 5,
+        AzBCDText = Ascii,
     }
 }

@@ -87,5 +87,16 @@ namespace JALBERIO.Common.Displays.Folders
         ListThresholds = 76,
         ListUserConfigurationCostants = 77,
         EventAlerts = 78,
+        DigitalAlarm = 79,
+        Graphic = 80,
+        Group = 81,
+        Log = 82,
+        MimicBlock = 83,
+        Numeric = 84,
+        Properties = 85,
+        Textual = 86,
+        Tools = 87,
+        Composite = 88,
+        PointsList = 89,
     }
 }

@@ -44,5 +44,14 @@ namespace JALBERIO.Common.Displays.Pages
         ReadOnly = 268435456,
         ElementMaxNbrReached = 536870912,
         NotAllowed = 1073741824,
+        RowError = TheRowIsInUse,
+        LocationError = PointOutOfPage,
+        AlreadyExistingError = PointOverlapped,
+        FPError = TooManyFloatPoint,
+        LogicError = TooManyLogicPoint,
+        N1Error = TooManyN1Point,
+        N2Error = TooManyN2Point,
+        N4Error = TooManyN4Point,
+        SNVTTypeError = UnsupportedSNVT,
     }
 } //End of PointAddingErrors enum...

@@ -119,5 +119,10 @@ namespace JALBERIO.Common.Displays.Points
         systemPoint = System,
         EventTime = Time,
         EventDate = Date,
+        Enumeration = Enum,
+        Numeric = 89,
+        Animation = 90,
+        Frame = 91,
+        Sound = 92,
     }
 }

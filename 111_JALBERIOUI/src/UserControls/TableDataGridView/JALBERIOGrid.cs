@@ -89,6 +89,11 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
 
         private ITableModel _tableModel;
         private JALBERIOGridRow m_oSelectedRow;
+        /// <summary>
+        /// The row the model is refreshing: Mono raises CellValueChanged for each cell it writes, also
+        /// with an equal value, and that must not refresh the row again.
+        /// </summary>
+        private JALBERIOGridRow m_oRefreshingRow;
         private DataGridViewCell m_oSelectedCell;
         private bool m_bValidateOnLostFocus;
         private object m_oPrevValue;
@@ -763,10 +768,21 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
 
             // Cancel here only skips refreshing the row. The new value is already stored in the
             // cell.
-            if (!v_bIsCancel)
+            if (!v_bIsCancel && v_oRow != m_oRefreshingRow)
             {
                 v_oRow.Refresh();
-                if (this._tableModel != null) this._tableModel.RefreshRow(v_oRow);
+                if (this._tableModel != null)
+                {
+                    m_oRefreshingRow = v_oRow;
+                    try
+                    {
+                        this._tableModel.RefreshRow(v_oRow);
+                    }
+                    finally
+                    {
+                        m_oRefreshingRow = null;
+                    }
+                }
             }
         }
 

@@ -25,6 +25,10 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
 		private Rectangle m_oImageExpandedBounds;
 		private bool m_bAllowPreciseClickToToggleCollapsed;
 
+		public JALBERIOTreeGridCell() : this(null)
+		{
+		}
+
 		public JALBERIOTreeGridCell(Image oImage)
 		{
 			m_oItemImage=oImage;

@@ -1,8 +1,8 @@
-using JALBERIO.FX.Displays.Interfaces.Points;
+using JALBERIO.Common.Displays.Points;
 
 namespace JALBERIO.FX.Displays.UI 
 {
-    public class SystemPoints : System.Collections.ObjectModel.Collection<JALBERIO.FX.Displays.Interfaces.Points.ISystem>
+    public class SystemPoints : System.Collections.ObjectModel.Collection<JALBERIO.Common.Displays.Points.ISystem>
     {
         public SystemPoints(ISystemPointType pointType) : base()
         {

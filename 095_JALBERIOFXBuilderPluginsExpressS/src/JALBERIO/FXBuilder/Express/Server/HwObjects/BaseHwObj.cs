@@ -287,7 +287,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         /// <summary>
         /// Attach the object to the IOM or the application
         /// </summary>
-        public void SetLocalization(eObjectLocalization value, IReadOnlyList<IChannel> channels)
+        public void SetLocalization(eObjectLocalization value, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> channels)
         {
             // The channel list is not used; only the localization changes.
             m_Localization = value;
@@ -342,7 +342,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             }
             else
             {
-                IApplicationItem oAppItem = oChSet.SetupInput.ApplicationProfileTerminalItem;
+                IApplicationItem oAppItem = ((IConnectionItem)oChSet.SetupInput).ApplicationProfileTerminalItem;
                 // A permanent terminal item gets the value too, or its type default when the value
                 // is out of range, so the item and the attribute stay in step.
                 if ((oAppItem != null) && oAppItem.IsPermanent)
@@ -391,7 +391,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             }
             else
             {
-                IApplicationItem oAppItem = oChSet.ChannelInput.ApplicationProfileTerminalItem;
+                IApplicationItem oAppItem = ((IConnectionItem)oChSet.ChannelInput).ApplicationProfileTerminalItem;
                 if ((oAppItem != null) && oAppItem.IsPermanent)
                 {
                     // The channel has associated with some permanent IO           
@@ -445,7 +445,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
                 oAttribute.Value = oType.GetDefault();
         }
 
-        private void pResetChannelType(IReadOnlyList<IChannel> selectedChannels)
+        private void pResetChannelType(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> selectedChannels)
         {
             TypeBuilder oTypeBuilder = TypeBuilder.GetInstance();
 
@@ -467,7 +467,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             }
         }
 
-        private void pResetSetupType(IReadOnlyList<IChannel> selectedChannels)
+        private void pResetSetupType(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> selectedChannels)
         {
             // Type reset only for SetupAttribute
             if (m_wrappedObject.SetupAttribute.Length > 0  && m_wrappedObject.SetupAttribute[0] != null)
@@ -509,7 +509,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         /// <param name="channels"></param>
         /// <param name="chNumber"></param>
         /// <param name="inUse"></param>
-        private void pUseChannel(IReadOnlyList<IChannel> channels, int chNumber, bool inUse)
+        private void pUseChannel(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> channels, int chNumber, bool inUse)
         {
             IChannel current = channels.Find(ch => ch.ChannelNumber == chNumber);
             // An unknown channel number is ignored.
@@ -524,7 +524,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             IEnumValue oSetup = (oChSet.Setup as IEnumValue);
             if (oChSet.SetupInput != null)
             {
-                IApplicationItem oAppItem = oChSet.SetupInput.ApplicationProfileTerminalItem;
+                IApplicationItem oAppItem = ((IConnectionItem)oChSet.SetupInput).ApplicationProfileTerminalItem;
                 if ((oAppItem != null) && oAppItem.IsPermanent)
                 {
                     // A permanent terminal item takes precedence over the stored setup.
@@ -541,7 +541,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             int iChannel = oChSet.ChannelNumber;
             if (oChSet.ChannelInput != null)
             {
-                IApplicationItem oAppItem = oChSet.ChannelInput.ApplicationProfileTerminalItem;
+                IApplicationItem oAppItem = ((IConnectionItem)oChSet.ChannelInput).ApplicationProfileTerminalItem;
                 if ((oAppItem != null) && oAppItem.IsPermanent)
                 {
                     // The item value is read as a float and rounded to the nearest integer, e.g.
@@ -552,7 +552,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             return iChannel;
         }
 
-        protected abstract IReadOnlyList<IChannel> pGetValidChannels(IReadOnlyList<IChannel> channels);
+        protected abstract JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> pGetValidChannels(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> channels);
 	}
 
     /// <summary>
@@ -562,7 +562,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
     {
         #region private Members
 
-        private IReadOnlyList<IState> m_IntersectionMap;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IState> m_IntersectionMap;
         #endregion
 
         #region Ctor
@@ -600,7 +600,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             }
         }
 
-        public IReadOnlyList<IState> IntersectionMap
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IState> IntersectionMap
         {
             get
             {
@@ -608,9 +608,9 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             }
         }
         #endregion
-        protected override IReadOnlyList<IChannel> pGetValidChannels(IReadOnlyList<IChannel> channels)
+        protected override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> pGetValidChannels(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> channels)
         {
-            IReadOnlyList<IChannel> oRet = null;
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oRet = null;
             if (channels != null)
             {
                 eChannelType chType = eChannelType.Hardware_Data;
@@ -639,9 +639,9 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         {
         }
         #endregion
-        protected override IReadOnlyList<IChannel> pGetValidChannels(IReadOnlyList<IChannel> channels)
+        protected override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> pGetValidChannels(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> channels)
         {
-            IReadOnlyList<IChannel> oRet = null;
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oRet = null;
             if (channels != null)
             {
                 // AO only accepts hardware data output channels, whatever its localization.

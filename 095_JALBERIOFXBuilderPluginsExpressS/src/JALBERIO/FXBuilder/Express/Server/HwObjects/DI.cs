@@ -46,9 +46,9 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         /// <summary>
         /// Returns null, not an empty list, when no channels are passed in.
         /// </summary>
-        protected override IReadOnlyList<IChannel> pGetValidChannels(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> channels)
+        protected override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> pGetValidChannels(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> channels)
         {
-            IReadOnlyList<IChannel> oChannels = null;
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oChannels = null;
             if (channels != null)
             {
                 oChannels = channels.FindAll(s_GetValidChannels);

@@ -28,7 +28,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         {
             if (this.HasFixedChannel == false) //cannot change the first-output relay fixed-key of the Failure Relay SWObject
             {
-                IReadOnlyList<IChannel> channels = this.m_ChannelDeployer.GetScanningChannels(this);
+                JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> channels = this.m_ChannelDeployer.GetScanningChannels(this);
                 int iCurrentChannelIndex = -1;
                 iCurrentChannelIndex = 0;
                 // When the value is not among the scanning channels the loop ends at Count, and
@@ -104,11 +104,11 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         }
 
         // MappedChannelIndex > 0
-        public IReadOnlyList<DO> Children
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DO> Children
         {
             get
             {
-                IReadOnlyList<DO> oResult = m_ObjectContainer.DOs.FindAll(oDo => oDo.IsChild && oDo.WrappedObject == this.WrappedObject);
+                JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DO> oResult = m_ObjectContainer.DOs.FindAll(oDo => oDo.IsChild && oDo.WrappedObject == this.WrappedObject);
                 return oResult;
             }
         }
@@ -143,9 +143,9 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         /// <summary>
         /// Returns null when no channels are passed in.
         /// </summary>
-        protected override IReadOnlyList<IChannel> pGetValidChannels(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> channels)
+        protected override JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> pGetValidChannels(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> channels)
         {
-            IReadOnlyList<IChannel> oChannels = null;
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oChannels = null;
             if (channels != null)
             {
                 oChannels = channels.FindAll(s_GetValidChannels);

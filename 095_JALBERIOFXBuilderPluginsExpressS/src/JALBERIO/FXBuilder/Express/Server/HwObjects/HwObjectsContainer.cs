@@ -7,7 +7,6 @@ using JALBERIO.Common.Objects;
 using JALBERIO.Common.Application;
 
 using JALBERIO.FXBuilder.Plugins.Express.Server;
-using JALBERIO.Common.Presets;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
@@ -34,12 +33,12 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         /// Snapshot taken in the constructor; RemoveObject does not update it, so it can still hold
         /// removed objects.
         /// </summary>
-        private IReadOnlyList<BaseHwObj> m_AllObjects;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<BaseHwObj> m_AllObjects;
 
-        private IReadOnlyList<IChannel> m_SupportedAIChannels;
-        private IReadOnlyList<IChannel> m_SupportedAOChannels;
-        private IReadOnlyList<IChannel> m_SupportedDIChannels;
-        private IReadOnlyList<IChannel> m_SupportedDOChannels;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> m_SupportedAIChannels;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> m_SupportedAOChannels;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> m_SupportedDIChannels;
+        private JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> m_SupportedDOChannels;
 
         private List<short> m_UsedAIChannels;
         private List<short> m_UsedAOChannels;
@@ -125,7 +124,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             }
         }
 
-        public IReadOnlyList<BaseHwObj> AllHwObjects
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<BaseHwObj> AllHwObjects
         {
             get
             {
@@ -136,7 +135,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         /// <summary>
         /// Each call wraps the live list, so later removals show through it.
         /// </summary>
-        public IReadOnlyList<AI> AIs
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<AI> AIs
         {
             get
             {
@@ -144,21 +143,21 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             }
         }
 
-        public IReadOnlyList<AO> AOs
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<AO> AOs
         {
             get
             {
                 return new ReadOnlyList<AO>(m_AOs);
             }
         }
-        public IReadOnlyList<DI> DIs
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DI> DIs
         {
             get
             {
                 return new ReadOnlyList<DI>(m_DIs);
             }
         }
-        public IReadOnlyList<DO> DOs
+        public JALBERIO.Utilities.Collections.Generics.IReadOnlyList<DO> DOs
         {
             get
             {
@@ -170,7 +169,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
 
         #region ---------------- Private Methods  ----------------------------
 
-        private void ResetAllChannels(IReadOnlyList<IChannel> oChannels)
+        private void ResetAllChannels(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oChannels)
         {
             
             this.ResetChannel(this.m_AIs, oChannels, eChannelType.Analog, eChannelDirection.Input);
@@ -181,18 +180,18 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             
         }
 
-        private void ResetAllSetups(IReadOnlyList<IChannel> oChannels)
+        private void ResetAllSetups(JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oChannels)
         {            
             this.ResetAnalogSetup(this.m_AIs, oChannels, eChannelDirection.Input);
             this.ResetAnalogSetup(this.m_AOs, oChannels, eChannelDirection.Output);
         }
 
-        private void ResetChannel(System.Collections.IEnumerable oHwObjList, IReadOnlyList<IChannel> oChannels, eChannelType chType, eChannelDirection chDir)
+        private void ResetChannel(System.Collections.IEnumerable oHwObjList, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oChannels, eChannelType chType, eChannelDirection chDir)
         {
 
             // Every point of one kind is offered the same choices: all channels of that type and
             // direction, in device order.
-            IReadOnlyList<IChannel> oOrderChannels = oChannels.FindAll(ch => ch.ChannelDirection == chDir && ch.ChannelType == chType);
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oOrderChannels = oChannels.FindAll(ch => ch.ChannelDirection == chDir && ch.ChannelType == chType);
             TypeBuilder oTypeBuilder = TypeBuilder.GetInstance();
 
             IAttribute oChannelAttr; 
@@ -222,12 +221,12 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
 
                 // A stored channel outside the new list is reset to the type default; otherwise
                 // the same state is kept on the new type.
-                if (((IType)oNewEnumType).OutOfRange(oOriginalValue.ToState().Value))
+                if (Converter.OutOfRange((IType)oNewEnumType, oOriginalValue.ToState().Value))
                 {
                     (oChannelAttr as IItem).Value = ((IType)oNewEnumType).GetDefault();
                 }
                 else
-                    (oChannelAttr as IItem).Value = oNewEnumType.CreateValue(oOriginalValue.ToState());
+                    (oChannelAttr as IItem).Value = oNewEnumType.CreateValue(oOriginalValue.ToState().Value);
             }
         }
 
@@ -235,9 +234,9 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         /// Sensor-type choices depend on the channel chosen, so each analog point gets its own list
         /// built from that channel's supported external device types.
         /// </summary>
-        private void ResetAnalogSetup(System.Collections.IEnumerable oHwObjList, IReadOnlyList<IChannel> oChannels, eChannelDirection chDir)
+        private void ResetAnalogSetup(System.Collections.IEnumerable oHwObjList, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oChannels, eChannelDirection chDir)
         {
-            IReadOnlyList<IChannel> oOrderChannels = oChannels.FindAll(ch => ch.ChannelDirection == chDir && ch.ChannelType == eChannelType.Analog);
+            JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oOrderChannels = oChannels.FindAll(ch => ch.ChannelDirection == chDir && ch.ChannelType == eChannelType.Analog);
             TypeBuilder oTypeBuilder = TypeBuilder.GetInstance();
 
             IAttribute oSetupAttr;
@@ -267,7 +266,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
 
                 // A stored setup not offered by the new channel falls back to the default.
                 if (oNewEnumType.States.Find(st => st.Value == originalValue.ToState().Value) != null)
-                    (oSetupAttr as IItem).Value = oNewEnumType.CreateValue(originalValue.ToState());
+                    (oSetupAttr as IItem).Value = oNewEnumType.CreateValue(originalValue.ToState().Value);
                 else
                     (oSetupAttr as IItem).Value = ((IType)oNewEnumType).GetDefault();
             }
@@ -378,7 +377,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         /// not yet used, and records the result as used. A requested channel is not checked against
         /// the used list, so two points asking for the same channel both keep it.
         /// </summary>
-        private short pGetValidChannelNumber(short chNumber, IReadOnlyList<IChannel> oSupportedChannels, List<short> oUsedChannels)
+        private short pGetValidChannelNumber(short chNumber, JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oSupportedChannels, List<short> oUsedChannels)
         {
             short iValidChNum = -1; //-1 not found
             short iFirstValidChNum = -1; //-1 not found

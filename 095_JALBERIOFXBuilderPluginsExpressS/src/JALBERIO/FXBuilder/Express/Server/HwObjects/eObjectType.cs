@@ -14,12 +14,25 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         DO=5,
         UI=6,
         UI_AI=7,
-        UI_DI=8
+        UI_DI=8,
+        AI_ST2=9,
+        AI_ST3=10,
+        AI_ST4=11,
+        DI_NEG=12,
+        Counter=13,
+        ThirdState=14,
+        OneState=DI,
+        InputCounter=DI_IC
     }
 
     public enum eObjectLocalization
     {        
       Device,
-      IOM
+      IOM,
+      Local = Device,
+      Standard = Device,
+      None = Device,
+      UI = IOM,
+      IOMLAN = IOM
     }
 }

@@ -11,7 +11,6 @@ using JALBERIO.Common.Events;
 using JALBERIO.Common.UoM;
 
 using JALBERIO.Skin.RefUri;
-using JALBERIO.Utilities.Generics.Containers;
 using System.Runtime.CompilerServices;
 
 namespace JALBERIO.FXBuilder.Plugin.Express.DataProvider

@@ -1,0 +1,94 @@
+using System.Linq;
+using System.Text.RegularExpressions;
+using JALBERIO.Common.Application;
+using JALBERIO.Common.Application.Compiler;
+using JALBERIO.Common.Displays;
+using JALBERIO.Common.Displays.Pages;
+using JALBERIO.Common.Displays.Points;
+using JALBERIO.Common.Items;
+using JALBERIO.FX.Applications.Data;
+using JALBERIO.FX.Common;
+using JALBERIO.FX.Compilers.Displays;
+using JALBERIO.FX.Displays;
+using Xunit;
+
+namespace Displays.Tests
+{
+    // FactoryRepository builds its factories unsynchronized: tests that use it run one at a time.
+    [Collection("FactoryRepository")]
+    public class DisplaysCompilerTests
+    {
+        private static IDisplayApplication LoadDisplay(string apd)
+        {
+            IApplication app = new ApdManager().LoadApplication(apd, new ParseContext(true), null);
+            return app.DeviceApplications["D1"].Displays.Locale;
+        }
+
+        private static string Serialize(IDisplayApplication display)
+        {
+            return FactoryRepository.GetFactory<IDisplayApplicationFactory>().CreateDisplayAppSerializer().Serialize(display);
+        }
+
+        [Fact]
+        public void TheSampleDisplayLoadsAndCompilesToHexWithItsLog()
+        {
+            IDisplayApplication display = LoadDisplay(Sample.File);
+
+            Assert.Equal("MUI", display.Display.Name);
+            IPage page = display.Folders.Single().Pages.Single();
+            Assert.Equal(new[] { PointTypeEnum.Text, PointTypeEnum.N2, PointTypeEnum.Enum }, page.Points.Select(p => p.Type.Id).ToArray());
+            Assert.Equal("Supply temp", page.Points[1].DataPoint.PointLabel);
+            Assert.Equal(new[] { 0, 1, 3, 6 }, ((IEnumDataPoint)page.Points[2].DataPoint).EnumStatuses.Where(s => s.IsSelected).Select(s => s.Value).ToArray());
+            Assert.Same(page, display.ApplicationButtons.Single(b => b.Buttons[0].Id == 5).TaskOnPress[0].Target);
+            Assert.Same(page, display.ApplicationLeds.Single(l => l.Led.Id == 1).LedConditions.Single().Source);
+
+            DisplaysCompiler compiler = new DisplaysCompiler(display, new CompileDictionary("<Points/>"), "GUID");
+            string stream = compiler.Compile(true);
+
+            Assert.Matches(new Regex("^([0-9A-F]{2})+$"), stream);
+            string log = compiler.GetLog(eLogFormat.TEXT).ToString();
+            // The N2 area holds the supply temperature and the logic area the mode.
+            Assert.Matches(new Regex(@"N2Area \([1-9]\d*\) = [0-9A-F]+"), log);
+            Assert.Matches(new Regex(@"LogicArea \([1-9]\d*\) = [0-9A-F]+"), log);
+        }
+
+        [Fact]
+        public void TheDisplayIsSerializedAndBuiltBackEqual()
+        {
+            IDisplayApplication display = LoadDisplay(Sample.File);
+            string xml = Serialize(display);
+
+            // As the display plug-in manager builds it: the display stream on the application stream.
+            IDisplayApplication rebuilt = new DisplayApplicationBuilder().Build(xml, System.IO.File.ReadAllText(Sample.File));
+
+            Assert.Equal(xml, Serialize(rebuilt));
+        }
+
+        [Fact]
+        public void ANewDisplayApplicationHasTheHomeFolderTheDefaultsAndTheControllerEvents()
+        {
+            string apd = Sample.File;
+
+            // As the display plug-in manager creates one: display model and firmware, on the application stream.
+            IDisplayApplication display = new DisplayApplicationBuilder().Build("MUI", "1.0", "en", System.IO.File.ReadAllText(apd), JALBERIO.Common.Devices.FXDisplayMode.Local);
+
+            Assert.Equal(PageTypeEnum.Home, display.Folders.Single().Pages.Single().Type.Id);
+            Assert.Equal(5, display.ApplicationButtons.Count);
+            Assert.Equal(2, display.ApplicationLeds.Count);
+            Assert.Equal(new[] { "HeatingMode", "Trend Event" }, display.ApplicationLogicEvents.Select(e => e.Text).ToArray());
+            Assert.Matches(new Regex("^([0-9A-F]{2})+$"), new DisplaysCompiler(display, new CompileDictionary("<Points/>"), "GUID").Compile(false));
+        }
+
+        [Fact]
+        public void APointOnAnItemTheControllerNoLongerHasIsLeftOut()
+        {
+            string apd = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.Guid.NewGuid() + ".apd");
+            System.IO.File.WriteAllText(apd, System.IO.File.ReadAllText(Sample.File).Replace(@"AppItemKey=""PGeneric_Profile\NVS\NV2""", @"AppItemKey=""PGeneric_Profile\NVS\NV9"""));
+
+            IDisplayApplication display = LoadDisplay(apd);
+
+            Assert.Equal(new[] { PointTypeEnum.Text, PointTypeEnum.Enum }, display.Folders[0].Pages[0].Points.Select(p => p.Type.Id).ToArray());
+            System.IO.File.Delete(apd);
+        }
+    }
+}

@@ -1,0 +1,51 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using System.Xml;
+using JALBERIO.FX.Interop.N2;
+using JALBERIO.FX.UI.N2;
+using Xunit;
+
+namespace PlugInsC.Tests
+{
+    public class N2Tests
+    {
+        /// <summary>
+        /// 013 WrapperPlugInN2 in FX Builder's order on the sample: the editor opens on the fast-mapped profile, a long
+        /// name typed in the grid is kept when the editor closes with OK; the profile then synchronizes unchanged and
+        /// is written to a PRN with the new name.
+        /// </summary>
+        [Fact]
+        public void EditedProfileSynchronizesAndWritesThePrn()
+        {
+            string apd = File.ReadAllText(Host.SampleApd);
+            WrapperPlugInN2 n2 = new WrapperPlugInN2();
+            n2.Initialize("FX15", "V2_0", "SI", Path.Combine(Host.DataPath, "Types", "SNVTs.xml"));
+
+            string profile = "";
+            Host.WhenShown<N2PlugInForm>(form =>
+            {
+                GridStandardPoint grid = form.GridStandardPoint;
+                DataGridViewRow row = grid.Rows.Cast<DataGridViewRow>().Single(r => Convert.ToString(r.Cells[0].Value) == "nviSpaceTemp");
+                row.Cells[(int)GridStandardPoint.eColumnType.LongName].Value = "SPACE_TEMP";
+                Host.Call(grid, "OnCellEnd", grid, new DataGridViewCellEventArgs((int)GridStandardPoint.eColumnType.LongName, row.Index));
+                form.Controls.OfType<Button>().Single(b => b.Text == "OK").PerformClick();
+            });
+            n2.LaunchPlugIn(apd, ref profile);
+            Host.ThrowIfFailed();
+            Assert.Contains("SPACE_TEMP", profile);
+
+            bool changed = true;
+            string synchronized = profile;
+            n2.SynchronizePlugIn(apd, ref synchronized, ref changed);
+            Assert.False(changed);
+            Assert.Equal(profile, synchronized);
+
+            string prn = Path.Combine(Path.GetTempPath(), "N2Tests.prn");
+            File.Delete(prn);
+            n2.GeneratePRN(apd, profile, prn);
+            Assert.Contains("SPACE_TEMP", File.ReadAllText(prn));
+        }
+    }
+}

@@ -1,0 +1,107 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using System.Xml;
+using JALBERIO.FX.Interop.NetworkViewer;
+using JALBERIO.FX.UI.NetworkViewer;
+using JALBERIO.UI.UserControls.TableDataGridView;
+using Xunit;
+
+// WinForms on one thread at a time, and the plug-ins keep process-wide state.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace PlugInsC.Tests
+{
+    public class NetworkViewerTests
+    {
+        private const string NETWORK =
+            "<Network><NetItem Type='FXDEVICE' SubType='FX15' Key='D1' Name='AHU Sample' N2Address='1' IsIomSupported='True'>" +
+            "<NetItem Type='IOM' SubType='XM07' Key='IOM1' Name='XM07_3' N2Address='3' Device='XM07' Enable='true'/>" +
+            "<NetItem Type='IOM' SubType='XM07' Key='IOM2' Name='XM07_b' N2Address='3' Device='XM07' Enable='true'/>" +
+            "</NetItem></Network>";
+
+        private readonly List<string> m_events = new List<string>();
+        private bool m_cancel;
+
+        private NetworkViewerInterop NewViewer()
+        {
+            NetworkViewerInterop viewer = new NetworkViewerInterop();
+            viewer.DeviceAdded += delegate(string xml, ref bool cancel) { m_events.Add("Added " + xml); cancel = m_cancel; };
+            viewer.DeviceChanged += delegate(string xml, ref bool cancel) { m_events.Add("Changed " + xml); cancel = m_cancel; };
+            viewer.DeviceAddressChanged += delegate(string xml, ref bool cancel) { m_events.Add("Address " + xml); cancel = m_cancel; };
+            viewer.DeviceRemoved += delegate(string key, ref bool cancel) { m_events.Add("Removed " + key); cancel = m_cancel; };
+            viewer.Init(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"));
+            return viewer;
+        }
+
+        private static JALBERIOGrid Grid(Form form)
+        {
+            return form.Controls.OfType<JALBERIOGrid>().Single();
+        }
+
+        private static JALBERIOGridRow Row(JALBERIOGrid grid, string key)
+        {
+            return grid.Rows.Cast<JALBERIOGridRow>().Single(r => ((NetworkViewItem)r.BoundItem).Key == key);
+        }
+
+        private static string Attribute(string xml, string name)
+        {
+            XmlDocument doc = new XmlDocument();
+            doc.LoadXml(xml);
+            return ((XmlElement)doc.SelectSingleNode("Network/NetItem")).GetAttribute(name);
+        }
+
+        /// <summary>
+        /// The host's tree is shown with its duplicate address made free (DeviceAddressChanged); adding an IOM from
+        /// the menu, readdressing it and removing it each reach the host, and the grid follows.
+        /// </summary>
+        [Fact]
+        public void UserChangesReachTheHostAsEvents()
+        {
+            NetworkViewerInterop viewer = NewViewer();
+            viewer.RefreshGrid(NETWORK);
+            Assert.Equal("4", Attribute(m_events.Single().Substring("Address ".Length), "N2Address"));
+            m_events.Clear();
+
+            viewer.Show(IntPtr.Zero, 0, 0, 300, 200);
+            NetworkViewFrm form = Application.OpenForms.OfType<NetworkViewFrm>().Single();
+            try
+            {
+                JALBERIOGrid grid = Grid(form);
+                Assert.Equal(3, grid.Rows.Count);
+
+                grid.CurrentCell = Row(grid, "D1").Cells[0];
+                Host.Call(form, "mnuAddIom_Click", new ToolStripMenuItem("XM14") { Name = "XM14" }, EventArgs.Empty);
+                string added = m_events.Single().Substring("Added ".Length);
+                Assert.Equal("XM14", Attribute(added, "SubType"));
+                Assert.Equal("5", Attribute(added, "N2Address"));
+                Assert.Equal("D1", Attribute(added, "ParentKey"));
+                Assert.Equal(4, grid.Rows.Count);
+
+                string key = Attribute(added, "Key");
+                JALBERIOGridRow row = Row(grid, key);
+                JALBERIOGridCellEventArgs taken = new JALBERIOGridCellEventArgs((int)NetworkViewColumns.Address, row.Index, row, "4");
+                Host.Call(form, "m_oGrid_OnCellValidating", grid, taken);
+                Assert.True(taken.Cancel);
+                Host.Call(form, "m_oGrid_OnCellValidating", grid, new JALBERIOGridCellEventArgs((int)NetworkViewColumns.Address, row.Index, row, "10"));
+                Assert.Equal("10", Attribute(m_events.Last().Substring("Address ".Length), "N2Address"));
+
+                grid.CurrentCell = row.Cells[0];
+                m_cancel = true;
+                Host.Call(form, "mnuRemove_Click", null, EventArgs.Empty);
+                Assert.Equal(4, grid.Rows.Count);
+                m_cancel = false;
+                Host.Call(form, "mnuRemove_Click", null, EventArgs.Empty);
+                Assert.Equal("Removed " + key, m_events.Last());
+                Assert.Equal(3, grid.Rows.Count);
+                Assert.Equal(2, form.RootItem.Children.Count);
+            }
+            finally
+            {
+                form.Close();
+            }
+        }
+    }
+}
