@@ -118,7 +118,7 @@ Namespace JALBERIO.FX.Compilers
             If Not moPeriodicOffload Is Nothing Then
                 ' When a periodic offload is configured, its trimmed string plus one byte is added
                 ' to the string length passed on.
-                liStringLength += CType(moPeriodicOffload.EventParameters.GetItemByKey(PARAM_TREND_STRING), BaseItem).Value.ToString().TrimEnd().Length + 1
+                liStringLength += CType(moPeriodicOffload.EventParameters.GetItemByKey(PARAM_TREND_STRING), JALBERIO.Common.Items.IItem).Value.ToString().TrimEnd().Length + 1
             End If
 
             ' The buffer must hold at least 2 + 8 bytes per trend, since references are copied

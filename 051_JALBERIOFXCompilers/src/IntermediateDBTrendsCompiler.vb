@@ -196,7 +196,7 @@ Namespace JALBERIO.FX.Compilers
             If Not moPeriodicOffload Is Nothing Then
                 ' Trend string length after trimming trailing spaces, plus one terminator: "ROOM1
                 ' " gives 6. It stays 0 without a periodic offload.
-                iTrendStringLen = CType(moPeriodicOffload.EventParameters.GetItemByKey(PARAM_TREND_STRING), BaseItem).Value.ToString().TrimEnd.Length + 1
+                iTrendStringLen = CType(moPeriodicOffload.EventParameters.GetItemByKey(PARAM_TREND_STRING), IItem).Value.ToString().TrimEnd.Length + 1
             End If
 
             baVarInforHeader = CompileTrendsDescriptor(iTrendStringLen)

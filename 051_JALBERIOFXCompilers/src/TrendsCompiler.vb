@@ -257,11 +257,11 @@ Namespace JALBERIO.FX.Compilers
 
             ' Byte 0 is the buffer-full percentage, and byte 1 stays zero. The Single is narrowed
             ' to Byte, so values outside 0..255 throw.
-            bytTrendEventParams(0) = CType(moBufferFull.EventParameters.GetItemByKey(PARAM_PERCENTAGE), BaseItem).Value.ToSingle
+            bytTrendEventParams(0) = CType(moBufferFull.EventParameters.GetItemByKey(PARAM_PERCENTAGE), IItem).Value.ToSingle
 
             ' Without periodic offload, bytes 2-3 stay zero.
             If Not moPeriodicOffload Is Nothing Then
-                Dim iEndPeriodicOffload As Int32 = Convert.ToInt32(CType(moPeriodicOffload.EventParameters.GetItemByKey(PARAM_OFFLOAD_PERIOD), BaseItem).Value.ToSingle)
+                Dim iEndPeriodicOffload As Int32 = Convert.ToInt32(CType(moPeriodicOffload.EventParameters.GetItemByKey(PARAM_OFFLOAD_PERIOD), IItem).Value.ToSingle)
                 bytEndPeriodicOffload = ExportManager.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(iEndPeriodicOffload)))
                 bytEndPeriodicOffload.CopyTo(bytTrendEventParams, 2)
             End If
@@ -292,7 +292,7 @@ Namespace JALBERIO.FX.Compilers
             ' The offload string comes before all trend names, so the offsets passed to
             ' CompileTrendsDescriptor must start past it when offload is present.
             If Not moPeriodicOffload Is Nothing Then
-                strName = CType(moPeriodicOffload.EventParameters.GetItemByKey(PARAM_TREND_STRING), BaseItem).Value.ToString
+                strName = CType(moPeriodicOffload.EventParameters.GetItemByKey(PARAM_TREND_STRING), IItem).Value.ToString
                 arrNameBytes = ExportManager.StringToByte(strName)
                 iLengthString += strName.Length + 1
                 ' With no offload and no trends, arrOutput stays Nothing when the table is built.
@@ -336,7 +336,7 @@ Namespace JALBERIO.FX.Compilers
             End If
 
             'fill bits 5 and 4 which has  information about the end mode option.
-            shtEndMode = CShort(CType(moBufferFull.EventParameters.GetItemByKey(PARAM_END_MODE), BaseItem).Value.ToSingle)
+            shtEndMode = CShort(CType(moBufferFull.EventParameters.GetItemByKey(PARAM_END_MODE), IItem).Value.ToSingle)
 
             ' Any end mode other than 1 or 2 leaves bits 4 and 5 both clear.
             Select Case shtEndMode

@@ -385,18 +385,19 @@ namespace JALBERIO.FX.Displays.UI
             // open for correction.
             bool result = mMainPresenter.ApplyChanges();
 
+            // The flag is set even when applying fails. After that, closing the window does not
+            // ask for confirmation. It is set first: under Mono the modal form closes as soon as
+            // DialogResult is set.
+            btnOKCancelClicked = true;
             if (result)
                 DialogResult = DialogResult.OK;
-            // The flag is set even when applying fails. After that, closing the window does not
-            // ask for confirmation.
-            btnOKCancelClicked = true;
         }
 
         private void btnCancel_Click(object sender, EventArgs e)
         {
-            DialogResult = DialogResult.Cancel;
             // Marks the close as intentional so that FormClosing skips the unsaved-changes prompt.
             btnOKCancelClicked = true;
+            DialogResult = DialogResult.Cancel;
         }
 
         private void btnApply_Click(object sender, EventArgs e)

@@ -10,7 +10,7 @@ using JALBERIO.Utilities.Collections.Generics;
 namespace JALBERIO.FX.Profiles
 {
     [Serializable]
-    public abstract class NetworkItem : BaseItem, INetworkItem
+    public abstract class NetworkItem : BaseItem, INetworkItem, ICompilableItem
     {
         private bool m_Visible;
         private bool m_Mandatory;

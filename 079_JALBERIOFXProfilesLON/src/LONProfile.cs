@@ -212,6 +212,34 @@ namespace JALBERIO.FX.Profiles.LON
 			return (LONNetworkTuningCP)new LONProfileHelper(this, JALBERIO.Common.UoM.eMeasureSystem.SI).GetReceiveHeartBeatVariable();
 		}
 
+		public LONNetworkTuningCP GetSendHeartBeatVariable()
+		{
+			return (LONNetworkTuningCP)new LONProfileHelper(this, JALBERIO.Common.UoM.eMeasureSystem.SI).GetSendHeartBeatVariable();
+		}
+
+		public LONNetworkTuningCP GetMinSendTimeVariable()
+		{
+			return (LONNetworkTuningCP)new LONProfileHelper(this, JALBERIO.Common.UoM.eMeasureSystem.SI).GetMinSendTimeVariable();
+		}
+
+		public LONNetworkTuningCP GetTuningNetworkItemFromName(string name)
+		{
+			return (LONNetworkTuningCP)new LONProfileHelper(this, JALBERIO.Common.UoM.eMeasureSystem.SI).GetTuningNetworkItemFromName(name);
+		}
+
+		public List<LONNetworkTuningCP> GetLONNetworkTuningCPList()
+		{
+			return new List<ILONTuningCP>(new LONProfileHelper(this, JALBERIO.Common.UoM.eMeasureSystem.SI).GetLONNetworkTuningCPList()).ConvertAll(cp => (LONNetworkTuningCP)cp);
+		}
+
+		public bool IsValid(ref string strReason, ref LONProfileValidator oValidator)
+		{
+			oValidator = new LONProfileValidator(this);
+			bool bValid = oValidator.IsValid();
+			if (!bValid) strReason = oValidator.GetErrorMessage();
+			return bValid;
+		}
+
 		public ILONFunctionalBlock GetFunctionalBlockFromName(string name)
 		{
 			foreach (ILONFunctionalBlock fblock in m_oFunctionalBlockList)

@@ -142,6 +142,44 @@ namespace JALBERIO.FX.Profiles.LON
             return (LONNetworkItem)new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).GetLONNetworkItemFromLONName(lonName);
         }
 
+        public static void CompactLonIndexes(JALBERIO.Common.Network.LON.ILONProfile oLONProfile)
+        {
+            new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).CompactLonIndexes();
+        }
+
+        public static int GetLONSystemItemPosition(JALBERIO.Common.Network.LON.ILONNetworkNV oLonNV, JALBERIO.Common.Network.LON.ILONProfile oLONProfile)
+        {
+            return new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).GetLONSystemItemPosition(oLonNV);
+        }
+
+        public static int GetLONSystemItemPosition(JALBERIO.Common.Network.LON.ILONNetworkCP oLonCP, JALBERIO.Common.Network.LON.ILONProfile oLONProfile)
+        {
+            return new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).GetLONSystemItemPosition(oLonCP);
+        }
+
+        public static bool IsNVSelfDocUnique(JALBERIO.Common.Network.LON.ILONNetworkNV oLonNV, JALBERIO.Common.Network.LON.ILONProfile oLONProfile)
+        {
+            return new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).IsNVSelfDocUnique(oLonNV);
+        }
+
+        public static bool MustCreateLonCPMinSendTime(JALBERIO.Common.Network.LON.ILONProfile oLONProfile, out LONNetworkCP oLonCPMinSendTime)
+        {
+            JALBERIO.Common.Network.LON.ILONNetworkCP oLonCP;
+            bool bMustCreate = new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).MustCreateLonCPMinSendTime(out oLonCP);
+            oLonCPMinSendTime = (LONNetworkCP)oLonCP;
+            return bMustCreate;
+        }
+
+        public static LONNetworkTuningCP GetCovFromName(JALBERIO.Common.Network.LON.ILONProfile oLONProfile, string strName)
+        {
+            return (LONNetworkTuningCP)new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).GetCovFromName(strName);
+        }
+
+        public static LONNetworkItem GetLONNetworkItemFromPointKey(JALBERIO.Common.Network.LON.ILONProfile oLONProfile, string pointKey)
+        {
+            return (LONNetworkItem)new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).GetLONNetworkItemFromPointKey(pointKey);
+        }
+
         public static string CalculateLONNameUnique(JALBERIO.Common.Network.LON.ILONProfile oLONProfile, JALBERIO.Common.Network.LON.ILONNetworkItem networkItem)
         {
             return new LONProfileHelper(oLONProfile, JALBERIO.Common.UoM.eMeasureSystem.SI).CalculateLONNameUnique(networkItem);

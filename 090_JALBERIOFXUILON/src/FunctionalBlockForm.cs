@@ -15,7 +15,7 @@ namespace JALBERIO.FX.UI.LON {
         /// </summary>
         private const int FB_MINIMUM = 20000;
         private const int FB_MAXIMUM = 25000;
-        private List<ILONFunctionalBlock> _listFunctionalBlocks;
+        private ILONFunctionalBlockList _listFunctionalBlocks;
 
         #region FIELDS
 
@@ -55,7 +55,7 @@ namespace JALBERIO.FX.UI.LON {
         ///<summary>
         ///Class constructor
         ///</summary>
-        public FunctionalBlockForm(List<ILONFunctionalBlock> listFunctionalBlocks) {
+        public FunctionalBlockForm(ILONFunctionalBlockList listFunctionalBlocks) {
             this._listFunctionalBlocks = listFunctionalBlocks;
             InitializeComponent();
             if (!this.DesignMode) {
@@ -83,7 +83,7 @@ namespace JALBERIO.FX.UI.LON {
                     }                    
                     // NumericUpDown holds a decimal; the range check keeps it non-negative so the
                     // UInt64 conversion cannot overflow.
-                    _functionalBlock.Key = Convert.ToUInt64(txtKey.Value);
+                    _functionalBlock.Key = Convert.ToInt64(txtKey.Value);
                     _functionalBlock.Name = txtName.Text;
                     this.DialogResult = DialogResult.OK;
                     this.Close();

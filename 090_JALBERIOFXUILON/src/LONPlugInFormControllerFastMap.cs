@@ -500,7 +500,7 @@ namespace JALBERIO.FX.UI.LON
             {
                 // On an FX05 device points can only be added, never removed from the network, and
                 // the pending cell edit is cancelled.
-                if (!bEnable && ((LONDeviceCaps)Profile.DeviceCapabilities).IsFX05Device)
+                if (!bEnable && ((LONDeviceCaps)Profile.DeviceCapabilities).LONCardType == JALBERIO.Common.Network.LON.eLONCardType.FX05)
                 {
                     oRow.DataGridView.CancelEdit();
                     MessageBox.Show("In case of FX05 device all the application points\nhave to be mapped on the Network.", "Warning", MessageBoxButtons.OK, MessageBoxIcon.Warning);
@@ -969,8 +969,7 @@ namespace JALBERIO.FX.UI.LON
 				// The UCPTs XML goes next to the XIF file, with ".XIF" replaced by "_UCPTS.XML" in
 				// the upper-cased path; for example C:\a\dev.xif becomes C:\A\DEV_UCPTS.XML.
 				xmlFileName = xmlFileName.ToUpper().Replace(".XIF", "_UCPTS.XML");
-				UCPTsBuilder xmlBuilder = new UCPTsBuilder(xmlFileName);
-				xmlBuilder.Save(Profile, MeasureSystem);
+				new LONFactory().CreateUCPTsBuilder(Profile, (JALBERIO.Common.UoM.eMeasureSystem)MeasureSystem).SaveBackwardCompatibility(xmlFileName);
 				// The profile keeps only the file name of the XML, without its folder, and the XIF
 				// builder below runs after it is set.
 				Profile.CPUserFile = xmlFileName.Substring(xmlFileName.LastIndexOf('\\') + 1);
@@ -1460,9 +1459,9 @@ namespace JALBERIO.FX.UI.LON
                     if (row.LONNetworkItem == null)
                         return;
                     
-                    // ulong.MaxValue stands for no block; it is also what an item with no block
+                    // long.MaxValue stands for no block; it is also what an item with no block
                     // gets, so such items compare as being in the same block.
-                    ulong fbKey = ulong.MaxValue;
+                    long fbKey = long.MaxValue;
                     foreach (LONFunctionalBlock item in Profile.FunctionalBlocks)
                     {
                         if (item.Name == e.FormattedValue.ToString())
@@ -1590,7 +1589,7 @@ namespace JALBERIO.FX.UI.LON
         /// <param name="strName">Name</param>
         /// <param name="nFunctionalBlock">functional block key</param>
         /// <returns>True/False</returns>
-        private bool pIsLonNameDuplicated(ILONNetworkItem oSelectedLonItem, string strName, ulong nFunctionalBlock)
+        private bool pIsLonNameDuplicated(ILONNetworkItem oSelectedLonItem, string strName, long nFunctionalBlock)
         {
             bool isDuplicated = false;
 
@@ -1643,7 +1642,7 @@ namespace JALBERIO.FX.UI.LON
         /// <param name="strName"></param>
         /// <param name="oLonItem"></param>
         /// <returns></returns>
-        private bool pIsLonNameEqual(ulong nFunctBlockKey, string strName, LONNetworkItem oLonItem)
+        private bool pIsLonNameEqual(long nFunctBlockKey, string strName, LONNetworkItem oLonItem)
         {
             if (nFunctBlockKey != pGetFunctionalBlockKey(oLonItem))
                 return false;
@@ -1657,9 +1656,9 @@ namespace JALBERIO.FX.UI.LON
         /// </summary>
         /// <param name="oLONNetworkItem">LON Item</param>
         /// <returns>key</returns>
-        private ulong pGetFunctionalBlockKey(ILONNetworkItem oLONNetworkItem)
+        private long pGetFunctionalBlockKey(ILONNetworkItem oLONNetworkItem)
         {
-            ulong functBlockKey = ulong.MaxValue;
+            long functBlockKey = long.MaxValue;
 			if (oLONNetworkItem.FunctionalBlock != null)
 				functBlockKey = oLONNetworkItem.FunctionalBlock.Key;
 

@@ -503,8 +503,7 @@ namespace JALBERIO.FX.UI.LON
 				// The companion name comes from the uppercased path, for example C:\A\dev.xif
 				// becomes C:\A\DEV_UCPTS.XML.
 				fileName = fileName.ToUpper().Replace(".XIF", "_UCPTS.XML");
-                UCPTsBuilder ucpts = new UCPTsBuilder(fileName);
-                ucpts.Save(this.Profile, this.MeasureSystem);
+                new LONFactory().CreateUCPTsBuilder(this.Profile, (JALBERIO.Common.UoM.eMeasureSystem)this.MeasureSystem).SaveBackwardCompatibility(fileName);
 
 				// Only the bare file name after the last backslash is stored, before the XIF is
 				// built, so the XIF can name its companion file.

@@ -30,7 +30,7 @@ namespace JALBERIO.FX.UI.LON
         /// </summary>
         public void Initialize(ref string deviceName, string measureSystem, string pathnameSVNTS)
         {
-            if (JALBERIO.FX.Profiles.LON.LONDeviceCaps.IsDeviceSupported(deviceName) == false)
+            if (JALBERIO.FX.Profiles.LON.LONConfig.GetInstance().IsDeviceSupported(deviceName) == false)
             {
                 deviceName = "";
                 return;
@@ -151,7 +151,7 @@ namespace JALBERIO.FX.UI.LON
         /// profile. Validation errors are only shown to the user and never stop the editor from
         /// opening.
         /// </summary>
-        private JALBERIO.FX.Profiles.LON.LONProfile pShowDialog(JALBERIO.Common.Network.INetworkProfile networkProfile)
+        private JALBERIO.FX.Profiles.LON.LONProfile pShowDialog(JALBERIO.FX.Profiles.NetworkProfile networkProfile)
         {
             JALBERIO.FX.Profiles.LON.LONProfile outLONProfile;
             JALBERIO.Common.Network.LON.eLONProfileType type = JALBERIO.Common.Network.LON.eLONProfileType.FastMap;
@@ -307,7 +307,7 @@ namespace JALBERIO.FX.UI.LON
 
         public bool IsDeviceSupported(string strDeviceName)
         {
-            return JALBERIO.FX.Profiles.LON.LONDeviceCaps.IsDeviceSupported(strDeviceName);
+            return JALBERIO.FX.Profiles.LON.LONConfig.GetInstance().IsDeviceSupported(strDeviceName);
         }
 
         /// <summary>
@@ -338,8 +338,8 @@ namespace JALBERIO.FX.UI.LON
 
                     // FX05 devices get a validator that also maps the profile against the network
                     // items.
-                    if (((JALBERIO.FX.Profiles.LON.LONDeviceCaps)llProfile.DeviceCapabilities).IsFX05Device)
-                        theValidator = new JALBERIO.FX.Profiles.LON.FX05LONProfileValidator(llProfile, new JALBERIO.FX.Profiles.LON.ProfileMapper(llProfile, iNetProfile.NetworkItems));
+                    if (((JALBERIO.FX.Profiles.LON.LONDeviceCaps)llProfile.DeviceCapabilities).LONCardType == JALBERIO.Common.Network.LON.eLONCardType.FX05)
+                        theValidator = new JALBERIO.FX.Profiles.LON.FX05LONProfileValidator(llProfile, new JALBERIO.FX.Profiles.LON.ProfileMapper(llProfile, new System.Collections.Generic.List<JALBERIO.Common.Items.INetworkItem>(iNetProfile.NetworkItems)));
                     else
                         theValidator = new JALBERIO.FX.Profiles.LON.LONProfileValidator(llProfile);
                     boResp = theValidator.IsValid();
@@ -459,7 +459,7 @@ namespace JALBERIO.FX.UI.LON
             }
             if (hasNodeObj == false)
             {
-                oLONProfile.FunctionalBlocks.Add(new JALBERIO.FX.Profiles.LON.LONFunctionalBlock(0ul, "NodeObj"));
+                oLONProfile.FunctionalBlocks.Add(new JALBERIO.FX.Profiles.LON.LONFunctionalBlock(0L, "NodeObj"));
             }
             foreach (JALBERIO.Common.Network.LON.ILONFunctionalBlock oFBlock in oLONProfile.FunctionalBlocks)
             {
@@ -482,7 +482,7 @@ namespace JALBERIO.FX.UI.LON
             // Duplicates are collected first and removed afterwards, because removing items while
             // enumerating the collection would invalidate the enumerator. The first occurrence of
             // each key is kept.
-            System.Collections.Generic.List<ulong> keyList = new System.Collections.Generic.List<ulong>();
+            System.Collections.Generic.List<long> keyList = new System.Collections.Generic.List<long>();
             System.Collections.Generic.List<JALBERIO.FX.Profiles.LON.LONFunctionalBlock> refList = new System.Collections.Generic.List<JALBERIO.FX.Profiles.LON.LONFunctionalBlock>();
             foreach (JALBERIO.Common.Network.LON.ILONFunctionalBlock oFBlock in oLONProfile.FunctionalBlocks)
             {
@@ -518,7 +518,7 @@ namespace JALBERIO.FX.UI.LON
 
             if (oLONProfile.FunctionalBlocks.Count < 2)
             {
-                oLONProfile.FunctionalBlocks.Add(new JALBERIO.FX.Profiles.LON.LONFunctionalBlock(20000ul, "PrimaryFB"));
+                oLONProfile.FunctionalBlocks.Add(new JALBERIO.FX.Profiles.LON.LONFunctionalBlock(20000L, "PrimaryFB"));
             }
         }
         #endregion
@@ -560,8 +560,7 @@ namespace JALBERIO.FX.UI.LON
                 // first, because CPUserFile is set from it and the XIF and saved profile both use
                 // it.
                 fileName = fileName.ToUpper().Replace(".XIF", "_UCPTS.XML");
-                JALBERIO.FX.Profiles.LON.UCPTsBuilder cptsBuilder = new JALBERIO.FX.Profiles.LON.UCPTsBuilder(fileName);
-                cptsBuilder.Save(theLONProfile, _measureSystem);
+                new JALBERIO.FX.Profiles.LON.LONFactory().CreateUCPTsBuilder(theLONProfile, (JALBERIO.Common.UoM.eMeasureSystem)_measureSystem).SaveBackwardCompatibility(fileName);
                 theLONProfile.CPUserFile = fileName.Substring(fileName.LastIndexOf('\\') + 1);
 
                 JALBERIO.FX.Profiles.LON.XifBuilder xBuilder = new JALBERIO.FX.Profiles.LON.XifBuilder(_connections, xifFile, _deviceName);

@@ -1,6 +1,7 @@
 using System;
 using System.Windows.Forms;
 
+using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.UoM;
 using JALBERIO.Common.Network.LON;
@@ -291,12 +292,12 @@ namespace JALBERIO.FX.UI.LON
             // convert the stored internal value first.
             if (_networkItem is LONNetworkTuningCP && _networkItem.Type is NumericType)
             {
-                lbMeasureValue.Text = ((NumericType)_networkItem.Type).Unit;
+                lbMeasureValue.Text = ((NumericType)_networkItem.Type).UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
 
                 if (_measureSystem == MeasureSystem.Metric)
                     txtValue.Value = Convert.ToDecimal(((NumericValue)_networkItem.Value).ToNumeric());
                 else
-                    txtValue.Value = Convert.ToDecimal(Utility.ConvertFromInternalValueToMeasureSystem(_measureSystem, (NumericType)_networkItem.Type, (NumericValue)_networkItem.Value));
+                    txtValue.Value = Convert.ToDecimal(Utility.ConvertFromInternalValueToMeasureSystem((eMeasureSystem)_measureSystem, (NumericType)_networkItem.Type, (NumericValue)_networkItem.Value));
             
                 pSetLimit((NumericType)_networkItem.Type);
             }
@@ -314,11 +315,11 @@ namespace JALBERIO.FX.UI.LON
             cbSNVTType.SelectedItem = _networkItem.Type;
         }
 
-        private ulong pGetFunctionalBlockKey(ILONNetworkItem oLONNetworkItem)
+        private long pGetFunctionalBlockKey(ILONNetworkItem oLONNetworkItem)
         {
-            // An item without a functional block gets ulong.MaxValue. It matches the selected
-            // block only if that block's key is also ulong.MaxValue.
-            ulong nLONFunctionalBlockKey = ulong.MaxValue;
+            // An item without a functional block gets long.MaxValue. It matches the selected
+            // block only if that block's key is also long.MaxValue.
+            long nLONFunctionalBlockKey = long.MaxValue;
             if (oLONNetworkItem.FunctionalBlock != null)
                 nLONFunctionalBlockKey = oLONNetworkItem.FunctionalBlock.Key;
             return nLONFunctionalBlockKey;
@@ -328,7 +329,7 @@ namespace JALBERIO.FX.UI.LON
         /// Names match when they are in the same functional block and equal after trimming,
         /// ignoring case.
         /// </summary>
-        private bool pIsLonNameEqual(ulong nFunctBlockKey, string strName, LONNetworkItem oLonItem)
+        private bool pIsLonNameEqual(long nFunctBlockKey, string strName, LONNetworkItem oLonItem)
         {
             bool bRetVal = false;
             
@@ -605,7 +606,7 @@ namespace JALBERIO.FX.UI.LON
 				        networkItem.IsSystemVariable    = true;
 				        networkItem.IsPermanent         = true;
                         networkItem.Type                = _typeBuilder.Build(Convert.ToString(selectedType.NumericID));
-                        ((LONNetworkCP)((LONNetworkTuningCP)networkItem)).ResourceIndex = Convert.ToUInt32("27");
+                        ((LONNetworkCP)((LONNetworkTuningCP)networkItem)).ResourceIndex = Convert.ToInt32("27");
                         networkItem.LONIndex            = maxLonIndexValueCPs;
 				        networkItem.FunctionalBlock     = (LONFunctionalBlock)cbFuncBlock.SelectedItem;
 				        networkItem.OnTheNetwork        = true;
@@ -716,12 +717,12 @@ namespace JALBERIO.FX.UI.LON
 
         private void pSetLimit(NumericType type)
         {
-            lbMeasureValue.Text = type.UnitsOfMeasures[_measureSystem].Unit.Label;
+            lbMeasureValue.Text = type.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
 
             try
             {
-                txtValue.Minimum    = Convert.ToDecimal(type.UnitsOfMeasures[_measureSystem].Min);
-                txtValue.Maximum    = Convert.ToDecimal(type.UnitsOfMeasures[_measureSystem].Max);
+                txtValue.Minimum    = Convert.ToDecimal(type.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Min);
+                txtValue.Maximum    = Convert.ToDecimal(type.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Max);
             }
             catch (System.Exception)
             {
@@ -737,7 +738,7 @@ namespace JALBERIO.FX.UI.LON
                 txtValue.Increment = increment;
             else
             {
-                IPhysicalUnit unit = (IPhysicalUnit)type.UnitsOfMeasures[_measureSystem].Unit;
+                IPhysicalUnit unit = (IPhysicalUnit)type.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit;
                 // Both the step and zero are converted, and their difference is used, so that unit
                 // offsets cancel. For example, with Celsius to Fahrenheit, 0.1 becomes 32.18 and 0
                 // becomes 32, giving a step of 0.18.

@@ -5,6 +5,7 @@ using System.Drawing;
 using System.Windows.Forms;
 using JALBERIO.Common.Types;
 using JALBERIO.FX.Profiles.LON;
+using JALBERIO.FX.UI.LON.Control;
 using System.Xml;
 
 namespace JALBERIO.FX.UI.LON {
@@ -77,7 +78,7 @@ namespace JALBERIO.FX.UI.LON {
                 listChangeOfValue.Items.Clear();
                 // populate list of COV variables
                 for (int i = 0; i < listNetworkTuning.Count; i++) {
-                    if (listNetworkTuning[i].IsCOV()) {
+                    if (Utility.IsCOV(listNetworkTuning[i])) {
                         ListViewItem item = new ListViewItem();
                         item.Tag = listNetworkTuning[i];
                         // The cast assumes every tuning CP is also a LONNetworkItem; any that is
@@ -307,10 +308,10 @@ namespace JALBERIO.FX.UI.LON {
                 } else {
                     // For non-SI systems the stored SI value is converted and shown with three
                     // decimals, while SI values are shown as stored.
-                    double valueCalc = Utility.ConvertFromInternalValueToMeasureSystem(LONPlugInFormController.MeasureSystem, (NumericType)(object)networkTuningVariable.Type, (NumericValue)(object)networkTuningVariable.Value);
+                    double valueCalc = Utility.ConvertFromInternalValueToMeasureSystem((JALBERIO.Common.UoM.eMeasureSystem)LONPlugInFormController.MeasureSystem, (NumericType)(object)networkTuningVariable.Type, (NumericValue)(object)networkTuningVariable.Value);
                     txtDeltaValue.Text = valueCalc.ToString("0.000");
                 }
-                lbDeltaUnit.Text = ((NumericType)(object)networkTuningVariable.Type).UnitsOfMeasures[LONPlugInFormController.MeasureSystem].Unit.Label;
+                lbDeltaUnit.Text = ((NumericType)(object)networkTuningVariable.Type).UnitsOfMeasures[(JALBERIO.Common.UoM.eMeasureSystem)LONPlugInFormController.MeasureSystem].Unit.Label;
             }
             pUpdateLinkedItems(networkTuningVariable);
         }

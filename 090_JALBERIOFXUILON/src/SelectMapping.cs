@@ -183,7 +183,7 @@ namespace JALBERIO.FX.UI.LON
             // Each profile's XmlFile is replaced by its full path when the file exists, which
             // changes the shared device caps object. GetFileName then returns that full path.
             // Device caps must be set before Load, because a null value throws here.
-            foreach (JALBERIO.FX.Profiles.LON.LONStandardProfile file in this.m_oLONDeviceCaps.StandardProfiles)
+            foreach (JALBERIO.FX.Profiles.LON.LONStandardProfile file in ((JALBERIO.Common.Network.LON.ILONDeviceCaps)this.m_oLONDeviceCaps).StandardProfiles)
             {
                 //Items are added to the listbox only if relevant files 
                 //are found in folder templatesDirectory

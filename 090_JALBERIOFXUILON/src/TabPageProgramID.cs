@@ -379,7 +379,7 @@ namespace JALBERIO.FX.UI.LON
                 ComboBoxItem item = cbDeviceManufacturer.SelectedItem;
                 LONProgramID programID = (LONProgramID)Profile.ProgramID;
                 // Manufacturer keys must be decimal number text; anything else throws here.
-                programID.Manufacturer = Convert.ToUInt64(item.Key);
+                programID.Manufacturer = Convert.ToInt64(item.Key);
                 this.programID.SetProgramID(programID);
             }            
         }

@@ -165,7 +165,14 @@ namespace JALBERIO.FXCommProBacNet.Engine
         eP2PUpload,
         eP2PDiagnosticsUpload,
         eP2PDownload,
-        eReadP2PInfos
+        eReadP2PInfos,
+        AddBinding,
+        RemoveBinding,
+        // Members the callers use under these names.
+        ReadP2PInfo = eReadP2PInfos,
+        DownloadP2PTable = eP2PDownload,
+        UploadP2PTable = eP2PUpload,
+        UploadP2PDiagnostics = eP2PDiagnosticsUpload
     }
 
     public enum SerializeMode

@@ -150,12 +150,12 @@ namespace JALBERIO.FXCommProN2.UI
                     IFxMasterDevice masterDevice = _n2device as IFxMasterDevice;
                     if (masterDevice.IsPassThroughEnabled == true)
                     {
-                        int idxImageOffLinePassthru = graphicsHelper.GetIndexOfImageStatePassthru(ImageList, eDevicesStates.OffLine);
+                        int idxImageOffLinePassthru = graphicsHelper.GetIndexOfImageStatePassthru(ImageList, eDevicesStates.eOffLine);
                         Animation(idxImageOffLinePassthru);
                     }
                     else
                     {
-                        int idxAnimationOffLine = graphicsHelper.GetIndexOfImageState(masterDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.OffLine);
+                        int idxAnimationOffLine = graphicsHelper.GetIndexOfImageState(masterDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.eOffLine);
                         Animation(idxAnimationOffLine);
                     }
                 }
@@ -163,20 +163,20 @@ namespace JALBERIO.FXCommProN2.UI
                 {
                     ushort familyID = _n2device.NetworkDevice.FamilyID;
 
-                    int idxAnimationOffLine = graphicsHelper.GetIndexOfImageState(familyID, ImageList, eDevicesStates.OffLine);
+                    int idxAnimationOffLine = graphicsHelper.GetIndexOfImageState(familyID, ImageList, eDevicesStates.eOffLine);
                     Animation(idxAnimationOffLine);
                 }
                 else if (_n2device is IFxDevice)
                 {
                     IFxDevice fxDevice = _n2device as IFxDevice;
                     ushort familyIDFxDevice = fxDevice.NetworkDevice.FamilyID;
-                    int idxAnimationOffLine = graphicsHelper.GetIndexOfImageState(familyIDFxDevice, ImageList, eDevicesStates.OffLine);
+                    int idxAnimationOffLine = graphicsHelper.GetIndexOfImageState(familyIDFxDevice, ImageList, eDevicesStates.eOffLine);
                     Animation(idxAnimationOffLine);
                 }
                 else
                 {
                     // Devices of no known type use family 0 for the image lookup.
-                    int idxAnimationOffLine = graphicsHelper.GetIndexOfImageState(0, ImageList, eDevicesStates.OffLine);
+                    int idxAnimationOffLine = graphicsHelper.GetIndexOfImageState(0, ImageList, eDevicesStates.eOffLine);
                     Animation(idxAnimationOffLine);
                 }
             }
@@ -199,17 +199,17 @@ namespace JALBERIO.FXCommProN2.UI
                     {
                         if (masterDevice.FxStatus == eRunMode.Run && masterDevice.FxErrorFlag == false)
                         {
-                            int idxImageOnLinePassthru = graphicsHelper.GetIndexOfImageStatePassthru(ImageList, eDevicesStates.OnLine);
+                            int idxImageOnLinePassthru = graphicsHelper.GetIndexOfImageStatePassthru(ImageList, eDevicesStates.eRunning);
                             SetItemImageStopAnimation(idxImageOnLinePassthru);
                         }
                         else if (masterDevice.FxErrorFlag)
                         {
-                            int idxAnimationOnLinePassthru = graphicsHelper.GetIndexOfImageStatePassthru(ImageList, eDevicesStates.OnLineError);
+                            int idxAnimationOnLinePassthru = graphicsHelper.GetIndexOfImageStatePassthru(ImageList, eDevicesStates.eError);
                             Animation(idxAnimationOnLinePassthru);
                         }
                         else
                         {
-                            int idxImageOnLineNotConfigPassthru = graphicsHelper.GetIndexOfImageStatePassthru(ImageList, eDevicesStates.OnLineNotConfigured);
+                            int idxImageOnLineNotConfigPassthru = graphicsHelper.GetIndexOfImageStatePassthru(ImageList, eDevicesStates.eAppLess);
                             SetItemImageStopAnimation(idxImageOnLineNotConfigPassthru);
                         }
                     }
@@ -217,17 +217,17 @@ namespace JALBERIO.FXCommProN2.UI
                     {
                         if (masterDevice.FxStatus == eRunMode.Run && masterDevice.FxErrorFlag == false)
                         {
-                            int idxImageOnLine = graphicsHelper.GetIndexOfImageState(masterDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.OnLine);
+                            int idxImageOnLine = graphicsHelper.GetIndexOfImageState(masterDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.eRunning);
                             SetItemImageStopAnimation(idxImageOnLine);
                         }
                         else if (masterDevice.FxErrorFlag)
                         {
-                            int idxAnimationOnLine = graphicsHelper.GetIndexOfImageState(masterDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.OnLineError);
+                            int idxAnimationOnLine = graphicsHelper.GetIndexOfImageState(masterDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.eError);
                             Animation(idxAnimationOnLine);
                         }
                         else
                         {
-                            int idxImageOnLineNotConfig = graphicsHelper.GetIndexOfImageState(masterDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.OnLineNotConfigured);
+                            int idxImageOnLineNotConfig = graphicsHelper.GetIndexOfImageState(masterDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.eAppLess);
                             SetItemImageStopAnimation(idxImageOnLineNotConfig);
                         }
                     }
@@ -238,24 +238,24 @@ namespace JALBERIO.FXCommProN2.UI
 
                     if (fxDevice.FxStatus == eRunMode.Run && fxDevice.FxErrorFlag == false)
                     {
-                        int idxImageOnLine = graphicsHelper.GetIndexOfImageState(fxDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.OnLine);
+                        int idxImageOnLine = graphicsHelper.GetIndexOfImageState(fxDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.eRunning);
                         SetItemImageStopAnimation(idxImageOnLine);
                     }
                     else if (fxDevice.FxErrorFlag)
                     {
-                        int idxAnimationOnLine = graphicsHelper.GetIndexOfImageState(fxDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.OnLineError);
+                        int idxAnimationOnLine = graphicsHelper.GetIndexOfImageState(fxDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.eError);
                         Animation(idxAnimationOnLine);
                     }
                     else
                     {
-                        int idxOnLineNotConfigured = graphicsHelper.GetIndexOfImageState(fxDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.OnLineNotConfigured);
+                        int idxOnLineNotConfigured = graphicsHelper.GetIndexOfImageState(fxDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.eAppLess);
                         SetItemImageStopAnimation(idxOnLineNotConfigured);
                     }
                 }
                 else
                 {
                     // Devices of no known type always show the not-configured image for family 0.
-                    int idxAnimationOnLine = graphicsHelper.GetIndexOfImageState(0, ImageList, eDevicesStates.OnLineNotConfigured);
+                    int idxAnimationOnLine = graphicsHelper.GetIndexOfImageState(0, ImageList, eDevicesStates.eAppLess);
                     SetItemImageStopAnimation(idxAnimationOnLine);
                 }
             }

@@ -462,7 +462,7 @@ namespace JALBERIO.FXCommProN2.UI
             ilEctNx.CreateImageListOfFalmilyId(device.NetworkDevice.FamilyID, _deviceImageList);
             int deviceImageIndex = ilEctNx.GetIndexOfImageState(device.NetworkDevice.FamilyID, 
                                                                 _deviceImageList, 
-                                                                eDevicesStates.Normal);
+                                                                eDevicesStates.eNone);
 
             DeviceListViewItem dlvi = new DeviceListViewItem(device, deviceImageIndex, _DeviceHasChangedStatus);
             dlvi.ToolTipText = Utils.GetTextFromKey(_rsM, KEY_TOOLTIP_DEVICE_TYPE) + dlvi.N2Device.N2Address;
@@ -490,7 +490,7 @@ namespace JALBERIO.FXCommProN2.UI
             ilEctNx.CreateImageListOfFalmilyId(device.NetworkDevice.FamilyID, _deviceImageList);
             int deviceImageIndex = ilEctNx.GetIndexOfImageState(device.NetworkDevice.FamilyID, 
                                                                 _deviceImageList, 
-                                                                eDevicesStates.Normal);
+                                                                eDevicesStates.eNone);
 
             DeviceListViewItem dlvi = new DeviceListViewItem(device, deviceImageIndex, _DeviceHasChangedStatus);
             dlvi.ToolTipText = Utils.GetTextFromKey(_rsM, KEY_TOOLTIP_DEVICE_TYPE) + dlvi.N2Device.N2Address;

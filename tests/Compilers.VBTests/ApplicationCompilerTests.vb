@@ -21,10 +21,8 @@ Public Class ApplicationCompilerTests
         Dim app As IExpressApplication = manager.LoadExpressApplication(Path.Combine(DataPath, Path.Combine("Samples", "AHUSample.apd")))
         Dim profile As DeviceProfile = CType(CType(app.DeviceApplications(0), DeviceApplication).Profile, DeviceProfile)
 
-        ' Count 2, then per CP: length, factor, offset in the values table.
-        Assert.Equal("0002" & "02000000" & "01000002", ApplicationCompiler.SerializeTable(ApplicationCompiler.CompileCPs(profile)))
-
-        ' As 017 CompileApplication does first, the network CPs hand their values to the device CPs.
+        ' As 017 CompileApplication does (no CompileCPs before it: the loader gave the CPs their export
+        ' indexes), the network CPs hand their values to the device CPs.
         For Each cp As DeviceCP In profile.CPs
             cp.Value = CType(cp.Source, NetworkItem).Value
         Next
@@ -34,6 +32,9 @@ Public Class ApplicationCompilerTests
         Dim setpoint As DeviceCP = CType(profile.CPs(0), DeviceCP)
         setpoint.Value = setpoint.Type.CreateValue("23.5")
         Assert.Equal("092E01", ApplicationCompiler.SerializeTable(ApplicationCompiler.CompileCPValues(profile)))
+
+        ' Count 2, then per CP: length, factor, offset in the values table.
+        Assert.Equal("0002" & "02000000" & "01000002", ApplicationCompiler.SerializeTable(ApplicationCompiler.CompileCPs(profile)))
     End Sub
 
 End Class

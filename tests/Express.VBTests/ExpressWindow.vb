@@ -104,12 +104,15 @@ Friend Class ExpressWindow
     ''' </summary>
     Public Shared Sub AnswerFile(ByVal path As String)
         ' Mono's dialog lists the folder on a worker thread that calls back into the dialog: it is
-        ' answered once it has been shown for a while, not closed under the worker.
-        Dim shown As Diagnostics.Stopwatch = Nothing
+        ' answered once that worker has finished, not closed under it.
         Answer(Function(f)
                    If f.GetType().Name <> "DialogForm" Then Return False
-                   If shown Is Nothing Then shown = Diagnostics.Stopwatch.StartNew()
-                   Return shown.ElapsedMilliseconds > 800
+                   Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+                   Dim dialog As Object = f.GetType().GetField("owner", flags).GetValue(f)
+                   Dim view As Object = GetType(FileDialog).GetField("mwfFileView", flags).GetValue(dialog)
+                   Dim vfs As Object = view.GetType().GetField("vfs", flags).GetValue(view)
+                   Dim worker As Threading.Thread = CType(vfs.GetType().GetField("worker", flags).GetValue(vfs), Threading.Thread)
+                   Return worker IsNot Nothing AndAlso Not worker.IsAlive
                End Function,
                Sub(f)
                    Dim name As ComboBox = Controls(f).OfType(Of ComboBox)().Last(Function(c) c.GetType() Is GetType(ComboBox))

@@ -36,7 +36,7 @@ namespace JALBERIO.Common.Types
         // Members the callers use under these names.
         ArrayType = 101,
         BI = Region_2,
-        CS = 102,
+        CS = Region_6,
         AI = Region_1,
         BO = Region_4,
     }

@@ -15,12 +15,6 @@ namespace JALBERIO.CommPro.UI.Device
         eRunning,
         eNone,
 
-        // Members the callers use under these names.
-        Normal = eNone,
-        OffLine = eOffLine,
-        OnLine = eRunning,
-        OnLineError = eError,
-        OnLineNotConfigured = eAppLess,
         // States of a pass-through device; their names are part of its image names.
         DEFAULT = 5,
         CAB_PASS_THRU_MODE,

@@ -147,14 +147,10 @@ namespace JALBERIO.FX.Common
             }
             return oApplicationItem;
         }
-        /// <summary>
-        /// The loop never goes round twice: each pass either returns or recurses. A source that is
-        /// neither Input, Output nor a target leaves trg unchanged, so the loop never ends.
-        /// </summary>
         private IApplicationItem pNavigateSources(ITarget trg)
         {
             IApplicationItem oApplicationItem = null;
-            while (trg.Source != null)
+            if (trg.Source != null)
             {
                 IApplicationItem oAppItem = (IApplicationItem)trg.Source;
                 if (oAppItem.ItemCategory == eItemCategory.Input || oAppItem.ItemCategory == eItemCategory.Output)

@@ -28,7 +28,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
         {
             // Appends to the file on every button node created; a failure to write throws out of
             // the constructor.
-            using (StreamWriter writer = new StreamWriter(@"c:\displayLog.txt", true))
+            using (StreamWriter writer = new StreamWriter(Path.Combine(Path.GetTempPath(), "displayLog.txt"), true))
             {
                 writer.WriteLine(data);
                 writer.Flush();

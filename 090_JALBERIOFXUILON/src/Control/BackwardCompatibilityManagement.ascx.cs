@@ -1,6 +1,7 @@
 using System;
 using System.Windows.Forms;
 using JALBERIO.Common.Network.LON;
+using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.FX.Compilers;
 using JALBERIO.FX.Profiles.LON;
@@ -38,8 +39,8 @@ namespace JALBERIO.FX.UI.LON.Control {
             // Direction is left out when sorting by LON index, so that column orders by permanence
             // and then by index alone.
             if (this.m_nColumn != (int)EnumBackwardCompColType.LONIndex) {
-                value1 += (GetDirection(rowA) == eDirection.INPUT ? "0" : "1");
-                value2 += (GetDirection(rowB) == eDirection.INPUT ? "0" : "1");
+                value1 += (GetDirection(rowA) == eDirection.Input ? "0" : "1");
+                value2 += (GetDirection(rowB) == eDirection.Input ? "0" : "1");
             }
             value1 += GetCellValue(rowA);
             value2 += GetCellValue(rowB);

@@ -41,8 +41,8 @@ namespace JALBERIO.FX.UI.LON.Control
             // sort before other directions ("1").
             if (m_nColumn != 8)
             {
-                sXPermanent += GetDirection(oRowX) == JALBERIO.Common.Types.eDirection.INPUT ? "0" : "1";
-                sYPermanent += GetDirection(oRowY) == JALBERIO.Common.Types.eDirection.INPUT ? "0" : "1";
+                sXPermanent += GetDirection(oRowX) == JALBERIO.Common.Items.eDirection.Input ? "0" : "1";
+                sYPermanent += GetDirection(oRowY) == JALBERIO.Common.Items.eDirection.Input ? "0" : "1";
             }
 
             string sX = GetCellValue(oRowX);

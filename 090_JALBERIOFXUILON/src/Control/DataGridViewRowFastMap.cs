@@ -97,7 +97,7 @@ namespace JALBERIO.FX.UI.LON.Control
 				if (item.Type is INumericType)
 				{
 					INumericType oNumericType = (INumericType)item.Type;
-					pCreateUnitLabelCell(oNumericType.UnitsOfMeasures[measureSystem].Unit.Label);
+					pCreateUnitLabelCell(oNumericType.UnitsOfMeasures[(eMeasureSystem)measureSystem].Unit.Label);
 				}
 				else
 					pCreateUnitLabelCell("");
@@ -116,7 +116,7 @@ namespace JALBERIO.FX.UI.LON.Control
 			if (item.Type is INumericType)
 			{
 				INumericType oNumericType = (INumericType)item.Type;
-				pCreateUnitLabelCell(oNumericType.UnitsOfMeasures[measureSystem].Unit.Label);
+				pCreateUnitLabelCell(oNumericType.UnitsOfMeasures[(eMeasureSystem)measureSystem].Unit.Label);
 			}
 			else
 				pCreateUnitLabelCell("");

@@ -181,7 +181,7 @@ namespace JALBERIO.FX.UI.LON.Control
                 INumericType iNumeric = (INumericType)lonItem.Type;
                 // The measure system must exist in the type's UnitsOfMeasures for this lookup to
                 // succeed.
-                oUnitCell.Value = iNumeric.UnitsOfMeasures[measureSystem].Unit.Label;
+                oUnitCell.Value = iNumeric.UnitsOfMeasures[(eMeasureSystem)measureSystem].Unit.Label;
             }
             else
             {

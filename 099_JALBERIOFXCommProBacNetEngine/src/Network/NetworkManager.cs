@@ -122,7 +122,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.Network
                 _removeController(c);
             }
             _updatePolledDevices();
-            _fireRemoveController(new NetworkEventArgs(controllerList, NetworkOperation.eControllerRemoveAll, OperationStatus.eSuccess));
+            if (controllerList.Count > 0)
+                _fireRemoveController(new NetworkEventArgs(controllerList, NetworkOperation.eControllerRemoveAll, OperationStatus.eSuccess));
         }
 
         public void SelectController(IController c)

@@ -11,9 +11,15 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel
     /// </summary>
     public class CommProConverter
     {
+        /// <summary>
+        /// A value not read yet ("-") throws ApplicationException, which Controller.IsOperational takes as not operational.
+        /// </summary>
         public static eBACnetSystemStatus ToBACnetSystemStatus(string value)
         {
-            return (eBACnetSystemStatus)Convert.ToInt32(value, CultureInfo.InvariantCulture);
+            int status;
+            if (!int.TryParse(value, NumberStyles.Integer, CultureInfo.InvariantCulture, out status))
+                throw new ApplicationException("System status not known: " + value);
+            return (eBACnetSystemStatus)status;
         }
 
         public static string ToBACnetSystemStatus(eBACnetSystemStatus status)

@@ -27,6 +27,10 @@ namespace JALBERIO.UI.Forms
         /// </summary>
         public static void Disable(Form form)
         {
+            // Under Mono (X11) a window has no Windows system menu and user32 is absent.
+            if (Environment.OSVersion.Platform == PlatformID.Unix)
+                return;
+
             IntPtr hWnd = form.Handle;
 
             int hMenu = GetSystemMenu(hWnd, 0);
@@ -43,6 +47,10 @@ namespace JALBERIO.UI.Forms
 
         public static void Enable(Form form)
         {
+            // Under Mono (X11) a window has no Windows system menu and user32 is absent.
+            if (Environment.OSVersion.Platform == PlatformID.Unix)
+                return;
+
             IntPtr hWnd = form.Handle;
 
             int hMenu = GetSystemMenu(hWnd, 0);

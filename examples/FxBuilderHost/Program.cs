@@ -1,0 +1,114 @@
+using System;
+using System.IO;
+using System.Xml;
+
+namespace FxBuilderHost
+{
+    /// <summary>
+    /// Plays FX Builder's part for the plug-ins it drives over COM: creates the plug-in's class, calls it in the
+    /// order FX Builder does with the XML strings in and out, and writes what comes back to a file.
+    /// Usage: FxBuilderHost &lt;verb&gt; &lt;arguments&gt;
+    /// </summary>
+    public static partial class Program
+    {
+        private delegate int Verb(string[] args);
+
+        [STAThread]
+        public static int Main(string[] args)
+        {
+            if (args.Length == 0)
+                return Usage();
+            Verb verb;
+            switch (args[0].ToLowerInvariant())
+            {
+                case "simulator":
+                    verb = Simulator;
+                    break;
+                case "events": verb = Events; break;
+                case "conditions": verb = Conditions; break;
+                case "splash": verb = Splash; break;
+                case "trends": verb = Trends; break;
+                case "compilers": verb = Compilers; break;
+                case "networkviewer": verb = NetworkViewer; break;
+                case "gateway": verb = Gateway; break;
+                case "iom": verb = Iom; break;
+                case "bacnet": verb = BACnet; break;
+                case "n2": verb = N2; break;
+                case "displays": verb = Displays; break;
+                default:
+                    return Usage();
+            }
+            string[] rest = new string[args.Length - 1];
+            Array.Copy(args, 1, rest, 0, rest.Length);
+            return verb(rest);
+        }
+
+        private static int Usage()
+        {
+            Console.Error.WriteLine("FxBuilderHost simulator <application.apd> <session in|-> <session out> [SI|US]");
+            Console.Error.WriteLine("FxBuilderHost events <application.apd> <events out.xml> <events area out.hex>");
+            Console.Error.WriteLine("FxBuilderHost conditions <application.apd> <conditions in.xml|-> <conditions out.xml>");
+            Console.Error.WriteLine("FxBuilderHost splash [version]");
+            Console.Error.WriteLine("FxBuilderHost trends <application.apd> <trends out.xml> <trends area out.hex>");
+            Console.Error.WriteLine("FxBuilderHost compilers <application.apd> <extended area out.xml>");
+            Console.Error.WriteLine("FxBuilderHost networkviewer <application.apd> <events out.txt>");
+            Console.Error.WriteLine("FxBuilderHost gateway <application.apd> <converted out.apd> <gateway out.xml>");
+            Console.Error.WriteLine("FxBuilderHost iom <application.apd> <iom out.xml>");
+            Console.Error.WriteLine("FxBuilderHost bacnet <application.apd> <profile in.xml|-> <profile out.xml> <documentation out.doc> <BACnet area out.txt>");
+            Console.Error.WriteLine("FxBuilderHost n2 <application.apd> <n2 profile in.xml|-> <n2 profile out.xml> (+ .prn, .doc, .hex beside it)");
+            Console.Error.WriteLine("FxBuilderHost displays <application.apd> <display out.xml> <display area out.hex> (+ .statistics.txt, .log beside them)");
+            return 2;
+        }
+
+        /// <summary>
+        /// 022 SimulatorWrapper.LaunchSimulator: the application as FX Builder hands it to the simulator, the
+        /// session of the last run (or none), not a macro, FX Builder's database path (none, a null BSTR: the simulator
+        /// then reads the framework database its configuration names beside it) and the unit system; the session comes
+        /// back when the window closes.
+        /// </summary>
+        private static int Simulator(string[] args)
+        {
+            if (args.Length < 3)
+                return Usage();
+            string appXml = SimulationDocument(args[0]).OuterXml;
+            string sessionXml = args[1] == "-" ? "" : File.ReadAllText(args[1]);
+            string units = args.Length > 3 ? args[3] : "SI";
+
+            new global::Simulator.SimulatorWrapper().LaunchSimulator(appXml, ref sessionXml, false, null, units);
+
+            File.WriteAllText(args[2], sessionXml);
+            return 0;
+        }
+
+        /// <summary>
+        /// The application document FX Builder passes to the simulator: the device and firmware of the
+        /// application, its main macro as Macro, and its export.
+        /// </summary>
+        public static XmlDocument SimulationDocument(string apdFile)
+        {
+            XmlDocument apd = new XmlDocument();
+            apd.XmlResolver = null;
+            apd.Load(apdFile);
+            XmlElement root = apd.DocumentElement;
+
+            XmlDocument doc = new XmlDocument();
+            XmlElement sim = doc.CreateElement(root.Name);
+            doc.AppendChild(sim);
+            foreach (string name in new string[] { "Device", "FWVersion", "Export" })
+            {
+                XmlNode node = root.SelectSingleNode(name);
+                if (node != null)
+                    sim.AppendChild(doc.ImportNode(node, true));
+            }
+            XmlNode macro = root.SelectSingleNode("AppObjects/O_Macro");
+            if (macro != null)
+            {
+                XmlElement element = doc.CreateElement("Macro");
+                foreach (XmlNode child in macro.ChildNodes)
+                    element.AppendChild(doc.ImportNode(child, true));
+                sim.AppendChild(element);
+            }
+            return doc;
+        }
+    }
+}

@@ -1,0 +1,252 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+Imports System.Xml
+Imports DevComponents.DotNetBar
+Imports SimulatorPlugin
+Imports Xunit
+
+''' <summary>
+''' The simulator window on the sample application, driven through its own menus and buttons as the user
+''' drives it after FX Builder launched it.
+''' </summary>
+Public Class SimulatorWindowTests
+
+    Private Shared Function SampleApplication() As XmlDocument
+        Dim bin As String = Path.GetDirectoryName(GetType(SimulatorWindowTests).Assembly.Location)
+        Return FxBuilderHost.Program.SimulationDocument(Path.Combine(bin, "Data", "Samples", "AHUSample.apd"))
+    End Function
+
+    Private Shared Function Bars(ByVal frm As FrmMain) As DotNetBarManager
+        Return CType(GetType(FrmMain).GetProperty("DNetBarMngr", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm, Nothing), DotNetBarManager)
+    End Function
+
+    Private Shared Function Item(ByVal frm As FrmMain, ByVal bar As String, ByVal name As String) As BaseItem
+        Return Bars(frm).Bars(bar).Items(name)
+    End Function
+
+    Private Shared Sub Pump(ByVal until As Func(Of Boolean))
+        For i As Integer = 0 To 400
+            Application.DoEvents()
+            If until() Then Return
+            Thread.Sleep(10)
+        Next
+    End Sub
+
+    Private Shared Function Open(ByVal session As XmlDocument) As FrmMain
+        Dim frm As New FrmMain()
+        frm.Init(Nothing)
+        frm.LoadApplication(SampleApplication(), session, False)
+        frm.UnitsSystemString = "SI"
+        frm.Show()
+        Pump(Function() Item(frm, "tlbProcessor", "bRun").Enabled)
+        Return frm
+    End Function
+
+    ''' <summary>Answers the next dialog of type T as the user would.</summary>
+    Private Shared Sub Answer(Of T As Form)(ByVal action As Action(Of T))
+        Dim timer As New System.Windows.Forms.Timer()
+        timer.Interval = 50
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms
+                                       If TypeOf f Is T AndAlso f.Visible Then
+                                           timer.Stop()
+                                           action(CType(f, T))
+                                           Return
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+    End Sub
+
+    Private Shared Function Control(Of T)(ByVal frm As FrmMain, ByVal name As String) As T
+        Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm, Nothing), T)
+    End Function
+
+    Private Shared Function FindNode(ByVal nodes As TreeNodeCollection, ByVal match As Func(Of TreeNode, Boolean)) As TreeNode
+        For Each node As TreeNode In nodes
+            If match(node) Then Return node
+            Dim found As TreeNode = FindNode(node.Nodes, match)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    ' Right-clicks the node of the tree whose item matches, as the user does.
+    Private Shared Sub RightClick(ByVal frm As FrmMain, ByVal treeName As String, ByVal match As Func(Of Object, Boolean))
+        Dim tree As TreeView = Control(Of TreeView)(frm, treeName)
+        tree.ExpandAll()
+        Dim node As TreeNode = FindNode(tree.Nodes, Function(n) TypeOf n Is JALBERIO.FX.UI.BaseItemNode AndAlso match(CType(n, JALBERIO.FX.UI.BaseItemNode).BaseItem))
+        node.EnsureVisible()
+        Dim at As System.Drawing.Rectangle = node.Bounds
+        GetType(FrmMain).GetMethod(treeName & "_MouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm,
+            New Object() {tree, New MouseEventArgs(MouseButtons.Right, 1, at.X + 2, at.Y + at.Height \ 2, 0)})
+    End Sub
+
+    Private Shared Function FindControl(Of T As Control)(ByVal parent As Control) As T
+        For Each child As Control In parent.Controls
+            If TypeOf child Is T Then Return CType(child, T)
+            Dim found As T = FindControl(Of T)(child)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    Private Shared Function Sheets(ByVal session As XmlDocument) As String()
+        Dim names As New List(Of String)
+        For Each node As XmlNode In session.SelectNodes("/Session/Baskets/Basket/Name")
+            names.Add(node.InnerText)
+        Next
+        Return names.ToArray()
+    End Function
+
+    <Fact>
+    Public Sub LaunchSimulatorShowsTheApplicationAndReturnsTheSessionSaved()
+        Dim session As String = ""
+        Dim timer As New System.Windows.Forms.Timer()
+        timer.Interval = 100
+        AddHandler timer.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms
+                                       Dim frm As FrmMain = TryCast(f, FrmMain)
+                                       If frm IsNot Nothing AndAlso Item(frm, "tlbProcessor", "bRun").Enabled Then
+                                           timer.Stop()
+                                           Item(frm, "tlbSession", "bSave").RaiseClick()
+                                           Item(frm, "brMainMenu", "bSessionMenu").SubItems("bExit").RaiseClick()
+                                           Return
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+
+        Call New Simulator.SimulatorWrapper().LaunchSimulator(SampleApplication().OuterXml, session, False, Nothing, "US")
+
+        Dim doc As New XmlDocument()
+        doc.LoadXml(session)
+        Assert.Equal(1, Sheets(doc).Length)
+        Assert.Equal("US", doc.SelectSingleNode("/Session/UnitSystem").InnerText)
+    End Sub
+
+    <Fact>
+    Public Sub TheSessionSavedAndLoadedKeepsItsWatchSheetsAndNewStartsAgain()
+        Dim frm As FrmMain = Open(Nothing)
+        Answer(Of FrmNameSheet)(Sub(dialog)
+                                     CType(dialog.Controls.Find("txtSheetName", True)(0), TextBox).Text = "Supply"
+                                     dialog.DialogResult = DialogResult.OK
+                                 End Sub)
+        Item(frm, "tlbSheet", "btnAddBasket").RaiseClick()
+        Item(frm, "tlbSession", "bSave").RaiseClick()
+        Dim saved As XmlDocument = frm.SessionDoc
+        frm.Close()
+
+        frm = Open(saved)
+        Item(frm, "tlbSession", "bSave").RaiseClick()
+        Dim loaded As String() = Sheets(frm.SessionDoc)
+        Item(frm, "tlbSession", "bNew").RaiseClick()
+        Item(frm, "tlbSession", "bSave").RaiseClick()
+        Dim renewed As String() = Sheets(frm.SessionDoc)
+        frm.Close()
+
+        Assert.Equal(2, Sheets(saved).Length)
+        Assert.Equal(Sheets(saved), loaded)
+        Assert.Contains("Supply", loaded)
+        Assert.Equal(1, renewed.Length)
+    End Sub
+
+    <Fact>
+    Public Sub RunMovesTheSimulationClockOnAndStopGivesTheButtonsBack()
+        Dim frm As FrmMain = Open(Nothing)
+        Dim simTime As BaseItem = Item(frm, "stbMain", "lblSimTime")
+        Dim clock As BaseItem = Item(frm, "stbMain", "lblTime")
+
+        Item(frm, "tlbProcessor", "bRun").RaiseClick()
+        Dim runEnabled As Boolean = Item(frm, "tlbProcessor", "bRun").Enabled
+        Pump(Function() simTime.Text = "Simulation Time: 1.0")
+        Dim runningTime As String = simTime.Text
+        Item(frm, "tlbProcessor", "bStop").RaiseClick()
+        Pump(Function() False)
+
+        Assert.False(runEnabled)
+        Assert.Equal("Simulation Time: 1.0", runningTime)
+        Assert.NotEqual("", clock.Text)
+        Assert.True(Item(frm, "tlbProcessor", "bRun").Enabled)
+        Assert.False(Item(frm, "tlbProcessor", "bStop").Enabled)
+        frm.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AWatchAddedFromTheObjectTreeIsKeptInTheRenamedSheet()
+        Dim frm As FrmMain = Open(Nothing)
+        RightClick(frm, "tvApplication", Function(item) TypeOf item Is JALBERIO.FX.Objects.Output)
+        Dim menu As BaseItem = Bars(frm).ContextMenus("cTreeMenu")
+        Dim addWatchOffered As Boolean = menu.SubItems("bAddWatch").Visible
+        menu.SubItems("bAddWatch").RaiseClick()
+        Answer(Of FrmNameSheet)(Sub(dialog)
+                                     CType(dialog.Controls.Find("txtSheetName", True)(0), TextBox).Text = "Loop"
+                                     dialog.DialogResult = DialogResult.OK
+                                 End Sub)
+        Item(frm, "tlbSheet", "btnRenameBasket").RaiseClick()
+        Item(frm, "tlbSession", "bSave").RaiseClick()
+        Dim session As XmlDocument = frm.SessionDoc
+        frm.Close()
+
+        Assert.True(addWatchOffered)
+        Assert.Equal(New String() {"Loop"}, Sheets(session))
+        Assert.Equal(1, session.SelectNodes("/Session/Baskets/Basket/Watches/Watch").Count)
+    End Sub
+
+    <Fact>
+    Public Sub TheLoggerSavesItsFileWhereTheLogSettingsSayAndTheGraphShowsTheTrack()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "SimulatorLog" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Try
+            Dim frm As FrmMain = Open(Nothing)
+            RightClick(frm, "tvApplication", Function(item) TypeOf item Is JALBERIO.FX.Objects.Output)
+            Bars(frm).ContextMenus("cTreeMenu").SubItems("bAddWatch").RaiseClick()
+            Answer(Of FrmSettings)(Sub(dialog)
+                                       CType(dialog.Controls.Find("chkAutoSave", True)(0), CheckBox).Checked = True
+                                       CType(dialog.Controls.Find("txtDirectory", True)(0), TextBox).Text = folder
+                                       CType(dialog.Controls.Find("txtFileName", True)(0), TextBox).Text = "Log.dat"
+                                       CType(dialog.Controls.Find("txtTimeFrame", True)(0), TextBox).Text = "3"
+                                       CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                                   End Sub)
+            Item(frm, "brMainMenu", "bConfiguration").SubItems("bSettings").RaiseClick()
+
+            Item(frm, "tlbProcessor", "bRun").RaiseClick()
+            Dim dispatcher As FXSimulatorEngine.Dispatcher = CType(GetType(FrmMain).GetField("_moDispatcher", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm), FXSimulatorEngine.Dispatcher)
+            ' The window stops the run, writes the log and runs on; then the user turns the saving off.
+            Pump(Function() Directory.GetFiles(folder).Length > 0)
+            Pump(Function() dispatcher.SimStatus = FXSimulatorEngine.eDispState.SimRun)
+            Answer(Of FrmSettings)(Sub(dialog)
+                                       CType(dialog.Controls.Find("chkAutoSave", True)(0), CheckBox).Checked = False
+                                       CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                                   End Sub)
+            Item(frm, "brMainMenu", "bConfiguration").SubItems("bSettings").RaiseClick()
+            Pump(Function() dispatcher.SimStatus = FXSimulatorEngine.eDispState.SimRun)
+            Item(frm, "tlbProcessor", "bStop").RaiseClick()
+            Pump(Function() dispatcher.SimStatus = FXSimulatorEngine.eDispState.SimStop)
+            ' The object cycle in progress still ends with its clock tick: wait until the clock stands still.
+            Dim clock As BaseItem = Item(frm, "stbMain", "lblTime")
+            Dim last As String = clock.Text
+            Dim still As Date = Date.Now.AddSeconds(1.2)
+            Pump(Function()
+                     If clock.Text <> last Then
+                         last = clock.Text
+                         still = Date.Now.AddSeconds(1.2)
+                     End If
+                     Return Date.Now > still
+                 End Function)
+            Dim graph As GraphicViewer.UCLogviewer = FindControl(Of GraphicViewer.UCLogviewer)(frm)
+            Dim tracks As Integer = graph.Chart.Series.Count
+            Item(frm, "tlbSession", "bSave").RaiseClick()
+            frm.Close()
+
+            Dim log As New XmlDocument()
+            log.Load(Path.Combine(folder, "Log.dat0"))
+            Assert.NotNull(log.DocumentElement)
+            Assert.Equal(1, tracks)
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+End Class
