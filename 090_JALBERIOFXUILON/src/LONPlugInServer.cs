@@ -25,11 +25,12 @@ namespace JALBERIO.FX.UI.LON
         }
 
         /// <summary>
-        /// The deviceName comes back blank when the device is not supported, and the fields stay
-        /// unset. Any later call that reads _connections will then throw a NullReferenceException.
+        /// The deviceName comes back blank when the device is not supported (the LON capabilities are
+        /// read from the database, so it is opened first), and the other fields stay unset.
         /// </summary>
         public void Initialize(ref string deviceName, string measureSystem, string pathnameSVNTS)
         {
+            _connections = new JALBERIO.Common.DBConnections(pathnameSVNTS);
             if (JALBERIO.FX.Profiles.LON.LONConfig.GetInstance().IsDeviceSupported(deviceName) == false)
             {
                 deviceName = "";
@@ -39,7 +40,6 @@ namespace JALBERIO.FX.UI.LON
             // Any value other than exactly "SI" selects IP units, including null and a different
             // case such as "si".
             _measureSystem = (measureSystem == "SI" ? JALBERIO.Common.UoM.MeasureSystem.SI : JALBERIO.Common.UoM.MeasureSystem.IP);
-            _connections = new JALBERIO.Common.DBConnections(pathnameSVNTS);
         }
 
         /// <summary>

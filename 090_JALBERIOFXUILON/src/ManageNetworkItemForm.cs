@@ -127,6 +127,24 @@ namespace JALBERIO.FX.UI.LON
             Close();
         }
 
+        private void btnConfirm_Click(object sender, EventArgs e)
+        {
+            if (!pCanCloseForm())
+                return;
+
+            _networkItem.Name = txtName.Text;
+            if (txtValue.Visible && _networkItem.Type is NumericType)
+            {
+                NumericType type = (NumericType)_networkItem.Type;
+                if (_measureSystem == MeasureSystem.Metric)
+                    _networkItem.Value = type.CreateValue(Convert.ToDouble(txtValue.Value));
+                else
+                    _networkItem.Value = type.CreateValue(Utility.ConvertFromMeasureSystemToInternalValue((eMeasureSystem)_measureSystem, type, Convert.ToDouble(txtValue.Value)));
+            }
+            DialogResult = DialogResult.OK;
+            Close();
+        }
+
         private void cbStorageClass_OnSelectedIndexChanged(object sender, EventArgs e)
         {
             string                  sStorageClass;
@@ -674,7 +692,7 @@ namespace JALBERIO.FX.UI.LON
                 // The new item, and any Min Send Time CP added for it, stay in the profile only
                 // while IsValid runs. On failure they are removed here. On success they are
                 // removed just below. So this method only ever leaves the profile as it found it,
-                // and the item itself is not kept.
+                // and the item is kept only as NetworkItem for the caller to add.
                 if (!_profile.IsValid(ref sError, ref validator))
 		        {
                     if (networkItem.IsPermanent)
@@ -710,6 +728,7 @@ namespace JALBERIO.FX.UI.LON
 		        {
                     _profile.NVItems.Remove((LONNetworkNV)networkItem);
 		        }
+                _networkItem = networkItem;
             }
 
             return true;

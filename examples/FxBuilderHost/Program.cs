@@ -34,7 +34,9 @@ namespace FxBuilderHost
                 case "iom": verb = Iom; break;
                 case "bacnet": verb = BACnet; break;
                 case "n2": verb = N2; break;
+                case "lon": verb = Lon; break;
                 case "displays": verb = Displays; break;
+                case "express": verb = Express; break;
                 default:
                     return Usage();
             }
@@ -56,7 +58,9 @@ namespace FxBuilderHost
             Console.Error.WriteLine("FxBuilderHost iom <application.apd> <iom out.xml>");
             Console.Error.WriteLine("FxBuilderHost bacnet <application.apd> <profile in.xml|-> <profile out.xml> <documentation out.doc> <BACnet area out.txt>");
             Console.Error.WriteLine("FxBuilderHost n2 <application.apd> <n2 profile in.xml|-> <n2 profile out.xml> (+ .prn, .doc, .hex beside it)");
+            Console.Error.WriteLine("FxBuilderHost lon <application.apd> <lon profile in.xml|-> <lon profile out.xml> (+ .doc, .hex, .xif beside it)");
             Console.Error.WriteLine("FxBuilderHost displays <application.apd> <display out.xml> <display area out.hex> (+ .statistics.txt, .log beside them)");
+            Console.Error.WriteLine("FxBuilderHost express <template.apt|apx> <skin.skc|-> <output folder> (+ express-result.txt in it)");
             return 2;
         }
 

@@ -220,7 +220,9 @@ namespace JALBERIOBacDocLib
             dev.Properties[9000] = familyId.ToString(CultureInfo.InvariantCulture);
             dev.Properties[9001] = "0";
             dev.Properties[9002] = applicationId.ToString(CultureInfo.InvariantCulture);
+            dev.Properties[9003] = instance.ToString(CultureInfo.InvariantCulture);
             dev.Properties[9005] = "0";
+            dev.Properties[9006] = "0";
             dev.Properties[9007] = "0";
             dev.Properties[12] = "1.0";
 
@@ -268,6 +270,11 @@ namespace JALBERIOBacDocLib
             o.Properties[103] = "0";
             o.Properties[36] = "0";
             o.Properties[28] = string.Empty;
+            if (type <= 2)
+            {
+                // Analog input, output, value: COV_Increment.
+                o.Properties[22] = "0.1";
+            }
             _objects.Add(o);
             return o;
         }
@@ -612,6 +619,19 @@ namespace JALBERIOBacDocLib
             dev.Properties[97] = "0000000000001100000000000000000000000000";
             dev.Properties[LOCAL_DATE] = string.Empty;
             dev.Properties[LOCAL_TIME] = string.Empty;
+            dev.Properties[58] = string.Empty;
+            dev.Properties[98] = "1";
+            dev.Properties[139] = "4";
+            dev.Properties[96] = "1111111111111111111111000000000000000000";
+            dev.Properties[167] = "0";
+            dev.Properties[119] = "0";
+            dev.Properties[24] = "0";
+            dev.Properties[10] = "2000";
+            dev.Properties[11] = "3000";
+            dev.Properties[73] = "3";
+            dev.Properties[64] = "127";
+            dev.Properties[63] = "1";
+            dev.Properties[155] = "1";
             return dev;
         }
 

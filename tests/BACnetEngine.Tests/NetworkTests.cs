@@ -19,10 +19,6 @@ namespace BACnetEngine.Tests
         public void TheScanFindsTheFxControllersAndTheThirdPartyDevice()
         {
             IController[] controllers = _host.Controllers();
-            IController a = controllers.Single(c => c.DeviceId == 1001);
-            _host.Invoke(() => _host.Engine.ObjectManager.SelectObject(a.DeviceObject()));
-            System.Threading.Thread.Sleep(3000);
-            _host.Invoke(() => { foreach (var p in a.DeviceObject().Properties) System.Console.WriteLine("P " + p.BACnetPropertyIdentifier + "=" + p.Value + " init=" + p.CommissioningQualifiers.ReadOnInit + " fx=" + p.GenericQualifiers.IsFx + " fail=" + a.DeviceObject().FailureState); });
 
             Assert.Equal(new[] { 1001, 1002, 2001 }, controllers.Select(c => c.DeviceId).OrderBy(i => i));
             IFxController ahu = (IFxController)controllers.Single(c => c.DeviceId == 1001);

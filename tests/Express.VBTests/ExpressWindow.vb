@@ -105,14 +105,16 @@ Friend Class ExpressWindow
     Public Shared Sub AnswerFile(ByVal path As String)
         ' Mono's dialog lists the folder on a worker thread that calls back into the dialog: it is
         ' answered once that worker has finished, not closed under it.
+        Dim shown As Diagnostics.Stopwatch = Nothing
         Answer(Function(f)
                    If f.GetType().Name <> "DialogForm" Then Return False
+                   If shown Is Nothing Then shown = Diagnostics.Stopwatch.StartNew()
                    Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
                    Dim dialog As Object = f.GetType().GetField("owner", flags).GetValue(f)
                    Dim view As Object = GetType(FileDialog).GetField("mwfFileView", flags).GetValue(dialog)
                    Dim vfs As Object = view.GetType().GetField("vfs", flags).GetValue(view)
                    Dim worker As Threading.Thread = CType(vfs.GetType().GetField("worker", flags).GetValue(vfs), Threading.Thread)
-                   Return worker IsNot Nothing AndAlso Not worker.IsAlive
+                   Return shown.ElapsedMilliseconds > 300 AndAlso (worker Is Nothing OrElse Not worker.IsAlive)
                End Function,
                Sub(f)
                    Dim name As ComboBox = Controls(f).OfType(Of ComboBox)().Last(Function(c) c.GetType() Is GetType(ComboBox))

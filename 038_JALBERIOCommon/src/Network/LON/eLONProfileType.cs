@@ -21,7 +21,7 @@ namespace JALBERIO.Common.Network.LON
         FixedMaps = FixedMap,
         BackwardCompatility = BackwardCompatibility,
         ACTIVE = 10,
-        LONMarkDevice = 11,
+        LONMarkDevice = FastMap,
         LON = FastMap,
         MNL = FixedMap,
         MNLOnly = BackwardCompatibility,

@@ -1,0 +1,70 @@
+namespace JALBERIO.FXCommProN2.UI
+{
+    partial class frmFileSelection
+    {
+        private System.ComponentModel.IContainer components = null;
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing && (components != null))
+                components.Dispose();
+            base.Dispose(disposing);
+        }
+
+        private void InitializeComponent()
+        {
+            this.clbFileTypes = new System.Windows.Forms.CheckedListBox();
+            this.lblFolder = new System.Windows.Forms.Label();
+            this.txtFolder = new System.Windows.Forms.TextBox();
+            this.btBrowse = new System.Windows.Forms.Button();
+            this.btOk = new System.Windows.Forms.Button();
+            this.btCancel = new System.Windows.Forms.Button();
+            this.SuspendLayout();
+            this.clbFileTypes.Location = new System.Drawing.Point(12, 12);
+            this.clbFileTypes.Name = "clbFileTypes";
+            this.clbFileTypes.Size = new System.Drawing.Size(330, 100);
+            this.clbFileTypes.CheckOnClick = true;
+            this.lblFolder.Location = new System.Drawing.Point(12, 122);
+            this.lblFolder.Name = "lblFolder";
+            this.lblFolder.Size = new System.Drawing.Size(80, 20);
+            this.txtFolder.Location = new System.Drawing.Point(95, 120);
+            this.txtFolder.Name = "txtFolder";
+            this.txtFolder.Size = new System.Drawing.Size(211, 20);
+            this.btBrowse.Location = new System.Drawing.Point(312, 119);
+            this.btBrowse.Name = "btBrowse";
+            this.btBrowse.Size = new System.Drawing.Size(30, 22);
+            this.btBrowse.Text = "...";
+            this.btBrowse.Click += new System.EventHandler(this.btBrowse_Click);
+            this.btOk.Location = new System.Drawing.Point(186, 152);
+            this.btOk.Name = "btOk";
+            this.btOk.Size = new System.Drawing.Size(75, 23);
+            this.btOk.Click += new System.EventHandler(this.btOk_Click);
+            this.btCancel.Location = new System.Drawing.Point(267, 152);
+            this.btCancel.Name = "btCancel";
+            this.btCancel.Size = new System.Drawing.Size(75, 23);
+            this.btCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel;
+            this.ClientSize = new System.Drawing.Size(354, 186);
+            this.Controls.Add(this.clbFileTypes);
+            this.Controls.Add(this.lblFolder);
+            this.Controls.Add(this.txtFolder);
+            this.Controls.Add(this.btBrowse);
+            this.Controls.Add(this.btOk);
+            this.Controls.Add(this.btCancel);
+            this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog;
+            this.MaximizeBox = false;
+            this.MinimizeBox = false;
+            this.ShowInTaskbar = false;
+            this.Name = "frmFileSelection";
+            this.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent;
+            this.CancelButton = this.btCancel;
+            this.ResumeLayout(false);
+        }
+
+        private System.Windows.Forms.CheckedListBox clbFileTypes;
+        private System.Windows.Forms.Label lblFolder;
+        private System.Windows.Forms.TextBox txtFolder;
+        private System.Windows.Forms.Button btBrowse;
+        private System.Windows.Forms.Button btOk;
+        private System.Windows.Forms.Button btCancel;
+    }
+}

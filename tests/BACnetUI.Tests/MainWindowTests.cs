@@ -1,0 +1,490 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using JALBERIOBacDocLib;
+using JALBERIO.FXCommProBacNet.Engine;
+using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
+using JALBERIO.FXCommProBacNet.UI.Application.Forms;
+using JALBERIO.FXCommProBacNet.UI.Application.FXServices;
+using JALBERIO.FXCommProBacNet.UI.Application.Network;
+using JALBERIO.FXCommProBacNet.UI.Application.Graphics;
+using JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView;
+using Xunit;
+
+namespace BACnetUI.Tests
+{
+    /// <summary>
+    /// Runs the program's main window and answers its dialogs as the user would.
+    /// </summary>
+    public class MainWindowProbe
+    {
+        private MainForm _form;
+        private readonly List<string> _seen = new List<string>();
+
+        public string[] Start()
+        {
+            Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory);
+            // The program runs once per process: the engine's JoB wrapper keeps the first driver it was
+            // given, which an earlier window of this test process closed at its exit. Start as a new process.
+            typeof(IEngineManager).Assembly.GetType("JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol.PrivateTransfertWrapper")
+                .GetField("_instance", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
+            _form = new MainForm();
+            _form.Show();
+            _pump(20);
+            List<string> items = new List<string>();
+            items.Add("visible=" + _form.Visible);
+            _collectItems(_form, items);
+            return items.ToArray();
+        }
+
+        /// <summary>
+        /// Connection > Open: the router is set to this computer's address, Connect, and the scan
+        /// that follows runs over the default address range. Gives the controllers of the network view.
+        /// </summary>
+        public string[] OpenConnectionAndScan()
+        {
+            bool configured = false, connected = false, scanned = false;
+            string nicAddress = null;
+            _answer(delegate(Form dialog)
+            {
+                string type = dialog.GetType().Name;
+                if (type == "ConnectionForm" && !configured)
+                {
+                    nicAddress = _find(dialog, "_txtIpAddress").Text;
+                    configured = true;
+                    _click(dialog, "_btnConfigure");
+                }
+                else if (type == "ConnectionSettingForm")
+                {
+                    _find(dialog, "_txtRouterIP").Text = nicAddress;
+                    _click(dialog, "_btnOK");
+                }
+                else if (type == "ConnectionForm" && !connected)
+                {
+                    connected = true;
+                    _click(dialog, "bScan");
+                }
+                else if (type == "ScanForm" && !scanned)
+                {
+                    scanned = true;
+                    _click(dialog, "bScan");
+                }
+                else if (type != "ConnectionForm" && type != "ScanForm" && type != "frmScanning")
+                {
+                    // Any other dialog (a message) is noted with its text and closed.
+                    _seen.Add(type + ":" + dialog.Text);
+                    dialog.DialogResult = DialogResult.OK;
+                }
+            }, "_mnuBarKEY_OPEN_CONNECTION");
+
+            List<string> controllers = new List<string>();
+            foreach (ListView view in _all<ListView>(_form))
+                foreach (ListViewItem item in view.Items)
+                    if (item.GetType().Name == "ControllerListViewItem")
+                        controllers.Add(item.Text);
+            controllers.AddRange(_seen.Select(s => "dialog:" + s));
+            return controllers.ToArray();
+        }
+
+        /// <summary>
+        /// Right click on the controller in the network view: selects it and opens its menu as the view's
+        /// own handler does, then clicks the menu item of that text.
+        /// </summary>
+        public void ClickControllerMenu(int deviceId, string itemText)
+        {
+            ControllerListViewItem item = _controllerItem(deviceId);
+            item.ListView.SelectedItems.Clear();
+            item.Selected = true;
+            typeof(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(item.ListView,
+                new object[] { new MouseEventArgs(MouseButtons.Left, 1, item.Bounds.X + 2, item.Bounds.Y + 2, 0) });
+            // The selection reads the controller's device object (its system status enables the menu items).
+            _pump(100);
+            // The menu _handleContextMenu builds for the selection (it shows it at the cursor and keeps no reference).
+            object network = _field(_form, "_uiNetworkManager");
+            Type menuType = network.GetType().Assembly.GetType("JALBERIO.FXCommProBacNet.UI.Application.Network.ControllerContextMenu");
+            object menu = Activator.CreateInstance(menuType, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance, null,
+                new object[] { network, _field(network, "_engineManager"), true, new List<IController> { item.Controller }, null }, null);
+            List<ToolStripItem> items = new List<ToolStripItem>();
+            _flatten(((ContextMenuStrip)_field(menu, "_cxMenu")).Items, items);
+            ToolStripItem click = items.First(i => i.Text == itemText);
+            _answer(delegate(Form dialog)
+            {
+                // The wait form closes itself when the service ends; a message is noted and closed.
+                if (dialog.GetType().Name == "frmScanning")
+                    return;
+                _seen.Add(dialog.GetType().Name + ":" + dialog.Text);
+                dialog.DialogResult = DialogResult.OK;
+            }, null, click);
+        }
+
+        /// <summary>Controller menu > Explore profile; gives the object names of the profile tree.</summary>
+        public string[] ExploreProfile(int deviceId)
+        {
+            ClickControllerMenu(deviceId, "Explore profile");
+            return _objectNodes().Select(n => n.Object.Name()).ToArray();
+        }
+
+        /// <summary>Right click on the object in the profile tree, "Add single watch" of the menu the tree builds for it.</summary>
+        public void WatchObject(string objectName)
+        {
+            ObjectTreeNodeItem node = _objectNodes().First(n => n.Object.Name() == objectName);
+            node.TreeView.SelectedNode = node;
+            Type menuType = node.TreeView.GetType().Assembly.GetType("JALBERIO.FXCommProBacNet.UI.Application.Profile.ProfileContextMenu");
+            object menu = Activator.CreateInstance(menuType, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance, null,
+                new object[] { _field(node.TreeView, "_uiProfileManager"), _field(node.TreeView, "_watchManager"), node.Object, null }, null);
+            List<ToolStripItem> items = new List<ToolStripItem>();
+            _flatten(((ContextMenuStrip)_field(menu, "_cxMenu")).Items, items);
+            items.First(i => i.Text == "Add single watch").PerformClick();
+            _pump(25);
+        }
+
+        /// <summary>
+        /// Selects the object in the profile tree and types the value into the property's row of the
+        /// object details grid.
+        /// </summary>
+        public void WriteProperty(string objectName, int propertyId, string value)
+        {
+            ObjectTreeNodeItem node = _objectNodes().First(n => n.Object.Name() == objectName);
+            node.TreeView.SelectedNode = node;
+            _pump(25);
+            DataGridView grid = _all<DataGridView>(_form).First(g => g.Rows.OfType<BACnetGridRow>().Any());
+            BACnetGridRow row = grid.Rows.OfType<BACnetGridRow>().First(r => r.UIBaseRowData.BACnetProperty.BACnetPropertyIdentifier == propertyId);
+            // What the grid does when the user ends editing the value cell.
+            row.Cells[1].Value = value;
+            typeof(DataGridView).GetMethod("OnCellEndEdit", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { new DataGridViewCellEventArgs(1, row.Index) });
+            _pump(25);
+        }
+
+        /// <summary>The cells of the object's row in the watch grid, once they show the value (or after 15 s).</summary>
+        public string[] WatchedRow(string objectName, string value)
+        {
+            string[] cells = new string[0];
+            for (int i = 0; i < 750 && !cells.Contains(value); i++)
+            {
+                _pump(1);
+                cells = _all<DataGridView>(_form).SelectMany(g => g.Rows.Cast<DataGridViewRow>())
+                    .Where(r => r.GetType().Name.StartsWith("WatchedObjectData") && ((ICommProObject)r.GetType().GetProperty("Object").GetValue(r)).Name() == objectName)
+                    .SelectMany(r => r.Cells.Cast<DataGridViewCell>()).Select(c => Convert.ToString(c.Value)).ToArray();
+            }
+            return cells;
+        }
+
+        private List<ObjectTreeNodeItem> _objectNodes()
+        {
+            List<ObjectTreeNodeItem> nodes = new List<ObjectTreeNodeItem>();
+            foreach (TreeView tree in _all<TreeView>(_form))
+                _nodes(tree.Nodes, nodes);
+            return nodes;
+        }
+
+        private static void _nodes(TreeNodeCollection collection, List<ObjectTreeNodeItem> found)
+        {
+            foreach (TreeNode node in collection)
+            {
+                if (node is ObjectTreeNodeItem)
+                    found.Add((ObjectTreeNodeItem)node);
+                _nodes(node.Nodes, found);
+            }
+        }
+
+        /// <summary>
+        /// Controller menu Application > Download past its file dialog: the progress form it opens for the
+        /// file, Start, then OK once the controller is done (questions answered Yes).
+        /// </summary>
+        public void DownloadApplication(int deviceId, string path)
+        {
+            UINetworkManager network = (UINetworkManager)_field(_form, "_uiNetworkManager");
+            List<IController> controllers = new List<IController> { _controllerItem(deviceId).Controller };
+            using (FrmDownloadAppProgress progress = new FrmDownloadAppProgress(network, (IEngineManager)_field(network, "_engineManager"), path, controllers, eJalberioFileTypeID.Application))
+            {
+                progress.Owner = _form;
+                bool started = false;
+                _answer(delegate(Form dialog)
+                {
+                    Button ok = (Button)_find(progress, "btOk");
+                    if (dialog != progress)
+                    {
+                        _seen.Add(dialog.GetType().Name + ":" + dialog.Text);
+                        dialog.DialogResult = DialogResult.Yes;
+                    }
+                    else if (!started || ok.Enabled)
+                    {
+                        started = true;
+                        _click(progress, "btOk");
+                    }
+                }, null, null, () => progress.ShowDialog());
+            }
+        }
+
+        /// <summary>Controller menu Application > Upload past its file dialog: the progress form, OK once it ended.</summary>
+        public void UploadApplication(int deviceId, string path)
+        {
+            IEngineManager engine = (IEngineManager)_field(_field(_form, "_uiNetworkManager"), "_engineManager");
+            using (frmUploadProgress progress = new frmUploadProgress(engine, _controllerItem(deviceId).Controller, path))
+            {
+                progress.Owner = _form;
+                System.Diagnostics.Stopwatch running = System.Diagnostics.Stopwatch.StartNew();
+                bool aborted = false;
+                _answer(delegate(Form dialog)
+                {
+                    if (dialog != progress)
+                    {
+                        // The abort question.
+                        dialog.DialogResult = DialogResult.Yes;
+                    }
+                    else if (_find(progress, "_lblStatus").Text.Length > 0)
+                    {
+                        // The status shows once the upload ended: OK closes the form.
+                        _click(progress, "_btnAbort");
+                    }
+                    else if (running.Elapsed.TotalSeconds > 60 && !aborted)
+                    {
+                        aborted = true;
+                        _click(progress, "_btnAbort");
+                    }
+                }, null, null, () => progress.ShowDialog());
+            }
+        }
+
+        /// <summary>The device ids of the network view, then those of the engine's list.</summary>
+        public string ControllerIds()
+        {
+            IEngineManager engine = (IEngineManager)_field(_field(_form, "_uiNetworkManager"), "_engineManager");
+            return string.Join(",", _all<ListView>(_form).SelectMany(v => v.Items.OfType<ControllerListViewItem>()).Select(i => i.Controller.DeviceId).OrderBy(i => i))
+                + "/" + string.Join(",", engine.NetworkManager.ControllerList().Select(c => c.DeviceId).OrderBy(i => i));
+        }
+
+        private ControllerListViewItem _controllerItem(int deviceId)
+        {
+            return _all<ListView>(_form).SelectMany(v => v.Items.OfType<ControllerListViewItem>()).First(i => i.Controller.DeviceId == deviceId);
+        }
+
+        /// <summary>Network > Remove all; gives the controllers left in the network view and in the engine.</summary>
+        public int[] RemoveAll()
+        {
+            _answer(delegate(Form dialog) { dialog.DialogResult = DialogResult.Yes; }, "_mnuBarKEY_REMOVE_ALL");
+            object network = _field(_form, "_uiNetworkManager");
+            IEngineManager engine = (IEngineManager)_field(network, "_engineManager");
+            return new[] { _all<ListView>(_form).Sum(v => v.Items.OfType<ControllerListViewItem>().Count()), engine.NetworkManager.ControllerList().Count() };
+        }
+
+        private static object _field(object owner, string name)
+        {
+            for (Type t = owner.GetType(); t != null; t = t.BaseType)
+            {
+                FieldInfo f = t.GetField(name, BindingFlags.NonPublic | BindingFlags.Instance);
+                if (f != null)
+                    return f.GetValue(owner);
+            }
+            throw new MissingFieldException(owner.GetType().Name, name);
+        }
+
+        /// <summary>File > Exit, answering Yes.</summary>
+        public bool Exit()
+        {
+            _answer(delegate(Form dialog) { dialog.DialogResult = DialogResult.Yes; }, null);
+            return _form.IsDisposed;
+        }
+
+        private void _answer(Action<Form> onDialog, string menuItem, ToolStripItem item = null, Action show = null)
+        {
+            System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer();
+            timer.Interval = 200;
+            timer.Tick += delegate
+            {
+                // Only the dialog on top takes input.
+                Form open = System.Windows.Forms.Application.OpenForms.Cast<Form>().LastOrDefault(f => f != _form && f.Modal && f.Visible);
+                if (open != null)
+                {
+                    if (!_seen.Contains(open.GetType().Name))
+                        _seen.Add(open.GetType().Name);
+                    onDialog(open);
+                }
+            };
+            timer.Start();
+            if (show != null)
+                show();
+            else if (item != null)
+                item.PerformClick();
+            else if (menuItem != null)
+                _findItem(_form, menuItem).PerformClick();
+            else
+                _form.Close();
+            _pump(10);
+            timer.Stop();
+        }
+
+        private static void _click(Form dialog, string button)
+        {
+            Button b = (Button)_find(dialog, button);
+            dialog.BeginInvoke(new MethodInvoker(b.PerformClick));
+        }
+
+        private static void _pump(int times)
+        {
+            for (int i = 0; i < times; i++)
+            {
+                System.Windows.Forms.Application.DoEvents();
+                Thread.Sleep(20);
+            }
+        }
+
+        private static Control _find(Control control, string name)
+        {
+            return _all<Control>(control).FirstOrDefault(c => c.Name == name);
+        }
+
+        private static IEnumerable<T> _all<T>(Control control) where T : Control
+        {
+            if (control is T)
+                yield return (T)control;
+            foreach (Control child in control.Controls)
+                foreach (T found in _all<T>(child))
+                    yield return found;
+        }
+
+        private static ToolStripItem _findItem(Control control, string name)
+        {
+            List<ToolStripItem> items = new List<ToolStripItem>();
+            foreach (ToolStrip strip in _all<ToolStrip>(control))
+                _flatten(strip.Items, items);
+            return items.First(i => i.Name == name);
+        }
+
+        private static void _collectItems(Control control, List<string> names)
+        {
+            List<ToolStripItem> items = new List<ToolStripItem>();
+            foreach (ToolStrip strip in _all<ToolStrip>(control))
+                _flatten(strip.Items, items);
+            foreach (ToolStripItem item in items)
+                if (!string.IsNullOrEmpty(item.Name))
+                    names.Add(item.Name + "=" + item.Enabled);
+        }
+
+        private static void _flatten(ToolStripItemCollection collection, List<ToolStripItem> items)
+        {
+            foreach (ToolStripItem item in collection)
+            {
+                items.Add(item);
+                ToolStripDropDownItem dropDown = item as ToolStripDropDownItem;
+                if (dropDown != null)
+                    _flatten(dropDown.DropDownItems, items);
+            }
+        }
+    }
+
+    public class MainWindowTests
+    {
+        private static void _run(Action<MainWindowProbe> job)
+        {
+            // The program finds its driver from the current directory: it runs from its folder.
+            string previous = Directory.GetCurrentDirectory();
+            try
+            {
+                job(new MainWindowProbe());
+            }
+            finally
+            {
+                Directory.SetCurrentDirectory(previous);
+            }
+        }
+
+        [Fact]
+        public void StartShowsTheMainWindowWithOnlyOpenConnectionOfTheNetworkCommands()
+        {
+            _run(probe =>
+            {
+                List<string> items = new List<string>(probe.Start());
+
+                Assert.Contains("visible=True", items);
+                Assert.Contains("_mnuBarKEY_OPEN_CONNECTION=True", items);
+                Assert.Contains("_mnuBarKEY_CLOSE_CONNECTION=False", items);
+                Assert.Contains("_mnuBarKEY_SCAN=False", items);
+                Assert.True(probe.Exit());
+            });
+        }
+
+        [Fact]
+        public void OpenConnectionScansAndShowsTheControllersOfTheNetworkAndRemoveAllEmptiesIt()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+                List<string> found = new List<string>(probe.OpenConnectionAndScan());
+
+                Assert.Contains("dialog:ScanForm", found);
+                Assert.Equal(3, found.Count(f => !f.StartsWith("dialog:")));
+                // Network > Remove all empties the view and the engine's list.
+                Assert.Equal(new[] { 0, 0 }, probe.RemoveAll());
+                Assert.True(probe.Exit());
+            });
+        }
+
+        [Fact]
+        public void AValueTypedIntoTheObjectDetailsIsWrittenToTheControllerAndShownByItsWatch()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+                probe.OpenConnectionAndScan();
+
+                string[] objects = probe.ExploreProfile(1001);
+                probe.WatchObject("TempSetpoint");
+                probe.WriteProperty("TempSetpoint", 85, "23.5");
+
+                Assert.Contains("SupplyTemp", objects);
+                Assert.Contains("HvacMode", objects);
+                Assert.Equal("23.5", BacDocNetwork.Current.FindDevice(1001).FindObjectByName("TempSetpoint").Properties[85]);
+                // The watch polls the value back from the controller.
+                Assert.Contains("23.5", probe.WatchedRow("TempSetpoint", "23.5"));
+                Assert.True(probe.Exit());
+            });
+        }
+
+        [Fact]
+        public void AnApplicationDownloadedFromTheControllerMenuIsUploadedBack()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+                probe.OpenConnectionAndScan();
+                string sample = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "AHUSample.apd");
+                string uploaded = Path.Combine(Path.GetTempPath(), "BACnetUIUpload.apd");
+                File.Delete(uploaded);
+
+                probe.DownloadApplication(1001, sample);
+                probe.UploadApplication(1001, uploaded);
+
+                Assert.Equal(File.ReadAllBytes(sample), File.ReadAllBytes(uploaded));
+                Assert.True(probe.Exit());
+            });
+        }
+
+        [Fact]
+        public void TheControllerMenuSynchronizesTheTimeRestartsAndRemovesTheController()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+                probe.OpenConnectionAndScan();
+                BacDocDevice ahu = BacDocNetwork.Current.FindDevice(1001);
+                ahu.DeviceObject.Properties[56] = "2000-01-01";
+
+                probe.ClickControllerMenu(1001, "Time synchronization");
+                probe.ClickControllerMenu(1001, "Reinitialize warm");
+
+                Assert.Equal(DateTime.Now.ToString("yyyy-MM-dd"), ahu.DeviceObject.Properties[56]);
+                Assert.Equal(1, ahu.LastReinitializeState);
+                probe.ClickControllerMenu(1001, "Reinitialize cold");
+                Assert.Equal(0, ahu.LastReinitializeState);
+                probe.ClickControllerMenu(1001, "Remove selected device");
+                Assert.Equal("1002,2001/1002,2001", probe.ControllerIds());
+                Assert.True(probe.Exit());
+            });
+        }
+    }
+}

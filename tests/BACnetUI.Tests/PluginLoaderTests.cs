@@ -1,0 +1,71 @@
+using System;
+using System.IO;
+using System.Threading;
+using JALBERIO.FXCommProBacNet.UI.PluginLoader;
+using Xunit;
+
+namespace BACnetUI.Tests
+{
+    /// <summary>A plug-in the provider finds in this assembly: it notes where it was shown and closed.</summary>
+    public class MarkerPlugin : MarshalByRefObject, IPlugin
+    {
+        private readonly string _marker;
+
+        public MarkerPlugin(string marker)
+        {
+            _marker = marker;
+        }
+
+        public event PluginCallback PluginFailed;
+        public event PluginCallback PluginClosed;
+
+        public void Show()
+        {
+            File.WriteAllText(_marker, AppDomain.CurrentDomain.FriendlyName);
+        }
+
+        public void Close(out object[] retArgs)
+        {
+            retArgs = new object[] { _marker };
+        }
+
+        public void Close()
+        {
+        }
+    }
+
+    public class PluginLoaderTests
+    {
+        [Fact]
+        public void ProviderShowsThePluginInItsOwnDomainAndUnloadsItOnClose()
+        {
+            string marker = Path.Combine(Path.GetTempPath(), "BACnetUI.Tests.plugin." + Guid.NewGuid().ToString("N"));
+            // The provider finds its loader beside the host program: a host domain whose base is
+            // the program folder, as for FXCommProBACnet.exe.
+            AppDomainSetup setup = new AppDomainSetup();
+            setup.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/', '\\') + Path.DirectorySeparatorChar;
+            AppDomain host = AppDomain.CreateDomain("Host", null, setup);
+            PluginProvider provider = (PluginProvider)host.CreateInstanceAndUnwrap(typeof(PluginProvider).Assembly.FullName, typeof(PluginProvider).FullName);
+            try
+            {
+                provider.Load("BACnetUI.Tests.dll", false, marker);
+                for (int i = 0; i < 200 && !provider.PluginOpen; i++)
+                    Thread.Sleep(50);
+
+                Assert.True(provider.PluginOpen);
+                Assert.Equal("Plugin AppDomain", File.ReadAllText(marker));
+
+                object[] retArgs;
+                provider.Close(out retArgs);
+                Assert.Equal(new object[] { marker }, retArgs);
+                Assert.False(provider.PluginOpen);
+                Assert.Throws<FileNotFoundException>(() => provider.Load("NoSuchPlugin.dll", false));
+            }
+            finally
+            {
+                AppDomain.Unload(host);
+                File.Delete(marker);
+            }
+        }
+    }
+}

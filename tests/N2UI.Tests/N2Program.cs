@@ -1,0 +1,257 @@
+using System;
+using System.Collections.Generic;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using JALBERIO.FXCommProN2.UI;
+using N2Bus;
+using Xunit;
+
+// Every test drives the one main window on the stand-in's port: run them one after the other.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace N2UI.Tests
+{
+    [CollectionDefinition("N2 program")]
+    public class N2ProgramCollection : ICollectionFixture<N2Program>
+    {
+    }
+
+    /// <summary>
+    /// FX CommPro N2 as Program.Main starts it (MainUI in a message loop on its own thread), beside
+    /// the N2 bus stand-in (FX15 at 1, FX VMA at 2, third-party device at 3). Dialogs the handlers
+    /// open are answered by the test's responders, as a user would fill them in.
+    /// </summary>
+    public class N2Program : IDisposable
+    {
+        public readonly N2BusStandIn Bus;
+        public MainUI Main;
+        private readonly List<KeyValuePair<Func<Form, bool>, Action<Form>>> _responders = new List<KeyValuePair<Func<Form, bool>, Action<Form>>>();
+        private Thread _ui;
+        public readonly List<string> Messages = new List<string>();
+        public readonly List<Exception> Errors = new List<Exception>();
+        private bool _scanned;
+
+        public N2Program()
+        {
+            if (System.Environment.GetEnvironmentVariable("N2UI_TRACE") != null)
+                AppDomain.CurrentDomain.FirstChanceException += (s, e) => { System.Console.WriteLine("FIRST: " + e.Exception.GetType().Name + " " + e.Exception.Message + "\n" + e.Exception.StackTrace); };
+            Bus = new N2BusStandIn(N2BusModel.CreateDefault());
+            ManualResetEvent shown = new ManualResetEvent(false);
+            Thread ui = _ui = new Thread(() =>
+            {
+                Application.ThreadException += (s, e) => { Errors.Add(e.Exception); if (System.Environment.GetEnvironmentVariable("N2UI_TRACE") != null) System.Console.WriteLine(e.Exception); };
+                Main = new MainUI();
+                Main.Shown += (s, e) => shown.Set();
+                System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer();
+                timer.Interval = 100;
+                timer.Tick += (s, e) => _answer();
+                timer.Start();
+                Application.Run(Main);
+            });
+            ui.SetApartmentState(ApartmentState.STA);
+            ui.IsBackground = true;
+            ui.Start();
+            Assert.True(shown.WaitOne(60000));
+            Assert.True(WaitFor(() => Get<object>("_client") != null && Get<object>("_installedInterfaces") != null, 30));
+            if (System.Environment.GetEnvironmentVariable("N2UI_TRACE") != null)
+            {
+                JALBERIO.FXCommProN2.Client.IN2Client c = Get<JALBERIO.FXCommProN2.Client.IN2Client>("_client");
+                c.AddedDevicesEvent += (s, e) => System.Console.WriteLine("ADDED " + e.Devices.Count + " thread " + Thread.CurrentThread.ManagedThreadId);
+                c.OperationResultEvent += (s, e) => System.Console.WriteLine("RESULT " + e.ProcedureType + " " + e.Result + " thread " + Thread.CurrentThread.ManagedThreadId);
+            }
+        }
+
+        /// <summary>The next open dialog of type T is handed to the action (on the UI thread).</summary>
+        public void Answer<T>(Action<T> action) where T : Form
+        {
+            lock (_responders)
+                _responders.Add(new KeyValuePair<Func<Form, bool>, Action<Form>>(f => f is T, f => action((T)f)));
+        }
+
+        /// <summary>The next message box is answered with the result (its text is kept in Messages).</summary>
+        public void AnswerMessageBox(DialogResult result)
+        {
+            lock (_responders)
+                _responders.Add(new KeyValuePair<Func<Form, bool>, Action<Form>>(f => f.GetType().Name.Contains("MessageBox"),
+                    f => { Messages.Add(f.Text + ": " + _text(f)); f.DialogResult = result; }));
+        }
+
+        private void _answer()
+        {
+            foreach (Form form in new List<Form>(Application.OpenForms.Count > 0 ? _forms() : new List<Form>()))
+            {
+                if (!form.Visible || form == Main)
+                    continue;
+                if (System.Environment.GetEnvironmentVariable("N2UI_TRACE") != null)
+                    System.Console.WriteLine("open: " + form.GetType().Name + " " + form.Text + " devices=" + DeviceItems().Count + " client=" + ((JALBERIO.FXCommProN2.Client.IN2Client)Get<object>("_client")).Devices.Count);
+                Action<Form> action = null;
+                lock (_responders)
+                {
+                    int i = _responders.FindIndex(r => r.Key(form));
+                    if (i >= 0)
+                    {
+                        action = _responders[i].Value;
+                        _responders.RemoveAt(i);
+                    }
+                }
+                if (action != null)
+                {
+                    action(form);
+                    return;
+                }
+                if (form.GetType().Name.Contains("MessageBox"))
+                {
+                    Messages.Add(form.Text + ": " + _text(form));
+                    form.Close();
+                    return;
+                }
+            }
+        }
+
+        private static List<Form> _forms()
+        {
+            List<Form> forms = new List<Form>();
+            foreach (Form f in Application.OpenForms)
+                forms.Add(f);
+            return forms;
+        }
+
+        private static string _text(Control control)
+        {
+            string text = control.Text;
+            foreach (Control child in control.Controls)
+                text += " " + _text(child);
+            return text;
+        }
+
+        /// <summary>Runs the action on the UI thread and waits for it (dialogs it opens are answered meanwhile).</summary>
+        public void Run(Action action)
+        {
+            IAsyncResult r = Main.BeginInvoke(action);
+            Assert.True(WaitFor(() => r.IsCompleted, 120, false));
+            Main.EndInvoke(r);
+        }
+
+        public T Call<T>(string method, params object[] args)
+        {
+            T result = default(T);
+            Run(() => result = (T)typeof(MainUI).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(Main, args));
+            return result;
+        }
+
+        public void Call(string method, params object[] args)
+        {
+            Call<object>(method, args);
+        }
+
+        /// <summary>The main window's menu and toolbar dispatcher, as an item click reaches it.</summary>
+        public void Click(string item)
+        {
+            Call("MenuOrToolBarItemClicked", item);
+        }
+
+        /// <summary>A device operation as the device list's context menu hands it to the main window.</summary>
+        public void Operate(eUIOperationType operation)
+        {
+            Call("_UINetMngr_PerformOperationEvent", Get<object>("_UINetMngr"), new UIOperationEventArgs(operation));
+        }
+
+        public T Get<T>(string field)
+        {
+            return Get<T>(Main, field);
+        }
+
+        public static T Get<T>(object owner, string field)
+        {
+            Type t = owner.GetType();
+            FieldInfo f = null;
+            while (f == null && t != null)
+            {
+                f = t.GetField(field, BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance);
+                t = t.BaseType;
+            }
+            return (T)f.GetValue(owner);
+        }
+
+        public bool WaitFor(Func<bool> condition, int seconds)
+        {
+            return WaitFor(condition, seconds, true);
+        }
+
+        private bool WaitFor(Func<bool> condition, int seconds, bool onUiThread)
+        {
+            DateTime end = DateTime.Now.AddSeconds(seconds);
+            while (true)
+            {
+                bool done = false;
+                if (onUiThread && Main != null && Main.IsHandleCreated)
+                    done = (bool)Main.Invoke(condition);
+                else
+                    done = condition();
+                if (done)
+                    return true;
+                if (DateTime.Now > end)
+                    return false;
+                Thread.Sleep(50);
+            }
+        }
+
+        /// <summary>
+        /// Connection > Open on the stand-in's port as an N2 connection, then the scan dialog the
+        /// program opens on its own, answered with the range 1-3.
+        /// </summary>
+        public void ConnectAndScan()
+        {
+            if (_scanned)
+                return;
+            Answer<FrmOpenConn>(f => ((Button)Find(f, "btConnect")).PerformClick());
+            Answer<FrmScan>(f =>
+            {
+                f.IsSingleAddress = false;
+                f.StartAddress = 1;
+                f.StopAddress = 3;
+                ((Button)Find(f, "btOk")).PerformClick();
+            });
+            Click("KEY_MNUBAR_CONNECTION_OPEN");
+            Assert.True(WaitFor(() => DeviceItems().Count == 3, 60));
+            _scanned = true;
+        }
+
+        public List<DeviceListViewItem> DeviceItems()
+        {
+            List<DeviceListViewItem> items = new List<DeviceListViewItem>();
+            foreach (ListViewItem item in Get<ListView>(Get<object>("_UINetMngr"), "_lvDeviceView").Items)
+            {
+                if (item is DeviceListViewItem)
+                    items.Add((DeviceListViewItem)item);
+            }
+            return items;
+        }
+
+        /// <summary>Selects the device at the N2 address in the device list, as a click does.</summary>
+        public void Select(string n2Address)
+        {
+            Run(() =>
+            {
+                foreach (DeviceListViewItem item in DeviceItems())
+                    item.Selected = item.N2Device.N2Address == n2Address;
+            });
+        }
+
+        public static Control Find(Control parent, string name)
+        {
+            Control[] found = parent.Controls.Find(name, true);
+            return found.Length > 0 ? found[0] : null;
+        }
+
+        public void Dispose()
+        {
+            // File > Exit, confirmed.
+            AnswerMessageBox(DialogResult.Yes);
+            Main.BeginInvoke(new Action(() => Main.Close()));
+            _ui.Join(30000);
+            Bus.Dispose();
+        }
+    }
+}
