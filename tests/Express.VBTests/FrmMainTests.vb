@@ -178,7 +178,7 @@ Public Class FrmMainTests
         End Using
     End Sub
 
-    <Fact(Skip:="Hangs on a message box while AHU loads since the last shared changes: under investigation")>
+    <Fact()>
     Public Sub DocumentationOpensTheTemplatesSpecification()
         Using window As ExpressWindow = SelectAHU()
             ' AHU.pdf is found; Mono has no viewer to hand it to, which the user is told.
