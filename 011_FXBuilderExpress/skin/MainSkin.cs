@@ -13,7 +13,7 @@ namespace JALBERIO
         /// <summary>
         /// The template's application token (its network profile's hash).
         /// </summary>
-        private const string APPLICATION_ID = "8db465d2fcdbf329935d15f5cadc2d679f4ce35cb2b66d167fe6b9a5788b6cc4";
+        private const string APPLICATION_ID = "810ed7e8707cf3b22455d9377232cbb44d9be4a96912a1d5030bf16afb54a0b4";
 
         public override void Initialize()
         {

@@ -10,8 +10,19 @@ using JALBERIO.Skin.Core.UI.Controls;
 using JALBERIO.Skin.Core.UI.Controls.Summary;
 using Xunit;
 
+// The test assembly is also the extension tab plug-in the test skin names (found beside it in bin/).
+[assembly: EntryPoint("Skin.Tests.ExtensionTab")]
+
 namespace Skin.Tests
 {
+    public class ExtensionTab : SkinTabBase
+    {
+        public override string Assembly { get { return "Skin.Tests"; } }
+        public override System.Drawing.Icon Icon { get { return System.Drawing.SystemIcons.Application; } }
+        public static ExtensionTab Listed;
+        public override UserControl GetContext() { Listed = this; return new UserControl(); }
+    }
+
     public class SkinManagerTests
     {
         private const string APPLICATION_ID = "{6F1C2A40-3B7E-4D0A-9C51-0D2E8B7A9F10}";
@@ -34,6 +45,15 @@ namespace JALBERIO
             base.Initialize(""1.0.0.0"", ""1.2.0.0"", ""Tests"", """ + APPLICATION_ID + @""");
             Tabs.Add(new SetpointTab(ConditionStore, ""Setpoint"", ""Room setpoint"", 0));
             Tabs.Add(new SetpointTab(ConditionStore, ""Overview"", ""Summary"", 2));
+            Tabs.Add(new ExtensionTabDefinition(ConditionStore));
+        }
+    }
+
+    public class ExtensionTabDefinition : SetpointTab
+    {
+        public ExtensionTabDefinition(ConditionStore store) : base(store, ""Charts"", ""Extension"", 3)
+        {
+            SetAssembly(""Skin.Tests"");
         }
     }
 
@@ -113,6 +133,8 @@ namespace JALBERIO
                 SkinTab shown = Find<SkinTab>(manager);
                 Assert.Equal("Setpoint", shown.Tab.Name);
                 Assert.Same(shown.Tab, manager.Skin.Tabs.SelectedTab);
+                // The custom tab comes from the plug-in assembly the skin names, listed beside the others.
+                Assert.Equal("Charts", ExtensionTab.Listed.Tab.Name);
 
                 // 35 °C is above the setpoint's 30 °C limit: forcing writes the limit to the device.
                 Assert.False(manager.CheckConsistence());
