@@ -11,6 +11,11 @@ using JALBERIO.FX.Devices;
 
 namespace JALBERIO.FX.Interop.Builders
 {
+    using Application = JALBERIO.FX.Applications.Application;
+    using Device = JALBERIO.FX.Devices.Device;
+    using Output = JALBERIO.FX.Objects.Output;
+    using DBConnections = JALBERIO.Common.DBConnections;
+
     public class AppBuilder
     {
         static TypeBuilderEx m_oTypeBuilder = null;
@@ -100,11 +105,11 @@ namespace JALBERIO.FX.Interop.Builders
 
                 if (oVbAppObject is IMacro)
                 {
-                    AddMacro((IMacro)oVbAppObject, oDeviceApp.AppObjects);
+                    AddMacro((IMacro)oVbAppObject, (AppObjects)oDeviceApp.AppObjects);
                 }
                 else
                 {
-                    AddAppObject(oVbAppObject, oDeviceApp.AppObjects);
+                    AddAppObject(oVbAppObject, (AppObjects)oDeviceApp.AppObjects);
                 }
             }
         }
@@ -128,11 +133,11 @@ namespace JALBERIO.FX.Interop.Builders
 
                     if (oVbAppObj is IMacro)
                     {
-                        AddMacro((IMacro)oVbAppObj, MdObj.AppObjects);
+                        AddMacro((IMacro)oVbAppObj, (AppObjects)MdObj.AppObjects);
                     }
                     else
                     {
-                        AddAppObject(oVbAppObj, MdObj.AppObjects);
+                        AddAppObject(oVbAppObj, (AppObjects)MdObj.AppObjects);
                     }
                 }
             }

@@ -25,7 +25,7 @@ namespace JALBERIO.FX.Interop.Builders
 
                 NetworkNV oAppNV = (NetworkNV)oItemsDictionary.GetItem(oVbNV.ExtendedKey);
 
-                oAppProfile.NVs.Add(oAppNV);
+                oAppProfile.AddItem(oAppNV);
 
                 // This part of the code is to handle the inter engine links  [Jira] [FX-418] - Data not getting propagated over to the Global Variables UI
                 oSubItemConnectable = oVbNV.LinkedSource;
@@ -37,9 +37,9 @@ namespace JALBERIO.FX.Interop.Builders
                     NetworkNV oAppNV1 = (NetworkNV)oItemsDictionary.GetItem(sSrc);
                     // The link is recorded only when this NV is an output; input NVs with a linked
                     // source stay unlinked.
-                    if (oAppNV.Direction == JALBERIO.Common.Types.eDirection.Output)
+                    if (oAppNV.Direction == JALBERIO.Common.Items.eDirection.Output)
                     {
-                        oAppNV.AddSource(oAppNV1);
+                        oAppNV.Source = oAppNV1;
                         // Removing all the targets, and adding the NV as the target
                         oAppNV1.Targets.Clear();
                         oAppNV1.Targets.Add(oAppNV);
@@ -56,7 +56,7 @@ namespace JALBERIO.FX.Interop.Builders
 
                 NetworkCP oAppCP = (NetworkCP)oItemsDictionary.GetItem(oVbCP.ExtendedKey);
 
-                oAppProfile.CPs.Add(ref oAppCP);
+                oAppProfile.AddItem(oAppCP);
             }
 
             return oAppProfile;

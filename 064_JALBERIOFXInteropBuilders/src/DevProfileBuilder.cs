@@ -8,6 +8,12 @@ using JALBERIO.Common.Items;
 
 namespace JALBERIO.FX.Interop.Builders
 {
+    using IInput = JalberioDBFaces.IInput;
+    using IOutput = JalberioDBFaces.IOutput;
+    using ISource = JALBERIO.Common.Items.ISource;
+    using ITarget = JALBERIO.Common.Items.ITarget;
+    using BaseItem = JALBERIO.FX.Common.BaseItem;
+
     /// <summary>
     /// Builds one device's profile from items already in the dictionary, and wires links between
     /// them. The dictionary must have been built with this device.
@@ -48,7 +54,7 @@ namespace JALBERIO.FX.Interop.Builders
                     // The item was built as a DeviceCP for explicit CPs, so this cast matches the
                     // dictionary.
                     oCP = (DeviceCP)oItemsDictionary.GetItem(oInput.ExtendedKey);
-                    oDevProfile.CPs.Add(ref oCP);
+                    oDevProfile.AddItem(oCP);
                 }
                 else
                 {
@@ -59,12 +65,12 @@ namespace JALBERIO.FX.Interop.Builders
                     if(oDeviceItem is DeviceNV)
                     {
                         oNV = (DeviceNV)oDeviceItem;
-                        oDevProfile.NVs.Add(ref oNV);
+                        oDevProfile.AddItem(oNV);
                     }
                     else
                     {
                         oCP = (DeviceCP)oDeviceItem;
-                        oDevProfile.CPs.Add(ref oCP);
+                        oDevProfile.AddItem(oCP);
                     }
                     if(oInput.IsConnected)
                     {
@@ -90,7 +96,7 @@ namespace JALBERIO.FX.Interop.Builders
                             
                             // This lookup can return null if the source was never put in the
                             // dictionary. Null is passed to AddSource as it is.
-                            oDeviceItem.AddSource((ISource)oItemsDictionary.GetItem(strLinkedItemKey));
+                            oDeviceItem.Source = (ISource)oItemsDictionary.GetItem(strLinkedItemKey);
                         }
                     }
                 }
@@ -113,8 +119,8 @@ namespace JALBERIO.FX.Interop.Builders
                         // If the key is not in the dictionary, oTarget is null, and casting it to
                         // ITarget before AddSource throws.
                         BaseItem oTarget = (BaseItem)oItemsDictionary.GetItem(strLinkedItemKey);
-                        ((DeviceItem)oNV).Targets.Add(oTarget);
-                        ((ITarget)oTarget).AddSource((ISource)oNV);
+                        ((DeviceItem)oNV).Targets.Add((ITarget)oTarget);
+                        ((ITarget)oTarget).Source = (ISource)oNV;
                     }
                 }
                 // The internal link only marks the output as used. Its linked item name is read
@@ -126,7 +132,7 @@ namespace JALBERIO.FX.Interop.Builders
                     bConnectedToInput = true;
                 }
                 if (oOutput.IsConnected || bConnectedToInput)
-                    oDevProfile.NVs.Add(ref oNV);
+                    oDevProfile.AddItem(oNV);
             }
             return oDevProfile;
         }

@@ -14,6 +14,15 @@ using Type = JALBERIO.Common.Types.Type;
 
 namespace JALBERIO.FX.Interop.Builders
 {
+    using IOverridableItem = JalberioDBFaces.IOverridableItem;
+    using IInput = JalberioDBFaces.IInput;
+    using IOutput = JalberioDBFaces.IOutput;
+    using IState = JalberioDBFaces.IState;
+    using State = JALBERIO.Common.Types.State;
+    using GraphicPoint = JALBERIO.Utilities.Drawing.GraphicPoint;
+    using TypeInfoList = JALBERIO.FX.Common.TypeInfoList;
+    using ISource = JALBERIO.Common.Items.ISource;
+
     /// <summary>
     /// Maps each item's extended key to the built network or device item. Network items are added
     /// before any device, so a device input can find the network item its linked source points to.
@@ -122,13 +131,13 @@ namespace JALBERIO.FX.Interop.Builders
                     oVbMacroItem = (IMacroItem)oVbMacroInput;
                     IInput oImport = (IInput)oVbMacroInput;
                     String strName = oVbMacroInput.Name;
-                    VariableTypeIDs aAvailableTypes = pBuildAvaliableTypes(oVbMacroItem.AvailableTypes);
+                    TypeInfoList aAvailableTypes = pBuildAvaliableTypes(oVbMacroItem.AvailableTypes);
                     String strTypeID = null;
                     // With no SNVT type, the first available type is used. When limit checking is
                     // on, that list is just "1", so the type built here is "1". An empty list
                     // throws.
                     if (oVbMacroInput.SNVTType == null)
-                        strTypeID = aAvailableTypes[0];
+                        strTypeID = aAvailableTypes[0].Id.ToString();
                     else
                         strTypeID = oVbMacroInput.SNVTType.ID;
                     oType = m_oTypeBuilder.Build(strTypeID);
@@ -172,7 +181,7 @@ namespace JALBERIO.FX.Interop.Builders
                         {
                             // Non-explicit inputs get no value here. Only their type, key and
                             // available types are set.
-                            oNV = new DeviceNV(strName, eDirection.IN, oType, false);
+                            oNV = new DeviceNV(strName, eDirection.In, oType, false);
                             oNV.Key = oImport.ExtendedKey;
                             oNV.AvailableTypes = aAvailableTypes;
                             m_oDictionary.Add(oNV.Key, oNV);
@@ -192,16 +201,16 @@ namespace JALBERIO.FX.Interop.Builders
                     oVbMacroItem = (IMacroItem)oVbMacroOutput;
                     IOutput oExport = (IOutput)oVbMacroOutput;
                     String strName = oVbMacroOutput.Name;
-                    VariableTypeIDs aAvailableTypes = pBuildAvaliableTypes(oVbMacroItem.AvailableTypes);
+                    TypeInfoList aAvailableTypes = pBuildAvaliableTypes(oVbMacroItem.AvailableTypes);
                     String strTypeID = null;
                     if (oVbMacroOutput.SNVTType == null)
-                        strTypeID = aAvailableTypes[0];
+                        strTypeID = aAvailableTypes[0].Id.ToString();
                     else
                         strTypeID = oVbMacroOutput.SNVTType.ID;
                     oType = m_oTypeBuilder.Build(strTypeID);
                     // Outputs are always built as output NVs. Links are not wired here;
                     // DevProfileBuilder wires them.
-                    oNV = new DeviceNV(strName, eDirection.OUT, oType, false);
+                    oNV = new DeviceNV(strName, eDirection.Out, oType, false);
                     oNV.Key = oExport.ExtendedKey;
                     oNV.AvailableTypes = aAvailableTypes;
                     m_oDictionary.Add(oNV.Key, oNV);
@@ -305,9 +314,9 @@ namespace JALBERIO.FX.Interop.Builders
         /// </summary>
         /// <param name="oVbAvailableTypes">Available types</param>
         /// <returns>String array of the available types</returns>
-        private VariableTypeIDs pBuildAvaliableTypes(ICompatibleSNVTs oVbAvailableTypes)
+        private TypeInfoList pBuildAvaliableTypes(ICompatibleSNVTs oVbAvailableTypes)
         {
-            VariableTypeIDs aTypes = new VariableTypeIDs();
+            TypeInfoList aTypes = new TypeInfoList();
             // When limits are checked, the COM list is ignored and "1" becomes the only available
             // type, whatever was passed in.
             if (m_bCheckLimits == true)
@@ -331,14 +340,14 @@ namespace JALBERIO.FX.Interop.Builders
         private eDirection pTranslateDirection(eDIRECTION Direction)
         {
             // Any direction other than input or output maps to UNKNOWN.
-            eDirection eDir = eDirection.UNKNOWN;
+            eDirection eDir = eDirection.Unknown;
             switch (Direction)
             {
                 case eDIRECTION.eDIRECTION_INPUT:
-                    eDir = eDirection.IN;
+                    eDir = eDirection.In;
                     break;
                 case eDIRECTION.eDIRECTION_OUTPUT:
-                    eDir = eDirection.OUT;
+                    eDir = eDirection.Out;
                     break;
             }
             return eDir;
@@ -400,8 +409,8 @@ namespace JALBERIO.FX.Interop.Builders
                 INumericType oNumericType = (INumericType)oNetworkCP.Type;
                 // The stored value is read as SI and then only relabelled with the configured
                 // measure system.
-                INumericValue oNumericValue = (INumericValue)oNumericType.CreateValue(strValue, MeasureSystem.SI); //si, appmanager has its own conversions
-                oNumericValue.System = m_eMeasureSystem; //measure system units
+                INumericValue oNumericValue = (INumericValue)oNumericType.CreateValue(strValue, eMeasureSystem.SI); //si, appmanager has its own conversions
+                oNumericValue.System = (eMeasureSystem)m_eMeasureSystem; //measure system units
                 oNetworkCP.Value = (Value)oNumericValue;
             }
             else if (oNetworkCP.Type is IEnumType) //there are not other types of SNVT possible
@@ -501,7 +510,7 @@ namespace JALBERIO.FX.Interop.Builders
             Type oType = m_oTypeBuilder.Build(strSnvtID);
             Value oValue = (Value)((AbstractType)oType).GetDefault();
             if (oType is INumericType)
-                ((INumericValue)oValue).System = m_eMeasureSystem;
+                ((INumericValue)oValue).System = (eMeasureSystem)m_eMeasureSystem;
             return oValue.ToString();
         }
         /// <summary>
@@ -547,8 +556,8 @@ namespace JALBERIO.FX.Interop.Builders
                     bool bParseException = false;
                     if(((AbstractType)(oDeviceCP.Type)).HasInvalid)
                     {
-                        oInvalid = ((INumericType)(oDeviceCP.Type)).Invalid;
-                        oInvalid.System = m_eMeasureSystem;
+                        oInvalid = (INumericValue)((INumericType)(oDeviceCP.Type)).Invalid;
+                        oInvalid.System = (eMeasureSystem)m_eMeasureSystem;
                     }
 
                     try
@@ -571,7 +580,7 @@ namespace JALBERIO.FX.Interop.Builders
                         if(dInvalid >= oInvalid.ToNumeric() || bParseException)
                             oDeviceCP.Value = (Value)oInvalid;
                         else
-                            oDeviceCP.Value = (Value)((INumericType)(oDeviceCP.Type)).CreateValue(value, m_eMeasureSystem);
+                            oDeviceCP.Value = (Value)((INumericType)(oDeviceCP.Type)).CreateValue(value, (eMeasureSystem)m_eMeasureSystem);
  
                     }
                     else
@@ -579,7 +588,7 @@ namespace JALBERIO.FX.Interop.Builders
                         // With no invalid value defined, an unparsable value leaves the CP without
                         // a value.
                         if(!bParseException)
-                            oDeviceCP.Value = (Value)((INumericType)(oDeviceCP.Type)).CreateValue(value, m_eMeasureSystem);
+                            oDeviceCP.Value = (Value)((INumericType)(oDeviceCP.Type)).CreateValue(value, (eMeasureSystem)m_eMeasureSystem);
                     }
                     
                     

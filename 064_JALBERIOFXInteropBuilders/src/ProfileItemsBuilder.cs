@@ -46,7 +46,7 @@ namespace JALBERIO.FX.Interop.Builders
             sObjType = "DEVICE_ITEM";
             foreach (FX.Applications.DeviceApplication oDeviceApp in oApp.DeviceApplications)
             {
-                foreach (FX.Profiles.DeviceItem oDeviceItem in oDeviceApp.Profile.NVs)
+                foreach (FX.Profiles.DeviceItem oDeviceItem in oDeviceApp.Profile.VolatilesItems)
                 {
                     sValueTypeId = oDeviceItem.Type.NumericID.ToString();
                     sValueType = UI.AppPointPlugIn.AppPointPlugInSvr.GetInstance().TypeOverrideToString(oDeviceItem);
@@ -54,7 +54,7 @@ namespace JALBERIO.FX.Interop.Builders
                     oProfileItems.Add(((JALBERIO.Common.Items.StructItem)oDeviceItem).Key, oDeviceItem.Name, sObjType, sValueTypeId, false, "", sValueType);
                 }
 
-                foreach (FX.Profiles.DeviceItem oDeviceItem in oDeviceApp.Profile.CPs)
+                foreach (FX.Profiles.DeviceItem oDeviceItem in oDeviceApp.Profile.PermanentItems)
                 {
                     sValueType = UI.AppPointPlugIn.AppPointPlugInSvr.GetInstance().TypeOverrideToString(oDeviceItem);
                     sValueTypeId = oDeviceItem.Type.NumericID.ToString();

@@ -29,6 +29,8 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 	using System.Windows.Forms;
 	using Application = JALBERIO.FX.Applications.Application;
 	using Type = JALBERIO.Common.Types.Type;
+	using BaseItem = JALBERIO.FX.Common.BaseItem;
+	using DBConnections = JALBERIO.Common.DBConnections;
 
 	public class AppPointPlugInSvr
 	{
@@ -218,7 +220,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			m_oSelectedDevApp = pRetrieveDeviceApp(m_oTempFxApp, m_strSelectedDevAppKey);
 			// The plug-in type is fixed here. Master means the selected device is a master device.
 			// StandAlone means it is the only device application. Slave covers everything else.
-			if (this.IsMasterDevice(m_oSelectedDevApp.Device)) {
+			if (this.IsMasterDevice((Device)m_oSelectedDevApp.Device)) {
 				m_ePlugInType = PlugInTypes.Master;
 			} else if (m_oTempFxApp.DeviceApplications.Count == 1) {
 				m_ePlugInType = PlugInTypes.StandAlone;
@@ -270,7 +272,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				oDeviceNode.Attributes.Append(oKeyAttr);
 
 				/* Save trends of selected device */
-				oTrendsNode = m_oTrendManager.SaveTrends(oXmlDocument, m_oTrends, this.m_eMeasureSystem.ToString());
+				oTrendsNode = m_oTrendManager.SaveTrends(oXmlDocument, m_oTrends, this.m_eMeasureSystem == MeasureSystem.US ? "US" : "SI");
 				oDeviceNode.AppendChild(oTrendsNode);
 
 				/* If trend event has been requested save it also */
@@ -295,7 +297,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					oKeyAttr.Value = strDevKey;
 					oDeviceNode.Attributes.Append(oKeyAttr);
 
-					oTrendsNode = m_oTrendManager.SaveTrends(oXmlDocument, oTrendsArea, this.m_eMeasureSystem.ToString());
+					oTrendsNode = m_oTrendManager.SaveTrends(oXmlDocument, oTrendsArea, this.m_eMeasureSystem == MeasureSystem.US ? "US" : "SI");
 					oDeviceNode.AppendChild(oTrendsNode);
 
 					// If trend event has been requested save it also
@@ -406,7 +408,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			}
 		}
 
-		public static bool IsScheduler(Type oType)
+		public static bool IsScheduler(IType oType)
 		{
 			bool bRetVal = false;
 			switch (((AbstractType)oType).NumericID)
@@ -518,7 +520,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					return m_oDevicesDictionary[strKey];
 				}
 			}
-			DeviceBuilder oDeviceBuilder = XmlDeviceBuilderFactory.CreateInstance(strDevPath, strDevName);
+			DeviceBuilder oDeviceBuilder = new XmlDeviceBuilder(strDevPath);
 			Device oTempDevice = oDeviceBuilder.Build(strDevName, strFWVer);
 			m_oDevicesDictionary.Add(strKey, oTempDevice);
 			return oTempDevice;
@@ -666,13 +668,13 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			strItemType = "DEVICE_ITEM";
 			foreach (DeviceApplication oDevApp in oApp.DeviceApplications)
 			{
-				foreach (DeviceNV oItem in oDevApp.Profile.NVs)
+				foreach (DeviceNV oItem in oDevApp.Profile.VolatilesItems)
 				{
 					strSnvtID = ((AbstractType)oItem.Type).NumericID.ToString();
 					strTypeOverride = AppPointPlugInSvr.GetInstance().TypeOverrideToString(oItem);
 					pWriteLine(oItem.Key, oItem.Name, strItemType, strSnvtID, false, "", strTypeOverride);
 				}
-				foreach (DeviceCP oItem in oDevApp.Profile.CPs)
+				foreach (DeviceCP oItem in oDevApp.Profile.PermanentItems)
 				{
 					strSnvtID = ((AbstractType)oItem.Type).NumericID.ToString();
 					if (oItem.Source != null)
@@ -786,7 +788,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				strFilePath = Path.Combine(strDirPath, "DEV_" + n.ToString("00") + "$" + oDeviceApplication.Name + "$" + oDeviceApplication.Device.Name + "$" + oDeviceApplication.Key + "$" + oDeviceApplication.Device.FWVersion + "$.appd");
 				oBinFormatter = new BinaryFormatter();
 				oStream = new FileStream(strFilePath, FileMode.Create, FileAccess.Write, FileShare.None);				
-				oBinFormatter.Serialize(oStream, oDeviceApplication.DevProfile);
+				oBinFormatter.Serialize(oStream, oDeviceApplication.Profile);
 				oStream.Close();
 
 				strFilePath = Path.Combine(strDirPath, "OBJ_" + n.ToString("00") + "$" + oDeviceApplication.Name + "$" + oDeviceApplication.Device.Name + "$" + oDeviceApplication.Key + "$" + oDeviceApplication.Device.FWVersion + "$.appd");
@@ -904,7 +906,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				m_oPluginForm.InternalGrid.AddNode(oDevAppGridNode);
 				// Rows are added in this order within each device: output NVs, CPs, input NVs,
 				// then objects.
-				foreach (DeviceNV oDevNV in oDevApp.Profile.NVs)
+				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
 					if (oDevNV.Direction == eDirection.Out)
 					{
@@ -912,12 +914,12 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 							pAddInternalGridRows(oDevNV, oDevAppGridNode);
 					}
 				}
-				foreach (DeviceCP oDevCP in oDevApp.Profile.CPs)
+				foreach (DeviceCP oDevCP in oDevApp.Profile.PermanentItems)
 				{
 					if (pCheckAddToInternalGrid(oDevCP))
 						pAddInternalGridRows(oDevCP, oDevAppGridNode);
 				}
-				foreach (DeviceNV oDevNV in oDevApp.Profile.NVs)
+				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
 					if (oDevNV.Direction == eDirection.In)
 					{
@@ -959,12 +961,12 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			} else {
 				m_oPluginForm.InternalGrid.HideRootNodesWithoutChildren();
 			}
-			if (!pAreEventsSupportedByDevice(m_oSelectedDevApp.Device))
+			if (!pAreEventsSupportedByDevice((Device)m_oSelectedDevApp.Device))
 			{
 				m_oPluginForm.SupervisorGrid.HideEventsColumn();
 				m_oPluginForm.InternalGrid.HideEventsColumn();
 			}
-			if (!pAreTrendsSupportedByDevice(m_oSelectedDevApp.Device))
+			if (!pAreTrendsSupportedByDevice((Device)m_oSelectedDevApp.Device))
 			{
 				m_oPluginForm.SupervisorGrid.HideTrendColumn();
 				m_oPluginForm.InternalGrid.HideTrendColumn();
@@ -1161,7 +1163,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			bool bFound = false;
 
 			DeviceApplication oDevApp = pRetrieveDeviceApp(m_oTempFxApp, oAppObject.Key);
-			bool bIsMasterDevice = this.IsMasterDevice(oDevApp.Device);
+			bool bIsMasterDevice = this.IsMasterDevice((Device)oDevApp.Device);
 			if (this.m_ePlugInType == PlugInTypes.Master && !bIsMasterDevice)
 				return false;
 			if (oAppObject is NativeObject)
@@ -1344,17 +1346,17 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			Application clonedFXApp = new Application(oFxApp.Name);
 			// The network profile is cloned first and loaded into the new application, so the link
 			// rebuild below can find cloned items by key.
-			NetworkProfile oNewNetProfile = (NetworkProfile)((CloneableAdapter)oFxApp.NetworkProfile).Clone();
+			NetworkProfile oNewNetProfile = (NetworkProfile)((ICloneable)oFxApp.NetworkProfile).Clone();
 			clonedFXApp.LoadProfile(oNewNetProfile);
 			foreach (DeviceApplication oDevApp in oFxApp.DeviceApplications)
 			{
 				DeviceApplication oNewDevApp = new DeviceApplication(oDevApp.Device);
 				oNewDevApp.SetName(oDevApp.Name);
 				oNewDevApp.SetKey(oDevApp.Key);
-				DeviceProfile oDevProfile = (DeviceProfile)((CloneableAdapter)oDevApp.Profile).Clone();
+				DeviceProfile oDevProfile = (DeviceProfile)((ICloneable)oDevApp.Profile).Clone();
 				oNewDevApp.LoadProfile(oDevProfile);
 				if (oDevApp.AppObjects != null)
-					oNewDevApp.LoadObjects(pCloneAppObjects(oDevApp.AppObjects));
+					oNewDevApp.LoadObjects(pCloneAppObjects((AppObjects)oDevApp.AppObjects));
 				clonedFXApp.DeviceApplications.Add(oNewDevApp);
 			}
 			// Cloned profiles still point at the items of the source application. Each link is
@@ -1393,7 +1395,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					if (oNetNV.Source != null)
 					{
 						oCurrentCloneNetItem = pRetrieveItem(clonedFXApp, pGetItemKey(oNetNV.Source), false);
-						oNetNV.AddSource((ISource)oCurrentCloneNetItem);
+						oNetNV.Source = (ISource)oCurrentCloneNetItem;
 					}
 				}
 			}
@@ -1402,14 +1404,14 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			// resolved.
 			foreach (DeviceApplication oDevApp in clonedFXApp.DeviceApplications)
 			{
-				foreach (DeviceNV oDevNV in oDevApp.Profile.NVs)
+				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
 					if (oDevNV.Direction == eDirection.Out)
 					{
 						if (oDevNV.Source != null)
 						{
 							oCurrentCloneNetItem = pRetrieveItem(clonedFXApp, pGetItemKey(oDevNV.Source), false);
-							oDevNV.AddSource((ISource)oCurrentCloneNetItem);
+							oDevNV.Source = (ISource)oCurrentCloneNetItem;
 						}
 					}
 					else
@@ -1439,12 +1441,12 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 
 		private bool pAreTrendsSupportedByDevice(Device oDevice)
 		{
-			return oDevice.AreTrendsSupported;
+			return oDevice.SupportsTrends;
 		}
 
 		private bool pAreEventsSupportedByDevice(Device oDevice)
 		{
-			return oDevice.AreEventsSupported;
+			return oDevice.SupportsEvents;
 		}
 
 		private bool pIsItemPermanent(object oItem)
@@ -1485,7 +1487,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			return oFxApp.DeviceApplications[strDevKey];
 		}
 
-		private Output pRetrieveObjectOutput(AppObjects oAppObjects, string strKey)
+		private Output pRetrieveObjectOutput(IEnumerable oAppObjects, string strKey)
 		{
 			if (oAppObjects != null)
 			{
@@ -1500,7 +1502,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					}
 					else
 					{
-						foreach (Output oOUT in oAppObject.Outpus)
+						foreach (Output oOUT in oAppObject.Outputs)
 						{
 							if (oOUT.Key == strKey)
 							{
@@ -1521,21 +1523,21 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			DeviceApplication oDevApp = pRetrieveDeviceApp(oFxApp, strKey);
 			if (oDevApp != null)
 			{
-				foreach (DeviceCP oDevCP in oDevApp.Profile.CPs)
+				foreach (DeviceCP oDevCP in oDevApp.Profile.PermanentItems)
 				{
 					oDevItem = pGetDeviceItemFromKey(oDevCP, strKey);
 					if (oDevItem != null)
-						return oDevItem.Type;
+						return (Type)oDevItem.Type;
 				}
-				foreach (DeviceNV oDevNV in oDevApp.Profile.NVs)
+				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
 					oDevItem = pGetDeviceItemFromKey(oDevNV, strKey);
 					if (oDevItem != null)
-						return oDevItem.Type;
+						return (Type)oDevItem.Type;
 				}
 				Output oOut = pRetrieveObjectOutput(oDevApp.AppObjects, strKey);
 				if (oOut != null)
-					return oOut.Type;
+					return (Type)oOut.Type;
 			}
 			else
 			{
@@ -1543,13 +1545,13 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				{
 					oNetItem = pGetNetworkItemFromPointKey(oNetCP, strKey);
 					if (oNetItem != null)
-						return oNetItem.Type;
+						return (Type)oNetItem.Type;
 				}
 				foreach (NetworkNV oNetNV in oFxApp.NetworkProfile.NVs)
 				{
 					oNetItem = pGetNetworkItemFromPointKey(oNetNV, strKey);
 					if (oNetItem != null)
-						return oNetItem.Type;
+						return (Type)oNetItem.Type;
 				}
 			}
 			return null;
@@ -1563,13 +1565,13 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			DeviceApplication oDevApp = pRetrieveDeviceApp(oFxApp, strKey);
 			if (oDevApp != null)
 			{
-				foreach (DeviceCP oDevCP in oDevApp.Profile.CPs)
+				foreach (DeviceCP oDevCP in oDevApp.Profile.PermanentItems)
 				{
 					oDevItem = pGetDeviceItemFromKey(oDevCP, strKey);
 					if (oDevItem != null)
 						return (Type)oDevItem.TypeOverride;
 				}
-				foreach (DeviceNV oDevNV in oDevApp.Profile.NVs)
+				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
 					oDevItem = pGetDeviceItemFromKey(oDevNV, strKey);
 					if (oDevItem != null)
@@ -1657,7 +1659,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			{
 				if (bPermanent)
 				{
-					foreach (DeviceCP oDevCP in oDevApp.Profile.CPs)
+					foreach (DeviceCP oDevCP in oDevApp.Profile.PermanentItems)
 					{
 						if (oDevCP.Key == strKey)
 						{
@@ -1668,7 +1670,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				}
 				else
 				{
-					foreach (DeviceNV oDevNV in oDevApp.Profile.NVs)
+					foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 					{
 						if (oDevNV.Key == strKey)
 						{
@@ -1722,45 +1724,45 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			if (oOldItem is NetworkNV)
 			{
 				// The index is found by key. If the key is missing, RemoveAt(-1) throws.
-				m_oTempFxApp.NetworkProfile.NVs.RemoveAt(pGetNetworkNVIndex(m_oTempFxApp.NetworkProfile, (NetworkNV)oOldItem));
+				m_oTempFxApp.NetworkProfile.RemoveItem(oOldItem);
 				if (oOldItem.Direction == eDirection.Out)
 				{
 					((ISource)oNewItem).Targets.Clear();
 					foreach (ITarget oTarget in ((ISource)oOldItem).Targets)
 					{
 						((ISource)oNewItem).Targets.Add(oTarget);
-						oTarget.AddSource((ISource)oNewItem);
+						oTarget.Source = (ISource)oNewItem;
 					}
 				}
 				else
 				{
-					((ITarget)oNewItem).AddSource(((ITarget)(oOldItem)).Source);
+					((ITarget)oNewItem).Source = ((ITarget)(oOldItem)).Source;
 					if (((ITarget)oNewItem).Source != null)
 					{
 						((ITarget)oNewItem).Source.Targets.Remove((ITarget)oOldItem);
-						((ITarget)oNewItem).Source.Targets.Add(oNewItem);
+						((ITarget)oNewItem).Source.Targets.Add((ITarget)oNewItem);
 					}
 				}
 			}
 			else
 			{
-				m_oTempFxApp.NetworkProfile.CPs.RemoveAt(pGetNetworkCPIndex(m_oTempFxApp.NetworkProfile, (NetworkCP)oOldItem));
+				m_oTempFxApp.NetworkProfile.RemoveItem(oOldItem);
 				((ISource)oNewItem).Targets.Clear();
 				foreach (ITarget oTarget in ((ISource)oOldItem).Targets)
 				{
 					((ISource)oNewItem).Targets.Add(oTarget);
-					oTarget.AddSource((ISource)oNewItem);
+					oTarget.Source = (ISource)oNewItem;
 				}
 			}
 			if (oNewItem is NetworkNV)
 			{
 				oNetNV = (NetworkNV)oNewItem;
-				m_oTempFxApp.NetworkProfile.NVs.Add(oNetNV);
+				m_oTempFxApp.NetworkProfile.AddItem(oNetNV);
 			}
 			else
 			{
 				oNetCP = (NetworkCP)oNewItem;
-				m_oTempFxApp.NetworkProfile.CPs.Add(oNetCP);
+				m_oTempFxApp.NetworkProfile.AddItem(oNetCP);
 			}
 		}
 
@@ -1775,14 +1777,14 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			oNewItem.AvailableTypes = oOldItem.AvailableTypes;
 			if (oOldItem is DeviceNV)
 			{
-				oDevApp.Profile.NVs.RemoveAt(pGetDeviceNVIndex(oDevApp.Profile, (DeviceNV)oOldItem));
+				oDevApp.Profile.RemoveItem(oOldItem);
 				if (oOldItem.Direction == eDirection.Out)
 				{
 					ISource oSource = ((ITarget)oOldItem).Source;
-					((ITarget)oNewItem).AddSource(null);
+					((ITarget)oNewItem).Source = null;
 					if (oSource != null)
 					{
-						((ITarget)oNewItem).AddSource(oSource);
+						((ITarget)oNewItem).Source = oSource;
 						oSource.Targets.Remove((ITarget)oOldItem);
 						oSource.Targets.Add((ITarget)oNewItem);
 					}
@@ -1793,18 +1795,18 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					foreach (ITarget oTarget in ((ISource)oOldItem).Targets)
 					{
 						((ISource)oNewItem).Targets.Add(oTarget);
-						oTarget.AddSource((ISource)oNewItem);
+						oTarget.Source = (ISource)oNewItem;
 					}
 				}
 			}
 			else
 			{
-				oDevApp.Profile.CPs.RemoveAt(pGetDeviceCPIndex(oDevApp.Profile, (DeviceCP)oOldItem));
+				oDevApp.Profile.RemoveItem(oOldItem);
 				ISource oSource = ((ITarget)oOldItem).Source;
-				((ITarget)oNewItem).AddSource(null);
+				((ITarget)oNewItem).Source = null;
 				if (oSource != null)
 				{
-					((ITarget)oNewItem).AddSource(oSource);
+					((ITarget)oNewItem).Source = oSource;
 					oSource.Targets.Remove((ITarget)oOldItem);
 					oSource.Targets.Add((ITarget)oNewItem);
 				}
@@ -1812,12 +1814,12 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			if (oNewItem is DeviceNV)
 			{
 				DeviceNV oDevNV = (DeviceNV)oNewItem;
-				oDevApp.Profile.NVs.Add(ref oDevNV);
+				oDevApp.Profile.AddItem(oDevNV);
 			}
 			else
 			{
 				DeviceCP oDevCP = (DeviceCP)oNewItem;
-				oDevApp.Profile.CPs.Add(ref oDevCP);
+				oDevApp.Profile.AddItem(oDevCP);
 			}
 		}
 
@@ -1844,9 +1846,9 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			else
 			{
 				NativeObject oNativeObject = (NativeObject)oAppObject;
-				if (oNativeObject.Outpus != null)
+				if (oNativeObject.Outputs != null)
 				{
-					foreach (Output oOUT in oNativeObject.Outpus)
+					foreach (Output oOUT in oNativeObject.Outputs)
 					{
 						if (oOUT.Displayable)
 							pAddInternalGridRows(oOUT, oAppObjGridNode);
@@ -2062,7 +2064,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			{
 				// "-1" stands for no value list, both when the type is missing from the defaults
 				// and when it is found.
-				strValues = m_oTypeInfo[oType.NumericID.ToString()].States;
+				strValues = m_oTypeInfo[oType.NumericID.ToString()].DefaultStates;
 			} catch (KeyNotFoundException oExc) {
 				String strDbg = oExc.Message;
 				strValues = "-1";
@@ -2698,7 +2700,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			{
 				if (oEvt is UserEvent)
 				{
-					if (((UserLogicEvent)oEvt).ItemKey == strKey)
+					if (((UserLogicEvent)oEvt).EventKey == strKey)
 						return (UserLogicEvent)oEvt;
 				}
 			}
@@ -2737,8 +2739,8 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				{
 					if (oDeviceCP.Type.HasInvalid)
 					{
-						INumericValue oInvalidValue = ((INumericType)oDeviceCP.Type).Invalid;
-						oInvalidValue.System = this.m_eMeasureSystem;
+						INumericValue oInvalidValue = (INumericValue)((INumericType)oDeviceCP.Type).Invalid;
+						oInvalidValue.System = (eMeasureSystem)this.m_eMeasureSystem;
 						((BaseItem)oDeviceCP).Value = (Value)oInvalidValue;
 					}
 				}
@@ -2916,7 +2918,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				if (oDevApp.Device is MasterDevice)
 					oMasterDevice = (MasterDevice)oDevApp.Device;
 				nNVsNumber = 0;
-				foreach (DeviceNV oDevNV in oDevApp.Profile.NVs)
+				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
 					if (oDevNV.Direction == eDirection.Out)
 					{
@@ -2937,13 +2939,13 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 						}
 					}
 				}
-				if (nNVsNumber > oDevApp.Device.MaxNumNV)
+				if (nNVsNumber > ((Device)oDevApp.Device).MaxNumNV)
 				{
 					System.Windows.Forms.MessageBox.Show("The number of volatile points of device \"" + oDevApp.Name + "\" is out of range", "Information", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information);
 					return false;
 				}
 				
-				if (oDevApp.Profile.CPs.Count > oDevApp.Device.MaxNumCP)
+				if (oDevApp.Profile.PermanentItems.Count > ((Device)oDevApp.Device).MaxNumCP)
 				{
 					System.Windows.Forms.MessageBox.Show("The number of permanent points of device \"" + oDevApp.Name + "\" is out of range", "Information", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information);
 					return false;
@@ -3016,7 +3018,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					else
 						oValue = (Value)((AbstractType)oNetworkCP.TypeOverride).GetDefault();
 					if (oNetworkCP.Type is INumericType)
-						((INumericValue)oValue).System = m_eMeasureSystem;		
+						((INumericValue)oValue).System = (eMeasureSystem)m_eMeasureSystem;		
 					oNetworkCP.Value = oValue;
 				}
 			}
@@ -3047,7 +3049,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				{
 					Value oValue = (Value)((AbstractType)oDeviceCP.Type).GetDefault();
 					if (oDeviceCP.Type is INumericType)
-						((INumericValue)oValue).System = m_eMeasureSystem;						
+						((INumericValue)oValue).System = (eMeasureSystem)m_eMeasureSystem;						
 					oDeviceCP.Value = oValue;
 				}
 			}
@@ -3089,14 +3091,14 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					bool bSharedSamplePeriod = false;
 					// With a shared sample period, every trend of the device takes the period of
 					// the first existing trend. The first trend takes the device default.
-					bSharedSamplePeriod = m_oSelectedDevApp.Device.TrendSettings.SelectSingleNode("SharedSamplePeriod").FirstChild.Value == "1";
-					oNewTrend = new Trend(strItemName, eTrendMode.Manual, 0);
-					oNewTrend.SetKey(strCurrItemKey);
+					bSharedSamplePeriod = ((Device)m_oSelectedDevApp.Device).TrendSettings.SelectSingleNode("SharedSamplePeriod").FirstChild.Value == "1";
+					oNewTrend = new Trend(strItemName, JALBERIO.Common.Trends.eTrendMode.Manual, 0);
+					oNewTrend.Key = strCurrItemKey;
 					if (bSharedSamplePeriod && m_oTempTrends.Count > 0)
 						oNewTrend.SamplePeriod = m_oTempTrends[0].SamplePeriod;
 					else
-						oNewTrend.SamplePeriod = (int)m_oSelectedDevApp.Device.TrendSamplePeriod;
-					oNewTrend.SetUnitConvID(this.m_eMeasureSystem.ToString());
+						oNewTrend.SamplePeriod = (int)((Device)m_oSelectedDevApp.Device).TrendSamplePeriod;
+					oNewTrend.SetUnitConvID(oCurrItemDataType is INumericType ? ((INumericType)oCurrItemDataType).UnitsOfMeasures[(eMeasureSystem)this.m_eMeasureSystem].UnitID.ToString() : "0");
 					m_oTempTrends.Add(oNewTrend);
 				}
 			}
@@ -3154,7 +3156,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					string strItemName = oTreeGrid.CurrentNode.FullItemName;
 					if (strItemName.Length > K_MAX_EVENT_NAME_LENGTH)
 						strItemName = strItemName.Substring(0, K_MAX_EVENT_NAME_LENGTH);
-					oNewItemEvent = new UserLogicEvent(strItemName, oTreeGrid.CurrentNode.ItemKey, oLogicStates, null);
+					oNewItemEvent = new UserLogicEvent(strItemName, oTreeGrid.CurrentNode.ItemKey, null, oLogicStates);
 					int nCurItemEventsNumOnDisplay = 0;
 					// Counts the events already sent to the display. A maximum of 0 or less means
 					// no display limit.

@@ -18,7 +18,11 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 	public enum ItemChangedContext
 	{
 		Undefined,
-		DataType
+		DataType,
+		ITEM_BEING_DELETED,
+		// Usage flags the host answers with (bits).
+		Image = 4,
+		HGT = 8
 	}
 
 	public enum ItemTypes

@@ -72,13 +72,13 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
                 {
                     switch (tnNode.Direction)
                     {
-                        case JALBERIO.Common.Types.eDirection.Input:
+                        case JALBERIO.Common.Items.eDirection.Input:
                             if(tnNode.IsPermanent())
                                 imageCurrent = Resources.img_cp;
                             else
                                 imageCurrent = Resources.img_in;
                             break;
-                        case JALBERIO.Common.Types.eDirection.Output:
+                        case JALBERIO.Common.Items.eDirection.Output:
                             imageCurrent = Resources.img_out;
                             break;
                     }
@@ -87,7 +87,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
                 {
                     if (tnNode.IsPermanent()) imageCurrent = Resources.img_PermanentField;
                     else {
-                        if (tnNode.Direction == JALBERIO.Common.Types.eDirection.Input) imageCurrent = Resources.img_VolatileField;
+                        if (tnNode.Direction == JALBERIO.Common.Items.eDirection.Input) imageCurrent = Resources.img_VolatileField;
                         else
                             imageCurrent = Resources.img_OutputField;
                     }
@@ -100,13 +100,13 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
                 {
                     switch (tnNode.Direction)
                     {
-                        case JALBERIO.Common.Types.eDirection.Input:
+                        case JALBERIO.Common.Items.eDirection.Input:
                             if (tnNode.IsPermanent())
                                 imageCurrent = Resources.img_cp;
                             else
                                 imageCurrent = Resources.img_in;
                             break;
-                        case JALBERIO.Common.Types.eDirection.Output:
+                        case JALBERIO.Common.Items.eDirection.Output:
                             imageCurrent = Resources.img_out;
                             break;
                     }
@@ -116,7 +116,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
                     if (tnNode.IsPermanent()) imageCurrent = Resources.img_PermanentField;
                     else
                     {
-                        if (tnNode.Direction == JALBERIO.Common.Types.eDirection.Input) imageCurrent = Resources.img_VolatileField;
+                        if (tnNode.Direction == JALBERIO.Common.Items.eDirection.Input) imageCurrent = Resources.img_VolatileField;
                         else
                             imageCurrent = Resources.img_OutputField;
                     }

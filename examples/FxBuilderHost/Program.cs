@@ -37,6 +37,7 @@ namespace FxBuilderHost
                 case "lon": verb = Lon; break;
                 case "displays": verb = Displays; break;
                 case "express": verb = Express; break;
+                case "apppoints": verb = AppPoints; break;
                 default:
                     return Usage();
             }
@@ -61,6 +62,7 @@ namespace FxBuilderHost
             Console.Error.WriteLine("FxBuilderHost lon <application.apd> <lon profile in.xml|-> <lon profile out.xml> (+ .doc, .hex, .xif beside it)");
             Console.Error.WriteLine("FxBuilderHost displays <application.apd> <display out.xml> <display area out.hex> (+ .statistics.txt, .log beside them)");
             Console.Error.WriteLine("FxBuilderHost express <template.apt|apx> <skin.skc|-> <output folder> (+ express-result.txt in it)");
+            Console.Error.WriteLine("FxBuilderHost apppoints <application.apd> <profile items out.txt> <events out.xml> <trends out.xml> [SI|US]");
             return 2;
         }
 

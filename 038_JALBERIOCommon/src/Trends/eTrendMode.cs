@@ -22,5 +22,6 @@ namespace JALBERIO.Common.Trends
         PeriodicSample = Periodic_Sample,
         LogValueChange = On_Change,
         LogicVectorChange = On_Change,
+        Manual = Periodic_Sample,
     }
 }
