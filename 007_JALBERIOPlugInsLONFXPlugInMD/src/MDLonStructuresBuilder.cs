@@ -32,7 +32,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
         }
         private int getSCPT2FileSize()
         {
-            return netProfile.networkSCPTsInfo.getStringArraySCPT2().Length / 2; // 2 ascii hex digit
+            return netProfile.networkSCPTsInfo.getStringArraySCPT2().Length;
         }
         private int getSISDFileSize()
         {

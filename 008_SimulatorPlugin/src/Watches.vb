@@ -166,12 +166,12 @@ Public Class Watch
 #Region " Methods "
 
        Private Function pGetKey(ByVal item As ISimulableItem) As String
-           Dim biItem As FX.BaseItem
+           Dim biItem As Object
            Dim currentPort As FX.Applications.Ports.SWPort
 
            ' BaseItem is tested first, so an item that is also an SWPort uses the BaseItem key.
-           If TypeOf (item) Is FX.BaseItem Then
-               biItem = CType(item, FX.BaseItem)
+           If TypeOf (item) Is JALBERIO.Common.Items.IApplicationItem Then
+               biItem = CType(item, Object)
                Return biItem.Key
            ElseIf TypeOf (item) Is FX.Applications.Ports.SWPort Then
                currentPort = CType(item, FX.Applications.Ports.SWPort)

@@ -411,12 +411,12 @@ namespace JALBERIO.PlugIns
 			domainSetup.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory;
 			// The probe path covers the application folder and the plug-in's own subfolder, so the
 			// plug-in's dependencies resolve inside its domain.
-			domainSetup.PrivateBinPath = AppDomain.CurrentDomain.BaseDirectory + ";" + AppDomain.CurrentDomain.BaseDirectory+plugInDir;
+			domainSetup.PrivateBinPath = AppDomain.CurrentDomain.BaseDirectory + ";" + Path.Combine(AppDomain.CurrentDomain.BaseDirectory, plugInDir);
 			domainSetup.ApplicationName = "PlugIn"+plugInDir;
 			// Shadow copying loads copies of the DLLs, so files in the plug-in folder are not
 			// locked while loaded.
 			domainSetup.ShadowCopyFiles = "true";
-			domainSetup.ShadowCopyDirectories = AppDomain.CurrentDomain.BaseDirectory+plugInDir;
+			domainSetup.ShadowCopyDirectories = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, plugInDir);
 			AppDomain domain = AppDomain.CreateDomain(plugInDir, null, domainSetup);
 			return domain;
 		}

@@ -961,7 +961,7 @@ namespace JALBERIO.FX.Displays
         /// </summary>
         protected internal virtual bool IsButtonToSave(ApplicationButton appBtn, ApplicationButton initAppButton)
         {
-            if (initAppButton == null || appBtn.Autorepeat != initAppButton.Autorepeat || appBtn.PasswordLevel != initAppButton.PasswordLevel ||
+            if (initAppButton == null || appBtn.Autorepeat != initAppButton.Autorepeat || appBtn.PasswordLevel.Id != initAppButton.PasswordLevel.Id ||
                 appBtn.TaskOnPress.Count != initAppButton.TaskOnPress.Count || appBtn.TaskOnRelease.Count != initAppButton.TaskOnRelease.Count)
             {
                 return true;

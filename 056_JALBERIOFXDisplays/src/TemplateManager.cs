@@ -151,6 +151,7 @@ namespace JALBERIO.FX.Displays
                     //Template may contains only items or text.
 
                     if (point.Type.Id == PointTypeEnum.Text ||
+                        PointsInfo.IsNumericPoint(point.Type.Id) ||
                         point.Type.Id == PointTypeEnum.Digital ||
                         point.Type.Id == PointTypeEnum.Analog ||
                         point.Type.Id == PointTypeEnum.Enum ||
@@ -191,7 +192,7 @@ namespace JALBERIO.FX.Displays
             Location pointLocation, XmlElement pointEl, XmlElement dpEl)
         {
             InfoPoint ip = null;
-            string key = dpEl.GetAttribute("ObjItemKey");
+            string key = dpEl.GetAttribute("AppItemKey");
             
             //Search item in control application;
             IApplicationItem refItem = _cntrApp.GetItemFromKey(key);
@@ -295,7 +296,7 @@ namespace JALBERIO.FX.Displays
             #region INTERNAL ENUM PARSING
             
             InfoPoint ip = null;
-            string key = dpEl.GetAttribute("ObjItemKey");
+            string key = dpEl.GetAttribute("AppItemKey");
             
             //Search item in control application;
             IApplicationItem refItem = _cntrApp.GetItemFromKey(key);
@@ -368,17 +369,17 @@ namespace JALBERIO.FX.Displays
             {
                 if (IsTaskToSave(task, null))
                 {
-                    return false;
+                    return true;
                 }
             }
             foreach (ApplicationTask task in appBtn.TaskOnPress)
             {
                 if (IsTaskToSave(task, null))
                 {
-                    return false;
+                    return true;
                 }
             }
-            return true;
+            return false;
             #endregion INTERNAL BUTTON SAVE CHECKING
 
 
@@ -406,7 +407,7 @@ namespace JALBERIO.FX.Displays
        
 
         /// <summary>
-        /// Returns true only when no condition refers to a menu or standard page.
+        /// Returns true only when a condition refers to a menu or standard page.
         /// </summary>
         protected internal override bool IsLedToSave(IApplicationLed appLed)
         {
@@ -414,10 +415,10 @@ namespace JALBERIO.FX.Displays
             {
                 if (_IsValidConditionForTemplate(cond))
                 {
-                    return false;
+                    return true;
                 }
             }
-            return true;
+            return false;
         }
 
         /// <summary>

@@ -287,6 +287,14 @@ namespace JALBERIO.FX.Profiles
         private vbfx::JALBERIO.FX.Targets m_ObjectTargets;
         private vbfx::JALBERIO.FX.ISource m_ObjectSource;
 
+        /// <summary>
+        /// Connected on the network side or to the objects.
+        /// </summary>
+        public new bool IsConnected
+        {
+            get { return base.IsConnected || m_ObjectSource != null || (m_ObjectTargets != null && m_ObjectTargets.Count > 0); }
+        }
+
         vbfx::JALBERIO.FX.Targets vbfx::JALBERIO.FX.ISource.Targets
         {
             get

@@ -291,9 +291,9 @@ namespace FXSimulatorEngine
 
         public int InstantValueOnStop(Outputbase oe)
         {
-            // Direct reads are allowed only when the state is exactly Stop or None. A combined
-            // value such as Stop with ObjStopped returns -1.
-            if ((CorDevState != eCoreDeviceState.CorDevStop)
+            // Direct reads are allowed only when both threads are parked (Stop; the Stopping flag
+            // stays set until they resume) or before the first run (None).
+            if (((CorDevState & eCoreDeviceState.CorDevStop) != eCoreDeviceState.CorDevStop)
                 && (CorDevState != eCoreDeviceState.CorDevNone))
             {
                 return -1;

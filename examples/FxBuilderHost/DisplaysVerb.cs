@@ -6,10 +6,10 @@ namespace FxBuilderHost
     public static partial class Program
     {
         /// <summary>
-        /// 065 DisplaysInterop: Initialize with FX Builder's database; Load opens the display editor on the application's
-        /// display (Create on the display model when the application has none); Save gives the display back with its
-        /// statistics; Compile, with the application points' references, gives the display area and its log. Writes the
-        /// display XML, the hex and the logs beside it.
+        /// 065 DisplaysInterop: Initialize with FX Builder's database; Create opens the display editor on a new display of
+        /// the model when the application has none; Load opens the editor on the application's display (or the one just
+        /// created); Save gives the display back with its statistics; Compile, with the application points' references,
+        /// gives the display area and its log. Writes the display XML, the hex and the logs beside it.
         /// </summary>
         private static int Displays(string[] args)
         {
@@ -21,12 +21,11 @@ namespace FxBuilderHost
 
             JALBERIO.FX.Interop.Displays.DisplaysInterop displays = new JALBERIO.FX.Interop.Displays.DisplaysInterop();
             displays.Initialize(DatabasePath());
-            string displayXml = display != null
-                ? displays.Load(display.OuterXml, apd)
-                : displays.Create("MUI", "1.0", apd, 0);
-            File.WriteAllText(args[1], displayXml);
+            string displayXml = display != null ? display.OuterXml : displays.Create("MUI", "1.0", apd, 0);
             if (displayXml.Length == 0)
                 return 1;
+            displayXml = displays.Load(displayXml, apd);
+            File.WriteAllText(args[1], displayXml);
 
             displayXml = displays.Save(displayXml, apd);
             File.WriteAllText(Path.ChangeExtension(args[1], ".statistics.txt"), displays.GetStatisticLog());

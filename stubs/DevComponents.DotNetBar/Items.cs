@@ -403,7 +403,8 @@ namespace DevComponents.DotNetBar
         public int Value
         {
             get { return m_Progress.Value; }
-            set { m_Progress.Value = value; }
+            // a value outside the range is taken as the nearest end (the LON plug-in window ends an operation with -1)
+            set { m_Progress.Value = Math.Max(m_Progress.Minimum, Math.Min(m_Progress.Maximum, value)); }
         }
 
         public int Minimum

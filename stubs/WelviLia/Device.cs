@@ -197,11 +197,7 @@ namespace WelviLia
                     case 0x6C: // set node mode
                         if (req[0] == 0) w.State = (byte)(w.State | 0x08);
                         else if (req[0] == 1) w.State = (byte)(w.State & ~0x08);
-                        else if (req[0] == 3 && req.Length > 1)
-                        {
-                            if (req[1] == 6) w.Winks++;
-                            else w.State = req[1];
-                        }
+                        else if (req[0] == 3 && req.Length > 1) w.State = req[1]; // change state: 2, 3, 4, 6 (hard offline)
                         reply = new byte[0];
                         break;
                     case 0x6D: // read memory: mode, address, count

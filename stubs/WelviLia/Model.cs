@@ -24,7 +24,7 @@ namespace WelviLia
 
         public ProjectData Project(int id)
         {
-            foreach (ProjectData p in Projects) if (p.Id == id) return p;
+            foreach (ProjectData p in Projects) if (p.Id == id && !p.Removed) return p;
             return null;
         }
     }
@@ -35,6 +35,9 @@ namespace WelviLia
         [XmlAttribute] public string Name;
         [XmlAttribute] public string Interface;
         [XmlAttribute] public string LogicalAddress = "";
+        /// <summary>Removed projects keep their id: one created again under the same name takes it back, so clients
+        /// that still hold the project reach the new one.</summary>
+        [XmlAttribute] public bool Removed;
         public List<string> Folders = new List<string>();
         public List<DevRef> Devices = new List<DevRef>();
         public List<DevRef> Discovered = new List<DevRef>();

@@ -159,8 +159,8 @@ namespace WelviLia
     {
         BelraVexObjectsServerClass _server;
         internal BelraVexProjects(BelraVexObjectsServerClass server) { _server = server; }
-        public int count { get { return BelraVexNetwork.Use(m => m.Projects.Count, false); } }
-        public BelraVexProject this[int index] { get { return new BelraVexProject(_server, BelraVexNetwork.Use(m => m.Projects[index - 1].Id, false)); } }
+        public int count { get { return BelraVexNetwork.Use(m => m.Projects.FindAll(p => !p.Removed).Count, false); } }
+        public BelraVexProject this[int index] { get { return new BelraVexProject(_server, BelraVexNetwork.Use(m => m.Projects.FindAll(p => !p.Removed)[index - 1].Id, false)); } }
 
         public BelraVexProject Add(string name, string logDir, int a, int b, string application, string networkInterface, bool c)
         {
@@ -168,8 +168,13 @@ namespace WelviLia
             {
                 if (!m.Interfaces.Contains(networkInterface))
                     throw new ArgumentException("Network interface not found: " + networkInterface);
-                ProjectData p = new ProjectData { Id = m.NextId++, Name = name, Interface = networkInterface };
-                m.Projects.Add(p);
+                ProjectData p = m.Projects.Find(r => r.Removed && r.Name == name);
+                if (p != null) { p.Removed = false; p.Interface = networkInterface; }
+                else
+                {
+                    p = new ProjectData { Id = m.NextId++, Name = name, Interface = networkInterface };
+                    m.Projects.Add(p);
+                }
                 return p.Id;
             }, true);
             BelraVexProject proj = new BelraVexProject(_server, id);
@@ -179,7 +184,14 @@ namespace WelviLia
 
         public void Remove(string name)
         {
-            BelraVexNetwork.Change(m => m.Projects.RemoveAll(p => p.Name == name));
+            BelraVexNetwork.Change(m =>
+            {
+                foreach (ProjectData p in m.Projects.FindAll(r => r.Name == name && !r.Removed))
+                {
+                    p.Removed = true; p.LogicalAddress = "";
+                    p.Folders.Clear(); p.Devices.Clear(); p.Discovered.Clear();
+                }
+            });
         }
     }
 

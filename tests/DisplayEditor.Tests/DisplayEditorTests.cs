@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -21,116 +22,289 @@ namespace DisplayEditor.Tests
             return owner.GetType().GetField(name, Any).GetValue(owner);
         }
 
-        private static void Call(object owner, string name, params object[] args)
+        private static object Call(object owner, string name, params object[] args)
         {
-            owner.GetType().GetMethod(name, Any).Invoke(owner, args);
+            return owner.GetType().GetMethod(name, Any).Invoke(owner, args);
         }
 
-        private static Form OpenForm(string typeName)
+        private static void Click(Form form, string handler)
         {
-            return Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == typeName);
+            Call(form, handler, form, EventArgs.Empty);
         }
 
         /// <summary>
-        /// As the user does in the editor: selects the sample page, clicks on the free row 1 of the page designer, adds a
-        /// text there (the text point dialog, answered with its OK) and closes the editor with OK.
+        /// The user of the editor: each step waits until its window is shown (the main window: with no dialog over it),
+        /// then acts on it (posted, so that a dialog the action opens is answered by a later step). A failure, a report of
+        /// the editor or a window not shown within 20 s closes every window.
         /// </summary>
         private class User
         {
-            public int Step;
+            private readonly Queue<KeyValuePair<string, Action<Form>>> m_steps = new Queue<KeyValuePair<string, Action<Form>>>();
+            private DateTime m_shown;
+            private DateTime m_last = DateTime.Now;
             public Exception Failure;
+            public readonly List<string> Messages = new List<string>();
+
+            public User Then(string window, Action<Form> action)
+            {
+                m_steps.Enqueue(new KeyValuePair<string, Action<Form>>(window, action));
+                return this;
+            }
+
+            public User ThenFile(string path)
+            {
+                return Then("DialogForm", f =>
+                {
+                    Controls(f).OfType<ComboBox>().Last(c => c.GetType() == typeof(ComboBox)).Text = path;
+                    Controls(f).OfType<Button>().First(b => b.Text == "Open" || b.Text == "Save").PerformClick();
+                });
+            }
+
+            public User ThenMessage(string answer = "OK")
+            {
+                return Then("MessageBoxForm", f =>
+                {
+                    Messages.Add((string)Field(f, "msgbox_text"));
+                    Controls(f).OfType<Button>().First(b => b.Text.Replace("&", "") == answer).PerformClick();
+                });
+            }
+
+            public bool Done
+            {
+                get { return m_steps.Count == 0; }
+            }
 
             public void Tick(object sender, EventArgs e)
             {
                 try
                 {
-                    Form report = OpenForm("ExceptionDialogForm") ?? OpenForm("MessageBoxForm");
-                    if (report != null)
+                    Form[] shown = Application.OpenForms.Cast<Form>().Where(f => f.Visible).ToArray();
+                    string next = m_steps.Count > 0 ? m_steps.Peek().Key : null;
+                    Form report = shown.FirstOrDefault(f => f.GetType().Name == "ExceptionDialogForm" || (f.GetType().Name == "MessageBoxForm" && next != "MessageBoxForm"));
+                    if (Failure != null)
+                        Fail(Failure);
+                    else if (report != null)
                         throw new InvalidOperationException("The editor reported: " + string.Join(" | ",
                             report.GetType().GetFields(Any).Select(f => f.GetValue(report)).Where(v => v is Exception || v is string)));
-                    Form text = OpenForm("TextPointEditor");
-                    if (Step == 1 && text != null)
+                    // The main window's steps wait until its dialogs are closed.
+                    Form top = shown.FirstOrDefault(f => f.GetType().Name == next && (next != "MainForm" || shown.Length == 1));
+                    if (next != null && (DateTime.Now - m_last).TotalSeconds > 20)
+                        throw new System.TimeoutException(next + " was not shown alone (" + string.Join(", ", shown.Select(f => f.GetType().Name)) + ")");
+                    if (top == null || !Ready(top)) return;
+                    m_last = DateTime.Now;
+                    Action<Form> action = m_steps.Dequeue().Value;
+                    top.BeginInvoke(new Action(() =>
                     {
-                        Step = 2;
-                        ((TextBox)Field(text, "txtPointText")).Text = "Fan on";
-                        ((Button)Field(text, "btnOk")).PerformClick();
-                        return;
-                    }
-                    Form main = OpenForm("MainForm");
-                    if (Step == 0 && main != null && main.Visible)
-                    {
-                        Step = 1;
-                        TreeView tree = (TreeView)Field(Field(main, "folderExplorer"), "tvMain");
-                        tree.SelectedNode = tree.Nodes[0].Nodes[0].Nodes[0];
-                        Control designer = (Control)Field(main, "pageEditor").GetType().GetProperty("Designer").GetValue(Field(main, "pageEditor"));
-                        Control surface = (Control)Field(designer, "mPageDesigner");
-                        System.Drawing.Size cells = (System.Drawing.Size)surface.GetType().GetProperty("ViewSize").GetValue(surface);
-                        int y = (int)((1.5 * surface.ClientSize.Height) / cells.Height);
-                        Call(surface, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, 2, y, 0));
-                        // The menu's dialog is modal: it is opened after this tick, and answered by the next one.
-                        main.BeginInvoke(new Action(() => { try { Call(designer, "mnuAddText_Click", designer, EventArgs.Empty); } catch (Exception ex) { Failure = ex.InnerException ?? ex; } }));
-                    }
-                    else if (Step == 2 && text == null && main != null)
-                    {
-                        Step = 3;
-                        Call(main, "btnOk_Click", main, EventArgs.Empty);
-                    }
+                        try { action(top); }
+                        catch (Exception ex) { Fail(ex); }
+                    }));
                 }
                 catch (Exception ex)
                 {
-                    Failure = ex is TargetInvocationException ? ex.InnerException : ex;
-                    foreach (Form form in Application.OpenForms.Cast<Form>().Reverse().ToArray())
-                    {
-                        if (form.GetType().Name == "MainForm")
-                            Call(form, "btnCancel_Click", form, EventArgs.Empty);
-                        else
-                            form.Close();
-                    }
+                    Fail(ex);
+                }
+            }
+
+            /// <summary>
+            /// Mono's file dialog lists the folder on a worker thread that calls back into the dialog: it is answered
+            /// once that worker has finished.
+            /// </summary>
+            private bool Ready(Form form)
+            {
+                if (form.GetType().Name != "DialogForm") return true;
+                if (m_shown == DateTime.MinValue) m_shown = DateTime.Now;
+                object view = typeof(FileDialog).GetField("mwfFileView", Any).GetValue(Field(form, "owner"));
+                Thread worker = (Thread)Field(Field(view, "vfs"), "worker");
+                if ((DateTime.Now - m_shown).TotalMilliseconds < 300 || (worker != null && worker.IsAlive)) return false;
+                m_shown = DateTime.MinValue;
+                return true;
+            }
+
+            private void Fail(Exception ex)
+            {
+                Failure = Failure ?? (ex is TargetInvocationException ? ex.InnerException : ex);
+                m_steps.Clear();
+                foreach (Form form in Application.OpenForms.Cast<Form>().Reverse().ToArray())
+                {
+                    if (form.GetType().Name == "MainForm")
+                        Click(form, "btnCancel_Click");
+                    else
+                        form.DialogResult = DialogResult.Cancel;
                 }
             }
         }
 
-        [Fact]
-        public void TheEditorAddsATextToThePageAndTheDisplayComesBackAndCompiles()
+        private static IEnumerable<Control> Controls(Control parent)
         {
-            string data = Path.Combine(Path.GetDirectoryName(typeof(DisplayEditorTests).Assembly.Location), "Data");
-            DBConnections.CreateInstance(data);
-            string apd = File.ReadAllText(Path.Combine(data, "Samples", "DisplaySample.apd"));
-            XmlDocument app = new XmlDocument();
-            app.LoadXml(apd);
+            foreach (Control child in parent.Controls)
+            {
+                yield return child;
+                foreach (Control grandChild in Controls(child))
+                    yield return grandChild;
+            }
+        }
 
-            DisplaysInterop displays = new DisplaysInterop();
-            displays.Initialize(data);
-            User user = new User();
+        private readonly string m_data = Path.Combine(Path.GetDirectoryName(typeof(DisplayEditorTests).Assembly.Location), "Data");
+        private readonly string m_apd;
+        private readonly DisplaysInterop m_displays = new DisplaysInterop();
+
+        public DisplayEditorTests()
+        {
+            DBConnections.CreateInstance(m_data);
+            // Mono's file dialog opens on the desktop folder and reports it when it is missing (a machine without a desktop).
+            Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop));
+            m_apd = File.ReadAllText(Path.Combine(m_data, "Samples", "DisplaySample.apd"));
+            m_displays.Initialize(m_data);
+        }
+
+        private string SampleDisplay()
+        {
+            XmlDocument app = new XmlDocument();
+            app.LoadXml(m_apd);
+            return app.SelectSingleNode("/*/Displays/Display").OuterXml;
+        }
+
+        /// <summary>
+        /// Opens the editor on the sample display through 065 Load, as FX Builder does (on an STA thread), lets the user
+        /// do his steps and press OK, and gives back the display that Load returns.
+        /// </summary>
+        private XmlDocument Edit(User user)
+        {
+            user.Then("MainForm", f => Click(f, "btnOk_Click"));
             string xml = null;
-            // The editor runs on an STA thread, as in FX Builder.
             Thread host = new Thread(() =>
             {
-                using (System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 300 })
+                using (System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 200 })
                 {
                     timer.Tick += user.Tick;
                     timer.Start();
-                    xml = displays.Load(app.SelectSingleNode("/*/Displays/Display").OuterXml, apd);
+                    xml = m_displays.Load(SampleDisplay(), m_apd);
                 }
             });
             host.SetApartmentState(ApartmentState.STA);
             host.IsBackground = true;
             host.Start();
             Assert.True(host.Join(120000), "The editor did not close.");
-            {
-                Assert.Null(user.Failure);
-                Assert.Equal(3, user.Step);
-                XmlDocument display = new XmlDocument();
-                display.LoadXml(xml);
-                XmlNodeList points = display.SelectNodes("/Display/Folders/Folder/Pages/Page[@Name='Supply']/Points/Point");
-                Assert.Equal(4, points.Count);
-                Assert.Contains("Fan on", xml);
+            Assert.Null(user.Failure);
+            Assert.True(user.Done, "The editor closed before the user was done.");
+            XmlDocument display = new XmlDocument();
+            display.LoadXml(xml);
+            return display;
+        }
 
-                string hex = displays.Compile(xml, apd, "<Points/>", "GUID", true);
-                Assert.Matches(new Regex("^([0-9A-F]{2})+$"), hex);
-                // The string table of the compiled display holds the new text ("Fan on" in hex).
-                Assert.Contains("46616E206F6E00", displays.GetCompileLog(0));
-            }
+        [Fact]
+        public void APageAndAPointAddedComeBackSerializedEqualAndCompileToHexWithTheLog()
+        {
+            XmlDocument display = Edit(new User().Then("MainForm", main =>
+            {
+                // Right click on the folder: Add Page.
+                object explorer = Field(main, "folderExplorer");
+                TreeView tree = (TreeView)Field(explorer, "tvMain");
+                tree.SelectedNode = tree.Nodes[0].Nodes[0];
+                Call(explorer, "InitializeContextMenu", tree.SelectedNode);
+                ToolStripMenuItem add = (ToolStripMenuItem)Field(explorer, "mnuAdd");
+                Assert.Equal("Add Page", add.Text);
+                Call(explorer, "MenuCommandClick", add, EventArgs.Empty);
+
+                // On the page Supply: a click on the free row 1 of the page designer, then Add text (its dialog is modal).
+                tree.SelectedNode = tree.Nodes[0].Nodes[0].Nodes[0];
+                Control designer = (Control)Field(main, "pageEditor").GetType().GetProperty("Designer").GetValue(Field(main, "pageEditor"));
+                Control surface = (Control)Field(designer, "mPageDesigner");
+                System.Drawing.Size cells = (System.Drawing.Size)surface.GetType().GetProperty("ViewSize").GetValue(surface);
+                Call(surface, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, 2, (int)((1.5 * surface.ClientSize.Height) / cells.Height), 0));
+                Call(designer, "mnuAddText_Click", designer, EventArgs.Empty);
+            }).Then("TextPointEditor", text =>
+            {
+                ((TextBox)Field(text, "txtPointText")).Text = "Fan on";
+                ((Button)Field(text, "btnOk")).PerformClick();
+            }));
+
+            Assert.Equal(2, display.SelectNodes("/Display/Folders/Folder[@Name='AHU']/Pages/Page").Count);
+            Assert.Equal(4, display.SelectNodes("/Display/Folders/Folder/Pages/Page[@Name='Supply']/Points/Point").Count);
+            string xml = display.OuterXml;
+            Assert.Contains("Fan on", xml);
+            // Saved as FX Builder saves it: built again from the stream and serialized, equal.
+            Assert.Equal(xml, m_displays.Save(xml, m_apd));
+
+            string hex = m_displays.Compile(xml, m_apd, "<Points/>", "GUID", true);
+            Assert.Matches(new Regex("^([0-9A-F]{2})+$"), hex);
+            // The string table of the compiled display holds the new text ("Fan on" in hex).
+            Assert.Contains("46616E206F6E00", m_displays.GetCompileLog(0));
+        }
+
+        [Fact]
+        public void ATemplateSavedAndLoadedGivesTheDisplayBack()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+            Directory.CreateDirectory(folder);
+            XmlDocument display = Edit(new User()
+                .Then("MainForm", main => Click(main, "btnSaveTemplate_Click"))
+                .ThenFile(Path.Combine(folder, "AHU.display"))
+                .Then("MainForm", main =>
+                {
+                    // The page is removed, then the template brings it back.
+                    object explorer = Field(main, "folderExplorer");
+                    TreeView tree = (TreeView)Field(explorer, "tvMain");
+                    tree.SelectedNode = tree.Nodes[0].Nodes[0].Nodes[0];
+                    Call(explorer, "MenuCommandClick", Field(explorer, "mnuRemove"), EventArgs.Empty);
+                    Click(main, "btnLoadTemplate_Click");
+                })
+                .ThenMessage("Yes")
+                .Then("OpenTemplateDialogForm", dialog =>
+                {
+                    // What Browse does once the folder is chosen; then the template is picked.
+                    Call(dialog, "pLoadFolder", folder);
+                    TabControl tabs = (TabControl)Field(dialog, "tabTemplates");
+                    tabs.SelectedTab = (TabPage)Field(dialog, "tabUser");
+                    ((ListView)Field(dialog, "lvUser")).Items.Cast<ListViewItem>().Single(i => i.Text == "AHU").Selected = true;
+                    ((Button)Field(dialog, "btnOK")).PerformClick();
+                }));
+
+            XmlDocument template = new XmlDocument();
+            template.Load(Path.Combine(folder, "AHU.display"));
+            Assert.Equal("AHU", ((XmlElement)template.SelectSingleNode("/Display/Template")).GetAttribute("Name"));
+            // The layout comes back: folder, page, points on their items and places, the button to the page, the LED on it.
+            XmlDocument sample = new XmlDocument();
+            sample.LoadXml(SampleDisplay());
+            Func<XmlDocument, string[]> layout = d => d.SelectNodes("//Folder/@Name | //Page/@Name | //Point/*/@Location | //DataPoint/@AppItemKey | //Task/@TargetId[. != ''] | //Condition/@SourceId")
+                .Cast<XmlNode>().Select(n => n.Value).ToArray();
+            Assert.Equal(layout(sample), layout(display));
+            Directory.Delete(folder, true);
+        }
+
+        [Fact]
+        public void LanguagesExportedAndImportedAddATranslation()
+        {
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".xml");
+            User user = new User()
+                .Then("MainForm", main => Click(main, "btnExportLanguages_Click"))
+                .ThenFile(file)
+                .ThenMessage()
+                .Then("MainForm", main =>
+                {
+                    // The translator's part: the first free column becomes Italian, with one text translated.
+                    XmlDocument report = new XmlDocument();
+                    report.Load(file);
+                    XmlNamespaceManager ns = new XmlNamespaceManager(report.NameTable);
+                    ns.AddNamespace("ss", "urn:schemas-microsoft-com:office:spreadsheet");
+                    XmlNodeList rows = report.SelectNodes("//ss:Table/ss:Row", ns);
+                    rows[6].SelectNodes("ss:Cell", ns)[6].InnerText = "Italiano";
+                    rows[8].SelectNodes("ss:Cell", ns)[6].InnerText = "y";
+                    rows.Cast<XmlNode>().Single(r => r.SelectNodes("ss:Cell", ns).Count > 6 && r.SelectNodes("ss:Cell", ns)[5].InnerText == "Supply air").SelectNodes("ss:Cell", ns)[6].InnerText = "Aria mandata";
+                    report.Save(file);
+                    Click(main, "btnImportLanguages_Click");
+                })
+                .ThenFile(file)
+                .ThenMessage();
+            XmlDocument display = Edit(user);
+
+            Assert.Equal(new[] { "Languages Report correctly exported", "Languages Report correctly imported" }, user.Messages);
+            XmlElement italian = (XmlElement)display.SelectSingleNode("/Display/Languages/Language[@Description='Italiano']");
+            Assert.NotNull(italian);
+            XmlElement english = (XmlElement)display.SelectSingleNode("/Display/Languages/Language[@Description='English']");
+            string id = ((XmlElement)english.SelectSingleNode("UserTexts/UserText[@Text='Supply air']")).GetAttribute("Id");
+            Assert.Equal("Aria mandata", ((XmlElement)italian.SelectSingleNode("UserTexts/UserText[@Id='" + id + "']")).GetAttribute("Text"));
+            File.Delete(file);
         }
     }
 }

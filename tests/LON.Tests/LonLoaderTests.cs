@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -8,6 +9,9 @@ using CommGalvoZoExpress;
 using DevComponents.DotNetBar;
 using JALBERIO.Network;
 using JALBERIO.Network.LON;
+using JALBERIO.Network.LON.LoomWrapper;
+using JALBERIO.PlugIns.LON;
+using JALBERIO.PlugIns.LON.FXPlugIn;
 using WelviLia;
 using Xunit;
 
@@ -29,6 +33,8 @@ namespace LON.Tests
         public LoaderFixture()
         {
             Environment.SetEnvironmentVariable("LON_NETWORK_STATE", State);
+            // the setup makes the user's folder for the service-pin files
+            Directory.CreateDirectory(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "CommGalvoZoExpress"));
             // the program runs in its own folder: plug-ins and the plug-in manager DLL are found there
             Environment.CurrentDirectory = AppDomain.CurrentDomain.BaseDirectory;
             m_UiThread = new Thread(() =>
@@ -207,10 +213,79 @@ namespace LON.Tests
             DotNetBarManager bars = (DotNetBarManager)Field(plugInWindow, "dotNetBarManager");
             plugInWindow.BeginInvoke(new Action(() => bars.GetItem("mnuWinkDevice", true).RaiseClick()));
             Assert.True(Wait(() => BelraVexNetwork.Use(m => m.Find(NODE).Winks, false) > winks));
+            // D13 node mode: Hard offline takes the node to the configured-offline state, it does not wink it
+            plugInWindow.BeginInvoke(new Action(() => bars.GetItem("mnuChangeStatusHardOffline", true).RaiseClick()));
+            Assert.True(Wait(() => BelraVexNetwork.Use(m => m.Find(NODE).State, false) == LonNodeStatus.NODE_STATE_CFG_OFFLINE));
+            Assert.Equal(winks + 1, BelraVexNetwork.Use(m => m.Find(NODE).Winks, false));
+            BelraVexNetwork.Change(m => m.Find(NODE).State = LonNodeStatus.NODE_STATE_CFG_ONLINE);
 
             // the user closes the plug-in window
             plugInWindow.Invoke(new Action(plugInWindow.Close));
             Assert.True(Wait(() => m_Engine.PlugInsOpenCount == 0));
+        }
+
+        [Fact]
+        public void MdPlugInDownloadsAnApdAndTheFilesReadBack()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), "LonApd_" + Guid.NewGuid().ToString("N"));
+            string apd = Path.Combine(folder, "AHUSampleV3.apd");
+            Directory.CreateDirectory(folder);
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "AHUSampleV3.apd"), apd);
+            // the plug-in runs in its own domain: its message boxes are answered and its window closed there
+            AppDomain domain = ((Array)Field(m_Engine.plugInsManager, "plugInsFound")).Cast<object>()
+                .Where(e => e != null && ((string)Field(e, "plugInFolder")).EndsWith("FX")).Select(e => (AppDomain)Field(e, "appDomain")).Single();
+            domain.DoCallBack(BoxAnswerer.Start);
+            OpenInterface();
+            Scan();
+            m_App.Post(() => { Row(MD20).Selected = true; Item("cmDevPlugIn").RaiseClick(); });
+            ManagedDevice managed = null;
+            Assert.True(Wait(() => (managed = ((System.Collections.ArrayList)Field(m_Engine, "_managedDevices")).Cast<ManagedDevice>()
+                .FirstOrDefault(d => d.device.PhysicalAddress == MD20 && d.plugIn != null)) != null, 30000), "the MD plug-in opens for the MD20");
+            try
+            {
+                Assert.Equal("MD-20 LON plug-in", managed.plugInInfo.getShortDescription());
+                Func<string> boxes = () => (string)domain.GetData(BoxAnswerer.KEY) ?? "";
+
+                // D12: the plug-in window's download, once its file dialog has given the APD
+                CommGalvoZoPlugIn plugIn = (CommGalvoZoPlugIn)Field(managed.plugIn, "_theRemotePlugIn");
+                Assert.Equal(DownloadResult.PERFORMED, plugIn.downloadApplication(apd, 1, false));
+                Assert.True(Wait(() => !plugIn.operationRunning, 180000), "the download ends");
+                Assert.Equal("Information;", boxes());
+                Assert.True(File.Exists(apd + ".jlf"));
+
+                Dictionary<int, byte[]> files = new Dictionary<int, byte[]>();
+                LoomNetworkDevice md20 = new LoomNetworkDevice(MD20);
+                try
+                {
+                    Assert.Equal(8, md20.filesCount);
+                    for (int i = 0; i < 8; i++)
+                    {
+                        byte[] data;
+                        Assert.Equal(JALBERIO.Common.LongOperationResult.SUCCESS, md20.blockingRandomFTPRead(md20.getFileID(i), 0, md20.getFileSize(i), out data));
+                        files[md20.getFileID(i)] = data;
+                    }
+                }
+                finally { md20.Dispose(); }
+                // the application is the APD's Export, the value file its CP values table (nciSetpoint 21.00, nciHvacMode 1)
+                Assert.Equal(JALBERIO.Utilities.Converters.BaseConverter.HexToByte("005A001704010000000000010000000000000000083401"), files[0xEFFE]);
+                Assert.Equal(new byte[] { 0x08, 0x34, 0x01 }, files[1]);
+                Assert.Equal("1.0;0,,0\x80,105,2,1;0,,0\x80,108,1,1\0", new string(files[2].Select(b => (char)b).ToArray()));
+                Assert.Equal(new byte[2048], files[0xEFFB]);
+                // SNVT table: count, then per NV its Neuron index, application index, scaling (A, B) and offset (C)
+                Assert.Equal(new byte[] { 0, 3, 0, 0, 0, 1, 0xFE, 0, 0, 1, 0, 1, 1, 0xFE, 0, 0, 2, 0, 2, 5, 0xFD, 0, 0 }, files[0xEFFC]);
+                // the sizes file names every written file with the size read back
+                byte[] sizes = files[0xEFFF];
+                Func<int, int> size = at => (sizes[at] << 16) + (sizes[at + 1] << 8) + sizes[at + 2];
+                Assert.Equal(new[] { files[1].Length, files[2].Length, files[0xEFFC].Length, files[0xEFFE].Length },
+                    new[] { size(4), size(10), size(22), size(28) });
+            }
+            finally
+            {
+                // the user closes the plug-in window
+                domain.DoCallBack(BoxAnswerer.CloseWindows);
+                Wait(() => m_Engine.PlugInsOpenCount == 0);
+                Directory.Delete(folder, true);
+            }
         }
 
         [Fact]
@@ -250,6 +325,44 @@ namespace LON.Tests
             string[] listed = m_App.Ui(() => dialog.Controls.OfType<ListView>().Single().Items.Cast<ListViewItem>().Select(i => i.Text).ToArray());
             m_App.Ui(() => dialog.Close());
             Assert.Contains("Generic loom plug-in", listed);
+        }
+    }
+
+    /// <summary>
+    /// Run in a plug-in's domain: answers its message boxes (OK, else Cancel) and keeps their captions there.
+    /// </summary>
+    public static class BoxAnswerer
+    {
+        public const string KEY = "LON.Tests.Boxes";
+
+        public static void Start()
+        {
+            Thread answerer = new Thread(() =>
+            {
+                while (true)
+                {
+                    Thread.Sleep(100);
+                    try
+                    {
+                        Form box = Application.OpenForms.Cast<Form>().ToArray().FirstOrDefault(f => f.GetType().Name == "MessageBoxForm" && f.Visible);
+                        if (box != null)
+                            box.Invoke(new Action(() =>
+                            {
+                                AppDomain.CurrentDomain.SetData(KEY, AppDomain.CurrentDomain.GetData(KEY) + box.Text + ";");
+                                box.Controls.OfType<Button>().First(b => b.Text.Replace("&", "") == "OK" || b.Text.Replace("&", "") == "Cancel").PerformClick();
+                            }));
+                    }
+                    catch (InvalidOperationException) { } // the forms changed meanwhile: look again
+                }
+            });
+            answerer.IsBackground = true;
+            answerer.Start();
+        }
+
+        public static void CloseWindows()
+        {
+            foreach (Form window in Application.OpenForms.OfType<CommGalvoZoPlugInMainForm>().ToArray())
+                window.Invoke(new Action(window.Close));
         }
     }
 }

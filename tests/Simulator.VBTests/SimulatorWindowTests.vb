@@ -83,6 +83,27 @@ Public Class SimulatorWindowTests
             New Object() {tree, New MouseEventArgs(MouseButtons.Right, 1, at.X + 2, at.Y + at.Height \ 2, 0)})
     End Sub
 
+    Private Shared Function Dispatcher(ByVal frm As FrmMain) As FXSimulatorEngine.Dispatcher
+        Return CType(GetType(FrmMain).GetField("_moDispatcher", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm), FXSimulatorEngine.Dispatcher)
+    End Function
+
+    ''' <summary>Stops the simulation from its button and waits until the controller stands still.</summary>
+    Private Shared Sub Halt(ByVal frm As FrmMain)
+        Item(frm, "tlbProcessor", "bStop").RaiseClick()
+        Pump(Function() Dispatcher(frm).SimStatus = FXSimulatorEngine.eDispState.SimStop)
+        ' The object cycle in progress still ends with its clock tick: wait until the clock stands still.
+        Dim clock As BaseItem = Item(frm, "stbMain", "lblTime")
+        Dim last As String = clock.Text
+        Dim still As Date = Date.Now.AddSeconds(1.2)
+        Pump(Function()
+                 If clock.Text <> last Then
+                     last = clock.Text
+                     still = Date.Now.AddSeconds(1.2)
+                 End If
+                 Return Date.Now > still
+             End Function)
+    End Sub
+
     Private Shared Function FindControl(Of T As Control)(ByVal parent As Control) As T
         For Each child As Control In parent.Controls
             If TypeOf child Is T Then Return CType(child, T)
@@ -212,7 +233,7 @@ Public Class SimulatorWindowTests
             Item(frm, "brMainMenu", "bConfiguration").SubItems("bSettings").RaiseClick()
 
             Item(frm, "tlbProcessor", "bRun").RaiseClick()
-            Dim dispatcher As FXSimulatorEngine.Dispatcher = CType(GetType(FrmMain).GetField("_moDispatcher", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm), FXSimulatorEngine.Dispatcher)
+            Dim dispatcher As FXSimulatorEngine.Dispatcher = SimulatorWindowTests.Dispatcher(frm)
             ' The window stops the run, writes the log and runs on; then the user turns the saving off.
             Pump(Function() Directory.GetFiles(folder).Length > 0)
             Pump(Function() dispatcher.SimStatus = FXSimulatorEngine.eDispState.SimRun)
@@ -222,19 +243,7 @@ Public Class SimulatorWindowTests
                                    End Sub)
             Item(frm, "brMainMenu", "bConfiguration").SubItems("bSettings").RaiseClick()
             Pump(Function() dispatcher.SimStatus = FXSimulatorEngine.eDispState.SimRun)
-            Item(frm, "tlbProcessor", "bStop").RaiseClick()
-            Pump(Function() dispatcher.SimStatus = FXSimulatorEngine.eDispState.SimStop)
-            ' The object cycle in progress still ends with its clock tick: wait until the clock stands still.
-            Dim clock As BaseItem = Item(frm, "stbMain", "lblTime")
-            Dim last As String = clock.Text
-            Dim still As Date = Date.Now.AddSeconds(1.2)
-            Pump(Function()
-                     If clock.Text <> last Then
-                         last = clock.Text
-                         still = Date.Now.AddSeconds(1.2)
-                     End If
-                     Return Date.Now > still
-                 End Function)
+            Halt(frm)
             Dim graph As GraphicViewer.UCLogviewer = FindControl(Of GraphicViewer.UCLogviewer)(frm)
             Dim tracks As Integer = graph.Chart.Series.Count
             Item(frm, "tlbSession", "bSave").RaiseClick()
@@ -247,6 +256,38 @@ Public Class SimulatorWindowTests
         Finally
             Directory.Delete(folder, True)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub AValueSetOnAProfileInputIsShownByItsWatchAndReachesTheController()
+        Dim frm As FrmMain = Open(Nothing)
+        Dim setpoint As JALBERIO.FX.Profiles.DeviceNV = Nothing
+        RightClick(frm, "tvProfile", Function(item)
+                                         If TypeOf item Is JALBERIO.FX.Profiles.DeviceNV AndAlso CType(item, JALBERIO.FX.Profiles.DeviceNV).Name = "Setpoint" Then setpoint = CType(item, JALBERIO.FX.Profiles.DeviceNV)
+                                         Return setpoint IsNot Nothing
+                                     End Function)
+        Dim menu As BaseItem = Bars(frm).ContextMenus("cTreeMenu")
+        Dim setValueOffered As Boolean = menu.SubItems("bSetValue").Visible
+        Answer(Of JALBERIO.Common.Types.UI.FrmNumeric)(Sub(dialog)
+                                                          CType(dialog.Controls.Find("chkInvalid", True)(0), CheckBox).Checked = False
+                                                          CType(dialog.Controls.Find("txtValue", True)(0), TextBox).Text = "23.5"
+                                                          CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                                                      End Sub)
+        menu.SubItems("bSetValue").RaiseClick()
+        Dim watch As ListViewItem = FindControl(Of ListView)(frm).Items(0)
+
+        ' One run writes the input into the controller; stopped, the controller's value is read back.
+        Item(frm, "tlbProcessor", "bRun").RaiseClick()
+        Pump(Function() Item(frm, "stbMain", "lblSimTime").Text = "Simulation Time: 1.0")
+        Halt(frm)
+        Dim inController As JALBERIO.Common.Types.Value = Dispatcher(frm).AddWatch(setpoint, JALBERIO.FX.eWatchMode.Query)
+        Item(frm, "tlbSession", "bSave").RaiseClick()
+        frm.Close()
+
+        Assert.True(setValueOffered)
+        Assert.Equal("Setpoint", watch.Text)
+        Assert.Equal("23.5", watch.SubItems(1).Text)
+        Assert.Equal("23.5", inController.ToString())
     End Sub
 
 End Class

@@ -1,4 +1,5 @@
 using System;
+using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Points;
 using JALBERIO.Common.Items;
 
@@ -9,7 +10,7 @@ namespace JALBERIO.FX.Displays.Points
     /// key DisplayControlApplication.GetItemFromKey finds it by.
     /// </summary>
     [Serializable]
-    public class ControlApplicationItem : IControlApplicationItem
+    public class ControlApplicationItem : IControlApplicationItem, IApplicationDependentItem
     {
         private IApplicationItem _item;
         private DisplayApplication _appl;
@@ -34,6 +35,11 @@ namespace JALBERIO.FX.Displays.Points
         public string ItemKey
         {
             get { return _item != null ? _item.Key : String.Empty; }
+        }
+
+        public void SetApplication(IDisplayApplication app)
+        {
+            _appl = (DisplayApplication)app;
         }
 
         /// <summary>

@@ -11,7 +11,7 @@ using JALBERIO.Utilities.Generics;
 namespace JALBERIO.FX.Displays.Points
 {
     [Serializable]
-    public class LogicStatus : NameValueCouple<int, string>, IEnumStatus, ICompile
+    public class LogicStatus : NameValueCouple<int, string>, IEnumStatus, ICompile, IApplicationDependentItem
     {
         #region attributes
 

@@ -1,3 +1,4 @@
+extern alias vbfx;
 using System;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Signals;
@@ -11,7 +12,7 @@ namespace JALBERIO.FX.Applications.Ports
     /// Provides the structure for Analog Input port objects
     /// </summary>
     [Serializable]
-    public class AIPort : AnalogPort, ISimulableInput
+    public class AIPort : AnalogPort, ISimulableInput, vbfx::JALBERIO.FX.ISimulableInput
     {
         /// <summary>
         /// Null until Update meets a second, different signal type at this channel; while null,
@@ -139,6 +140,10 @@ namespace JALBERIO.FX.Applications.Ports
             Value = val;
         }
 
+        void vbfx::JALBERIO.FX.ISimulableInput.SetValue(Value val)
+        {
+            SetValue(val);
+        }
         #endregion
     }
 }

@@ -1,3 +1,4 @@
+extern alias vbfx;
 using System;
 using JALBERIO.Common.Signals;
 using JALBERIO.Common.Types;
@@ -10,7 +11,7 @@ namespace JALBERIO.FX.Applications.Ports
     /// Provides the structure for Analog Output port objects
     /// </summary>
     [Serializable]
-    public class AOPort : AnalogPort, ISimulableOutput
+    public class AOPort : AnalogPort, ISimulableOutput, vbfx::JALBERIO.FX.ISimulableOutput
     {
         /// <summary>
         /// Provides the structure for Analog Output port objects
@@ -54,6 +55,11 @@ namespace JALBERIO.FX.Applications.Ports
         public void UpdateValue(IValue oVal)
         {
             Value = oVal;
+        }
+
+        void vbfx::JALBERIO.FX.ISimulableOutput.UpdateValue(Value oVal)
+        {
+            UpdateValue(oVal);
         }
         #endregion
     }

@@ -1,3 +1,4 @@
+extern alias vbfx;
 using System;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Signals;
@@ -10,7 +11,7 @@ namespace JALBERIO.FX.Applications.Ports
     /// Provides the structure for Digital Input port objects
     /// </summary>
     [Serializable]
-    public class DIPort : DigitalPort, ISimulableInput
+    public class DIPort : DigitalPort, ISimulableInput, vbfx::JALBERIO.FX.ISimulableInput
     {
         /// <summary>
         /// Provides the structure for Digital Input port objects
@@ -54,6 +55,11 @@ namespace JALBERIO.FX.Applications.Ports
         public void SetValue(IValue val)
         {
             Value = val;
+        }
+
+        void vbfx::JALBERIO.FX.ISimulableInput.SetValue(Value val)
+        {
+            SetValue(val);
         }
         #endregion
     }

@@ -1,3 +1,4 @@
+extern alias vbfx;
 using System;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Signals;
@@ -10,7 +11,7 @@ namespace JALBERIO.FX.Applications.Ports
     /// Provides the structure for Digital Output port objects
     /// </summary>
     [Serializable]
-    public class DOPort : DigitalPort, ISimulableOutput
+    public class DOPort : DigitalPort, ISimulableOutput, vbfx::JALBERIO.FX.ISimulableOutput
     {
         /// <summary>
         /// Provides the structure for Digital Output port objects
@@ -54,6 +55,11 @@ namespace JALBERIO.FX.Applications.Ports
         public void UpdateValue(IValue value)
         {
             Value = value;
+        }
+
+        void vbfx::JALBERIO.FX.ISimulableOutput.UpdateValue(Value value)
+        {
+            UpdateValue(value);
         }
         #endregion
     }

@@ -1,3 +1,4 @@
+extern alias vbfx;
 using System;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
@@ -13,7 +14,7 @@ namespace JALBERIO.FX.Applications.Ports
     /// SW port based on channels
     /// </summary>
     [Serializable]
-    public abstract class SWPort: BasePort, ISimulableItem
+    public abstract class SWPort: BasePort, ISimulableItem, vbfx::JALBERIO.FX.ISimulableItem
     {
         private ISignalType moSignalType;
         private IValue moValue;
@@ -175,6 +176,28 @@ namespace JALBERIO.FX.Applications.Ports
             return moValue;
         }
 
+        #endregion
+
+        #region JALBERIO.FX simulation (the simulator window and its dispatcher)
+        vbfx::JALBERIO.FX.FWContext vbfx::JALBERIO.FX.ISimulableItem.GetFWContext()
+        {
+            ushort chNum = Convert.ToUInt16(NumChannel);
+            vbfx::JALBERIO.FX.ePortType portType = (m_ChannelType == eChannelType.Analog) ? vbfx::JALBERIO.FX.ePortType.Analog : vbfx::JALBERIO.FX.ePortType.Digital;
+
+            if (!m_bIsXTXP)
+                return new vbfx::JALBERIO.FX.FWSignalDesc(chNum, 0, m_Direction, portType);
+            return new vbfx::JALBERIO.FX.FW_XTXP_SignalDesc(chNum, 0, m_Direction, portType, (byte)m_xtxpAddr, m_channelAddr);
+        }
+
+        AbstractType vbfx::JALBERIO.FX.ISimulableItem.GetTypeInfo()
+        {
+            return moSignalType as AbstractType;
+        }
+
+        Value vbfx::JALBERIO.FX.ISimulableItem.GetValue()
+        {
+            return moValue as Value;
+        }
         #endregion
 
         /// <summary>
