@@ -245,8 +245,10 @@ namespace JALBERIOBacDocLib
             msv.Properties[74] = "3";
             msv.Properties[STATE_TEXT] = "Auto,Heat,Cool";
             msv.UpdatePresentValue();
+            d.AddObject(FILE_TYPE, 1, "Firmware", false);
             d.AddObject(FILE_TYPE, 2, "Application", false);
             d.AddObject(FILE_TYPE, 3, "Database", false);
+            d._files[1] = new byte[0];
             d._files[2] = new byte[0];
             d._files[3] = new byte[0];
             return d;

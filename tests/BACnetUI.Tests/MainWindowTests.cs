@@ -20,13 +20,17 @@ namespace BACnetUI.Tests
     /// <summary>
     /// Runs the program's main window and answers its dialogs as the user would.
     /// </summary>
-    public class MainWindowProbe
+    public partial class MainWindowProbe
     {
         private MainForm _form;
         private readonly List<string> _seen = new List<string>();
 
         public string[] Start()
         {
+            // The program's domain base ends with a separator, and the driver appends "bacdoc.ini" to
+            // it: the runner's test domain, whose base has none, gets one as the program has it.
+            AppDomainSetup setup = (AppDomainSetup)typeof(AppDomain).GetProperty("SetupInformationNoCopy", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(AppDomain.CurrentDomain);
+            setup.ApplicationBase = setup.ApplicationBase.TrimEnd('/', '\\') + Path.DirectorySeparatorChar;
             Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory);
             // The program runs once per process: the engine's JoB wrapper keeps the first driver it was
             // given, which an earlier window of this test process closed at its exit. Start as a new process.
@@ -94,7 +98,7 @@ namespace BACnetUI.Tests
         /// Right click on the controller in the network view: selects it and opens its menu as the view's
         /// own handler does, then clicks the menu item of that text.
         /// </summary>
-        public void ClickControllerMenu(int deviceId, string itemText)
+        public void ClickControllerMenu(int deviceId, string itemText, Action<Form> onDialog = null)
         {
             ControllerListViewItem item = _controllerItem(deviceId);
             item.ListView.SelectedItems.Clear();
@@ -110,8 +114,12 @@ namespace BACnetUI.Tests
                 new object[] { network, _field(network, "_engineManager"), true, new List<IController> { item.Controller }, null }, null);
             List<ToolStripItem> items = new List<ToolStripItem>();
             _flatten(((ContextMenuStrip)_field(menu, "_cxMenu")).Items, items);
-            ToolStripItem click = items.First(i => i.Text == itemText);
-            _answer(delegate(Form dialog)
+            // "Group/Item" names an item of a group's submenu.
+            string[] path = itemText.Split('/');
+            ToolStripItem click = path.Length == 2
+                ? ((ToolStripDropDownItem)items.First(i => i.Text == path[0])).DropDownItems.Cast<ToolStripItem>().First(i => i.Text == path[1])
+                : items.First(i => i.Text == itemText);
+            _answer(onDialog ?? delegate(Form dialog)
             {
                 // The wait form closes itself when the service ends; a message is noted and closed.
                 if (dialog.GetType().Name == "frmScanning")
@@ -129,7 +137,7 @@ namespace BACnetUI.Tests
         }
 
         /// <summary>Right click on the object in the profile tree, "Add single watch" of the menu the tree builds for it.</summary>
-        public void WatchObject(string objectName)
+        public void WatchObject(string objectName, string itemText = "Add single watch")
         {
             ObjectTreeNodeItem node = _objectNodes().First(n => n.Object.Name() == objectName);
             node.TreeView.SelectedNode = node;
@@ -138,7 +146,7 @@ namespace BACnetUI.Tests
                 new object[] { _field(node.TreeView, "_uiProfileManager"), _field(node.TreeView, "_watchManager"), node.Object, null }, null);
             List<ToolStripItem> items = new List<ToolStripItem>();
             _flatten(((ContextMenuStrip)_field(menu, "_cxMenu")).Items, items);
-            items.First(i => i.Text == "Add single watch").PerformClick();
+            items.First(i => i.Text == itemText).PerformClick();
             _pump(25);
         }
 

@@ -1,0 +1,368 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using JALBERIOBacDocLib;
+using JALBERIO.FXCommProBacNet.Engine;
+using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
+using JALBERIO.FXCommProBacNet.UI.Application.Graphics;
+using Xunit;
+
+namespace BACnetUI.Tests
+{
+    public partial class MainWindowProbe
+    {
+        private readonly Dictionary<Form, DateTime> _fileDialogs = new Dictionary<Form, DateTime>();
+
+        public IEngineManager Engine
+        {
+            get { return (IEngineManager)_field(_field(_form, "_uiNetworkManager"), "_engineManager"); }
+        }
+
+        /// <summary>
+        /// Mono's open/save dialog: once it has listed its folder (a worker thread that calls back into
+        /// the dialog), it is sent to the file's folder with the file's name; once that folder is
+        /// listed, Open/Save is pressed. False for any other dialog.
+        /// </summary>
+        private bool _answerFile(Form dialog, string path)
+        {
+            if (dialog.GetType().Name != "DialogForm")
+                return false;
+            if (!_fileDialogs.ContainsKey(dialog))
+                _fileDialogs[dialog] = DateTime.Now;
+            BindingFlags flags = BindingFlags.Instance | BindingFlags.NonPublic;
+            object owner = dialog.GetType().GetField("owner", flags).GetValue(dialog);
+            object view = typeof(FileDialog).GetField("mwfFileView", flags).GetValue(owner);
+            object vfs = view.GetType().GetField("vfs", flags).GetValue(view);
+            Thread worker = (Thread)vfs.GetType().GetField("worker", flags).GetValue(vfs);
+            if ((DateTime.Now - _fileDialogs[dialog]).TotalMilliseconds > 300 && (worker == null || !worker.IsAlive))
+            {
+                if (_fileDialogs[dialog] != DateTime.MinValue.AddYears(1))
+                {
+                    typeof(FileDialog).GetMethod("SetFileAndDirectory", flags).Invoke(owner, new object[] { path });
+                    _fileDialogs[dialog] = DateTime.MinValue.AddYears(1);
+                }
+                else
+                    dialog.BeginInvoke(new MethodInvoker(((Button)typeof(FileDialog).GetField("openSaveButton", flags).GetValue(owner)).PerformClick));
+            }
+            return true;
+        }
+
+        /// <summary>
+        /// A menu bar item; its file dialog gets the path, the session load form is closed with its OK
+        /// once the load ended, any other box is noted and closed with OK.
+        /// </summary>
+        public List<string> ClickMenu(string menuItem, string path)
+        {
+            _seen.Clear();
+            _answer(delegate(Form dialog)
+            {
+                if (dialog.GetType().Name == "frmSession")
+                {
+                    Button ok = (Button)_find(dialog, "btnOk_Abort");
+                    if (ok.Enabled && Convert.ToString(ok.Tag) == "KEY_OK")
+                    {
+                        _seen.Add("frmSession:" + string.Join("|", _all<ListView>(dialog).First().Items.Cast<ListViewItem>().Select(i => i.Text)));
+                        _click(dialog, "btnOk_Abort");
+                    }
+                }
+                else if (!_answerFile(dialog, path))
+                {
+                    _seen.Add(dialog.GetType().Name + ":" + dialog.Text);
+                    dialog.DialogResult = DialogResult.OK;
+                }
+            }, menuItem);
+            return new List<string>(_seen);
+        }
+
+        /// <summary>Tools > Settings: the write priority typed and OK.</summary>
+        public void ChangeWritePriority(int priority)
+        {
+            _answer(delegate(Form dialog)
+            {
+                if (dialog.GetType().Name == "FrmSettings")
+                {
+                    ((NumericUpDown)_find(dialog, "_nudWritePriority")).Value = priority;
+                    _click(dialog, "btOk");
+                }
+                else
+                    dialog.DialogResult = DialogResult.OK;
+            }, "_mnuBarKEY_SETTINGS");
+        }
+
+        /// <summary>About: the version shown, then OK.</summary>
+        public string About()
+        {
+            string version = null;
+            _answer(delegate(Form dialog)
+            {
+                version = _find(dialog, "_lblVersion").Text;
+                _click(dialog, "_btnOK");
+            }, "_mnuBarKEY_ABOUT_INFO");
+            return version;
+        }
+
+        /// <summary>Controller menu > Rename: the name typed into the label the network view opens, then Enter.</summary>
+        public string Rename(int deviceId, string name)
+        {
+            ClickControllerMenu(deviceId, "Rename");
+            ControllerListViewItem item = _controllerItem(deviceId);
+            object items = _field(item.ListView, "item_control");
+            TextBox box = (TextBox)_field(items, "edit_text_box");
+            box.Text = name;
+            typeof(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(box, new object[] { new KeyEventArgs(Keys.Return) });
+            _pump(10);
+            return item.Text;
+        }
+
+        /// <summary>
+        /// The status bar's logger: its lines, then its Save button (the file dialog gets the path)
+        /// and its Clear button; gives the lines, the file written and the lines left.
+        /// </summary>
+        public string[] SaveAndClearLogger(string path)
+        {
+            ToolStrip bar = _all<ToolStrip>(_form).First(s => s.Items.OfType<ToolStripComboBox>().Any(c => c.Name == "cmbLogger"));
+            ToolStripComboBox logger = bar.Items.OfType<ToolStripComboBox>().First(c => c.Name == "cmbLogger");
+            int index = bar.Items.IndexOf(logger);
+            string shown = string.Concat(logger.Items.Cast<object>());
+            _answer(delegate(Form dialog) { if (!_answerFile(dialog, path)) dialog.DialogResult = DialogResult.OK; }, null, bar.Items[index + 1]);
+            bar.Items[index + 2].PerformClick();
+            return new[] { shown, File.Exists(path) ? File.ReadAllText(path) : null, string.Concat(logger.Items.Cast<object>()) };
+        }
+
+        /// <summary>Window menu: the pane's item clicked (shows or hides it); gives whether it is checked (shown).</summary>
+        public bool ToggleWindow(string name)
+        {
+            ToolStripMenuItem item = (ToolStripMenuItem)_findItem(_form, "_WinMnu" + name);
+            item.PerformClick();
+            _pump(5);
+            return item.Checked;
+        }
+
+        public bool WindowShown(string name)
+        {
+            return ((ToolStripMenuItem)_findItem(_form, "_WinMnu" + name)).Checked;
+        }
+
+        /// <summary>
+        /// Controller menu Firmware > Download: the file dialog gets the path, the progress form is
+        /// started and closed with OK once the controller is done (questions answered Yes).
+        /// </summary>
+        public void DownloadFirmware(int deviceId, string path)
+        {
+            bool started = false;
+            ClickControllerMenu(deviceId, "Firmware/Download", delegate(Form dialog)
+            {
+                if (_answerFile(dialog, path))
+                    return;
+                if (dialog.GetType().Name != "FrmDownloadAppProgress")
+                {
+                    _seen.Add(dialog.GetType().Name + ":" + dialog.Text);
+                    dialog.DialogResult = DialogResult.Yes;
+                }
+                else if (!started || _find(dialog, "btOk").Enabled)
+                {
+                    started = true;
+                    _click(dialog, "btOk");
+                }
+            });
+        }
+
+        /// <summary>
+        /// Tools > Box Flow Test: Next on the wizard's first page, the VMA controllers its network page
+        /// lists, then Cancel there and Yes to the question. Gives the pages seen and the controllers.
+        /// </summary>
+        public List<string> BoxFlowTest()
+        {
+            List<string> seen = new List<string>();
+            _answer(delegate(Form dialog)
+            {
+                string page = dialog.GetType().Name;
+                if (page == "Mainform" && !seen.Contains(page))
+                {
+                    seen.Add(page);
+                    _click(dialog, "_btnGo");
+                }
+                else if (page == "NetworkForm" && !seen.Contains(page))
+                {
+                    seen.Add(page);
+                    DataGridView grid = _all<DataGridView>(dialog).First();
+                    seen.AddRange(grid.Rows.Cast<DataGridViewRow>().Select(r => "device:" + Convert.ToString(r.Cells[1].Value)));
+                    _click(dialog, "_btnCancel");
+                }
+                else if (page == "MessageBoxForm")
+                {
+                    seen.Add(page);
+                    dialog.DialogResult = DialogResult.Yes;
+                }
+            }, "_mnuBarKEY_BOX_FLOW_TEST");
+            return seen;
+        }
+
+        /// <summary>The objects of the object watch grid.</summary>
+        public string[] WatchedObjects()
+        {
+            return _all<DataGridView>(_form).SelectMany(g => g.Rows.Cast<DataGridViewRow>())
+                .Where(r => r.GetType().Name.StartsWith("WatchedObjectData"))
+                .Select(r => ((ICommProObject)r.GetType().GetProperty("Object").GetValue(r)).Name()).ToArray();
+        }
+
+        /// <summary>The header texts of the device watch grid and its rows' first cells.</summary>
+        public string[] DeviceWatch()
+        {
+            DataGridView grid = _all<DataGridView>(_form).First(g => g.GetType().Name == "DeviceDataGridView");
+            return grid.Columns.Cast<DataGridViewColumn>().Select(c => c.HeaderText)
+                .Concat(grid.Rows.Cast<DataGridViewRow>().Select(r => "row:" + Convert.ToString(r.Cells[0].Value))).ToArray();
+        }
+    }
+
+    public class MainWindowJobsTests
+    {
+        [Fact]
+        public void AFirmwareFileDownloadedFromTheControllerMenuReachesTheControllersFirmwareFile()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+                probe.OpenConnectionAndScan();
+                string firmware = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "FX15Firmware.a37");
+                byte[] image = new JALBERIO.CommPro.Device.Motorola.MotorolaInterpreter().GetByteArray(firmware, false);
+
+                probe.DownloadFirmware(1001, firmware);
+
+                // The controller's file 1 holds the image behind its length and checksum.
+                byte[] file = BacDocNetwork.Current.FindDevice(1001).GetFile(1);
+                Assert.Equal(image.Length + 8, file.Length);
+                Assert.Equal(image, file.Skip(8).ToArray());
+                Assert.Equal(new byte[] { 0, 0, (byte)(image.Length >> 8), (byte)image.Length }, file.Take(4).ToArray());
+                Assert.True(probe.Exit());
+            });
+        }
+
+        [Fact]
+        public void ADeviceTemplateDefinedOnAControllerIsSavedLoadedAndApplied()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+                probe.OpenConnectionAndScan();
+                string template = _temp("bcnttem");
+                probe.ExploreProfile(1001);
+
+                probe.ClickControllerMenu(1001, "Define device template");
+                probe.WatchObject("TempSetpoint", "Add single device watch");
+                probe.ClickMenu("_mnuBarKEY_DEVICE_TEMPLATE_SAVE", template);
+                probe.ClickMenu("_mnuBarKEY_DEVICE_TEMPLATE_LOAD", template);
+                string[] loaded = probe.DeviceWatch();
+                probe.ClickControllerMenu(1001, "Apply device template");
+
+                Assert.Contains("TempSetpoint", File.ReadAllText(template));
+                Assert.Contains(loaded, c => c.StartsWith("TempSetpoint"));
+                Assert.Contains(probe.DeviceWatch(), c => c.StartsWith("TempSetpoint"));
+                Assert.Equal(1, probe.DeviceWatch().Count(c => c.StartsWith("row:")));
+                File.Delete(template);
+                Assert.True(probe.Exit());
+            });
+        }
+
+        private static void _run(Action<MainWindowProbe> job)
+        {
+            string previous = Directory.GetCurrentDirectory();
+            try
+            {
+                job(new MainWindowProbe());
+            }
+            finally
+            {
+                Directory.SetCurrentDirectory(previous);
+            }
+        }
+
+        private static string _temp(string name)
+        {
+            string path = Path.Combine(Path.GetTempPath(), "BACnetUI." + Guid.NewGuid().ToString("N") + "." + name);
+            return path;
+        }
+
+        [Fact]
+        public void AboutShowsTheProgramVersionAndSettingsGoToTheEngine()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+
+                Assert.Equal("Version " + typeof(JALBERIO.FXCommProBacNet.UI.Application.Forms.MainForm).Assembly.GetName().Version, probe.About());
+                probe.ChangeWritePriority(9);
+                Assert.Equal(9, probe.Engine.ObjectManager.Parameters.WritePropertyPriority);
+                Assert.True(probe.Exit());
+            });
+        }
+
+        [Fact]
+        public void TheBoxFlowTestWizardListsTheVMAControllersOfTheNetwork()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+                probe.OpenConnectionAndScan();
+
+                List<string> seen = probe.BoxFlowTest();
+
+                // The stand-in network holds no VMA controller (families 0x0A01-0x0A03): the page lists none.
+                Assert.Equal(new[] { "Mainform", "NetworkForm", "MessageBoxForm" }, seen);
+                Assert.True(probe.Exit());
+            });
+        }
+
+        [Fact]
+        public void RenameAndTheLoggerSaveAndClearFromTheirMenus()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+                probe.OpenConnectionAndScan();
+                string log = _temp("txt");
+
+                Assert.Equal("Air handler", probe.Rename(1001, "Air handler"));
+                Assert.Equal("Air handler", probe.Engine.NetworkManager.ControllerList().First(c => c.DeviceId == 1001).Name);
+                string[] logger = probe.SaveAndClearLogger(log);
+                Assert.NotEqual("", logger[0]);
+                Assert.Equal(logger[0], logger[1]);
+                Assert.Equal("", logger[2]);
+                File.Delete(log);
+                Assert.True(probe.Exit());
+            });
+        }
+
+        [Fact]
+        public void ASavedSessionLoadsBackItsControllers()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+                probe.OpenConnectionAndScan();
+                string session = _temp("bcntses");
+
+                probe.ExploreProfile(1001);
+                probe.WatchObject("TempSetpoint");
+                // The layout goes with the session: a pane hidden when it is saved is hidden again by the load.
+                Assert.False(probe.ToggleWindow("Watch view"));
+                probe.ClickMenu("_mnuBarKEY_SAVE_SESSION", session);
+                Assert.True(probe.ToggleWindow("Watch view"));
+                probe.RemoveAll();
+                List<string> seen = probe.ClickMenu("_mnuBarKEY_LOAD_SESSION", session);
+
+                Assert.Contains(seen, s => s.StartsWith("frmSession:"));
+                Assert.Contains("<Layout>", File.ReadAllText(session));
+                Assert.Equal("1001,1002,2001/1001,1002,2001", probe.ControllerIds());
+                Assert.False(probe.WindowShown("Watch view"));
+                Assert.Equal(new[] { "TempSetpoint" }, probe.WatchedObjects());
+                File.Delete(session);
+                Assert.True(probe.Exit());
+            });
+        }
+    }
+}
