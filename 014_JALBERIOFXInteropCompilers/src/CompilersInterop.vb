@@ -570,8 +570,7 @@ Public Class CompilersInterop
 					gwCompiler = New JALBERIO.FX.Compilers.Objetcs.N2GatewayCompiler()
 
 				Case "Sys91"
-					' The Sys91 compiler is written on the other gateway model (074), which is not built.
-					Throw New NotSupportedException("Sys91 gateway objects are not supported.")
+					compiler = New Sys91Compiler(devSubtype)
 
 				' Debug.Assert has no effect in release builds. compiler then stays Nothing
 				' and the export call below throws NullReferenceException.

@@ -45,10 +45,8 @@ namespace JALBERIO.FX.Applications.Data
             {
                 m_oToolVersion = new Version(strTool.Substring(strTool.LastIndexOf(' ') + 1));
             }
-            if (!string.IsNullOrEmpty(strFileVersion))
-            {
-                m_oFileVersion = new Version(strFileVersion);
-            }
+            // Without a version of its own, the file's version is the tool's (ApdManager.GetApdVersion).
+            m_oFileVersion = string.IsNullOrEmpty(strFileVersion) ? m_oToolVersion : new Version(strFileVersion);
             if (!string.IsNullOrEmpty(strLastModification))
             {
                 m_dtLastModification = DateTime.Parse(strLastModification, CultureInfo.InvariantCulture);
@@ -130,12 +128,13 @@ namespace JALBERIO.FX.Applications.Data
         }
 
         /// <summary>
-        /// The application file carries no guid in its header; a template's guid is held by the
-        /// template (IApplicationTemplate.Guid).
+        /// The application file carries no guid in its header (a template's guid is held by the
+        /// template, IApplicationTemplate.Guid): the compiled header's application id starts at 0,
+        /// as the VB compiler writes it.
         /// </summary>
         public string GUUID
         {
-            get { return null; }
+            get { return "00000000"; }
         }
 
         public string SysLib

@@ -45,8 +45,8 @@ Namespace JALBERIO.FX.Compilers
 
         Private m_strDevType As String
 
-        Private m_oInputAddress As JALBERIO.FX.Objects.Input
-        Private m_oInputEnable As JALBERIO.FX.Objects.Input
+        Private m_oInputAddress As JALBERIO.FX.Objects.Items.Input
+        Private m_oInputEnable As JALBERIO.FX.Objects.Items.Input
 
 
         Private m_oXmlDocSys91 As Xml.XmlDocument
@@ -87,7 +87,7 @@ Namespace JALBERIO.FX.Compilers
             Dim nItemOffset As Integer
 
 
-            For Each oInp As JALBERIO.FX.Objects.Input In appObj.Inputs
+            For Each oInp As JALBERIO.FX.Objects.Items.Input In appObj.Inputs
                 Dim oGtwInput As JALBERIO.FX.Objects.Gateway.GatewayInput = DirectCast(oInp, JALBERIO.FX.Objects.Gateway.GatewayInput)
                 ' Only inputs that are connected and carry a non-empty Reference get a descriptor.
                 ' pCalculateDDBSize applies the same test, so both sizes count the same inputs.
@@ -108,12 +108,12 @@ Namespace JALBERIO.FX.Compilers
             Next
 
 
-            For Each oOut As JALBERIO.FX.Objects.Output In appObj.Outputs
+            For Each oOut As JALBERIO.FX.Objects.Items.Output In appObj.Outputs
                 m_nNumOuts += 1
                 oItems.Add(oOut)
             Next
 
-            For Each oAtt As JALBERIO.FX.Objects.Attribute In appObj.Attributes
+            For Each oAtt As JALBERIO.FX.Objects.Items.Attribute In appObj.Attributes
                 m_nNumAtts += 1
                 oItems.Add(oAtt)
                 m_nAttribsSize += 4 + oAtt.Type.Length
@@ -209,7 +209,7 @@ Namespace JALBERIO.FX.Compilers
             End If
 
             ' CByte throws OverflowException if DeviceAddress is outside 0-255.
-            ySelDev(2) = CByte(DirectCast(appObj, JALBERIO.FX.Objects.Gateway.GatewayObject).DeviceAddress)
+            ySelDev(2) = CByte(DirectCast(DirectCast(appObj, JALBERIO.FX.Objects.Gateway.GatewayObject).GatewayDevice, JALBERIO.Common.Devices.ILocalBusDevice).Address)
 
             ' nOffset is now 26, where the first descriptor goes.
             nOffset += SEL_DEV_SIZE
@@ -223,7 +223,7 @@ Namespace JALBERIO.FX.Compilers
             ' throws ArgumentException.
             ReDim yCDBObj(appObj.FWDimension.CDB - 1)
             ' Inputs, Outputs and Attributes
-            For Each oItem As JALBERIO.FX.Objects.ObjectItem In oItems
+            For Each oItem As JALBERIO.FX.Objects.Items.ObjectItem In oItems
                 yBuff = pCompileSys91Item(oItem)
                 yBuff.CopyTo(yCDBObj, nOffset)
                 nOffset += yBuff.Length
@@ -244,14 +244,14 @@ Namespace JALBERIO.FX.Compilers
         ''' yBits(7) carries DisplayWritable for outputs only. Modes A and NS set index 5, M sets 6,
         ''' AM sets both, and any other mode leaves them clear.
         ''' </summary>
-        Private Function pCalculateByte1(ByVal oAppObjItem As JALBERIO.FX.Objects.ObjectItem) As Byte
+        Private Function pCalculateByte1(ByVal oAppObjItem As JALBERIO.FX.Objects.Items.ObjectItem) As Byte
             Dim yBits As New Collections.BitArray(8, False)
             ' Throws InvalidCastException if the item does not implement IN2ObjectItem.
             Dim oN2Item As JALBERIO.Common.Items.IN2ObjectItem = DirectCast(oAppObjItem, JALBERIO.Common.Items.IN2ObjectItem)
 
-            If TypeOf oAppObjItem Is JALBERIO.FX.Objects.Output Then
-                Dim oOut As JALBERIO.FX.Objects.Output = DirectCast(oAppObjItem, JALBERIO.FX.Objects.Output)
-                yBits(7) = oOut.DisplayWritable
+            If TypeOf oAppObjItem Is JALBERIO.FX.Objects.Items.Output Then
+                Dim oOut As JALBERIO.FX.Objects.Items.Output = DirectCast(oAppObjItem, JALBERIO.FX.Objects.Items.Output)
+                yBits(7) = oOut.IsUIWritable
             Else
                 yBits(7) = False
             End If
@@ -276,7 +276,7 @@ Namespace JALBERIO.FX.Compilers
         ''' Indexes 0-2 carry the low three bits of the size ID, 3 marks ActualValue, 4-6 come from
         ''' bMode and 7 stays clear. A size ID of 9 is written as 1.
         ''' </summary>
-        Private Function pCalculateByte0(ByVal oAppObjItem As JALBERIO.FX.Objects.ObjectItem) As Byte
+        Private Function pCalculateByte0(ByVal oAppObjItem As JALBERIO.FX.Objects.Items.ObjectItem) As Byte
             Dim yBits As New Collections.BitArray(8, False)
             Dim oN2Item As JALBERIO.Common.Items.IN2ObjectItem = DirectCast(oAppObjItem, JALBERIO.Common.Items.IN2ObjectItem)
 
@@ -333,7 +333,7 @@ Namespace JALBERIO.FX.Compilers
         ''' Inputs take 8 bytes, outputs 5 and attributes 4 plus SizeArea1. Bytes 0-1 are the config
         ''' bytes, 2-3 the resource number, and the rest is data.
         ''' </summary>
-        Private Function pCompileSys91Item(ByVal oAppObjItem As JALBERIO.FX.Objects.ObjectItem) As Byte()
+        Private Function pCompileSys91Item(ByVal oAppObjItem As JALBERIO.FX.Objects.Items.ObjectItem) As Byte()
 
             Dim yItemBytes() As Byte = Nothing
 
@@ -347,7 +347,7 @@ Namespace JALBERIO.FX.Compilers
 
             Dim oN2Item As JALBERIO.Common.Items.IN2ObjectItem = DirectCast(oAppObjItem, JALBERIO.Common.Items.IN2ObjectItem)
 
-            If TypeOf (oAppObjItem) Is JALBERIO.FX.Objects.Input Then
+            If TypeOf (oAppObjItem) Is JALBERIO.FX.Objects.Items.Input Then
                 '*** DATA
                 'Convert to BYTE ARRAY. 
                 ReDim yItemBytes(7)
@@ -359,7 +359,7 @@ Namespace JALBERIO.FX.Compilers
                     ' throws outside 0-255.
                     yItemBytes(7) = Convert.ToByte(pGetSys91BitSet(oN2Item))
                 End If
-            ElseIf TypeOf (oAppObjItem) Is JALBERIO.FX.Objects.Output Then
+            ElseIf TypeOf (oAppObjItem) Is JALBERIO.FX.Objects.Items.Output Then
                 '*** DATA
                 'Convert to BYTE ARRAY. 
                 ReDim yItemBytes(4)
@@ -367,7 +367,7 @@ Namespace JALBERIO.FX.Compilers
                 If pGetSys91BitSet(oN2Item) <> -1 Then
                     yItemBytes(4) = Convert.ToByte(pGetSys91BitSet(oN2Item))
                 End If
-            ElseIf TypeOf (oAppObjItem) Is JALBERIO.FX.Objects.Attribute Then
+            ElseIf TypeOf (oAppObjItem) Is JALBERIO.FX.Objects.Items.Attribute Then
                 Dim nDataSize As Integer = pGetSys91ItemSizeID(oN2Item)
 
                 Dim nLength As Integer = pGetSizeArea1(nDataSize)
@@ -447,7 +447,7 @@ Namespace JALBERIO.FX.Compilers
             Dim strObjNro As String = oGatewayItem.ObjNumber
             Dim strAttNro As String = oGatewayItem.AttNumber
 
-            Dim oAppObjItem As JALBERIO.FX.Objects.ObjectItem = DirectCast(oGatewayItem, JALBERIO.FX.Objects.ObjectItem)
+            Dim oAppObjItem As JALBERIO.FX.Objects.Items.ObjectItem = DirectCast(oGatewayItem, JALBERIO.FX.Objects.Items.ObjectItem)
 
             Dim oXmlNodeMod As Xml.XmlNode = m_oXmlDocSys91.SelectSingleNode("Device/Modules/Module[@BaseAddress=""" & strObjNro & """]")
 

@@ -27,7 +27,7 @@ namespace Devices.Tests
         {
             IDevice dev = Factory().CreateDevice("FX15", "V2_0");
 
-            Assert.Equal(new object[] { "FX15", "V2_0", "0x0401", eDeviceType.L, 120, true, false },
+            Assert.Equal(new object[] { "FX15", "V2_0", "0401", eDeviceType.L, 120, true, false },
                 new object[] { dev.Name, dev.FWVersion, dev.FamilyId, dev.DeviceType, dev.MaxNumObjects, dev.SupportsGateway, dev.SupportsXtXp });
             Assert.Equal(new[] { 4, 2, 4, 3 },
                 new[] { dev.NumberOfAIChannels, dev.NumberOfAOChannels, dev.NumberOfDIChannels, dev.NumberOfDOChannels });

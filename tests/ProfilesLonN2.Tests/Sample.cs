@@ -4,6 +4,9 @@ using JALBERIO.Common;
 using JALBERIO.FX.Profiles;
 using JALBERIO.FX.Types;
 
+// The program fills 050's FactoryRepository from one thread; the test classes run one after the other as well.
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
+
 namespace ProfilesLonN2.Tests
 {
     /// <summary>

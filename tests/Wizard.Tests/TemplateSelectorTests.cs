@@ -6,6 +6,10 @@ using System.Windows.Forms;
 using JALBERIO.FX.Interop.ExpressPlusLoader.ApplicationSelector;
 using JALBERIO.FX.Interop.ExpressPlusLoader.ApplicationSelector.UI;
 using JALBERIO.FX.Interop.ExpressPlusLoader.ApplicationSelector.UI.Engine;
+using JALBERIO.Common.Application;
+using JALBERIO.Common.Macro;
+using JALBERIO.Common.UoM;
+using JALBERIO.FX.Applications.Data;
 using Xunit;
 
 namespace Wizard.Tests
@@ -86,6 +90,47 @@ namespace Wizard.Tests
             Assert.Equal(new[] { "Configure", "Interface", "Target device" }, titles);
             Assert.Equal(1, result.Status);
             Assert.Empty(Directory.GetFiles(templates, "*.apd"));
+        }
+
+        /// <summary>
+        /// G17 to the end: FX Builder runs the express wizard on a template; Next through configure, interface (the
+        /// device filters compile the template), target device (FX15, the one approved), hardware I/O and the
+        /// application name, then Finish: the application file comes back and opens on FX15 with the template's
+        /// points and objects.
+        /// </summary>
+        [Fact]
+        public void TheWizardCreatesTheApplicationFromTheTemplate()
+        {
+            string output = Path.Combine(Path.GetTempPath(), "WizardTests_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(output);
+            JALBERIO.FX.Interop.ExpressPlusLoader.ExpressPlusLoader loader = new JALBERIO.FX.Interop.ExpressPlusLoader.ExpressPlusLoader();
+            loader.Initialize(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"), output, "SI");
+            string titles = "", device = null;
+            Host.WhenShown<JALBERIO.FXBuilder.Plugins.Express.UI.Workflow.WorkflowForm>(wizard =>
+            {
+                Label title = (Label)wizard.Controls.Find("lblTitle", true)[0];
+                for (int step = 0; step < 5 && wizard.Visible; step++)
+                {
+                    titles += title.Text + ";";
+                    if (title.Text == "Target device")
+                        device = wizard.Controls.Find("pnlStep", true)[0].Controls[0].Controls.OfType<ListView>().Single().SelectedItems[0].Text;
+                    Host.Click(wizard, "btnNext");
+                }
+                if (wizard.Visible)
+                    Host.Click(wizard, "btnCancel");
+            });
+
+            JALBERIO.FX.Interop.ExpressPlusLoader.AppFromTemplateResult result =
+                loader.LaunchAppFromTemplate(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "AHUTemplate.apx"), "", output, null);
+
+            Assert.Equal("Configure;Interface;Target device;Configure Hardware I/O;Generate application;", titles);
+            Assert.Equal("FX15", device);
+            Assert.Equal(0, result.Status);
+            Assert.Equal(Path.Combine(output, "AHUTemplate.apd"), result.ApplicationFile);
+            IApplication app = new ApdManager().LoadApplication(result.ApplicationFile, new ParseContext(true), null);
+            Assert.Equal(new object[] { "AHU Sample", "FX15", eMeasureSystem.SI }, new object[] { app.Header.Name, app.DeviceApplications[0].Device.Name, app.Header.UnitSystem });
+            Assert.Equal(6, app.NetworkProfile.NetworkItems.Count);
+            Assert.Contains(((IContainerElement)app.DeviceApplications[0]).AppElements, e => e.SwID == "O_AI_ID");
         }
 
         static T Field<T>(object owner, string name)

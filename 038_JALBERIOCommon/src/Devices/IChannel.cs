@@ -46,7 +46,7 @@ namespace JALBERIO.Common.Devices
         DigitalType = 5,
         DI = 6,
         AI = 7,
-        Binary = 8,
+        Binary = Digital,
         UNKNOWN = Unknown,
         Universal_Input = Universal,
         Digital_Input = Digital,
@@ -61,8 +61,8 @@ namespace JALBERIO.Common.Devices
         None = 15,
         AnalogInvalid = 16,
         Software = 17,
-        Hardware_Data = 18,
-        Hardware_Switch = 19,
+        Hardware_Data = Analog,
+        Hardware_Switch = Digital,
     }
 
     /// <summary>

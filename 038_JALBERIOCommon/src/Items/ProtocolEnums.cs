@@ -43,6 +43,6 @@ namespace JALBERIO.Common.Items
         AlarmMask = 11,
         WhiteCMD = 12,
         ActualValue = 13,
-        READ_MULTIPLE = 14,
+        READ_MULTIPLE = Read,
     }
 }

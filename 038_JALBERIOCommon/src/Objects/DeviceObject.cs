@@ -21,7 +21,7 @@ namespace JALBERIO.Common.Objects
         Configuration = 8,
         Hardware = 9,
         NotAttribute = 10,
-        Advanced = 11,
+        Advanced = UnitDependent,
         Value = UnitDependent,
 	}
 

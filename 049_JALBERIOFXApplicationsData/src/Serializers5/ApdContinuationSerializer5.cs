@@ -248,12 +248,13 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
             XmlUtility.AddNode(destDoc, oRootEl, "Description", oHeader.Description);
             XmlUtility.AddNode(destDoc, oRootEl, "User", oHeader.Author);
             XmlUtility.AddNode(destDoc, oRootEl, "Code", oHeader.Code);
-            // ToolVersion and UnitSystem are converted with ToString, so a null value throws here,
-            // unlike the string fields.
+            // ToolVersion is converted with ToString, so a null value throws here, unlike the string
+            // fields.
             XmlUtility.AddNode(destDoc, oRootEl, "Tool", oHeader.ToolVersion.ToString());
             XmlUtility.AddNode(destDoc, oRootEl, "Device", oHeader.Device);
             XmlUtility.AddNode(destDoc, oRootEl, "FWVersion", oHeader.FwVersion);
-            XmlUtility.AddNode(destDoc, oRootEl, "UnitSystem", oHeader.UnitSystem.ToString());
+            // Named explicitly: the enum's aliases (Primary, Metric, ...) make ToString's name vary.
+            XmlUtility.AddNode(destDoc, oRootEl, "UnitSystem", oHeader.UnitSystem == JALBERIO.Common.UoM.eMeasureSystem.US ? "US" : oHeader.UnitSystem == JALBERIO.Common.UoM.eMeasureSystem.UK ? "UK" : "SI");
 
             // Supervisor is always written, with SysLib as its only child.
             XmlElement supervisorNode = XmlUtility.AddNode(destDoc, oRootEl, "Supervisor");

@@ -123,15 +123,15 @@ namespace JALBERIO.FX.Common
             }
         }
         /// <summary>
-        /// Depth-first search over the targets for the first item whose category is Input or
-        /// Output, looking through intermediate sources. Returns null when none is found.
+        /// Depth-first search over the targets for the first item of the application's network
+        /// profile, looking through intermediate sources. Returns null when none is found.
         /// </summary>
         private IApplicationItem pNavigateTargets(ISource src)
         {
             IApplicationItem oApplicationItem = null;
             foreach (IApplicationItem oTarget in src.Targets)
             {
-                if (oTarget.ItemCategory == eItemCategory.Input || oTarget.ItemCategory == eItemCategory.Output)
+                if (oTarget is INetworkItem)
                 {
                     oApplicationItem = oTarget;
                     break;
@@ -153,7 +153,7 @@ namespace JALBERIO.FX.Common
             if (trg.Source != null)
             {
                 IApplicationItem oAppItem = (IApplicationItem)trg.Source;
-                if (oAppItem.ItemCategory == eItemCategory.Input || oAppItem.ItemCategory == eItemCategory.Output)
+                if (oAppItem is INetworkItem)
                 {
                     return oAppItem;
                 }
@@ -265,7 +265,7 @@ namespace JALBERIO.FX.Common
 
         /// <summary>
         /// Right items look downstream through their targets and Left items look upstream through
-        /// their source, each stopping at the first Input or Output item.
+        /// their source, each stopping at the first item of the application's network profile.
         /// </summary>
         public IApplicationItem ApplicationProfileTerminalItem
         {

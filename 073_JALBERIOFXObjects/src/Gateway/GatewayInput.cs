@@ -64,10 +64,11 @@ namespace JALBERIO.FX.Objects.Gateway
 
 		/// <summary>
 		/// Input of a gateway object rebuilt from its XML (GwObjectManager.Build): the command and
-		/// mode are looked up by ID; an empty ID or reference leaves them unset.
+		/// mode are looked up by ID; an empty ID or reference leaves them unset. The compatibility list
+		/// comes from the XML afterwards (UpdateCompatibilityList).
 		/// </summary>
 		public GatewayInput(string strName, string strReference, string strN2CmdID, string strIOModeID, bool bIsConnected)
-			: this(strName, "", (IGatewayDevAttribBinding)null)
+			: this(strName, null, (IGatewayDevAttribBinding)null)
 		{
 			if (strN2CmdID != "")
 				m_oN2Cmd = JALBERIO.FX.Devices.Gateway.N2Commands.GetInstance().GetItem(strN2CmdID);

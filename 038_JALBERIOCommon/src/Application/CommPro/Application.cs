@@ -108,8 +108,8 @@ namespace JALBERIO.Common.Application
         JCIXL = 7,
         WCIIaSsc5XP = 8,
         Apd = 9,
-        Partial = 10,
-        Xml = 11,
+        Partial = WCIIaSsc5XP,
+        Xml = WCIIaSsc5XP,
     }
 
     #endregion Parsing services
@@ -1040,7 +1040,7 @@ namespace JALBERIO.Common.Application.Compiler
         FaxNotifications = 1032,
         MailNotifications = 1033,
         PrinterNotifications = 1034,
-        E_DB_N2IDTABLE = 1035,
+        E_DB_N2IDTABLE = N2,
         E_DB_LONIDTABLE = 1036,
         E_DB_ITEMS = 1037,
         E_DB_REFERENCESTABLE = 1038,
@@ -1078,7 +1078,7 @@ namespace JALBERIO.Common.Application.Compiler
         DistributedResourceFixedSizeAreas = 1067,
         DistributedResourceVariableAreas = 1068,
         ResourcesReferences = 1069,
-        _NVs_Table = 1070,
+        _NVs_Table = NV,
         ArrayStructMap = 1071,
         LONTable = LON,
         CPValues = 1072,
@@ -1090,7 +1090,7 @@ namespace JALBERIO.Common.Application.Compiler
         _N2_Extended_Table = 1077,
         TABLE_SEGMENT_PROCESS = 1078,
         BACnetObjs = 1079,
-        CPDescriptors = 1080,
+        CPDescriptors = CP,
         TABLE_CROSSREFERENCE = 1081,
         GlobalObject = 1082,
         Struct = 1083,
@@ -1232,7 +1232,7 @@ namespace JALBERIO.Common.Application.Compiler
 
         // Members the callers use under these names.
         DB = 2,
-        FW = 3,
+        FW = FwDatabase,
     }
     #endregion Enum & Struct
 

@@ -32,7 +32,7 @@ namespace JALBERIO.Common.Conditions
             CSharpMethod += "}\n";
             CSharpMethod += "}";
             CompilerResults oResult = mProvider.CompileAssemblyFromSource(mParams, CSharpMethod);
-            if (oResult.Errors.Count == 0)
+            if (!oResult.Errors.HasErrors)
             {
                 m_EvaluatorInstance = oResult.CompiledAssembly.CreateInstance("JALBERIOConditionEval");
 
