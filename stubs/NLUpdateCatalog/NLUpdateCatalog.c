@@ -19,14 +19,28 @@ static int copy_file(const char *from, const char *to)
     return 0;
 }
 
+/* The callers pass Windows paths: a backslash separates folders as a slash does. */
+static const char *unix_path(const char *path, char *buffer, size_t size)
+{
+    char *c;
+    if (!path) return NULL;
+    snprintf(buffer, size, "%s", path);
+    for (c = buffer; *c; c++) if (*c == '\\') *c = '/';
+    return buffer;
+}
+
 /* Error codes as the callers report them: 2 bad resource folder, 3 bad list file, 4 list not opened, 5 bad line,
    6 empty list, 7 bad catalog path, 8 catalog not opened, 11 file not added. */
 int UpdateCatalog(const char *key, const char *typeDirectory, const char *listFile, const char *catalogPath)
 {
     struct stat st;
-    char line[512], from[1024], to[1024], catalog[1024];
+    char line[512], from[1024], to[1024], catalog[1024], types[1024], listPath[1024], catalogFolder[1024];
     int count = 0;
     FILE *list;
+
+    typeDirectory = unix_path(typeDirectory, types, sizeof types);
+    listFile = unix_path(listFile, listPath, sizeof listPath);
+    catalogPath = unix_path(catalogPath, catalogFolder, sizeof catalogFolder);
 
     if (!typeDirectory || stat(typeDirectory, &st) != 0 || !S_ISDIR(st.st_mode)) return 2;
     if (!listFile || !*listFile) return 3;

@@ -11,15 +11,69 @@ namespace LON.Tests
     public class InstallerTests
     {
         /// <summary>
-        /// Plays installutil's uninstall as Windows runs it: Installer.Uninstall raises BeforeUninstall and
-        /// AfterUninstall through the protected OnBeforeUninstall/OnAfterUninstall (Mono's Uninstall raises neither).
+        /// Plays installutil as Windows runs it: Installer.Install/Uninstall raise the Before and After events
+        /// through the protected OnBefore.../OnAfter... (Mono's Install and Uninstall raise none).
         /// </summary>
-        static void Uninstall(Installer installer)
+        static void Run(Installer installer, params string[] steps)
         {
             installer.Context = new InstallContext();
             Hashtable savedState = new Hashtable();
-            foreach (string step in new[] { "OnBeforeUninstall", "OnAfterUninstall" })
+            foreach (string step in steps)
                 typeof(Installer).GetMethod(step, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(installer, new object[] { savedState });
+        }
+
+        static void Uninstall(Installer installer)
+        {
+            Run(installer, "OnBeforeUninstall", "OnAfterUninstall");
+        }
+
+        [Fact]
+        public void InstallImportsTheCatalogAddOnsBesideTheProgram()
+        {
+            // Mono has no Program Files folder: the installer's catalog, JALBERIO\LON\Types, is taken relative to the
+            // current directory, where the setup has put the catalog the program ships.
+            Assert.Equal("", Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles));
+            string oldDirectory = Environment.CurrentDirectory;
+            string root = Path.Combine(Path.GetTempPath(), "LonInstall_" + Guid.NewGuid().ToString("N"));
+            string types = Path.Combine(root, "JALBERIO", "LON", "Types");
+            Directory.CreateDirectory(types);
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "LON", "Types", "LDRF.CAT"), Path.Combine(types, "LDRF.CAT"));
+            // the setup puts the add-ons in CatalogAddOns beside the program; a folder without files.lst is skipped
+            string addOns = Path.Combine(Path.GetDirectoryName(typeof(CustomInstaller).Assembly.Location), "CatalogAddOns");
+            bool ownAddOns = !Directory.Exists(addOns);
+            string addOn = Path.Combine(addOns, "MD20_" + Guid.NewGuid().ToString("N")), empty = addOn + "_empty";
+            Directory.CreateDirectory(addOn);
+            Directory.CreateDirectory(empty);
+            File.WriteAllText(Path.Combine(addOn, "md20.xml"), "<catalog><type program=\"90000A5014050401\" kind=\"nv\" index=\"1\" name=\"UNVT_mode\">" +
+                "<field name=\"mode\" type=\"Enum\" offset=\"0\" size=\"1\" min=\"0\" max=\"1\"><enum value=\"0\" name=\"AUTO\" /><enum value=\"1\" name=\"MANUAL\" /></field></type></catalog>");
+            File.WriteAllText(Path.Combine(addOn, "files.lst"), "md20.xml\n");
+            // the catalog path the installer's network manager sets is shared by the process's value converters
+            PropertyInfo converterCatalog = typeof(JALBERIO.Network.LON.LoomWrapper.LoomClient).Assembly
+                .GetType("JALBERIO.Network.LON.LoomWrapper.NLXSynchroValue").GetProperty("CatalogPath");
+            object oldCatalog = converterCatalog.GetValue(null);
+            try
+            {
+                Environment.CurrentDirectory = root;
+                using (CustomInstaller installer = new CustomInstaller())
+                    Run(installer, "OnBeforeInstall", "OnAfterInstall");
+
+                Assert.True(File.Exists(Path.Combine(types, "md20.xml")));
+                using (NLX.Converter catalog = new NLX.Converter(types, "LDRF.CAT"))
+                    Assert.True(catalog.IsAKnownProgramIDScope("90000A5014050401", 3));
+            }
+            finally
+            {
+                Environment.CurrentDirectory = oldDirectory;
+                converterCatalog.SetValue(null, oldCatalog);
+                if (ownAddOns)
+                    Directory.Delete(addOns, true);
+                else
+                {
+                    Directory.Delete(addOn, true);
+                    Directory.Delete(empty, true);
+                }
+                Directory.Delete(root, true);
+            }
         }
 
         [Fact]
