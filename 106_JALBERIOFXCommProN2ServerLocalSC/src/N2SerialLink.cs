@@ -626,8 +626,9 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 				{
 					int remaining = (int)(max_sleep);
 					// Monitor.Wait releases the lock so captureRxChars can add data and pulse.
-					notTimedOut = Monitor.Wait(this, remaining);
-					// Mono's SerialPort never raises DataReceived: take in what the port holds.
+					// Mono's SerialPort never raises DataReceived: the port is looked at every
+					// 20 ms at most, and what it holds is taken in.
+					notTimedOut = Monitor.Wait(this, Math.Min(remaining, 20));
 					if (!bNewCharsReceived && comPort.BytesToRead > 0)
 						captureRxChars();
 				}

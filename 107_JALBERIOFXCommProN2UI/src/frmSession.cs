@@ -104,8 +104,10 @@ namespace JALBERIO.FXCommProN2.UI
         {
             // Opened in Shown rather than the constructor so the form and its animation are on
             // screen before loading starts.
-            System.IO.Stream stream = new System.IO.FileStream(this._fileSessionPath, System.IO.FileMode.Open);
-            this._n2Client.SessionManager.Load(stream);   
+            // Load reads the whole file before it queues its work: the file is closed again here, so
+            // the UI session manager can open it when the load has executed.
+            using (System.IO.Stream stream = new System.IO.FileStream(this._fileSessionPath, System.IO.FileMode.Open))
+                this._n2Client.SessionManager.Load(stream);
         }
 
         /// <summary>

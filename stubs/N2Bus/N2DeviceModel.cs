@@ -380,7 +380,8 @@ namespace N2Bus
         {
             N2BusModel bus = new N2BusModel();
             N2Device fx = bus.Add(new N2Device(1, 0x10, "FX15"));
-            fx.SetIdentity(0x0401, 0x0000, 2, 0, 3, 0x0000);
+            // Supported operations: file transfer 0x0010, file system 0x0020, trends 0x0040, pass-through 0x0100.
+            fx.SetIdentity(0x0401, 0x0000, 2, 0, 3, 0x0170);
             // Record 0xFFFF is the header (20 bytes) of the application the controller runs: here the
             // sample application (family 0x0401, application ID 1).
             fx.Records[0xFFFF] = new byte[] { 0x00, 0x5A, 0x00, 0x17, 0x04, 0x01, 0x00, 0x00, 0x00, 0x00, 0x00, 0x01, 0, 0, 0, 0, 0, 0, 0, 0 };
@@ -402,6 +403,7 @@ namespace N2Bus
             fx.Trends.Add(supply);
             N2Device slave = new N2Device(10, 0x10, "FX15");
             slave.SetIdentity(0x0401, 0x0000, 2, 0, 3, 0x0000);
+            slave.Records[0xFFFF] = (byte[])fx.Records[0xFFFF].Clone();
             slave.AddPoint(5, 0, Float(19.0f));
             fx.SubNet.Add(slave);
             fx.SubNetFlags[10] = (2 << 3) | 1;

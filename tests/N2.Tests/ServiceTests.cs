@@ -86,6 +86,8 @@ namespace N2.Tests
         {
             using (N2Network net = new N2Network())
             {
+                // A controller without file transfer (supported operations 0) takes the standard download.
+                net.Model.Devices[1].Records[0xFFF7] = new byte[] { 0x00, 0x00 };
                 IN2Device fx = Scan(net, 1);
                 string apd = Path.Combine(Path.GetDirectoryName(typeof(ServiceTests).Assembly.Location), "Data", "Samples", "AHUSample.apd");
                 net.Client.StopDevicesPolling();

@@ -45,14 +45,6 @@ namespace N2UI.Tests
             return item == null ? null : item.N2Device;
         }
 
-        private string Requests()
-        {
-            object net = _app.Get<object>("_UINetMngr");
-            System.Collections.IList sel = null;
-            _app.Run(() => sel = (System.Collections.IList)net.GetType().GetProperty("SelectedDevices").GetValue(net));
-            return "can=" + _app.Get<bool>("bCanDoOperation") + " sel=" + sel.Count + (sel.Count > 0 ? sel[0].GetType().Name + " ops=" + ((IN2Device)sel[0]).NetworkDevice.SupportedOperation + " fam=" + ((IN2Device)sel[0]).NetworkDevice.FamilyID.ToString("X4") : "") + " " + string.Join(" | ", _app.Bus.Model.Requests.Take(40)) + " || " + string.Join(" | ", _app.Messages);
-        }
-
         private N2Device Fx15
         {
             get { return _app.Bus.Model.Devices[1]; }
@@ -69,18 +61,18 @@ namespace N2UI.Tests
             Assert.True(Math.Abs((Fx15.Clock.Value - DateTime.Now).TotalMinutes) < 2);
         }
 
-        [Fact(Skip = "Fault found: after the program's scan the FX15 reads supported operations 0 (N2.Tests' direct client scan reads them), so it is built as FxDevice, not FxMasterDevice: no start/stop or trend service")]
+        [Fact]
         public void StopAndStartApplicationChangeTheDeviceRunMode()
         {
             _app.Select("1");
             _app.Operate(eUIOperationType.StopApp);
-            Assert.True(_app.WaitFor(() => (Fx15.StatusWord & N2Device.RUN_MODE_MASK) == 0, 20), Requests());
+            Assert.True(_app.WaitFor(() => (Fx15.StatusWord & N2Device.RUN_MODE_MASK) == 0, 20));
 
             _app.Operate(eUIOperationType.StartApp);
             Assert.True(_app.WaitFor(() => (Fx15.StatusWord & N2Device.RUN_MODE_MASK) == 3, 20));
         }
 
-        [Fact(Skip = "Same fault as StopAndStartApplicationChangeTheDeviceRunMode: the trend service is missing from the FX15's operations")]
+        [Fact]
         public void TrendUploadWritesTheTrendFileOfTheSelectedDevice()
         {
             string folder = Path.Combine(Path.GetTempPath(), "N2UI.Trends." + Guid.NewGuid().ToString("N"));
@@ -93,10 +85,9 @@ namespace N2UI.Tests
                     N2Program.Find(f, "txtFolder").Text = folder;
                     ((Button)N2Program.Find(f, "btOk")).PerformClick();
                 });
-                _app.Answer<frmUploadProgress>(f => _closeWhenDone(f));
+                _app.Answer<frmUploadProgress>(f => CloseWhenDone(f));
                 _app.Operate(eUIOperationType.UploadTrend);
 
-                Assert.True(Directory.GetFiles(folder).Length == 1, Requests() + " files: " + string.Join(",", Directory.GetFiles(Path.GetTempPath(), "*.jtf")));
                 string jtf = Assert.Single(Directory.GetFiles(folder, "*.jtf"));
                 Assert.Contains("nvoSupplyTemp", Encoding.ASCII.GetString(File.ReadAllBytes(jtf)));
             }
@@ -107,7 +98,7 @@ namespace N2UI.Tests
         }
 
         /// <summary>The upload dialog runs its uploads on its own; Close is enabled once the last one ended.</summary>
-        private static void _closeWhenDone(frmUploadProgress form)
+        internal static void CloseWhenDone(frmUploadProgress form)
         {
             Button close = (Button)N2Program.Find(form, "btClose");
             Timer timer = new Timer();

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
@@ -41,6 +42,10 @@ namespace N2UI.Tests
             Thread ui = _ui = new Thread(() =>
             {
                 Application.ThreadException += (s, e) => { Errors.Add(e.Exception); if (System.Environment.GetEnvironmentVariable("N2UI_TRACE") != null) System.Console.WriteLine(e.Exception); };
+                // Program.Main reads the plug-ins of Config\LocalSettings.xml beside the program
+                // (Application.StartupPath, in the runner the runner's folder): the entry of bin/Config.
+                typeof(PluginManager).GetField("_AvailablePlugins", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null,
+                    new List<PluginDataInfo> { new PluginDataInfo("FX VMA Box Flow Test", "JALBERIO.FXCommProN2.FxVMAPlugin.dll", "FxVMAPlugin.ico") });
                 Main = new MainUI();
                 Main.Shown += (s, e) => shown.Set();
                 System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer();
@@ -77,6 +82,53 @@ namespace N2UI.Tests
                     f => { Messages.Add(f.Text + ": " + _text(f)); f.DialogResult = result; }));
         }
 
+        /// <summary>
+        /// The next file dialog (Mono's DialogForm) gets the path typed in and Open/Save pressed,
+        /// once its folder listing is done.
+        /// </summary>
+        public void AnswerFileDialog(string path)
+        {
+            System.Diagnostics.Stopwatch shown = null;
+            BindingFlags flags = BindingFlags.Instance | BindingFlags.NonPublic;
+            lock (_responders)
+                _responders.Add(new KeyValuePair<Func<Form, bool>, Action<Form>>(f =>
+                {
+                    if (f.GetType().Name != "DialogForm")
+                        return false;
+                    if (shown == null)
+                        shown = System.Diagnostics.Stopwatch.StartNew();
+                    object dialog = f.GetType().GetField("owner", flags).GetValue(f);
+                    object view = typeof(FileDialog).GetField("mwfFileView", flags).GetValue(dialog);
+                    object vfs = view.GetType().GetField("vfs", flags).GetValue(view);
+                    Thread worker = (Thread)vfs.GetType().GetField("worker", flags).GetValue(vfs);
+                    if (shown.ElapsedMilliseconds < 300 || (worker != null && worker.IsAlive))
+                        return false;
+                    // The dialog checks the folder it shows: it is first taken to the file's folder.
+                    string folder = System.IO.Path.GetDirectoryName(path);
+                    if ((string)view.GetType().GetProperty("CurrentRealFolder").GetValue(view) == folder)
+                        return true;
+                    view.GetType().GetMethod("ChangeDirectory", new[] { typeof(object), typeof(string) }).Invoke(view, new object[] { null, folder });
+                    shown.Restart();
+                    return false;
+                }, f =>
+                {
+                    List<Control> all = _all(f);
+                    all.FindLast(c => c.GetType() == typeof(ComboBox)).Text = path;
+                    ((Button)all.Find(c => c is Button && (c.Text == "Open" || c.Text == "Save"))).PerformClick();
+                }));
+        }
+
+        private static List<Control> _all(Control parent)
+        {
+            List<Control> list = new List<Control>();
+            foreach (Control child in parent.Controls)
+            {
+                list.Add(child);
+                list.AddRange(_all(child));
+            }
+            return list;
+        }
+
         private void _answer()
         {
             foreach (Form form in new List<Form>(Application.OpenForms.Count > 0 ? _forms() : new List<Form>()))
@@ -84,7 +136,7 @@ namespace N2UI.Tests
                 if (!form.Visible || form == Main)
                     continue;
                 if (System.Environment.GetEnvironmentVariable("N2UI_TRACE") != null)
-                    System.Console.WriteLine("open: " + form.GetType().Name + " " + form.Text + " devices=" + DeviceItems().Count + " client=" + ((JALBERIO.FXCommProN2.Client.IN2Client)Get<object>("_client")).Devices.Count);
+                    System.Console.WriteLine("open: " + form.GetType().Name + " " + _text(form) + " devices=" + DeviceItems().Count + " client=" + ((JALBERIO.FXCommProN2.Client.IN2Client)Get<object>("_client")).Devices.Count);
                 Action<Form> action = null;
                 lock (_responders)
                 {
@@ -97,7 +149,20 @@ namespace N2UI.Tests
                 }
                 if (action != null)
                 {
-                    action(form);
+                    // Outside the timer's tick, so that the boxes the answer opens get answered too.
+                    Main.BeginInvoke(new Action(() =>
+                    {
+                        try
+                        {
+                            action(form);
+                        }
+                        catch (Exception e)
+                        {
+                            Errors.Add(e);
+                            if (System.Environment.GetEnvironmentVariable("N2UI_TRACE") != null)
+                                System.Console.WriteLine(e);
+                        }
+                    }));
                     return;
                 }
                 if (form.GetType().Name.Contains("MessageBox"))
@@ -119,7 +184,9 @@ namespace N2UI.Tests
 
         private static string _text(Control control)
         {
-            string text = control.Text;
+            // Mono's message box draws its text: it is kept in a field.
+            FieldInfo box = control.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic);
+            string text = box != null ? (string)box.GetValue(control) : control.Text;
             foreach (Control child in control.Controls)
                 text += " " + _text(child);
             return text;
@@ -220,8 +287,14 @@ namespace N2UI.Tests
 
         public List<DeviceListViewItem> DeviceItems()
         {
+            return Items("_lvDeviceView");
+        }
+
+        /// <summary>The items of the device list ("_lvDeviceView") or of the sub-net list ("_lvSubnetView").</summary>
+        public List<DeviceListViewItem> Items(string view)
+        {
             List<DeviceListViewItem> items = new List<DeviceListViewItem>();
-            foreach (ListViewItem item in Get<ListView>(Get<object>("_UINetMngr"), "_lvDeviceView").Items)
+            foreach (ListViewItem item in Get<ListView>(Get<object>("_UINetMngr"), view).Items)
             {
                 if (item is DeviceListViewItem)
                     items.Add((DeviceListViewItem)item);
@@ -229,13 +302,21 @@ namespace N2UI.Tests
             return items;
         }
 
-        /// <summary>Selects the device at the N2 address in the device list, as a click does.</summary>
+        /// <summary>
+        /// Selects the device at the N2 address in the device list, or in the sub-net list (its tab
+        /// brought to the front), as a click does.
+        /// </summary>
         public void Select(string n2Address)
         {
             Run(() =>
             {
+                bool inSubNet = Items("_lvSubnetView").Any(i => i.N2Device.N2Address == n2Address);
+                foreach (DeviceListViewItem item in Items("_lvSubnetView"))
+                    item.Selected = inSubNet && item.N2Device.N2Address == n2Address;
                 foreach (DeviceListViewItem item in DeviceItems())
-                    item.Selected = item.N2Device.N2Address == n2Address;
+                    item.Selected = !inSubNet && item.N2Device.N2Address == n2Address;
+                object tabs = Get<object>(Get<object>("_UINetMngr"), "_TabCtrl");
+                tabs.GetType().GetProperty("SelectedTabIndex").SetValue(tabs, inSubNet ? 1 : 0);
             });
         }
 

@@ -1,0 +1,58 @@
+using System.Linq;
+using System.Windows.Forms;
+using JALBERIO.FXCommProN2.UI;
+using Xunit;
+
+namespace N2UI.Tests
+{
+    [Collection("N2 program")]
+    public class SubNetTests
+    {
+        private readonly N2Program _app;
+
+        public SubNetTests(N2Program app)
+        {
+            _app = app;
+            _app.ConnectAndScan();
+        }
+
+        [Fact]
+        public void SubNetOpenedByTheWizardListsItsDeviceWhichIsDetachedAttachedAndClosed()
+        {
+            // The FX15 at 1 reaches an FX controller at 10 on its sub-net.
+            N2Bus.N2Device master = _app.Bus.Model.Devices[1];
+            _app.Select("1");
+            _app.Answer<frmPassthruWizard>(f =>
+            {
+                Button next = (Button)N2Program.Find(f, "btNext");
+                next.PerformClick();
+                Timer timer = new Timer();
+                timer.Interval = 200;
+                timer.Tick += (s, e) =>
+                {
+                    // Enabled again once the sub-net is open and its devices listed: Finish adds them.
+                    if (next.Enabled)
+                    {
+                        timer.Stop();
+                        next.PerformClick();
+                    }
+                };
+                timer.Start();
+            });
+            _app.Operate(eUIOperationType.OpenSubNet);
+            Assert.True(_app.WaitFor(() => _app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 30));
+            Assert.True(master.PassThrough);
+
+            _app.Select("10");
+            _app.Operate(eUIOperationType.DetachDevice);
+            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) != 0, 20));
+            _app.Operate(eUIOperationType.AttachDevice);
+            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) == 0, 20));
+
+            _app.Select("1");
+            _app.Operate(eUIOperationType.CloseSubNet);
+            Assert.True(_app.WaitFor(() => !master.PassThrough, 30));
+            Assert.True(_app.WaitFor(() => !_app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 10));
+        }
+    }
+}
