@@ -249,9 +249,9 @@ Public Class PlugInManager
 
         Dim svTrendMng As TrendManager = New TrendMngrAttrBase()
         Dim svTrendEvtMngr As SysEventMngrAttrBase = New SysEventMngrAttrBase()
-        ' The measure system is written as its enum name ("SI" or "US"), the same text _GetUoM
-        ' maps back on load.
-        Dim elemTrendsArea As XmlElement = svTrendMng.SaveTrends(_outerDoc, _trends, _trendUoM.ToString())
+        ' The measure system is written by name ("SI" or "US"), the same text _GetUoM maps back on
+        ' load (ToString may give one of the enum's aliases).
+        Dim elemTrendsArea As XmlElement = svTrendMng.SaveTrends(_outerDoc, _trends, If(_trendUoM = JALBERIO.Common.UoM.MeasureSystem.US, "US", "SI"))
         Dim elemTEvtArea As XmlNode = svTrendEvtMngr.SaveTrendEvent(_outerDoc, _trendEvent)
 
         ' Export Trend Event to interop file only when there exists one or more event states.

@@ -73,7 +73,7 @@ Public Class N2Compiler
         Dim oRegion As IN2Region
         Dim aPoints() As IN2Point = Nothing
 
-        ' Extended layout: byte 0 is always zero and each region type from BI to CS adds one
+        ' Extended layout: byte 0 is always zero and each region (1 to 7) adds one
         ' length byte after it, inside an eight-byte header that the point records follow.
         nRegionLen = 0
         ReDim aTableHead(0)
@@ -81,7 +81,7 @@ Public Class N2Compiler
         aWord(0) = 0
         nLoop = 1
         If Not oProfile Is Nothing Then
-            For nTypeDefinition = N2Types.BI To N2Types.CS
+            For nTypeDefinition = N2Types.MinValue To N2Types.MaxValue
                 nRegionLen = 0
                 ' When optimized, only the BI and AI regions are counted; every other type writes
                 ' a zero length and contributes no records.
@@ -115,7 +115,7 @@ Public Class N2Compiler
             aWord.CopyTo(aTable, 0)
             ' This pass must pick the same regions as the counting pass, in the same order, or the
             ' records stop matching both the header lengths and the buffer size.
-            For nTypeDefinition = N2Types.BI To N2Types.CS
+            For nTypeDefinition = N2Types.MinValue To N2Types.MaxValue
                 If bOptimized Then
                     If nTypeDefinition = N2Types.BI Or nTypeDefinition = N2Types.AI Then
                         oRegion = New N2Region(nTypeDefinition)

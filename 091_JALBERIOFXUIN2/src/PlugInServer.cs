@@ -132,7 +132,7 @@ namespace JALBERIO.FX.UI.N2
               if (n2ProfileStream != "")
           networkProfile.ProtocolProfile		= pCreateN2Profile(networkProfile,n2ProfileStream);	// Step 3. - Generate a protocol profile instance  (only if one is passed in)
               N2Compiler n2Compiler				= new N2Compiler(_deviceName, _firmwareVersion, 
-              																			 _pathnameSVNTS);						// Step 4. - Instantiate a compiler object
+              																			 Path.GetDirectoryName(Path.GetDirectoryName(Path.GetFullPath(_pathnameSVNTS))));	// Step 4. - Instantiate a compiler object (on the SNVT file's database)
               CDBApplicationTable appTblStandard   = null;
 
               // Initialize the CDBObject that will contain the compiled N2 profile

@@ -1,5 +1,7 @@
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
+using System.Xml;
 using JALBERIO.FX.Interop.ConditionEditor;
 using JALBERIO.FX.UI.ConditionsEditor;
 using Xunit;
@@ -8,8 +10,8 @@ namespace PlugIns.Tests
 {
     /// <summary>
     /// The conditions editor as FX Builder runs it (009 PluginLauncher): Initialize, then LaunchPlugIn with the
-    /// application profile and the conditions. Ok compiles every condition with the VB CodeDom compiler, which
-    /// Mono here lacks (vbnc), so the window is left with Cancel.
+    /// application profile and the conditions. Add and Ok compile the conditions with the VB CodeDom compiler (Mono
+    /// runs vbnc from PATH: .ci/bin/vbnc).
     /// </summary>
     public class ConditionsEditorTests
     {
@@ -39,6 +41,54 @@ namespace PlugIns.Tests
             Assert.Equal(new[] { "Heating" }, conditions);
             Assert.Equal(new[] { "nciHvacMode" }, variables);
             Assert.Equal(CONDITIONS, stream);
+        }
+
+        [Fact]
+        public void AConditionAddedInTheWindowCompilesAndComesBack()
+        {
+            PluginLauncher launcher = new PluginLauncher();
+            launcher.Initialize(Host.DataPath);
+            Host.WhenShown<MainForm>(form =>
+            {
+                try
+                {
+                    // New... on the conditions' root, then the name and the expression, Add, Ok.
+                    ((ToolStripMenuItem)typeof(MainForm).GetField("addToolStripMenuItem", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).PerformClick();
+                    Host.Find<TextBox>(form, "txtConditionName").Text = "Cooling";
+                    Host.Find<Control>(form, "_txtSyntax").Text = "nciHvacMode = 3";
+                    Click(form, "btnApply", "OK");
+                    // Mono asks whether to exit as soon as Ok sets the DialogResult (see Host.AnswerMessageBox).
+                    Click(form, "_btnOk", "Yes");
+                }
+                catch
+                {
+                    // The window asks before it closes otherwise: leave it by Cancel, Yes.
+                    Host.AnswerMessageBox("Yes");
+                    Host.Find<Button>(form, "_btnCancel").PerformClick();
+                    throw;
+                }
+            });
+
+            string stream = "";
+            launcher.LaunchPlugIn(Host.SampleProfile(), ref stream);
+            Host.ThrowIfFailed();
+
+            XmlDocument conditions = new XmlDocument();
+            conditions.LoadXml(stream);
+            Assert.Equal("%PGeneric_Profile\\CPS\\CP2% = 3", conditions.SelectSingleNode("//Condition[@Name='Cooling']/Expression").InnerText);
+        }
+
+        /// <summary>
+        /// Clicks the button and answers the box it shows; a syntax error fails the test with the window's error list.
+        /// </summary>
+        private static void Click(Form form, string button, string answer)
+        {
+            Timer answering = Host.AnswerMessageBox(answer);
+            Host.Find<Button>(form, button).PerformClick();
+            answering.Stop();
+            string[] errors = Host.Find<ListView>(form, "lvErrors").Items.Cast<ListViewItem>().Select(i => i.Text).ToArray();
+            if (errors.Length > 0)
+                throw new System.InvalidOperationException(string.Join(" | ", errors));
         }
     }
 }

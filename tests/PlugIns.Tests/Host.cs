@@ -86,9 +86,10 @@ namespace PlugIns.Tests
 
         /// <summary>
         /// Answers the next message box with the button of this text (Mono raises a modal form's closing events as
-        /// soon as a button sets its DialogResult, so a window that asks before closing asks then).
+        /// soon as a button sets its DialogResult, so a window that asks before closing asks then). Stop the timer
+        /// returned where no box may come.
         /// </summary>
-        public static void AnswerMessageBox(string button)
+        public static Timer AnswerMessageBox(string button)
         {
             Timer timer = new Timer();
             timer.Interval = 100;
@@ -102,6 +103,7 @@ namespace PlugIns.Tests
                 }
             };
             timer.Start();
+            return timer;
         }
 
         public static void ThrowIfFailed()

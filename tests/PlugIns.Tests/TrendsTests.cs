@@ -8,12 +8,12 @@ namespace PlugIns.Tests
 {
     /// <summary>
     /// The trends plug-in as FX Builder runs it (018 TrendsInterop): Initialize with the device, LaunchPlugIn (the
-    /// trends window) gives the trends area back.
+    /// trends window) gives the trends area back; Compile turns the application with that area into the trends tables.
     /// </summary>
     public class TrendsTests
     {
         [Fact]
-        public void TrendsEditedInTheWindowComeBackWithTheTrendEvent()
+        public void TrendsEditedInTheWindowComeBackAndCompileToTheTrendsTables()
         {
             TrendsInterop trends = new TrendsInterop();
             trends.Initialize(Host.DataPath, "FX15", "V2_0");
@@ -31,6 +31,7 @@ namespace PlugIns.Tests
 
             XmlDocument area = new XmlDocument();
             area.LoadXml(trendStream);
+            Assert.Equal("SI", area.DocumentElement.GetAttribute("TrendUoM"));
             XmlElement renamed = (XmlElement)area.SelectSingleNode("Trends_Area/Trends/Trend[@DisplayName='SupplyTempLog']");
             Assert.Equal("PGeneric_Profile\\NVS\\NV2", renamed.GetAttribute("ItemKey"));
             Assert.Equal("60", renamed.GetAttribute("SamplePeriod"));
@@ -39,6 +40,25 @@ namespace PlugIns.Tests
             Assert.Equal("1", onChange.GetAttribute("TrendMode"));
             Assert.NotNull(onChange.SelectSingleNode("StartCondition[@ItemKey='PGeneric_Profile\\CPS\\CP2']"));
             Assert.Equal("90", area.SelectSingleNode("Trends_Area/TrendEvent/States/State/Parameters/Param[@Key='10']/@Value").Value);
+
+            // FX Builder keeps the area in the application and compiles it with the points' references (a new instance).
+            XmlDocument app = Host.SampleApplication();
+            app.DocumentElement.ReplaceChild(app.ImportNode(area.DocumentElement, true), app.SelectSingleNode("/*/Trends_Area"));
+            XmlDocumentFragment points = app.CreateDocumentFragment();
+            points.InnerXml = "<ApplicationPoints><Point Key='PGeneric_Profile\\NVS\\NV1' Reference='2000' Type='105' />" +
+                "<Point Key='PGeneric_Profile\\NVS\\NV2' Reference='2001' Type='105' />" +
+                "<Point Key='PGeneric_Profile\\CPS\\CP2' Reference='6001' Type='108' /></ApplicationPoints><DevicePoints />";
+            app.DocumentElement.AppendChild(points);
+            string hex = "";
+            trends = new TrendsInterop();
+            trends.Initialize(Host.DataPath, "FX15", "V2_0");
+            trends.Compile(app.OuterXml, 0, ref hex);
+            // Header (1, trend option: buffer full broadcast, end mode stop; two trends, one condition, 44 bytes, the
+            // services' default priorities), then each trend (mode, point reference, start condition, name offset), the
+            // condition (one byte, equal to 1 on CP2), and after ";" the buffer full percentage, periods and names.
+            Assert.Equal("01180201002C" + "00000000112200340000" + "00000000" +
+                         "02002001FFFF0000" + "0100200000FF000E" + "2100600101FFFFFF" +
+                         ";5A000000" + "003C0001" + "537570706C7954656D704C6F6700" + "53706163652074656D706572617475726500", hex);
         }
     }
 }

@@ -14,10 +14,10 @@ namespace PlugInsC.Tests
         /// <summary>
         /// 013 WrapperPlugInN2 in FX Builder's order on the sample: the editor opens on the fast-mapped profile, a long
         /// name typed in the grid is kept when the editor closes with OK; the profile then synchronizes unchanged and
-        /// is written to a PRN with the new name.
+        /// is written to a PRN and documented with the new name, and compiles to the N2 table.
         /// </summary>
         [Fact]
-        public void EditedProfileSynchronizesAndWritesThePrn()
+        public void EditedProfileSynchronizesWritesThePrnAndIsDocumentedAndCompiled()
         {
             string apd = File.ReadAllText(Host.SampleApd);
             WrapperPlugInN2 n2 = new WrapperPlugInN2();
@@ -46,6 +46,18 @@ namespace PlugInsC.Tests
             File.Delete(prn);
             n2.GeneratePRN(apd, profile, prn);
             Assert.Contains("SPACE_TEMP", File.ReadAllText(prn));
+
+            string doc = Path.Combine(Path.GetTempPath(), "N2Tests.doc");
+            File.Delete(doc);
+            n2.GenerateDocumentation(apd, profile, doc);
+            Assert.Contains("SPACE_TEMP", File.ReadAllText(doc));
+
+            string standard = "", extended = "";
+            n2.CompilePlugIn(apd, profile, ref standard, ref extended);
+            // FX15 exports the extended table only: byte 0, a length per region 1-7 (ADF 4, ADI 1), then per point its
+            // slot (permanent, type length), export index, offset and factor.
+            Assert.Equal("", standard);
+            Assert.Equal("0000000000040100" + "20000002" + "20010002" + "20020003" + "A0000002" + "900100FF", extended);
         }
     }
 }

@@ -208,7 +208,7 @@ namespace JALBERIO.Common.Conditions
 
         public String ConvertExpression(String expressionWithKeys, List<INetworkItem> networkItems)
         {
-            string keyVariablePattern = "%P[\\w]*%";
+            string keyVariablePattern = "%P[\\w\\\\]*%";
             StringBuilder srcStringBuilder = new StringBuilder(expressionWithKeys);
             MatchCollection mc = null;
             do
@@ -291,7 +291,7 @@ namespace JALBERIO.Common.Conditions
         public List<String> ExtractVariableKeys(String expressionWithKeys)
         {
             List<String> retVal = new List<String>();
-            String condRegex = "%P[\\w]*%";
+            String condRegex = "%P[\\w\\\\]*%";
             MatchCollection mc = null;
             StringBuilder srcStringBuilder = new StringBuilder(expressionWithKeys);
             mc = Regex.Matches(srcStringBuilder.ToString(), condRegex, RegexOptions.CultureInvariant);
@@ -346,7 +346,7 @@ namespace JALBERIO.Common.Conditions
         protected String _convertKeysToValues(ICondition cond)
         {
             String retValue = String.Empty;
-            string keyVariablePattern = "%P[\\w]*%";
+            string keyVariablePattern = "%P[\\w\\\\]*%";
             StringBuilder srcStringBuilder = new StringBuilder(cond.Expression);
             MatchCollection mc = null;
             List<INetworkItem> variables = new List<INetworkItem>(cond.Variables);
