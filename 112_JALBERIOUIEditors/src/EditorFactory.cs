@@ -20,6 +20,7 @@ namespace JALBERIO.UI.Editors
             switch (item.Type.TypeInfo.EditingType)
             {
                 case eEditingType._NUMERIC:
+                case eEditingType.NumberValue:
                     {
                         var wk = new FrmNumeric(item.Name, item.Type as INumericType, item.Value as INumericValue);
                         wk.UnitsSystem = unitSystem;
@@ -74,6 +75,7 @@ namespace JALBERIO.UI.Editors
                     }
                     break;
                 case eEditingType._SCHEDULER:
+                case eEditingType.NumberTextStates:
                     editor = new FrmSchedulerEditor(item as IStructItem);
                     break;
                 case eEditingType._SIGNAL_ASSIGNMENT:

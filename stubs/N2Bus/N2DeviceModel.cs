@@ -113,6 +113,9 @@ namespace N2Bus
         public readonly Dictionary<string, byte[]> CustomRecords = new Dictionary<string, byte[]>();
         /// <summary>The sub-command of the last upload or download request.</summary>
         public int TransferFile = -1;
+        /// <summary>The firmware code in flash: the records (by number) of a firmware download (download
+        /// request sub-command 1); records 0xFDFF/0xFDFE erase it.</summary>
+        public readonly SortedDictionary<int, byte[]> Flash = new SortedDictionary<int, byte[]>();
         /// <summary>File system (records 0xA000 + 4 * area + command): the file of each area
         /// (0 application byte code, 1 zipped files), the file coming in, the upload position.</summary>
         public readonly Dictionary<int, byte[]> Files = new Dictionary<int, byte[]>();
@@ -209,6 +212,54 @@ namespace N2Bus
                 list.Add(new int[] { file[p], (int)_getUInt32(file, p + 2), (int)_getUInt32(file, p + 6) });
             }
             return list;
+        }
+
+        /// <summary>Box Flow test files of a VMA: 0 the test table (test objects and their items), 1 the
+        /// result of the last test.</summary>
+        public readonly Dictionary<int, byte[]> BoxFlowFiles = new Dictionary<int, byte[]>();
+        private int _boxFlowFile;
+        private int _boxFlowPosition = -1;
+
+        /// <summary>
+        /// Box Flow records: 0xB003 the selected file's info (bit 0 of byte 0: present, size at 4),
+        /// 0xB001 the next part of the file during a sequential upload ([0, offset (3 bytes)] + data;
+        /// the last part is flagged).
+        /// </summary>
+        public byte[] ReadBoxFlowRecord(int id, out bool last)
+        {
+            last = true;
+            byte[] file;
+            BoxFlowFiles.TryGetValue(_boxFlowFile, out file);
+            if (id == 0xB003)
+            {
+                byte[] info = new byte[8];
+                info[0] = (byte)(file != null ? 0x01 : 0x00);
+                _putUInt32(info, 4, file != null ? (uint)file.Length : 0);
+                return info;
+            }
+            if (id != 0xB001 || file == null || _boxFlowPosition < 0)
+                return null;
+            int n = Math.Min(FILE_CHUNK, file.Length - _boxFlowPosition);
+            byte[] chunk = new byte[4 + n];
+            chunk[1] = (byte)(_boxFlowPosition >> 16); chunk[2] = (byte)(_boxFlowPosition >> 8); chunk[3] = (byte)_boxFlowPosition;
+            Array.Copy(file, _boxFlowPosition, chunk, 4, n);
+            _boxFlowPosition += n;
+            last = _boxFlowPosition >= file.Length;
+            return chunk;
+        }
+
+        /// <summary>
+        /// 0xB002 [file, test index] selects the file; 0xB003 [2] starts, [3] ends its sequential upload.
+        /// </summary>
+        public bool WriteBoxFlowRecord(int id, byte[] data)
+        {
+            if (id == 0xB002 && data.Length >= 1)
+                _boxFlowFile = data[0];
+            else if (id == 0xB003 && data.Length >= 1 && (data[0] == 2 || data[0] == 3))
+                _boxFlowPosition = data[0] == 2 ? 0 : -1;
+            else
+                return false;
+            return true;
         }
 
         /// <summary>
@@ -380,10 +431,15 @@ namespace N2Bus
         {
             N2BusModel bus = new N2BusModel();
             N2Device fx = bus.Add(new N2Device(1, 0x10, "FX15"));
-            // Supported operations: file transfer 0x0010, file system 0x0020, trends 0x0040, pass-through 0x0100.
-            fx.SetIdentity(0x0401, 0x0000, 2, 0, 3, 0x0170);
+            // Supported operations: file transfer 0x0010, file system 0x0020, trends 0x0040, pass-through 0x0100,
+            // sequential firmware download 0x0200 (into file area 16). Firmware 3.0 (the program refuses to
+            // update an FX15 below 3).
+            fx.SetIdentity(0x0401, 0x0000, 3, 0, 3, 0x0370);
             // Record 0xFFFF is the header (20 bytes) of the application the controller runs: here the
             // sample application (family 0x0401, application ID 1).
+            // Calibration tables kept across a firmware download: device (0xFB00) and display (0xFC00).
+            fx.Records[0xFB00] = new byte[] { 0x01, 0xF4, 0x00, 0x32, 0x03, 0xE8, 0x00, 0x00 };
+            fx.Records[0xFC00] = new byte[] { 0x00, 0x80, 0x00, 0x40 };
             fx.Records[0xFFFF] = new byte[] { 0x00, 0x5A, 0x00, 0x17, 0x04, 0x01, 0x00, 0x00, 0x00, 0x00, 0x00, 0x01, 0, 0, 0, 0, 0, 0, 0, 0 };
             // Point numbers on the wire count from 0 (the .prn point address 1 is point 0).
             fx.AddPoint(1, 0, Float(21.5f));
@@ -411,6 +467,19 @@ namespace N2Bus
             N2Device vma = bus.Add(new N2Device(2, 0x10, "FXVMA"));
             vma.SetIdentity(0x0A01, 0x0001, 1, 2, 1, 0x0000);
             vma.Records[0xFFFF] = new byte[] { 0x00, 0x20, 0x00, 0x10, 0x0A, 0x01, 0x00, 0x01, 0x00, 0x00, 0x00, 0x02, 0, 0, 0, 0, 0, 0, 0, 0 };
+            // The Box Flow test table: one test object (ID 1, mode 1) whose items (direction, reference,
+            // type, name) the controller keeps in records 0x2001 on.
+            vma.BoxFlowFiles[0] = BoxFlowTable(1, 1, new object[][] {
+                new object[] { 0, 0x2001, 108, "TestEnable", new byte[] { 0x00 } },
+                new object[] { 0, 0x2002, 108, "StartingMode", new byte[] { 0x01 } },
+                new object[] { 0, 0x2003, 8, "StepsRequired", new byte[] { 0x00, 0x05 } },
+                new object[] { 0, 0x2004, 8, "TestStrokeTime", new byte[] { 0x00, 0x5A } },
+                new object[] { 0, 0x2005, 108, "TestHysteresis", new byte[] { 0x00 } },
+                new object[] { 0, 0x2006, 8, "SettlingTime", new byte[] { 0x00, 0x1E } },
+                new object[] { 0, 0x2007, 8, "EffStrokeTime", new byte[] { 0x00, 0x5A } },
+                new object[] { 1, 0x2008, 8, "TestStatus", new byte[] { 0x00, 0x00 } },
+                new object[] { 1, 0x2009, 8, "ErrorSummary", new byte[] { 0x00, 0x00 } },
+                new object[] { 1, 0x200A, 15, "RatedBoxFlow", new byte[] { 0x00, 0x64 } } }, vma.Records);
             vma.AddPoint(1, 0, Float(0.0f));
             vma.AddPoint(3, 0, Float(0.0f));
 
@@ -419,6 +488,33 @@ namespace N2Bus
             other.AddPoint(5, 1, Float(13.0f));
             other.AddPoint(4, 0, new byte[0]);
             return bus;
+        }
+
+        /// <summary>
+        /// A Box Flow test table (object count, a 20-byte object: ID, item count, mode at 18; a 24-byte
+        /// item each: direction, reference at 2, type at 6, name at 8 last character first) whose item
+        /// values (the last field of each item) go into the records.
+        /// </summary>
+        public static byte[] BoxFlowTable(int id, int mode, object[][] items, Dictionary<int, byte[]> records)
+        {
+            byte[] table = new byte[4 + 20 + 24 * items.Length];
+            table[3] = 1;
+            table[4] = (byte)(id >> 8); table[5] = (byte)id;
+            table[6] = (byte)(items.Length >> 8); table[7] = (byte)items.Length;
+            table[22] = (byte)(mode >> 8); table[23] = (byte)mode;
+            for (int i = 0; i < items.Length; i++)
+            {
+                int p = 24 + 24 * i;
+                int reference = (int)items[i][1], type = (int)items[i][2];
+                table[p] = (byte)(int)items[i][0];
+                table[p + 2] = (byte)(reference >> 8); table[p + 3] = (byte)reference;
+                table[p + 6] = (byte)(type >> 8); table[p + 7] = (byte)type;
+                byte[] name = Encoding.ASCII.GetBytes((string)items[i][3]);
+                for (int c = 0; c < name.Length && c < 16; c++)
+                    table[p + 23 - c] = name[c];
+                records[reference] = (byte[])items[i][4];
+            }
+            return table;
         }
 
         /// <summary>IEEE single, least significant byte first, as the program writes its values.</summary>
@@ -606,6 +702,8 @@ namespace N2Bus
                 record = dev.ReadTrendRecord(id);
             else if (id == 0xE500)
                 record = dev.SlaveList();
+            else if (id == 0xB001 || (id == 0xB003 && dev.BoxFlowFiles.Count > 0))
+                record = dev.ReadBoxFlowRecord(id, out last);
             else
                 dev.Records.TryGetValue(id, out record);
             if (record == null)
@@ -625,6 +723,15 @@ namespace N2Bus
             Array.Copy(d, 5, record, 0, n);
             if ((id & 0xFF00) == 0xA000)
                 return dev.WriteFileRecord((id & 0xFC) >> 2, id & 0x03, record) ? "A\r" : _nak(NAK_INVALID_DATA);
+            if (id >= 0xB001 && id <= 0xB003 && dev.BoxFlowFiles.Count > 0)
+                return dev.WriteBoxFlowRecord(id, record) ? "A\r" : _nak(NAK_INVALID_DATA);
+            if (dev.TransferFile == 1 && id < 0xF000)
+            {
+                dev.Flash[id] = record;
+                return "A\r";
+            }
+            if (id == 0xFDFF || id == 0xFDFE)
+                dev.Flash.Clear();
             if (id == 0xDA04)
             {
                 foreach (N2Trend trend in dev.Trends)

@@ -30,7 +30,7 @@ namespace N2UI.Tests
                 // The FX15 (file system and file transfer) gets the application through its file system.
                 _app.Select("1");
                 _app.AnswerFileDialog(apd);
-                _app.Answer<FrmDownloadAppProgress>(f => _download(f));
+                _app.Answer<FrmDownloadAppProgress>(f => Download(f));
                 _app.Operate(eUIOperationType.DownloadStdApplication);
                 Assert.True(_app.Bus.Model.Devices[1].Files.ContainsKey(0), string.Join(" | ", _app.Messages));
 
@@ -59,7 +59,7 @@ namespace N2UI.Tests
         /// Clicks the browse button of the device's application cell (the file dialog is answered),
         /// Start, and OK once the download ended.
         /// </summary>
-        private static void _download(FrmDownloadAppProgress form)
+        internal static void Download(FrmDownloadAppProgress form)
         {
             DataGridView grid = (DataGridView)N2Program.Find(form, "dgDeviceList");
             MouseEventArgs click = new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0);

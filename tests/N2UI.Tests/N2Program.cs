@@ -74,6 +74,13 @@ namespace N2UI.Tests
                 _responders.Add(new KeyValuePair<Func<Form, bool>, Action<Form>>(f => f is T, f => action((T)f)));
         }
 
+        /// <summary>The next open dialog of the named type (one the tests cannot name: internal) is handed to the action.</summary>
+        public void Answer(string typeName, Action<Form> action)
+        {
+            lock (_responders)
+                _responders.Add(new KeyValuePair<Func<Form, bool>, Action<Form>>(f => f.GetType().Name == typeName, action));
+        }
+
         /// <summary>The next message box is answered with the result (its text is kept in Messages).</summary>
         public void AnswerMessageBox(DialogResult result)
         {
@@ -98,6 +105,8 @@ namespace N2UI.Tests
                     if (shown == null)
                         shown = System.Diagnostics.Stopwatch.StartNew();
                     object dialog = f.GetType().GetField("owner", flags).GetValue(f);
+                    if (!(dialog is FileDialog))
+                        return false;
                     object view = typeof(FileDialog).GetField("mwfFileView", flags).GetValue(dialog);
                     object vfs = view.GetType().GetField("vfs", flags).GetValue(view);
                     Thread worker = (Thread)vfs.GetType().GetField("worker", flags).GetValue(vfs);
@@ -116,6 +125,19 @@ namespace N2UI.Tests
                     all.FindLast(c => c.GetType() == typeof(ComboBox)).Text = path;
                     ((Button)all.Find(c => c is Button && (c.Text == "Open" || c.Text == "Save"))).PerformClick();
                 }));
+        }
+
+        /// <summary>The next folder dialog gets the folder chosen and OK pressed.</summary>
+        public void AnswerFolderDialog(string folder)
+        {
+            lock (_responders)
+                _responders.Add(new KeyValuePair<Func<Form, bool>, Action<Form>>(
+                    f => f.GetType().Name == "DialogForm" && f.GetType().GetField("owner", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(f) is FolderBrowserDialog,
+                    f =>
+                    {
+                        ((FolderBrowserDialog)f.GetType().GetField("owner", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(f)).SelectedPath = folder;
+                        f.DialogResult = DialogResult.OK;
+                    }));
         }
 
         private static List<Control> _all(Control parent)

@@ -49,9 +49,9 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.SeqFwDwnldCommands
             UInt16 recordId = READ_CONFIGURATION_RECORD_ID;
 
             byte[] data = this._networkDevice.UploadRecord(recordId);
-            // The first two bytes of the configuration record are read as a UInt16 service mask in
-            // machine byte order.
-            bool supported = Utils.IsServiceSupported(BitConverter.ToUInt16(data, 0), eServicesList.SeqFwDownload);
+            // The first two bytes of the configuration record are the service mask, most significant
+            // byte first (as N2NetworkDevice.SupportedOperation reads it).
+            bool supported = Utils.IsServiceSupported((UInt16)((data[0] << 8) | data[1]), eServicesList.SeqFwDownload);
 
             // If the service is unsupported, the step throws before the later steps can run.
             if (!supported)
