@@ -137,6 +137,9 @@ namespace JALBERIOBacDocLib
         public const int JOB_SERVICE = 9000;
         internal const uint DEVICE_TYPE = 8;
         internal const int FILE_TYPE = 10;
+        internal const int P2P_TYPE = 1023;
+        internal const int CALENDAR_TYPE = 6;
+        internal const int SCHEDULE_TYPE = 17;
         internal const int FILE_SIZE = 42;
         internal const int OBJECT_IDENTIFIER = 75;
         internal const int OBJECT_LIST = 76;
@@ -245,12 +248,33 @@ namespace JALBERIOBacDocLib
             msv.Properties[74] = "3";
             msv.Properties[STATE_TEXT] = "Auto,Heat,Cool";
             msv.UpdatePresentValue();
+            // An on/off schedule (scheduler type 9102: 0 on/off, 1 on/off alternate, 0x10 weekly, 0x11 weekly
+            // alternate) and an exception days calendar, each with its custom point: the reference's third
+            // byte is its kind (193 on/off, 192 weekly, 194 calendar).
+            BacDocObject schedule = d.AddObject(SCHEDULE_TYPE, 1, "HeatingProgram", false);
+            _setProperties(schedule, new int[] { 85, 9110, 9111, 174, 9112, 9113, 9102 }, "0");
+            _setProperties(schedule, new int[] { 32, 123, 38, 54 }, string.Empty);
+            schedule.Properties[88] = "16";
+            // Monday and Tuesday (day masks 2 and 4) 07:00 to 09:00 in standby (3); the other events are
+            // free (status 255).
+            d._customPoints[_customPointKey(schedule.Identifier, 0x00, 0x01, 0xC1)] =
+                _records(10, new byte[] { 0, 0, 0, 0, 255, 0 }, new byte[] { 7, 0, 9, 0, 3, 2 }, new byte[] { 7, 0, 9, 0, 3, 4 });
+            BacDocObject calendar = d.AddObject(CALENDAR_TYPE, 1, "Holidays", false);
+            calendar.Properties[PRESENT_VALUE] = "0";
+            calendar.Properties[9100] = "1";
+            calendar.Properties[23] = string.Empty;
+            // 24 to 26 December a holiday (1); the other periods are free.
+            d._customPoints[_customPointKey(calendar.Identifier, 0x00, 0x02, 0xC2)] =
+                _records(20, new byte[] { 0, 0, 0, 0, 255 }, new byte[] { 12, 24, 12, 26, 1 });
             d.AddObject(FILE_TYPE, 1, "Firmware", false);
             d.AddObject(FILE_TYPE, 2, "Application", false);
             d.AddObject(FILE_TYPE, 3, "Database", false);
             d._files[1] = new byte[0];
             d._files[2] = new byte[0];
             d._files[3] = new byte[0];
+            // The peer-to-peer table and its diagnostics: vendor objects (type 1023) moved as files.
+            d._files[(P2P_TYPE << 22) | 1] = new byte[0];
+            d._files[(P2P_TYPE << 22) | 2] = new byte[0];
             return d;
         }
 
@@ -513,7 +537,8 @@ namespace JALBERIOBacDocLib
                 return null;
             }
             int objId = (request[2] << 24) | (request[3] << 16) | (request[4] << 8) | request[5];
-            int fileInstance = objId & 0x3FFFFF;
+            // A file object by its instance, any other object (the P2P tables) by its identifier.
+            int fileInstance = (objId >> 22) == FILE_TYPE ? objId & 0x3FFFFF : objId;
             byte[] reply;
             switch (request[0])
             {
@@ -659,8 +684,34 @@ namespace JALBERIOBacDocLib
 
         private static string _customPointKey(int objId, byte[] request)
         {
+            return _customPointKey(objId, request[6], request[7], request[8]);
+        }
+
+        private static string _customPointKey(int objId, byte reference0, byte reference1, byte kind)
+        {
             return objId.ToString("X8", CultureInfo.InvariantCulture) + ":" +
-                   request[6].ToString("X2") + request[7].ToString("X2") + request[8].ToString("X2");
+                   reference0.ToString("X2") + reference1.ToString("X2") + kind.ToString("X2");
+        }
+
+        private static void _setProperties(BacDocObject o, int[] propIds, string value)
+        {
+            foreach (int propId in propIds)
+            {
+                o.Properties[propId] = value;
+            }
+        }
+
+        /// <summary>
+        /// A custom point's raw value: the records given, then free records up to the count.
+        /// </summary>
+        private static byte[] _records(int count, byte[] free, params byte[][] records)
+        {
+            List<byte> raw = new List<byte>();
+            for (int i = 0; i < count; i++)
+            {
+                raw.AddRange(i < records.Length ? records[i] : free);
+            }
+            return raw.ToArray();
         }
 
         /// <summary>

@@ -354,8 +354,10 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 			// manage only WAIT FOM with FX custom point
 			if ((_frmWaitForScan != null) && _frmWaitForScan.Visible)
 			{
+				// Disposed only once the editor or the report below is closed: Mono ends a modal dialog at
+				// once when it is opened inside the loop of a modal form already disposed.
+				frmScanning waitForm = _frmWaitForScan;
 				_frmWaitForScan.Close();
-				_frmWaitForScan.Dispose();
 				_frmWaitForScan = null;
 
 				if (e.type == ServiceType.eReadFxCustomItem && e.OperationStatus == OperationStatus.eSuccess)
@@ -393,6 +395,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 						Title_col1, Title_col2, ObjectType, fixMessage);
 					frmOpeRepo.ShowDialog();
 				}
+				waitForm.Dispose();
 			}
 		}
 		#endregion
