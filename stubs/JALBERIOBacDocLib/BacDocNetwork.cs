@@ -138,6 +138,7 @@ namespace JALBERIOBacDocLib
         internal const uint DEVICE_TYPE = 8;
         internal const int FILE_TYPE = 10;
         internal const int P2P_TYPE = 1023;
+        internal const int BOX_FLOW_TYPE = 1000;
         internal const int CALENDAR_TYPE = 6;
         internal const int SCHEDULE_TYPE = 17;
         internal const int FILE_SIZE = 42;
@@ -180,6 +181,7 @@ namespace JALBERIOBacDocLib
         private readonly List<BacDocObject> _objects = new List<BacDocObject>();
         private readonly Dictionary<int, byte[]> _files = new Dictionary<int, byte[]>();
         private readonly Dictionary<string, byte[]> _customPoints = new Dictionary<string, byte[]>();
+        private readonly Dictionary<string, string> _boxFlowItems = new Dictionary<string, string>();
         private readonly bool _fx;
         private bool _online = true;
         private int _lastReinitializeState = -1;
@@ -275,6 +277,31 @@ namespace JALBERIOBacDocLib
             // The peer-to-peer table and its diagnostics: vendor objects (type 1023) moved as files.
             d._files[(P2P_TYPE << 22) | 1] = new byte[0];
             d._files[(P2P_TYPE << 22) | 2] = new byte[0];
+            return d;
+        }
+
+        /// <summary>
+        /// An FX VMA (family 0x0A01) with its Box Flow test files (vendor objects of type 1000: 0 the
+        /// summary, bit 0 of byte 0 set when the test table is there, bytes 4-7 the last result's
+        /// position; 1 the test table; 2 the last result) and the values of the table's items, kept as
+        /// custom points of object 0xFFFFFFFF by reference (type factor 0).
+        /// </summary>
+        public static BacDocDevice CreateVmaController(int instance, int mac, string name)
+        {
+            BacDocDevice d = CreateFxController(instance, mac, name, "FX-VMA", 0x0A01, 1);
+            d._files[(BOX_FLOW_TYPE << 22) | 0] = new byte[] { 1, 0, 0, 0, 0, 0, 0, 0 };
+            d._files[(BOX_FLOW_TYPE << 22) | 1] = d._boxFlowTable(1, 1, new object[][] {
+                new object[] { 0, 0x2001, 108, "TestEnable", new byte[] { 0x00 } },
+                new object[] { 0, 0x2002, 108, "StartingMode", new byte[] { 0x01 } },
+                new object[] { 0, 0x2003, 8, "StepsRequired", new byte[] { 0x00, 0x05 } },
+                new object[] { 0, 0x2004, 8, "TestStrokeTime", new byte[] { 0x00, 0x5A } },
+                new object[] { 0, 0x2005, 108, "TestHysteresis", new byte[] { 0x00 } },
+                new object[] { 0, 0x2006, 8, "SettlingTime", new byte[] { 0x00, 0x1E } },
+                new object[] { 0, 0x2007, 8, "EffStrokeTime", new byte[] { 0x00, 0x5A } },
+                new object[] { 1, 0x2008, 108, "TestStatus", new byte[] { 0x00 } },
+                new object[] { 1, 0x2009, 8, "ErrorSummary", new byte[] { 0x00, 0x00 } },
+                new object[] { 1, 0x200A, 15, "RatedBoxFlow", new byte[] { 0x00, 0x64 } } });
+            d._files[(BOX_FLOW_TYPE << 22) | 2] = new byte[0];
             return d;
         }
 
@@ -562,6 +589,7 @@ namespace JALBERIOBacDocLib
                         byte[] raw = new byte[size];
                         Array.Copy(request, 10, raw, 0, size);
                         _customPoints[_customPointKey(objId, request)] = raw;
+                        _boxFlowWritten(_customPointKey(objId, request), raw);
                         return _resultReply(request, 0);
                     }
                 case 5: // read custom point data, or the list of references when the reference is 0
@@ -596,6 +624,7 @@ namespace JALBERIOBacDocLib
                         reply[0] = (byte)(request[0] | 0x80);
                         reply[9] = (byte)data.Count;
                         data.CopyTo(reply, 10);
+                        _boxFlowRead(key);
                         return reply;
                     }
                 case 6: // sequential download: offset, size, data
@@ -712,6 +741,132 @@ namespace JALBERIOBacDocLib
                 raw.AddRange(i < records.Length ? records[i] : free);
             }
             return raw.ToArray();
+        }
+
+        /// <summary>
+        /// A Box Flow test table (object count, a 20-byte object: ID, item count, mode at 18; a 24-byte
+        /// item each: direction, reference at 2, type at 6, name at 8 last character first); each
+        /// item's value (its last field) becomes the custom point of its reference.
+        /// </summary>
+        private byte[] _boxFlowTable(int id, int mode, object[][] items)
+        {
+            byte[] table = new byte[4 + 20 + 24 * items.Length];
+            table[3] = 1;
+            table[4] = (byte)(id >> 8); table[5] = (byte)id;
+            table[6] = (byte)(items.Length >> 8); table[7] = (byte)items.Length;
+            table[22] = (byte)(mode >> 8); table[23] = (byte)mode;
+            for (int i = 0; i < items.Length; i++)
+            {
+                int p = 24 + 24 * i;
+                int reference = (int)items[i][1], type = (int)items[i][2];
+                table[p] = (byte)(int)items[i][0];
+                table[p + 2] = (byte)(reference >> 8); table[p + 3] = (byte)reference;
+                table[p + 6] = (byte)(type >> 8); table[p + 7] = (byte)type;
+                string name = (string)items[i][3];
+                for (int c = 0; c < name.Length && c < 16; c++)
+                    table[p + 23 - c] = (byte)name[c];
+                _customPoints[_customPointKey(-1, (byte)(reference >> 8), (byte)reference, 0)] = (byte[])items[i][4];
+                _boxFlowItems[name] = _customPointKey(-1, (byte)(reference >> 8), (byte)reference, 0);
+            }
+            return table;
+        }
+
+        /// <summary>
+        /// TestEnable written 1 while the test is idle (TestStatus 0) starts a test at state 1 (start
+        /// position); TestEnable 0 stops it (TestStatus 0).
+        /// </summary>
+        private void _boxFlowWritten(string key, byte[] raw)
+        {
+            string enable, status;
+            if (!_boxFlowItems.TryGetValue("TestEnable", out enable) || key != enable || !_boxFlowItems.TryGetValue("TestStatus", out status))
+            {
+                return;
+            }
+            if (raw.Length == 0 || raw[0] == 0)
+            {
+                _customPoints[status] = new byte[] { 0 };
+            }
+            else if (_customPoints[status][0] == 0)
+            {
+                _customPoints[status] = new byte[] { 1 };
+            }
+        }
+
+        /// <summary>
+        /// Each read of TestStatus during a test moves the test on: 1 start position, 3 away from it,
+        /// 4 back to it (hysteresis both ways), 5 done; the end writes the result (file 2) and its
+        /// position into the summary (bytes 4-7).
+        /// </summary>
+        private void _boxFlowRead(string key)
+        {
+            string status;
+            if (!_boxFlowItems.TryGetValue("TestStatus", out status) || key != status)
+            {
+                return;
+            }
+            byte state = _customPoints[status][0];
+            if (state != 1 && state != 3 && state != 4)
+            {
+                return;
+            }
+            bool twoWays = _boxFlowItem("TestHysteresis") != 0;
+            state = (byte)(state == 1 ? 3 : state == 3 && twoWays ? 4 : 5);
+            _customPoints[status] = new byte[] { state };
+            if (state == 5)
+            {
+                _files[(BOX_FLOW_TYPE << 22) | 2] = _boxFlowResult(twoWays);
+                _files[(BOX_FLOW_TYPE << 22) | 0][7] = 2;
+            }
+        }
+
+        /// <summary>
+        /// A test result: time stamp, test index, steps, hysteresis, starting mode, stroke time, status
+        /// (1 at set point), error summary, rated flow, data size, then the samples (position %, flow),
+        /// one for each step of each way from the start position; the flow follows the position.
+        /// </summary>
+        private byte[] _boxFlowResult(bool twoWays)
+        {
+            int steps = _boxFlowItem("StepsRequired");
+            int samples = twoWays ? 2 * steps + 1 : steps + 1;
+            float rated = _boxFlowItem("RatedBoxFlow");
+            byte[] r = new byte[20 + 8 * samples];
+            _putBigEndian(r, 0, BitConverter.GetBytes((int)(DateTime.UtcNow - new DateTime(1970, 1, 1)).TotalSeconds));
+            r[5] = (byte)steps;
+            r[6] = (byte)(twoWays ? 1 : 0);
+            r[7] = (byte)_boxFlowItem("StartingMode");
+            _putBigEndian(r, 8, BitConverter.GetBytes((float)_boxFlowItem("TestStrokeTime")));
+            r[12] = 1;
+            r[13] = (byte)_boxFlowItem("ErrorSummary");
+            _putBigEndian(r, 14, BitConverter.GetBytes(rated));
+            r[18] = (byte)((8 * samples) >> 8);
+            r[19] = (byte)(8 * samples);
+            for (int i = 0; i < samples; i++)
+            {
+                int step = i <= steps ? i : 2 * steps - i;
+                _putBigEndian(r, 20 + 8 * i, BitConverter.GetBytes(100f * step / steps));
+                _putBigEndian(r, 24 + 8 * i, BitConverter.GetBytes(rated * step / steps));
+            }
+            return r;
+        }
+
+        /// <summary>A Box Flow item's value as an unsigned number, most significant byte first.</summary>
+        private int _boxFlowItem(string name)
+        {
+            int value = 0;
+            foreach (byte b in _customPoints[_boxFlowItems[name]])
+            {
+                value = value * 256 + b;
+            }
+            return value;
+        }
+
+        private static void _putBigEndian(byte[] target, int position, byte[] value)
+        {
+            if (BitConverter.IsLittleEndian)
+            {
+                Array.Reverse(value);
+            }
+            value.CopyTo(target, position);
         }
 
         /// <summary>

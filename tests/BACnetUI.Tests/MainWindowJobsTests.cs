@@ -6,6 +6,7 @@ using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using JALBERIOBacDocLib;
+using JALBERIO.CommPro.VMA.Interfaces;
 using JALBERIO.FXCommProBacNet.Engine;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.UI.Application.Graphics;
@@ -173,7 +174,10 @@ namespace BACnetUI.Tests
 
         /// <summary>
         /// Tools > Box Flow Test: Next on the wizard's first page, the VMA controllers its network page
-        /// lists, then Cancel there and Yes to the question. Gives the pages seen and the controllers.
+        /// lists and Next there (all ticked), the wait form that reads their test tables, on the start
+        /// mode page its rows and the test parameters read, Next there and on the parameters page; the
+        /// testing page starts the test and polls it until Next comes up (the end message answered),
+        /// then the results page's row and Finish there.
         /// </summary>
         public List<string> BoxFlowTest()
         {
@@ -181,23 +185,33 @@ namespace BACnetUI.Tests
             _answer(delegate(Form dialog)
             {
                 string page = dialog.GetType().Name;
-                if (page == "Mainform" && !seen.Contains(page))
+                if (seen.Contains(page) && page != "MessageBoxForm")
                 {
-                    seen.Add(page);
-                    _click(dialog, "_btnGo");
+                    if (page == "FxVMAsTestingForm" && _find(dialog, "_btnGo").Enabled)
+                        _click(dialog, "_btnGo");
+                    return;
                 }
-                else if (page == "NetworkForm" && !seen.Contains(page))
+                seen.Add(page);
+                if (page == "MessageBoxForm")
                 {
-                    seen.Add(page);
-                    DataGridView grid = _all<DataGridView>(dialog).First();
+                    seen[seen.Count - 1] += ":" + dialog.Text;
+                    dialog.DialogResult = DialogResult.OK;
+                    return;
+                }
+                DataGridView grid = _all<DataGridView>(dialog).FirstOrDefault();
+                if (page == "NetworkForm")
                     seen.AddRange(grid.Rows.Cast<DataGridViewRow>().Select(r => "device:" + Convert.ToString(r.Cells[1].Value)));
-                    _click(dialog, "_btnCancel");
-                }
-                else if (page == "MessageBoxForm")
+                else if (page == "FxVMAsStartModeForm" || page == "FxVMAsResultsForm")
+                    seen.AddRange(grid.Rows.Cast<DataGridViewRow>().Select(r => "row:" + string.Join(",", r.Cells.Cast<DataGridViewCell>().Select(c => Convert.ToString(c.Value)))));
+                if (page == "FxVMAsStartModeForm")
                 {
-                    seen.Add(page);
-                    dialog.DialogResult = DialogResult.Yes;
+                    IFxVMAWizardManager wizard = (IFxVMAWizardManager)_field(dialog, "_wizardManager");
+                    IBoxFlowTestParams read = wizard.IFxVMADeviceDatas()[0].IBoxFlowTestObjects[0].BoxFlowTestParams;
+                    seen.Add(string.Format("steps={0} stroke={1} hysteresis={2} mode={3} settling={4} eff={5}", read.TestSteps,
+                        read.TestStrokeTime, (int)read.TestHysteresis, (int)read.StartingMode, read.SettlingTime, read.EffStrokeTime));
                 }
+                if (page != "FrmVMAsWait" && page != "FxVMAsTestingForm")
+                    _click(dialog, "_btnGo");
             }, "_mnuBarKEY_BOX_FLOW_TEST");
             return seen;
         }
@@ -302,19 +316,38 @@ namespace BACnetUI.Tests
         }
 
         [Fact]
-        public void TheBoxFlowTestWizardListsTheVMAControllersOfTheNetwork()
+        public void TheBoxFlowTestWizardReadsTheVMAsParametersRunsItsTestAndShowsTheResult()
         {
-            _run(probe =>
+            // The network with a VMA (family 0x0A01 of FxVMAConfigFile.xml) at address 4 besides the FX controllers.
+            BacDocNetwork network = BacDocNetwork.Current;
+            BacDocNetwork.Current = BacDocNetwork.CreateDefault();
+            BacDocNetwork.Current.Devices.Add(BacDocDevice.CreateVmaController(1004, 4, "VMA-4"));
+            try
             {
-                probe.Start();
-                probe.OpenConnectionAndScan();
+                _run(probe =>
+                {
+                    probe.Start();
+                    probe.OpenConnectionAndScan();
 
-                List<string> seen = probe.BoxFlowTest();
+                    List<string> seen = probe.BoxFlowTest().Where(p => p != "FrmVMAsWait").ToList();
 
-                // The stand-in network holds no VMA controller (families 0x0A01-0x0A03): the page lists none.
-                Assert.Equal(new[] { "Mainform", "NetworkForm", "MessageBoxForm" }, seen);
-                Assert.True(probe.Exit());
-            });
+                    // Only the VMA is listed, named by its family; its table's inputs give the parameters (5 steps,
+                    // 90 s stroke, one way, starting closed, settling 30 s instead of the file's 10).
+                    Assert.Equal(new[] { "Mainform", "NetworkForm", "device:FX VMA (4)", "FxVMAsStartModeForm",
+                        "row:FX VMA (4),4," + ActuatorStartingMode.Close + ",", "steps=5 stroke=90 hysteresis=0 mode=1 settling=30 eff=90",
+                        "FxVMAsTestParamsForm", "FxVMAsTestingForm" }, seen.Take(8));
+                    // The test ran on the VMA until it reported done (its end message answered); the results page
+                    // shows the flow of each step of its result (rated 100 l/s over 5 steps); test enable off again.
+                    Assert.Equal(new[] { "MessageBoxForm:Box Flow Test", "FxVMAsResultsForm",
+                        "row:FX VMA (4),4,0,20,40,60,80,100,100," + BoxFlowTestStatus.eAtSetpoint + "," }, seen.Skip(8));
+                    Assert.Equal(new byte[] { 0 }, BacDocNetwork.Current.FindDevice(1004).CustomPoints["FFFFFFFF:200100"]);
+                    Assert.True(probe.Exit());
+                });
+            }
+            finally
+            {
+                BacDocNetwork.Current = network;
+            }
         }
 
         [Fact]

@@ -289,6 +289,9 @@ namespace JALBERIO.CommPro.VMA.UI
             // to the log length.
             txtHistory.Text = txtHistory.Text + DateTime.Now.ToString("HH:mm:ss") + ": " + message + "\r\n";
             txtHistory.ScrollToCaret();
+            // Under Mono (X11) user32 is absent: ScrollToCaret has shown the last line.
+            if (Environment.OSVersion.Platform == PlatformID.Unix)
+                return;
             // Scrollbar thumb and content are both moved to the last line, so the newest entry
             // stays visible.
             SetScrollPos(this.txtHistory.Handle, SB_VERT, this.txtHistory.Lines.Length - 1, true);
