@@ -262,6 +262,89 @@ namespace N2Bus
             return true;
         }
 
+        /// <summary>The record of each Box Flow test item, by name (set with the test table).</summary>
+        public readonly Dictionary<string, int> BoxFlowItems = new Dictionary<string, int>();
+
+        /// <summary>
+        /// TestEnable written 1 while the test is idle (TestStatus 0) starts a test at state 1 (start
+        /// position); TestEnable 0 stops it (TestStatus 0).
+        /// </summary>
+        public void BoxFlowRecordWritten(int id, byte[] record)
+        {
+            int enable, status;
+            if (!BoxFlowItems.TryGetValue("TestEnable", out enable) || id != enable || !BoxFlowItems.TryGetValue("TestStatus", out status))
+                return;
+            if (record.Length == 0 || record[0] == 0)
+                Records[status] = new byte[] { 0 };
+            else if (Records[status][0] == 0)
+                Records[status] = new byte[] { 1 };
+        }
+
+        /// <summary>
+        /// Each read of TestStatus during a test moves the test on: 1 start position, 3 away from it,
+        /// 4 back to it (hysteresis both ways), 5 done; the end writes the result (file 1).
+        /// </summary>
+        public void BoxFlowRecordRead(int id)
+        {
+            int status;
+            if (!BoxFlowItems.TryGetValue("TestStatus", out status) || id != status)
+                return;
+            byte state = Records[status][0];
+            if (state != 1 && state != 3 && state != 4)
+                return;
+            bool twoWays = _boxFlowItem("TestHysteresis") != 0;
+            state = (byte)(state == 1 ? 3 : state == 3 && twoWays ? 4 : 5);
+            Records[status] = new byte[] { state };
+            if (state == 5)
+                BoxFlowFiles[1] = _boxFlowResult(twoWays);
+        }
+
+        /// <summary>
+        /// A test result (file 1): time stamp, test index, steps, hysteresis, starting mode, stroke time,
+        /// status (1 at set point), error summary, rated flow, data size, then the samples (position %,
+        /// flow), one for each step of each way from the start position; the flow follows the position.
+        /// </summary>
+        private byte[] _boxFlowResult(bool twoWays)
+        {
+            int steps = _boxFlowItem("StepsRequired");
+            int samples = twoWays ? 2 * steps + 1 : steps + 1;
+            float rated = _boxFlowItem("RatedBoxFlow");
+            byte[] r = new byte[20 + 8 * samples];
+            _putUInt32(r, 0, (uint)(DateTime.UtcNow - new DateTime(1970, 1, 1)).TotalSeconds);
+            r[5] = (byte)steps;
+            r[6] = (byte)(twoWays ? 1 : 0);
+            r[7] = (byte)_boxFlowItem("StartingMode");
+            _putSingle(r, 8, _boxFlowItem("TestStrokeTime"));
+            r[12] = 1;
+            r[13] = (byte)_boxFlowItem("ErrorSummary");
+            _putSingle(r, 14, rated);
+            r[18] = (byte)((8 * samples) >> 8); r[19] = (byte)(8 * samples);
+            for (int i = 0; i < samples; i++)
+            {
+                int step = i <= steps ? i : 2 * steps - i;
+                _putSingle(r, 20 + 8 * i, 100f * step / steps);
+                _putSingle(r, 24 + 8 * i, rated * step / steps);
+            }
+            return r;
+        }
+
+        /// <summary>A Box Flow item's record as an unsigned number, most significant byte first.</summary>
+        private int _boxFlowItem(string name)
+        {
+            int value = 0;
+            foreach (byte b in Records[BoxFlowItems[name]])
+                value = value * 256 + b;
+            return value;
+        }
+
+        private static void _putSingle(byte[] b, int pos, float v)
+        {
+            byte[] f = BitConverter.GetBytes(v);
+            if (BitConverter.IsLittleEndian)
+                Array.Reverse(f);
+            f.CopyTo(b, pos);
+        }
+
         /// <summary>
         /// The slave list record: slave count, count in this record, then flags and address of each.
         /// </summary>
@@ -477,9 +560,9 @@ namespace N2Bus
                 new object[] { 0, 0x2005, 108, "TestHysteresis", new byte[] { 0x00 } },
                 new object[] { 0, 0x2006, 8, "SettlingTime", new byte[] { 0x00, 0x1E } },
                 new object[] { 0, 0x2007, 8, "EffStrokeTime", new byte[] { 0x00, 0x5A } },
-                new object[] { 1, 0x2008, 8, "TestStatus", new byte[] { 0x00, 0x00 } },
+                new object[] { 1, 0x2008, 108, "TestStatus", new byte[] { 0x00 } },
                 new object[] { 1, 0x2009, 8, "ErrorSummary", new byte[] { 0x00, 0x00 } },
-                new object[] { 1, 0x200A, 15, "RatedBoxFlow", new byte[] { 0x00, 0x64 } } }, vma.Records);
+                new object[] { 1, 0x200A, 15, "RatedBoxFlow", new byte[] { 0x00, 0x64 } } }, vma);
             vma.AddPoint(1, 0, Float(0.0f));
             vma.AddPoint(3, 0, Float(0.0f));
 
@@ -495,7 +578,7 @@ namespace N2Bus
         /// item each: direction, reference at 2, type at 6, name at 8 last character first) whose item
         /// values (the last field of each item) go into the records.
         /// </summary>
-        public static byte[] BoxFlowTable(int id, int mode, object[][] items, Dictionary<int, byte[]> records)
+        public static byte[] BoxFlowTable(int id, int mode, object[][] items, N2Device device)
         {
             byte[] table = new byte[4 + 20 + 24 * items.Length];
             table[3] = 1;
@@ -512,7 +595,8 @@ namespace N2Bus
                 byte[] name = Encoding.ASCII.GetBytes((string)items[i][3]);
                 for (int c = 0; c < name.Length && c < 16; c++)
                     table[p + 23 - c] = name[c];
-                records[reference] = (byte[])items[i][4];
+                device.Records[reference] = (byte[])items[i][4];
+                device.BoxFlowItems[(string)items[i][3]] = reference;
             }
             return table;
         }
@@ -705,7 +789,10 @@ namespace N2Bus
             else if (id == 0xB001 || (id == 0xB003 && dev.BoxFlowFiles.Count > 0))
                 record = dev.ReadBoxFlowRecord(id, out last);
             else
+            {
                 dev.Records.TryGetValue(id, out record);
+                dev.BoxFlowRecordRead(id);
+            }
             if (record == null)
                 return _nak(NAK_INVALID_DATA);
             return _ack((last ? "01" : "00") + (record.Length).ToString("X4") + (2 * record.Length).ToString("X4") + _hexText(record));
@@ -741,6 +828,7 @@ namespace N2Bus
             if (id == 0xFFF8 && n >= 2)
                 _operationMode(dev, record[0], record[1]);
             dev.Records[id] = record;
+            dev.BoxFlowRecordWritten(id, record);
             dev.Download.Add(record);
             if (id == 0x0000 && record.Length >= 20)
                 dev.Records[0xFFFF] = _header(record);

@@ -218,7 +218,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.Procedures
                                 value = ItemToWrite.Item.Type.CreateValue(0);
 
                                 valueProvider.WriteCustomPointValue(addr, ItemToWrite.Reference, value);
-                                dev.NetStatusDuringTest = NetworkStatus.Undefined;
+                                dev.NetStatusDuringTest = NetworkStatus.Online;
                                 
                                 timer.Start();
 

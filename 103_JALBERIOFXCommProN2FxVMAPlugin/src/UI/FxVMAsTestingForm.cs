@@ -146,11 +146,11 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.UI {
             this.Cursor = Cursors.Default;
 
             MessageBox.Show(message2, sTitle);
-            // Only devices marked for testing count, and one that was unreachable during the test
+            // Only devices marked for testing count, and one that was online during the test
             // is enough to enable Next.
             foreach (IFxVMADeviceData data in _wizardManager.IFxVMADeviceDatas()) {
                 if (data.ToBeTested) {
-                    if (data.NetStatusDuringTest == NetworkStatus.Offline) {
+                    if (data.NetStatusDuringTest == NetworkStatus.Online) {
                         bRet = true;
                         break;
                     }
@@ -319,9 +319,11 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.UI {
                 txtHistory.ScrollToCaret();
 
                 // Bar 1 is the vertical scroll bar. Both calls move the view to the last line so
-                // the newest message stays visible.
-                SetScrollPos(this.txtHistory.Handle, 1, this.txtHistory.Lines.Length - 1, true);
-                SendMessage(this.txtHistory.Handle, EM_LINESCROLL, 0, this.txtHistory.Lines.Length - 1);
+                // the newest message stays visible. Under Mono (X11) user32 is absent.
+                if (Environment.OSVersion.Platform != PlatformID.Unix) {
+                    SetScrollPos(this.txtHistory.Handle, 1, this.txtHistory.Lines.Length - 1, true);
+                    SendMessage(this.txtHistory.Handle, EM_LINESCROLL, 0, this.txtHistory.Lines.Length - 1);
+                }
             }
         }
 
