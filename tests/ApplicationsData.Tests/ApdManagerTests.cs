@@ -6,6 +6,8 @@ using JALBERIO.Common.Application;
 using JALBERIO.Common.Events;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Macro;
+using JALBERIO.Common.Network;
+using JALBERIO.Common.Network.N2;
 using JALBERIO.FX.Applications.Data;
 using Xunit;
 
@@ -86,6 +88,38 @@ namespace ApplicationsData.Tests
             IApplicationElement devApp = (IApplicationElement)app.DeviceApplications[0];
             Assert.Equal(@"PGeneric_Profile\NVS\NV1", Source(devApp.Inputs[0]));
             Assert.Single(((ISource)devApp.Outputs[0]).Targets);
+        }
+
+        [Fact]
+        public void AnN2ProfileSavedLoadsBackWithEachPointInItsRegion()
+        {
+            XmlDocument apd = new XmlDocument();
+            apd.Load(Sample.File);
+            XmlDocumentFragment n2 = apd.CreateDocumentFragment();
+            n2.InnerXml = "<NetworkProfiles><N2Profile>" +
+                "<Region ID=\"2\"><Point Number=\"0\" SName=\"OSPPLYTM\" LName=\"nvoSupplyTemp\" PointKey=\"PGeneric_Profile\\NVS\\NV2\" /></Region>" +
+                "<Region ID=\"5\"><Point Number=\"1\" SName=\"OVLVePos\" LName=\"nvoValvePos\" PointKey=\"PGeneric_Profile\\NVS\\NV3\" /></Region>" +
+                "</N2Profile></NetworkProfiles>";
+            apd.DocumentElement.InsertAfter(n2, apd.SelectSingleNode("Configuration/ApplicationProfile"));
+            string dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+            Directory.CreateDirectory(dir);
+            string file = Path.Combine(dir, "AHUN2.apd");
+            apd.Save(file);
+
+            IApplication app = Load(file);
+            ApdManager.Save(app, file, eFileFormat.WCIIaSsc5XP, null);
+            IApplication reloaded = Load(file);
+            Directory.Delete(dir, true);
+
+            // The file's region IDs are the region numbers: 2 binary inputs, 5 analog data (float).
+            Assert.Equal("Region_2 nvoSupplyTemp 0|Region_5 nvoValvePos 1", Regions(app));
+            Assert.Equal(Regions(app), Regions(reloaded));
+        }
+
+        private static string Regions(IApplication app)
+        {
+            IN2Profile n2 = (IN2Profile)app.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2);
+            return string.Join("|", n2.Regions.SelectMany(r => r.Points.Select(p => "Region_" + (int)r.Index + " " + p.LongName + " " + p.ObjectNumber)));
         }
 
         private static string Points(IApplication app)

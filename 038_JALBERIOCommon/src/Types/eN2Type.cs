@@ -33,13 +33,13 @@ namespace JALBERIO.Common.Types
 
         // Members the callers use under these names.
         AI = Region_1,
-        AO = Region_3,
-        BI = Region_2,
+        AO = Region_2,
+        BI = Region_3,
         BO = Region_4,
-        AV = 101,
-        BV = 102,
-        MV = 103,
-        CUSTOM = 104,
+        AV = Region_5,
+        BV = Region_6,
+        MV = Region_7,
+        CUSTOM = Record,
         FLOAT = Region_1,
         SIGNED_INT = Region_3,
         INCR = Region_5,
@@ -73,6 +73,6 @@ namespace JALBERIO.Common.Types
         trend = Region_6,
         sequence = Region_7,
         extend = N2_ARRAY,
-        DigitalInput = 138,
+        DigitalInput = Region_1,
     }
 }
