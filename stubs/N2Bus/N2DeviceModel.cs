@@ -524,6 +524,9 @@ namespace N2Bus
             fx.Records[0xFB00] = new byte[] { 0x01, 0xF4, 0x00, 0x32, 0x03, 0xE8, 0x00, 0x00 };
             fx.Records[0xFC00] = new byte[] { 0x00, 0x80, 0x00, 0x40 };
             fx.Records[0xFFFF] = new byte[] { 0x00, 0x5A, 0x00, 0x17, 0x04, 0x01, 0x00, 0x00, 0x00, 0x00, 0x00, 0x01, 0, 0, 0, 0, 0, 0, 0, 0 };
+            // The application's holiday period (custom point of Data/Samples/AHUSampleN2.apd, record 0x6002):
+            // begin month and day, end month and day, status (1 unoccupied).
+            fx.Records[0x6002] = new byte[] { 12, 24, 1, 2, 1 };
             // Point numbers on the wire count from 0 (the .prn point address 1 is point 0).
             fx.AddPoint(1, 0, Float(21.5f));
             fx.AddPoint(1, 1, Float(18.0f));
