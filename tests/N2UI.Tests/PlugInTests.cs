@@ -60,5 +60,48 @@ namespace N2UI.Tests
             Assert.Equal(30, read.SettlingTime);
             Assert.Equal(90m, read.EffStrokeTime);
         }
+
+        [Fact]
+        public void BoxFlowTestRunsOnTheVmaAndShowsItsResult()
+        {
+            string[] row = null;
+            int messages = _app.Messages.Count;
+            _app.Answer<Mainform>(f => N2Program.Get<Button>(f, "_btnGo").PerformClick());
+            _app.Answer<NetworkForm>(f => N2Program.Get<Button>(f, "_btnGo").PerformClick());
+            // The start mode the VMA reports (Close) is kept.
+            _app.Answer<FxVMAsStartModeForm>(f => N2Program.Get<Button>(f, "_btnGo").PerformClick());
+            _app.Answer<FxVMAsTestParamsForm>(f => N2Program.Get<Button>(f, "_btnGo").PerformClick());
+            // The testing page turns Next on once its "test completed" box is answered.
+            _app.Answer<FxVMAsTestingForm>(f =>
+            {
+                Timer timer = new Timer { Interval = 200 };
+                timer.Tick += (s, e) =>
+                {
+                    if (!N2Program.Get<Button>(f, "_btnGo").Enabled)
+                        return;
+                    timer.Stop();
+                    N2Program.Get<Button>(f, "_btnGo").PerformClick();
+                };
+                timer.Start();
+            });
+            _app.AnswerMessageBox(DialogResult.OK);
+            // The results page has no Cancel: Next ends the wizard.
+            _app.Answer<FxVMAsResultsForm>(f =>
+            {
+                row = N2Program.Get<DataGridView>(f, "_dgResult").Rows[0].Cells.Cast<DataGridViewCell>().Select(c => string.Concat(c.Value)).ToArray();
+                N2Program.Get<Button>(f, "_btnGo").PerformClick();
+            });
+            _app.Click("JALBERIO.FXCommProN2.FxVMAPlugin.dll");
+
+            Assert.True(row != null, string.Join(" | ", _app.Messages.Concat(_app.Errors.Select(e => e.Message))));
+            Assert.Equal(messages + 1, _app.Messages.Count);
+            // Address, the flow at 0 %..100 % from the closed start, rated flow, status.
+            Assert.Equal(new[] { "2", "0", "20", "40", "60", "80", "100", "100", "eAtSetpoint" }, row.Skip(1).Take(9));
+            N2Bus.N2Device vma = _app.Bus.Model.Devices[2];
+            // The VMA kept its start mode, wrote its result (file 1) and had its test turned off at the end.
+            Assert.Equal(new byte[] { 1 }, vma.Records[0x2002]);
+            Assert.True(vma.BoxFlowFiles.ContainsKey(1));
+            Assert.Equal(new byte[] { 0 }, vma.Records[0x2001]);
+        }
     }
 }

@@ -282,10 +282,10 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.UI
                         {
                             if(item.Item.Name.Equals("StartingMode"))
                             {
-                                // The device input named "StartingMode" receives 1 for Open and 0
+                                // The device input named "StartingMode" receives 0 for Open and 1
                                 // for Close. BoxFlowTestParams is then given the same choice, so
                                 // both hold the same position.
-                                item.Item.Value = item.Item.Type.CreateValue(((DataGridViewComboBoxCell)(dataViewRow.Cells[2])).Value.ToString().Equals(ActuatorStartingMode.Open.ToString()) ? 1 : 0);
+                                item.Item.Value = item.Item.Type.CreateValue(((DataGridViewComboBoxCell)(dataViewRow.Cells[2])).Value.ToString().Equals(ActuatorStartingMode.Open.ToString()) ? 0 : 1);
                                 break;
                             }
                         }
