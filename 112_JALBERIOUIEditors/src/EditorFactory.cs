@@ -42,21 +42,10 @@ namespace JALBERIO.UI.Editors
                     }
                     break;
                 case eEditingType._IP_NUMERIC:
-                    editor = new FrmIPAddress(item.Name, item.Type as INumericType, item.Value as INumericValue);
+                    editor = new JALBERIO.Common.Types.UI.FrmIPAddress(item);
                     break;
                 case eEditingType._ENUM:
-                    {
-                        // A type override takes precedence over the declared type for the choice
-                        // list. The cast assumes every enum item implements IOverridableItem.
-                        if (((IOverridableItem)item).TypeOverride != null)
-                        {
-                            editor = new FrmEnum(item.Name, ((IOverridableItem)item).TypeOverride as IEnumType, item.Value as IEnumValue);
-                        }
-                        else
-                        {
-                            editor = new FrmEnum(item.Name, item.Type as IEnumType, item.Value as IEnumValue);
-                        }
-                    }
+                    editor = new JALBERIO.Common.Types.UI.FrmEnum(item);
                     break;
                 case eEditingType._TEXT:
                     editor = new FrmText(item.Name, item.Type as ITextType, item.Value as ITextValue);
@@ -65,6 +54,7 @@ namespace JALBERIO.UI.Editors
                     editor = new FrmBitfield(item.Name, item.Type as INumericType, item.Value as INumericValue);
                     break;
                 case eEditingType._STRUCT:
+                case eEditingType.TimeStateAndTimerValue:
                 // PID settings are edited as grouped values with the same dialog as structs, so
                 // they also need the unit system.
                 case eEditingType._PID:
@@ -84,7 +74,7 @@ namespace JALBERIO.UI.Editors
                     // ISignalType.
                     if ((type as ISignalType).ChannelType == JALBERIO.Common.Devices.eChannelType.DIGITAL)
                     {
-                        editor = new FrmDigital(item.Name, item.Type as IEnumType, item.Value as IEnumValue);
+                        editor = new JALBERIO.Common.Types.UI.FrmDigital(item);
                     }
                     else
                     {

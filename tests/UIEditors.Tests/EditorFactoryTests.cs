@@ -48,6 +48,7 @@ namespace UIEditors.Tests
                 Tuple.Create((IItem)Leaf("location", new TextType("SNVT_36", 31), "hall"), "FrmText"),
                 Tuple.Create((IItem)Leaf("alarms", new NumType("N2_Region_2", eEditingType._BITFIELD, 0, 255) { Length = 1 }, 5), "FrmBitfield"),
                 Tuple.Create((IItem)new StructItem("loop", new StructType("SNVT_95", eEditingType._STRUCT, new NumType("N2_Region_2", eEditingType._NUMERIC, 0, 100))), "FrmStructItem"),
+                Tuple.Create(ItemBuilder.Build("switch", TypeBuilder.GetInstance().Build("95")), "FrmStructItem"),
                 Tuple.Create((IItem)new StructItem("pid", new StructType("PID", eEditingType._PID, new NumType("N2_Region_2", eEditingType._NUMERIC, 0, 100))), "FrmStructItem"),
                 Tuple.Create((IItem)new StructItem("program", SchedulerTests.OnOffType()), "FrmSchedulerEditor"),
                 Tuple.Create((IItem)Leaf("pump", pump, 1), "FrmDigital"),
@@ -78,6 +79,13 @@ namespace UIEditors.Tests
             UiDriver.Click((Form)editor, "setValueBt");
             mode.Value = editor.Value;
             Assert.Equal(2, ((IEnumValue)mode.Value).ToNumeric());
+
+            // A shipped enum type (SNVT_occupancy) makes the value from the text its list shows.
+            IItem occupancy = ItemBuilder.Build("occupancy", TypeBuilder.GetInstance().Build("109"));
+            editor = Edit(occupancy);
+            UiDriver.Find<ComboBox>((Form)editor, "cmbStates").SelectedIndex = 3;
+            UiDriver.Click((Form)editor, "setValueBt");
+            Assert.Equal(3, ((IEnumValue)editor.Value).ToNumeric());
 
             Item location = Leaf("location", new TextType("SNVT_36", 31), "hall");
             editor = Edit(location);

@@ -104,6 +104,8 @@ namespace UIEditors.Tests
     class State : NameValueCouple<int, string>, IState
     {
         public State(string name, int value) : base(name, value) { }
+        // The text a state shows in a list is the one its type's CreateValue(string) reads back.
+        public override string ToString() => Name;
     }
 
     class StateList : ReadOnlyList<IState>, IStates

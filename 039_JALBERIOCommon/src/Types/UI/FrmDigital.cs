@@ -15,17 +15,17 @@ namespace JALBERIO.Common.Types.UI
 	/// Editor for a binary value. Callers read Value after ShowEditor; it changes only when OK is
 	/// pressed.
 	/// </summary>
-	public class FrmDigital : System.Windows.Forms.Form, IFormEditor
+	public class FrmDigital : System.Windows.Forms.Form, IFormEditor, IItemEditor
 	{
 		#region Variables
-		private DigitalType _digitType = null;
+		private IEnumType _digitType = null;
 		private IEnumValue _enumValue = null;
 		private string _name = null;
 		#endregion
 
 		#region Constructors - destructor
 
-		internal FrmDigital(IItem item)
+		public FrmDigital(IItem item)
 		{
 			//
 			// Required for Windows Form Designer support
@@ -33,9 +33,9 @@ namespace JALBERIO.Common.Types.UI
 			InitializeComponent();
 
 			_name = item.Name;
-			// item.Type must be a DigitalType and item.Value an IEnumValue, or these casts throw.
+			// item.Type must be an IEnumType and item.Value an IEnumValue, or these casts throw.
 			// A null value is shown as Off.
-			_digitType = (DigitalType)item.Type;
+			_digitType = (IEnumType)item.Type;
 			_enumValue = (IEnumValue)item.Value;
 
 			load();
@@ -100,6 +100,18 @@ namespace JALBERIO.Common.Types.UI
 		{
 			// A binary value has no units, so the unit system is ignored.
 			set	{  }
+		}
+
+		public System.Windows.Forms.Control ControlOwner
+		{
+			get { return this.Owner; }
+			set { this.Owner = value as Form; }
+		}
+
+		public System.Windows.Forms.FormStartPosition StartPos
+		{
+			get { return this.StartPosition; }
+			set { this.StartPosition = value; }
 		}
 
 		DialogResult IFormEditor.DialogResult

@@ -9,7 +9,7 @@ namespace JALBERIO.Common.Types.UI
     /// <summary>
     /// Dialog that lets the user pick one state of an enumerated value from a list.
     /// </summary>
-    public class FrmEnum : Form, IFormEditor
+    public class FrmEnum : Form, IFormEditor, IItemEditor
     {
         private System.Windows.Forms.ComboBox cmbStates;
         private System.Windows.Forms.Button btnCancel;
@@ -108,7 +108,7 @@ namespace JALBERIO.Common.Types.UI
 
         private System.ComponentModel.IContainer components = null;
 
-        internal FrmEnum(IItem item)
+        public FrmEnum(IItem item)
         {
             InitializeComponent();
             if (item.Name != null && item.Name != "") this.lblVarName.Text = item.Name;
@@ -197,6 +197,18 @@ namespace JALBERIO.Common.Types.UI
         public JALBERIO.Common.UoM.MeasureSystem UnitsSystem
         {
             set { }
+        }
+
+        public System.Windows.Forms.Control ControlOwner
+        {
+            get { return this.Owner; }
+            set { this.Owner = value as Form; }
+        }
+
+        public System.Windows.Forms.FormStartPosition StartPos
+        {
+            get { return this.StartPosition; }
+            set { this.StartPosition = value; }
         }
 
         #endregion

@@ -14,7 +14,7 @@ namespace JALBERIO.Common.Types.UI
 	/// Modal editor that shows a numeric value as a dotted IP address and writes back a new value
 	/// of the same numeric type on OK.
 	/// </summary>
-	public class FrmIPAddress : System.Windows.Forms.Form, IFormEditor
+	public class FrmIPAddress : System.Windows.Forms.Form, IFormEditor, IItemEditor
 	{
         private INumericType	_numType;
         private INumericValue   _numValue;
@@ -24,7 +24,7 @@ namespace JALBERIO.Common.Types.UI
         private System.Windows.Forms.TextBox txtIP;
         private IPAddress       _ipAddress;
 
-        internal FrmIPAddress(IItem item)
+        public FrmIPAddress(IItem item)
 		{
 			InitializeComponent();
 
@@ -39,7 +39,7 @@ namespace JALBERIO.Common.Types.UI
         public IValue Value
         {
             get{ return _numValue; }
-            set{ _numValue = (NumericValue)value;
+            set{ _numValue = (INumericValue)value;
                  // The number is passed to IPAddress(long) as is, so its bytes map to the address
                  // in the order that constructor uses; OK reverses this through Address.
                  _ipAddress = new IPAddress(System.Convert.ToInt64(_numValue.InternalValue));
@@ -54,6 +54,18 @@ namespace JALBERIO.Common.Types.UI
         public MeasureSystem UnitsSystem
         {
             set{}
+        }
+
+        public System.Windows.Forms.Control ControlOwner
+        {
+            get { return this.Owner; }
+            set { this.Owner = value as Form; }
+        }
+
+        public System.Windows.Forms.FormStartPosition StartPos
+        {
+            get { return this.StartPosition; }
+            set { this.StartPosition = value; }
         }
         #endregion
 
