@@ -261,6 +261,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
 
 		private void _ShowDiagnostics()
 		{
+			this.diagnosticsGrid.Rows.Clear();
 			foreach (IP2PBinding binding in _p2pManager.Bindings)
 			{
 				var row = new DiagnosticBindingRow(binding);

@@ -577,10 +577,19 @@ namespace JALBERIOBacDocLib
                     _files[fileInstance] = new byte[0];
                     DeviceObject.Properties[SYSTEM_STATUS] = "3";
                     return _resultReply(request, 0);
-                case 1: // end file download
+                case 1: // end file download: a new P2P table starts with fresh diagnostics
                     DeviceObject.Properties[SYSTEM_STATUS] = "0";
+                    if (fileInstance == ((P2P_TYPE << 22) | 1))
+                    {
+                        _files[(P2P_TYPE << 22) | 2] = new byte[0];
+                    }
                     return _resultReply(request, 0);
-                case 2: // start file upload
+                case 2: // start file upload (the P2P diagnostics as the table's last run left them)
+                    if (fileInstance == ((P2P_TYPE << 22) | 2))
+                    {
+                        _runP2PTable();
+                    }
+                    return _resultReply(request, (byte)(_files.ContainsKey(fileInstance) ? 0 : 1));
                 case 3: // end file upload
                     return _resultReply(request, (byte)(_files.ContainsKey(fileInstance) ? 0 : 1));
                 case 4: // write custom point data
@@ -867,6 +876,68 @@ namespace JALBERIOBacDocLib
                 Array.Reverse(value);
             }
             value.CopyTo(target, position);
+        }
+
+        /// <summary>
+        /// One run of the P2P table (a 8-byte header, the binding count first; 32 bytes a binding: server
+        /// device at 0, its object at 4, property at 8, flags at 29: 2 RPM, 4 COV, 8 push): each binding's
+        /// server is asked once. The diagnostics (a 2-byte count, 10 bytes a binding: state, sub-state,
+        /// last failure time (year since 2000, month, day, hour, minute, second from bit 26 down), error
+        /// type and class, error code, failure count) keep the last failure of each binding; a server
+        /// missing or offline is no answer, a missing object or property an error.
+        /// </summary>
+        private void _runP2PTable()
+        {
+            byte[] table = GetFile((P2P_TYPE << 22) | 1) ?? new byte[0];
+            byte[] last = GetFile((P2P_TYPE << 22) | 2) ?? new byte[0];
+            int count = table.Length < 8 ? 0 : (table[0] << 8) | table[1];
+            byte[] diagnostics = new byte[2 + 10 * count];
+            diagnostics[0] = (byte)(count >> 8);
+            diagnostics[1] = (byte)count;
+            if (last.Length == diagnostics.Length)
+            {
+                Array.Copy(last, diagnostics, last.Length);
+            }
+            for (int i = 0; i < count && table.Length >= 8 + 32 * (i + 1); i++)
+            {
+                int e = 8 + 32 * i, d = 2 + 10 * i;
+                int server = ((table[e + 1] & 0x3F) << 16) | (table[e + 2] << 8) | table[e + 3];
+                int objId = (table[e + 4] << 24) | (table[e + 5] << 16) | (table[e + 6] << 8) | table[e + 7];
+                int propId = (table[e + 8] << 8) | table[e + 9];
+                int flags = table[e + 29];
+                BacDocDevice device = BacDocNetwork.Current.FindDevice(server);
+                BacDocObject o = device == null ? null : device.FindObject((objId >> 22) & 0x3FF, objId & 0x3FFFFF);
+                int errorInfo = 0, errorCode = 0;
+                if (device == null || !device.Online)
+                {
+                    errorInfo = 0x40;
+                }
+                else if (o == null)
+                {
+                    errorInfo = 0x11;
+                    errorCode = UNKNOWN_OBJECT;
+                }
+                else if (!o.Properties.ContainsKey(propId))
+                {
+                    errorInfo = 0x12;
+                    errorCode = UNKNOWN_PROPERTY;
+                }
+                // Push, pull by COV, by read property multiple, by read property; offline while unanswered.
+                diagnostics[d] = (byte)(errorInfo == 0x40 ? 5 : (flags & 8) != 0 ? 1 : (flags & 4) != 0 ? 2 : (flags & 2) != 0 ? 3 : 4);
+                diagnostics[d + 1] = (byte)(errorInfo == 0x40 ? 1 : 0);
+                if (errorInfo != 0)
+                {
+                    DateTime now = DateTime.Now;
+                    int time = ((now.Year - 2000) << 26) | (now.Month << 22) | (now.Day << 17) | (now.Hour << 12) | (now.Minute << 6) | now.Second;
+                    _putBigEndian(diagnostics, d + 2, BitConverter.GetBytes(time));
+                    diagnostics[d + 6] = (byte)errorInfo;
+                    diagnostics[d + 7] = (byte)errorCode;
+                    int failures = ((diagnostics[d + 8] << 8) | diagnostics[d + 9]) + 1;
+                    diagnostics[d + 8] = (byte)(failures >> 8);
+                    diagnostics[d + 9] = (byte)failures;
+                }
+            }
+            _files[(P2P_TYPE << 22) | 2] = diagnostics;
         }
 
         /// <summary>

@@ -64,6 +64,33 @@ namespace BACnetUI.Tests
         }
 
         private string _server;
+        private string _path;
+        private readonly Dictionary<Form, DateTime> _fileDialogs = new Dictionary<Form, DateTime>();
+
+        /// <summary>A menu item of the window that opens a file dialog, which gets the path.</summary>
+        public void ClickFile(string item, string path, params DialogResult[] answers)
+        {
+            _path = path;
+            Click(item, answers);
+        }
+
+        /// <summary>A menu item of the diagnostics window.</summary>
+        public void ClickDiagnostics(string item, params DialogResult[] answers)
+        {
+            Form diagnostics = Application.OpenForms.Cast<Form>().First(f => f.GetType().Name == "FrmDiagnostics");
+            object button = _field(diagnostics, item);
+            _onWindowThread(_window(), answers, delegate { button.GetType().GetMethod("RaiseClick").Invoke(button, null); });
+        }
+
+        /// <summary>The rows of the diagnostics window, its cells as shown; null while it is not shown.</summary>
+        public string[] Diagnostics()
+        {
+            Form diagnostics = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "FrmDiagnostics" && f.Visible);
+            if (diagnostics == null)
+                return null;
+            return ((DataGridView)_field(diagnostics, "diagnosticsGrid")).Rows.Cast<DataGridViewRow>()
+                .Select(row => string.Join("|", row.Cells.Cast<DataGridViewCell>().Select(c => Convert.ToString(c.Value)))).ToArray();
+        }
 
         /// <summary>The dialogs open over the window (the window itself is shown modal by the plug-in).</summary>
         public string[] Dialogs()
@@ -104,14 +131,31 @@ namespace BACnetUI.Tests
                 Type menuType = bindings.GetType().Assembly.GetType("JALBERIO.FXCommProBACnet.UI.P2PPlugin.BindingContextMenu");
                 object menu = Activator.CreateInstance(menuType, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance, null, new object[] { bindings, node }, null);
                 ((ContextMenuStrip)menuType.BaseType.GetField("_menu", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(menu)).Items[0].PerformClick();
-                // A press on the "..." part of the new row's server object cell, then the click.
                 DataGridView grid = (DataGridView)_field(window, "dgvObjectBindings");
-                int row = grid.Rows.Count - 1;
-                DataGridViewCell cell = grid.Rows[row].Cells[2];
-                cell.GetType().GetField("_clicked", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(cell, true);
-                typeof(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { new DataGridViewCellEventArgs(2, row) });
-                cell.GetType().GetField("_clicked", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(cell, false);
+                _press(grid, grid.Rows.Count - 1, 2);
             });
+        }
+
+        /// <summary>The last row's server device button, answered with the server of that name; then its server object button.</summary>
+        public void PickServer(string server)
+        {
+            Form window = _window();
+            _server = server;
+            _onWindowThread(window, new DialogResult[0], delegate
+            {
+                DataGridView grid = (DataGridView)_field(window, "dgvObjectBindings");
+                _press(grid, grid.Rows.Count - 1, 1);
+                _press(grid, grid.Rows.Count - 1, 2);
+            });
+        }
+
+        /// <summary>A press on the "..." part of a row's button cell, then the click.</summary>
+        private static void _press(DataGridView grid, int row, int column)
+        {
+            DataGridViewCell cell = grid.Rows[row].Cells[column];
+            cell.GetType().GetField("_clicked", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(cell, true);
+            typeof(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { new DataGridViewCellEventArgs(column, row) });
+            cell.GetType().GetField("_clicked", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(cell, false);
         }
 
         private static IEnumerable<TreeNode> _nodes(TreeNodeCollection nodes)
@@ -167,12 +211,44 @@ namespace BACnetUI.Tests
                     if (ok.Enabled)
                         ok.PerformClick();
                     break;
+                case "DialogForm":
+                    _answerFile(dialog);
+                    break;
+                case "FrmSelectServerDevice":
+                    foreach (ListViewItem server in ((ListView)_field(dialog, "_lvServers")).Items)
+                        server.Selected = server.Text == _server;
+                    ((Button)_field(dialog, "_btnOK")).PerformClick();
+                    break;
                 case "FrmSelectServerObject":
                     TreeView profile = (TreeView)_field(dialog, "_tvServerProfile");
                     profile.SelectedNode = _nodes(profile.Nodes).First(n => n.GetType().Name == "BindableTreeNode");
                     ((Button)_field(dialog, "_btnOK")).PerformClick();
                     break;
             }
+        }
+
+        /// <summary>
+        /// Mono's open/save dialog, as MainWindowProbe answers it: once it has listed its folder it is
+        /// sent to the file's folder with the file's name; once that is listed, Open/Save is pressed.
+        /// </summary>
+        private void _answerFile(Form dialog)
+        {
+            if (!_fileDialogs.ContainsKey(dialog))
+                _fileDialogs[dialog] = DateTime.Now;
+            BindingFlags flags = BindingFlags.Instance | BindingFlags.NonPublic;
+            object owner = dialog.GetType().GetField("owner", flags).GetValue(dialog);
+            object view = typeof(FileDialog).GetField("mwfFileView", flags).GetValue(owner);
+            object vfs = view.GetType().GetField("vfs", flags).GetValue(view);
+            Thread worker = (Thread)vfs.GetType().GetField("worker", flags).GetValue(vfs);
+            if ((DateTime.Now - _fileDialogs[dialog]).TotalMilliseconds < 300 || (worker != null && worker.IsAlive))
+                return;
+            if (_fileDialogs[dialog] != DateTime.MinValue)
+            {
+                typeof(FileDialog).GetMethod("SetFileAndDirectory", flags).Invoke(owner, new object[] { _path });
+                _fileDialogs[dialog] = DateTime.MinValue;
+            }
+            else
+                ((Button)typeof(FileDialog).GetField("openSaveButton", flags).GetValue(owner)).PerformClick();
         }
 
         /// <summary>The titles of the message boxes answered since the last click.</summary>
@@ -246,12 +322,17 @@ namespace BACnetUI.Tests
 
     public class P2PTests
     {
-        [Fact]
-        public void ABindingMadeInThePluginIsDownloadedToTheControllerAndUploadedBack()
+        /// <summary>
+        /// Starts the program, scans, opens the plug-in on the FX15 and, as the user does, adds the FX07
+        /// (Network > Add devices) and binds TempSetpoint from the client profile's menu: the row is bound
+        /// to the single server (auto-bind), its server object picked. Then runs the test, which gives the
+        /// driver of the plug-in window open at its end, and closes the plug-in and the program.
+        /// </summary>
+        private static void _run(Func<MainWindowProbe, P2PPluginDriver, P2PPluginDriver> test)
         {
             string previous = Directory.GetCurrentDirectory();
             MainWindowProbe probe = new MainWindowProbe();
-            P2PPluginDriver driver = null;
+            P2PPluginDriver driver = _current = null;
             try
             {
                 // The engine's P2P manager is one per process and keeps the first network manager it was
@@ -260,21 +341,53 @@ namespace BACnetUI.Tests
                     .GetField("_manager", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
                 probe.Start();
                 probe.OpenConnectionAndScan();
-                driver = probe.OpenPeerToPeer(1001);
-                Assert.NotNull(driver);
-                string[] window = null;
-                Assert.True(probe.PumpUntil(() => (window = driver.Window()) != null));
-                Assert.Equal("FX15 (1)", window[1]);
-                Assert.Contains("OBJ_ANALOG_VALUE:1", window);
+                driver = _open(probe);
+                Assert.Equal("FX15 (1)", driver.Window()[1]);
+                Assert.Contains("OBJ_ANALOG_VALUE:1", driver.Window());
 
-                // Network > Add devices: FX07 is read and listed as a server. Bind on a client object makes a
-                // row bound to that single server (auto-bind); its server object is picked.
                 driver.AddDevice("FX07 (2)");
                 Assert.True(probe.PumpUntil(() => driver.Window().Contains("server:FX07 (2)") && driver.Dialogs().Length == 0));
                 driver.Bind("TempSetpoint");
                 Assert.True(probe.PumpUntil(() => probe.ServicesManager().P2PManager.Bindings.Count == 1));
                 Assert.Contains(driver.Window(), l => l.StartsWith("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),"));
 
+                driver = test(probe, driver);
+
+                // File > Close, Yes: the plug-in closes and tells the program.
+                driver.Click("menuItemClose", DialogResult.Yes);
+                Assert.True(probe.PumpUntil(() => !probe.PeerToPeerOpen()));
+                Assert.True(probe.Exit());
+            }
+            finally
+            {
+                if (_current != null && probe.PeerToPeerOpen())
+                {
+                    _current.CloseAll();
+                    probe.PumpUntil(() => !probe.PeerToPeerOpen());
+                    probe.Exit();
+                }
+                BacDocNetwork.Current.FindDevice(1002).Online = true;
+                Directory.SetCurrentDirectory(previous);
+            }
+        }
+
+        /// <summary>The driver of the plug-in window open last.</summary>
+        private static P2PPluginDriver _current;
+
+        /// <summary>Controller menu > Peer to peer on the FX15; the driver once the window is shown.</summary>
+        private static P2PPluginDriver _open(MainWindowProbe probe)
+        {
+            P2PPluginDriver driver = _current = probe.OpenPeerToPeer(1001);
+            Assert.NotNull(driver);
+            Assert.True(probe.PumpUntil(() => driver.Window() != null));
+            return driver;
+        }
+
+        [Fact]
+        public void ABindingMadeInThePluginIsDownloadedToTheControllerAndUploadedBack()
+        {
+            _run((probe, driver) =>
+            {
                 // Network > Download: the table compiled from the bindings goes to the controller's P2P table
                 // object; the plug-in reports it and asks whether to close (No).
                 byte[] compiled = probe.ServicesManager().P2PManager.Compile();
@@ -289,22 +402,112 @@ namespace BACnetUI.Tests
                 Assert.Equal(new[] { "Success" }, driver.Answered());
                 Assert.Equal(compiled, probe.ServicesManager().P2PManager.Compile());
                 Assert.Contains(driver.Window(), l => l.StartsWith("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),"));
+                return driver;
+            });
+        }
 
-                // File > Close, Yes: the plug-in closes and tells the program.
-                driver.Click("menuItemClose", DialogResult.Yes);
-                Assert.True(probe.PumpUntil(() => !probe.PeerToPeerOpen()));
-                Assert.True(probe.Exit());
+        [Fact]
+        public void BindingsSavedToAP2PFileAreRestoredByOpenInTheReopenedPluginAndReported()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), "b19-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            try
+            {
+                _run((probe, driver) =>
+                {
+                    // With a second server added, Bind on FanEnable leaves the row without a server
+                    // (auto-bind takes a single server only); its server button offers both, FX07 is picked.
+                    driver.AddDevice("Device (3)");
+                    Assert.True(probe.PumpUntil(() => driver.Window().Count(l => l.StartsWith("server:")) == 2 && driver.Dialogs().Length == 0));
+                    driver.Bind("FanEnable");
+                    Assert.True(probe.PumpUntil(() => driver.Window().Any(l => l.StartsWith("binding:FanEnable")) && driver.Dialogs().Length == 0));
+                    Assert.Contains("binding:FanEnable (1),,,", string.Join("\n", driver.Window()));
+                    Assert.Single(probe.ServicesManager().P2PManager.Bindings);
+                    driver.PickServer("FX07 (2)");
+                    Assert.True(probe.PumpUntil(() => probe.ServicesManager().P2PManager.Bindings.Count == 2 && driver.Dialogs().Length == 0));
+                    Assert.Contains(driver.Window(), l => l.StartsWith("binding:FanEnable (1),FX07 (2),FanEnable (1),"));
+
+                    // File > Save: the compiled table, one byte a line.
+                    byte[] compiled = probe.ServicesManager().P2PManager.Compile();
+                    string table = Path.Combine(folder, "AHU.p2p");
+                    driver.ClickFile("menuItemSave", table);
+                    string[] lines = new string[0];
+                    Assert.True(probe.PumpUntil(() => File.Exists(table) && (lines = File.ReadAllLines(table)).Length > 0 && driver.Dialogs().Length == 0));
+                    Assert.Equal(compiled.Select(b => b.ToString()).ToArray(), lines);
+
+                    // File > Close, Yes, and Peer to peer again: the plug-in starts without bindings.
+                    driver.Click("menuItemClose", DialogResult.Yes);
+                    Assert.True(probe.PumpUntil(() => !probe.PeerToPeerOpen()));
+                    Assert.Empty(probe.ServicesManager().P2PManager.Bindings);
+                    driver = _open(probe);
+                    Assert.Contains("server:FX07 (2)", driver.Window());
+                    Assert.DoesNotContain(driver.Window(), l => l.StartsWith("binding:"));
+
+                    // File > Open the .p2p: the bindings are back in the grid and in the table.
+                    driver.ClickFile("menuItemOpen", table);
+                    Assert.True(probe.PumpUntil(() => driver.Window().Count(l => l.StartsWith("binding:")) == 2 && driver.Dialogs().Length == 0));
+                    Assert.Contains(driver.Window(), l => l.StartsWith("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),"));
+                    Assert.Contains(driver.Window(), l => l.StartsWith("binding:FanEnable (1),FX07 (2),FanEnable (1),"));
+                    Assert.Equal(compiled, probe.ServicesManager().P2PManager.Compile());
+
+                    // File > Save report: the table's header and its bindings.
+                    string report = Path.Combine(folder, "AHU.csv");
+                    driver.ClickFile("menuItemReport", report);
+                    Assert.True(probe.PumpUntil(() => File.Exists(report) && (lines = File.ReadAllLines(report)).Length > 0 && driver.Dialogs().Length == 0));
+                    Assert.Equal(8, lines.Length);
+                    Assert.Equal("2;0;3;" + ((compiled[4] << 8) | compiled[5]), lines[1]);
+                    Assert.StartsWith("FX15 (1) [1];TempSetpoint [1];", lines[6]);
+                    Assert.Contains(";FX07 (2) [2];SupplyTemp [1];", lines[6]);
+                    Assert.StartsWith("FX15 (1) [1];FanEnable [1];", lines[7]);
+                    Assert.Contains(";FX07 (2) [2];FanEnable [1];", lines[7]);
+                    Assert.All(lines.Skip(6), l => Assert.EndsWith(";16", l));
+                    return driver;
+                });
             }
             finally
             {
-                if (driver != null && probe.PeerToPeerOpen())
-                {
-                    driver.CloseAll();
-                    probe.PumpUntil(() => !probe.PeerToPeerOpen());
-                    probe.Exit();
-                }
-                Directory.SetCurrentDirectory(previous);
+                Directory.Delete(folder, true);
             }
+        }
+
+        [Fact]
+        public void DiagnosticsUploadedFromTheControllerShowHowItsBindingsRan()
+        {
+            _run((probe, driver) =>
+            {
+                driver.Click("menuItemDownload", DialogResult.OK, DialogResult.No);
+                Assert.True(probe.PumpUntil(() => driver.Answered().Length == 2));
+
+                // The server is offline while the controller runs its table: Network > Upload diagnostics
+                // shows the binding offline, unanswered, with the time of its failure.
+                BacDocNetwork.Current.FindDevice(1002).Online = false;
+                DateTime before = DateTime.Now.AddSeconds(-1);
+                driver.Click("menuItemDiagnostics");
+                string[] rows = null;
+                Assert.True(probe.PumpUntil(() => (rows = driver.Diagnostics()) != null && rows.Length > 0));
+                DateTime after = DateTime.Now;
+                Assert.Single(rows);
+                string[] cells = rows[0].Split('|');
+                Assert.Equal(new[] { "Offline", "Waiting for a response" }, cells.Skip(4).Take(2));
+                DateTime failure = DateTime.Parse(cells[6]);
+                Assert.InRange(failure, before, after);
+                Assert.Equal(new[] { "No answer", "", "", "1" }, cells.Skip(7));
+
+                // Back online: the next upload shows it pulling by read property, the last failure kept.
+                BacDocNetwork.Current.FindDevice(1002).Online = true;
+                driver.Click("menuItemDiagnostics");
+                Assert.True(probe.PumpUntil(() => (rows = driver.Diagnostics()) != null && rows.Any(r => r.Contains("|Idle|"))));
+                Assert.Single(rows);
+                cells = rows[0].Split('|');
+                Assert.Equal(new[] { "Pull (read property)", "Idle" }, cells.Skip(4).Take(2));
+                Assert.Equal(failure, DateTime.Parse(cells[6]));
+                Assert.Equal(new[] { "No answer", "", "", "1" }, cells.Skip(7));
+
+                // Its File > Close, Yes.
+                driver.ClickDiagnostics("menuItemExit", DialogResult.Yes);
+                Assert.True(probe.PumpUntil(() => driver.Diagnostics() == null && driver.Dialogs().Length == 0));
+                return driver;
+            });
         }
     }
 }

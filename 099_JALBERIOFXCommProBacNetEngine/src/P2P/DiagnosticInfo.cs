@@ -44,15 +44,14 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P
            if (lastFailureTime != 0)
            {
               // Packed layout from bit 31 down: year-2000 (6 bits), month (4), day (5), hour (5),
-              // minute (6), then seconds in the low 5 bits. Example: year field 24, month 3 and
-              // day 15 give 2024-03-15. Bits 5 and 11 are not read. Out-of-range fields make the
-              // DateTime constructor throw.
+              // minute (6), then seconds in the low 6 bits. Example: year field 24, month 3 and
+              // day 15 give 2024-03-15. Out-of-range fields make the DateTime constructor throw.
               int year = ((lastFailureTime >> 26) & 0x3F) + 2000;
               int month = ((lastFailureTime >> 22) & 0x0F);
               int day = ((lastFailureTime >> 17) & 0x1F);
               int hour = ((lastFailureTime >> 12) & 0x1F);
               int minutes = ((lastFailureTime >> 6) & 0x3F);
-              int seconds = ((lastFailureTime >> 0) & 0x1F);
+              int seconds = ((lastFailureTime >> 0) & 0x3F);
               dt = new DateTime(year, month, day, hour, minutes, seconds);
            }
            return (dt);
