@@ -116,6 +116,18 @@ namespace ApplicationsData.Tests
             Assert.Equal(Regions(app), Regions(reloaded));
         }
 
+        [Fact]
+        public void ATrendOnAnObjectOutputFindsItsItem()
+        {
+            // The trends builder looks the key up among the network items and the objects' items.
+            string apd = File.ReadAllText(Sample.File).Replace("<Trend ItemKey=\"PGeneric_Profile\\NVS\\NV2\"", "<Trend ItemKey=\"D1/O1\\ROU\\Value\"");
+            Assert.Contains("<Trend ItemKey=\"D1/O1", apd);
+
+            IApplication app = new ApdManager().LoadApplication(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(apd)), new ParseContext(true), null);
+
+            Assert.Same(Object(app, "O_AI_ID").Outputs.First(o => o.Name == "Value"), app.DeviceApplications[0].TrendContainer.Trends[0].TrendedItem);
+        }
+
         private static string Regions(IApplication app)
         {
             IN2Profile n2 = (IN2Profile)app.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2);

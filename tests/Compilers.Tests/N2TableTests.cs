@@ -12,6 +12,8 @@ using Xunit;
 
 namespace Compilers.Tests
 {
+    // FactoryRepository builds its factories unsynchronized: tests that use it run one at a time.
+    [Collection("FactoryRepository")]
     public class N2TableTests
     {
         /// <summary>

@@ -88,5 +88,35 @@ namespace PlugInsLON.Tests
             Assert.True(File.Exists(Path.Combine(folder, "LONTESTS_UCPTS.XML")));
             Assert.Contains("LONTESTS_UCPTS.XML", profile);
         }
+
+        /// <summary>
+        /// The program ID tab's "Standard LonMark certified" choice gives the profile a program ID of format 8.
+        /// </summary>
+        [Fact]
+        public void TheLonMarkCertifiedChoiceWritesAFormat8ProgramID()
+        {
+            string apd = File.ReadAllText(Host.SampleApd);
+            WrapperPlugInLON lon = new WrapperPlugInLON();
+            string device = "FX15";
+            lon.Initialize(ref device, "SI", Host.DataPath);
+
+            string profile = "";
+            Host.WhenShown<SelectMapping>(selection =>
+            {
+                ((RadioButton)Field(selection, "btnFastMap")).Checked = true;
+                Host.WhenShown<LONPlugInForm>(form =>
+                {
+                    TabPageProgramID page = (TabPageProgramID)Field(form, "tabPageProgramID");
+                    ((RadioButton)Field(page, "btnLonMarkCertified")).Checked = true;
+                    Host.Call(page, "ClickProgramIDFormat", page, EventArgs.Empty);
+                    Host.Call(form, "btnConfirm_Click", form, EventArgs.Empty);
+                });
+                Host.Call(selection, "btnConfirm_Click", selection, EventArgs.Empty);
+            });
+            lon.LaunchPlugIn(apd, ref profile);
+            Host.ThrowIfFailed();
+
+            Assert.Contains("ProgramID=\"8", profile);
+        }
     }
 }

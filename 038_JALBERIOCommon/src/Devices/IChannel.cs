@@ -44,8 +44,8 @@ namespace JALBERIO.Common.Devices
         UnKnown = Unknown,
         AnalogType = 4,
         DigitalType = 5,
-        DI = 6,
-        AI = 7,
+        DI = DigitalType,
+        AI = AnalogType,
         Binary = Digital,
         UNKNOWN = Unknown,
         Universal_Input = Universal,
@@ -83,8 +83,8 @@ namespace JALBERIO.Common.Devices
         INPUT = Input,
         OUTPUT = Output,
         Unknown = 6,
-        In = 7,
-        Out = 8,
+        In = Input,
+        Out = Output,
     }
     
     /// <summary>

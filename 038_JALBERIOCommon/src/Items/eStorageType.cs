@@ -15,6 +15,6 @@ namespace JALBERIO.Common.Items
         VOLATILE = Volatile,
         ST_CP = 4,
         ST_VOLATILE = 5,
-        NonPersistant = 6,
+        NonPersistant = Permanent,
     }
 }

@@ -357,12 +357,12 @@ namespace JALBERIO.Common.Application
         All = AppObjectInputs | AppObjectOutputs | AppObjectAttributes,
 
         // Members the callers use under these names.
-        fxlocalbusObjects = 8,
-        IndirectReference = 16,
-        Trends = 32,
-        Inputs = 64,
-        Outputs = 128,
-        Attributes = 256,
+        fxlocalbusObjects = All,
+        IndirectReference = All,
+        Trends = All,
+        Inputs = AppObjectInputs,
+        Outputs = AppObjectOutputs,
+        Attributes = AppObjectAttributes,
     }
     /// <summary>
     /// Profile 
@@ -1219,10 +1219,10 @@ namespace JALBERIO.Common.Application.Compiler
         ExhaustFlowSharedSource,
 
         // Members the callers use under these names.
-        None = 4,
-        Flow_1 = 5,
-        Flow_2 = 6,
-        ExhaustFlow = 7,
+        None = Invalid,
+        Flow_1 = Flow1SharedSource,
+        Flow_2 = Flow2SharedSource,
+        ExhaustFlow = ExhaustFlowSharedSource,
     }
 
     public enum eResultFormat : int

@@ -10,8 +10,8 @@ namespace JALBERIO.Common.Network.LON
         BackwardCompatibility,
 
         // Members the callers use under these names.
-        FunctionalBlock = 3,
-        Backwards = 4,
+        FunctionalBlock = FastMap,
+        Backwards = BackwardCompatibility,
         LogicConfig = 5,
         unknown = 6,
         ecOnline = 7,

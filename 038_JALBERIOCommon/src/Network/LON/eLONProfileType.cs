@@ -12,12 +12,12 @@ namespace JALBERIO.Common.Network.LON
 
         // Members the callers use under these names.
         COMMISSIONED = BackwardCompatibility,
-        BakwardWithRoomConle = 4,
-        LC = 5,
+        BakwardWithRoomConle = BackwardCompatibility,
+        LC = FixedMap,
         FASTMAP = FastMap,
         FIXEDMAP = FixedMap,
         Dynamic = 6,
-        Fixed = 7,
+        Fixed = FastMap,
         FixedMaps = FixedMap,
         BackwardCompatility = BackwardCompatibility,
         ACTIVE = 10,

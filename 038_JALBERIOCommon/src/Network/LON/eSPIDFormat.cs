@@ -9,9 +9,9 @@ namespace JALBERIO.Common.Network.LON
         Development=9,
 
         // Members the callers use under these names.
-        LonMarkCertified = 10,
-        StandardDevelopmentWith7mSelfID = 11,
-        Format9 = 12,
-        Format8 = 13,
+        LonMarkCertified = Standard,
+        StandardDevelopmentWith7mSelfID = Development,
+        Format9 = Development,
+        Format8 = Standard,
     }
 }
