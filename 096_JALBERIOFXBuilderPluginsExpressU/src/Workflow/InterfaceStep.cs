@@ -32,7 +32,8 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.Workflow
             pSelect(cbLocalDisplay, data.InitialValues.PopLocalDisplay());
             pSelect(cbRemoteDisplay, data.InitialValues.PopRemoteDisplay());
             eProtocolProfiles protocol = data.InitialValues.PopProtocol();
-            if (protocol != eProtocolProfiles.None) pSelect(cbProtocol, protocol.ToString());
+            // By value: the enum's aliases make its ToString give any of the protocol's names.
+            if (protocol != eProtocolProfiles.None) pSelect(cbProtocol, Array.Find(K_PROTOCOLS, p => (eProtocolProfiles)Enum.Parse(typeof(eProtocolProfiles), p) == protocol));
         }
 
         protected override CfmEventArgs DoCreateCommitEventArgs()
