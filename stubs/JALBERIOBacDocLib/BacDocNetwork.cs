@@ -261,13 +261,24 @@ namespace JALBERIOBacDocLib
             // free (status 255).
             d._customPoints[_customPointKey(schedule.Identifier, 0x00, 0x01, 0xC1)] =
                 _records(10, new byte[] { 0, 0, 0, 0, 255, 0 }, new byte[] { 7, 0, 9, 0, 3, 2 }, new byte[] { 7, 0, 9, 0, 3, 4 });
+            // A weekly schedule: groups of five events (group, hour, minute, status, day mask); group 0
+            // occupied (0) Monday to Friday (2 + 4 + 8 + 16 + 32) from 07:00, unoccupied (1) from 18:00.
+            BacDocObject weekly = d.AddObject(SCHEDULE_TYPE, 2, "OccupancyProgram", false);
+            _setProperties(weekly, new int[] { 85, 9110, 9111, 174, 9112, 9113 }, "0");
+            _setProperties(weekly, new int[] { 32, 123, 38, 54 }, string.Empty);
+            weekly.Properties[88] = "16";
+            weekly.Properties[9102] = "16";
+            byte[] occupancy = _records(25, new byte[] { 0, 0, 0, 255, 0 }, new byte[] { 0, 7, 0, 0, 62 }, new byte[] { 0, 18, 0, 1, 62 });
+            for (int i = 5; i < 25; i++)
+                occupancy[i * 5] = (byte)(i / 5);
+            d._customPoints[_customPointKey(weekly.Identifier, 0x00, 0x03, 0xC0)] = occupancy;
             BacDocObject calendar = d.AddObject(CALENDAR_TYPE, 1, "Holidays", false);
             calendar.Properties[PRESENT_VALUE] = "0";
             calendar.Properties[9100] = "1";
             calendar.Properties[23] = string.Empty;
             // 24 to 26 December a holiday (1); the other periods are free.
             d._customPoints[_customPointKey(calendar.Identifier, 0x00, 0x02, 0xC2)] =
-                _records(20, new byte[] { 0, 0, 0, 0, 255 }, new byte[] { 12, 24, 12, 26, 1 });
+                _records(25, new byte[] { 0, 0, 0, 0, 255 }, new byte[] { 12, 24, 12, 26, 1 });
             d.AddObject(FILE_TYPE, 1, "Firmware", false);
             d.AddObject(FILE_TYPE, 2, "Application", false);
             d.AddObject(FILE_TYPE, 3, "Database", false);
