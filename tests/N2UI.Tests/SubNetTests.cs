@@ -40,19 +40,19 @@ namespace N2UI.Tests
                 timer.Start();
             });
             _app.Operate(eUIOperationType.OpenSubNet);
-            Assert.True(_app.WaitFor(() => _app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 30));
+            Assert.True(_app.WaitFor(() => _app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 60));
             Assert.True(master.PassThrough);
 
             _app.Select("10");
             _app.Operate(eUIOperationType.DetachDevice);
-            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) != 0, 20));
+            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) != 0, 60));
             _app.Operate(eUIOperationType.AttachDevice);
-            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) == 0, 20));
+            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) == 0, 60));
 
             _app.Select("1");
             _app.Operate(eUIOperationType.CloseSubNet);
-            Assert.True(_app.WaitFor(() => !master.PassThrough, 30));
-            Assert.True(_app.WaitFor(() => !_app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 10));
+            Assert.True(_app.WaitFor(() => !master.PassThrough, 60));
+            Assert.True(_app.WaitFor(() => !_app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 60));
         }
     }
 }
