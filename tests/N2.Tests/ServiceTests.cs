@@ -103,7 +103,7 @@ namespace N2.Tests
         }
 
         [Fact]
-        public void ApplicationDownloadedByFileTransferUploadsBackEqual()
+        public void ApplicationUploadedByFileTransferTakesTheControllersConfigurationValues()
         {
             using (N2Network net = new N2Network())
             {
@@ -111,7 +111,13 @@ namespace N2.Tests
                 net.Model.Devices[1].Records[0xFFF7] = new byte[] { 0x00, 0x30 };
                 IN2Device fx = Scan(net, 1);
                 net.Client.StopDevicesPolling();
-                string apd = Path.Combine(Path.GetDirectoryName(typeof(ServiceTests).Assembly.Location), "Data", "Samples", "AHUSample.apd");
+                // The sample with its export as the compiler writes it: the header, then the 14-byte
+                // pointer table (the CP values table at 34), then the CP values.
+                XmlDocument sample = new XmlDocument();
+                sample.Load(Path.Combine(Path.GetDirectoryName(typeof(ServiceTests).Assembly.Location), "Data", "Samples", "AHUSample.apd"));
+                sample.SelectSingleNode("//Export/Header").InnerText += "0000000000000000000000220000";
+                string apd = Path.Combine(Path.GetTempPath(), "N2Download.apd");
+                sample.Save(apd);
                 // As the program downloads to a controller with file transfer: the list of files. The
                 // client leaves a dump of the zipped file in "C:\", under Mono a folder "C:" of the
                 // current directory.
@@ -130,12 +136,20 @@ namespace N2.Tests
                 }
                 Assert.Equal(ProcedureResult.Success, WaitResult(net, ProcedureType.ApplicationDownload, 60).Result);
                 Assert.True(net.Model.Devices[1].Files.ContainsKey(0) && net.Model.Devices[1].Files.ContainsKey(1));
+                // Set on the controller after the download: nciSetpoint 24.00, nciHvacMode 3.
+                byte[] code = net.Model.Devices[1].Files[0];
+                Assert.Equal(new byte[] { 0x08, 0x34, 0x01 }, code.Skip(34).ToArray());
+                code[34] = 0x09; code[35] = 0x60; code[36] = 0x03;
 
                 string uploaded = Path.Combine(Path.GetTempPath(), "N2Upload.apd");
                 File.Delete(uploaded);
                 Assert.True(net.Client.UploadFile(fx, eJalberioFileTypeID.Application, uploaded));
                 Assert.Equal(ProcedureResult.Success, WaitResult(net, ProcedureType.ApplicationUpload, 60).Result);
-                Assert.Equal(File.ReadAllBytes(apd), File.ReadAllBytes(uploaded));
+                // The upload merges the controller's configuration values into the .apd.
+                XmlDocument doc = new XmlDocument();
+                doc.Load(uploaded);
+                Assert.Equal("24", ((XmlElement)doc.SelectSingleNode("//ApPoint[@Name='nciSetpoint']")).GetAttribute("Value"));
+                Assert.Equal("096003", doc.SelectSingleNode("//Export/Section[@Description='CP Values Table']").InnerText);
             }
         }
 

@@ -175,7 +175,7 @@ namespace JALBERIO.FXCommProN2.Client.Application
                 // case.
                 if (fwDb.DBFormat != eCDBApplicationFormat.Distributed)
                 {
-                    tbCPs = fwDb.GetArea(eDBArea.Common_Configuration_Parameters).GetTable(eDBTable.Current);
+                    tbCPs = fwDb.GetArea(eDBArea.MainDB).GetTable(eDBTable.CPValues);
 
                     _updateNetworkProfileCPs(updApp.NetworkProfile, tbCPs);
                 }
@@ -189,7 +189,7 @@ namespace JALBERIO.FXCommProN2.Client.Application
                     // control database. With no device applications this throws, and the error
                     // comes back wrapped as an ApplicationException.
                     FwDatabase ctrlDb = extDistDb.GetControlDatabase(updApp.DeviceApplications[0].Key);
-                    tbCPs = ctrlDb.GetArea(eDBArea.Common_Configuration_Parameters).GetTable(eDBTable.Current);
+                    tbCPs = ctrlDb.GetArea(eDBArea.MainDB).GetTable(eDBTable.CPValues);
 
                     _updateNetworkProfileCPs(updApp.NetworkProfile, tbCPs);
 
@@ -197,7 +197,7 @@ namespace JALBERIO.FXCommProN2.Client.Application
                     {
                         IDeviceApplication devApp = updApp.DeviceApplications[i];
                         ctrlDb = extDistDb.GetControlDatabase(devApp.Key);
-                        tbCPs = ctrlDb.GetArea(eDBArea.Common_Configuration_Parameters).GetTable(eDBTable.Current);
+                        tbCPs = ctrlDb.GetArea(eDBArea.MainDB).GetTable(eDBTable.CPValues);
 
                         _updateDeviceProfileCPs(devApp.Profile, tbCPs);
                     }

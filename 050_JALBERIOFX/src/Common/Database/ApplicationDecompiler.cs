@@ -292,13 +292,13 @@ namespace JALBERIO.FX.Common.Database
                 _buildStandAloneHeader(stream, fwDb);
 
                 //Objects
-                pointers = (DBTable)fwDb.GetArea(eDBArea.DCP).GetTable(eDBTable.DCP_POINTERS);
+                pointers = (DBTable)fwDb.GetArea(eDBArea.MainDB).GetTable(eDBTable.Pointers);
                 offset = _extract2ByteValue(pointers.GetBytes(), 0, 2);
                 if (offset != 0)
                 {
                     // The objects table starts with its own total length.
                     length = _extract2ByteValue(stream, offset, 2);
-                    _addTableToFwDb(fwDb, eDBTable.DCP_OBJECTS, "Objects", stream, offset, length);
+                    _addTableToFwDb(fwDb, eDBTable.Objects, "Objects", stream, offset, length);
 
                 }
 
@@ -311,7 +311,7 @@ namespace JALBERIO.FX.Common.Database
                     // Byte at offset+1 is the point count; 6 bytes per point plus a 2-byte prefix,
                     // so 10 points give 62 bytes.
                     length = (volatilePoints * 6) + 2;
-                    _addTableToFwDb(fwDb, eDBTable.DCP_VOLATILE_POINTS, "Volatile Points", stream, offset, length);
+                    _addTableToFwDb(fwDb, eDBTable.NV, "Volatile Points", stream, offset, length);
                 }
 
 
@@ -324,7 +324,7 @@ namespace JALBERIO.FX.Common.Database
                     // Same prefix as volatile points but 4 bytes per entry: 10 points give 42
                     // bytes.
                     length = (permanentPoints * 4) + 2;
-                    _addTableToFwDb(fwDb, eDBTable.DCP_PERMANENT_POINTERS, "Permanent Points", stream, offset, length);
+                    _addTableToFwDb(fwDb, eDBTable.CP, "Permanent Points", stream, offset, length);
                 }
 
                 //N2
@@ -341,7 +341,7 @@ namespace JALBERIO.FX.Common.Database
                 {
                     //Lon+N1
                     length = _extract2ByteValue(stream, offset, 2);
-                    _addTableToFwDb(fwDb, eDBTable.DCP_LON_TABLE, "LON table", stream, offset, length);
+                    _addTableToFwDb(fwDb, eDBTable.Lon, "LON table", stream, offset, length);
                 }
 
 
@@ -351,7 +351,7 @@ namespace JALBERIO.FX.Common.Database
                 {
                     // The permanent values table runs to the end of the stream.
                     length = stream.Length - offset;
-                    _addTableToFwDb(fwDb, eDBTable.DCP_PERMANENT_VALUE, "Permanent points values", stream, offset, length);
+                    _addTableToFwDb(fwDb, eDBTable.CPValues, "Permanent points values", stream, offset, length);
                 }
             }
             catch (Exception ex)
@@ -377,7 +377,7 @@ namespace JALBERIO.FX.Common.Database
                 //Header and Pointers
                 _buildStandAloneHeader(stream, fwDb);
 
-                pointers = (DBTable)fwDb.GetArea(eDBArea.DCP).GetTable(eDBTable.DCP_POINTERS);
+                pointers = (DBTable)fwDb.GetArea(eDBArea.MainDB).GetTable(eDBTable.Pointers);
                 offset = _extract2ByteValue(pointers.GetBytes(), 12, 2);
                 if (offset != 0)
                 {
@@ -407,9 +407,9 @@ namespace JALBERIO.FX.Common.Database
         {
             int from = 0;
 
-            _addTableToFwDb(fwDb, eDBTable.DCP_HEADER, "Header", stream, from, 20);
+            _addTableToFwDb(fwDb, eDBTable.Header, "Header", stream, from, 20);
             from += 20;
-            _addTableToFwDb(fwDb, eDBTable.DCP_POINTERS, "Pointers", stream, from, 14);
+            _addTableToFwDb(fwDb, eDBTable.Pointers, "Pointers", stream, from, 14);
 
         }
 
@@ -428,7 +428,7 @@ namespace JALBERIO.FX.Common.Database
                 n2tableLength++;
             }
 
-            _addTableToFwDb(fwDb, eDBTable.DCP_N2_TABLE, "N2 table", stream, offset, n2tableLength);
+            _addTableToFwDb(fwDb, eDBTable.N2, "N2 table", stream, offset, n2tableLength);
         }
         #endregion
         #region Private util methods

@@ -31,19 +31,19 @@ namespace JALBERIO.FX.Common.Database
          XmlNode export = doc.CreateNode(XmlNodeType.Element, "Export", "");
 
 
-         AddInnerNode(doc, export, "Header", "Header of Application", 1, eDBArea.HEADER_NO_DISTRIBUTION_AREA, new eDBTable[] { eDBTable.HEADER_IDENTIFIER_TABLE, eDBTable.POINTERS_TABLE });
-         AddInnerNode(doc, export, "Section", "Objects Table", 2, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.OBJECTS_TABLE);
-         AddInnerNode(doc, export, "Section", "NV Definition Table", 3, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.NV_DEFINITION_TABLE);
-         AddInnerNode(doc, export, "Section", "CP Definition Table", 4, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.CP_DEFINITION_TABLE);
-         AddInnerNode(doc, export, "Section", "N2 Points Table", 5, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.N2_POINTS_TABLE);
-         AddInnerNode(doc, export, "Section", "LON Table", 6, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.LON_TABLE);
-         AddInnerNode(doc, export, "Section", "CP Values Table", 7, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.CP_VALUES_TABLE);
+         AddInnerNode(doc, export, "Header", "Header of Application", 1, eDBArea.MainDB, new eDBTable[] { eDBTable.Header, eDBTable.POINTERS_TABLE });
+         AddInnerNode(doc, export, "Section", "Objects Table", 2, eDBArea.MainDB, eDBTable.OBJECTS_TABLE);
+         AddInnerNode(doc, export, "Section", "NV Definition Table", 3, eDBArea.MainDB, eDBTable.NV_DEFINITION_TABLE);
+         AddInnerNode(doc, export, "Section", "CP Definition Table", 4, eDBArea.MainDB, eDBTable.CP_DEFINITION_TABLE);
+         AddInnerNode(doc, export, "Section", "N2 Points Table", 5, eDBArea.MainDB, eDBTable.N2_POINTS_TABLE);
+         AddInnerNode(doc, export, "Section", "LON Table", 6, eDBArea.MainDB, eDBTable.LON_TABLE);
+         AddInnerNode(doc, export, "Section", "CP Values Table", 7, eDBArea.MainDB, eDBTable.CP_VALUES_TABLE);
 
-         IDBArea area = m_Db.GetArea(eDBArea.DISPLAY_AREA);
+         IDBArea area = m_Db.GetArea(eDBArea.DisplayDB);
          // The display section is written only when the display area exists and is not empty.
          if (area != null && area.GetSize() > 0)
          {
-            AddInnerNode(doc, export, "Display", "Display", 8, eDBArea.DISPLAY_AREA, eDBTable.FORMATTED_DISPLAY_TABLE);
+            AddInnerNode(doc, export, "Display", "Display", 8, eDBArea.DisplayDB, eDBTable.DisplaySchneider);
          }
          return export;
       }
