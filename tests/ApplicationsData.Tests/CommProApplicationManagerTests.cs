@@ -17,8 +17,8 @@ namespace ApplicationsData.Tests
             ICommProApplicationManager manager = new CommProApplicationManager();
 
             ICommProApplicationN2 n2 = manager.BuildCommProApplicationN2(Sample.File, new ParseContext(false), null);
-            // The controller database is the one the file exports: header and CP values table.
-            Assert.Equal("005A001704010000000000010000000000000000" + "083401", n2.ApplicationExport);
+            // The controller database is the one the file exports: header, pointers and CP values table.
+            Assert.Equal("0085002004010000000000010000000000000000" + "0000000000000000000000220000" + "083401", n2.ApplicationExport);
             Assert.Equal(eCDBApplicationFormat.Standalone, n2.CDBFormat);
             Assert.Equal("D1", n2.DeviceApplications[0].Key);
 
@@ -29,7 +29,7 @@ namespace ApplicationsData.Tests
 
             ICommProApplicationBACnet bacnet = manager.BuildCommProApplicationBACnet(saved);
             Assert.Equal("23", bacnet.NetworkProfile.NetworkItems.First(i => i.Name == "nciSetpoint").Value.Serialize());
-            Assert.Equal(23, bacnet.ExportStream().Length);
+            Assert.Equal(37, bacnet.ExportStream().Length);
             // Saving it again unchanged gives the same file.
             Assert.Equal(saved, manager.SaveCommProApplicationBACnet(bacnet, saved));
         }

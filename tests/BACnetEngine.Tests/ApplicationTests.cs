@@ -47,15 +47,20 @@ namespace BACnetEngine.Tests
             // The controller holds the application's database and was restarted warm to run it.
             Assert.Equal(export, device.Files[2]);
             Assert.Equal(1, device.LastReinitializeState);
+            // Set on the controller after the download: nciSetpoint 24.00, nciHvacMode 3.
+            Assert.Equal(new byte[] { 0x08, 0x34, 0x01 }, export.Skip(34).ToArray());
+            device.Files[2][34] = 0x09; device.Files[2][35] = 0x60; device.Files[2][36] = 0x03;
 
             string uploaded = Path.Combine(Path.GetTempPath(), "BACnetEngineUpload.apd");
             File.Delete(uploaded);
             _run(s => s.UploadApplication(ahu, uploaded, null));
 
-            // The database read back from the controller holds the .apd that was downloaded, and
+            // The .apd read back from the controller takes the controller's configuration values, and
             // the controller's application database is saved beside it.
-            Assert.Equal(File.ReadAllBytes(Sample), File.ReadAllBytes(uploaded));
-            Assert.Equal(export, File.ReadAllBytes(Path.ChangeExtension(uploaded, ".txt")));
+            ICommProApplicationBACnet app = new CommProApplicationManager().BuildCommProApplicationBACnet(File.ReadAllBytes(uploaded));
+            Assert.Equal("24", app.NetworkProfile.NetworkItems.First(i => i.Name == "nciSetpoint").Value.Serialize());
+            Assert.Equal(device.Files[2], app.ExportStream());
+            Assert.Equal(device.Files[2], File.ReadAllBytes(Path.ChangeExtension(uploaded, ".txt")));
         }
 
         [Fact]

@@ -5,6 +5,7 @@ using System.Linq;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
+using System.Xml;
 using JALBERIOBacDocLib;
 using JALBERIO.FXCommProBacNet.Engine;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
@@ -467,7 +468,12 @@ namespace BACnetUI.Tests
                 probe.DownloadApplication(1001, sample);
                 probe.UploadApplication(1001, uploaded);
 
-                Assert.Equal(File.ReadAllBytes(sample), File.ReadAllBytes(uploaded));
+                // The .apd read back, merged with the controller's database: the same export and values.
+                XmlDocument expected = new XmlDocument(), actual = new XmlDocument();
+                expected.Load(sample);
+                actual.Load(uploaded);
+                Assert.Equal(expected.SelectSingleNode("//Export").InnerText, actual.SelectSingleNode("//Export").InnerText);
+                Assert.Equal("21", ((XmlElement)actual.SelectSingleNode("//ApPoint[@Name='nciSetpoint']")).GetAttribute("Value"));
                 Assert.True(probe.Exit());
             });
         }

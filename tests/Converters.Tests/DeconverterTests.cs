@@ -81,7 +81,7 @@ namespace Converters.Tests
             Assert.Null(root.SelectSingleNode("ApplicationProfile"));
             Assert.Null(root.SelectSingleNode("NetworkProfiles"));
             Assert.Equal(4, root.SelectNodes("Profile/NVs/*").Count);
-            Assert.Equal("005A001704010000000000010000000000000000", root.SelectSingleNode("Export/Header").InnerText);
+            Assert.Equal("00850020040100000000000100000000000000000000000000000000000000220000", root.SelectSingleNode("Export/Header").InnerText);
             XmlDocument written = new XmlDocument();
             written.Load(Path.Combine(tmpDir, Path.GetFileName(file)));
             Assert.Equal(root.OuterXml, written.DocumentElement.OuterXml);

@@ -267,7 +267,7 @@ namespace LON.Tests
                 }
                 finally { md20.Dispose(); }
                 // the application is the APD's Export, the value file its CP values table (nciSetpoint 21.00, nciHvacMode 1)
-                Assert.Equal(JALBERIO.Utilities.Converters.BaseConverter.HexToByte("005A001704010000000000010000000000000000083401"), files[0xEFFE]);
+                Assert.Equal(JALBERIO.Utilities.Converters.BaseConverter.HexToByte("00850020040100000000000100000000000000000000000000000000000000220000083401"), files[0xEFFE]);
                 Assert.Equal(new byte[] { 0x08, 0x34, 0x01 }, files[1]);
                 Assert.Equal("1.0;0,,0\x80,105,2,1;0,,0\x80,108,1,1\0", new string(files[2].Select(b => (char)b).ToArray()));
                 Assert.Equal(new byte[2048], files[0xEFFB]);

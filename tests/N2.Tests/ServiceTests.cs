@@ -111,13 +111,9 @@ namespace N2.Tests
                 net.Model.Devices[1].Records[0xFFF7] = new byte[] { 0x00, 0x30 };
                 IN2Device fx = Scan(net, 1);
                 net.Client.StopDevicesPolling();
-                // The sample with its export as the compiler writes it: the header, then the 14-byte
-                // pointer table (the CP values table at 34), then the CP values.
-                XmlDocument sample = new XmlDocument();
-                sample.Load(Path.Combine(Path.GetDirectoryName(typeof(ServiceTests).Assembly.Location), "Data", "Samples", "AHUSample.apd"));
-                sample.SelectSingleNode("//Export/Header").InnerText += "0000000000000000000000220000";
-                string apd = Path.Combine(Path.GetTempPath(), "N2Download.apd");
-                sample.Save(apd);
+                // The sample's export: the header, the 14-byte pointer table (the CP values table at 34),
+                // then the CP values.
+                string apd = Path.Combine(Path.GetDirectoryName(typeof(ServiceTests).Assembly.Location), "Data", "Samples", "AHUSample.apd");
                 // As the program downloads to a controller with file transfer: the list of files. The
                 // client leaves a dump of the zipped file in "C:\", under Mono a folder "C:" of the
                 // current directory.

@@ -3,6 +3,7 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
+using System.Xml;
 using JALBERIO.FXCommProN2.UI;
 using Xunit;
 
@@ -47,7 +48,12 @@ namespace N2UI.Tests
                 _app.Operate(eUIOperationType.UploadApplication);
 
                 string uploaded = Assert.Single(Directory.GetFiles(folder, "*.apd"));
-                Assert.Equal(File.ReadAllBytes(apd), File.ReadAllBytes(uploaded));
+                // The .apd read back, merged with the controller's database: the same export and values.
+                XmlDocument expected = new XmlDocument(), actual = new XmlDocument();
+                expected.Load(apd);
+                actual.Load(uploaded);
+                Assert.Equal(expected.SelectSingleNode("//Export").InnerText, actual.SelectSingleNode("//Export").InnerText);
+                Assert.Equal("21", ((XmlElement)actual.SelectSingleNode("//ApPoint[@Name='nciSetpoint']")).GetAttribute("Value"));
             }
             finally
             {

@@ -154,8 +154,8 @@ namespace JALBERIO.FXCommProBACnetApp.Client.Application
                 // profile; device profiles are left untouched.
                 if (fwDB.DBFormat != JALBERIO.Common.Types.eCDBApplicationFormat.eCDBApplicationFormatBacnet)
                 {
-                    cpsTable = fwDB.GetArea(JALBERIO.Common.Application.Compiler.eDBArea.eCP_Values).
-                                        GetTable(JALBERIO.Common.Application.Compiler.eDBTable.eCPsValues);
+                    cpsTable = fwDB.GetArea(JALBERIO.Common.Application.Compiler.eDBArea.MainDB).
+                                        GetTable(JALBERIO.Common.Application.Compiler.eDBTable.CPValues);
 
                     _updateNetworkProfileCPs(updApp.NetworkProfile, cpsTable);
                 }
@@ -171,8 +171,8 @@ namespace JALBERIO.FXCommProBACnetApp.Client.Application
                     JALBERIO.FX.Common.Database.FwDatabase fxDb = distribDB.GetControlDatabase
                                 (updApp.DeviceApplications[0].Key);
 
-                    cpsTable = fxDb.GetArea(JALBERIO.Common.Application.Compiler.eDBArea.eCP_Values).
-                                GetTable(JALBERIO.Common.Application.Compiler.eDBTable.eCPsValues);
+                    cpsTable = fxDb.GetArea(JALBERIO.Common.Application.Compiler.eDBArea.MainDB).
+                                GetTable(JALBERIO.Common.Application.Compiler.eDBTable.CPValues);
                     _updateNetworkProfileCPs(updApp.NetworkProfile, cpsTable);
 
                     // Each device profile reads from its own control database, selected by the key
@@ -182,8 +182,8 @@ namespace JALBERIO.FXCommProBACnetApp.Client.Application
                         JALBERIO.Common.Application.IDeviceApplication devApplication = updApp.DeviceApplications[i];
                         fxDb = distribDB.GetControlDatabase(devApplication.Key);
 
-                        cpsTable = fxDb.GetArea(JALBERIO.Common.Application.Compiler.eDBArea.eCP_Values).
-                        GetTable(JALBERIO.Common.Application.Compiler.eDBTable.eCPsValues);
+                        cpsTable = fxDb.GetArea(JALBERIO.Common.Application.Compiler.eDBArea.MainDB).
+                        GetTable(JALBERIO.Common.Application.Compiler.eDBTable.CPValues);
 
                         _updateDeviceProfileCPs(devApplication.Profile, cpsTable);
                     }
