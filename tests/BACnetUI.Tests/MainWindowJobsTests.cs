@@ -26,25 +26,26 @@ namespace BACnetUI.Tests
         /// <summary>
         /// Mono's open/save dialog: once it has listed its folder (a worker thread that calls back into
         /// the dialog), it is sent to the file's folder with the file's name; once that folder is
-        /// listed, Open/Save is pressed. False for any other dialog.
+        /// listed, Open/Save is pressed. False for any other dialog. The caller keeps the dialogs seen
+        /// (the P2P plug-in's driver answers its own this way).
         /// </summary>
-        private bool _answerFile(Form dialog, string path)
+        internal static bool AnswerFileDialog(Dictionary<Form, DateTime> fileDialogs, Form dialog, string path)
         {
             if (dialog.GetType().Name != "DialogForm")
                 return false;
-            if (!_fileDialogs.ContainsKey(dialog))
-                _fileDialogs[dialog] = DateTime.Now;
+            if (!fileDialogs.ContainsKey(dialog))
+                fileDialogs[dialog] = DateTime.Now;
             BindingFlags flags = BindingFlags.Instance | BindingFlags.NonPublic;
             object owner = dialog.GetType().GetField("owner", flags).GetValue(dialog);
             object view = typeof(FileDialog).GetField("mwfFileView", flags).GetValue(owner);
             object vfs = view.GetType().GetField("vfs", flags).GetValue(view);
             Thread worker = (Thread)vfs.GetType().GetField("worker", flags).GetValue(vfs);
-            if ((DateTime.Now - _fileDialogs[dialog]).TotalMilliseconds > 300 && (worker == null || !worker.IsAlive))
+            if ((DateTime.Now - fileDialogs[dialog]).TotalMilliseconds > 300 && (worker == null || !worker.IsAlive))
             {
-                if (_fileDialogs[dialog] != DateTime.MinValue.AddYears(1))
+                if (fileDialogs[dialog] != DateTime.MinValue.AddYears(1))
                 {
                     typeof(FileDialog).GetMethod("SetFileAndDirectory", flags).Invoke(owner, new object[] { path });
-                    _fileDialogs[dialog] = DateTime.MinValue.AddYears(1);
+                    fileDialogs[dialog] = DateTime.MinValue.AddYears(1);
                 }
                 else
                     dialog.BeginInvoke(new MethodInvoker(((Button)typeof(FileDialog).GetField("openSaveButton", flags).GetValue(owner)).PerformClick));
@@ -70,7 +71,7 @@ namespace BACnetUI.Tests
                         _click(dialog, "btnOk_Abort");
                     }
                 }
-                else if (!_answerFile(dialog, path))
+                else if (!AnswerFileDialog(_fileDialogs, dialog, path))
                 {
                     _seen.Add(dialog.GetType().Name + ":" + dialog.Text);
                     dialog.DialogResult = DialogResult.OK;
@@ -129,7 +130,7 @@ namespace BACnetUI.Tests
             ToolStripComboBox logger = bar.Items.OfType<ToolStripComboBox>().First(c => c.Name == "cmbLogger");
             int index = bar.Items.IndexOf(logger);
             string shown = string.Concat(logger.Items.Cast<object>());
-            _answer(delegate(Form dialog) { if (!_answerFile(dialog, path)) dialog.DialogResult = DialogResult.OK; }, null, bar.Items[index + 1]);
+            _answer(delegate(Form dialog) { if (!AnswerFileDialog(_fileDialogs, dialog, path)) dialog.DialogResult = DialogResult.OK; }, null, bar.Items[index + 1]);
             bar.Items[index + 2].PerformClick();
             return new[] { shown, File.Exists(path) ? File.ReadAllText(path) : null, string.Concat(logger.Items.Cast<object>()) };
         }
@@ -157,7 +158,7 @@ namespace BACnetUI.Tests
             bool started = false;
             ClickControllerMenu(deviceId, "Firmware/Download", delegate(Form dialog)
             {
-                if (_answerFile(dialog, path))
+                if (AnswerFileDialog(_fileDialogs, dialog, path))
                     return;
                 if (dialog.GetType().Name != "FrmDownloadAppProgress")
                 {

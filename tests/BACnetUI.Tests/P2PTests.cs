@@ -212,7 +212,7 @@ namespace BACnetUI.Tests
                         ok.PerformClick();
                     break;
                 case "DialogForm":
-                    _answerFile(dialog);
+                    MainWindowProbe.AnswerFileDialog(_fileDialogs, dialog, _path);
                     break;
                 case "FrmSelectServerDevice":
                     foreach (ListViewItem server in ((ListView)_field(dialog, "_lvServers")).Items)
@@ -225,30 +225,6 @@ namespace BACnetUI.Tests
                     ((Button)_field(dialog, "_btnOK")).PerformClick();
                     break;
             }
-        }
-
-        /// <summary>
-        /// Mono's open/save dialog, as MainWindowProbe answers it: once it has listed its folder it is
-        /// sent to the file's folder with the file's name; once that is listed, Open/Save is pressed.
-        /// </summary>
-        private void _answerFile(Form dialog)
-        {
-            if (!_fileDialogs.ContainsKey(dialog))
-                _fileDialogs[dialog] = DateTime.Now;
-            BindingFlags flags = BindingFlags.Instance | BindingFlags.NonPublic;
-            object owner = dialog.GetType().GetField("owner", flags).GetValue(dialog);
-            object view = typeof(FileDialog).GetField("mwfFileView", flags).GetValue(owner);
-            object vfs = view.GetType().GetField("vfs", flags).GetValue(view);
-            Thread worker = (Thread)vfs.GetType().GetField("worker", flags).GetValue(vfs);
-            if ((DateTime.Now - _fileDialogs[dialog]).TotalMilliseconds < 300 || (worker != null && worker.IsAlive))
-                return;
-            if (_fileDialogs[dialog] != DateTime.MinValue)
-            {
-                typeof(FileDialog).GetMethod("SetFileAndDirectory", flags).Invoke(owner, new object[] { _path });
-                _fileDialogs[dialog] = DateTime.MinValue;
-            }
-            else
-                ((Button)typeof(FileDialog).GetField("openSaveButton", flags).GetValue(owner)).PerformClick();
         }
 
         /// <summary>The titles of the message boxes answered since the last click.</summary>
