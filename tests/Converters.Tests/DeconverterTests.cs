@@ -3,6 +3,7 @@ using System.IO;
 using System.Linq;
 using System.Xml;
 using JALBERIO.Common;
+using JALBERIO.Common.Exceptions;
 using JALBERIO.Common.UoM;
 using JALBERIO.FX.AppDeconverter;
 using JALBERIO.FX.Deconverter.Interop;
@@ -40,8 +41,9 @@ namespace Converters.Tests
         }
 
         /// <summary>
-        /// The host sets the SNVT file and asks for the old profile: the LON NVs and CPs in LON
-        /// index order, with their SNVT types, directions and CP values.
+        /// The host sets the SNVT file and asks for the old profile (FxBuilderHost's deconvert verb): the
+        /// LON NVs and CPs in LON index order, with their SNVT types, directions and CP values. An
+        /// application without a LON profile, or no file, fails the call with a message that says so.
         /// </summary>
         [Fact]
         public void InteropGivesTheOldProfileOfTheApplication()
@@ -63,6 +65,11 @@ namespace Converters.Tests
             Assert.Equal("@1|2", p.SelectSingleNode("NVs/nvoSupplyTemp/SISD").InnerText);
             Assert.Equal("21", p.SelectSingleNode("CPs/cpnciSetpoint/Value").InnerText);
             Assert.Equal("1", p.SelectSingleNode("CPs/cpnciHvacMode/Value").InnerText);
+
+            Assert.Contains("no LON profile", Assert.Throws<ApdFormatException>(() =>
+                deconverter.ConvertToOldProfileFormat(Path.Combine(Data, "Samples", "AHUSample.apd"))).Message);
+            Assert.Contains("does not exist", Assert.Throws<ApdFormatException>(() =>
+                deconverter.ConvertToOldProfileFormat(file + ".missing")).Message);
         }
 
         /// <summary>
