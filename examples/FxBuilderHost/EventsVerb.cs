@@ -2,6 +2,9 @@ using System;
 using System.Configuration;
 using System.IO;
 using System.Xml;
+using JALBERIO.Common.Network;
+using JALBERIO.Common.Types;
+using JALBERIO.FX;
 
 namespace FxBuilderHost
 {
@@ -57,21 +60,20 @@ namespace FxBuilderHost
 
         /// <summary>
         /// The application points with the references FX Builder gives them in the controller's database
-        /// (050 ExportManager.BuildNetworkitemReference: 60 and the export index for a permanent point, 20 and the
-        /// export index for the others) and their type.
+        /// (050 ExportManager.BuildNetworkitemReference of each point of the loaded application) and their type.
         /// </summary>
         public static XmlElement ApplicationPoints(XmlDocument app)
         {
+            INetworkProfile profile = LoadApplication(app).NetworkProfile;
             XmlDocument doc = new XmlDocument();
             XmlElement points = doc.CreateElement("ApplicationPoints");
             doc.AppendChild(points);
             foreach (XmlElement apPoint in app.SelectNodes("/*/ApplicationProfile/ApPoint"))
             {
-                XmlElement info = (XmlElement)apPoint.SelectSingleNode("ExtendedInfo");
-                int index = info != null && info.HasAttribute("ExportIndex") ? int.Parse(info.GetAttribute("ExportIndex")) : 0;
                 XmlElement point = doc.CreateElement("Point");
                 point.SetAttribute("Key", apPoint.GetAttribute("Key"));
-                point.SetAttribute("Reference", (apPoint.GetAttribute("Permanent") == "1" ? "60" : "20") + index.ToString("X2"));
+                point.SetAttribute("Reference", ExportManager.ByteToHex(ExportManager.BuildNetworkitemReference(
+                    profile.RetrieveItem(apPoint.GetAttribute("Key")), eCDBApplicationFormat.eCDBApplicationFormat_Compact)));
                 point.SetAttribute("Type", apPoint.GetAttribute("Type"));
                 points.AppendChild(point);
             }

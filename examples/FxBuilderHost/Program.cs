@@ -1,6 +1,10 @@
 using System;
 using System.IO;
+using System.Text;
 using System.Xml;
+using JALBERIO.Common;
+using JALBERIO.Common.Application;
+using JALBERIO.FX.Applications.Data;
 
 namespace FxBuilderHost
 {
@@ -54,7 +58,7 @@ namespace FxBuilderHost
             Console.Error.WriteLine("FxBuilderHost splash [version]");
             Console.Error.WriteLine("FxBuilderHost trends <application.apd> <trends out.xml> <trends area out.hex>");
             Console.Error.WriteLine("FxBuilderHost compilers <application.apd> <extended area out.xml>");
-            Console.Error.WriteLine("FxBuilderHost networkviewer <application.apd> <events out.txt>");
+            Console.Error.WriteLine("FxBuilderHost networkviewer <application.apd|network.xml> <events out.txt> [key of a device to disable ...]");
             Console.Error.WriteLine("FxBuilderHost gateway <application.apd> <converted out.apd> <gateway out.xml>");
             Console.Error.WriteLine("FxBuilderHost iom <application.apd> <iom out.xml>");
             Console.Error.WriteLine("FxBuilderHost bacnet <application.apd> <profile in.xml|-> <profile out.xml> <documentation out.doc> <BACnet area out.txt>");
@@ -84,6 +88,16 @@ namespace FxBuilderHost
 
             File.WriteAllText(args[2], sessionXml);
             return 0;
+        }
+
+        /// <summary>
+        /// FX Builder's own model of an application (the document it hands to a plug-in, or the .apd), loaded by
+        /// 049's ApdManager over FX Builder's database.
+        /// </summary>
+        public static IApplication LoadApplication(XmlDocument app)
+        {
+            DBConnections.CreateInstance(DatabasePath());
+            return new ApdManager().LoadApplication(new MemoryStream(Encoding.UTF8.GetBytes(app.OuterXml)), new ParseContext(true), null);
         }
 
         /// <summary>

@@ -20,6 +20,7 @@ namespace PlugInsC.Tests
             "<Network><NetItem Type='FXDEVICE' SubType='FX15' Key='D1' Name='AHU Sample' N2Address='1' IsIomSupported='True'>" +
             "<NetItem Type='IOM' SubType='XM07' Key='IOM1' Name='XM07_3' N2Address='3' Device='XM07' Enable='true'/>" +
             "<NetItem Type='IOM' SubType='XM07' Key='IOM2' Name='XM07_b' N2Address='3' Device='XM07' Enable='true'/>" +
+            "<NetItem Type='Gateway' SubType='N2Open' Key='GW1' Name='VAV1' N2Address='7' Device='N2Open' Enable='true'/>" +
             "</NetItem></Network>";
 
         private readonly List<string> m_events = new List<string>();
@@ -54,14 +55,18 @@ namespace PlugInsC.Tests
         }
 
         /// <summary>
-        /// The host's tree is shown with its duplicate address made free (DeviceAddressChanged); adding an IOM from
-        /// the menu, readdressing it and removing it each reach the host, and the grid follows.
+        /// The host's tree, read from its file, is shown with its duplicate address made free (DeviceAddressChanged);
+        /// adding an IOM from the menu, readdressing it and removing it each reach the host, and the grid follows; a
+        /// gateway the host disables is renamed as disabled; the host's RemoveAllRows empties the grid.
         /// </summary>
         [Fact]
         public void UserChangesReachTheHostAsEvents()
         {
             NetworkViewerInterop viewer = NewViewer();
-            viewer.RefreshGrid(NETWORK);
+            string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".xml");
+            File.WriteAllText(file, NETWORK);
+            viewer.RefreshGrid(viewer.GetXmlFromFile(file));
+            File.Delete(file);
             Assert.Equal("4", Attribute(m_events.Single().Substring("Address ".Length), "N2Address"));
             m_events.Clear();
 
@@ -70,7 +75,7 @@ namespace PlugInsC.Tests
             try
             {
                 JALBERIOGrid grid = Grid(form);
-                Assert.Equal(3, grid.Rows.Count);
+                Assert.Equal(4, grid.Rows.Count);
 
                 grid.CurrentCell = Row(grid, "D1").Cells[0];
                 Host.Call(form, "mnuAddIom_Click", new ToolStripMenuItem("XM14") { Name = "XM14" }, EventArgs.Empty);
@@ -78,7 +83,7 @@ namespace PlugInsC.Tests
                 Assert.Equal("XM14", Attribute(added, "SubType"));
                 Assert.Equal("5", Attribute(added, "N2Address"));
                 Assert.Equal("D1", Attribute(added, "ParentKey"));
-                Assert.Equal(4, grid.Rows.Count);
+                Assert.Equal(5, grid.Rows.Count);
 
                 string key = Attribute(added, "Key");
                 JALBERIOGridRow row = Row(grid, key);
@@ -91,12 +96,20 @@ namespace PlugInsC.Tests
                 grid.CurrentCell = row.Cells[0];
                 m_cancel = true;
                 Host.Call(form, "mnuRemove_Click", null, EventArgs.Empty);
-                Assert.Equal(4, grid.Rows.Count);
+                Assert.Equal(5, grid.Rows.Count);
                 m_cancel = false;
                 Host.Call(form, "mnuRemove_Click", null, EventArgs.Empty);
                 Assert.Equal("Removed " + key, m_events.Last());
-                Assert.Equal(3, grid.Rows.Count);
-                Assert.Equal(2, form.RootItem.Children.Count);
+                Assert.Equal(4, grid.Rows.Count);
+                Assert.Equal(3, form.RootItem.Children.Count);
+
+                viewer.EnableDevice("GW1", false);
+                JALBERIOGridRow gateway = Row(grid, "GW1");
+                Host.Call(form, "m_oGrid_OnCellValidating", grid, new JALBERIOGridCellEventArgs((int)NetworkViewColumns.Device, gateway.Index, gateway, "VAV2"));
+                Assert.Equal("False", Attribute(m_events.Last().Substring("Changed ".Length), "Enable"));
+
+                viewer.RemoveAllRows();
+                Assert.Empty(grid.Rows);
             }
             finally
             {
