@@ -12,14 +12,20 @@ namespace FxBuilderHost
     public static partial class Program
     {
         /// <summary>
-        /// 062 AppPointPlugIn.Launch with FX Builder's call-back, the selected device, the application's profile and
-        /// devices (its JalberioDBFaces objects, filled from the .apd), the unit system, FX Builder's folder and the
-        /// events, trends and conditions; writes the profile items, events and trends that come back.
+        /// 062 AppPointPlugIn as FX Builder calls it: ExtractAPD writes the start-up application when the application
+        /// file does not exist yet; a new CP (name=type list) takes GetDefaultType of its types and GetDefaultValue of
+        /// that type; CheckLimits on the profile; then Launch with FX Builder's call-back, the selected device, the
+        /// application's profile and devices (its JalberioDBFaces objects, filled from the .apd), the unit system, FX
+        /// Builder's folder and the events, trends and conditions. Writes the profile items (read through Count and
+        /// the indexer), events and trends that come back.
         /// </summary>
         private static int AppPoints(string[] args)
         {
             if (args.Length < 4)
                 return Usage();
+            AppPointPlugIn plugIn = new AppPointPlugIn();
+            if (!File.Exists(args[0]))
+                plugIn.ExtractAPD(args[0]);
             XmlDocument apd = new XmlDocument();
             apd.XmlResolver = null;
             apd.Load(args[0]);
@@ -28,15 +34,23 @@ namespace FxBuilderHost
             string trends = host.TrendsXml;
             string conditions = "";
             string units = args.Length > 4 ? args[4] : "SI";
+            if (args.Length > 5)
+            {
+                string[] cp = args[5].Split('=');
+                string type = plugIn.GetDefaultType(cp[1], DatabasePath());
+                host.AddCP(cp[0], type, plugIn.GetDefaultValue(type, DatabasePath(), true), cp[1].Split(','));
+            }
+            if (!plugIn.CheckLimits(host.Profile, host.Devices, units, DatabasePath()))
+                return 1;
 
-            ProfileItems items = new AppPointPlugIn().Launch(host, host.Device, host.Profile, host.Devices, units, DatabasePath(),
+            ProfileItems items = plugIn.Launch(host, host.Device, host.Profile, host.Devices, units, DatabasePath(),
                 ref events, ref trends, ref conditions, false);
             if (items == null)
                 return 1;
             StringBuilder text = new StringBuilder();
-            foreach (ProfileItem item in items)
-                text.AppendLine(string.Join("\t", new string[] { item.Key, item.Name, item.ItemType, item.SnvtID,
-                    item.Permanent ? "1" : "0", item.Value, item.TypeOverride }));
+            for (int i = 0; i < items.Count; i++)
+                text.AppendLine(string.Join("\t", new string[] { items[i].Key, items[i].Name, items[i].ItemType, items[i].SnvtID,
+                    items[i].Permanent ? "1" : "0", items[i].Value, items[i].TypeOverride }));
             File.WriteAllText(args[1], text.ToString());
             File.WriteAllText(args[2], events);
             File.WriteAllText(args[3], trends);
@@ -167,6 +181,22 @@ namespace FxBuilderHost
             XmlNode trends = root.SelectSingleNode("Trends_Area");
             EventsXml = "<Devices><Device Key=\"" + DEVICE_KEY + "\">" + pByPointKey(events == null ? "<Events />" : events.OuterXml, pointKeys) + "</Device></Devices>";
             TrendsXml = trends == null ? "" : "<Devices><Device Key=\"" + DEVICE_KEY + "\">" + pByPointKey(trends.OuterXml, pointKeys) + "</Device></Devices>";
+        }
+
+        /// <summary>
+        /// A CP the user adds to the profile, of the type and value given, that may take these types.
+        /// </summary>
+        public void AddCP(string name, string type, string value, string[] types)
+        {
+            ConfigProperty cp = new ConfigProperty();
+            cp.Name = name;
+            cp.Value = value;
+            cp.SNVTType = new SNVTType(type);
+            foreach (string available in types)
+                cp.AvailableTypes.Add(new SNVTType(available));
+            cp.PointKey = "P" + (Profile.NVs.Count + Profile.CPs.Count + 1);
+            cp.ExtendedKey = "PGeneric_Profile\\CPS\\" + name;
+            Profile.CPs.Add(cp);
         }
 
         /// <summary>

@@ -1,3 +1,4 @@
+using System;
 using System.IO;
 
 namespace FxBuilderHost
@@ -6,9 +7,10 @@ namespace FxBuilderHost
     {
         /// <summary>
         /// 070 WrapperPlugInLON: Initialize with the application's device, unit system and FX Builder's database,
-        /// LaunchPlugIn (mode selection for a new profile, then the LON profile editor) with the application and its
-        /// LON profile (none, or a profile file), then SynchronizePlugIn, IsValid, GenerateDocumentation, CompilePlugIn
-        /// and GenerateXIF on what comes back. Writes the profile, the documentation, the compiled table and the XIF
+        /// IsDeviceSupported for the device (an empty profile is written for a device it refuses), LaunchPlugIn (mode
+        /// selection for a new profile, then the LON profile editor) with the application and its LON profile (none,
+        /// or a profile file), then SynchronizePlugIn, IsValid, GenerateDocumentation, CompilePlugIn and GenerateXIF
+        /// on what comes back. Writes the profile, the documentation, the compiled table and the XIF
         /// (with its _UCPTS.XML) beside the output name.
         /// </summary>
         private static int Lon(string[] args)
@@ -25,8 +27,12 @@ namespace FxBuilderHost
             string device = app.SelectSingleNode("/*/Device").InnerText;
             lon.Initialize(ref device, app.SelectSingleNode("/*/UnitSystem") == null ? "SI" : app.SelectSingleNode("/*/UnitSystem").InnerText,
                 DatabasePath());
-            if (device == "")
+            if (!lon.IsDeviceSupported(app.SelectSingleNode("/*/Device").InnerText))
+            {
+                File.WriteAllText(args[2], "");
+                Console.Error.WriteLine("IsDeviceSupported: the LON profile does not support " + app.SelectSingleNode("/*/Device").InnerText);
                 return 1;
+            }
             lon.LaunchPlugIn(apd, ref profile);
             bool synchronized = false;
             lon.SynchronizePlugIn(apd, ref profile, ref synchronized);

@@ -1,3 +1,4 @@
+using System;
 using System.IO;
 
 namespace FxBuilderHost
@@ -6,10 +7,10 @@ namespace FxBuilderHost
     {
         /// <summary>
         /// 013 WrapperPlugInN2: Initialize with the application's device, firmware, unit system and FX Builder's SNVT
-        /// file, LaunchPlugIn (the N2 profile editor) with the application and its N2 profile (none, or a profile
-        /// file), then SynchronizePlugIn, GeneratePRN, GenerateDocumentation and CompilePlugIn on what comes back.
-        /// Writes the profile, the PRN, the documentation and the compiled tables (standard, extended) beside the
-        /// output name.
+        /// file, IsDeviceSupported for the device (an empty profile is written for a device it refuses), LaunchPlugIn
+        /// (the N2 profile editor) with the application and its N2 profile (none, or a profile file), then
+        /// SynchronizePlugIn, GeneratePRN, GenerateDocumentation and CompilePlugIn on what comes back. Writes the
+        /// profile, the PRN, the documentation and the compiled tables (standard, extended) beside the output name.
         /// </summary>
         private static int N2(string[] args)
         {
@@ -25,6 +26,12 @@ namespace FxBuilderHost
             n2.Initialize(app.SelectSingleNode("/*/Device").InnerText, app.SelectSingleNode("/*/FWVersion").InnerText,
                 app.SelectSingleNode("/*/UnitSystem") == null ? "SI" : app.SelectSingleNode("/*/UnitSystem").InnerText,
                 Path.Combine(DatabasePath(), "Types", "SNVTs.xml"));
+            if (!n2.IsDeviceSupported(app.SelectSingleNode("/*/Device").InnerText))
+            {
+                File.WriteAllText(args[2], "");
+                Console.Error.WriteLine("IsDeviceSupported: the N2 profile does not support " + app.SelectSingleNode("/*/Device").InnerText);
+                return 1;
+            }
             n2.LaunchPlugIn(apd, ref profile);
             bool synchronized = false;
             n2.SynchronizePlugIn(apd, ref profile, ref synchronized);

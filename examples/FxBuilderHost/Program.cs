@@ -66,7 +66,7 @@ namespace FxBuilderHost
             Console.Error.WriteLine("FxBuilderHost lon <application.apd> <lon profile in.xml|-> <lon profile out.xml> (+ .doc, .hex, .xif beside it)");
             Console.Error.WriteLine("FxBuilderHost displays <application.apd> <display out.xml> <display area out.hex> (+ .statistics.txt, .log beside them)");
             Console.Error.WriteLine("FxBuilderHost express <template.apt|apx> <skin.skc|-> <output folder> (+ express-result.txt in it)");
-            Console.Error.WriteLine("FxBuilderHost apppoints <application.apd> <profile items out.txt> <events out.xml> <trends out.xml> [SI|US]");
+            Console.Error.WriteLine("FxBuilderHost apppoints <application.apd> <profile items out.txt> <events out.xml> <trends out.xml> [SI|US] [new CP name=type list]");
             return 2;
         }
 

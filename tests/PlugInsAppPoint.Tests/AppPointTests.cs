@@ -47,7 +47,8 @@ namespace PlugInsAppPoint.Tests
                 ref events, ref trends, ref conditions, false);
             Host.ThrowIfFailed();
 
-            Assert.Contains(items.Cast<ProfileItem>(), i => i.Key == "P1" && i.Name == "nviRoomTemp" && i.ItemType == "NETWORK_ITEM");
+            // FX Builder reads the items through Count and the indexer.
+            Assert.Contains(Enumerable.Range(0, items.Count).Select(n => items[n]), i => i.Key == "P1" && i.Name == "nviRoomTemp" && i.ItemType == "NETWORK_ITEM");
             XmlDocument trendsDoc = new XmlDocument();
             trendsDoc.LoadXml(trends);
             Assert.Equal(new[] { "P1", "P2", "P3" }, trendsDoc.SelectNodes("//Trend/@ItemKey").Cast<XmlNode>().Select(a => a.Value).OrderBy(k => k));

@@ -11,7 +11,8 @@ namespace PlugInsC.Tests
     public class LonSynchronizeTests
     {
         /// <summary>
-        /// G8 synchronize: a fast-mapped profile closed with OK, handed back unchanged with the same application, is
+        /// G8 synchronize (FxBuilderHost's lon verb): the FX15 is supported, the generic platform device is not; a
+        /// fast-mapped profile closed with OK, handed back unchanged with the same application, is
         /// reported as not synchronized and comes back equal (CP self-documentation and system CP values read back
         /// as written).
         /// </summary>
@@ -22,6 +23,8 @@ namespace PlugInsC.Tests
             WrapperPlugInLON lon = new WrapperPlugInLON();
             string device = "FX15";
             lon.Initialize(ref device, "SI", Host.DataPath);
+            Assert.True(lon.IsDeviceSupported("FX15"));
+            Assert.False(lon.IsDeviceSupported("FXGEN"));
             string profile = "";
             Host.WhenShown<SelectMapping>(selection =>
             {

@@ -12,7 +12,8 @@ namespace PlugInsC.Tests
     public class N2Tests
     {
         /// <summary>
-        /// 013 WrapperPlugInN2 in FX Builder's order on the sample: the editor opens on the fast-mapped profile, a long
+        /// 013 WrapperPlugInN2 in FX Builder's order on the sample (FxBuilderHost's n2 verb): the FX15 is supported, the
+        /// generic platform device is not; the editor opens on the fast-mapped profile, a long
         /// name typed in the grid is kept when the editor closes with OK; the profile then synchronizes unchanged and
         /// is written to a PRN and documented with the new name, and compiles to the N2 table.
         /// </summary>
@@ -22,6 +23,8 @@ namespace PlugInsC.Tests
             string apd = File.ReadAllText(Host.SampleApd);
             WrapperPlugInN2 n2 = new WrapperPlugInN2();
             n2.Initialize("FX15", "V2_0", "SI", Path.Combine(Host.DataPath, "Types", "SNVTs.xml"));
+            Assert.True(n2.IsDeviceSupported("FX15"));
+            Assert.False(n2.IsDeviceSupported("FXGEN"));
 
             string profile = "";
             Host.WhenShown<N2PlugInForm>(form =>
