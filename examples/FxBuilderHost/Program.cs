@@ -42,6 +42,10 @@ namespace FxBuilderHost
                 case "displays": verb = Displays; break;
                 case "express": verb = Express; break;
                 case "apppoints": verb = AppPoints; break;
+                case "plc": verb = Plc; break;
+                case "convert": verb = ApdConvert; break;
+                case "deconvert": verb = ApdDeconvert; break;
+                case "gatewayconvert": verb = GatewayConvert; break;
                 default:
                     return Usage();
             }
@@ -67,6 +71,10 @@ namespace FxBuilderHost
             Console.Error.WriteLine("FxBuilderHost displays <application.apd> <display out.xml> <display area out.hex> (+ .statistics.txt, .log beside them)");
             Console.Error.WriteLine("FxBuilderHost express <template.apt|apx> <skin.skc|-> <output folder> (+ express-result.txt in it)");
             Console.Error.WriteLine("FxBuilderHost apppoints <application.apd> <profile items out.txt> <events out.xml> <trends out.xml> [SI|US] [new CP name=type list]");
+            Console.Error.WriteLine("FxBuilderHost plc <program.src> <result out.txt> <variables.var | NAME=II.B (logic) NAME=II (memory) ...>");
+            Console.Error.WriteLine("FxBuilderHost convert <application before 4.0.apd> <converted out.apd>");
+            Console.Error.WriteLine("FxBuilderHost deconvert <application.apd> <old profile out.xml>");
+            Console.Error.WriteLine("FxBuilderHost gatewayconvert <application with old gateway objects.apd> <converted out.apd>");
             return 2;
         }
 

@@ -2,7 +2,10 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Xml;
+using System.Windows.Forms;
 using ApdConverter;
+using ApdConverterInterop;
+using PlugIns.Tests;
 using JALBERIO.Common;
 using JALBERIO.Common.Network.LON;
 using JALBERIO.FX.Profiles;
@@ -66,6 +69,31 @@ namespace Converters.Tests
             Assert.Equal("P2", doc.SelectSingleNode("Configuration/Events/Event/@ItemKey").Value);
             Assert.Equal(new[] { "P2", "P1" }, doc.SelectNodes("Configuration/Trends_Area/Trends/Trend/@ItemKey").Cast<XmlNode>().Select(a => a.Value));
             Assert.Equal("P5", doc.SelectSingleNode("Configuration/Trends_Area/Trends/Trend/StartCondition/@ItemKey").Value);
+        }
+
+        /// <summary>
+        /// FX Builder's call (FxBuilderHost's convert verb): in the converter's window the user picks LON and clicks
+        /// Convert; the file is converted in place and LaunchConverter says so.
+        /// </summary>
+        [Fact]
+        public void ConversionManagerConvertsThroughItsWindow()
+        {
+            string file = CopyToTemp("AHUSampleV3.apd");
+            ApdConversionManager manager = new ApdConversionManager();
+            manager.Init(Data);
+
+            Host.WhenShown<FrmApdConverter>(form =>
+            {
+                Host.Find<RadioButton>(form, "rbLON").PerformClick();
+                Host.Find<Button>(form, "btnConvert").PerformClick();
+            });
+            Assert.Equal((int)FormResult.ConversionDone, manager.LaunchConverter(file));
+            Host.ThrowIfFailed();
+
+            XmlDocument doc = new XmlDocument();
+            doc.Load(file);
+            Assert.EndsWith(" 4.0.0", doc.SelectSingleNode("Configuration/Tool").InnerText);
+            Assert.NotNull(doc.SelectSingleNode("Configuration/NetworkProfiles/LONProfile"));
         }
 
         /// <summary>

@@ -117,22 +117,23 @@ Public Class PLCCompilerTests
     End Sub
 
     ''' <summary>
-    ''' Variables added one by one serve Compile3; a bad address or a second definition is refused.
+    ''' The COM host's path with its own variables (FxBuilderHost's plc verb): added one by one, they serve Compile3;
+    ''' a bad address or a second definition is refused.
     ''' </summary>
     <Fact>
     Public Sub AddedVariables_ServeCompile3()
         Dim hex As String = Nothing
-        Dim c As New Compiler
+        Dim c As New PLCCompilerInterop
 
         c.ClearAllVariables()
         Assert.True(c.AddLogicVariable("in2", &H10, 7))
         Assert.True(c.AddMemoryVariable("w", &HFF))
         Assert.False(c.AddLogicVariable("IN2", 1, 0))
-        Assert.Equal(15, c.Errors(0).ErrorCode)  ' eERR_LOGIC_VAR_ADDING
+        Assert.Equal(15, c.Errors.ItemByIndex(0).ErrorCode)  ' eERR_LOGIC_VAR_ADDING
         Assert.False(c.AddLogicVariable("X", &H100, 0))
         Assert.False(c.AddLogicVariable("X", 0, 8))
         Assert.False(c.AddMemoryVariable("Y", 256))
-        Assert.Equal(16, c.Errors(0).ErrorCode)  ' eERR_MEMORY_VAR_ADDING
+        Assert.Equal(16, c.Errors.ItemByIndex(0).ErrorCode)  ' eERR_MEMORY_VAR_ADDING
 
         Assert.Equal(0, c.Compile3(Src(vbTab & "OR" & vbTab & "IN2", vbTab & "PUTD" & vbTab & "W"), hex))
         Assert.Equal("6710" & "40FF", hex)
