@@ -725,7 +725,7 @@ Public Class WatchManager
           '*** struttura (quindi del punto padre del field) e non sul field.
           bCanAddWatch = CType(CType(oDItem, StructItem).RetrieveRoot, DeviceItem).IsConnected
         Else
-          bCanAddWatch = oDItem.Connected
+          bCanAddWatch = oDItem.IsConnected
         End If
       End If
       If bCanAddWatch Then

@@ -198,11 +198,11 @@ Public Class Watch
        End Function
 
        Private Function pGetName(ByVal item As ISimulableItem) As String
-           Dim biItem As FX.BaseItem
+           Dim biItem As JALBERIO.Common.Items.IApplicationItem
            Dim currentPort As FX.Applications.Ports.SWPort
 
-           If TypeOf (item) Is FX.BaseItem Then
-               biItem = CType(item, FX.BaseItem)
+           If TypeOf (item) Is JALBERIO.Common.Items.IApplicationItem Then
+               biItem = CType(item, JALBERIO.Common.Items.IApplicationItem)
                Return biItem.CompleteName
            ElseIf TypeOf (item) Is FX.Applications.Ports.SWPort Then
                currentPort = CType(item, FX.Applications.Ports.SWPort)

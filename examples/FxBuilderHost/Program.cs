@@ -88,7 +88,8 @@ namespace FxBuilderHost
 
         /// <summary>
         /// The application document FX Builder passes to the simulator: the device and firmware of the
-        /// application, its main macro as Macro, and its export.
+        /// application, its main macro as Macro with each profile item keyed as FX Builder keys the application's
+        /// items (D1\RIN\name, D1\ROU\name), and its export.
         /// </summary>
         public static XmlDocument SimulationDocument(string apdFile)
         {
@@ -112,6 +113,8 @@ namespace FxBuilderHost
                 XmlElement element = doc.CreateElement("Macro");
                 foreach (XmlNode child in macro.ChildNodes)
                     element.AppendChild(doc.ImportNode(child, true));
+                foreach (XmlElement item in element.SelectNodes("I_AppObject/InReferences/*|I_AppObject/OutReferences/*"))
+                    item.AppendChild(doc.CreateElement("Key")).InnerText = (item.ParentNode.Name == "InReferences" ? @"D1\RIN\" : @"D1\ROU\") + item.Name;
                 sim.AppendChild(element);
             }
             return doc;

@@ -121,6 +121,32 @@ Public Class SimulatorWindowTests
         Return names.ToArray()
     End Function
 
+    Private Shared Function Watches(ByVal session As XmlDocument) As String()
+        Dim watched As New List(Of String)
+        For Each node As XmlNode In session.SelectNodes("/Session/Baskets/Basket/Watches/Watch")
+            watched.Add(node("Name").InnerText & " " & node("ItemKey").InnerText)
+        Next
+        Return watched.ToArray()
+    End Function
+
+    ' Sets the profile input from its context menu ("Set value", which also watches it) and gives it back.
+    Private Shared Function SetInput(ByVal frm As FrmMain, ByVal name As String, ByVal value As String) As JALBERIO.FX.Profiles.DeviceNV
+        Dim input As JALBERIO.FX.Profiles.DeviceNV = Nothing
+        RightClick(frm, "tvProfile", Function(item)
+                                         input = TryCast(item, JALBERIO.FX.Profiles.DeviceNV)
+                                         Return input IsNot Nothing AndAlso input.Name = name
+                                     End Function)
+        Dim setValue As BaseItem = Bars(frm).ContextMenus("cTreeMenu").SubItems("bSetValue")
+        Assert.True(setValue.Visible)
+        Answer(Of JALBERIO.Common.Types.UI.FrmNumeric)(Sub(dialog)
+                                                          CType(dialog.Controls.Find("chkInvalid", True)(0), CheckBox).Checked = False
+                                                          CType(dialog.Controls.Find("txtValue", True)(0), TextBox).Text = value
+                                                          CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                                                      End Sub)
+        setValue.RaiseClick()
+        Return input
+    End Function
+
     <Fact>
     Public Sub LaunchSimulatorShowsTheApplicationAndReturnsTheSessionSaved()
         Dim session As String = ""
@@ -148,13 +174,16 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
-    Public Sub TheSessionSavedAndLoadedKeepsItsWatchSheetsAndNewStartsAgain()
+    Public Sub TheSessionSavedAndLoadedKeepsItsWatchSheetsAndWatchesAndNewStartsAgain()
         Dim frm As FrmMain = Open(Nothing)
         Answer(Of FrmNameSheet)(Sub(dialog)
                                      CType(dialog.Controls.Find("txtSheetName", True)(0), TextBox).Text = "Supply"
                                      dialog.DialogResult = DialogResult.OK
                                  End Sub)
         Item(frm, "tlbSheet", "btnAddBasket").RaiseClick()
+        SetInput(frm, "Setpoint", "21")
+        RightClick(frm, "tvApplication", Function(item) TypeOf item Is JALBERIO.FX.Objects.Output)
+        Bars(frm).ContextMenus("cTreeMenu").SubItems("bAddWatch").RaiseClick()
         Item(frm, "tlbSession", "bSave").RaiseClick()
         Dim saved As XmlDocument = frm.SessionDoc
         frm.Close()
@@ -162,6 +191,7 @@ Public Class SimulatorWindowTests
         frm = Open(saved)
         Item(frm, "tlbSession", "bSave").RaiseClick()
         Dim loaded As String() = Sheets(frm.SessionDoc)
+        Dim watched As String() = Watches(frm.SessionDoc)
         Item(frm, "tlbSession", "bNew").RaiseClick()
         Item(frm, "tlbSession", "bSave").RaiseClick()
         Dim renewed As String() = Sheets(frm.SessionDoc)
@@ -170,6 +200,7 @@ Public Class SimulatorWindowTests
         Assert.Equal(2, Sheets(saved).Length)
         Assert.Equal(Sheets(saved), loaded)
         Assert.Contains("Supply", loaded)
+        Assert.Equal(New String() {"Setpoint D1\RIN\Setpoint", "SupplyTempSensor.Value D1/O1\ROU\Value"}, watched)
         Assert.Equal(1, renewed.Length)
     End Sub
 
