@@ -11,7 +11,7 @@ Namespace JALBERIO.FX
     InputOutput = InpOut
     DIRECTION_TO_SIM = Input
     DIRECTION_FROM_SIM = Output
-    OnLine = 3
+    OnLine = InpOut
     NOT_DEFINED = 4
   End Enum
 End Namespace

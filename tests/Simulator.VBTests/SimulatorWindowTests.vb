@@ -226,9 +226,9 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
-    Public Sub AWatchAddedFromTheObjectTreeIsKeptInTheRenamedSheet()
+    Public Sub AWatchAddedFromTheObjectTreeOnThePIDOutputIsKeptInTheRenamedSheet()
         Dim frm As FrmMain = Open(Nothing)
-        RightClick(frm, "tvApplication", Function(item) TypeOf item Is JALBERIO.FX.Objects.Output)
+        RightClick(frm, "tvApplication", Function(item) TypeOf item Is JALBERIO.FX.Objects.Output AndAlso CType(item, JALBERIO.FX.Objects.Output).CompleteName = "SupplyTempLoop.Output")
         Dim menu As BaseItem = Bars(frm).ContextMenus("cTreeMenu")
         Dim addWatchOffered As Boolean = menu.SubItems("bAddWatch").Visible
         menu.SubItems("bAddWatch").RaiseClick()
