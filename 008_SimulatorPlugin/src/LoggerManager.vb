@@ -31,7 +31,7 @@ Public MustInherit Class LoggerManager
     Private miMaxFrames As Integer
     Private miFramesLogged As Integer
     Private Const SIMULATION_TICK As Integer = 1
-    Private Const LOG_FILE As String = "C:\Progetti\Temp\Log.tmp"
+    Private Shared ReadOnly LOG_FILE As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Log.tmp")
     Private disposed As Boolean = False
     Private moUnitSystem As MeasureSystem
 

@@ -247,7 +247,7 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
-    Public Sub TheLoggerSavesItsFileWhereTheLogSettingsSayAndTheGraphShowsTheTrack()
+    Public Sub TheLoggerSavesItsFileWhereTheLogSettingsSayAndOnSaveLogAndTheGraphShowsTheTrack()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "SimulatorLog" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Try
@@ -277,6 +277,9 @@ Public Class SimulatorWindowTests
             Halt(frm)
             Dim graph As GraphicViewer.UCLogviewer = FindControl(Of GraphicViewer.UCLogviewer)(frm)
             Dim tracks As Integer = graph.Chart.Series.Count
+            Dim saved As String = Path.Combine(Path.GetTempPath(), "Log.tmp")
+            File.Delete(saved)
+            Item(frm, "brMainMenu", "bLoggerMenu").SubItems("bSaveLog").RaiseClick()
             Item(frm, "tlbSession", "bSave").RaiseClick()
             frm.Close()
 
@@ -284,6 +287,8 @@ Public Class SimulatorWindowTests
             log.Load(Path.Combine(folder, "Log.dat0"))
             Assert.NotNull(log.DocumentElement)
             Assert.Equal(1, tracks)
+            log.Load(saved)
+            Assert.Equal(1, log.SelectNodes("/Session/Tracks/Track").Count)
         Finally
             Directory.Delete(folder, True)
         End Try
