@@ -295,35 +295,30 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
-    Public Sub AValueSetOnAProfileInputIsShownByItsWatchAndReachesTheController()
+    Public Sub AValueSetOnAProfileInputIsShownByItsWatchInSIAndUSAndReachesTheController()
         Dim frm As FrmMain = Open(Nothing)
-        Dim setpoint As JALBERIO.FX.Profiles.DeviceNV = Nothing
-        RightClick(frm, "tvProfile", Function(item)
-                                         If TypeOf item Is JALBERIO.FX.Profiles.DeviceNV AndAlso CType(item, JALBERIO.FX.Profiles.DeviceNV).Name = "Setpoint" Then setpoint = CType(item, JALBERIO.FX.Profiles.DeviceNV)
-                                         Return setpoint IsNot Nothing
-                                     End Function)
-        Dim menu As BaseItem = Bars(frm).ContextMenus("cTreeMenu")
-        Dim setValueOffered As Boolean = menu.SubItems("bSetValue").Visible
-        Answer(Of JALBERIO.Common.Types.UI.FrmNumeric)(Sub(dialog)
-                                                          CType(dialog.Controls.Find("chkInvalid", True)(0), CheckBox).Checked = False
-                                                          CType(dialog.Controls.Find("txtValue", True)(0), TextBox).Text = "23.5"
-                                                          CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
-                                                      End Sub)
-        menu.SubItems("bSetValue").RaiseClick()
+        Dim setpoint As JALBERIO.FX.Profiles.DeviceNV = SetInput(frm, "Setpoint", "21")
         Dim watch As ListViewItem = FindControl(Of ListView)(frm).Items(0)
+        Dim shown As String = watch.SubItems(1).Text
 
         ' One run writes the input into the controller; stopped, the controller's value is read back.
         Item(frm, "tlbProcessor", "bRun").RaiseClick()
         Pump(Function() Item(frm, "stbMain", "lblSimTime").Text = "Simulation Time: 1.0")
         Halt(frm)
-        Dim inController As JALBERIO.Common.Types.Value = Dispatcher(frm).AddWatch(setpoint, JALBERIO.FX.eWatchMode.Query)
+        Dim inController As String = Dispatcher(frm).AddWatch(setpoint, JALBERIO.FX.eWatchMode.Query).ToString()
+        Answer(Of JALBERIO.Common.Types.UI.FrmUnits)(Sub(dialog)
+                                                        CType(dialog.Controls.Find("rdbUS", True)(0), RadioButton).Checked = True
+                                                        CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                                                    End Sub)
+        Item(frm, "brMainMenu", "bConfiguration").SubItems("bUnits").RaiseClick()
+        Dim shownInUS As String() = {watch.SubItems(1).Text, watch.SubItems(2).Text}
         Item(frm, "tlbSession", "bSave").RaiseClick()
         frm.Close()
 
-        Assert.True(setValueOffered)
         Assert.Equal("Setpoint", watch.Text)
-        Assert.Equal("23.5", watch.SubItems(1).Text)
-        Assert.Equal("23.5", inController.ToString())
+        Assert.Equal("21", shown)
+        Assert.Equal("21", inController)
+        Assert.Equal(New String() {"69.8", "°F"}, shownInUS)
     End Sub
 
 End Class

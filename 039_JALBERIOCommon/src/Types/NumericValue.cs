@@ -93,9 +93,16 @@ namespace JALBERIO.Common.Types
             return _value.ToString(global::System.Globalization.CultureInfo.InvariantCulture);
         }
 
+        /// <summary>
+        /// The presentation value: in another system than SI rounded to the decimals of its unit, as
+        /// the value editor rounds it (21 °C gives 69.8 °F).
+        /// </summary>
         public override string ToString()
         {
-            return _value.ToString();
+            INumericType numType = Type as INumericType;
+            if (numType == null || _system == eMeasureSystem.SI)
+                return _value.ToString();
+            return Math.Round(PresentationValue, numType.UnitsOfMeasures[_system].Decimals).ToString();
         }
 
         public static bool operator ==(NumericValue v1, NumericValue v2)
