@@ -121,6 +121,32 @@ Public Class SimulatorWindowTests
         Return names.ToArray()
     End Function
 
+    Private Shared Function Watches(ByVal session As XmlDocument) As String()
+        Dim watched As New List(Of String)
+        For Each node As XmlNode In session.SelectNodes("/Session/Baskets/Basket/Watches/Watch")
+            watched.Add(node("Name").InnerText & " " & node("ItemKey").InnerText)
+        Next
+        Return watched.ToArray()
+    End Function
+
+    ' Sets the profile input from its context menu ("Set value", which also watches it) and gives it back.
+    Private Shared Function SetInput(ByVal frm As FrmMain, ByVal name As String, ByVal value As String) As JALBERIO.FX.Profiles.DeviceNV
+        Dim input As JALBERIO.FX.Profiles.DeviceNV = Nothing
+        RightClick(frm, "tvProfile", Function(item)
+                                         input = TryCast(item, JALBERIO.FX.Profiles.DeviceNV)
+                                         Return input IsNot Nothing AndAlso input.Name = name
+                                     End Function)
+        Dim setValue As BaseItem = Bars(frm).ContextMenus("cTreeMenu").SubItems("bSetValue")
+        Assert.True(setValue.Visible)
+        Answer(Of JALBERIO.Common.Types.UI.FrmNumeric)(Sub(dialog)
+                                                          CType(dialog.Controls.Find("chkInvalid", True)(0), CheckBox).Checked = False
+                                                          CType(dialog.Controls.Find("txtValue", True)(0), TextBox).Text = value
+                                                          CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                                                      End Sub)
+        setValue.RaiseClick()
+        Return input
+    End Function
+
     <Fact>
     Public Sub LaunchSimulatorShowsTheApplicationAndReturnsTheSessionSaved()
         Dim session As String = ""
@@ -148,13 +174,16 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
-    Public Sub TheSessionSavedAndLoadedKeepsItsWatchSheetsAndNewStartsAgain()
+    Public Sub TheSessionSavedAndLoadedKeepsItsWatchSheetsAndWatchesAndNewStartsAgain()
         Dim frm As FrmMain = Open(Nothing)
         Answer(Of FrmNameSheet)(Sub(dialog)
                                      CType(dialog.Controls.Find("txtSheetName", True)(0), TextBox).Text = "Supply"
                                      dialog.DialogResult = DialogResult.OK
                                  End Sub)
         Item(frm, "tlbSheet", "btnAddBasket").RaiseClick()
+        SetInput(frm, "Setpoint", "21")
+        RightClick(frm, "tvApplication", Function(item) TypeOf item Is JALBERIO.FX.Objects.Output)
+        Bars(frm).ContextMenus("cTreeMenu").SubItems("bAddWatch").RaiseClick()
         Item(frm, "tlbSession", "bSave").RaiseClick()
         Dim saved As XmlDocument = frm.SessionDoc
         frm.Close()
@@ -162,6 +191,7 @@ Public Class SimulatorWindowTests
         frm = Open(saved)
         Item(frm, "tlbSession", "bSave").RaiseClick()
         Dim loaded As String() = Sheets(frm.SessionDoc)
+        Dim watched As String() = Watches(frm.SessionDoc)
         Item(frm, "tlbSession", "bNew").RaiseClick()
         Item(frm, "tlbSession", "bSave").RaiseClick()
         Dim renewed As String() = Sheets(frm.SessionDoc)
@@ -170,6 +200,7 @@ Public Class SimulatorWindowTests
         Assert.Equal(2, Sheets(saved).Length)
         Assert.Equal(Sheets(saved), loaded)
         Assert.Contains("Supply", loaded)
+        Assert.Equal(New String() {"Setpoint D1\RIN\Setpoint", "SupplyTempSensor.Value D1/O1\ROU\Value"}, watched)
         Assert.Equal(1, renewed.Length)
     End Sub
 
@@ -195,9 +226,9 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
-    Public Sub AWatchAddedFromTheObjectTreeIsKeptInTheRenamedSheet()
+    Public Sub AWatchAddedFromTheObjectTreeOnThePIDOutputIsKeptInTheRenamedSheet()
         Dim frm As FrmMain = Open(Nothing)
-        RightClick(frm, "tvApplication", Function(item) TypeOf item Is JALBERIO.FX.Objects.Output)
+        RightClick(frm, "tvApplication", Function(item) TypeOf item Is JALBERIO.FX.Objects.Output AndAlso CType(item, JALBERIO.FX.Objects.Output).CompleteName = "SupplyTempLoop.Output")
         Dim menu As BaseItem = Bars(frm).ContextMenus("cTreeMenu")
         Dim addWatchOffered As Boolean = menu.SubItems("bAddWatch").Visible
         menu.SubItems("bAddWatch").RaiseClick()
@@ -216,7 +247,7 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
-    Public Sub TheLoggerSavesItsFileWhereTheLogSettingsSayAndTheGraphShowsTheTrack()
+    Public Sub TheLoggerSavesItsFileWhereTheLogSettingsSayAndOnSaveLogAndTheGraphShowsTheTrack()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "SimulatorLog" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Try
@@ -246,6 +277,9 @@ Public Class SimulatorWindowTests
             Halt(frm)
             Dim graph As GraphicViewer.UCLogviewer = FindControl(Of GraphicViewer.UCLogviewer)(frm)
             Dim tracks As Integer = graph.Chart.Series.Count
+            Dim saved As String = Path.Combine(Path.GetTempPath(), "Log.tmp")
+            File.Delete(saved)
+            Item(frm, "brMainMenu", "bLoggerMenu").SubItems("bSaveLog").RaiseClick()
             Item(frm, "tlbSession", "bSave").RaiseClick()
             frm.Close()
 
@@ -253,41 +287,38 @@ Public Class SimulatorWindowTests
             log.Load(Path.Combine(folder, "Log.dat0"))
             Assert.NotNull(log.DocumentElement)
             Assert.Equal(1, tracks)
+            log.Load(saved)
+            Assert.Equal(1, log.SelectNodes("/Session/Tracks/Track").Count)
         Finally
             Directory.Delete(folder, True)
         End Try
     End Sub
 
     <Fact>
-    Public Sub AValueSetOnAProfileInputIsShownByItsWatchAndReachesTheController()
+    Public Sub AValueSetOnAProfileInputIsShownByItsWatchInSIAndUSAndReachesTheController()
         Dim frm As FrmMain = Open(Nothing)
-        Dim setpoint As JALBERIO.FX.Profiles.DeviceNV = Nothing
-        RightClick(frm, "tvProfile", Function(item)
-                                         If TypeOf item Is JALBERIO.FX.Profiles.DeviceNV AndAlso CType(item, JALBERIO.FX.Profiles.DeviceNV).Name = "Setpoint" Then setpoint = CType(item, JALBERIO.FX.Profiles.DeviceNV)
-                                         Return setpoint IsNot Nothing
-                                     End Function)
-        Dim menu As BaseItem = Bars(frm).ContextMenus("cTreeMenu")
-        Dim setValueOffered As Boolean = menu.SubItems("bSetValue").Visible
-        Answer(Of JALBERIO.Common.Types.UI.FrmNumeric)(Sub(dialog)
-                                                          CType(dialog.Controls.Find("chkInvalid", True)(0), CheckBox).Checked = False
-                                                          CType(dialog.Controls.Find("txtValue", True)(0), TextBox).Text = "23.5"
-                                                          CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
-                                                      End Sub)
-        menu.SubItems("bSetValue").RaiseClick()
+        Dim setpoint As JALBERIO.FX.Profiles.DeviceNV = SetInput(frm, "Setpoint", "21")
         Dim watch As ListViewItem = FindControl(Of ListView)(frm).Items(0)
+        Dim shown As String = watch.SubItems(1).Text
 
         ' One run writes the input into the controller; stopped, the controller's value is read back.
         Item(frm, "tlbProcessor", "bRun").RaiseClick()
         Pump(Function() Item(frm, "stbMain", "lblSimTime").Text = "Simulation Time: 1.0")
         Halt(frm)
-        Dim inController As JALBERIO.Common.Types.Value = Dispatcher(frm).AddWatch(setpoint, JALBERIO.FX.eWatchMode.Query)
+        Dim inController As String = Dispatcher(frm).AddWatch(setpoint, JALBERIO.FX.eWatchMode.Query).ToString()
+        Answer(Of JALBERIO.Common.Types.UI.FrmUnits)(Sub(dialog)
+                                                        CType(dialog.Controls.Find("rdbUS", True)(0), RadioButton).Checked = True
+                                                        CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                                                    End Sub)
+        Item(frm, "brMainMenu", "bConfiguration").SubItems("bUnits").RaiseClick()
+        Dim shownInUS As String() = {watch.SubItems(1).Text, watch.SubItems(2).Text}
         Item(frm, "tlbSession", "bSave").RaiseClick()
         frm.Close()
 
-        Assert.True(setValueOffered)
         Assert.Equal("Setpoint", watch.Text)
-        Assert.Equal("23.5", watch.SubItems(1).Text)
-        Assert.Equal("23.5", inController.ToString())
+        Assert.Equal("21", shown)
+        Assert.Equal("21", inController)
+        Assert.Equal(New String() {"69.8", "°F"}, shownInUS)
     End Sub
 
 End Class
