@@ -18,7 +18,6 @@ using JALBERIO.FX.Common;
 using JALBERIO.FX.Profiles.BACnet;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.Utilities.Collections.Generics;
-using Moq;
 using Xunit;
 
 namespace BACnetProfiles.Tests
@@ -31,8 +30,8 @@ namespace BACnetProfiles.Tests
 
         /// <summary>
         /// An AHU application on an FX15: a supply temperature output, a permanent HVAC mode and
-        /// an event on the mode. No folder implements IApplication yet, so the container alone is
-        /// mocked; its parts are the program's own.
+        /// an event on the mode, put together through the application factory as the .apd loader
+        /// builds the application it synchronizes the BACnet profile with.
         /// </summary>
         IApplication Application()
         {
@@ -46,22 +45,17 @@ namespace BACnetProfiles.Tests
             netProfile.AddItem(m_temp);
             netProfile.AddItem(m_mode);
 
-            DeviceApplication devApp = new DeviceApplication(FactoryRepository.GetFactory<IDeviceFactory>().CreateDevice("FX15", "V2_0"));
-            devApp.SetKey("D1");
+            IApplicationFactory apps = FactoryRepository.GetFactory<IApplicationFactory>();
+            IApplication app = apps.CreateApplication(apps.CreateHeader("AHU", "", "", "", "", "", "", eMeasureSystem.SI, "FX15", "V2_0", "", "", ""));
+            app.LoadProfile(netProfile);
+            IDeviceApplication devApp = apps.CreateDeviceApplication("D1", "", "", FactoryRepository.GetFactory<IDeviceFactory>().CreateDevice("FX15", "V2_0"));
+            app.DeviceApplications.Add(devApp);
             m_event = FactoryRepository.GetFactory<IEventFactory>().CreateLogicEvent("HeatingMode", m_mode, true);
             m_event.SendUI = true;
             m_event.AckRequired = true;
             m_event.ExportIndex = 7;
             devApp.LoadEvents(new List<IEvent> { m_event });
-
-            Mock<IDeviceApplications> devApps = new Mock<IDeviceApplications>();
-            devApps.Setup(d => d[0]).Returns(devApp);
-            Mock<IApplication> app = new Mock<IApplication>();
-            app.Setup(a => a.Name).Returns("AHU");
-            app.Setup(a => a.DeviceApplications).Returns(devApps.Object);
-            app.Setup(a => a.NetworkProfile).Returns(netProfile);
-            app.As<IContainerElement>().Setup(c => c.AppElements).Returns(new ReadOnlyList<IApplicationElement>(new List<IApplicationElement>()));
-            return app.Object;
+            return app;
         }
 
         static IFXBACnetObject Add(IBACnetProfileManager manager, IBACnetProfile profile, eBACnetObjectTypes type, string presentValue)
