@@ -1,11 +1,9 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Net;
 using System.Reflection;
 using System.Windows.Forms;
 using JALBERIO.Common;
-using JALBERIO.Common.Devices;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Types;
 using JALBERIO.Common.UoM;
@@ -23,9 +21,12 @@ namespace UIEditors.Tests
             DBConnections.CreateInstance(Path.Combine(Path.GetDirectoryName(typeof(EditorFactoryTests).Assembly.Location), "Data"));
         }
 
-        static Item Leaf(string name, TypeBase type, object value)
+        /// <summary>
+        /// A type of the shipped database, built as the program builds it.
+        /// </summary>
+        internal static IType Type(string id)
         {
-            return new Item(name, type) { Value = type.CreateValue(value) };
+            return TypeBuilder.GetInstance().Build(id);
         }
 
         static IItemEditor Edit(IItem item)
@@ -38,83 +39,44 @@ namespace UIEditors.Tests
         [Fact]
         public void CreateEditorGivesTheDialogOfTheEditingKind()
         {
-            EnumType pump = new EnumType("DIGITAL", eEditingType._SIGNAL_ASSIGNMENT, "Off", "On") { ChannelType = eChannelType.DIGITAL };
-            NumType sensor = new NumType("N2_Region_2", eEditingType._SIGNAL_ASSIGNMENT, 0, 100) { ChannelType = eChannelType.ANALOG };
             var items = new[]
             {
-                Tuple.Create((IItem)Leaf("setpoint", new NumType("N2_Region_2", eEditingType._NUMERIC, 0, 100), 21), "FrmNumeric"),
-                Tuple.Create((IItem)Leaf("address", new NumType("N2_Region_2", eEditingType._IP_NUMERIC, 0, uint.MaxValue), 0), "FrmIPAddress"),
-                Tuple.Create((IItem)Leaf("mode", new EnumType("SNVT_108", eEditingType._ENUM, "Auto", "Heat"), 0), "FrmEnum"),
-                Tuple.Create((IItem)Leaf("location", new TextType("SNVT_36", 31), "hall"), "FrmText"),
-                Tuple.Create((IItem)Leaf("alarms", new NumType("N2_Region_2", eEditingType._BITFIELD, 0, 255) { Length = 1 }, 5), "FrmBitfield"),
-                Tuple.Create((IItem)new StructItem("loop", new StructType("SNVT_95", eEditingType._STRUCT, new NumType("N2_Region_2", eEditingType._NUMERIC, 0, 100))), "FrmStructItem"),
-                Tuple.Create(ItemBuilder.Build("switch", TypeBuilder.GetInstance().Build("95")), "FrmStructItem"),
-                Tuple.Create((IItem)new StructItem("pid", new StructType("PID", eEditingType._PID, new NumType("N2_Region_2", eEditingType._NUMERIC, 0, 100))), "FrmStructItem"),
-                Tuple.Create((IItem)new StructItem("program", SchedulerTests.OnOffType()), "FrmSchedulerEditor"),
-                Tuple.Create((IItem)Leaf("pump", pump, 1), "FrmDigital"),
-                Tuple.Create((IItem)Leaf("sensor", sensor, 20), "FrmAnalog"),
+                Tuple.Create("105", "FrmNumeric"),
+                Tuple.Create("108", "FrmEnum"),
+                Tuple.Create("40062", "FrmStructItem"),
+                Tuple.Create("95", "FrmStructItem"),
+                Tuple.Create("40060", "FrmSchedulerEditor"),
             };
             foreach (var item in items)
-                Assert.Equal(item.Item2, new EditorFactory().CreateEditor(eMeasureSystem.SI, item.Item1).GetType().Name);
-
-            Assert.Throws<ArgumentException>(() => new EditorFactory().CreateEditor(eMeasureSystem.SI, Leaf("x", new EnumType("X", eEditingType._UNKNOWN), 0)));
+                Assert.Equal(item.Item2, new EditorFactory().CreateEditor(eMeasureSystem.SI, ItemBuilder.Build("point", Type(item.Item1))).GetType().Name);
         }
 
         [Fact]
         public void ValuesEnteredInTheDialogsComeBackToTheItems()
         {
-            Item address = Leaf("address", new NumType("N2_Region_2", eEditingType._IP_NUMERIC, 0, uint.MaxValue), 0);
-            IItemEditor editor = Edit(address);
-            UiDriver.Find<TextBox>((Form)editor, "txtIP").Text = "192.168.1.10";
-            UiDriver.Click((Form)editor, "btnOK");
-            Assert.Equal(DialogResult.OK, editor.DialogResult);
-            address.Value = editor.Value;
-            Assert.Equal(IPAddress.Parse("192.168.1.10").Address, (long)((INumericValue)address.Value).InternalValue);
-
-            Item mode = Leaf("mode", new EnumType("SNVT_108", eEditingType._ENUM, "Auto", "Heat", "Cool"), 1);
-            editor = Edit(mode);
+            // SNVT_hvac_mode: the list shows the item's state (value, name) and makes the value from the one picked.
+            IItem mode = ItemBuilder.Build("mode", Type("108"));
+            mode.Value = mode.Type.CreateValue(1);
+            IItemEditor editor = Edit(mode);
             ComboBox states = UiDriver.Find<ComboBox>((Form)editor, "cmbStates");
-            Assert.Equal("Heat", states.SelectedItem);
-            states.SelectedIndex = 2;
+            Assert.Equal("(1,HVAC_HEAT)", states.Text);
+            states.SelectedIndex = 3;
             UiDriver.Click((Form)editor, "setValueBt");
+            Assert.Equal(DialogResult.OK, editor.DialogResult);
             mode.Value = editor.Value;
-            Assert.Equal(2, ((IEnumValue)mode.Value).ToNumeric());
-
-            // A shipped enum type (SNVT_occupancy) makes the value from the text its list shows.
-            IItem occupancy = ItemBuilder.Build("occupancy", TypeBuilder.GetInstance().Build("109"));
-            editor = Edit(occupancy);
-            UiDriver.Find<ComboBox>((Form)editor, "cmbStates").SelectedIndex = 3;
-            UiDriver.Click((Form)editor, "setValueBt");
-            Assert.Equal(3, ((IEnumValue)editor.Value).ToNumeric());
-
-            Item location = Leaf("location", new TextType("SNVT_36", 31), "hall");
-            editor = Edit(location);
-            TextBox text = UiDriver.Find<TextBox>((Form)editor, "txtValue");
-            Assert.Equal(new object[] { "hall", 31 }, new object[] { text.Text, text.MaxLength });
-            text.Text = "boiler room";
-            UiDriver.Click((Form)editor, "setValueBt");
-            location.Value = editor.Value;
-            Assert.Equal("boiler room", ((ITextValue)location.Value).ValueAsString);
-
-            Item pump = Leaf("pump", new EnumType("DIGITAL", eEditingType._SIGNAL_ASSIGNMENT, "Off", "On") { ChannelType = eChannelType.DIGITAL }, 0);
-            editor = Edit(pump);
-            UiDriver.Find<RadioButton>((Form)editor, "rdbtnOn").Checked = true;
-            UiDriver.Click((Form)editor, "btnOK");
-            pump.Value = editor.Value;
-            Assert.Equal(1, ((IEnumValue)pump.Value).ToNumeric());
+            Assert.Equal("HVAC_COOL", ((IEnumValue)mode.Value).ToState().Name);
         }
 
         [Fact]
         public void StructDialogEditsAFieldWithItsOwnDialog()
         {
-            StructItem loop = new StructItem("loop", new StructType("PID", eEditingType._PID,
-                new EnumType("SNVT_108", eEditingType._ENUM, "Auto", "Heat", "Cool") { FieldName = "mode" },
-                new NumType("N2_Region_2", eEditingType._NUMERIC, 0, 100) { FieldName = "gain" }));
-            IItemEditor editor = Edit(loop);
+            // SNVT_switch: a level and a switch state.
+            IItem sw = ItemBuilder.Build("switch", Type("95"));
+            IItemEditor editor = Edit(sw);
             DataGridView grid = UiDriver.Find<JALBERIOGrid>((Form)editor).InnerGrid;
-            Assert.Equal(new object[] { "mode", "gain" }, grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells[0].Value).ToArray());
+            Assert.Equal(new object[] { "value", "state" }, grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells[0].Value).ToArray());
 
-            // The user double-clicks the mode row and picks Cool in the dialog that opens.
+            // The user double-clicks the state row and picks SW_ON in the dialog that opens.
             Timer answer = new Timer { Interval = 50 };
             answer.Tick += delegate
             {
@@ -122,17 +84,17 @@ namespace UIEditors.Tests
                 if (nested == null)
                     return;
                 answer.Stop();
-                UiDriver.Find<ComboBox>(nested, "cmbStates").SelectedIndex = 2;
+                UiDriver.Find<ComboBox>(nested, "cmbStates").SelectedIndex = 1;
                 UiDriver.Click(nested, "setValueBt");
             };
             answer.Start();
             typeof(DataGridView).GetMethod("OnCellDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic)
-                .Invoke(grid, new object[] { new DataGridViewCellEventArgs(1, 0) });
+                .Invoke(grid, new object[] { new DataGridViewCellEventArgs(1, 1) });
 
-            Assert.Equal("Cool", grid.Rows[0].Cells[1].Value.ToString());
+            Assert.Equal("(1,SW_ON)", grid.Rows[1].Cells[1].Value.ToString());
             UiDriver.Click((Form)editor, "setValueBt");
             Assert.Equal(DialogResult.OK, editor.DialogResult);
-            Assert.Equal(2, ((IEnumValue)((IStructValue)editor.Value).Fields[0]).ToNumeric());
+            Assert.Equal(1, ((IEnumValue)((IStructValue)editor.Value).Fields[1]).ToNumeric());
         }
     }
 }

@@ -18,33 +18,6 @@ namespace UIEditors.Tests
     {
         static readonly DateTime Day = new DateTime(2000, 1, 1);
 
-        /// <summary>
-        /// Weekly occupancy: 25 records of group, hour, minute, status and day mask.
-        /// </summary>
-        internal static IStructType OccupancyType()
-        {
-            IStructType record = new StructType("SNVT_40052", eEditingType._STRUCT,
-                new NumType("N2_Region_2", eEditingType._NUMERIC, 0, 4), new NumType("N2_Region_2", eEditingType._NUMERIC, 0, 24),
-                new NumType("N2_Region_2", eEditingType._NUMERIC, 0, 59),
-                new EnumType("SNVT_109", eEditingType._ENUM, "OC_OCCUPIED", "OC_UNOCCUPIED", "OC_BYPASS", "OC_STANDBY"),
-                new EnumType("DAY_MASK", eEditingType._ENUM));
-            return new StructType("SNVT_40050", eEditingType._SCHEDULER, Enumerable.Repeat((IType)record, 25).ToArray());
-        }
-
-        /// <summary>
-        /// On/off events: 10 records of begin hour and minute, end hour and minute, status and day
-        /// mask.
-        /// </summary>
-        internal static IStructType OnOffType()
-        {
-            NumType hour = new NumType("N2_Region_2", eEditingType._NUMERIC, 0, 24);
-            NumType minute = new NumType("N2_Region_2", eEditingType._NUMERIC, 0, 59);
-            IStructType record = new StructType("SNVT_40062", eEditingType._STRUCT, hour, minute, hour, minute,
-                new EnumType("SNVT_109", eEditingType._ENUM, "OC_OCCUPIED", "OC_UNOCCUPIED", "OC_BYPASS", "OC_STANDBY"),
-                new EnumType("DAY_MASK", eEditingType._ENUM));
-            return new StructType("SNVT_40060", eEditingType._SCHEDULER, Enumerable.Repeat((IType)record, 10).ToArray());
-        }
-
         static IStructValue EmptyOccupancy(IStructType type)
         {
             return (IStructValue)type.CreateValue(Enumerable.Range(0, 25).Select(i =>
@@ -61,7 +34,8 @@ namespace UIEditors.Tests
         [Fact]
         public void OccupancySchedulerTurnsTheDrawnAndMovedEventIntoWeeklyRecords()
         {
-            var scheduler = JALBERIO.FX.UI.Schedulers.SchedulerBuilder.GetScheduler(EmptyOccupancy(OccupancyType()));
+            // week_occupancy: 25 records of group, hour, minute, status and day mask.
+            var scheduler = JALBERIO.FX.UI.Schedulers.SchedulerBuilder.GetScheduler(EmptyOccupancy((IStructType)EditorFactoryTests.Type("40050")));
             UserControl control = (UserControl)scheduler;
             using (Form host = new Form())
             {
@@ -95,7 +69,8 @@ namespace UIEditors.Tests
         [Fact]
         public void OnOffSchedulerOfTheEditorWritesOneEventForTheDaysWithTheSameTimes()
         {
-            StructItem item = new StructItem("Heating program", OnOffType());
+            // on_off: 10 records of begin hour and minute, end hour and minute, status and day mask.
+            IItem item = ItemBuilder.Build("Heating program", EditorFactoryTests.Type("40060"));
             IItemEditor editor = new EditorFactory().CreateEditor(eMeasureSystem.SI, item);
             Form form = (Form)editor;
             Assert.Equal("FrmSchedulerEditor", form.GetType().Name);
