@@ -280,12 +280,9 @@ Public Class FrmMainTests
     End Sub
 
     <Fact()>
-    Public Sub TheInstallerRunsWithTheProgramsPackageSettings()
-        ' As the setup's custom action runs it (Mono's installutil hands installers no parameters).
-        Dim installer As New FXBuilderExpress.ExpressInstaller()
-        installer.Context = New System.Configuration.Install.InstallContext()
-        installer.Context.Parameters("targetdir") = mDir
-        Assert.Null(Record.Exception(Sub() installer.Install(New Hashtable())))
+    Public Sub TheSetupRunsTheInstaller()
+        ' The setup's custom action, played by the example host, with the installation folder.
+        Assert.Equal(0, InstallerHost.Program.Main({GetType(FXBuilderExpress.ExpressInstaller).Assembly.Location, "/targetdir=" & mDir}))
     End Sub
 
     <Fact()>

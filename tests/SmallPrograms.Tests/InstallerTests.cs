@@ -1,7 +1,4 @@
 using System;
-using System.Collections;
-using System.ComponentModel;
-using System.Configuration.Install;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
@@ -28,25 +25,11 @@ namespace SmallPrograms.Tests
         }
 
         /// <summary>
-        /// Plays the setup's part as installutil does on Windows: every RunInstaller(true) class of
-        /// the assembly gets the parameters as its context, then is installed and committed. (Mono's
-        /// installutil takes the same steps but hands the installers no context and no parameters.)
+        /// The setup runs the assembly's installers with its parameters, through the example host.
         /// </summary>
-        static void RunInstallers(Assembly assembly, params string[] namesAndValues)
+        static void RunInstallers(Assembly assembly, params string[] parameters)
         {
-            foreach (Type type in assembly.GetExportedTypes())
-            {
-                RunInstallerAttribute run = (RunInstallerAttribute)Attribute.GetCustomAttribute(type, typeof(RunInstallerAttribute));
-                if (run == null || !run.RunInstaller || !typeof(Installer).IsAssignableFrom(type))
-                    continue;
-                Installer installer = (Installer)Activator.CreateInstance(type);
-                installer.Context = new InstallContext();
-                for (int i = 0; i < namesAndValues.Length; i += 2)
-                    installer.Context.Parameters[namesAndValues[i]] = namesAndValues[i + 1];
-                Hashtable state = new Hashtable();
-                installer.Install(state);
-                installer.Commit(state);
-            }
+            Assert.Equal(0, InstallerHost.Program.Main(new[] { assembly.Location }.Concat(parameters).ToArray()));
         }
 
         [Fact]
@@ -62,10 +45,10 @@ namespace SmallPrograms.Tests
                 "</LocalSettings>");
 
             // Without a language the file stays as it is.
-            RunInstallers(typeof(SetupManager.SetupManager).Assembly, "TARGETDIR", target);
+            RunInstallers(typeof(SetupManager.SetupManager).Assembly, "/TARGETDIR=" + target);
             Assert.Contains("<Value>en-US</Value>", File.ReadAllText(settings));
 
-            RunInstallers(typeof(SetupManager.SetupManager).Assembly, "TARGETDIR", target, "BTN_LANGUAGE", "es-ES");
+            RunInstallers(typeof(SetupManager.SetupManager).Assembly, "/TARGETDIR=" + target, "/BTN_LANGUAGE=es-ES");
 
             XmlDocument doc = new XmlDocument();
             doc.Load(settings);
@@ -94,7 +77,7 @@ namespace SmallPrograms.Tests
             // Only names ending in dbe or cn2o are packages.
             File.WriteAllText(Path.Combine(packages, "readme.txt"), "not a package");
 
-            RunInstallers(typeof(InstallHelper).Assembly, "targetdir", target, "packagePath", "Packages", "dbPath", "Catalogue");
+            RunInstallers(typeof(InstallHelper).Assembly, "/targetdir=" + target, "/packagePath=Packages", "/dbPath=Catalogue");
 
             string skin = Assert.Single(Directory.GetFiles(catalogue, "Green.skc", SearchOption.AllDirectories));
             Assert.Equal("green skin", File.ReadAllText(skin));

@@ -1,0 +1,81 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Configuration.Install;
+using System.IO;
+using System.Reflection;
+
+namespace InstallerHost
+{
+    /// <summary>
+    /// Plays the setup's part for the custom actions of an assembly: creates each RunInstaller(true) class, gives it
+    /// the parameters as its context, installs and commits them all (or uninstalls them).
+    /// Usage: InstallerHost &lt;assembly&gt; [/key=value ...] [/uninstall]
+    /// </summary>
+    public static class Program
+    {
+        [STAThread]
+        public static int Main(string[] args)
+        {
+            if (args.Length == 0)
+            {
+                Console.Error.WriteLine("InstallerHost <assembly> [/key=value ...] [/uninstall]");
+                return 2;
+            }
+            InstallContext context = new InstallContext();
+            bool uninstall = false;
+            for (int i = 1; i < args.Length; i++)
+            {
+                string arg = args[i].TrimStart('/');
+                int equals = arg.IndexOf('=');
+                if (equals < 0)
+                    uninstall |= arg.Equals("uninstall", StringComparison.OrdinalIgnoreCase);
+                else
+                    context.Parameters[arg.Substring(0, equals)] = arg.Substring(equals + 1);
+            }
+
+            List<Installer> installers = new List<Installer>();
+            foreach (Type type in Assembly.LoadFrom(Path.GetFullPath(args[0])).GetExportedTypes())
+            {
+                RunInstallerAttribute run = (RunInstallerAttribute)Attribute.GetCustomAttribute(type, typeof(RunInstallerAttribute));
+                if (run != null && run.RunInstaller && type.IsSubclassOf(typeof(Installer)))
+                {
+                    Installer installer = (Installer)Activator.CreateInstance(type);
+                    installer.Context = context;
+                    installers.Add(installer);
+                }
+            }
+            Hashtable state = new Hashtable();
+            try
+            {
+                if (uninstall)
+                    Steps(installers, state, "OnBeforeUninstall", "Uninstall", "OnAfterUninstall");
+                else
+                {
+                    Steps(installers, state, "OnBeforeInstall", "Install", "OnAfterInstall");
+                    Steps(installers, state, "OnCommitting", "Commit", "OnCommitted");
+                }
+            }
+            catch (TargetInvocationException e)
+            {
+                Console.Error.WriteLine(e.InnerException);
+                return 1;
+            }
+            Console.WriteLine("{0} installer(s) {1}.", installers.Count, uninstall ? "uninstalled" : "installed and committed");
+            return 0;
+        }
+
+        /// <summary>
+        /// Runs the steps on every installer. The Before/After events are raised here, as Windows' Installer base
+        /// raises them around Install, Commit and Uninstall (Mono's base raises none).
+        /// </summary>
+        private static void Steps(List<Installer> installers, IDictionary state, params string[] steps)
+        {
+            foreach (Installer installer in installers)
+                foreach (string step in steps)
+                    typeof(Installer).GetMethod(step, BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic)
+                        .Invoke(installer, new object[] { state });
+        }
+    }
+}
