@@ -41,7 +41,9 @@ Public Class DataGridViewNumericUpDownCell
     ''' The editor takes the cell's bounds; a value outside them is brought inside.
     ''' </summary>
     Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
-        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+        ' Mono's text box cell puts its own text box in place of the editor made from EditType; there
+        ' the grid prepares the editor itself after this call.
+        If Type.GetType("Mono.Runtime") Is Nothing Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
         Dim editor As DataGridViewNumericUpDownEditingControl = CType(DataGridView.EditingControl, DataGridViewNumericUpDownEditingControl)
         editor.Minimum = _minimum
         editor.Maximum = _maximum

@@ -776,7 +776,10 @@ namespace  JALBERIO.FX.Displays.UI.Controls
 
 			public override void InitializeEditingControl(int rowIndex, object initialFormattedValue, DataGridViewCellStyle dataGridViewCellStyle)
 			{
-				base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
+				// Mono's text box cell puts its own text box in place of the DisplayTextbox; the grid
+				// prepares the editor itself after this call there.
+				if (System.Type.GetType("Mono.Runtime") == null)
+					base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
 				DisplayTextbox dispText = this.DataGridView.EditingControl as DisplayTextbox;
 				// The DTO comes from dgvMain.Tag, which CacheParameters sets. SetContent must run
 				// before any text cell is edited.

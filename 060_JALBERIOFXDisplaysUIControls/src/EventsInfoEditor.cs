@@ -143,7 +143,10 @@ namespace JALBERIO.FX.Displays.UI.Controls
 
             public override void InitializeEditingControl(int rowIndex, object initialFormattedValue, DataGridViewCellStyle dataGridViewCellStyle)
             {
-                base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
+                // Mono's text box cell puts its own text box in place of the DisplayTextbox; the grid
+                // prepares the editor itself after this call there.
+                if (Type.GetType("Mono.Runtime") == null)
+                    base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
                 DisplayTextbox textbox = this.DataGridView.EditingControl as DisplayTextbox;
                 DataGridViewRow row = this.DataGridView.Rows[rowIndex];
                 // Each row's own Tag is preferred, because pSetCellLength adjusts that Tag's

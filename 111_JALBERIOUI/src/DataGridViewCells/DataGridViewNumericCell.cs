@@ -1,4 +1,5 @@
 using System;
+using System.ComponentModel;
 using System.Windows.Forms;
 
 namespace JALBERIO.UI.DataGridViewCells
@@ -40,9 +41,18 @@ namespace JALBERIO.UI.DataGridViewCells
             get { return _valueType; }
         }
 
+        public override object ParseFormattedValue(object formattedValue, DataGridViewCellStyle cellStyle, TypeConverter formattedValueTypeConverter, TypeConverter valueTypeConverter)
+        {
+            // Mono would parse with the converter of the text the cell holds and take any text.
+            return base.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter ?? TypeDescriptor.GetConverter(_valueType));
+        }
+
         public override void InitializeEditingControl(int rowIndex, object initialFormattedValue, DataGridViewCellStyle dataGridViewCellStyle)
         {
-            base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
+            // Mono's text box cell puts its own text box in place of the editor made from EditType;
+            // there the grid prepares the editor itself after this call.
+            if (Type.GetType("Mono.Runtime") == null)
+                base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
 
             Controls.NumericCellEditingControl el = (Controls.NumericCellEditingControl)DataGridView.EditingControl;
             el.SetMaximumValue(this.MaximumValue);
