@@ -21,7 +21,8 @@ namespace PlugIns.Tests
             {
                 // Columns: point, data type, unit, user name, mode, sample period, start and stop condition.
                 DataGridView grid = Host.Find<DataGridView>(form, "dgvTrends");
-                grid.Rows[0].Cells[3].Value = "SupplyTempLog";
+                TypeInto(grid.Rows[0].Cells[3], "SupplyTempLog");
+                TypeInto(grid.Rows[0].Cells[5], "30");
                 Host.Find<Button>(form, "btnOK").PerformClick();
             });
 
@@ -34,10 +35,11 @@ namespace PlugIns.Tests
             Assert.Equal("SI", area.DocumentElement.GetAttribute("TrendUoM"));
             XmlElement renamed = (XmlElement)area.SelectSingleNode("Trends_Area/Trends/Trend[@DisplayName='SupplyTempLog']");
             Assert.Equal("PGeneric_Profile\\NVS\\NV2", renamed.GetAttribute("ItemKey"));
-            Assert.Equal("60", renamed.GetAttribute("SamplePeriod"));
-            // The analog point's log-on-change trend keeps its mode and its start condition.
+            Assert.Equal("30", renamed.GetAttribute("SamplePeriod"));
+            // The analog point's log-on-change trend keeps its mode, its period and its start condition.
             XmlElement onChange = (XmlElement)area.SelectSingleNode("Trends_Area/Trends/Trend[@ItemKey='PGeneric_Profile\\NVS\\NV1']");
             Assert.Equal("1", onChange.GetAttribute("TrendMode"));
+            Assert.Equal("15", onChange.GetAttribute("SamplePeriod"));
             Assert.NotNull(onChange.SelectSingleNode("StartCondition[@ItemKey='PGeneric_Profile\\CPS\\CP2']"));
             Assert.Equal("90", area.SelectSingleNode("Trends_Area/TrendEvent/States/State/Parameters/Param[@Key='10']/@Value").Value);
 
@@ -58,7 +60,16 @@ namespace PlugIns.Tests
             // condition (one byte, equal to 1 on CP2), and after ";" the buffer full percentage, periods and names.
             Assert.Equal("01180201002C" + "00000000112200340000" + "00000000" +
                          "02002001FFFF0000" + "0100200000FF000E" + "2100600101FFFFFF" +
-                         ";5A000000" + "003C0001" + "537570706C7954656D704C6F6700" + "53706163652074656D706572617475726500", hex);
+                         ";5A000000" + "001E000F" + "537570706C7954656D704C6F6700" + "53706163652074656D706572617475726500", hex);
+        }
+
+        /// <summary>A click into the cell, the text typed into its editor, the edit ended.</summary>
+        private static void TypeInto(DataGridViewCell cell, string text)
+        {
+            cell.DataGridView.CurrentCell = cell;
+            cell.DataGridView.BeginEdit(true);
+            cell.DataGridView.EditingControl.Text = text;
+            cell.DataGridView.EndEdit();
         }
     }
 }
