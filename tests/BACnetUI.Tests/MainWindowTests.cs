@@ -152,19 +152,37 @@ namespace BACnetUI.Tests
         }
 
         /// <summary>
-        /// Selects the object in the profile tree and types the value into the property's row of the
-        /// object details grid.
+        /// Selects the object in the profile tree, clicks into the property's value cell of the object
+        /// details grid, types the value and ends the edit. False when the cell refuses the value: the
+        /// edit is then dropped (Escape).
         /// </summary>
-        public void WriteProperty(string objectName, int propertyId, string value)
+        public bool WriteProperty(string objectName, int propertyId, string value)
         {
             ObjectTreeNodeItem node = _objectNodes().First(n => n.Object.Name() == objectName);
             node.TreeView.SelectedNode = node;
             _pump(25);
             DataGridView grid = _all<DataGridView>(_form).First(g => g.Rows.OfType<BACnetGridRow>().Any());
-            BACnetGridRow row = grid.Rows.OfType<BACnetGridRow>().First(r => r.UIBaseRowData.BACnetProperty.BACnetPropertyIdentifier == propertyId);
-            // What the grid does when the user ends editing the value cell.
-            row.Cells[1].Value = value;
-            typeof(DataGridView).GetMethod("OnCellEndEdit", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] { new DataGridViewCellEventArgs(1, row.Index) });
+            grid.CurrentCell = grid.Rows.OfType<BACnetGridRow>().First(r => r.UIBaseRowData.BACnetProperty.BACnetPropertyIdentifier == propertyId).Cells[1];
+            grid.BeginEdit(true);
+            grid.EditingControl.Text = value;
+            bool ended = grid.EndEdit();
+            if (!ended)
+                grid.CancelEdit();
+            _pump(25);
+            return ended;
+        }
+
+        /// <summary>
+        /// Right click on the property's value cell in the object details grid: the menu the grid's
+        /// handler builds for it (it shows it at the cursor and keeps no reference), then its item of that text.
+        /// </summary>
+        public void ClickPropertyMenu(int propertyId, string itemText)
+        {
+            object view = _field(_field(_form, "_uiObjDetailsManager"), "_objectDataGridView");
+            object menu = Activator.CreateInstance(view.GetType().Assembly.GetType("JALBERIO.FXCommProBacNet.UI.Application.ContextMenu.PropertyContextMenu"),
+                BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance, null,
+                new object[] { _field(view, "_ObjectManager"), _field(view, "_selectedBacNetObejct"), propertyId, _field(view, "_loggerCallBack") }, null);
+            ((ContextMenuStrip)_field(menu, "_cxMenu")).Items.Cast<ToolStripItem>().First(i => i.Text == itemText).PerformClick();
             _pump(25);
         }
 
@@ -443,13 +461,21 @@ namespace BACnetUI.Tests
 
                 string[] objects = probe.ExploreProfile(1001);
                 probe.WatchObject("TempSetpoint");
-                probe.WriteProperty("TempSetpoint", 85, "23.5");
+                Assert.True(probe.WriteProperty("TempSetpoint", 85, "23.5"));
 
                 Assert.Contains("SupplyTemp", objects);
                 Assert.Contains("HvacMode", objects);
-                Assert.Equal("23.5", BacDocNetwork.Current.FindDevice(1001).FindObjectByName("TempSetpoint").Properties[85]);
+                BacDocObject setpoint = BacDocNetwork.Current.FindDevice(1001).FindObjectByName("TempSetpoint");
+                Assert.Equal("23.5", setpoint.Properties[85]);
                 // The watch polls the value back from the controller.
                 Assert.Contains("23.5", probe.WatchedRow("TempSetpoint", "23.5"));
+                // A value that is no number is refused and not written.
+                Assert.False(probe.WriteProperty("TempSetpoint", 85, "-"));
+                Assert.Equal("23.5", setpoint.Properties[85]);
+                // Relinquish gives the present value back to the relinquish default.
+                probe.ClickPropertyMenu(85, "Relinquish");
+                Assert.Contains(setpoint.Properties[104], probe.WatchedRow("TempSetpoint", setpoint.Properties[104]));
+                Assert.Equal(setpoint.Properties[104], setpoint.Properties[85]);
                 Assert.True(probe.Exit());
             });
         }
