@@ -306,5 +306,23 @@ namespace DisplayEditor.Tests
             Assert.Equal("Aria mandata", ((XmlElement)italian.SelectSingleNode("UserTexts/UserText[@Id='" + id + "']")).GetAttribute("Text"));
             File.Delete(file);
         }
+
+        [Fact]
+        public void AnEventsDisplayedNameTypedIntoItsCellComesBack()
+        {
+            XmlDocument display = Edit(new User().Then("MainForm", main =>
+            {
+                // A click into the first event's Displayed Name, the name typed, the edit ended.
+                object events = Field(Field(main, "eventsEditor"), "eventsInfoEditor");
+                DataGridView grid = (DataGridView)Field(events, "dgvMain");
+                grid.CurrentCell = grid.Rows[0].Cells[((DataGridViewColumn)Field(events, "colEventName")).Index];
+                grid.BeginEdit(true);
+                grid.EditingControl.Text = "HeatMode";
+                grid.EndEdit();
+            }));
+
+            string id = ((XmlElement)display.SelectSingleNode("/Display/Events/Event[@EventKey='PGeneric_Profile\\CPS\\CP2']")).GetAttribute("TextId");
+            Assert.NotNull(display.SelectSingleNode("/Display/Languages/Language[@Description='English']/UserTexts/UserText[@Id='" + id + "' and @Text='HeatMode']"));
+        }
     }
 }
