@@ -50,11 +50,12 @@ namespace JALBERIO.UI.DataGridViewCells
         public override void InitializeEditingControl(int rowIndex, object initialFormattedValue, DataGridViewCellStyle dataGridViewCellStyle)
         {
             // Mono's text box cell puts its own text box in place of the editor made from EditType;
-            // there the grid prepares the editor itself after this call.
+            // there the grid prepares the editor itself after this call, but for its text.
             if (Type.GetType("Mono.Runtime") == null)
                 base.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle);
 
             Controls.NumericCellEditingControl el = (Controls.NumericCellEditingControl)DataGridView.EditingControl;
+            el.Text = Convert.ToString(initialFormattedValue);
             el.SetMaximumValue(this.MaximumValue);
             el.SetMinimumValue(this.MinimumValue);
             el.SetValueType(_valueType);
