@@ -194,8 +194,8 @@ Public Class UIPlugInManager : Inherits PlugInManager
       If trendMode = eTrendMode.PeriodicSample Then
         samplePeriod = row.Cells(5).Value
       Else
-        ' Other modes show no period: the trend keeps its own.
-        samplePeriod = Trends(row.Index).SamplePeriod
+        ' Modes other than periodic sample always save a period of 1, whatever the cell shows.
+        samplePeriod = 1
       End If
       ' The condition object lives in Tag and the cell text only displays it. A reset cell has
       ' Tag Nothing.
