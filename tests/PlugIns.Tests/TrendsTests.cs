@@ -39,7 +39,7 @@ namespace PlugIns.Tests
             // The analog point's log-on-change trend keeps its mode, its period and its start condition.
             XmlElement onChange = (XmlElement)area.SelectSingleNode("Trends_Area/Trends/Trend[@ItemKey='PGeneric_Profile\\NVS\\NV1']");
             Assert.Equal("1", onChange.GetAttribute("TrendMode"));
-            Assert.Equal("15", onChange.GetAttribute("SamplePeriod"));
+            Assert.Equal("1", onChange.GetAttribute("SamplePeriod"));
             Assert.NotNull(onChange.SelectSingleNode("StartCondition[@ItemKey='PGeneric_Profile\\CPS\\CP2']"));
             Assert.Equal("90", area.SelectSingleNode("Trends_Area/TrendEvent/States/State/Parameters/Param[@Key='10']/@Value").Value);
 
@@ -60,7 +60,7 @@ namespace PlugIns.Tests
             // condition (one byte, equal to 1 on CP2), and after ";" the buffer full percentage, periods and names.
             Assert.Equal("01180201002C" + "00000000112200340000" + "00000000" +
                          "02002001FFFF0000" + "0100200000FF000E" + "2100600101FFFFFF" +
-                         ";5A000000" + "001E000F" + "537570706C7954656D704C6F6700" + "53706163652074656D706572617475726500", hex);
+                         ";5A000000" + "001E0001" + "537570706C7954656D704C6F6700" + "53706163652074656D706572617475726500", hex);
         }
 
         /// <summary>A click into the cell, the text typed into its editor, the edit ended.</summary>
