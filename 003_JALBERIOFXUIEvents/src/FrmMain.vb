@@ -142,6 +142,9 @@ Public Class FrmMain
     Private Sub FrmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         System.Windows.Forms.Application.EnableVisualStyles()
+        ' Mono creates the form's binding context on the first combo edit and ends that edit with an
+        ' empty value: it is created here.
+        Me.BindingContext = New BindingContext()
 
         ' Shows the first event's states at load, which also sets _oldEvent.
         If dgvEvents.Rows.Count > 0 Then
@@ -259,6 +262,9 @@ Public Class FrmMain
     End Sub
 
     Private Sub dgvEvents_CellBeginEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellCancelEventArgs) Handles dgvEvents.CellBeginEdit
+        ' Mono raises no CurrentCellDirtyStateChanged for a combo cell: its value before the edit is
+        ' kept here for the swap in CellValueChanged.
+        m_oPrevCellValue = dgvEvents.Rows(e.RowIndex).Cells(e.ColumnIndex).Value
 
         If e.ColumnIndex = COL_NOTIFICATION_IDX Then
 
@@ -587,10 +593,11 @@ Public Class FrmMain
             Case COL_STATE_ENABLE_IDX
                 If oRow.EventItem.Type = eEventType.SYSTEM Then
                     ' For system events, the first state row cannot be disabled. The value is
-                    ' forced back to True, which re-enters this handler and re-enables the row.
+                    ' forced back to True, which re-enters this handler: Mono raises the event on
+                    ' every write, so it is written only when it is not True yet.
                     If e.RowIndex = 0 Then
                         dgvStates.CancelEdit()
-                        cell.Value = True
+                        If Not CBool(cell.Value) Then cell.Value = True
                         Exit Sub
                     End If
                 Else

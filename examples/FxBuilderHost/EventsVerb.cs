@@ -25,7 +25,8 @@ namespace FxBuilderHost
             string eventsXml = events.LaunchPlugIn();
             File.WriteAllText(args[1], eventsXml);
 
-            File.WriteAllText(args[2], events.Compile(eventsXml, ApplicationPoints(app).OuterXml, "<DevicePoints />", device, fw));
+            // Compile reads the events of the application it is given, where FX Builder keeps the edited ones.
+            File.WriteAllText(args[2], events.Compile("<Configuration>" + eventsXml + "</Configuration>", ApplicationPoints(app).OuterXml, "<DevicePoints />", device, fw));
             return 0;
         }
 

@@ -1,49 +1,68 @@
-Imports JALBERIO.FX.Interop.Events
+Imports System.Reflection
 Imports JALBERIO.FX.UI.Events
 Imports Xunit
 
 ''' <summary>
-''' The events plug-in as FX Builder runs it (020 EventsInterop): Initialize, LaunchPlugIn (the events window), Compile.
+''' The events plug-in as FX Builder runs it, through the host's events verb (020 EventsInterop): Initialize,
+''' LaunchPlugIn (the events window), Compile.
 ''' </summary>
 Public Class EventsTests
 
     <Fact()>
     Public Sub EventsEditedInTheWindowComeBackAndCompileToTheEventsArea()
-        Dim interop As New EventsInterop()
-        interop.Initialize(DataPath, SampleApplication().OuterXml)
+        Dim eventsFile As String = Path.GetTempFileName()
+        Dim hexFile As String = Path.GetTempFileName()
         WhenShown(Of FrmMain)(Sub(form)
-                                  Dim grid As DataGridView = Find(Of DataGridView)(form, "dgvEvents")
-                                  ' Columns: point, user name, send UI, UI ack, notify way, then E-Mail, SMS, Printer.
-                                  grid.Rows(0).Cells(1).Value = "HeatingModeChanged"
-                                  ' The sample gives each event an E-Mail priority only: the user gives SMS and Printer theirs.
-                                  For Each row As DataGridViewRow In grid.Rows
-                                      row.Cells(6).Value = "1 High"
-                                      row.Cells(7).Value = "2"
-                                  Next
+                                  Dim events As DataGridView = Find(Of DataGridView)(form, "dgvEvents")
+                                  ' Columns: point, user name, send UI, UI ack, notify way, then E-Mail, SMS, Printer (its
+                                  ' priority the last, kept for it).
+                                  Edit(events, events.Rows(0).Cells(1), Sub(control) control.Text = "HeatingModeChanged")
+                                  ' E-Mail takes SMS's priority and SMS E-Mail's.
+                                  Edit(events, events.Rows(0).Cells(5), Sub(control) CType(control, ComboBox).SelectedItem = "2")
+                                  ' The event's Heating state is printed.
+                                  Dim states As DataGridView = Find(Of DataGridView)(form, "dgvStates")
+                                  Click(states, states.Rows(1).Cells(5))
                                   Find(Of Button)(form, "btOK").PerformClick()
                               End Sub)
 
-        Dim eventsXml As String = interop.LaunchPlugIn()
+        Assert.Equal(0, FxBuilderHost.Program.Main(New String() {"events", Path.Combine(DataPath, "Samples", "AHUSample.apd"), eventsFile, hexFile}))
 
-        ' FX Builder keeps the edited events in the application and compiles the application's events.
-        Dim app As XmlDocument = SampleApplication()
-        Dim events As XmlDocumentFragment = app.CreateDocumentFragment()
-        events.InnerXml = eventsXml
-        app.DocumentElement.ReplaceChild(events, app.SelectSingleNode("/*/Events"))
-        Dim renamed As XmlElement = CType(app.SelectSingleNode("/*/Events/Event[@Name='HeatingModeChanged']"), XmlElement)
+        Dim saved As New XmlDocument()
+        saved.Load(eventsFile)
+        Dim renamed As XmlElement = CType(saved.SelectSingleNode("/Events/Event[@Name='HeatingModeChanged']"), XmlElement)
         Assert.Equal("PGeneric_Profile\CPS\CP2", renamed.GetAttribute("ItemKey"))
-        Assert.Equal(New String() {"F3=3", "F4=1", "F6=2"}, _
+        Assert.Equal(New String() {"F3=2", "F4=1", "F6=3"}, _
             renamed.SelectNodes("NotificationPriorities/NotificationPriority").Cast(Of XmlElement)().Select(Function(p) p.GetAttribute("ServiceID") & "=" & p.GetAttribute("Priority")).ToArray())
-
-        Dim hex As String = interop.Compile(app.OuterXml, _
-            "<ApplicationPoints><Point Key=""PGeneric_Profile\CPS\CP2"" Reference=""6001"" Type=""108"" /></ApplicationPoints>", _
-            "<DevicePoints />", "FX15", "V2_0")
-        ' Header (1, two events), the two states of the renamed event, each with the point's reference and the
-        ' priorities per service (priority, service: 3 E-Mail, 1 SMS, 2 Printer), then the system event's table.
+        Assert.NotNull(renamed.SelectSingleNode("States/State[@Value='1']/Notifications/Notification[@ServiceID='F6']"))
+        ' Header (1, two events), the descriptors of both events with the point's reference and the priorities per
+        ' service (priority, service: 2 E-Mail, 1 SMS, 4 Printer), then the renamed event's states: Heating printed.
         Assert.Equal("0102" & _
-                     "02" & "19" & "6001" & "001A" & "321124000000" & _
-                     "00" & "19" & "6001" & "001F" & "321124000000" & _
-                     "02" & "0100" & "0300", hex)
+                     "02" & "19" & "6001" & "001A" & "221134000000" & _
+                     "00" & "19" & "6001" & "001F" & "221134000000" & _
+                     "02" & "0104" & "0300", File.ReadAllText(hexFile))
+        File.Delete(eventsFile)
+        File.Delete(hexFile)
+    End Sub
+
+    ''' <summary>
+    ''' The user enters the cell, changes its editing control and leaves the cell.
+    ''' </summary>
+    Private Shared Sub Edit(ByVal grid As DataGridView, ByVal cell As DataGridViewCell, ByVal change As Action(Of Control))
+        grid.CurrentCell = cell
+        grid.BeginEdit(True)
+        change(grid.EditingControl)
+        grid.EndEdit()
+    End Sub
+
+    ''' <summary>
+    ''' A left click in the middle of the cell.
+    ''' </summary>
+    Private Shared Sub Click(ByVal grid As DataGridView, ByVal cell As DataGridViewCell)
+        Dim bounds As Drawing.Rectangle = grid.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, False)
+        Dim e As New MouseEventArgs(MouseButtons.Left, 1, bounds.X + bounds.Width \ 2, bounds.Y + bounds.Height \ 2, 0)
+        For Each method As String In New String() {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+            GetType(DataGridView).GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(grid, New Object() {e})
+        Next
     End Sub
 
 End Class

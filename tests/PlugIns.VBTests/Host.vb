@@ -4,29 +4,12 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' What the tests need of FX Builder: its database, the sample application as it hands it to the plug-ins, and a
-''' user for the plug-in's modal window (the test's action runs on the window once it is shown).
+''' What the tests need of FX Builder: its database and a user for the plug-in's modal window (the test's action runs
+''' on the window once it is shown).
 ''' </summary>
 Friend Module Host
 
     Friend ReadOnly DataPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data")
-
-    ''' <summary>
-    ''' The sample .apd as FX Builder hands it over: the main device application's key (D1), the item key of each
-    ''' application point beside its point key, and its services area with the address book (empty here).
-    ''' </summary>
-    Friend Function SampleApplication() As XmlDocument
-        Dim app As New XmlDocument()
-        app.Load(Path.Combine(DataPath, Path.Combine("Samples", "AHUSample.apd")))
-        app.DocumentElement.AppendChild(app.CreateElement("Key")).InnerText = "D1"
-        If app.SelectSingleNode("/*/Services_Area") Is Nothing Then
-            app.DocumentElement.AppendChild(app.CreateElement("Services_Area")).AppendChild(app.CreateElement("AddressBook"))
-        End If
-        For Each point As XmlElement In app.SelectNodes("/*/ApplicationProfile/ApPoint")
-            point.SetAttribute("ItemKey", point.GetAttribute("Key"))
-        Next
-        Return app
-    End Function
 
     ''' <summary>
     ''' Runs action on the first open form of type T once the modal call has shown it; fails the test if no such form

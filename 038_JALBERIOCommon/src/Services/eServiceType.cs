@@ -19,7 +19,7 @@ namespace JALBERIO.Common.Services
         Folder = 8,
         GSM_SMS = 9,
         GSM_MMS = 10,
-        Console = 11,
+        Console = Printer,
         LCD = 12,
         Mail = Email,
         File = Printer,
