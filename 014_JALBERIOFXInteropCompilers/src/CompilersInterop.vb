@@ -713,11 +713,12 @@ Public Class CompilersInterop
 		' The device's services must include an SMS service. Only parameters that can be
 		' changed from the display are listed.
 		Dim smsservice As Devices.Services.SmsService = CType(devServices(eServiceType.Sms), Devices.Services.SmsService)
-		For Each p As Parameter In smsservice.Parameters
+		' The device's services hold their parameters as IParameter: the reference is built from the export index.
+		For Each p As IParameter In smsservice.Parameters
 			If p.DisplayChangeable Then
 				parameterNode = XMLUtility.AddNode(extAppDoc, parametersNode, XML_PARAMETER_ELEM)
 				XMLUtility.AddNode(extAppDoc, parameterNode, XML_PARAM_KEY_ELEM, p.Key)
-				XMLUtility.AddNode(extAppDoc, parameterNode, XML_PARAM_REF_ELEM, p.DisplayReference(ExportManager.eDisplayRefType.ServiceParameter))
+				XMLUtility.AddNode(extAppDoc, parameterNode, XML_PARAM_REF_ELEM, ExportManager.ByteToHex(ExportManager.BuildDisplayReference(p.ExportIndex, ExportManager.eDisplayRefType.ServiceParameter)))
 			End If
 		Next
 	End Sub

@@ -14,38 +14,30 @@ Public Class CompilersInteropTests
 
     Private Shared ReadOnly DataPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data")
 
-    Private Shared Function SampleWithPoints() As XmlDocument
-        Dim apx As New XmlDocument()
-        apx.Load(Path.Combine(DataPath, Path.Combine("Samples", "AHUSample.apd")))
-        ' The host's application XML names each point's item key beside its point key.
-        For Each point As XmlElement In apx.SelectNodes("Configuration/ApplicationProfile/ApPoint")
-            point.SetAttribute("ItemKey", point.GetAttribute("Key"))
-        Next
-        Dim points As XmlDocumentFragment = apx.CreateDocumentFragment()
-        points.InnerXml = "<ApplicationPoints>" & _
-            "<Point Key=""PGeneric_Profile\CPS\CP2"" Reference=""4102"" Type=""108"" />" & _
-            "<Point Key=""PGeneric_Profile\NVS\NV1"" Reference=""4002"" Type=""105"" />" & _
-            "<Point Key=""PGeneric_Profile\NVS\NV2"" Reference=""4004"" Type=""105"" />" & _
-            "</ApplicationPoints><DevicePoints />"
-        apx.DocumentElement.AppendChild(points)
-        Return apx
-    End Function
-
+    ''' <summary>
+    ''' The host's compilers verb on the sample: SetDBPath, then CompileExtendedArea with the application as FX Builder
+    ''' hands it over (services area with its address book, trends area) and its points' references.
+    ''' </summary>
     <Fact()> _
-    Public Sub TheSampleCompilesToAnExtendedAreaWithItsEventsArea()
-        Dim interop As New CompilersInterop()
-        interop.SetDBPath(DataPath)
-        Dim apx As XmlDocument = SampleWithPoints()
-        apx.DocumentElement.RemoveChild(apx.SelectSingleNode("Configuration/Trends_Area"))
+    Public Sub TheCompilersVerbWritesTheSamplesExtendedArea()
+        Dim output As String = Path.GetTempFileName()
+        Assert.Equal(0, FxBuilderHost.Program.Main(New String() {"compilers", Path.Combine(DataPath, "Samples", "AHUSample.apd"), output}))
 
         Dim result As New XmlDocument()
-        result.LoadXml(interop.CompileExtendedArea(apx.OuterXml, ""))
-
-        Dim fixedArea As XmlNode = result.SelectSingleNode("ExtendedApplication/ExportExtended/Section[@Description='GlobalFixedArea']")
-        ' The events area: the user event's two states, each a descriptor with the point's reference 4102.
-        Assert.Contains("194102001A", fixedArea.InnerText)
-        Assert.Contains("194102001F", fixedArea.InnerText)
-        Assert.Equal(3, result.SelectNodes("ExtendedApplication/ExportExtended/Section").Count)
+        result.Load(output)
+        File.Delete(output)
+        Dim fixedArea As String = result.SelectSingleNode("ExtendedApplication/ExportExtended/Section[@Description='GlobalFixedArea']").InnerText
+        ' The events area: the user event's two states, each a descriptor with the reference of CP2 (permanent, 6001).
+        Assert.Contains("196001001A", fixedArea)
+        Assert.Contains("196001001F", fixedArea)
+        ' The trends' names.
+        Assert.Contains("537570706C792074656D7065726174757265", fixedArea)
+        ' The device's resources: the modem (dial 0, baud rate code 4, auto baud, 2 rings; 3 retries; ATZ) and the
+        ' RS232 port (baud rate code 3; no flow control, stop bits 1, 8 data bits, no parity).
+        Dim variableArea As String = result.SelectSingleNode("ExtendedApplication/ExportExtended/Section[@Description='GlobalVariableArea']").InnerText
+        Assert.Contains("4A6041545A00", variableArea)
+        Assert.EndsWith("030C", variableArea)
+        Assert.NotNull(result.SelectSingleNode("ExtendedApplication/AddressBook/Parameters"))
     End Sub
 
     ''' <summary>

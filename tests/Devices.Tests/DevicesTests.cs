@@ -71,7 +71,7 @@ namespace Devices.Tests
             Assert.Equal(new object[] { 1f, "ATZ", "Card PIN" },
                 new object[] { ((HwResource)modem).ExportID, modem.InitString.Value.ToString(), modem.CardPin.Name });
             IRS232Resource rs232 = (IRS232Resource)dev.SupportedHwResources[eResourceType.RS232];
-            Assert.Equal(new object[] { 3f, "9600", "Parity" },
+            Assert.Equal(new object[] { 3f, "3", "Parity" },
                 new object[] { ((HwResource)rs232).ExportID, rs232.BaudRate.Value.ToString(), rs232.Parity.Name });
 
             Assert.Equal(new[] { 8, 0, 65534 },
