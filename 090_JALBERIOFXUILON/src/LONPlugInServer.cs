@@ -555,11 +555,11 @@ namespace JALBERIO.FX.UI.LON
 
             if (theLONProfile != null)
             {
-                // The uppercased name has ".XIF" replaced to form the CP user file. For example,
-                // "c:\a\dev.xif" becomes "C:\A\DEV_UCPTS.XML". This CP file has to be written
-                // first, because CPUserFile is set from it and the XIF and saved profile both use
-                // it.
-                fileName = fileName.ToUpper().Replace(".XIF", "_UCPTS.XML");
+                // The uppercased file name has ".XIF" replaced to form the CP user file, in the same
+                // folder. For example, "c:\a\dev.xif" becomes "c:\a\DEV_UCPTS.XML". This CP file has
+                // to be written first, because CPUserFile is set from it and the XIF and saved
+                // profile both use it.
+                fileName = Path.Combine(Path.GetDirectoryName(fileName), Path.GetFileName(fileName).ToUpper().Replace(".XIF", "_UCPTS.XML"));
                 new JALBERIO.FX.Profiles.LON.LONFactory().CreateUCPTsBuilder(theLONProfile, (JALBERIO.Common.UoM.eMeasureSystem)_measureSystem).SaveBackwardCompatibility(fileName);
                 theLONProfile.CPUserFile = fileName.Substring(fileName.LastIndexOf('\\') + 1);
 

@@ -20,21 +20,17 @@ namespace PlugInsLON.Tests
         }
 
         /// <summary>
-        /// 070 WrapperPlugInLON in FX Builder's order on the sample: a new profile is fast-mapped from the mode
-        /// selection, an NV renamed in the editor's grid is kept when the editor closes with OK and through the
-        /// synchronization; the profile is then valid, documented, compiles and is written to the XIF (and its UCPT file) with the new name.
+        /// The host's lon verb (070 WrapperPlugInLON in FX Builder's order) on the sample: a new profile is fast-mapped
+        /// from the mode selection, an NV renamed in the editor's grid is kept when the editor closes with OK and
+        /// through the synchronization; the profile is then valid, documented with each NV's SNVT, compiled and
+        /// written to the XIF (and its UCPT file) with the new name, in a folder with lower-case letters.
         /// </summary>
         [Fact]
         public void EditedProfileSynchronizesCompilesAndWritesTheXif()
         {
-            string apd = File.ReadAllText(Host.SampleApd);
-            WrapperPlugInLON lon = new WrapperPlugInLON();
-            string device = "FX15";
-            lon.Initialize(ref device, "SI", Host.DataPath);
-            Assert.Equal("FX15", device);
-
-            string profile = "";
-            string renamed = null;
+            string folder = Path.Combine(Path.GetTempPath(), "lontests-" + Guid.NewGuid().ToString("N"));
+            string output = Path.Combine(Directory.CreateDirectory(folder).FullName, "ahu.xml");
+            string renamed = "nvRenamed";
             Host.WhenShown<SelectMapping>(selection =>
             {
                 ((RadioButton)Field(selection, "btnFastMap")).Checked = true;
@@ -43,50 +39,24 @@ namespace PlugInsLON.Tests
                     DataGridViewPoint grid = form.GetTabPagePoints().GetNetworkItemGrid();
                     DataGridViewRowFastMap row = grid.Rows.OfType<DataGridViewRowFastMap>().First(r => r.LONNetworkItem is LONNetworkNV
                         && r.LONNetworkItem.OnTheNetwork && !r.LONNetworkItem.IsSystemVariable);
-                    renamed = "nvRenamed";
                     object args = Activator.CreateInstance(typeof(DataGridViewCellValidatingEventArgs), BindingFlags.NonPublic | BindingFlags.Instance,
                         null, new object[] { (int)eColumnType.LONName, row.Index, renamed }, null);
                     Host.Call(Field(form, "_controller"), "OnTabPagePointsCellValidatingHandler", grid, args);
-                    Host.Call(form, "btnConfirm_Click", form, EventArgs.Empty);
+                    ((Button)Field(form, "btnConfirm")).PerformClick();
                 });
-                Host.Call(selection, "btnConfirm_Click", selection, EventArgs.Empty);
+                ((Button)Field(selection, "btnConfirm")).PerformClick();
             });
-            lon.LaunchPlugIn(apd, ref profile);
+            Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "lon", Host.SampleApd, "-", output }));
             Host.ThrowIfFailed();
-            Assert.Contains("\"" + renamed + "\"", profile);
 
-            bool changed = false;
-            lon.SynchronizePlugIn(apd, ref profile, ref changed);
-            Assert.Contains("\"" + renamed + "\"", profile);
-            string reason = "";
-            Assert.True(lon.IsValid(apd, profile, ref reason), reason);
-
-            string doc = Path.Combine(Path.GetTempPath(), "LonTests.doc");
-            File.Delete(doc);
-            lon.GenerateDocumentation(apd, profile, doc);
-            Assert.Contains(renamed, File.ReadAllText(doc));
-
-            string compiled = "";
-            lon.CompilePlugIn(apd, profile, ref compiled);
-            Assert.NotEqual("", compiled);
-
-            // The plug-in upper-cases the whole path for the UCPT file's name (FX Builder runs on Windows): an
-            // upper-case name in an upper-case working folder keeps it the same file here.
-            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "LONTESTS")).FullName;
-            string cwd = Environment.CurrentDirectory;
-            Environment.CurrentDirectory = folder;
-            try
-            {
-                File.Delete("LONTESTS.XIF");
-                lon.GenerateXIF(apd, ref profile, "LONTESTS.XIF");
-            }
-            finally
-            {
-                Environment.CurrentDirectory = cwd;
-            }
-            Assert.Contains(renamed, File.ReadAllText(Path.Combine(folder, "LONTESTS.XIF")));
-            Assert.True(File.Exists(Path.Combine(folder, "LONTESTS_UCPTS.XML")));
-            Assert.Contains("LONTESTS_UCPTS.XML", profile);
+            Assert.Contains("\"" + renamed + "\"", File.ReadAllText(output));
+            string doc = File.ReadAllText(Path.ChangeExtension(output, ".doc"));
+            Assert.Contains(renamed, doc);
+            Assert.Contains("SNVT_temp_p", doc);
+            Assert.NotEqual("", File.ReadAllText(Path.ChangeExtension(output, ".hex")).Trim());
+            Assert.Contains(renamed, File.ReadAllText(Path.ChangeExtension(output, ".xif")));
+            Assert.True(File.Exists(Path.Combine(folder, "AHU_UCPTS.XML")));
+            Directory.Delete(folder, true);
         }
 
         /// <summary>

@@ -56,6 +56,14 @@ namespace JALBERIO.Common.Types
             get { return _name; }
         }
 
+        /// <summary>
+        /// The type's name ("SNVT_temp_p"), as the grids and documentation show a type.
+        /// </summary>
+        public override string ToString()
+        {
+            return _name;
+        }
+
         public string FieldName
         {
             get { return _fieldName; }

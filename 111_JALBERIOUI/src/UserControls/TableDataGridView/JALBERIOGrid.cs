@@ -289,6 +289,10 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
         public void RemoveAllRows()
         {
             this.m_oRootJALBERIOGridRows.Clear();
+            // Mono's Rows.Clear keeps the current cell, and its edit, on the rows it removes: the edit is dropped
+            // and the cell left first.
+            this.DataGrid.CancelEdit();
+            this.DataGrid.CurrentCell = null;
             this.DataGrid.Rows.Clear();
         }
 
