@@ -172,24 +172,102 @@ namespace DisplayEditor.Tests
         {
             user.Then("MainForm", f => Click(f, "btnOk_Click"));
             string xml = null;
-            Thread host = new Thread(() =>
+            Drive(user, () => xml = m_displays.Load(SampleDisplay(), m_apd));
+            XmlDocument display = new XmlDocument();
+            display.LoadXml(xml);
+            return display;
+        }
+
+        /// <summary>
+        /// Runs the host's part (on an STA thread, as FX Builder) while the user does his steps.
+        /// </summary>
+        private static void Drive(User user, Action host)
+        {
+            Thread thread = new Thread(() =>
             {
                 using (System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 200 })
                 {
                     timer.Tick += user.Tick;
                     timer.Start();
-                    xml = m_displays.Load(SampleDisplay(), m_apd);
+                    host();
                 }
             });
-            host.SetApartmentState(ApartmentState.STA);
-            host.IsBackground = true;
-            host.Start();
-            Assert.True(host.Join(120000), "The editor did not close.");
+            thread.SetApartmentState(ApartmentState.STA);
+            thread.IsBackground = true;
+            thread.Start();
+            Assert.True(thread.Join(120000), "The editor did not close.");
             Assert.Null(user.Failure);
             Assert.True(user.Done, "The editor closed before the user was done.");
+        }
+
+        /// <summary>
+        /// The host's displays verb on an application without a display: the editor of the new display gets a folder
+        /// (with its page), on the page a text and the Contrast system point; OK, then OK in the editor that Load
+        /// opens: the display XML, its hex and the compile log are written.
+        /// </summary>
+        [Fact]
+        public void ADisplayCreatedWithATextAndASystemPointIsWrittenAndCompiled()
+        {
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName;
+            User user = new User().Then("MainForm", main =>
+            {
+                // Right click on the layout: Add Folder; the new folder comes with a page.
+                object explorer = Field(main, "folderExplorer");
+                TreeView tree = (TreeView)Field(explorer, "tvMain");
+                tree.SelectedNode = tree.Nodes[0];
+                Call(explorer, "InitializeContextMenu", tree.SelectedNode);
+                ToolStripMenuItem add = (ToolStripMenuItem)Field(explorer, "mnuAdd");
+                Assert.Equal("Add Folder", add.Text.Replace("&", ""));
+                Call(explorer, "MenuCommandClick", add, EventArgs.Empty);
+                tree.SelectedNode = tree.Nodes[0].Nodes[0].Nodes[0];
+                // A right click on row 1 of the page designer, Text.
+                RightClick(main, 0);
+                ((ToolStripMenuItem)Field(Designer(main), "mnuAddText")).PerformClick();
+            }).Then("TextPointEditor", text =>
+            {
+                ((TextBox)Field(text, "txtPointText")).Text = "Fan on";
+                ((Button)Field(text, "btnOk")).PerformClick();
+            }).Then("MainForm", main =>
+            {
+                // A right click on row 2, System Point, Contrast.
+                RightClick(main, 1);
+                ToolStripMenuItem system = (ToolStripMenuItem)Field(Designer(main), "mnuAddSystemPoint");
+                system.DropDownItems.OfType<ToolStripMenuItem>().First(i => i.Text == "Contrast").PerformClick();
+            }).Then("SystemPointEditor", point => ((Button)Controls(point).OfType<Button>().First(b => b.Text.Replace("&", "") == "OK")).PerformClick())
+                .Then("MainForm", f => Click(f, "btnOk_Click"))
+                .Then("MainForm", f => Click(f, "btnOk_Click"));
+            string xml = Path.Combine(folder, "display.xml"), hex = Path.Combine(folder, "display.hex");
+            Drive(user, () => Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "displays", Path.Combine(m_data, "Samples", "AHUSample.apd"), xml, hex })));
+
             XmlDocument display = new XmlDocument();
-            display.LoadXml(xml);
-            return display;
+            display.Load(xml);
+            // The text point (type 7) and the Contrast system point (type 0, system item 1) on the new folder's page.
+            Assert.Equal(new[] { "7", "0" }, display.SelectNodes("/Display/Folders/Folder[@Name='Folder_1']/Pages/Page/Points/Point/@TypeId").Cast<XmlNode>().Select(n => n.Value));
+            Assert.Equal("1", ((XmlElement)display.SelectSingleNode("//Point[@TypeId='0']/DataPoint")).GetAttribute("SystemId"));
+            Assert.Matches(new Regex("^([0-9A-F]{2})+$"), File.ReadAllText(hex));
+            // The system area holds the Contrast point, the string table "Contrast" and "Fan on".
+            string log = File.ReadAllText(Path.ChangeExtension(hex, ".log"));
+            Assert.Matches(new Regex("SystemArea \\([1-9][0-9]*\\)"), log);
+            Assert.Contains("436F6E747261737400", log);
+            Assert.Contains("46616E206F6E00", log);
+            Directory.Delete(folder, true);
+        }
+
+        private static Control Designer(Form main)
+        {
+            return (Control)Field(main, "pageEditor").GetType().GetProperty("Designer").GetValue(Field(main, "pageEditor"));
+        }
+
+        /// <summary>
+        /// A right click on the given row of the page designer's surface.
+        /// </summary>
+        private static void RightClick(Form main, int row)
+        {
+            Control surface = (Control)Field(Designer(main), "mPageDesigner");
+            System.Drawing.Size cells = (System.Drawing.Size)surface.GetType().GetProperty("ViewSize").GetValue(surface);
+            MouseEventArgs e = new MouseEventArgs(MouseButtons.Right, 1, 2, (int)(((row + 0.5) * surface.ClientSize.Height) / cells.Height), 0);
+            Call(surface, "OnMouseDown", e);
+            Call(surface, "OnMouseUp", e);
         }
 
         [Fact]

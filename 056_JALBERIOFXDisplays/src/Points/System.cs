@@ -9,7 +9,7 @@ namespace JALBERIO.FX.Displays.Points
     /// A system item with an out-of-range min and max, a text id, and a menu category and order.
     /// </summary>
     [Serializable()]
-    public class SystemItem : ISystem
+    public class SystemItem : ISystem, IFirmwareItem
     {
         /// <summary>
         /// Id of the system item
