@@ -8,7 +8,6 @@ using JALBERIO.BACnet.Core;
 using JALBERIO.FX.Profiles.BACnet;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.UI.UserControls.TableDataGridView;
-using JALBERIO.FX.Interop.BACnet;
 using PlugIns.Tests;
 using Xunit;
 
@@ -17,37 +16,28 @@ namespace PlugInsB.Tests
     public class BACnetTests
     {
         /// <summary>
-        /// The sample application as FX Builder hands it to the BACnet plug-in: the whole .apd.
-        /// </summary>
-        static string Application()
-        {
-            return File.ReadAllText(Path.Combine(Host.DataPath, "Samples", "AHUSample.apd"));
-        }
-
-        static BACnetInterop Plugin()
-        {
-            BACnetInterop bacnet = new BACnetInterop();
-            bacnet.Initialize("AHU Sample", "FX15", "V2_0", "SI", Host.DataPath);
-            return bacnet;
-        }
-
-        /// <summary>
-        /// In the BACnet window the user adds an Analog Value, links its Present Value to nvoSupplyTemp and closes with
-        /// OK: the profile that comes back is synchronized, documented (the Word stand-in's file) and compiled.
+        /// The host's bacnet verb on the sample: in the BACnet window the user, with the device's name being edited,
+        /// fast-maps the hardware points (the window stays), adds an Analog Value, links its Present Value to
+        /// nvoSupplyTemp and closes with OK: the profile written is synchronized, documented (the Word stand-in's
+        /// file) and compiled.
         /// </summary>
         [Fact]
         public void AnalogValueLinkedInTheWindowIsSynchronizedDocumentedAndCompiled()
         {
-            string app = Application();
-            string profile = "";
             Host.WhenShown<Form>(form =>
             {
+                JALBERIOGrid properties = Host.Find<JALBERIOGrid>(form, "grdBACnetProperties");
+                JALBERIOGridRow name = properties.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.ObjectName);
+                properties.InnerGrid.CurrentCell = name.Cells[1];
+                properties.InnerGrid.BeginEdit(true);
+                // Fast map, Hardware points.
+                ((DevComponents.DotNetBar.BaseItem)form.GetType().GetField("mnuMapHwPoints", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).RaiseClick();
+
                 // Right click on the Analog Value template, Add.
                 JALBERIOGrid objects = Host.Find<JALBERIOGrid>(form, "grdBACnetProfile");
                 JALBERIOGridRow template = objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IBACnetObjTemplate && ((IBACnetObjTemplate)r.BoundItem).Type == eBACnetObjectTypes.AV);
                 template.Cells[0].ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Name == "Add").PerformClick();
                 // Its Present Value: the selection button, then nvoSupplyTemp in the points window, OK.
-                JALBERIOGrid properties = Host.Find<JALBERIOGrid>(form, "grdBACnetProperties");
                 JALBERIOGridRow presentValue = properties.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.PresentValue);
                 DataGridViewCell button = presentValue.Cells.Cast<DataGridViewCell>().First(c => c is JALBERIOSelectionCell);
                 WhenShown("FXPointFrm", points =>
@@ -63,27 +53,18 @@ namespace PlugInsB.Tests
 
                 Host.Find<Button>(form, "btnOk").PerformClick();
             });
-            Plugin().LaunchPlugIn(app, ref profile);
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName;
+            string profile = Path.Combine(folder, "bacnet.xml"), doc = Path.Combine(folder, "bacnet.doc"), code = Path.Combine(folder, "bacnet.txt");
+            Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "bacnet", Path.Combine(Host.DataPath, "Samples", "AHUSample.apd"), "-", profile, doc, code }));
             Host.ThrowIfFailed();
 
-            // The Analog Value linked to nvoSupplyTemp comes back, and stays linked once synchronized.
-            const string linked = "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='85']/@FXItmKey";
-            Assert.Equal(@"PGeneric_Profile\NVS\NV2", Select(profile, linked));
-            Plugin().SynchronizeProfile(app, ref profile);
-            Assert.Equal(@"PGeneric_Profile\NVS\NV2", Select(profile, linked));
-
-            string file = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".doc");
-            Plugin().GenerateDocumentation(app, profile, file);
-            Assert.Contains("nvoSupplyTemp", File.ReadAllText(file));
-            File.Delete(file);
-
-            XmlDocument sample = new XmlDocument();
-            sample.LoadXml(app);
-            string code = profile, log = "";
-            Plugin().CompileProfile(Points(sample), app, ref code, ref log);
+            // The Analog Value linked to nvoSupplyTemp comes back, linked once synchronized.
+            Assert.Equal(@"PGeneric_Profile\NVS\NV2", Select(File.ReadAllText(profile), "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='85']/@FXItmKey"));
+            Assert.Contains("nvoSupplyTemp", File.ReadAllText(doc));
             // The object's name in the string area (UTF-16).
-            Assert.Matches("^[0-9A-F]+$", code);
-            Assert.Contains("006E0076006F0053007500700070006C007900540065006D0070", code);
+            Assert.Matches("^[0-9A-F]+$", File.ReadAllText(code));
+            Assert.Contains("006E0076006F0053007500700070006C007900540065006D0070", File.ReadAllText(code));
+            Directory.Delete(folder, true);
         }
 
         static string Select(string xml, string path)
@@ -111,25 +92,6 @@ namespace PlugInsB.Tests
                 }
             };
             timer.Start();
-        }
-
-        /// <summary>
-        /// The application points with their references in the controller (60/20 and the export index) and type.
-        /// </summary>
-        static string Points(XmlDocument app)
-        {
-            XmlDocument doc = new XmlDocument();
-            XmlElement points = (XmlElement)doc.AppendChild(doc.CreateElement("ApplicationPoints"));
-            foreach (XmlElement apPoint in app.SelectNodes("/*/ApplicationProfile/ApPoint"))
-            {
-                XmlElement info = (XmlElement)apPoint.SelectSingleNode("ExtendedInfo");
-                int index = info != null && info.HasAttribute("ExportIndex") ? int.Parse(info.GetAttribute("ExportIndex")) : 0;
-                XmlElement point = (XmlElement)points.AppendChild(doc.CreateElement("Point"));
-                point.SetAttribute("Key", apPoint.GetAttribute("Key"));
-                point.SetAttribute("Reference", (apPoint.GetAttribute("Permanent") == "1" ? "60" : "20") + index.ToString("X2"));
-                point.SetAttribute("Type", apPoint.GetAttribute("Type"));
-            }
-            return doc.OuterXml;
         }
     }
 }
