@@ -231,19 +231,30 @@ namespace JALBERIOBacDocLib
             dev.Properties[9007] = "0";
             dev.Properties[12] = "1.0";
 
+            // Analog input and output with their range (Min_Pres_Value 69, Max_Pres_Value 65).
             BacDocObject ai = d.AddObject(0, 1, "SupplyTemp", false);
             ai.Properties[PRESENT_VALUE] = "21.5";
             ai.Properties[117] = "62";
+            ai.Properties[69] = "-40";
+            ai.Properties[65] = "120";
             BacDocObject ao = d.AddObject(1, 1, "ValveCmd", true);
             ao.Properties[RELINQUISH_DEFAULT] = "0";
             ao.Properties[117] = "98";
+            ao.Properties[69] = "0";
+            ao.Properties[65] = "100";
             ao.UpdatePresentValue();
             BacDocObject av = d.AddObject(2, 1, "TempSetpoint", true);
             av.Properties[RELINQUISH_DEFAULT] = "20";
             av.Properties[117] = "62";
             av.UpdatePresentValue();
+            // A binary value with its state texts (Inactive_Text 46, Active_Text 4) and the FX values
+            // of its states (10003, 10004).
             BacDocObject bv = d.AddObject(5, 1, "FanEnable", true);
             bv.Properties[RELINQUISH_DEFAULT] = "0";
+            bv.Properties[46] = "Off";
+            bv.Properties[4] = "On";
+            bv.Properties[10003] = "0";
+            bv.Properties[10004] = "1";
             bv.UpdatePresentValue();
             BacDocObject msv = d.AddObject(19, 1, "HvacMode", true);
             msv.Properties[RELINQUISH_DEFAULT] = "1";
@@ -338,6 +349,15 @@ namespace JALBERIOBacDocLib
             {
                 // Analog input, output, value: COV_Increment.
                 o.Properties[22] = "0.1";
+            }
+            if (type == FILE_TYPE)
+            {
+                // File_Type, the FX file flags, Modification_Date, Archive, Read_Only, File_Access_Method
+                // (stream) and Record_Count.
+                o.Properties[43] = name;
+                _setProperties(o, new int[] { 10002, 13, 99, 141 }, "0");
+                o.Properties[71] = string.Empty;
+                o.Properties[41] = "1";
             }
             _objects.Add(o);
             return o;
@@ -708,6 +728,9 @@ namespace JALBERIOBacDocLib
             dev.Properties[64] = "127";
             dev.Properties[63] = "1";
             dev.Properties[155] = "1";
+            // Device_Address_Binding and Active_COV_Subscriptions: no entries.
+            dev.Properties[30] = string.Empty;
+            dev.Properties[152] = string.Empty;
             return dev;
         }
 

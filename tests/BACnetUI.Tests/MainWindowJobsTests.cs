@@ -10,6 +10,7 @@ using JALBERIO.CommPro.VMA.Interfaces;
 using JALBERIO.FXCommProBacNet.Engine;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.UI.Application.Graphics;
+using JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView;
 using Xunit;
 
 namespace BACnetUI.Tests
@@ -225,6 +226,31 @@ namespace BACnetUI.Tests
                 .Select(r => ((ICommProObject)r.GetType().GetProperty("Object").GetValue(r)).Name()).ToArray();
         }
 
+        /// <summary>
+        /// Selects the object in the profile tree (null: the controller in the network view) and gives
+        /// the rows of the object details grid as "property id=value", once they show the object and
+        /// no row but the priority array (read on a later selection) shows "-" any more, or after 15 s.
+        /// </summary>
+        public string[] Details(string objectName = null, int deviceId = 0)
+        {
+            if (objectName == null)
+                _selectController(deviceId);
+            else
+            {
+                TreeNode node = _objectNodes().First(n => n.Object.Name() == objectName);
+                node.TreeView.SelectedNode = node;
+            }
+            string shown = objectName == null ? "75=" + deviceId : "77=" + objectName;
+            string[] rows = new string[0];
+            for (int i = 0; i < 750 && (!rows.Contains(shown) || rows.Any(r => r.EndsWith("=-") && !r.StartsWith("87="))); i++)
+            {
+                _pump(1);
+                rows = _all<DataGridView>(_form).SelectMany(g => g.Rows.OfType<BACnetGridRow>())
+                    .Select(r => r.UIBaseRowData.BACnetProperty.BACnetPropertyIdentifier + "=" + Convert.ToString(r.Cells[1].Value).Trim()).ToArray();
+            }
+            return rows;
+        }
+
         /// <summary>The header texts of the device watch grid and its rows' first cells.</summary>
         public string[] DeviceWatch()
         {
@@ -300,6 +326,26 @@ namespace BACnetUI.Tests
         {
             string path = Path.Combine(Path.GetTempPath(), "BACnetUI." + Guid.NewGuid().ToString("N") + "." + name);
             return path;
+        }
+
+        [Fact]
+        public void SelectedObjectsAndTheControllerShowThePropertiesReadFromTheController()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+                probe.OpenConnectionAndScan();
+                probe.ExploreProfile(1001);
+
+                // What the program's object templates read: the range of the analog input and output, the
+                // value's units, the file's kind and size, the device's object list (read on selecting it).
+                Assert.Subset(new HashSet<string>(probe.Details("SupplyTemp")), new HashSet<string> { "85=21.5", "69=-40", "65=120" });
+                Assert.Subset(new HashSet<string>(probe.Details("ValveCmd")), new HashSet<string> { "69=0", "65=100", "104=0" });
+                Assert.Subset(new HashSet<string>(probe.Details("TempSetpoint")), new HashSet<string> { "104=20", "117=degrees Celsius" });
+                Assert.Subset(new HashSet<string>(probe.Details("Firmware")), new HashSet<string> { "77=Firmware", "43=Firmware", "42=0" });
+                Assert.DoesNotContain("76=-", probe.Details(deviceId: 1001));
+                Assert.True(probe.Exit());
+            });
         }
 
         [Fact]

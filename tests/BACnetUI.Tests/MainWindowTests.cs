@@ -101,11 +101,7 @@ namespace BACnetUI.Tests
         /// </summary>
         public void ClickControllerMenu(int deviceId, string itemText, Action<Form> onDialog = null)
         {
-            ControllerListViewItem item = _controllerItem(deviceId);
-            item.ListView.SelectedItems.Clear();
-            item.Selected = true;
-            typeof(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(item.ListView,
-                new object[] { new MouseEventArgs(MouseButtons.Left, 1, item.Bounds.X + 2, item.Bounds.Y + 2, 0) });
+            ControllerListViewItem item = _selectController(deviceId);
             // The selection reads the controller's device object (its system status enables the menu items).
             _pump(100);
             // The menu _handleContextMenu builds for the selection (it shows it at the cursor and keeps no reference).
@@ -128,6 +124,17 @@ namespace BACnetUI.Tests
                 _seen.Add(dialog.GetType().Name + ":" + dialog.Text);
                 dialog.DialogResult = DialogResult.OK;
             }, null, click);
+        }
+
+        /// <summary>A click on the controller in the network view selects it.</summary>
+        private ControllerListViewItem _selectController(int deviceId)
+        {
+            ControllerListViewItem item = _controllerItem(deviceId);
+            item.ListView.SelectedItems.Clear();
+            item.Selected = true;
+            typeof(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(item.ListView,
+                new object[] { new MouseEventArgs(MouseButtons.Left, 1, item.Bounds.X + 2, item.Bounds.Y + 2, 0) });
+            return item;
         }
 
         /// <summary>Controller menu > Explore profile; gives the object names of the profile tree.</summary>

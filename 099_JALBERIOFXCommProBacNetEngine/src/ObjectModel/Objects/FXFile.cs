@@ -10,7 +10,7 @@ using JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure;
 
 namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
 {
-    public class FXFile : File, ICommProObject
+    public class FXFile : File, ICommProObject, IObjectRequestProvider
     {
         VisitableList<BACnetProperty> _propertyList;
         FxObjectImp _privateImp;

@@ -14,7 +14,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
     /// This class abstracts the general BACnet object representing the 
     /// Notification Class object of communicating Controllers.
     /// </summary>
-    public class FXNotificationClass : NotificationClass, ICommProObject
+    public class FXNotificationClass : NotificationClass, ICommProObject, IObjectRequestProvider
     {
         VisitableList<BACnetProperty> _propertyList;
         FxObjectImp _privateImp;

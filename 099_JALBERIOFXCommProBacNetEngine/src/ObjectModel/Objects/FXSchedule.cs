@@ -14,7 +14,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
     /// This class abstracts the general BACnet object representing the 
     /// Schedule object of communicating Controllers.
     /// </summary>
-    public class FXSchedule : Schedule, IFxCustomPoint
+    public class FXSchedule : Schedule, IFxCustomPoint, IObjectRequestProvider
     {
         VisitableList<BACnetProperty> _propertyList;
         VisitableList<IFxCustomItem> _fxItemsList;

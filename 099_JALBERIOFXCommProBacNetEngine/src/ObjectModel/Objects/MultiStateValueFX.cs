@@ -16,7 +16,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
     /// This class abstracts the general BACnet object representing the 
     /// Multi-state Value object of communicating Controllers.
     /// </summary>
-    public class MultiStateValueFX : MultiStateValue, ICommProObject
+    public class MultiStateValueFX : MultiStateValue, ICommProObject, IObjectRequestProvider
     {
         VisitableList<BACnetProperty> _propertyList;
         bool _failureState = true;
