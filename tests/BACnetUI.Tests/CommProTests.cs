@@ -32,7 +32,7 @@ namespace BACnetUI.Tests
         private string App(string family, string customer)
         {
             return Write("app" + family + customer + ".xml",
-                "<Application><FWVersion>2.0</FWVersion><Export><Header>00000000" + family + customer + "00000001</Header></Export></Application>");
+                "<Application><FWVersion>V3_0</FWVersion><Export><Header>00000000" + family + customer + "00000001</Header></Export></Application>");
         }
 
         private static IDeviceCompatibilityParams Device(IAppCompatibilityManager manager, ushort family, ushort customer, string fw)
@@ -47,18 +47,13 @@ namespace BACnetUI.Tests
         [Fact]
         public void DownloadCheckReadsTheApplicationFileAndComparesItWithTheDevice()
         {
-            string db = Write("FxDeviceCompatibility.xml",
-                "<FX_Platform><ProductFamilies><ProductFamily Name=\"FX\"><ProgrammableModels>" +
-                "<ProgrammableModel Name=\"FX15\" FamilyId=\"0401\"><ProgrammableFwVersions><ProgrammableFwVersion Id=\"2.0\">" +
-                "<FwRevisions><FwRevision Id=\"3\" /><FwRevision Id=\"5\" /></FwRevisions>" +
-                "</ProgrammableFwVersion></ProgrammableFwVersions></ProgrammableModel>" +
-                "</ProgrammableModels></ProductFamily></ProductFamilies></FX_Platform>");
+            // The shipped database: the FX15 (family 0401) takes firmware V3_0 applications from revision 3 on.
             IAppCompatibilityManager manager = new CompatibilityMaker().GetAppCompatibilityManager();
-            manager.OpenDatabase(db);
+            manager.OpenDatabase(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "FxDeviceCompatibility.xml"));
             string app = App("0401", "0000");
 
             IAppCompatibilityParams appParams = manager.CreateAppParams(app);
-            Assert.Equal(new object[] { (ushort)0x0401, (ushort)0, "2.0" }, new object[] { appParams.FamilyID, appParams.CustomerID, appParams.FwVersion });
+            Assert.Equal(new object[] { (ushort)0x0401, (ushort)0, "V3_0" }, new object[] { appParams.FamilyID, appParams.CustomerID, appParams.FwVersion });
 
             Assert.Equal(AppCompatibleState.Compatible, manager.CheckApplicationCompatibility(app, Device(manager, 0x0401, 0, "4")));
             Assert.Equal(AppCompatibleState.FirmwareNotCompatible, manager.CheckApplicationCompatibility(app, Device(manager, 0x0401, 0, "2")));

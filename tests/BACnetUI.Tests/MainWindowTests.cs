@@ -5,13 +5,13 @@ using System.Linq;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
+using System.Drawing;
 using System.Xml;
+using JALBERIO.FX.Applications.Data;
 using JALBERIOBacDocLib;
 using JALBERIO.FXCommProBacNet.Engine;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.UI.Application.Forms;
-using JALBERIO.FXCommProBacNet.UI.Application.FXServices;
-using JALBERIO.FXCommProBacNet.UI.Application.Network;
 using JALBERIO.FXCommProBacNet.UI.Application.Graphics;
 using JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView;
 using Xunit;
@@ -208,62 +208,91 @@ namespace BACnetUI.Tests
         }
 
         /// <summary>
-        /// Controller menu Application > Download past its file dialog: the progress form it opens for the
-        /// file, Start, then OK once the controller is done (questions answered Yes).
+        /// Controller menu Application > Download: in the download form the controller's row is
+        /// clicked, then its file cell's button (the file dialog gets the path, the question on the
+        /// missing BACnet profile is answered Yes), Start, and OK once the controller is done. Gives
+        /// the row's notes (the compatibility found) and its progress text.
         /// </summary>
-        public void DownloadApplication(int deviceId, string path)
+        public string[] DownloadApplication(int deviceId, string path)
         {
-            UINetworkManager network = (UINetworkManager)_field(_form, "_uiNetworkManager");
-            List<IController> controllers = new List<IController> { _controllerItem(deviceId).Controller };
-            using (FrmDownloadAppProgress progress = new FrmDownloadAppProgress(network, (IEngineManager)_field(network, "_engineManager"), path, controllers, eJalberioFileTypeID.Application))
+            string[] row = null;
+            ClickControllerMenu(deviceId, "Application/Download", delegate(Form dialog)
             {
-                progress.Owner = _form;
-                bool started = false;
-                _answer(delegate(Form dialog)
+                if (AnswerFileDialog(_fileDialogs, dialog, path))
+                    return;
+                if (dialog.GetType().Name != "FrmDownloadApps")
                 {
-                    Button ok = (Button)_find(progress, "btOk");
-                    if (dialog != progress)
+                    dialog.DialogResult = DialogResult.Yes;
+                    return;
+                }
+                DataGridView grid = (DataGridView)_find(dialog, "dgDeviceList");
+                Button ok = (Button)_find(dialog, "btOk");
+                if (grid.Rows[0].Cells[3].Tag == null)
+                {
+                    Rectangle cell = grid.GetCellDisplayRectangle(3, 0, false);
+                    dialog.BeginInvoke(new MethodInvoker(delegate
                     {
-                        _seen.Add(dialog.GetType().Name + ":" + dialog.Text);
-                        dialog.DialogResult = DialogResult.Yes;
-                    }
-                    else if (!started || ok.Enabled)
-                    {
-                        started = true;
-                        _click(progress, "btOk");
-                    }
-                }, null, null, () => progress.ShowDialog());
-            }
+                        _clickAt(grid, grid.GetCellDisplayRectangle(1, 0, false).Location + new Size(5, 5));
+                        _clickAt(grid, new Point(cell.Right - 5, cell.Top + 5));
+                    }));
+                }
+                else if (row == null)
+                {
+                    // Start, or Close when the file is not compatible.
+                    row = new[] { Convert.ToString(grid.Rows[0].Cells[5].Value), null };
+                    _click(dialog, ok.Enabled ? "btOk" : "btStop");
+                }
+                else if (ok.Enabled && Convert.ToString(ok.Tag) == "KEY_PROGRESS_BT_OK")
+                {
+                    row[1] = Convert.ToString(grid.Rows[0].Cells[4].Value);
+                    _click(dialog, "btOk");
+                }
+            });
+            return row;
         }
 
-        /// <summary>Controller menu Application > Upload past its file dialog: the progress form, OK once it ended.</summary>
-        public void UploadApplication(int deviceId, string path)
+        /// <summary>A click on the control at the point (left unless told): button down, up, then the click.</summary>
+        private static void _clickAt(Control control, Point point, MouseButtons button = MouseButtons.Left)
         {
-            IEngineManager engine = (IEngineManager)_field(_field(_form, "_uiNetworkManager"), "_engineManager");
-            using (frmUploadProgress progress = new frmUploadProgress(engine, _controllerItem(deviceId).Controller, path))
+            MouseEventArgs e = new MouseEventArgs(button, 1, point.X, point.Y, 0);
+            foreach (string handler in new[] { "OnMouseDown", "OnMouseUp", "OnMouseClick" })
+                typeof(Control).GetMethod(handler, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control, new object[] { e });
+        }
+
+        /// <summary>
+        /// Controller menu Application > Upload: the file dialog gets the path, the progress form is
+        /// closed with OK once it shows the result, which is given; after 60 s Abort is clicked (the
+        /// question answered Yes), and a form still open 30 s later is given up ("hung").
+        /// </summary>
+        public string UploadApplication(int deviceId, string path)
+        {
+            string status = null;
+            System.Diagnostics.Stopwatch running = null;
+            ClickControllerMenu(deviceId, "Application/Upload", delegate(Form dialog)
             {
-                progress.Owner = _form;
-                System.Diagnostics.Stopwatch running = System.Diagnostics.Stopwatch.StartNew();
-                bool aborted = false;
-                _answer(delegate(Form dialog)
+                Control shown = _find(dialog, "_lblStatus");
+                if (AnswerFileDialog(_fileDialogs, dialog, path))
+                    return;
+                if (shown == null)
                 {
-                    if (dialog != progress)
-                    {
-                        // The abort question.
-                        dialog.DialogResult = DialogResult.Yes;
-                    }
-                    else if (_find(progress, "_lblStatus").Text.Length > 0)
-                    {
-                        // The status shows once the upload ended: OK closes the form.
-                        _click(progress, "_btnAbort");
-                    }
-                    else if (running.Elapsed.TotalSeconds > 60 && !aborted)
-                    {
-                        aborted = true;
-                        _click(progress, "_btnAbort");
-                    }
-                }, null, null, () => progress.ShowDialog());
-            }
+                    dialog.DialogResult = DialogResult.Yes;
+                    return;
+                }
+                running = running ?? System.Diagnostics.Stopwatch.StartNew();
+                if (shown.Text.Length > 0)
+                {
+                    status = shown.Text;
+                    _click(dialog, "_btnAbort");
+                }
+                else if (running.Elapsed.TotalSeconds > 90)
+                {
+                    status = "hung";
+                    dialog.Dispose();
+                }
+                else if (running.Elapsed.TotalSeconds > 60 && _find(dialog, "_btnAbort").Enabled)
+                    _click(dialog, "_btnAbort");
+            });
+            return status;
         }
 
         /// <summary>The device ids of the network view, then those of the engine's list.</summary>
@@ -464,6 +493,8 @@ namespace BACnetUI.Tests
         [Fact]
         public void AnApplicationDownloadedFromTheControllerMenuIsUploadedBack()
         {
+            // The network as the program finds it at its start: the FX15 holds no application yet.
+            BacDocNetwork.Current = BacDocNetwork.CreateDefault();
             _run(probe =>
             {
                 probe.Start();
@@ -472,15 +503,20 @@ namespace BACnetUI.Tests
                 string uploaded = Path.Combine(Path.GetTempPath(), "BACnetUIUpload.apd");
                 File.Delete(uploaded);
 
-                probe.DownloadApplication(1001, sample);
-                probe.UploadApplication(1001, uploaded);
+                // An upload from a controller without application ends with an error and OK closes it.
+                Assert.Equal("Error", probe.UploadApplication(1001, uploaded));
+                // The shipped compatibility database finds the sample compatible with the FX15's firmware.
+                Assert.Equal(new[] { "App compatibility compatible", "Download completed" }, probe.DownloadApplication(1001, sample));
+                Assert.Equal("Upload: OK", probe.UploadApplication(1001, uploaded));
 
-                // The .apd read back, merged with the controller's database: the same export and values.
+                // The .apd read back, merged with the controller's database: the same export and values; it loads.
                 XmlDocument expected = new XmlDocument(), actual = new XmlDocument();
                 expected.Load(sample);
                 actual.Load(uploaded);
                 Assert.Equal(expected.SelectSingleNode("//Export").InnerText, actual.SelectSingleNode("//Export").InnerText);
                 Assert.Equal("21", ((XmlElement)actual.SelectSingleNode("//ApPoint[@Name='nciSetpoint']")).GetAttribute("Value"));
+                Assert.Equal(BacDocNetwork.Current.FindDevice(1001).Files[2],
+                    new CommProApplicationManager().BuildCommProApplicationBACnet(File.ReadAllBytes(uploaded)).ExportStream());
                 Assert.True(probe.Exit());
             });
         }

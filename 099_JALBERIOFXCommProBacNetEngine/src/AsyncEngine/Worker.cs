@@ -372,7 +372,6 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
 			this._averageWorkerTime = visitor.Sum / this._timeQueue.Count;
 
 
-			// If the procedure threw, no ResultEvent is raised; only the waiting flag is reset.
 			if (e.Error == null)
 			{
 				if (e.Cancelled == true)
@@ -399,6 +398,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
 						this.ResultEvent(this, errorArgs);
 					}
 				}
+			}
+			else
+			{
+				// A procedure that threw ends as one that failed.
+				LogTracer.WriteException("Worker: " + this._currentRequest.ProcedureType, e.Error);
+				this.ResultEvent(this, new WorkerEventArgs(this._currentRequest.ProcedureType, ProcedureStatus.Completed, ProcedureResult.Unsuccess, this._currentRequest.ProcedureParameters));
 			}
 
 			// Reset on every path so the tick can dispatch the next request.

@@ -134,22 +134,22 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
                         Stream apdSynched = null;
 
-                        try
+                        if (ok)
                         {
-                            // Runs even when the file-system upload failed, with a null stream;
-                            // _retriveFile then throws ArgumentNullException, which the sync catch
-                            // does not handle.
-                            byte[] jalberioFileSystemNew = CommProUtility.ZIP_Decompress(_retriveFile(3, jFileSStream));
+                            try
+                            {
+                                byte[] jalberioFileSystemNew = CommProUtility.ZIP_Decompress(_retriveFile(3, jFileSStream));
 
-                            apdSynched = _executeApplicationSynchronization(maPStream, jalberioFileSystemNew);
-                        }
-                        catch (FxApplicationSynchronizerException ex)
-                        {
-                            LogTracer.WriteException("UploadApplicationProcedure " + ex.Message, ex);
+                                apdSynched = _executeApplicationSynchronization(maPStream, jalberioFileSystemNew);
+                            }
+                            catch (FxApplicationSynchronizerException ex)
+                            {
+                                LogTracer.WriteException("UploadApplicationProcedure " + ex.Message, ex);
 
-                            _params.ErrorCode = UploadApplicationReport.eErrorAppSynchronization;
+                                _params.ErrorCode = UploadApplicationReport.eErrorAppSynchronization;
 
-                            ok = false;
+                                ok = false;
+                            }
                         }
 
                         if (ok)
