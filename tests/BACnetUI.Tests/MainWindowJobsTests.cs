@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -226,6 +227,16 @@ namespace BACnetUI.Tests
                 .Select(r => ((ICommProObject)r.GetType().GetProperty("Object").GetValue(r)).Name()).ToArray();
         }
 
+        /// <summary>A right click on the device watch grid, then Export of its menu (if enabled); the file dialog gets the path.</summary>
+        public void ExportDeviceWatch(string path)
+        {
+            DataGridView grid = _all<DataGridView>(_form).First(g => g.GetType().Name == "DeviceDataGridView");
+            _clickAt(grid, new Point(grid.Width / 2, grid.Height - 5), MouseButtons.Right);
+            ToolStripItem export = ((ContextMenuStrip)_field(_field(grid, "_ctxMenu"), "_cxMenu")).Items.Cast<ToolStripItem>().First(i => i.Text == "Device watch export");
+            if (export.Enabled)
+                _answer(delegate(Form dialog) { if (!AnswerFileDialog(_fileDialogs, dialog, path)) dialog.DialogResult = DialogResult.OK; }, null, export);
+        }
+
         /// <summary>
         /// Selects the object in the profile tree (null: the controller in the network view) and gives
         /// the rows of the object details grid as "property id=value", once they show the object and
@@ -299,12 +310,19 @@ namespace BACnetUI.Tests
                 probe.ClickMenu("_mnuBarKEY_DEVICE_TEMPLATE_LOAD", template);
                 string[] loaded = probe.DeviceWatch();
                 probe.ClickControllerMenu(1001, "Apply device template");
+                string export = _temp("xls");
+                probe.ExportDeviceWatch(export);
 
                 Assert.Contains("TempSetpoint", File.ReadAllText(template));
                 Assert.Contains(loaded, c => c.StartsWith("TempSetpoint"));
                 Assert.Contains(probe.DeviceWatch(), c => c.StartsWith("TempSetpoint"));
                 Assert.Equal(1, probe.DeviceWatch().Count(c => c.StartsWith("row:")));
+                // The export: the grid's headers and its row, tab separated (the controller's value of TempSetpoint).
+                string[] exported = File.ReadAllLines(export);
+                Assert.StartsWith("\"Device_name\"\t\"Device_address\"\t\"TempSetpoint_In_", exported[0]);
+                Assert.Equal("\"FX15 (1)\"\t\"1\"\t\"" + BacDocNetwork.Current.FindDevice(1001).FindObjectByName("TempSetpoint").Properties[85] + "\"", exported[1]);
                 File.Delete(template);
+                File.Delete(export);
                 Assert.True(probe.Exit());
             });
         }

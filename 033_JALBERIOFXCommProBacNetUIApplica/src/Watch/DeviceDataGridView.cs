@@ -6,6 +6,7 @@ using System.Windows.Forms;
 
 using JALBERIO.FXCommProBacNet.Engine.Object;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
+using JALBERIO.FXCommProBacNet.UI.Application.ContextMenu;
 using JALBERIO.UI.Controls;
 
 namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
@@ -43,6 +44,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
         private UIWatchManager _UIWatchManager;
         private IObjectManager _objectManager;
         private ResourceManager _resourcesManager;
+        private DeviceWatchContextMenu _ctxMenu;
 
         public event EventHandler<RemovingRowEventArgs> RemovingRowEvent;
 
@@ -61,6 +63,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             SelectionMode = DataGridViewSelectionMode.FullRowSelect;
 
             UserDeletingRow += new DataGridViewRowCancelEventHandler(_userDeletingRow);
+            MouseUp += new MouseEventHandler(_mouseUp);
         }
 
         /// <summary>
@@ -242,6 +245,25 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             if (cell is DeviceObjectComboCell)
                 return ((DeviceObjectComboCell)cell).Object;
             return null;
+        }
+
+        /// <summary>
+        /// A right click opens the device watch menu on the selected rows' controllers and objects,
+        /// or on every row when none is selected, as the object watch does.
+        /// </summary>
+        private void _mouseUp(object sender, MouseEventArgs e)
+        {
+            if (e.Button != MouseButtons.Right)
+                return;
+            List<IController> controllers = new List<IController>();
+            List<ICommProObject> objects = new List<ICommProObject>();
+            foreach (DeviceDataGridRow row in (SelectedRows.Count > 0 ? (System.Collections.IList)SelectedRows : Rows))
+            {
+                controllers.Add(row.Controller);
+                objects.AddRange(GetRowObjects(row.Index));
+            }
+            _ctxMenu = new DeviceWatchContextMenu(_UIWatchManager, _objectManager, objects, controllers, null);
+            _ctxMenu.Show();
         }
 
         private void _userDeletingRow(object sender, DataGridViewRowCancelEventArgs e)
