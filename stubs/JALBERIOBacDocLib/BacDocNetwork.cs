@@ -6,8 +6,8 @@ using System.Globalization;
 namespace JALBERIOBacDocLib
 {
     /// <summary>
-    /// The devices on the network: two FX controllers (an FX15 and an FX07) and one third-party
-    /// device, all on network 1000. Current can be replaced to start from a fresh network.
+    /// The devices on the network: three FX controllers (an FX15, an FX07 and an FX VMA) and one
+    /// third-party device, all on network 1000. Current can be replaced to start from a fresh network.
     /// </summary>
     public class BacDocNetwork
     {
@@ -43,6 +43,7 @@ namespace JALBERIOBacDocLib
             network.Devices.Add(BacDocDevice.CreateFxController(1001, 1, "AHU-1", "FX15", 0x0401, 5));
             network.Devices.Add(BacDocDevice.CreateFxController(1002, 2, "FCU-2", "FX07", 0x0900, 2));
             network.Devices.Add(BacDocDevice.CreateThirdPartyDevice(2001, 3, "Meter-3", 99));
+            network.Devices.Add(BacDocDevice.CreateVmaController(1004, 4, "VMA-4"));
             return network;
         }
     }

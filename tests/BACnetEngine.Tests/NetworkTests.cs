@@ -20,7 +20,7 @@ namespace BACnetEngine.Tests
         {
             IController[] controllers = _host.Controllers();
 
-            Assert.Equal(new[] { 1001, 1002, 2001 }, controllers.Select(c => c.DeviceId).OrderBy(i => i));
+            Assert.Equal(new[] { 1001, 1002, 1004, 2001 }, controllers.Select(c => c.DeviceId).OrderBy(i => i));
             IFxController ahu = (IFxController)controllers.Single(c => c.DeviceId == 1001);
             Assert.Equal(0x0401, ahu.FamilyID);
             Assert.Equal("FX15 (1)", ahu.Name);

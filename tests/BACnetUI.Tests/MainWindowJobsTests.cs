@@ -383,36 +383,26 @@ namespace BACnetUI.Tests
         [Fact]
         public void TheBoxFlowTestWizardReadsTheVMAsParametersRunsItsTestAndShowsTheResult()
         {
-            // The network with a VMA (family 0x0A01 of FxVMAConfigFile.xml) at address 4 besides the FX controllers.
-            BacDocNetwork network = BacDocNetwork.Current;
-            BacDocNetwork.Current = BacDocNetwork.CreateDefault();
-            BacDocNetwork.Current.Devices.Add(BacDocDevice.CreateVmaController(1004, 4, "VMA-4"));
-            try
+            // The started network holds a VMA (family 0x0A01 of FxVMAConfigFile.xml) at address 4 besides the FX controllers.
+            _run(probe =>
             {
-                _run(probe =>
-                {
-                    probe.Start();
-                    probe.OpenConnectionAndScan();
+                probe.Start();
+                probe.OpenConnectionAndScan();
 
-                    List<string> seen = probe.BoxFlowTest().Where(p => p != "FrmVMAsWait").ToList();
+                List<string> seen = probe.BoxFlowTest().Where(p => p != "FrmVMAsWait").ToList();
 
-                    // Only the VMA is listed, named by its family; its table's inputs give the parameters (5 steps,
-                    // 90 s stroke, one way, starting closed, settling 30 s instead of the file's 10).
-                    Assert.Equal(new[] { "Mainform", "NetworkForm", "device:FX VMA (4)", "FxVMAsStartModeForm",
-                        "row:FX VMA (4),4," + ActuatorStartingMode.Close + ",", "steps=5 stroke=90 hysteresis=0 mode=1 settling=30 eff=90",
-                        "FxVMAsTestParamsForm", "FxVMAsTestingForm" }, seen.Take(8));
-                    // The test ran on the VMA until it reported done (its end message answered); the results page
-                    // shows the flow of each step of its result (rated 100 l/s over 5 steps); test enable off again.
-                    Assert.Equal(new[] { "MessageBoxForm:Box Flow Test", "FxVMAsResultsForm",
-                        "row:FX VMA (4),4,0,20,40,60,80,100,100," + BoxFlowTestStatus.eAtSetpoint + "," }, seen.Skip(8));
-                    Assert.Equal(new byte[] { 0 }, BacDocNetwork.Current.FindDevice(1004).CustomPoints["FFFFFFFF:200100"]);
-                    Assert.True(probe.Exit());
-                });
-            }
-            finally
-            {
-                BacDocNetwork.Current = network;
-            }
+                // Only the VMA is listed, named by its family; its table's inputs give the parameters (5 steps,
+                // 90 s stroke, one way, starting closed, settling 30 s instead of the file's 10).
+                Assert.Equal(new[] { "Mainform", "NetworkForm", "device:FX VMA (4)", "FxVMAsStartModeForm",
+                    "row:FX VMA (4),4," + ActuatorStartingMode.Close + ",", "steps=5 stroke=90 hysteresis=0 mode=1 settling=30 eff=90",
+                    "FxVMAsTestParamsForm", "FxVMAsTestingForm" }, seen.Take(8));
+                // The test ran on the VMA until it reported done (its end message answered); the results page
+                // shows the flow of each step of its result (rated 100 l/s over 5 steps); test enable off again.
+                Assert.Equal(new[] { "MessageBoxForm:Box Flow Test", "FxVMAsResultsForm",
+                    "row:FX VMA (4),4,0,20,40,60,80,100,100," + BoxFlowTestStatus.eAtSetpoint + "," }, seen.Skip(8));
+                Assert.Equal(new byte[] { 0 }, BacDocNetwork.Current.FindDevice(1004).CustomPoints["FFFFFFFF:200100"]);
+                Assert.True(probe.Exit());
+            });
         }
 
         [Fact]
@@ -455,7 +445,7 @@ namespace BACnetUI.Tests
 
                 Assert.Contains(seen, s => s.StartsWith("frmSession:"));
                 Assert.Contains("<Layout>", File.ReadAllText(session));
-                Assert.Equal("1001,1002,2001/1001,1002,2001", probe.ControllerIds());
+                Assert.Equal("1001,1002,1004,2001/1001,1002,1004,2001", probe.ControllerIds());
                 Assert.False(probe.WindowShown("Watch view"));
                 Assert.Equal(new[] { "TempSetpoint" }, probe.WatchedObjects());
                 File.Delete(session);

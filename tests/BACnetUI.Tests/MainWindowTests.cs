@@ -462,7 +462,7 @@ namespace BACnetUI.Tests
                 List<string> found = new List<string>(probe.OpenConnectionAndScan());
 
                 Assert.Contains("dialog:ScanForm", found);
-                Assert.Equal(3, found.Count(f => !f.StartsWith("dialog:")));
+                Assert.Equal(4, found.Count(f => !f.StartsWith("dialog:")));
                 // Network > Remove all empties the view and the engine's list.
                 Assert.Equal(new[] { 0, 0 }, probe.RemoveAll());
                 Assert.True(probe.Exit());
@@ -539,7 +539,7 @@ namespace BACnetUI.Tests
                 probe.ClickControllerMenu(1001, "Reinitialize cold");
                 Assert.Equal(0, ahu.LastReinitializeState);
                 probe.ClickControllerMenu(1001, "Remove selected device");
-                Assert.Equal("1002,2001/1002,2001", probe.ControllerIds());
+                Assert.Equal("1002,1004,2001/1002,1004,2001", probe.ControllerIds());
                 Assert.True(probe.Exit());
             });
         }
