@@ -6,8 +6,8 @@ using System.Globalization;
 namespace JALBERIOBacDocLib
 {
     /// <summary>
-    /// The devices on the network: two FX controllers (an FX15 and an FX07) and one third-party
-    /// device, all on network 1000. Current can be replaced to start from a fresh network.
+    /// The devices on the network: three FX controllers (an FX15, an FX07 and an FX VMA) and one
+    /// third-party device, all on network 1000. Current can be replaced to start from a fresh network.
     /// </summary>
     public class BacDocNetwork
     {
@@ -43,6 +43,7 @@ namespace JALBERIOBacDocLib
             network.Devices.Add(BacDocDevice.CreateFxController(1001, 1, "AHU-1", "FX15", 0x0401, 5));
             network.Devices.Add(BacDocDevice.CreateFxController(1002, 2, "FCU-2", "FX07", 0x0900, 2));
             network.Devices.Add(BacDocDevice.CreateThirdPartyDevice(2001, 3, "Meter-3", 99));
+            network.Devices.Add(BacDocDevice.CreateVmaController(1004, 4, "VMA-4"));
             return network;
         }
     }
@@ -231,19 +232,30 @@ namespace JALBERIOBacDocLib
             dev.Properties[9007] = "0";
             dev.Properties[12] = "1.0";
 
+            // Analog input and output with their range (Min_Pres_Value 69, Max_Pres_Value 65).
             BacDocObject ai = d.AddObject(0, 1, "SupplyTemp", false);
             ai.Properties[PRESENT_VALUE] = "21.5";
             ai.Properties[117] = "62";
+            ai.Properties[69] = "-40";
+            ai.Properties[65] = "120";
             BacDocObject ao = d.AddObject(1, 1, "ValveCmd", true);
             ao.Properties[RELINQUISH_DEFAULT] = "0";
             ao.Properties[117] = "98";
+            ao.Properties[69] = "0";
+            ao.Properties[65] = "100";
             ao.UpdatePresentValue();
             BacDocObject av = d.AddObject(2, 1, "TempSetpoint", true);
             av.Properties[RELINQUISH_DEFAULT] = "20";
             av.Properties[117] = "62";
             av.UpdatePresentValue();
+            // A binary value with its state texts (Inactive_Text 46, Active_Text 4) and the FX values
+            // of its states (10003, 10004).
             BacDocObject bv = d.AddObject(5, 1, "FanEnable", true);
             bv.Properties[RELINQUISH_DEFAULT] = "0";
+            bv.Properties[46] = "Off";
+            bv.Properties[4] = "On";
+            bv.Properties[10003] = "0";
+            bv.Properties[10004] = "1";
             bv.UpdatePresentValue();
             BacDocObject msv = d.AddObject(19, 1, "HvacMode", true);
             msv.Properties[RELINQUISH_DEFAULT] = "1";
@@ -338,6 +350,15 @@ namespace JALBERIOBacDocLib
             {
                 // Analog input, output, value: COV_Increment.
                 o.Properties[22] = "0.1";
+            }
+            if (type == FILE_TYPE)
+            {
+                // File_Type, the FX file flags, Modification_Date, Archive, Read_Only, File_Access_Method
+                // (stream) and Record_Count.
+                o.Properties[43] = name;
+                _setProperties(o, new int[] { 10002, 13, 99, 141 }, "0");
+                o.Properties[71] = string.Empty;
+                o.Properties[41] = "1";
             }
             _objects.Add(o);
             return o;
@@ -708,6 +729,9 @@ namespace JALBERIOBacDocLib
             dev.Properties[64] = "127";
             dev.Properties[63] = "1";
             dev.Properties[155] = "1";
+            // Device_Address_Binding and Active_COV_Subscriptions: no entries.
+            dev.Properties[30] = string.Empty;
+            dev.Properties[152] = string.Empty;
             return dev;
         }
 

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -10,6 +11,7 @@ using JALBERIO.CommPro.VMA.Interfaces;
 using JALBERIO.FXCommProBacNet.Engine;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
 using JALBERIO.FXCommProBacNet.UI.Application.Graphics;
+using JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView;
 using Xunit;
 
 namespace BACnetUI.Tests
@@ -225,6 +227,41 @@ namespace BACnetUI.Tests
                 .Select(r => ((ICommProObject)r.GetType().GetProperty("Object").GetValue(r)).Name()).ToArray();
         }
 
+        /// <summary>A right click on the device watch grid, then Export of its menu (if enabled); the file dialog gets the path.</summary>
+        public void ExportDeviceWatch(string path)
+        {
+            DataGridView grid = _all<DataGridView>(_form).First(g => g.GetType().Name == "DeviceDataGridView");
+            _clickAt(grid, new Point(grid.Width / 2, grid.Height - 5), MouseButtons.Right);
+            ToolStripItem export = ((ContextMenuStrip)_field(_field(grid, "_ctxMenu"), "_cxMenu")).Items.Cast<ToolStripItem>().First(i => i.Text == "Device watch export");
+            if (export.Enabled)
+                _answer(delegate(Form dialog) { if (!AnswerFileDialog(_fileDialogs, dialog, path)) dialog.DialogResult = DialogResult.OK; }, null, export);
+        }
+
+        /// <summary>
+        /// Selects the object in the profile tree (null: the controller in the network view) and gives
+        /// the rows of the object details grid as "property id=value", once they show the object and
+        /// no row but the priority array (read on a later selection) shows "-" any more, or after 15 s.
+        /// </summary>
+        public string[] Details(string objectName = null, int deviceId = 0)
+        {
+            if (objectName == null)
+                _selectController(deviceId);
+            else
+            {
+                TreeNode node = _objectNodes().First(n => n.Object.Name() == objectName);
+                node.TreeView.SelectedNode = node;
+            }
+            string shown = objectName == null ? "75=" + deviceId : "77=" + objectName;
+            string[] rows = new string[0];
+            for (int i = 0; i < 750 && (!rows.Contains(shown) || rows.Any(r => r.EndsWith("=-") && !r.StartsWith("87="))); i++)
+            {
+                _pump(1);
+                rows = _all<DataGridView>(_form).SelectMany(g => g.Rows.OfType<BACnetGridRow>())
+                    .Select(r => r.UIBaseRowData.BACnetProperty.BACnetPropertyIdentifier + "=" + Convert.ToString(r.Cells[1].Value).Trim()).ToArray();
+            }
+            return rows;
+        }
+
         /// <summary>The header texts of the device watch grid and its rows' first cells.</summary>
         public string[] DeviceWatch()
         {
@@ -273,12 +310,19 @@ namespace BACnetUI.Tests
                 probe.ClickMenu("_mnuBarKEY_DEVICE_TEMPLATE_LOAD", template);
                 string[] loaded = probe.DeviceWatch();
                 probe.ClickControllerMenu(1001, "Apply device template");
+                string export = _temp("xls");
+                probe.ExportDeviceWatch(export);
 
                 Assert.Contains("TempSetpoint", File.ReadAllText(template));
                 Assert.Contains(loaded, c => c.StartsWith("TempSetpoint"));
                 Assert.Contains(probe.DeviceWatch(), c => c.StartsWith("TempSetpoint"));
                 Assert.Equal(1, probe.DeviceWatch().Count(c => c.StartsWith("row:")));
+                // The export: the grid's headers and its row, tab separated (the controller's value of TempSetpoint).
+                string[] exported = File.ReadAllLines(export);
+                Assert.StartsWith("\"Device_name\"\t\"Device_address\"\t\"TempSetpoint_In_", exported[0]);
+                Assert.Equal("\"FX15 (1)\"\t\"1\"\t\"" + BacDocNetwork.Current.FindDevice(1001).FindObjectByName("TempSetpoint").Properties[85] + "\"", exported[1]);
                 File.Delete(template);
+                File.Delete(export);
                 Assert.True(probe.Exit());
             });
         }
@@ -303,6 +347,26 @@ namespace BACnetUI.Tests
         }
 
         [Fact]
+        public void SelectedObjectsAndTheControllerShowThePropertiesReadFromTheController()
+        {
+            _run(probe =>
+            {
+                probe.Start();
+                probe.OpenConnectionAndScan();
+                probe.ExploreProfile(1001);
+
+                // What the program's object templates read: the range of the analog input and output, the
+                // value's units, the file's kind and size, the device's object list (read on selecting it).
+                Assert.Subset(new HashSet<string>(probe.Details("SupplyTemp")), new HashSet<string> { "85=21.5", "69=-40", "65=120" });
+                Assert.Subset(new HashSet<string>(probe.Details("ValveCmd")), new HashSet<string> { "69=0", "65=100", "104=0" });
+                Assert.Subset(new HashSet<string>(probe.Details("TempSetpoint")), new HashSet<string> { "104=20", "117=degrees Celsius" });
+                Assert.Subset(new HashSet<string>(probe.Details("Firmware")), new HashSet<string> { "77=Firmware", "43=Firmware", "42=0" });
+                Assert.DoesNotContain("76=-", probe.Details(deviceId: 1001));
+                Assert.True(probe.Exit());
+            });
+        }
+
+        [Fact]
         public void AboutShowsTheProgramVersionAndSettingsGoToTheEngine()
         {
             _run(probe =>
@@ -319,36 +383,26 @@ namespace BACnetUI.Tests
         [Fact]
         public void TheBoxFlowTestWizardReadsTheVMAsParametersRunsItsTestAndShowsTheResult()
         {
-            // The network with a VMA (family 0x0A01 of FxVMAConfigFile.xml) at address 4 besides the FX controllers.
-            BacDocNetwork network = BacDocNetwork.Current;
-            BacDocNetwork.Current = BacDocNetwork.CreateDefault();
-            BacDocNetwork.Current.Devices.Add(BacDocDevice.CreateVmaController(1004, 4, "VMA-4"));
-            try
+            // The started network holds a VMA (family 0x0A01 of FxVMAConfigFile.xml) at address 4 besides the FX controllers.
+            _run(probe =>
             {
-                _run(probe =>
-                {
-                    probe.Start();
-                    probe.OpenConnectionAndScan();
+                probe.Start();
+                probe.OpenConnectionAndScan();
 
-                    List<string> seen = probe.BoxFlowTest().Where(p => p != "FrmVMAsWait").ToList();
+                List<string> seen = probe.BoxFlowTest().Where(p => p != "FrmVMAsWait").ToList();
 
-                    // Only the VMA is listed, named by its family; its table's inputs give the parameters (5 steps,
-                    // 90 s stroke, one way, starting closed, settling 30 s instead of the file's 10).
-                    Assert.Equal(new[] { "Mainform", "NetworkForm", "device:FX VMA (4)", "FxVMAsStartModeForm",
-                        "row:FX VMA (4),4," + ActuatorStartingMode.Close + ",", "steps=5 stroke=90 hysteresis=0 mode=1 settling=30 eff=90",
-                        "FxVMAsTestParamsForm", "FxVMAsTestingForm" }, seen.Take(8));
-                    // The test ran on the VMA until it reported done (its end message answered); the results page
-                    // shows the flow of each step of its result (rated 100 l/s over 5 steps); test enable off again.
-                    Assert.Equal(new[] { "MessageBoxForm:Box Flow Test", "FxVMAsResultsForm",
-                        "row:FX VMA (4),4,0,20,40,60,80,100,100," + BoxFlowTestStatus.eAtSetpoint + "," }, seen.Skip(8));
-                    Assert.Equal(new byte[] { 0 }, BacDocNetwork.Current.FindDevice(1004).CustomPoints["FFFFFFFF:200100"]);
-                    Assert.True(probe.Exit());
-                });
-            }
-            finally
-            {
-                BacDocNetwork.Current = network;
-            }
+                // Only the VMA is listed, named by its family; its table's inputs give the parameters (5 steps,
+                // 90 s stroke, one way, starting closed, settling 30 s instead of the file's 10).
+                Assert.Equal(new[] { "Mainform", "NetworkForm", "device:FX VMA (4)", "FxVMAsStartModeForm",
+                    "row:FX VMA (4),4," + ActuatorStartingMode.Close + ",", "steps=5 stroke=90 hysteresis=0 mode=1 settling=30 eff=90",
+                    "FxVMAsTestParamsForm", "FxVMAsTestingForm" }, seen.Take(8));
+                // The test ran on the VMA until it reported done (its end message answered); the results page
+                // shows the flow of each step of its result (rated 100 l/s over 5 steps); test enable off again.
+                Assert.Equal(new[] { "MessageBoxForm:Box Flow Test", "FxVMAsResultsForm",
+                    "row:FX VMA (4),4,0,20,40,60,80,100,100," + BoxFlowTestStatus.eAtSetpoint + "," }, seen.Skip(8));
+                Assert.Equal(new byte[] { 0 }, BacDocNetwork.Current.FindDevice(1004).CustomPoints["FFFFFFFF:200100"]);
+                Assert.True(probe.Exit());
+            });
         }
 
         [Fact]
@@ -391,7 +445,7 @@ namespace BACnetUI.Tests
 
                 Assert.Contains(seen, s => s.StartsWith("frmSession:"));
                 Assert.Contains("<Layout>", File.ReadAllText(session));
-                Assert.Equal("1001,1002,2001/1001,1002,2001", probe.ControllerIds());
+                Assert.Equal("1001,1002,1004,2001/1001,1002,1004,2001", probe.ControllerIds());
                 Assert.False(probe.WindowShown("Watch view"));
                 Assert.Equal(new[] { "TempSetpoint" }, probe.WatchedObjects());
                 File.Delete(session);
