@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Text;
 using JALBERIO.FX.Compilers;
 using JALBERIO.FX.Compilers.BACnet;
@@ -8,6 +9,7 @@ using JALBERIO.FX.Profiles.BACnet;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.FX.Profiles.BACnet.Configuration;
 using JALBERIO.FX.Profiles;
+using JALBERIO.FX.Applications.Data;
 using JALBERIO.FX.Applications.Data.Serializers;
 using JALBERIO.FX.Types;
 using JALBERIO.BACnet.Core;
@@ -387,11 +389,11 @@ namespace JALBERIO.FX.UI.BACnet
 
                 ApdNewNetworkProfileBuilder builder = new ApdNewNetworkProfileBuilder(_typeBuilder);
                 // Only the ApplicationProfile under Configuration is used to build the network
-                // profile. The whole Configuration element is then passed on for the items.
+                // profile. The items, with the info of the objects they are linked to, and the
+                // events come from the whole application.
                 _netProfile = builder.Build((XmlElement)doc.SelectSingleNode("//Configuration/ApplicationProfile"));
 
-                XmlElement config = (XmlElement)doc.SelectSingleNode("Configuration");
-                _itemsSupplier = _profMan.BuildItemsSupplier(_netProfile, config, TypeBuilderEx.GetInstance(_dbPaths.SNVTFile));
+                _itemsSupplier = _profMan.BuildItemsSupplier(new ApdManager().LoadApplication(new MemoryStream(Encoding.UTF8.GetBytes(networkProfileStream)), new ParseContext(false), null));
             }
         }
         protected BACnetMappableItems _createMappableItems()

@@ -17,12 +17,12 @@ namespace PlugInsB.Tests
     {
         /// <summary>
         /// The host's bacnet verb on the sample: in the BACnet window the user, with the device's name being edited,
-        /// fast-maps the hardware points (the window stays), adds an Analog Value, links its Present Value to
-        /// nvoSupplyTemp and closes with OK: the profile written is synchronized, documented (the Word stand-in's
-        /// file) and compiled.
+        /// fast-maps the hardware points (the window stays; the sample's AI gives an Analog Input on nvoSupplyTemp),
+        /// adds an Analog Value, links its Present Value to nviSpaceTemp and closes with OK: the profile written keeps
+        /// both objects once synchronized, and is documented (the Word stand-in's file) and compiled.
         /// </summary>
         [Fact]
-        public void AnalogValueLinkedInTheWindowIsSynchronizedDocumentedAndCompiled()
+        public void HardwarePointsFastMappedAndAnAnalogValueLinkedInTheWindowAreSynchronizedDocumentedAndCompiled()
         {
             Host.WhenShown<Form>(form =>
             {
@@ -37,13 +37,13 @@ namespace PlugInsB.Tests
                 JALBERIOGrid objects = Host.Find<JALBERIOGrid>(form, "grdBACnetProfile");
                 JALBERIOGridRow template = objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IBACnetObjTemplate && ((IBACnetObjTemplate)r.BoundItem).Type == eBACnetObjectTypes.AV);
                 template.Cells[0].ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Name == "Add").PerformClick();
-                // Its Present Value: the selection button, then nvoSupplyTemp in the points window, OK.
+                // Its Present Value: the selection button, then nviSpaceTemp in the points window, OK.
                 JALBERIOGridRow presentValue = properties.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.PresentValue);
                 DataGridViewCell button = presentValue.Cells.Cast<DataGridViewCell>().First(c => c is JALBERIOSelectionCell);
                 WhenShown("FXPointFrm", points =>
                 {
                     JALBERIOGrid grid = Host.Find<JALBERIOGrid>(points, "grdFXPoint");
-                    JALBERIOGridRow point = grid.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetItem && ((IFXBACnetItem)r.BoundItem).Name == "nvoSupplyTemp");
+                    JALBERIOGridRow point = grid.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetItem && ((IFXBACnetItem)r.BoundItem).Name == "nviSpaceTemp");
                     grid.InnerGrid.CurrentCell = point.Cells[0];
                     Host.Find<Button>(points, "btnOK").PerformClick();
                 });
@@ -58,12 +58,18 @@ namespace PlugInsB.Tests
             Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "bacnet", Path.Combine(Host.DataPath, "Samples", "AHUSample.apd"), "-", profile, doc, code }));
             Host.ThrowIfFailed();
 
-            // The Analog Value linked to nvoSupplyTemp comes back, linked once synchronized.
-            Assert.Equal(@"PGeneric_Profile\NVS\NV2", Select(File.ReadAllText(profile), "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='85']/@FXItmKey"));
+            // Once synchronized, the Analog Input of the AI's output nvoSupplyTemp, with the AI's high limit as its
+            // maximum value, and the Analog Value linked to nviSpaceTemp.
+            string xml = File.ReadAllText(profile);
+            Assert.Equal(@"PGeneric_Profile\NVS\NV2", Select(xml, "BACnetProfile/Objs/Obj[@Id='0']/Props/Prop[@Id='85']/@FXItmKey"));
+            Assert.Equal("120", Select(xml, "BACnetProfile/Objs/Obj[@Id='0']/Props/Prop[@Id='65']/@Value"));
+            Assert.Equal(@"PGeneric_Profile\NVS\NV1", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='85']/@FXItmKey"));
             Assert.Contains("nvoSupplyTemp", File.ReadAllText(doc));
-            // The object's name in the string area (UTF-16).
+            Assert.Contains("nviSpaceTemp", File.ReadAllText(doc));
+            // The objects' names (SupplyTempSensor, nviSpaceTemp) in the string area (UTF-16).
             Assert.Matches("^[0-9A-F]+$", File.ReadAllText(code));
-            Assert.Contains("006E0076006F0053007500700070006C007900540065006D0070", File.ReadAllText(code));
+            Assert.Contains("0053007500700070006C007900540065006D007000530065006E0073006F0072", File.ReadAllText(code));
+            Assert.Contains("006E007600690053007000610063006500540065006D0070", File.ReadAllText(code));
             Directory.Delete(folder, true);
         }
 
