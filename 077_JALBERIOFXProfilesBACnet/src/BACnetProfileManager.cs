@@ -812,8 +812,10 @@ namespace JALBERIO.FX.Profiles.BACnet
         }
 
         /// <summary>
-        /// Reads a BACnetProfile element as ApdBACnetProfileSerializer writes it. The device object
-        /// is not saved, so it is created first, where synchronizing expects it.
+        /// Reads a BACnetProfile element as ApdBACnetProfileSerializer writes it and links it to the
+        /// items supplier built before, as the .apd loader synchronizes the profile it reads (the
+        /// serializer writes an object reference only once it is linked). The device object is not
+        /// saved, so it is created first, where synchronizing expects it; Update names it.
         /// </summary>
         IBACnetProfile IBACnetProfileManager.Load(XmlElement el)
         {
@@ -860,6 +862,8 @@ namespace JALBERIO.FX.Profiles.BACnet
                 }
             }
 
+            IFXBACnetObject device = profile.FXBACnetObjs[0];
+            _synchronize(profile, device.Name, device.GetPropertyById(eBACnetPropertyIdentifier.MODEL_NAME).Value.Value);
             return profile;
         }
 

@@ -142,7 +142,8 @@ namespace BACnetProfiles.Tests
 
         /// <summary>
         /// A profile as the .apd saves it (no device object, links by FX key) loads without its
-        /// application: Update links it to the network items and names the device.
+        /// application, linked to the network items (an object on an unknown key is dropped);
+        /// Update names the device.
         /// </summary>
         [Fact]
         public void ManagerLoadsASavedProfileAndUpdatesItFromTheNetworkProfile()
@@ -156,6 +157,8 @@ namespace BACnetProfiles.Tests
 
             manager.BuildItemsSupplier(app.NetworkProfile, null, null);
             IBACnetProfile profile = manager.Load(doc.DocumentElement);
+            Assert.Equal(m_temp.Key, ((IFXBACnetItemProperty)profile.FXBACnetObjs[1].GetPropertyById(eBACnetPropertyIdentifier.PresentValue)).Item.Key);
+            Assert.DoesNotContain(profile.FXBACnetObjs, o => o.Type == eBACnetObjectTypes.MSV);
             manager.Update(profile, "AHU", "FX15");
 
             Assert.Equal(new[] { eBACnetObjectTypes.Device, eBACnetObjectTypes.AV, eBACnetObjectTypes.File, eBACnetObjectTypes.File },
