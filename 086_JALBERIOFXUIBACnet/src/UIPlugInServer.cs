@@ -22,8 +22,8 @@ namespace JALBERIO.FX.UI.BACnet
             BACnetFrmMain FrmMain = new BACnetFrmMain(_appName, _devName);
 
             _associateDelegate(FrmMain);
-            // The item supplier is built from the network profile before the mappable items that
-            // are drawn from it.
+            // The item supplier is built from the application before the mappable items that are
+            // drawn from it.
             _createBACnetItemsSupplier(networkProfileStream);
             _bacnetMappableItems = _createMappableItems();
             _loadBACnetProfile(BACnetProfileStream);
