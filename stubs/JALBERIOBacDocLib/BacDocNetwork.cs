@@ -534,6 +534,12 @@ namespace JALBERIOBacDocLib
             {
                 text = ((bool)value) ? "1" : "0";
             }
+            else if (value is int && type <= 2 && propId == PRESENT_VALUE)
+            {
+                // An analog present value (a REAL) takes an integer as the REAL's bits: the driver's invalid float.
+                float real = BitConverter.ToSingle(BitConverter.GetBytes((int)value), 0);
+                text = float.IsNaN(real) ? "1.#QNAN" : real.ToString(CultureInfo.InvariantCulture);
+            }
             else if (value != null)
             {
                 text = Convert.ToString(value, CultureInfo.InvariantCulture);

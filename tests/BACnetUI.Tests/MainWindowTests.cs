@@ -508,6 +508,9 @@ namespace BACnetUI.Tests
                 // A value that is no number is refused and not written.
                 Assert.False(probe.WriteProperty("TempSetpoint", 85, "-"));
                 Assert.Equal("23.5", setpoint.Properties[85]);
+                // Invalid value writes the invalid float, which the watch shows as such.
+                probe.ClickPropertyMenu(85, "Invalid value");
+                Assert.Contains("INVALID", probe.WatchedRow("TempSetpoint", "INVALID"));
                 // Relinquish gives the present value back to the relinquish default.
                 probe.ClickPropertyMenu(85, "Relinquish");
                 Assert.Contains(setpoint.Properties[104], probe.WatchedRow("TempSetpoint", setpoint.Properties[104]));
