@@ -3,6 +3,8 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Text;
+using System.Text.RegularExpressions;
 using System.Threading;
 using System.Xml.Serialization;
 
@@ -14,6 +16,8 @@ namespace WelviLia
         public List<WireDevice> Wire = new List<WireDevice>();
         public List<ProjectData> Projects = new List<ProjectData>();
         public int NextId = 100;
+        /// <summary>New at every write: a client that holds the model of this stamp need not read the file again.</summary>
+        [XmlAttribute] public string Stamp = "";
 
         public WireDevice Find(string neuronId)
         {
@@ -142,12 +146,14 @@ namespace WelviLia
     /// <summary>
     /// The network as every client sees it: one state file (LON_NETWORK_STATE, else LonNetworkStandIn.xml in the
     /// temporary folder), first filled from the network description embedded here, read and written under a
-    /// process-wide lock.
+    /// process-wide lock. Each AppDomain keeps the model it last read or wrote while the file's stamp is unchanged.
     /// </summary>
     public static class BelraVexNetwork
     {
         static readonly Mutex s_lock = new Mutex(false, "WelviLiaLonNetworkStandIn");
         static readonly XmlSerializer s_serializer = new XmlSerializer(typeof(NetModel));
+        static readonly Regex s_stamp = new Regex("<NetModel [^>]*Stamp=\"([^\"]*)\"");
+        static NetModel s_last;
 
         public static string StateFile
         {
@@ -164,10 +170,16 @@ namespace WelviLia
             try
             {
                 NetModel model = load();
-                T result = action(model);
+                T result;
+                try { result = action(model); }
+                catch { s_last = null; throw; } // a change may have been left half made
                 if (write)
+                {
+                    model.Stamp = Guid.NewGuid().ToString("N");
                     using (FileStream fs = File.Create(StateFile))
                         s_serializer.Serialize(fs, model);
+                    s_last = model;
+                }
                 return result;
             }
             finally { s_lock.ReleaseMutex(); }
@@ -194,10 +206,18 @@ namespace WelviLia
 
         static NetModel load()
         {
-            Stream s = File.Exists(StateFile) ? (Stream)File.OpenRead(StateFile)
-                : typeof(BelraVexNetwork).Assembly.GetManifestResourceStream("WelviLia.Network.xml");
-            using (s)
-                return (NetModel)s_serializer.Deserialize(s);
+            if (!File.Exists(StateFile))
+                using (Stream s = typeof(BelraVexNetwork).Assembly.GetManifestResourceStream("WelviLia.Network.xml"))
+                    return s_last = (NetModel)s_serializer.Deserialize(s);
+            using (FileStream fs = File.OpenRead(StateFile))
+            {
+                byte[] head = new byte[512];
+                Match m = s_stamp.Match(Encoding.UTF8.GetString(head, 0, fs.Read(head, 0, head.Length)));
+                if (s_last != null && m.Success && m.Groups[1].Value == s_last.Stamp)
+                    return s_last;
+                fs.Position = 0;
+                return s_last = (NetModel)s_serializer.Deserialize(fs);
+            }
         }
     }
 }

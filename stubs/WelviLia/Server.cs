@@ -31,6 +31,8 @@ namespace WelviLia
         bool _eventsEnabled = true;
         Timer _servicePinPoll;
         Dictionary<string, int> _servicePins;
+        /// <summary>The projects this server (client) opened: the server opens the interface for them.</summary>
+        internal readonly List<int> Opened = new List<int>();
 
         public BelraVexObjectsServerClass() { _clientId = Interlocked.Increment(ref s_nextClient); }
 
@@ -212,8 +214,6 @@ namespace WelviLia
 
     public class BelraVexProject : _BelraVexProject
     {
-        // projects opened by each server (client): the server opens the interface for them
-        static readonly List<KeyValuePair<BelraVexObjectsServerClass, int>> s_opened = new List<KeyValuePair<BelraVexObjectsServerClass, int>>();
         internal readonly BelraVexObjectsServerClass Server;
         readonly int _id;
 
@@ -221,12 +221,9 @@ namespace WelviLia
 
         internal static List<int> OpenedBy(BelraVexObjectsServerClass server, string networkInterface)
         {
-            List<int> ids = new List<int>();
-            lock (s_opened)
-                foreach (var e in s_opened)
-                    if (e.Key == server && BelraVexNetwork.Use(m => m.Project(e.Value) != null && m.Project(e.Value).Interface == networkInterface, false))
-                        ids.Add(e.Value);
-            return ids;
+            List<int> ids;
+            lock (server.Opened) ids = new List<int>(server.Opened);
+            return ids.FindAll(id => BelraVexNetwork.Use(m => m.Project(id) != null && m.Project(id).Interface == networkInterface, false));
         }
 
         internal ProjectData Data(NetModel m)
@@ -240,9 +237,9 @@ namespace WelviLia
         public string Name { get { return BelraVexNetwork.Use(m => Data(m).Name, false); } }
         public string networkInterface { get { return BelraVexNetwork.Use(m => Data(m).Interface, false); } }
         public eBelraVexAttachment attachment { get; set; }
-        public bool isOpened { get { lock (s_opened) return s_opened.Exists(e => e.Key == Server && e.Value == _id); } }
-        public void OpenProject() { lock (s_opened) if (!isOpened) s_opened.Add(new KeyValuePair<BelraVexObjectsServerClass, int>(Server, _id)); }
-        public void CloseProject() { lock (s_opened) s_opened.RemoveAll(e => e.Key == Server && e.Value == _id); }
+        public bool isOpened { get { lock (Server.Opened) return Server.Opened.Contains(_id); } }
+        public void OpenProject() { lock (Server.Opened) if (!isOpened) Server.Opened.Add(_id); }
+        public void CloseProject() { lock (Server.Opened) Server.Opened.Remove(_id); }
         public void RestoreDevices() { }
         public BelraVexProjectSettings projectSettings { get { return new BelraVexProjectSettings(); } }
         public BelraVexDevices devices { get { return new BelraVexDevices(this, false); } }
@@ -374,9 +371,7 @@ namespace WelviLia
             subnetError = false;
             BelraVexDevice dev = BelraVexNetwork.Use(m =>
             {
-                WireDevice w = m.Find(neuronId);
-                if (w == null || w.Interface != _proj.Data(m).Interface)
-                    throw new InvalidOperationException("Device " + neuronId + " does not answer");
+                mustAnswer(m, neuronId);
                 ProjectData p = _proj.Data(m);
                 p.Discovered.RemoveAll(d => string.Equals(d.NeuronId, neuronId, StringComparison.OrdinalIgnoreCase));
                 DevRef r = new DevRef { Id = m.NextId++, Name = name, NeuronId = neuronId.ToLowerInvariant() };
@@ -387,6 +382,14 @@ namespace WelviLia
             return dev;
         }
 
+        void mustAnswer(NetModel m, string neuronId)
+        {
+            WireDevice w = m.Find(neuronId);
+            if (w == null || w.Interface != _proj.Data(m).Interface)
+                throw new InvalidOperationException("Device " + neuronId + " does not answer");
+        }
+
+        /// <summary>The node is asked for its program ID: a node that does not answer is not discovered.</summary>
         public BelraVexDevice AddToDiscovered(string name, string neuronId)
         {
             if (neuronId == null || neuronId.Length != 12)
@@ -394,6 +397,7 @@ namespace WelviLia
             Convert.ToInt64(neuronId, 16);
             return BelraVexNetwork.Use(m =>
             {
+                mustAnswer(m, neuronId);
                 DevRef r = new DevRef { Id = m.NextId++, Name = name, NeuronId = neuronId.ToLowerInvariant() };
                 _proj.Data(m).Discovered.Add(r);
                 return new BelraVexDevice(_proj, r.Id, r.NeuronId);

@@ -43,17 +43,17 @@ namespace LON.Tests
         }
 
         [Fact]
-        public void AnAbsentDeviceIsOnlyDiscovered()
+        public void AnAbsentDeviceIsNotDiscovered()
         {
             Assert.True(m_Interface.OpenNetwork("LON1", 0));
-            Assert.True(m_Interface.addDeviceByNeuronID("0a0b0c0d0e0f"));
+            Assert.False(m_Interface.addDeviceByNeuronID("0a0b0c0d0e0f"));
             LoomNetworkDevice absent = new LoomNetworkDevice("0a0b0c0d0e0f");
             try
             {
                 Assert.False(m_Interface.ExploreDevice(absent));
                 Assert.False(absent.isReachable);
                 Assert.Null(absent.getNodeStatus());
-                Assert.Single(m_Interface.DevicesDiscovered);
+                Assert.Empty(m_Interface.DevicesDiscovered);
             }
             finally { absent.Dispose(); }
         }
