@@ -133,6 +133,17 @@ namespace LON.Tests
             Assert.True(Wait(() => Devices.Items.Count == 2), "the scan lists both nodes");
         }
 
+        /// <summary>The lines of the main window's log.</summary>
+        string[] Log
+        {
+            get { return ((JALBERIO.UI.EventsLogControl)Field(m_App.Form, "eventsLogged")).LoggedEvents.Cast<JALBERIO.UI.LoggedEvent>().Select(e => e.description).ToArray(); }
+        }
+
+        int DiscoveredInTheNetworkDatabase()
+        {
+            return BelraVexNetwork.Use(m => m.Projects.Where(p => !p.Removed).Sum(p => p.Discovered.Count), false);
+        }
+
         ListViewItem Row(string neuronId)
         {
             return Devices.Items.Cast<ListViewItem>().FirstOrDefault(i => ((INetworkDevice)i.Tag).PhysicalAddress == neuronId);
@@ -186,6 +197,47 @@ namespace LON.Tests
             Click("mnuNetworkRemoveAll");
             Assert.True(Wait(() => Devices.Items.Count == 0));
             Assert.Empty(m_Engine.networkInterface.DevicesDiscovered);
+        }
+
+        [Fact]
+        public void ScanListsALargeNetworkAndEscAbortsARunningScan()
+        {
+            const int ADDED = 400;
+            BelraVexNetwork.Change(m =>
+            {
+                for (int i = 0; i < ADDED; i++)
+                    m.Wire.Add(new WireDevice { Interface = "LON1", NeuronId = (0x070000000000L + i).ToString("x12"), ProgramId = "80000C0B03040402", Subnet = 2 + i / 100, Node = 1 + i % 100 });
+            });
+            // a slow network: the scan goes on from its first node once the user has pressed ESC
+            ManualResetEvent escPressed = new ManualResetEvent(false);
+            __BelraVexObjectsServer_AdvancementExEventHandler slowNetwork = delegate { escPressed.WaitOne(20000); escPressed.Set(); };
+            BelraVexObjectsServer server = null;
+            try
+            {
+                OpenInterface();
+                server = (BelraVexObjectsServer)typeof(LoomClient).GetProperty("loomServer", BindingFlags.NonPublic | BindingFlags.Instance)
+                    .GetValue(Field(m_Engine.networkInterface, "_loomClient"));
+                server.AdvancementEx += slowNetwork;
+                Click("mnuNetworkFindScan");
+                // ESC on the wait dialog once the window lists the first node found
+                Form wait = (Form)Field(m_App.Form, "_waitDlg");
+                Assert.True(Wait(() => wait.Visible && Log.Any(l => l.EndsWith("added to discovered collection"))));
+                m_App.Ui(() => typeof(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic | BindingFlags.Instance)
+                    .Invoke(wait, new object[] { new KeyEventArgs(Keys.Escape) }));
+                escPressed.Set();
+                Assert.True(Wait(() => !wait.Visible, 60000));
+                Assert.Contains("Scan network interrupted by the user", m_App.Ui(() => Log));
+                Assert.InRange(DiscoveredInTheNetworkDatabase(), 1, ADDED);
+
+                Click("mnuNetworkFindScan");
+                Assert.True(Wait(() => Devices.Items.Count == ADDED + 2, 120000), "the scan lists the whole network");
+            }
+            finally
+            {
+                if (server != null)
+                    server.AdvancementEx -= slowNetwork;
+                BelraVexNetwork.Change(m => m.Wire.RemoveAll(w => w.NeuronId.StartsWith("07")));
+            }
         }
 
         [Fact]

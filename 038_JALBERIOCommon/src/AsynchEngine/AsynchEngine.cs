@@ -42,6 +42,8 @@ namespace JALBERIO.Common.AsynchEngine
             public object ResultData;
         }
 
+        private const int WAIT_SLICE_MS = 50;
+
         private readonly string _name;
         private readonly List<Request> _queue = new List<Request>();
         private Thread _worker;
@@ -113,7 +115,8 @@ namespace JALBERIO.Common.AsynchEngine
 
         /// <summary>
         /// Queues the request and waits for it; returns what the service returned, and throws what
-        /// it threw. Called from a service on the engine thread, the request runs at once.
+        /// it threw. Called from a service on the engine thread, the request runs at once; called
+        /// from a thread that runs a message loop, the messages are handled while it waits.
         /// </summary>
         public object EnqueueRequestAndWait(int clientID, int enqueueingMode, Delegate action, object[] args)
         {
@@ -126,7 +129,13 @@ namespace JALBERIO.Common.AsynchEngine
             {
                 request.Completed = new ManualResetEvent(false);
                 _enqueue(request);
-                request.Completed.WaitOne();
+                // A window's thread keeps handling its messages while it waits (the engine may be
+                // busy with a long request, a scan, that the user aborts from a window).
+                if (System.Windows.Forms.Application.MessageLoop)
+                    while (!request.Completed.WaitOne(WAIT_SLICE_MS))
+                        System.Windows.Forms.Application.DoEvents();
+                else
+                    request.Completed.WaitOne();
                 request.Completed.Close();
             }
 
