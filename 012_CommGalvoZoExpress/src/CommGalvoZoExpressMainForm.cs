@@ -807,11 +807,13 @@ namespace CommGalvoZoExpress {
                     }
                 }
 
+                // A copy of the items is walked (the collection shrinks as they go), and none stays
+                // selected once the engine removed it: the details pane would read it back.
+                ArrayList lvis = new ArrayList(selItems);
+                devicesLV.SelectedItems.Clear();
                 Engine.removeDevices(devs);
 
-                // The collection is read again after the engine removal, so the list items for
-                // these devices must still be in devicesLV at this point.
-                foreach(ListViewItem lvi in selItems){
+                foreach(ListViewItem lvi in lvis){
                     devicesLV.Items.Remove(lvi);
                 }
             }

@@ -80,7 +80,7 @@ namespace LON.Tests
     /// </summary>
     public class LonLoaderTests : IClassFixture<LoaderFixture>
     {
-        const string MD20 = "04a1b2c3d401", NODE = "05f0e1d2c3b4";
+        const string MD20 = "04a1b2c3d401", NODE = "05f0e1d2c3b4", SILENT = "0102030405ff";
         readonly LoaderFixture m_App;
         readonly Engine m_Engine;
 
@@ -139,6 +139,21 @@ namespace LON.Tests
             get { return ((JALBERIO.UI.EventsLogControl)Field(m_App.Form, "eventsLogged")).LoggedEvents.Cast<JALBERIO.UI.LoggedEvent>().Select(e => e.description).ToArray(); }
         }
 
+        /// <summary>Network > Add device by Neuron ID..., the Neuron ID typed in the dialog, OK.</summary>
+        void AddByNeuronId(string neuronId)
+        {
+            Click("mnuNetworkFindNeuron");
+            Form dialog = null;
+            Assert.True(Wait(() => (dialog = Application.OpenForms.OfType<AddByNeuronIDForm>().FirstOrDefault()) != null));
+            m_App.Ui(() =>
+            {
+                dialog.Controls.OfType<TextBox>().Single().Text = neuronId;
+                Button ok = dialog.Controls.OfType<Button>().Single(b => b.Text == "OK");
+                Assert.True(ok.Enabled);
+                ok.PerformClick();
+            });
+        }
+
         int DiscoveredInTheNetworkDatabase()
         {
             return BelraVexNetwork.Use(m => m.Projects.Where(p => !p.Removed).Sum(p => p.Discovered.Count), false);
@@ -187,16 +202,32 @@ namespace LON.Tests
         }
 
         [Fact]
-        public void AddByNeuronIdThenRemoveAll()
+        public void AddByNeuronIdRemoveAndScanAgain()
         {
             OpenInterface();
-            Assert.True(m_Engine.networkInterface.addDeviceByNeuronID(NODE));
+            AddByNeuronId(NODE);
             Assert.True(Wait(() => Row(NODE) != null));
-            Assert.False(m_Engine.networkInterface.addDeviceByNeuronID("not-a-nid"));
+            // a well-formed Neuron ID with no node behind it: the add fails as the log tells, the program goes on
+            AddByNeuronId(SILENT);
+            Assert.True(Wait(() => Log.Any(l => l.StartsWith("Failed to add device by NeuronID (" + SILENT + ")"))));
+            Scan();
+
+            // the selected devices leave the list and the network database, and a later scan finds them again
+            m_App.Ui(() =>
+            {
+                Row(MD20).Selected = true;
+                Row(NODE).Selected = true;
+                Assert.True(Item("cmDevRemove").Enabled);
+                Item("cmDevRemove").RaiseClick();
+            });
+            Assert.Equal(0, m_App.Ui(() => Devices.Items.Count));
+            Assert.Empty(m_Engine.networkInterface.DevicesDiscovered);
+            Scan();
 
             Click("mnuNetworkRemoveAll");
             Assert.True(Wait(() => Devices.Items.Count == 0));
             Assert.Empty(m_Engine.networkInterface.DevicesDiscovered);
+            Scan();
         }
 
         [Fact]
