@@ -41,9 +41,10 @@ namespace LON.Tests
             {
                 try
                 {
-                    // the user's settings name the type catalog shipped with the program
+                    // the catalog folder the program takes by default, LON\types beside its folder (the test runner,
+                    // not the program, is the entry here)
                     AppSetting settings = new AppSetting();
-                    settings.Update("CatalogPath", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "LON", "Types"), true);
+                    settings.Update("CatalogPath", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "LON", "types"), true);
                     settings.Save();
                     Engine = new Engine();
                     Engine.Start();
