@@ -471,7 +471,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
             // Check the tool that generate the APD file
             XmlNode tool = apdXML.SelectSingleNode("Configuration/Tool");
             // Only tool text starting with "FXBuilder 3" is used as is. Anything else is
-            // deconverted first, using SNVTS.xml from the folder of the executable. A file without
+            // deconverted first, using SNVTs.xml from the folder of the executable. A file without
             // Configuration/Tool makes SelectSingleNode return null, and this access then throws.
             if (tool.InnerText.IndexOf("FXBuilder 3") != 0) {
                 // de-convert the application 
@@ -479,7 +479,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
                 string execDir = execAssembly.Directory.FullName;
 
                 string tmpdir = System.IO.Path.Combine(execDir, "AppDeconverter");
-                string pathSNVTS = System.IO.Path.Combine(execDir, @"Database\Types\SNVTS.xml");
+                string pathSNVTS = System.IO.Path.Combine(execDir, @"DataBase\Types\SNVTs.xml");
 
                 rootEl = JALBERIO.FX.AppDeconverter.Engine.Deconvert(applicationFileName, pathSNVTS, tmpdir);
                 // debug dump of the deconverted APD

@@ -362,6 +362,12 @@ namespace LON.Tests
                 Func<int, int> size = at => (sizes[at] << 16) + (sizes[at + 1] << 8) + sizes[at + 2];
                 Assert.Equal(new[] { files[1].Length, files[2].Length, files[0xEFFC].Length, files[0xEFFE].Length },
                     new[] { size(4), size(10), size(22), size(28) });
+
+                // D12: Device > Refresh profile in the plug-in window reloads the profile and logs no failure
+                domain.DoCallBack(BoxAnswerer.RefreshProfile);
+                Func<string> log = () => { domain.DoCallBack(BoxAnswerer.ReadLog); return (string)domain.GetData(BoxAnswerer.LOG); };
+                Assert.True(Wait(() => log().Contains("Reload profile completed"), 60000));
+                Assert.DoesNotContain("Reload profile failed!", log());
             }
             finally
             {
@@ -417,7 +423,7 @@ namespace LON.Tests
     /// </summary>
     public static class BoxAnswerer
     {
-        public const string KEY = "LON.Tests.Boxes";
+        public const string KEY = "LON.Tests.Boxes", LOG = "LON.Tests.Log";
 
         public static void Start()
         {
@@ -441,6 +447,22 @@ namespace LON.Tests
             });
             answerer.IsBackground = true;
             answerer.Start();
+        }
+
+        /// <summary>Device > Refresh profile in the plug-in window.</summary>
+        public static void RefreshProfile()
+        {
+            Form window = Application.OpenForms.OfType<CommGalvoZoPlugInMainForm>().Single();
+            DotNetBarManager bars = (DotNetBarManager)LonLoaderTests.Field(window, "dotNetBarManager");
+            window.BeginInvoke(new Action(() => bars.GetItem("mnuRefreshProfile", true).RaiseClick()));
+        }
+
+        /// <summary>Keeps the lines of the plug-in window's log in the domain's data.</summary>
+        public static void ReadLog()
+        {
+            Form window = Application.OpenForms.OfType<CommGalvoZoPlugInMainForm>().Single();
+            window.Invoke(new Action(() => AppDomain.CurrentDomain.SetData(LOG, string.Join("\n",
+                ((JALBERIO.UI.EventsLogControl)LonLoaderTests.Field(window, "plugInLog")).LoggedEvents.Cast<JALBERIO.UI.LoggedEvent>().Select(e => e.description)))));
         }
 
         public static void CloseWindows()

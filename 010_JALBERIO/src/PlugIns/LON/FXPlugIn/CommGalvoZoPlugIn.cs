@@ -327,11 +327,12 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
             }
             else
             {
-                // In asynchronous mode the method returns FAILED_OTHER at once. The real outcome
+                // In asynchronous mode the method returns EXECUTING at once. The real outcome
                 // arrives through _asynchReloadProfile_result.
                 LongOperationObserver observer = new LongOperationObserver(progressUpdate, new AsynchRequestEvent(_asynchReloadProfile_result));
                 
                 this._loomNetworkEngine.asynchExplore(observer,_exclusiveModeKey);
+                profileReloadRes = LongOperationResult.EXECUTING;
             }
 
             return profileReloadRes;
