@@ -41,9 +41,10 @@ namespace LON.Tests
             {
                 try
                 {
-                    // the user's settings name the type catalog shipped with the program
+                    // the catalog folder the program takes by default, LON\types beside its folder (the test runner,
+                    // not the program, is the entry here)
                     AppSetting settings = new AppSetting();
-                    settings.Update("CatalogPath", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "LON", "Types"), true);
+                    settings.Update("CatalogPath", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "LON", "types"), true);
                     settings.Save();
                     Engine = new Engine();
                     Engine.Start();
@@ -80,7 +81,7 @@ namespace LON.Tests
     /// </summary>
     public class LonLoaderTests : IClassFixture<LoaderFixture>
     {
-        const string MD20 = "04a1b2c3d401", NODE = "05f0e1d2c3b4";
+        const string MD20 = "04a1b2c3d401", NODE = "05f0e1d2c3b4", SILENT = "0102030405ff";
         readonly LoaderFixture m_App;
         readonly Engine m_Engine;
 
@@ -133,6 +134,32 @@ namespace LON.Tests
             Assert.True(Wait(() => Devices.Items.Count == 2), "the scan lists both nodes");
         }
 
+        /// <summary>The lines of the main window's log.</summary>
+        string[] Log
+        {
+            get { return ((JALBERIO.UI.EventsLogControl)Field(m_App.Form, "eventsLogged")).LoggedEvents.Cast<JALBERIO.UI.LoggedEvent>().Select(e => e.description).ToArray(); }
+        }
+
+        /// <summary>Network > Add device by Neuron ID..., the Neuron ID typed in the dialog, OK.</summary>
+        void AddByNeuronId(string neuronId)
+        {
+            Click("mnuNetworkFindNeuron");
+            Form dialog = null;
+            Assert.True(Wait(() => (dialog = Application.OpenForms.OfType<AddByNeuronIDForm>().FirstOrDefault()) != null));
+            m_App.Ui(() =>
+            {
+                dialog.Controls.OfType<TextBox>().Single().Text = neuronId;
+                Button ok = dialog.Controls.OfType<Button>().Single(b => b.Text == "OK");
+                Assert.True(ok.Enabled);
+                ok.PerformClick();
+            });
+        }
+
+        int DiscoveredInTheNetworkDatabase()
+        {
+            return BelraVexNetwork.Use(m => m.Projects.Where(p => !p.Removed).Sum(p => p.Discovered.Count), false);
+        }
+
         ListViewItem Row(string neuronId)
         {
             return Devices.Items.Cast<ListViewItem>().FirstOrDefault(i => ((INetworkDevice)i.Tag).PhysicalAddress == neuronId);
@@ -176,16 +203,73 @@ namespace LON.Tests
         }
 
         [Fact]
-        public void AddByNeuronIdThenRemoveAll()
+        public void AddByNeuronIdRemoveAndScanAgain()
         {
             OpenInterface();
-            Assert.True(m_Engine.networkInterface.addDeviceByNeuronID(NODE));
+            AddByNeuronId(NODE);
             Assert.True(Wait(() => Row(NODE) != null));
-            Assert.False(m_Engine.networkInterface.addDeviceByNeuronID("not-a-nid"));
+            // a well-formed Neuron ID with no node behind it: the add fails as the log tells, the program goes on
+            AddByNeuronId(SILENT);
+            Assert.True(Wait(() => Log.Any(l => l.StartsWith("Failed to add device by NeuronID (" + SILENT + ")"))));
+            Scan();
+
+            // the selected devices leave the list and the network database, and a later scan finds them again
+            m_App.Ui(() =>
+            {
+                Row(MD20).Selected = true;
+                Row(NODE).Selected = true;
+                Assert.True(Item("cmDevRemove").Enabled);
+                Item("cmDevRemove").RaiseClick();
+            });
+            Assert.Equal(0, m_App.Ui(() => Devices.Items.Count));
+            Assert.Empty(m_Engine.networkInterface.DevicesDiscovered);
+            Scan();
 
             Click("mnuNetworkRemoveAll");
             Assert.True(Wait(() => Devices.Items.Count == 0));
             Assert.Empty(m_Engine.networkInterface.DevicesDiscovered);
+            Scan();
+        }
+
+        [Fact]
+        public void ScanListsALargeNetworkAndEscAbortsARunningScan()
+        {
+            const int ADDED = 400;
+            BelraVexNetwork.Change(m =>
+            {
+                for (int i = 0; i < ADDED; i++)
+                    m.Wire.Add(new WireDevice { Interface = "LON1", NeuronId = (0x070000000000L + i).ToString("x12"), ProgramId = "80000C0B03040402", Subnet = 2 + i / 100, Node = 1 + i % 100 });
+            });
+            // a slow network: the scan goes on from its first node once the user has pressed ESC
+            ManualResetEvent escPressed = new ManualResetEvent(false);
+            __BelraVexObjectsServer_AdvancementExEventHandler slowNetwork = delegate { escPressed.WaitOne(20000); escPressed.Set(); };
+            BelraVexObjectsServer server = null;
+            try
+            {
+                OpenInterface();
+                server = (BelraVexObjectsServer)typeof(LoomClient).GetProperty("loomServer", BindingFlags.NonPublic | BindingFlags.Instance)
+                    .GetValue(Field(m_Engine.networkInterface, "_loomClient"));
+                server.AdvancementEx += slowNetwork;
+                Click("mnuNetworkFindScan");
+                // ESC on the wait dialog once the window lists the first node found
+                Form wait = (Form)Field(m_App.Form, "_waitDlg");
+                Assert.True(Wait(() => wait.Visible && Log.Any(l => l.EndsWith("added to discovered collection"))));
+                m_App.Ui(() => typeof(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic | BindingFlags.Instance)
+                    .Invoke(wait, new object[] { new KeyEventArgs(Keys.Escape) }));
+                escPressed.Set();
+                Assert.True(Wait(() => !wait.Visible, 60000));
+                Assert.Contains("Scan network interrupted by the user", m_App.Ui(() => Log));
+                Assert.InRange(DiscoveredInTheNetworkDatabase(), 1, ADDED);
+
+                Click("mnuNetworkFindScan");
+                Assert.True(Wait(() => Devices.Items.Count == ADDED + 2, 120000), "the scan lists the whole network");
+            }
+            finally
+            {
+                if (server != null)
+                    server.AdvancementEx -= slowNetwork;
+                BelraVexNetwork.Change(m => m.Wire.RemoveAll(w => w.NeuronId.StartsWith("07")));
+            }
         }
 
         [Fact]
@@ -278,6 +362,12 @@ namespace LON.Tests
                 Func<int, int> size = at => (sizes[at] << 16) + (sizes[at + 1] << 8) + sizes[at + 2];
                 Assert.Equal(new[] { files[1].Length, files[2].Length, files[0xEFFC].Length, files[0xEFFE].Length },
                     new[] { size(4), size(10), size(22), size(28) });
+
+                // D12: Device > Refresh profile in the plug-in window reloads the profile and logs no failure
+                domain.DoCallBack(BoxAnswerer.RefreshProfile);
+                Func<string> log = () => { domain.DoCallBack(BoxAnswerer.ReadLog); return (string)domain.GetData(BoxAnswerer.LOG); };
+                Assert.True(Wait(() => log().Contains("Reload profile completed"), 60000));
+                Assert.DoesNotContain("Reload profile failed!", log());
             }
             finally
             {
@@ -333,7 +423,7 @@ namespace LON.Tests
     /// </summary>
     public static class BoxAnswerer
     {
-        public const string KEY = "LON.Tests.Boxes";
+        public const string KEY = "LON.Tests.Boxes", LOG = "LON.Tests.Log";
 
         public static void Start()
         {
@@ -357,6 +447,22 @@ namespace LON.Tests
             });
             answerer.IsBackground = true;
             answerer.Start();
+        }
+
+        /// <summary>Device > Refresh profile in the plug-in window.</summary>
+        public static void RefreshProfile()
+        {
+            Form window = Application.OpenForms.OfType<CommGalvoZoPlugInMainForm>().Single();
+            DotNetBarManager bars = (DotNetBarManager)LonLoaderTests.Field(window, "dotNetBarManager");
+            window.BeginInvoke(new Action(() => bars.GetItem("mnuRefreshProfile", true).RaiseClick()));
+        }
+
+        /// <summary>Keeps the lines of the plug-in window's log in the domain's data.</summary>
+        public static void ReadLog()
+        {
+            Form window = Application.OpenForms.OfType<CommGalvoZoPlugInMainForm>().Single();
+            window.Invoke(new Action(() => AppDomain.CurrentDomain.SetData(LOG, string.Join("\n",
+                ((JALBERIO.UI.EventsLogControl)LonLoaderTests.Field(window, "plugInLog")).LoggedEvents.Cast<JALBERIO.UI.LoggedEvent>().Select(e => e.description)))));
         }
 
         public static void CloseWindows()
