@@ -738,7 +738,7 @@ namespace JALBERIO.FXCommProN2.Client
 
         private void SaveByteArrayToDisk(Byte[] array)
         {
-            String fname = @"C:\FX16+ Download Byte array";
+            String fname = Path.Combine(Path.GetTempPath(), "FX16+ Download Byte array");
             StreamWriter sw = new StreamWriter(fname);
             Int32 lsb, msb;
             
