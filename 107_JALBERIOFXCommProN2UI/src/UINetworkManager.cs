@@ -401,7 +401,7 @@ namespace JALBERIO.FXCommProN2.UI
                     {
                         ((DeviceListViewItem)this._lvDeviceView.Items[op]).UnregisterEvents();
                         _client.RemoveDevice(device);
-                        _lvDeviceView.Dispose();
+                        device.Dispose();
                     }
                 }
             }
@@ -424,7 +424,7 @@ namespace JALBERIO.FXCommProN2.UI
                     {
                         ((DeviceListViewItem)this._lvSubnetView.Items[op]).UnregisterEvents();
                         _client.RemoveDevice(device);
-                        _lvSubnetView.Dispose();
+                        device.Dispose();
                     }
                 }
             }
