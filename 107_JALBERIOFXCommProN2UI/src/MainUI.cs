@@ -2122,6 +2122,9 @@ namespace JALBERIO.FXCommProN2.UI
 						f.Dispose();
 					}
 				}
+				// Under Mono a modal dialog enables its owner again only when it is closed, not
+				// when it is disposed.
+				frm.Enabled = true;
 			}
 		}
 
