@@ -378,6 +378,13 @@ namespace JALBERIO.FXCommProN2.UI
 
         private void _UIProfMngr_SelectedItemEvent(object sender, SelectedItemEventArgs e)
 		{
+            // Raised on the thread the profile view starts for each selection: the views are
+            // updated on the UI thread, one selection after the other.
+            if (this.InvokeRequired)
+            {
+                this.BeginInvoke(new SelectedItemHandler(this._UIProfMngr_SelectedItemEvent), sender, e);
+                return;
+            }
             // Selecting a point reads it and syncs the selection in the watch and network views
             // and in the details pane.
             if (e.Items[0] is JALBERIO.FXCommProN2.Client.ICommProN2Point)
