@@ -88,12 +88,13 @@ namespace N2Bus
         public const byte STATUS_OVERRIDE = 0x02;
         public const byte STATUS_BINARY_ON = 0x40;
         public const ushort RUN_MODE_MASK = 0x0003;
+        public const ushort PASS_THROUGH_ACTIVE = 0x0008;
 
         public byte Address;
         /// <summary>The identify answer: 0x10 for the JALBERIO vendor (FX and VMA controllers).</summary>
         public byte Model;
         public string ModelName;
-        /// <summary>Status word of the status answer (run mode in bits 0-1, fault 0x80).</summary>
+        /// <summary>Status word of the status answer (run mode in bits 0-1, pass-through active 0x08, fault 0x80).</summary>
         public ushort StatusWord = 0x0003;
         public ushort DaysInService = 12;
         public DateTime? Clock;
@@ -106,7 +107,11 @@ namespace N2Bus
         /// connection, 1 FX direct, 2 gateway; bits 0-1 the device type, 1 FX).</summary>
         public readonly List<N2Device> SubNet = new List<N2Device>();
         public readonly Dictionary<byte, byte> SubNetFlags = new Dictionary<byte, byte>();
-        public bool PassThrough;
+        public bool PassThrough
+        {
+            get { return (StatusWord & PASS_THROUGH_ACTIVE) != 0; }
+            set { StatusWord = (ushort)(value ? StatusWord | PASS_THROUGH_ACTIVE : StatusWord & ~PASS_THROUGH_ACTIVE); }
+        }
         public readonly Dictionary<int, byte[]> Records = new Dictionary<int, byte[]>();
         /// <summary>Records of the file under transfer, in the order they came.</summary>
         public readonly List<byte[]> Download = new List<byte[]>();

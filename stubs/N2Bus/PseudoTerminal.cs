@@ -22,6 +22,10 @@ namespace N2Bus
         [DllImport("libc", SetLastError = true)] private static extern int write(int fd, byte[] buffer, IntPtr count);
         [DllImport("libc", SetLastError = true)] private static extern int close(int fd);
         [DllImport("libc", SetLastError = true)] private static extern int poll(ref PollFd fd, uint nfds, int timeout);
+        [DllImport("libc", SetLastError = true)] private static extern int open(string path, int flags);
+        [DllImport("libc", SetLastError = true)] private static extern int tcflush(int fd, int queue);
+        private const int O_NONBLOCK = 0x800;
+        private const int TCIFLUSH = 0;
 
         [StructLayout(LayoutKind.Sequential)]
         private struct PollFd
@@ -85,7 +89,17 @@ namespace N2Bus
             if (poll(ref pfd, 1, timeout) <= 0 || (pfd.revents & 1) == 0)
             {
                 if (pfd.revents != 0)
-                    System.Threading.Thread.Sleep(timeout); // POLLHUP: no program on the port
+                {
+                    // POLLHUP: no program on the port. As on a serial line, what it did not read
+                    // before closing the port is lost (it is not read after the next open).
+                    int slave = open(_slaveName, O_RDWR | O_NOCTTY | O_NONBLOCK);
+                    if (slave >= 0)
+                    {
+                        tcflush(slave, TCIFLUSH);
+                        close(slave);
+                    }
+                    System.Threading.Thread.Sleep(timeout);
+                }
                 return 0;
             }
             int n = read(_master, buffer, (IntPtr)buffer.Length);
