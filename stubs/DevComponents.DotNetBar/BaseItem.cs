@@ -240,20 +240,10 @@ namespace DevComponents.DotNetBar
             }
         }
 
-        internal bool HasVisibleSubItems
-        {
-            get
-            {
-                foreach (BaseItem sub in m_SubItems)
-                    if (sub.Visible) return true;
-                return false;
-            }
-        }
-
         private void View_Click(object sender, EventArgs e)
         {
-            // An item that opens sub-items is no command of its own.
-            if (m_Enabled && !(m_View is ToolStripDropDownItem && HasVisibleSubItems))
+            // An item that opens sub-items is clicked too, as it opens them.
+            if (m_Enabled)
                 DoClick();
         }
 
