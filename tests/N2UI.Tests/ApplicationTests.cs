@@ -4,6 +4,7 @@ using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using System.Xml;
+using JALBERIO.FXCommProN2.Client;
 using JALBERIO.FXCommProN2.UI;
 using Xunit;
 
@@ -28,24 +29,25 @@ namespace N2UI.Tests
             Directory.CreateDirectory(folder);
             try
             {
-                // The FX15 (file system and file transfer) gets the application through its file system.
-                _app.Select("1");
+                // The FX15 (file system and file transfer) gets the application, found compatible with its
+                // firmware, through its file system.
+                string notes = null;
                 _app.AnswerFileDialog(apd);
-                _app.Answer<FrmDownloadAppProgress>(f => Download(f));
-                _app.Operate(eUIOperationType.DownloadStdApplication);
-                Assert.True(_app.Bus.Model.Devices[1].Files.ContainsKey(0), string.Join(" | ", _app.Messages));
+                _app.Answer<FrmDownloadAppProgress>(f => notes = Download(f));
+                _app.DeviceMenu("1", eKeyDeviceOperation.CM_DEV_DOWNLOAD_NCM_APP.ToString());
+                Assert.True(_app.Bus.Model.Devices[1].Files.ContainsKey(0), string.Join(" | ", _app.Messages.Concat(_app.Errors.Select(e => e.Message))));
+                Assert.Equal("Compatible", notes);
 
-                // The device's file system is read again after the download.
+                // The device's file system is read again after the download: its menu offers the upload.
                 JALBERIO.FXCommProN2.Client.IFxDevice fx = (JALBERIO.FXCommProN2.Client.IFxDevice)_app.DeviceItems().First(i => i.N2Device.N2Address == "1").N2Device;
                 Assert.True(_app.WaitFor(() => fx.FileSystem != null, 30));
-                _app.Select("1");
                 _app.Answer<frmFileSelection>(f =>
                 {
                     N2Program.Find(f, "txtFolder").Text = folder;
                     ((Button)N2Program.Find(f, "btOk")).PerformClick();
                 });
                 _app.Answer<frmUploadProgress>(f => DeviceTests.CloseWhenDone(f));
-                _app.Operate(eUIOperationType.UploadApplication);
+                _app.DeviceMenu("1", eKeyDeviceOperation.CM_DEV_UPLOAD_APP.ToString());
 
                 string uploaded = Assert.Single(Directory.GetFiles(folder, "*.apd"));
                 // The .apd read back, merged with the controller's database: the same export and values.
@@ -62,41 +64,34 @@ namespace N2UI.Tests
         }
 
         /// <summary>
-        /// Clicks the browse button of the device's application cell (the file dialog is answered),
-        /// Start, and OK once the download ended.
+        /// Clicks the browse button of the device's application (or firmware) cell (the file dialog is
+        /// answered), Start, which must be enabled, and OK once the download ended; gives the row's notes.
         /// </summary>
-        internal static void Download(FrmDownloadAppProgress form)
+        internal static string Download(FrmDownloadAppProgress form)
         {
             DataGridView grid = (DataGridView)N2Program.Find(form, "dgDeviceList");
             MouseEventArgs click = new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0);
-            typeof(FrmDownloadAppProgress).GetMethod("dgDeviceList_CellMouseDown", BindingFlags.Instance | BindingFlags.NonPublic)
-                .Invoke(form, new object[] { grid, new DataGridViewCellMouseEventArgs(2, 0, grid.Rows[0].Cells[2].Size.Width - 5, 5, click) });
+            typeof(DataGridView).GetMethod("OnCellMouseDown", BindingFlags.Instance | BindingFlags.NonPublic)
+                .Invoke(grid, new object[] { new DataGridViewCellMouseEventArgs(2, 0, grid.Rows[0].Cells[2].Size.Width - 5, 5, click) });
+            string notes = (string)grid.Rows[0].Cells[grid.ColumnCount - 1].Value;
             Button ok = (Button)N2Program.Find(form, "btOk");
-            // The client leaves a dump of the zipped file in "C:\", under Mono a folder "C:" of the
-            // current directory.
-            string dir = Path.Combine(Path.GetTempPath(), "N2UI.Tests");
-            Directory.CreateDirectory(Path.Combine(dir, "C:"));
-            string current = Environment.CurrentDirectory;
-            Environment.CurrentDirectory = dir;
-            try
-            {
-                ok.PerformClick();
-            }
-            finally
-            {
-                Environment.CurrentDirectory = current;
-            }
+            Assert.True(ok.Enabled, notes);
+            ok.PerformClick();
             Timer timer = new Timer();
             timer.Interval = 200;
             timer.Tick += (s, e) =>
             {
-                if (ok.Enabled)
+                // A firmware download over a direct connection ends with the connection, closing the form.
+                if (form.IsDisposed)
+                    timer.Stop();
+                else if (ok.Enabled)
                 {
                     timer.Stop();
                     ok.PerformClick();
                 }
             };
             timer.Start();
+            return notes;
         }
     }
 }

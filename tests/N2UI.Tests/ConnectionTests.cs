@@ -34,5 +34,16 @@ namespace N2UI.Tests
             Assert.Equal(new[] { "1", "2", "3" }, _app.DeviceItems().Select(i => i.N2Device.N2Address).OrderBy(a => a));
             Assert.IsAssignableFrom<IFxDevice>(_app.DeviceItems().First(i => i.N2Device.N2Address == "1").N2Device);
         }
+
+        [Fact]
+        public void ClosedConnectionOpenedAgainListsTheDevicesAgain()
+        {
+            _app.ConnectAndScan();
+            _app.CloseConnection();
+            Assert.Empty(_app.DeviceItems());
+
+            _app.ConnectAndScan();
+            Assert.Equal(new[] { "1", "2", "3" }, _app.DeviceItems().Select(i => i.N2Device.N2Address).OrderBy(a => a));
+        }
     }
 }

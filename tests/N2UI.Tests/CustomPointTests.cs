@@ -34,9 +34,8 @@ namespace N2UI.Tests
             IN2Device device = null;
             try
             {
-                _app.Select("1");
                 _app.AnswerFileDialog(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "AHUSampleN2.apd"));
-                _app.Operate(eUIOperationType.ExploreProfile);
+                _app.DeviceMenu("1", "KEY_CM_DEV_EXPLORE_PROFILE");
                 object profile = _app.Get<object>("_UIProfMngr");
                 device = N2Program.Get<IN2Device>(profile, "_currentDevice");
                 TreeView tree = N2Program.Get<TreeView>(profile, "_tvCustomPoints");
@@ -47,18 +46,19 @@ namespace N2UI.Tests
                 Assert.Equal("nciHoliday", holiday.LongName);
                 Assert.Equal("6002", holiday.RecordID);
 
-                // The Custom points tab to the front, the point selected.
+                // The Custom points tab to the front.
                 _app.Run(() =>
                 {
                     object tabs = N2Program.Get<object>(profile, "_TabProfileView");
                     tabs.GetType().GetProperty("SelectedTabIndex").SetValue(tabs, 1);
-                    tree.SelectedNode = node;
                 });
-                Assert.True(_app.WaitFor(() => holiday.Value.ToString().StartsWith("{12 24 1 2 "), 20), holiday.Value.ToString());
 
-                // The editor: the end_day row double-clicked, 3 typed in its value editor, then Set value.
+                // The editor (of the value read as the point was selected): the end_day row double-clicked,
+                // 3 typed in its value editor, then Set value.
+                string read = null;
                 _app.Answer("FrmStructItem", f =>
                 {
+                    read = holiday.Value.ToString();
                     JALBERIOGrid grid = (JALBERIOGrid)N2Program.Find(f, "jalberioGrid1");
                     DataGridViewRow row = grid.Rows.Cast<DataGridViewRow>().Single(r => ((IItem)((JALBERIOGridRow)r).BoundItem).Name == "end_day");
                     _app.Answer("FrmNumeric", n =>
@@ -67,10 +67,11 @@ namespace N2UI.Tests
                         ((Button)N2Program.Find(n, "btnOK")).PerformClick();
                     });
                     object dataGrid = typeof(JALBERIOGrid).GetField("DataGrid", BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public).GetValue(grid);
-                    typeof(JALBERIOGrid).GetMethod("DataGrid_CellDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(grid, new object[] { dataGrid, new DataGridViewCellEventArgs(1, row.Index) });
+                    typeof(DataGridView).GetMethod("OnCellDoubleClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(dataGrid, new object[] { new DataGridViewCellEventArgs(1, row.Index) });
                     ((Button)N2Program.Find(f, "setValueBt")).PerformClick();
                 });
-                _app.Run(() => profile.GetType().GetMethod("HandleCtxMenuSelectedOperation", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(profile, new object[] { eUIOperationType.CustomPointEdit }));
+                _app.ProfileMenu(node, N2Program.Get<System.Resources.ResourceManager>(profile, "_rsM").GetString("KEY_CM_PRO_CUSPNT_EDIT"));
+                Assert.True(read != null && read.StartsWith("{12 24 1 2 "), read);
 
                 byte[] record = null;
                 Assert.True(_app.WaitFor(() => (record = _app.Bus.Model.Devices[1].Records[0x6002])[3] == 3, 20), string.Join("; ", _app.Messages));

@@ -6,6 +6,7 @@ using JALBERIO.FXCommProN2.Client.Firmware;
 using JALBERIO.FXCommProN2.UI.FirmwareRecovery;
 using JALBERIO.FXCommProN2.UI.RemoteDisplayConnection;
 using JALBERIO.CommPro.Device.Motorola;
+using JALBERIO.FXCommProN2.Client;
 using JALBERIO.FXCommProN2.UI;
 using Xunit;
 
@@ -22,25 +23,39 @@ namespace N2UI.Tests
             _app.ConnectAndScan();
         }
 
+        /// <summary>
+        /// Over a direct connection the FX15's menu offers the firmware download; the controller restarts on
+        /// it, the program closes the connection it lost and its window is usable again.
+        /// </summary>
         [Fact]
-        public void FirmwareDownloadedSequentiallyReachesTheDeviceFirmwareArea()
+        public void FirmwareDownloadedSequentiallyReachesTheDeviceFirmwareAreaAndLeavesTheWindowUsable()
         {
             string a37 = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "FX15Firmware.a37");
             int messages = _app.Messages.Count;
-            _app.Select("1");
-            _app.AnswerFileDialog(a37);
-            _app.Answer<FrmDownloadAppProgress>(f => ApplicationTests.Download(f));
-            _app.Operate(eUIOperationType.DownloadFw);
+            _app.CloseConnection();
+            try
+            {
+                _app.Open(1);
+                Assert.True(_app.WaitFor(() => _app.DeviceItems().Count == 1, 60));
+                _app.AnswerFileDialog(a37);
+                _app.Answer<FrmDownloadAppProgress>(f => ApplicationTests.Download(f));
+                _app.DeviceMenu("1", eKeyDeviceOperation.CM_DEV_DOWNLOAD_FW.ToString());
 
-            // The code of the file reaches file area 16 behind an 8-byte header (length, checksum),
-            // in 128-byte records whose last one is filled up with 0xFF.
-            byte[] stored;
-            Assert.True(_app.Bus.Model.Devices[1].Files.TryGetValue(16, out stored), string.Join(" | ", _app.Messages.Skip(messages)));
-            byte[] code = new MotorolaInterpreter().GetByteArray(a37, true);
-            Assert.Equal(code.Length, (stored[0] << 24) | (stored[1] << 16) | (stored[2] << 8) | stored[3]);
-            Assert.Equal(code, stored.Skip(8).Take(code.Length));
-            Assert.True(stored.Skip(8 + code.Length).All(b => b == 0xFF));
-            Assert.Empty(_app.Errors);
+                // The code of the file reaches file area 16 behind an 8-byte header (length, checksum),
+                // in 128-byte records whose last one is filled up with 0xFF.
+                byte[] stored;
+                Assert.True(_app.Bus.Model.Devices[1].Files.TryGetValue(16, out stored), string.Join(" | ", _app.Messages.Skip(messages)));
+                byte[] code = new MotorolaInterpreter().GetByteArray(a37, true);
+                Assert.Equal(code.Length, (stored[0] << 24) | (stored[1] << 16) | (stored[2] << 8) | stored[3]);
+                Assert.Equal(code, stored.Skip(8).Take(code.Length));
+                Assert.True(stored.Skip(8 + code.Length).All(b => b == 0xFF));
+                Assert.True(_app.WaitFor(() => _app.DeviceItems().Count == 0 && _app.Main.Enabled, 60));
+                Assert.Empty(_app.Errors);
+            }
+            finally
+            {
+                _app.ConnectAndScan();
+            }
         }
 
         [Fact]
@@ -49,8 +64,7 @@ namespace N2UI.Tests
             string a37 = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "FX15Firmware.a37");
             int messages = _app.Messages.Count;
             // The controller to recover is no longer in the device list.
-            _app.Select("1");
-            _app.Operate(eUIOperationType.DeviceRemove);
+            _app.DeviceMenu("1", "KEY_CM_DEV_REMOVE_DEVICE");
             Assert.True(_app.WaitFor(() => !_app.DeviceItems().Any(i => i.N2Device.N2Address == "1"), 10));
             try
             {
@@ -99,7 +113,7 @@ namespace N2UI.Tests
                     f.SingleAddress = 1;
                     ((Button)N2Program.Find(f, "btOk")).PerformClick();
                 });
-                _app.Operate(eUIOperationType.DeviceAdd);
+                _app.Click("KEY_MNUBAR_NETWORK_SCAN");
                 Assert.True(_app.WaitFor(() => _app.DeviceItems().Any(i => i.N2Device.N2Address == "1"), 30));
             }
         }

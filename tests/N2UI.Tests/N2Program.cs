@@ -4,6 +4,7 @@ using System.Linq;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
+using DevComponents.DotNetBar;
 using JALBERIO.FXCommProN2.UI;
 using N2Bus;
 using Xunit;
@@ -234,10 +235,102 @@ namespace N2UI.Tests
             Call<object>(method, args);
         }
 
-        /// <summary>The main window's menu and toolbar dispatcher, as an item click reaches it.</summary>
+        /// <summary>
+        /// The menu bar's menu that holds the item (named as the program names it: its key or a plug-in's
+        /// assembly) clicked open, then the item clicked, which must be enabled and shown.
+        /// </summary>
         public void Click(string item)
         {
-            Call("MenuOrToolBarItemClicked", item);
+            Run(() =>
+            {
+                FieldInfo view = typeof(BaseItem).GetField("m_View", BindingFlags.Instance | BindingFlags.NonPublic);
+                ButtonItem menu = Get<List<ButtonItem>>("_MenuBar").First(m => m.SubItems.Cast<BaseItem>().Any(i => i.Name == "_mnuBar" + item));
+                ((ToolStripItem)view.GetValue(menu)).PerformClick();
+                ToolStripItem click = (ToolStripItem)view.GetValue(menu.SubItems.Cast<BaseItem>().First(i => i.Name == "_mnuBar" + item));
+                Assert.True(click.Enabled && click.Available, item);
+                click.PerformClick();
+            });
+        }
+
+        /// <summary>
+        /// Right click on the device (selected as a click does): the menu UINetworkManager._HandleContextMenu
+        /// builds for the selection (it shows it at the cursor and keeps no reference), then its item of that
+        /// name clicked, which must be enabled and shown.
+        /// </summary>
+        public void DeviceMenu(string n2Address, string item)
+        {
+            Select(n2Address);
+            object network = Get<object>("_UINetMngr");
+            _clickMenu("DeviceCommProContextMenu", item, Get<object>(network, "_rsM"), _callback(network, "_HandleCtxMenuSelectedOperation"),
+                network.GetType().GetProperty("SelectedDevices").GetValue(network), Get<bool>(network, "_enableIomAppDownload"),
+                Get<bool>(network, "_bMultiDeviceSupported"), Get<JALBERIO.FXCommProN2.Client.IN2Client>(network, "_client").ConnectionType, Get<object>(network, "_uiWatchTemplateMngr"));
+        }
+
+        /// <summary>
+        /// Right click on the node of the profile tree (selected as a click does), as
+        /// UIProfileManager.TreeViewInsidePage_MouseDown handles it: a point gets the menu of its tab, the
+        /// device or a group the grouping menu; then the menu's item of that name (or text) clicked, which
+        /// must be enabled and shown.
+        /// </summary>
+        public void ProfileMenu(TreeNode node, string item)
+        {
+            object profile = Get<object>("_UIProfMngr");
+            Run(() => node.TreeView.SelectedNode = node);
+            // The operations act on the point the thread the selection starts keeps.
+            Thread selection = Get<Thread>(profile, "t");
+            if (selection != null)
+                selection.Join(10000);
+            object rsM = Get<object>(profile, "_rsM");
+            if (!(node is N2TreeNodeItem))
+            {
+                object menu = Get<object>(profile, "_ctxMenu");
+                Run(() => menu.GetType().GetMethod("ShowCheckingItem").Invoke(menu, new object[] { Get<object>(profile, "_currentViewMode"),
+                    Get<object>(profile, "_uiWatchTemplateMngr"), Get<object>(profile, "_DevAddress") }));
+                _clickMenu(menu, item);
+            }
+            else if (node.TreeView == Get<TreeView>(profile, "_tvN2Points"))
+                _clickMenu("ProfileN2PointsCommProContextMenu", item, rsM, Get<object>(profile, "_uiWatchTemplateMngr"),
+                    _callback(profile, "HandleCtxMenuSelectedOperation"), ((N2TreeNodeItem)node).N2Point);
+            else
+                _clickMenu("ProfileCustomPointsCommProContextMenu", item, rsM, _callback(profile, "HandleCtxMenuSelectedOperation"), ((N2TreeNodeItem)node).N2Point);
+        }
+
+        private static Delegate _callback(object target, string method)
+        {
+            Type callback = typeof(MainUI).Assembly.GetType("JALBERIO.FXCommProN2.UI.CommProContextMenu+SelectedOperationCallBack");
+            return Delegate.CreateDelegate(callback, target, target.GetType().GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic));
+        }
+
+        private void _clickMenu(string menuClass, string item, params object[] args)
+        {
+            object menu = null;
+            Run(() => menu = Activator.CreateInstance(typeof(MainUI).Assembly.GetType("JALBERIO.FXCommProN2.UI." + menuClass),
+                BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic, null, args, null));
+            _clickMenu(menu, item);
+        }
+
+        private void _clickMenu(object menu, string item)
+        {
+            Run(() =>
+            {
+                ContextMenuStrip strip = Get<ContextMenuStrip>(menu, "_cxMenu");
+                List<ToolStripItem> items = new List<ToolStripItem>();
+                _flatten(strip.Items, items);
+                ToolStripItem click = items.FirstOrDefault(i => i.Name == item || i.Text == item);
+                Assert.True(click != null && click.Enabled && click.Available, item + " in " + string.Join(", ", items.Select(i => i.Name + "/" + i.Text)));
+                strip.Close();
+                click.PerformClick();
+            });
+        }
+
+        private static void _flatten(ToolStripItemCollection items, List<ToolStripItem> all)
+        {
+            foreach (ToolStripItem i in items)
+            {
+                all.Add(i);
+                if (i is ToolStripDropDownItem)
+                    _flatten(((ToolStripDropDownItem)i).DropDownItems, all);
+            }
         }
 
         /// <summary>A device operation as the device list's context menu hands it to the main window.</summary>
@@ -294,7 +387,6 @@ namespace N2UI.Tests
         {
             if (_scanned)
                 return;
-            Answer<FrmOpenConn>(f => ((Button)Find(f, "btConnect")).PerformClick());
             Answer<FrmScan>(f =>
             {
                 f.IsSingleAddress = false;
@@ -302,9 +394,28 @@ namespace N2UI.Tests
                 f.StopAddress = 3;
                 ((Button)Find(f, "btOk")).PerformClick();
             });
-            Click("KEY_MNUBAR_CONNECTION_OPEN");
+            Open(0);
             Assert.True(WaitFor(() => DeviceItems().Count == 3, 60));
             _scanned = true;
+        }
+
+        /// <summary>Connection > Open on the stand-in's port, of the connection type at that index (0 N2, 1 direct).</summary>
+        public void Open(int connectionType)
+        {
+            Answer<FrmOpenConn>(f =>
+            {
+                Get<ComboBox>(_all(f).OfType<ConnGroupBox>().First(), "_cbConnType").SelectedIndex = connectionType;
+                ((Button)Find(f, "btConnect")).PerformClick();
+            });
+            Click("KEY_MNUBAR_CONNECTION_OPEN");
+        }
+
+        /// <summary>Connection > Close, confirmed; ConnectAndScan opens it again.</summary>
+        public void CloseConnection()
+        {
+            AnswerMessageBox(DialogResult.Yes);
+            Click("KEY_MNUBAR_CONNECTION_CLOSE");
+            _scanned = false;
         }
 
         public List<DeviceListViewItem> DeviceItems()

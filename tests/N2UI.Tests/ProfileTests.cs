@@ -23,9 +23,8 @@ namespace N2UI.Tests
         [Fact]
         public void ExploredPrnFillsTheProfileTreeWithTheDevicePoints()
         {
-            _app.Select("1");
             _app.AnswerFileDialog(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "FX15.PRN"));
-            _app.Operate(eUIOperationType.ExploreProfile);
+            _app.DeviceMenu("1", "KEY_CM_DEV_EXPLORE_PROFILE");
 
             TreeView tree = N2Program.Get<TreeView>(_app.Get<object>("_UIProfMngr"), "_tvN2Points");
             string[] points = null;

@@ -1,5 +1,6 @@
 using System.Linq;
 using System.Windows.Forms;
+using JALBERIO.FXCommProN2.Client;
 using JALBERIO.FXCommProN2.UI;
 using Xunit;
 
@@ -21,7 +22,6 @@ namespace N2UI.Tests
         {
             // The FX15 at 1 reaches an FX controller at 10 on its sub-net.
             N2Bus.N2Device master = _app.Bus.Model.Devices[1];
-            _app.Select("1");
             _app.Answer<frmPassthruWizard>(f =>
             {
                 Button next = (Button)N2Program.Find(f, "btNext");
@@ -39,18 +39,20 @@ namespace N2UI.Tests
                 };
                 timer.Start();
             });
-            _app.Operate(eUIOperationType.OpenSubNet);
+            _app.DeviceMenu("1", eKeyDeviceOperation.CM_DEV_OPEN_SUBNET.ToString());
             Assert.True(_app.WaitFor(() => _app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 60));
             Assert.True(master.PassThrough);
 
-            _app.Select("10");
-            _app.Operate(eUIOperationType.DetachDevice);
-            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) != 0, 60));
-            _app.Operate(eUIOperationType.AttachDevice);
-            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) == 0, 60));
+            IN2Device slave = _app.Items("_lvSubnetView").First(i => i.N2Device.N2Address == "10").N2Device;
+            _app.DeviceMenu("10", eKeyDeviceOperation.CM_DEV_DETACH.ToString());
+            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) != 0 && !slave.IsAttached, 60));
+            _app.DeviceMenu("10", eKeyDeviceOperation.CM_DEV_ATTACH.ToString());
+            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) == 0 && slave.IsAttached, 60));
 
-            _app.Select("1");
-            _app.Operate(eUIOperationType.CloseSubNet);
+            // The controller reports its pass-through in its status: the master's menu offers to close the sub-net.
+            IFxMasterDevice fx = (IFxMasterDevice)_app.DeviceItems().First(i => i.N2Device.N2Address == "1").N2Device;
+            Assert.True(_app.WaitFor(() => fx.IsPassThroughEnabled, 60));
+            _app.DeviceMenu("1", eKeyDeviceOperation.CM_DEV_CLOSE_SUBNET.ToString());
             Assert.True(_app.WaitFor(() => !master.PassThrough, 60));
             Assert.True(_app.WaitFor(() => !_app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 60));
         }

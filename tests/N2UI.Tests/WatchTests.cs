@@ -26,18 +26,18 @@ namespace N2UI.Tests
             string export = Path.ChangeExtension(template, ".xls");
             try
             {
-                _app.Select("1");
                 _app.AnswerFileDialog(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "FX15.PRN"));
-                _app.Operate(eUIOperationType.ExploreProfile);
-                _app.Operate(eUIOperationType.DefineTemplate);
+                _app.DeviceMenu("1", "KEY_CM_DEV_EXPLORE_PROFILE");
+                _app.DeviceMenu("1", "KEY_CM_DEV_DEFINE_TEMPLATE");
 
                 // The supply temperature dragged from the profile onto the template view.
                 IN2Device fx = _app.DeviceItems().First(i => i.N2Device.N2Address == "1").N2Device;
                 ICommProN2Point supply = fx.N2Profile.Regions.SelectMany(r => r.N2Points).First(p => p.LongName == "nvoSupplyTemp");
                 _app.Call("PerformOperation", _app.Get<object>("_UIProfMngr"), new UIPointOperationEventArgs(new List<ICommProN2Point> { supply }, eUIOperationType.WatchAdd));
 
+                // File > Save watch template, enabled as the File menu opens.
                 _app.AnswerFileDialog(template);
-                _app.Operate(eUIOperationType.SaveWatchTemplate);
+                _app.Click("KEY_MNUBAR_SAVE_WATCH_TEMPLATE");
                 Assert.Contains("nvoSupplyTemp", File.ReadAllText(template));
 
                 _app.AnswerFileDialog(export);
