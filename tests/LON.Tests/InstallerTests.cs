@@ -1,7 +1,6 @@
 using System;
-using System.Collections;
-using System.Configuration.Install;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using CommGalvoZoExpress;
 using Xunit;
@@ -10,21 +9,10 @@ namespace LON.Tests
 {
     public class InstallerTests
     {
-        /// <summary>
-        /// Plays installutil as Windows runs it: Installer.Install/Uninstall raise the Before and After events
-        /// through the protected OnBefore.../OnAfter... (Mono's Install and Uninstall raise none).
-        /// </summary>
-        static void Run(Installer installer, params string[] steps)
+        /// <summary>The setup's custom action on 012, through the example that plays the setup.</summary>
+        static void Setup(params string[] parameters)
         {
-            installer.Context = new InstallContext();
-            Hashtable savedState = new Hashtable();
-            foreach (string step in steps)
-                typeof(Installer).GetMethod(step, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(installer, new object[] { savedState });
-        }
-
-        static void Uninstall(Installer installer)
-        {
-            Run(installer, "OnBeforeUninstall", "OnAfterUninstall");
+            Assert.Equal(0, InstallerHost.Program.Main(new[] { typeof(CustomInstaller).Assembly.Location }.Concat(parameters).ToArray()));
         }
 
         [Fact]
@@ -54,8 +42,7 @@ namespace LON.Tests
             try
             {
                 Environment.CurrentDirectory = root;
-                using (CustomInstaller installer = new CustomInstaller())
-                    Run(installer, "OnBeforeInstall", "OnAfterInstall");
+                Setup();
 
                 Assert.True(File.Exists(Path.Combine(types, "md20.xml")));
                 using (NLX.Converter catalog = new NLX.Converter(types, "LDRF.CAT"))
@@ -94,14 +81,12 @@ namespace LON.Tests
                 Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", appData);
                 Assert.Equal(appData, Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData));
 
-                using (CustomInstaller installer = new CustomInstaller())
-                    Uninstall(installer);
+                Setup("/uninstall");
                 Assert.False(Directory.Exists(own));
                 Assert.True(Directory.Exists(other));
 
                 // a second uninstall finds nothing to remove
-                using (CustomInstaller installer = new CustomInstaller())
-                    Uninstall(installer);
+                Setup("/uninstall");
             }
             finally
             {
