@@ -732,6 +732,8 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
 
         private void DataGrid_CellBeginEdit(object sender, DataGridViewCellCancelEventArgs e)
         {
+            // Mono begins an edit on any click of the current cell: a right-click opens the cell's menu, as on .NET.
+            e.Cancel = Control.MouseButtons == MouseButtons.Right;
             this.m_oPrevValue =  this.DataGrid[e.ColumnIndex, e.RowIndex].Value;
         }
         private void DataGrid_CellEndEdit(object sender, DataGridViewCellEventArgs e)
