@@ -72,12 +72,18 @@ namespace JALBERIO.FX.Profiles.BACnet
     }
 
     /// <summary>
-    /// Notification priorities; each state's value is a priority, so editing changes the value.
+    /// Notification priorities, one state a transition of eBACnetPriority (to-offnormal, to-normal) as the
+    /// compiler reads them, each starting at the property's default value; each state's value is a priority,
+    /// so editing changes the value.
     /// </summary>
     [Serializable]
     public class Priority : FXBACnetStatesProperty
     {
-        public Priority(BACnetProperty bacnetProp) : base(bacnetProp) { }
+        public Priority(BACnetProperty bacnetProp) : base(bacnetProp)
+        {
+            foreach (eBACnetPriority transition in Enum.GetValues(typeof(eBACnetPriority)))
+                AddState(TypeBuilder.GetInstance().BuildState(transition.ToString(), Convert.ToByte(Value.Value)));
+        }
 
         protected override IState BuildChangedState(IState state, string value)
         {
