@@ -17,12 +17,13 @@ namespace PlugInsB.Tests
     {
         /// <summary>
         /// The host's bacnet verb on the sample: in the BACnet window the user, with the device's name being edited,
-        /// fast-maps the hardware points (the window stays; the sample's AI gives an Analog Input on nvoSupplyTemp),
-        /// adds an Analog Value, links its Present Value to nviSpaceTemp and closes with OK: the profile written keeps
-        /// both objects once synchronized, and is documented (the Word stand-in's file) and compiled.
+        /// fast-maps the hardware points (the window stays; the sample's AI gives an Analog Input on nvoSupplyTemp) and
+        /// the events (the HeatingMode event gives an Event Enrollment and its Notification Class, each shown by a
+        /// click), adds an Analog Value, links its Present Value to nviSpaceTemp and closes with OK: the profile written
+        /// keeps the objects once synchronized, and is documented (the Word stand-in's file) and compiled.
         /// </summary>
         [Fact]
-        public void HardwarePointsFastMappedAndAnAnalogValueLinkedInTheWindowAreSynchronizedDocumentedAndCompiled()
+        public void HardwarePointsAndEventsFastMappedAndAnAnalogValueLinkedInTheWindowAreSynchronizedDocumentedAndCompiled()
         {
             Host.WhenShown<Form>(form =>
             {
@@ -31,10 +32,14 @@ namespace PlugInsB.Tests
                 properties.InnerGrid.CurrentCell = name.Cells[1];
                 properties.InnerGrid.BeginEdit(true);
                 // Fast map, Hardware points.
-                ((DevComponents.DotNetBar.BaseItem)form.GetType().GetField("mnuMapHwPoints", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).RaiseClick();
+                ClickMenu(form, "mnuMapHwPoints");
+                // Fast map, Events; a click on the event enrollment and on its notification class shows each.
+                ClickMenu(form, "mnuMapEvents");
+                JALBERIOGrid objects = Host.Find<JALBERIOGrid>(form, "grdBACnetProfile");
+                foreach (JALBERIOGridRow row in objects.Rows.Cast<JALBERIOGridRow>().Where(r => r.BoundItem is IFXBACnetObject && new[] { eBACnetObjectTypes.EVENT_ENROLLMENT, eBACnetObjectTypes.NOTIFICATION_CLASS }.Contains(((IFXBACnetObject)r.BoundItem).Type)).ToList())
+                    objects.InnerGrid.CurrentCell = row.Cells[0];
 
                 // Right click on the Analog Value template, Add.
-                JALBERIOGrid objects = Host.Find<JALBERIOGrid>(form, "grdBACnetProfile");
                 JALBERIOGridRow template = objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IBACnetObjTemplate && ((IBACnetObjTemplate)r.BoundItem).Type == eBACnetObjectTypes.AV);
                 template.Cells[0].ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Name == "Add").PerformClick();
                 // Its Present Value: the selection button, then nviSpaceTemp in the points window, OK.
@@ -66,11 +71,26 @@ namespace PlugInsB.Tests
             Assert.Equal(@"PGeneric_Profile\NVS\NV1", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='85']/@FXItmKey"));
             Assert.Contains("nvoSupplyTemp", File.ReadAllText(doc));
             Assert.Contains("nviSpaceTemp", File.ReadAllText(doc));
-            // The objects' names (SupplyTempSensor, nviSpaceTemp) in the string area (UTF-16).
+            // The objects' names (SupplyTempSensor, nviSpaceTemp, HeatingMode, NC_AckNotRequired) in the string area (UTF-16).
             Assert.Matches("^[0-9A-F]+$", File.ReadAllText(code));
             Assert.Contains("0053007500700070006C007900540065006D007000530065006E0073006F0072", File.ReadAllText(code));
             Assert.Contains("006E007600690053007000610063006500540065006D0070", File.ReadAllText(code));
+            Assert.Contains("00480065006100740069006E0067004D006F00640065", File.ReadAllText(code));
+            Assert.Contains("004E0043005F00410063006B004E006F007400520065007100750069007200650064", File.ReadAllText(code));
             Directory.Delete(folder, true);
+        }
+
+        /// <summary>
+        /// The form's Fast map menu clicked open, then its item of that name clicked, which must be enabled and shown.
+        /// </summary>
+        static void ClickMenu(Form form, string item)
+        {
+            FieldInfo view = typeof(DevComponents.DotNetBar.BaseItem).GetField("m_View", BindingFlags.NonPublic | BindingFlags.Instance);
+            DevComponents.DotNetBar.BaseItem menuItem = (DevComponents.DotNetBar.BaseItem)form.GetType().GetField(item, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form);
+            ((ToolStripItem)view.GetValue(menuItem.Parent)).PerformClick();
+            ToolStripItem click = (ToolStripItem)view.GetValue(menuItem);
+            Assert.True(click.Enabled && click.Available, item);
+            click.PerformClick();
         }
 
         static string Select(string xml, string path)
