@@ -8,7 +8,7 @@ using JALBERIO.Utilities.Converters;
 namespace JALBERIO.FX.Profiles
 {
     [Serializable]
-    public class NetworkCP : NetworkItem, ISource
+    public class NetworkCP : NetworkItem, ISource, ITarget
     {
         private IValue moDefVal;
 
@@ -212,5 +212,10 @@ namespace JALBERIO.FX.Profiles
         }
 
         #endregion ISource implementation
+
+        /// <summary>
+        /// A CP is an input, linked as a target as an input NV is; like the NV it keeps no type list of its own.
+        /// </summary>
+        public ITypeInfoList CompatibleList { get { return null; } set { } }
     }
 }

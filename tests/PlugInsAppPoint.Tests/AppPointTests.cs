@@ -15,9 +15,10 @@ namespace PlugInsAppPoint.Tests
     public class AppPointTests
     {
         /// <summary>
-        /// FX Builder launches the plug-in on the sample application; in the supervisor grid the user renames the input
-        /// nviSpaceTemp and ticks the trend of nvoValvePos, then OK: the points come back with the new name and the trends
-        /// with a new one for nvoValvePos beside the sample's, the sample's event kept.
+        /// FX Builder launches the plug-in on the sample application; in the supervisor grid the user ticks Permanent on
+        /// and renames the input nviSpaceTemp and ticks the trend of nvoValvePos, then OK: the points come back with the
+        /// input permanent under its new name and the trends with a new one for nvoValvePos beside the sample's, the
+        /// sample's event kept.
         /// </summary>
         [Fact]
         public void LaunchRenamesAPointAndAddsATrendInTheSupervisorGrid()
@@ -36,6 +37,7 @@ namespace PlugInsAppPoint.Tests
                 while (form.Cursor != Cursors.Default && (DateTime.Now - started).TotalSeconds < 20)
                     Application.DoEvents();
                 TreeGrid grid = form.SupervisorGrid;
+                Raise(grid.InnerGrid, "OnCellClick", new DataGridViewCellEventArgs((int)AppPointGridCells.Permanent, Row(grid, "nviSpaceTemp").Index));
                 TreeGridNode spaceTemp = Row(grid, "nviSpaceTemp");
                 grid.InnerGrid.CurrentCell = spaceTemp.Cells[(int)AppPointGridCells.Name];
                 Raise(grid.InnerGrid, "OnCellValidating", Activator.CreateInstance(typeof(DataGridViewCellValidatingEventArgs),
@@ -48,7 +50,7 @@ namespace PlugInsAppPoint.Tests
             Host.ThrowIfFailed();
 
             // FX Builder reads the items through Count and the indexer.
-            Assert.Contains(Enumerable.Range(0, items.Count).Select(n => items[n]), i => i.Key == "P1" && i.Name == "nviRoomTemp" && i.ItemType == "NETWORK_ITEM");
+            Assert.Contains(Enumerable.Range(0, items.Count).Select(n => items[n]), i => i.Key == "P1" && i.Name == "nviRoomTemp" && i.ItemType == "NETWORK_ITEM" && i.Permanent);
             XmlDocument trendsDoc = new XmlDocument();
             trendsDoc.LoadXml(trends);
             Assert.Equal(new[] { "P1", "P2", "P3" }, trendsDoc.SelectNodes("//Trend/@ItemKey").Cast<XmlNode>().Select(a => a.Value).OrderBy(k => k));
