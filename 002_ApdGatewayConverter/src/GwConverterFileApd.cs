@@ -87,16 +87,18 @@ namespace ApdGatewayConverter
                     // underscore.
                     string[] nameArray = objDev.FirstChild.Name.Split(new char[] { '_' }, 2);
 
+                    int objDevIndex = gwCollection.Count;
                     foreach (DeviceConvert item in gwCollection)
                     {
                         if (addrDev == item.DeviceAddr)
                         {
                             item.AddObj(objDev.FirstChild);
                             Stored = true;
+                            objDevIndex = gwCollection.IndexOf(item);
                         }
                     }
-                    // Indexdev only advances for new addresses, so objects grouped with an earlier
-                    // device get the same DevKey as that device.
+                    // Indexdev only advances for new addresses; an object grouped with an earlier
+                    // device takes that device's index as its DevKey.
                     if (!Stored)
                     {
                         Indexdev += 1;
@@ -141,7 +143,7 @@ namespace ApdGatewayConverter
                     }
 
                     XmlNode DevKeyNode = xmlApd.CreateNode(XmlNodeType.Element, DEVKEY,"");
-                    DevKeyNode.InnerText = "Gw" + Indexdev.ToString();
+                    DevKeyNode.InnerText = "Gw" + objDevIndex.ToString();
 
                          
                     //Crea il punto GatewayPoint in base al progetto vecchio appena letto.

@@ -94,14 +94,19 @@ namespace Gateway.Tests
         public void GwConverterServerMovesTheOldDevicesToGatewayDevicesInPlace()
         {
             string file = CopyOfSample();
+            // A third object, on DX1 (address 5) with no points of its own, after the VAV1 object: grouped with the first device.
+            XmlDocument apd = new XmlDocument();
+            apd.Load(file);
+            XmlNode third = Objects(apd)[1].ParentNode.InsertAfter(Objects(apd)[0].CloneNode(true), Objects(apd)[1]);
+            third.SelectSingleNode("N2Devices/*/N2Objects").RemoveAll();
+            apd.Save(file);
 
             new GwConverterServer(DataPath()).ConvertNewGWApdFormat(file);
 
-            XmlDocument apd = new XmlDocument();
             apd.Load(file);
             File.Delete(file);
             XmlNodeList objects = Objects(apd);
-            Assert.Equal(new[] { "Gw0", "Gw1", null },
+            Assert.Equal(new[] { "Gw0", "Gw1", "Gw0", null },
                 objects.Cast<XmlNode>().Select(n => n.SelectSingleNode("DevKey")?.InnerText));
             Assert.Null(objects[0].SelectSingleNode("N2Devices"));
             Assert.NotNull(objects[0].SelectSingleNode("Outputs/DX1_AI1_AI"));
