@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using JALBERIO.Common.Application;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Objects.Items;
@@ -185,11 +186,16 @@ namespace JALBERIO.FX.Profiles
 
         /// <summary>
         /// Network items are found by their PointKey, the key the protocol profiles refer to them
-        /// by; other items by Key. Returns default(T) when no item matches.
+        /// by; other items by Key. A struct's fields, which a protocol profile may expose one by one,
+        /// are searched after the items. Returns default(T) when no item matches.
         /// </summary>
         private T SearchInCollection(string key, List<T> list)
         {
-            return list.Find(item => (item is INetworkItem ? ((INetworkItem)item).PointKey : item.Key) == key);
+            T theItem = list.Find(item => (item is INetworkItem ? ((INetworkItem)item).PointKey : item.Key) == key);
+            foreach (T item in list)
+                if (theItem == null && item.Fields != null)
+                    theItem = SearchInCollection(key, item.Fields.OfType<T>().ToList());
+            return theItem;
         }
     }
 }

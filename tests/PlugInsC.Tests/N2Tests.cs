@@ -12,15 +12,18 @@ namespace PlugInsC.Tests
     public class N2Tests
     {
         /// <summary>
-        /// 013 WrapperPlugInN2 in FX Builder's order on the sample (FxBuilderHost's n2 verb): the FX15 is supported, the
-        /// generic platform device is not; the editor opens on the fast-mapped profile, a long
-        /// name typed in the grid is kept when the editor closes with OK; the profile then synchronizes unchanged and
-        /// is written to a PRN and documented with the new name, and compiles to the N2 table.
+        /// 013 WrapperPlugInN2 in FX Builder's order on the sample with a struct output (FxBuilderHost's n2 verb): the
+        /// FX15 is supported, the generic platform device is not; the editor opens on the fast-mapped profile, a long
+        /// name typed in the grid is kept when the editor closes with OK; the profile then synchronizes unchanged, the
+        /// struct's fields kept, and is written to a PRN and documented with the new name, and compiles to the N2 table.
         /// </summary>
         [Fact]
         public void EditedProfileSynchronizesWritesThePrnAndIsDocumentedAndCompiled()
         {
-            string apd = File.ReadAllText(Host.SampleApd);
+            // The sample with a switch output (struct SNVT 95): its fields are N2 points of their own.
+            string apd = File.ReadAllText(Host.SampleApd).Replace("<ApPoint Key=\"PGeneric_Profile\\CPS\\CP1\"",
+                "<ApPoint Key=\"PGeneric_Profile\\NVS\\NV4\" Name=\"nvoFanCmd\" Direction=\"Out\" Type=\"95\"><ExtendedInfo Location=\"0;0\" ExportIndex=\"3\" /></ApPoint>"
+                + "<ApPoint Key=\"PGeneric_Profile\\CPS\\CP1\"");
             WrapperPlugInN2 n2 = new WrapperPlugInN2();
             n2.Initialize("FX15", "V2_0", "SI", Path.Combine(Host.DataPath, "Types", "SNVTs.xml"));
             Assert.True(n2.IsDeviceSupported("FX15"));
@@ -44,6 +47,7 @@ namespace PlugInsC.Tests
             n2.SynchronizePlugIn(apd, ref synchronized, ref changed);
             Assert.False(changed);
             Assert.Equal(profile, synchronized);
+            Assert.Contains("LName=\"nvoFanCmd.state\"", synchronized);
 
             string prn = Path.Combine(Path.GetTempPath(), "N2Tests.prn");
             File.Delete(prn);
@@ -57,10 +61,10 @@ namespace PlugInsC.Tests
 
             string standard = "", extended = "";
             n2.CompilePlugIn(apd, profile, ref standard, ref extended);
-            // FX15 exports the extended table only: byte 0, a length per region 1-7 (ADF 4, ADI 1), then per point its
-            // slot (permanent, type length), export index, offset and factor.
+            // FX15 exports the extended table only: byte 0, a length per region 1-7 (ADF 5, ADI 1, BD 1), then per point
+            // its slot (permanent, type length), export index, offset and factor.
             Assert.Equal("", standard);
-            Assert.Equal("0000000000040100" + "20000002" + "20010002" + "20020003" + "A0000002" + "900100FF", extended);
+            Assert.Equal("0000000000050101" + "20000002" + "20010002" + "20020003" + "100300FF" + "A0000002" + "900100FF" + "100301FF", extended);
         }
     }
 }
