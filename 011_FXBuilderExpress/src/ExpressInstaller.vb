@@ -43,6 +43,7 @@ Public Class ExpressInstaller
     ''' Nothing.
     ''' </summary>
     Public Overrides Sub Install(ByVal stateSaver As System.Collections.IDictionary)
+        Dim catalogueService As New CatalogueUpdater
         ' Base Install runs nested installers and fills stateSaver for rollback and uninstall.
         MyBase.Install(stateSaver)
 

@@ -23,6 +23,14 @@ namespace InstallerHost
                 Console.Error.WriteLine("InstallerHost <assembly> [/key=value ...] [/uninstall]");
                 return 2;
             }
+            // The installers read their settings from the assembly's configuration file, as the program does: where one
+            // lies beside the assembly, they run in a domain of their own that has it.
+            string assembly = Path.GetFullPath(args[0]), config = assembly + ".config";
+            if (File.Exists(config) && config != AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
+            {
+                AppDomainSetup setup = new AppDomainSetup { ApplicationBase = Path.GetDirectoryName(assembly), ConfigurationFile = config };
+                return AppDomain.CreateDomain(Path.GetFileName(assembly), null, setup).ExecuteAssembly(typeof(Program).Assembly.Location, args);
+            }
             InstallContext context = new InstallContext();
             bool uninstall = false;
             for (int i = 1; i < args.Length; i++)
@@ -36,7 +44,7 @@ namespace InstallerHost
             }
 
             List<Installer> installers = new List<Installer>();
-            foreach (Type type in Assembly.LoadFrom(Path.GetFullPath(args[0])).GetExportedTypes())
+            foreach (Type type in Assembly.LoadFrom(assembly).GetExportedTypes())
             {
                 RunInstallerAttribute run = (RunInstallerAttribute)Attribute.GetCustomAttribute(type, typeof(RunInstallerAttribute));
                 if (run != null && run.RunInstaller && type.IsSubclassOf(typeof(Installer)))

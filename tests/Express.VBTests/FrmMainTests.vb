@@ -1,3 +1,4 @@
+Imports System.Diagnostics
 Imports System.Xml
 Imports JALBERIO.Common.Express
 Imports JALBERIO.Common.Items
@@ -281,8 +282,19 @@ Public Class FrmMainTests
 
     <Fact()>
     Public Sub TheSetupRunsTheInstaller()
-        ' The setup's custom action, played by the example host, with the installation folder.
-        Assert.Equal(0, InstallerHost.Program.Main({GetType(FXBuilderExpress.ExpressInstaller).Assembly.Location, "/targetdir=" & mDir}))
+        ' The setup's custom action, played by the example host as a process, with the installation folder; the
+        ' installer's CatalogueUpdater (traced) reads the program's settings from FXBuilderExpress.exe.config.
+        Dim host As New ProcessStartInfo("mono", String.Format("--trace=M:JALBERIO.Catalogue.CatalogueManager.CatalogueUpdater:.ctor ""{0}"" ""{1}"" ""/targetdir={2}""",
+            GetType(InstallerHost.Program).Assembly.Location, GetType(FXBuilderExpress.ExpressInstaller).Assembly.Location, mDir))
+        host.UseShellExecute = False
+        host.RedirectStandardOutput = True
+        Using run As Process = Process.Start(host)
+            Dim output As String = run.StandardOutput.ReadToEnd()
+            run.WaitForExit()
+            Assert.Equal(0, run.ExitCode)
+            Assert.Contains("LEAVE: JALBERIO.Catalogue.CatalogueManager.CatalogueUpdater:.ctor", output)
+            Assert.Contains(Environment.NewLine & "1 installer(s) installed and committed." & Environment.NewLine, output)
+        End Using
     End Sub
 
     <Fact()>
