@@ -880,7 +880,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
         /// </summary>
         protected void LogEvent(object sender, int logLevel, string message)
         {
-            if (plugInLog.InvokeRequired)
+            if (InvokeRequired)
             {
                 _uiInvoker.addRequest(this, "LogEvent", new object[] { sender, logLevel, message });
             }
