@@ -475,7 +475,7 @@ namespace ApdConverter
                     case eConversionType.LON:
                         _lonBuilder     = new OldLONProfileBuilder(_typeBuilder, _header.UnitSystem);
                         _lonProfile     = _lonBuilder.Build((INetworkProfile)_netProfile, (XmlElement)profileNode);
-                        (_lonProfile as LONProfile).Type    = eLONProfileType.COMMISSIONED;
+                        (_lonProfile as LONProfile).Type    = eLONProfileType.BackwardCompatibility;
                         // Without a new name, the LON capabilities use the device name from the
                         // file.
                         if(string.IsNullOrEmpty(strNewDeviceName))  strNewDeviceName    = _device.Name;

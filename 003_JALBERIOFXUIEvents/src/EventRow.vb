@@ -116,7 +116,7 @@ Public Class EventRow
     Private Function _GetIcon(ByVal oItem As IApplicationItem) As System.Drawing.Icon
         If (TypeOf (oItem) Is INetworkItem) Then
             Dim oNetItem As INetworkItem = CType(oItem, INetworkItem)
-            If (oNetItem.Direction = eDirection.InputFromField) Then
+            If (oNetItem.Direction = eDirection.Input) Then
                 If (oNetItem.IsPermanent) Then
                     If (oItem.IsFieldItem) Then Return My.Resources.EventsImg.FiledCp
                     Return My.Resources.EventsImg.Permanent
@@ -124,13 +124,13 @@ Public Class EventRow
                     If (oItem.IsFieldItem) Then Return My.Resources.EventsImg.FieldIn
                     Return My.Resources.EventsImg.VolatileIn
                 End If
-            ElseIf (oNetItem.Direction = eDirection.OutputToField) Then
+            ElseIf (oNetItem.Direction = eDirection.Output) Then
                 If (oItem.IsFieldItem) Then Return My.Resources.EventsImg.FieldOut
                 Return My.Resources.EventsImg.VolatileOut
             End If
         ElseIf (TypeOf (oItem) Is IDeviceItem) Then
             Dim oDevItem As IDeviceItem = CType(oItem, IDeviceItem)
-            If (oDevItem.Direction = eDirection.InputFromField) Then
+            If (oDevItem.Direction = eDirection.Input) Then
                 If (Not oDevItem.IsPermanent) Then
                     If (oItem.IsFieldItem) Then Return My.Resources.EventsImg.FieldIn
                     Return My.Resources.EventsImg.VolatileIn
@@ -142,7 +142,7 @@ Public Class EventRow
                 If (oItem.IsFieldItem) Then Return My.Resources.EventsImg.FieldOut
                 Return My.Resources.EventsImg.VolatileOut
             End If
-        ElseIf (TypeOf (oItem) Is IObjectItem AndAlso oItem.Direction = eDirection.OutputToField) Then
+        ElseIf (TypeOf (oItem) Is IObjectItem AndAlso oItem.Direction = eDirection.Output) Then
             'Event can be only Object Type OUT (To Field). Not IN
             Return My.Resources.EventsImg.VolatileOut
         Else

@@ -182,7 +182,7 @@ Public Class FrmMain
         ' notification dialog.
         Dim contactType As eServiceType = CType(_SelectServiceType(dgvStates.Columns(iColIdx).HeaderText), eServiceType)
 
-        If contactType > eServiceType.SYSTEM_NOT_DEFINED AndAlso Not dgvStates.SelectedCells(0).ReadOnly Then
+        If contactType > eServiceType.Unknown AndAlso Not dgvStates.SelectedCells(0).ReadOnly Then
             If _oUIPlugInManager.SelectService(contactType).CanBeUsedByContacts Then
                 ' For services used by contacts the result is stored as text to match the combo
                 ' items. Other services store the returned value unconverted.
@@ -232,7 +232,7 @@ Public Class FrmMain
         If dgvEvents.Columns.Count > 3 Then
             Dim chbx As DataGridViewExtendedCheckBox = CType(dgvEvents.Rows(dgvEvents.Rows.Count - 1).Cells(COL_ACK_IDX), DataGridViewExtendedCheckBox)
             ' Ack stays locked when Send UI is unchecked or the event is a system event.
-            If dgvEvents.Rows(dgvEvents.Rows.Count - 1).Cells(COL_SEND_IDX).Value = False Or evt.Type = eEventType.SYSTEM Then
+            If dgvEvents.Rows(dgvEvents.Rows.Count - 1).Cells(COL_SEND_IDX).Value = False Or evt.Type = eEventType.System_event Then
                 chbx.Enabled = False
                 _EnableCell(chbx, False)
             End If
@@ -317,7 +317,7 @@ Public Class FrmMain
 
             Dim stateRow As StateRow
             For Each stateRow In dgvStates.Rows
-                If _oldEvent.Type = eEventType.LOGIC Then
+                If _oldEvent.Type = eEventType.Logic_event Then
                     _SaveState(CType(_oldEvent, UserLogicEvent), stateRow)
                 Else
                     _SaveState(CType(_oldEvent, SystemEvent), stateRow)
@@ -374,7 +374,7 @@ Public Class FrmMain
                     Else
                         ' Ack is re-enabled only for LOGIC events, matching the rule applied when
                         ' the row was created.
-                        If CType(eventRow.EventItem, BaseEvent).Type = eEventType.LOGIC Then
+                        If CType(eventRow.EventItem, BaseEvent).Type = eEventType.Logic_event Then
                             chkbx.Enabled = True
                             _EnableCell(chkbx, True)
                         End If
@@ -541,7 +541,7 @@ Public Class FrmMain
             ' This needs a selected cell in dgvEvents. The owning row is taken as the current
             ' event.
             oEvRow = CType(dgvEvents.SelectedCells(0).OwningRow, EventRow)
-            If oEvRow.EventItem.Type = eEventType.SYSTEM Then
+            If oEvRow.EventItem.Type = eEventType.System_event Then
                 myCheck = CType(dgvStates.Rows(dgvStates.Rows.Count - 1).Cells(COL_STATE_ENABLE_IDX), CheckBoxCell)
                 myCheck.Enabled = False
                 _EnableCell(myCheck, False)
@@ -591,7 +591,7 @@ Public Class FrmMain
 
         Select Case e.ColumnIndex
             Case COL_STATE_ENABLE_IDX
-                If oRow.EventItem.Type = eEventType.SYSTEM Then
+                If oRow.EventItem.Type = eEventType.System_event Then
                     ' For system events, the first state row cannot be disabled. The value is
                     ' forced back to True, which re-enters this handler: Mono raises the event on
                     ' every write, so it is written only when it is not True yet.
@@ -645,11 +645,11 @@ Public Class FrmMain
                     ' USER and ADMINISTRATOR contacts both load a notification and differ only in
                     ' the flag passed. NONE removes the service from the state.
                     Select Case isel.Type
-                        Case eContactType.USER
+                        Case eContactType.Single_contact
                             _oUIPlugInManager.LoadNotification(stateRow.StateItem, CType(servType, eServiceType), isel.Key, True)
-                        Case eContactType.ADMINISTRATOR
+                        Case eContactType.Group_contact
                             _oUIPlugInManager.LoadNotification(stateRow.StateItem, CType(servType, eServiceType), isel.Key, False)
-                        Case eContactType.NONE
+                        Case eContactType.no_contact
                             _oUIPlugInManager.RemoveNotification(stateRow.StateItem, CType(servType, eServiceType))
                     End Select
                 Else
@@ -1208,13 +1208,13 @@ Public Class FrmMain
             Case SERVICE_SMS
                 Return CShort(eServiceType.SMS)
             Case SERVICE_MAIL
-                Return CShort(eServiceType.MAIL)
+                Return CShort(eServiceType.Email)
             Case SERVICE_PRINTER
                 Return CShort(eServiceType.PRINTER)
             Case SERVICE_FAX
                 Return CShort(eServiceType.FAX)
             Case Else
-                Return CShort(eServiceType.SYSTEM_NOT_DEFINED)
+                Return CShort(eServiceType.Unknown)
 
         End Select
 
@@ -1254,7 +1254,7 @@ Public Class FrmMain
 
         Dim stateRow As StateRow
         For Each stateRow In dgvStates.Rows
-            If _oldEvent.Type = eEventType.LOGIC Then
+            If _oldEvent.Type = eEventType.Logic_event Then
                 _SaveState(CType(_oldEvent, UserLogicEvent), stateRow)
             Else
                 _SaveState(CType(_oldEvent, SystemEvent), stateRow)
@@ -1279,7 +1279,7 @@ Public Class FrmMain
 
         Dim stateRow As StateRow
         For Each stateRow In dgvStates.Rows
-            If _oldEvent.Type = eEventType.LOGIC Then
+            If _oldEvent.Type = eEventType.Logic_event Then
                 _SaveState(CType(_oldEvent, UserLogicEvent), stateRow)
             Else
                 _SaveState(CType(_oldEvent, SystemEvent), stateRow)

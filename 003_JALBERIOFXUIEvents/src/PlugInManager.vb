@@ -289,7 +289,7 @@ Public Class PlugInManager
             Dim bIsFull As Boolean = False
             ' A trend event gets at most one extra state: the buffer-full state is added only if
             ' no state already has that value.
-            If oEvent.Type = eEventType.Trend Then
+            If oEvent.Type = eEventType.Trend_system_event Then
 
                 For Each oState As State In oEvent.States
                     If oState.Value = TREND_BUFF_FULL Then

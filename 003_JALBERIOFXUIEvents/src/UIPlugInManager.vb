@@ -108,12 +108,12 @@ Public Class UIPlugInManager
             CloneEvents(Me._events)
 
             For Each ev As BaseEvent In _events
-                If ev.Type = JALBERIO.Common.Events.eEventType.Logic Then
+                If ev.Type = JALBERIO.Common.Events.eEventType.Logic_event Then
                     Dim logicEv As UserLogicEvent = DirectCast(ev, UserLogicEvent)
 
                     nItem = oRetriver.GetItemFromPointKey(logicEv.EventKey)
                 Else
-                    If ev.Type = JALBERIO.Common.Events.eEventType.System Then
+                    If ev.Type = JALBERIO.Common.Events.eEventType.System_event Then
                         nItem = Nothing
                     End If
                 End If
@@ -151,7 +151,7 @@ Public Class UIPlugInManager
                 Dim bPriorityError As Boolean = False
 
                 For Each oSerTyp As JALBERIO.FX.Devices.Services.Service In Me.Services
-                    If oSerTyp.Type = JALBERIO.Common.Services.eServiceType.Console Then
+                    If oSerTyp.Type = JALBERIO.Common.Services.eServiceType.Printer Then
                         bPriorityDisable = True
                         Exit For
                     End If
@@ -160,7 +160,7 @@ Public Class UIPlugInManager
                 If bPriorityDisable Then
                     If Not oEvent.Broadcast And oEvent.NotificationPriorities IsNot Nothing Then
                         For Each iSerProp As JALBERIO.FX.Events.NotificationPriority In oEvent.NotificationPriorities
-                            If iSerProp.serviceType = JALBERIO.Common.Services.eServiceType.Console Then
+                            If iSerProp.serviceType = JALBERIO.Common.Services.eServiceType.Printer Then
                                 ' When a console service exists, its stored priority must
                                 ' equal m_nMaxNumOfServices. Any other value marks the event's
                                 ' priorities as inconsistent, and every priority cell then
@@ -201,7 +201,7 @@ Public Class UIPlugInManager
                     If Not oSer.Type = JALBERIO.Common.Services.eServiceType.LCD Then
                         arrCells(i) = New System.Windows.Forms.DataGridViewComboBoxCell
                         If bPriorityDisable Then
-                            If oSer.Type = JALBERIO.Common.Services.eServiceType.Console Then
+                            If oSer.Type = JALBERIO.Common.Services.eServiceType.Printer Then
                                 DirectCast(arrCells(i), System.Windows.Forms.DataGridViewComboBoxCell).Items.AddRange(m_arrPriorityStrings)
                             Else
                                 ' Non-console services get every priority string except the
@@ -280,9 +280,9 @@ Public Class UIPlugInManager
         ' The event type is expected to be System or Logic. For any other type oListState
         ' stays Nothing and the loop below fails.
         Select Case oEvent.Type
-            Case JALBERIO.Common.Events.eEventType.System
+            Case JALBERIO.Common.Events.eEventType.System_event
                 oListState = DirectCast(Me._systemEventStates, List(Of JALBERIO.Common.Events.ILogicEventState))
-            Case JALBERIO.Common.Events.eEventType.Logic
+            Case JALBERIO.Common.Events.eEventType.Logic_event
                 If DirectCast(EventItem, JALBERIO.Common.Items.Item).TypeOverride Is Nothing Then
                     oListState = DirectCast(Me._createStateList(DirectCast(EventItem.Type, JALBERIO.Common.Types.IEnumType).States), List(Of JALBERIO.Common.Events.ILogicEventState))
                 Else
@@ -309,7 +309,7 @@ Public Class UIPlugInManager
                 oStateRow = New StateRow(oSysState, aSer, _createStateRowTemplate(nNumServices))
             End If
             ' A system state with value 17 is never added to the grid.
-            If oEvent.Type = JALBERIO.Common.Events.eEventType.System AndAlso oStateRow.StateItem.Value = 17 Then
+            If oEvent.Type = JALBERIO.Common.Events.eEventType.System_event AndAlso oStateRow.StateItem.Value = 17 Then
                 'Do nothing
             Else
                 RaiseEvent AddStateGridRow(oStateRow)
@@ -356,7 +356,7 @@ Public Class UIPlugInManager
             If Services IsNot Nothing Then
                 For Each oSer As JALBERIO.FX.Devices.Services.Service In Services
                     Select Case oSer.Type
-                        Case JALBERIO.Common.Services.eServiceType.Console
+                        Case JALBERIO.Common.Services.eServiceType.Printer
                             arrCells(nCloIndex) = New CheckBoxCell
                             nCloIndex += 1
                         Case JALBERIO.Common.Services.eServiceType.LCD
@@ -587,7 +587,4 @@ Public Enum eContactType
     Single_contact
     Group_contact
     no_contact
-    USER = Single_contact
-    ADMINISTRATOR = Group_contact
-    NONE = no_contact
 End Enum

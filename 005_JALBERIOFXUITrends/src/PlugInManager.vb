@@ -292,7 +292,7 @@ Public Class PlugInManager
         Dim dbArea As CDBArea = trendsCompiler.CompileTrends()
 
         For Each table As CDBTrendsTable In dbArea.Tables
-            If table.Type <> eCDBTrendTable.Event Then
+            If table.Type <> eCDBTrendTable.TrendEventParameter Then
                 export = export & ExportManager.ByteToHex(table.Area)
             Else
                 export = export & ";" & ExportManager.ByteToHex(table.Area)

@@ -38,14 +38,14 @@ Public Class PrioritiesRow
         Dim nFirstCell As Integer = services.Count - 1
         'The panel service is not always present in the services collection,
         'so it is only left out of the priorities when it is there
-        If Not services(eServiceType.Panel) Is Nothing Then nFirstCell -= 1
+        If Not services(eServiceType.LCD) Is Nothing Then nFirstCell -= 1
 
         'Build column with cmbO items
         Dim strNumbers(nFirstCell) As String
         Dim bNextIsLog As Boolean
 
         For x = 0 To services.Count - 1
-            If services(x).Type <> eServiceType.Panel Then
+            If services(x).Type <> eServiceType.LCD Then
                 ' CInt(True) is -1 in VB, so every entry after the Panel moves down one slot.
                 ' For Email, Panel, Printer, Log the list fills slots 0, 1, 2 with "1", "2",
                 ' "3".
@@ -95,7 +95,7 @@ Public Class PrioritiesRow
         End If
 
         For Each serv As Devices.Services.Service In services
-            If serv.Type <> eServiceType.Panel Then
+            If serv.Type <> eServiceType.LCD Then
                 dgvCells(x) = New DataGridViewComboBoxCell
                 dgvCells(x).Tag = serv.Type
 

@@ -59,7 +59,7 @@ Public Class TrendEventStateRow
         For Each svc In services
             style = eDgvCellStyle.eNormal
             'Not allowing Panel service for TrendEvents
-            If svc.Type = eServiceType.Panel Then
+            If svc.Type = eServiceType.LCD Then
                 Continue For
             ElseIf svc.Type = eServiceType.Printer Then
                 If CType(state, IState).Value = 1 Then

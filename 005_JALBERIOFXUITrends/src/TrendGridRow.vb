@@ -59,7 +59,7 @@ Public Class TrendGridRow
             ' and that cell is disabled below.
             If TypeOf trend.TrendedItem.Type Is EnumType Then
                 Cell(4) = New DataGridViewComboBoxCell
-                CType(Cell(4), DataGridViewComboBoxCell).Items.AddRange(New String() {EnumStringConverter.EnumToString(eTrendMode.Polling), EnumStringConverter.EnumToString(eTrendMode.LogValueChange)})
+                CType(Cell(4), DataGridViewComboBoxCell).Items.AddRange(New String() {EnumStringConverter.EnumToString(eTrendMode.Periodic_Sample), EnumStringConverter.EnumToString(eTrendMode.On_Change)})
             Else
                 Cell(4) = New DataGridViewTextBoxCell
                 bNoEnumTrendMode = True
@@ -138,7 +138,7 @@ Public Class TrendGridRow
     ''' value.
     ''' </summary>
     Public Sub SetTrendMode(ByVal mode As JALBERIO.Common.Trends.eTrendMode)
-        If mode = eTrendMode.Polling AndAlso TypeOf Cells(5) Is DataGridViewNumericUpDownCell = False Then
+        If mode = eTrendMode.Periodic_Sample AndAlso TypeOf Cells(5) Is DataGridViewNumericUpDownCell = False Then
             ' The cell is replaced by remove and insert (Mono's cell collection inserts on an indexed set).
             Cells.RemoveAt(5)
             Cells.Insert(5, New DataGridViewNumericUpDownCell)
@@ -151,7 +151,7 @@ Public Class TrendGridRow
 
             TrendCellStyle.SetStyle(eDgvCellStyle.eNormal, Cells(5))
 
-        ElseIf mode = eTrendMode.LogValueChange AndAlso TypeOf Cells(5) Is DataGridViewNumericUpDownCell Then
+        ElseIf mode = eTrendMode.On_Change AndAlso TypeOf Cells(5) Is DataGridViewNumericUpDownCell Then
             Cells.RemoveAt(5)
             Cells.Insert(5, New DataGridViewTextBoxCell)
             Cells(5).Value = SP_NULL_VALUE

@@ -37,7 +37,7 @@ Public Class TrendsPlugInResManager
     Public Shared Function GetBaseItemIcon(ByVal baseItem As JALBERIO.Common.Items.IApplicationItem) As System.Drawing.Icon
         _GetInstance()
         Dim isField As Boolean = baseItem.IsFieldItem
-        If baseItem.Direction = JALBERIO.Common.Items.eDirection.IN Then
+        If baseItem.Direction = JALBERIO.Common.Items.eDirection.Input Then
             If baseItem.IsPermanent Then
                 If isField Then
                     Return _resManager.GetObject(IN_PERM_FIELD_ICO)
@@ -51,7 +51,7 @@ Public Class TrendsPlugInResManager
                     Return _resManager.GetObject(IN_VOLATILE_ICO)
                 End If
             End If
-        ElseIf baseItem.Direction = JALBERIO.Common.Items.eDirection.OUT Then
+        ElseIf baseItem.Direction = JALBERIO.Common.Items.eDirection.Output Then
             If isField Then
                 Return _resManager.GetObject(OUT_VOLAT_FIELD_ICO)
             Else

@@ -191,7 +191,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
         trendMode = Trends(row.Index).Mode
       End If
       Dim samplePeriod As Integer = 0
-      If trendMode = eTrendMode.PeriodicSample Then
+      If trendMode = eTrendMode.Periodic_Sample Then
         samplePeriod = row.Cells(5).Value
       Else
         ' Modes other than periodic sample always save a period of 1, whatever the cell shows.
@@ -465,7 +465,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
 
       Case eDgvTrendsColumns.TrendMode
         ' set row start and stop trigger conditions type
-        _SetTrendsMode(New Point(e.RowIndex, e.ColumnIndex), eTrendMode.PeriodicSample)
+        _SetTrendsMode(New Point(e.RowIndex, e.ColumnIndex), eTrendMode.Periodic_Sample)
     End Select
 
     ' Enable Apply Button
@@ -1286,10 +1286,10 @@ Public Class UIPlugInManager : Inherits PlugInManager
         _SetTrendsUoMLabel(MeasureSystem.US)
 
       Case eTrendMenuItem.LVChange.ToString
-        _SetTrendsMode(New Point(COL_HEADER_INDX, eDgvTrendsColumns.TrendMode), eTrendMode.LogicVectorChange)
+        _SetTrendsMode(New Point(COL_HEADER_INDX, eDgvTrendsColumns.TrendMode), eTrendMode.On_Change)
 
       Case eTrendMenuItem.PSample.ToString
-        _SetTrendsMode(New Point(COL_HEADER_INDX, eDgvTrendsColumns.TrendMode), eTrendMode.PeriodicSample)
+        _SetTrendsMode(New Point(COL_HEADER_INDX, eDgvTrendsColumns.TrendMode), eTrendMode.Periodic_Sample)
 
       Case eTrendMenuItem.EditSamplePeriod.ToString
         _SetTrendsSamplePeriod()

@@ -68,8 +68,8 @@ Public Class frmCondition
 
         ' The array index is cast to and from eTriggerConditionType, so entries must stay in the
         ' enum's numeric order.
-        _triggerType = New String() {EnumStringConverter.EnumToString(eTriggerConditionType.OnSet), _
-                                     EnumStringConverter.EnumToString(eTriggerConditionType.OnReset)}
+        _triggerType = New String() {EnumStringConverter.EnumToString(eTriggerConditionType.Different), _
+                                     EnumStringConverter.EnumToString(eTriggerConditionType.Equal)}
         cmbTriggerTypes.Items.AddRange(_triggerType)
     End Sub
 

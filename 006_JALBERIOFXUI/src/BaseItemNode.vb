@@ -18,7 +18,7 @@ Public MustInherit Class BaseItemNode : Inherits TreeNode
 
             ' Directions other than input or output change no icon, but they still reach the
             ' struct rebuild below.
-            If (source.Direction = JALBERIO.Common.Items.eDirection.kInput) Then
+            If (source.Direction = JALBERIO.Common.Items.eDirection.Input) Then
                 If (source.IsConnected AndAlso (Not (source.Type) Is Nothing)) Then
                     ' this NV has been assigned SNVT type
                     If (source.IsMandatory) Then
@@ -44,7 +44,7 @@ Public MustInherit Class BaseItemNode : Inherits TreeNode
                     End If
                 End If
 
-            ElseIf (source.Direction = JALBERIO.Common.Items.eDirection.kOutput) Then
+            ElseIf (source.Direction = JALBERIO.Common.Items.eDirection.Output) Then
                 If (source.IsConnected) Then
                     Me.ImageIndex = 13
                     Me.SelectedImageIndex = 13

@@ -14,7 +14,7 @@ Public Class DeviceNVnode
     Public Sub New(ByVal DeviceNV As DeviceNV)
         MyBase.New(DeviceNV)
         MyBase.Text = DeviceNV.Name
-        If (DeviceNV.Direction = JALBERIO.Common.Items.eDirection.kInput) Then
+        If (DeviceNV.Direction = JALBERIO.Common.Items.eDirection.Input) Then
 
             MyBase.ImageIndex = 12
             MyBase.SelectedImageIndex = 12
@@ -36,7 +36,7 @@ Public Class DeviceNVnode
     Public Sub New(ByVal DeviceNV As DeviceNV, ByVal imageIndex As Integer)
         MyBase.New(DeviceNV)
         MyBase.Text = DeviceNV.Name
-        If (DeviceNV.Direction = JALBERIO.Common.Items.eDirection.kInput) Then
+        If (DeviceNV.Direction = JALBERIO.Common.Items.eDirection.Input) Then
 
             MyBase.ImageIndex = imageIndex
             MyBase.SelectedImageIndex = imageIndex

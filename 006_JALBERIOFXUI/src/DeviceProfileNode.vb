@@ -51,9 +51,9 @@ Public Class DeviceProfileNode
     Public Sub DrawConnections(ByVal connectMode As eConnectMode)
         'draw connections if any of the DeviceNVs is connected.
 
-        pConnectItems(eVarType.Volatile, JALBERIO.Common.Items.eDirection.kInput, connectMode)
-        pConnectItems(eVarType.Volatile, JALBERIO.Common.Items.eDirection.kOutput, connectMode)
-        pConnectItems(eVarType.Persistant, JALBERIO.Common.Items.eDirection.kInput, connectMode)
+        pConnectItems(eVarType.NV, JALBERIO.Common.Items.eDirection.Input, connectMode)
+        pConnectItems(eVarType.NV, JALBERIO.Common.Items.eDirection.Output, connectMode)
+        pConnectItems(eVarType.CP, JALBERIO.Common.Items.eDirection.Input, connectMode)
 
 
     End Sub
@@ -64,7 +64,7 @@ Public Class DeviceProfileNode
     ''' </summary>
     Private Sub pConnectItems(ByVal varType As eVarType, ByVal dir As JALBERIO.Common.Items.eDirection, ByVal mode As eConnectMode)
 
-        If (varType = eVarType.Persistant) Then
+        If (varType = eVarType.CP) Then
             Dim cpsNode As TreeNode
 
             cpsNode = pGetNode(DEV_CPs_NODE_NAME)
@@ -99,7 +99,7 @@ Public Class DeviceProfileNode
 
             End If
         Else
-            If (dir = JALBERIO.Common.Items.eDirection.kInput) Then
+            If (dir = JALBERIO.Common.Items.eDirection.Input) Then
 
                 Dim nviNode As TreeNode
 
@@ -120,7 +120,7 @@ Public Class DeviceProfileNode
                         End If
                     Next
                 End If
-            ElseIf (dir = JALBERIO.Common.Items.eDirection.kOutput) Then
+            ElseIf (dir = JALBERIO.Common.Items.eDirection.Output) Then
                 Dim nvoNode As TreeNode
 
                 nvoNode = pGetNode(DEV_NVOs_NODE_NAME)
@@ -182,9 +182,9 @@ Public Class DeviceProfileNode
                     Next
                 End If
 
-                If (nv.Direction = JALBERIO.Common.Items.eDirection.kInput) Then
+                If (nv.Direction = JALBERIO.Common.Items.eDirection.Input) Then
                     tnNvisNode.Nodes.Add(deviceNVNode)
-                ElseIf (nv.Direction = JALBERIO.Common.Items.eDirection.kOutput) Then
+                ElseIf (nv.Direction = JALBERIO.Common.Items.eDirection.Output) Then
                     tnNvosNode.Nodes.Add(deviceNVNode)
                 End If
 

@@ -5,9 +5,6 @@ Public Enum eConnectMode
     eInternal
     eExternal
     eBoth
-
-    ' Members the callers use under these names.
-    Target = eInternal
 End Enum
 
 #Region " ENUM ImageIndex "

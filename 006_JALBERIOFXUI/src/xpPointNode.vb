@@ -68,7 +68,7 @@ Public Class xpPointNode
         If moSWPort Is Nothing Then
         Else
             If moSWPort.Type = JALBERIO.Common.Devices.eChannelType.Analog Then
-                If moSWPort.Direction = JALBERIO.Common.Items.eDirection.eDirInput Then
+                If moSWPort.Direction = JALBERIO.Common.Items.eDirection.Input Then
                     ' An analog input port must be an AIPort or CType throws. An input without
                     ' a fixed type shows the alert icon.
                     If CType(moSWPort, AIPort).HasFixedType Then

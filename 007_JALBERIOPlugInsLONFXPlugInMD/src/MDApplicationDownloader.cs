@@ -251,7 +251,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
                     throw new DownloadException(-1, STR_FILE_SYSTEM_CORRUPTED);
 
                 changeOfControlProgID = false;
-                rc = LongOperationResult.success;
+                rc = LongOperationResult.SUCCESS;
             } catch (DownloadException e) {
                 Trace.WriteLine(e.StackTrace);
                 progrUpdate(progrListener, 0, STR_DOWNLOAD_FAILED + e.Message);
@@ -270,10 +270,10 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
 
             // An abort overrides every other result, success included.
             if (_bAbort)
-                rc = LongOperationResult.aborted;
+                rc = LongOperationResult.ABORTED;
 
             switch (rc) {
-                case LongOperationResult.success:
+                case LongOperationResult.SUCCESS:
                     try {
                         if (changeOfControlProgID)
                             _clonedDevice.reloadProfile();
@@ -282,7 +282,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
                         rc = LongOperationResult.communicationError;
                     }
                     break;
-                case LongOperationResult.aborted:
+                case LongOperationResult.ABORTED:
                     System.Diagnostics.Trace.WriteLine("operation aborted");
                     break;
                 // Tries to bring the device back online. If that works the result is deviceError,
@@ -311,7 +311,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
             // From here on abort() finds null and returns operationDone.
             _clonedDevice.Dispose();
             _clonedDevice = null;
-            if (rc == LongOperationResult.success) {
+            if (rc == LongOperationResult.SUCCESS) {
                 System.Windows.Forms.MessageBox.Show("To show correctly the CPs it's necessary to close and reopen this plug-in.", "Information", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information);
             }
         
@@ -593,7 +593,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
             LongOperationResult iRes;
             do {
                 iRes = targetDev.blockingSequentialFTPWrite(fileID, data);
-                if (iRes == LongOperationResult.success) {
+                if (iRes == LongOperationResult.SUCCESS) {
                     writtenData = data.Length;
                     bRetry = false;
                 } else {
@@ -619,7 +619,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
             LongOperationResult iRes;
             do {
                 iRes = targetDev.blockingRandomFTPWrite(fileID, 0, data);
-                if (iRes == LongOperationResult.success) {
+                if (iRes == LongOperationResult.SUCCESS) {
                     writtenData = data.Length;
                     bRetry = false;
                 } else {

@@ -17,7 +17,7 @@ Imports JALBERIO.Common.Utilities
 Friend Class ItemValuesManager
     Private m_changhedItems As New Dictionary(Of String, JALBERIO.FX.ISimulableItem)
     Private m_devApp As DeviceApplication = Nothing
-    Private m_unit As MeasureSystem = MeasureSystem.Metric
+    Private m_unit As MeasureSystem = MeasureSystem.SI
 
     Friend Sub LoadApplication(ByVal app As DeviceApplication)
         m_devApp = app
@@ -317,7 +317,7 @@ Friend Class ItemValuesManager
         ElseIf TypeOf item Is Objects.Output Then
             Dim outputItem As Objects.Output = CType(item, Objects.Output)
             If outputItem.DisplayWritable Then
-                Return eSimulDir.InputOutput
+                Return eSimulDir.InpOut
             Else
                 Return eSimulDir.Output
             End If

@@ -590,7 +590,7 @@ Public Class NewUIWatchManager
 
     Private Sub moWatchTabControl_TabMoved(ByVal sender As Object, ByVal e As DevComponents.DotNetBar.TabStripTabMovedEventArgs) Handles moWatchTabControl.TabMoved
         ' Tabs can't be reordered while the dispatcher is running.
-        If DispatcherState = FXSimulatorEngine.eDispState.Running Then
+        If DispatcherState = FXSimulatorEngine.eDispState.SimRun Then
             e.Cancel = True
         End If
 

@@ -185,7 +185,7 @@ Public Class Session
       If oProfile IsNot Nothing Then
          If oProfile.NVs IsNot Nothing Then
             For Each nv As DeviceNV In oProfile.NVs
-               If nv.Direction = eDirection.eInput AndAlso nv.Type Is Nothing AndAlso nv.IsConnected Then
+               If nv.Direction = eDirection.Input AndAlso nv.Type Is Nothing AndAlso nv.IsConnected Then
                   Return 1
                End If
             Next

@@ -135,7 +135,7 @@ Public Class WatchManager
         Dim oMeasureSystem As MeasureSystem = UoM.MeasureSystem.SI
         If Not (measureSystemNode Is Nothing) Then
             If measureSystemNode.InnerText = "US" Then
-                oMeasureSystem = UoM.MeasureSystem.USCustomary
+                oMeasureSystem = UoM.MeasureSystem.US
             End If
         End If
 
@@ -268,7 +268,7 @@ Public Class WatchManager
         ElseIf dir = eSimulDir.Output Then
             simOut = pGetSimulOut(item)
             If Not simOut Is Nothing Then
-                moDispatcher.AddWatch(simOut, eWatchMode.Normal)
+                moDispatcher.AddWatch(simOut, eWatchMode.Monitoring)
             End If
         End If
 
@@ -297,7 +297,7 @@ Public Class WatchManager
         ElseIf dir = eSimulDir.Output Then
             simOut = pGetSimulOut(item)
             If Not simOut Is Nothing Then
-                moDispatcher.AddWatch(simOut, eWatchMode.Normal)
+                moDispatcher.AddWatch(simOut, eWatchMode.Monitoring)
             End If
         End If
 
@@ -330,7 +330,7 @@ Public Class WatchManager
 
             ' Siamo alla fine della sessione con l'utente che ha rimosso degli item
             ' non loggabili; pulisco la coda delle rimovibili.
-            If moDispatcher.SimStatus = eDispState.STOPPED Then
+            If moDispatcher.SimStatus = eDispState.SimStop Then
                 moDispatcher.ClearRemovableFromWatchList()
             End If
         End If

@@ -189,10 +189,10 @@ Public Class Watch
        ''' </summary>
        Private Function pGetMode(ByVal simulDir As JALBERIO.FX.eSimulDir) As SpecialMode
            Dim eRet As SpecialMode
-           If simulDir = FX.eSimulDir.DIRECTION_FROM_SIM Then
-               eRet = SpecialMode.NOT_EDITABLE
-           ElseIf simulDir = FX.eSimulDir.DIRECTION_TO_SIM Then
-               eRet = SpecialMode.OVERRIDE
+           If simulDir = FX.eSimulDir.Output Then
+               eRet = SpecialMode.Read
+           ElseIf simulDir = FX.eSimulDir.Input Then
+               eRet = SpecialMode.Write
            End If
            Return eRet
        End Function

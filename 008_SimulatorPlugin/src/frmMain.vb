@@ -350,15 +350,15 @@ Partial Public Class FrmMain : Inherits Form
 
         Select Case state
 
-            Case eLoadingState.Connection
+            Case eLoadingState.StartLoadingConnections
                 sMsg = "Connection"
-            Case eLoadingState.DeviceInfo
+            Case eLoadingState.StartLoadingDeviceInfo
                 sMsg = "Device Info"
-            Case eLoadingState.DeviceProfile
+            Case eLoadingState.StartLoadingDeviceProfile
                 sMsg = "Profile"
-            Case eLoadingState.ObjectAndProfileApplied
+            Case eLoadingState.StopLoadingDeviceProfile
                 sMsg = "Object"
-            Case eLoadingState.PortsAndAllConnectionApplied
+            Case eLoadingState.StopLoadingPorts
                 sMsg = "Ports"
             Case Else
                 sMsg = ""
@@ -460,7 +460,7 @@ Partial Public Class FrmMain : Inherits Form
     Private Sub FrmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' Closing is refused while the dispatcher is running. Idle, Busy and Polling states all
         ' let the form close.
-        If moDispatcher.SimStatus = eDispState.Run Then
+        If moDispatcher.SimStatus = eDispState.SimRun Then
             MsgBox("Stop the simulation before exit!", MsgBoxStyle.Information)
             e.Cancel = True
             Return
@@ -509,7 +509,7 @@ Partial Public Class FrmMain : Inherits Form
 
         ' pDriveSimulation disables Step before a single step. The next tick re-enables it, so
         ' Step cannot be pressed again until the previous step has produced a tick.
-        If ((mLastCommand = eCommand.Step) Or (mLastCommand = eCommand.Pause)) Then
+        If ((mLastCommand = eCommand.SimStep) Or (mLastCommand = eCommand.Pause)) Then
             If Me.InvokeRequired Then
                 Me.Invoke(New ButtonItemUpdater(AddressOf pEnableButtonItem), TOOLBAR_PROCESSOR_NAME, PROCESSOR_BUTTON_STEP, True)
             Else
@@ -619,7 +619,7 @@ Partial Public Class FrmMain : Inherits Form
 
     Private Sub moWatchMngr_AddedWatch(ByVal watch As Watch) Handles moWatchMngr.AddedWatch
         ' Watches added while stopped are not logged until the next run.
-        If moDispatcher.SimStatus = eDispState.Run Then
+        If moDispatcher.SimStatus = eDispState.SimRun Then
             moLoggerMngr.Log(watch)
         End If
 
@@ -629,9 +629,9 @@ Partial Public Class FrmMain : Inherits Form
     Private Sub moWatchMngr_UpdatedWatch(ByVal watch As Watch) Handles moWatchMngr.UpdatedWatch
         ' Only a running simulation logs. Idle and Busy updates are ignored, and any other state,
         ' Polling included, shows a diagnostic message.
-        If (moDispatcher.SimStatus = eDispState.Run) Then
+        If (moDispatcher.SimStatus = eDispState.SimRun) Then
             moLoggerMngr.Log(watch)
-        ElseIf (moDispatcher.SimStatus = eDispState.Idle Or moDispatcher.SimStatus = eDispState.Busy) Then
+        ElseIf (moDispatcher.SimStatus = eDispState.SimStop Or moDispatcher.SimStatus = eDispState.SimStateCross) Then
 
         Else
             MsgBox("FrmMain:moWatchMngr_UpdatedWatch " & moDispatcher.SimStatus.ToString())
@@ -826,11 +826,11 @@ Partial Public Class FrmMain : Inherits Form
 
                 'Processor
             Case PROCESSOR_BUTTON_RUN
-                pDriveSimulation(eCommand.Run)
+                pDriveSimulation(eCommand.SimRun)
             Case PROCESSOR_BUTTON_STOP
-                pDriveSimulation(eCommand.Stop)
+                pDriveSimulation(eCommand.SimStop)
             Case PROCESSOR_BUTTON_STEP
-                pDriveSimulation(eCommand.Step)
+                pDriveSimulation(eCommand.SimStep)
             Case PROCESSOR_BUTTON_COMPILE
 
                 'WatchList
@@ -976,10 +976,10 @@ Partial Public Class FrmMain : Inherits Form
         Dim bStop As Boolean
 
         Select Case simulationState
-            Case eDispState.Run, eDispState.Busy
+            Case eDispState.SimRun, eDispState.SimStateCross
                 bStop = False
 
-            Case eDispState.Idle, eDispState.Polling
+            Case eDispState.SimStop, eDispState.SimOffline
                 bStop = True
         End Select
 
@@ -1419,7 +1419,7 @@ Partial Public Class FrmMain : Inherits Form
         tvHardware.Nodes.Clear()
 
         Dim oProfileNode As New DeviceProfileNode(devApp.Profile, TAB_NETWORK_NAME)
-        oProfileNode.DrawConnections(eConnectMode.Target)
+        oProfileNode.DrawConnections(eConnectMode.eInternal)
         oProfileNode.Expand()
         tvProfile.Nodes.Add(oProfileNode)
 
@@ -1468,8 +1468,8 @@ Partial Public Class FrmMain : Inherits Form
         mLastCommand = command
         ' Run locks the UI for the whole run. Step keeps the UI enabled and disables only Step,
         ' which the next clock tick re-enables.
-        If command = eCommand.Run Or command = eCommand.Step Then
-            If command = eCommand.Run Then
+        If command = eCommand.SimRun Or command = eCommand.SimStep Then
+            If command = eCommand.SimRun Then
                 pEnableUI(False)
             Else
                 pEnableUI(True)
@@ -1568,7 +1568,7 @@ Partial Public Class FrmMain : Inherits Form
                 pEnableUI(True)
 
             End If
-        ElseIf command = eCommand.Stop Then
+        ElseIf command = eCommand.SimStop Then
             moDispatcher.Execute(command)
             pEnableUI(True)
         Else
@@ -1585,7 +1585,7 @@ Partial Public Class FrmMain : Inherits Form
 
         If Not oProf Is Nothing Then
             For Each oDeviceNV As DeviceNV In oProf.NVs
-                If oDeviceNV.Direction = JALBERIO.Common.Items.eDirection.In AndAlso oDeviceNV.IsExported Then
+                If oDeviceNV.Direction = JALBERIO.Common.Items.eDirection.Input AndAlso oDeviceNV.IsExported Then
                     moDispatcher.WriteInput(oDeviceNV)
                 End If
             Next
@@ -1723,7 +1723,7 @@ Partial Public Class FrmMain : Inherits Form
         delMutex.WaitOne()
 
         If Not item Is Nothing Then
-            Dim val As Value = moDispatcher.AddWatch(item, eWatchMode.Query)
+            Dim val As Value = moDispatcher.AddWatch(item, eWatchMode.InstantWatching)
             If Not val Is Nothing Then
                 MsgBox("RetValue!" & CType(val, NumericValue).ToString)
             End If
@@ -1838,7 +1838,7 @@ Partial Public Class FrmMain : Inherits Form
     Private Sub moDetailMngr_ItemValueVisualized(ByVal item As JALBERIO.FX.ISimulableItem) Handles moDetailMngr.ItemValueVisualized
         If TypeOf item Is IApplicationItem Then
             Dim ItmTmp As IApplicationItem = CType(item, IApplicationItem)
-            If (ItmTmp.Direction = eDirection.Out) Then
+            If (ItmTmp.Direction = eDirection.Output) Then
             End If
         End If
 
@@ -2240,12 +2240,12 @@ Partial Public Class FrmMain : Inherits Form
             Dim devItem As JALBERIO.FX.Profiles.DeviceItem = CType(item, DeviceItem)
             ' Types can be changed only while the simulation is not running, and only for items
             ' whose type is not fixed.
-            If (Not devItem.HasFixedType And moDispatcher.SimStatus <> eDispState.Run) Then
+            If (Not devItem.HasFixedType And moDispatcher.SimStatus <> eDispState.SimRun) Then
                 cntx.SubItems(BTN_SET_TYPE).Visible = True
                 oEnableMenu = True
             End If
 
-        ElseIf TypeOf (item) Is AIPort And moDispatcher.SimStatus <> eDispState.Run Then
+        ElseIf TypeOf (item) Is AIPort And moDispatcher.SimStatus <> eDispState.SimRun Then
             Dim aip As AIPort = CType(item, AIPort)
             If Not aip.HasFixedType Then
                 cntx.SubItems(BTN_SET_TYPE).Visible = True
@@ -2283,7 +2283,7 @@ Partial Public Class FrmMain : Inherits Form
 
                         oEnableMenu = True
 
-                    Case eSimulDir.Output, eSimulDir.OnLine  'Output or On-Line
+                    Case eSimulDir.Output, eSimulDir.InpOut  'Output or On-Line
                         cntx.SubItems(BTN_ADD_WATCH).Visible = True
                         oEnableMenu = True
                 End Select
@@ -2505,10 +2505,10 @@ Partial Public Class FrmMain : Inherits Form
         ' simulation and waits until the dispatcher reports Idle, so no frames arrive while the
         ' log is written. Then it clears the log, restarts and waits for Run. The calling thread
         ' is blocked while it waits.
-        If moDispatcher.SimStatus = eDispState.Run Then
-            moDispatcher.Execute(eCommand.Stop)
+        If moDispatcher.SimStatus = eDispState.SimRun Then
+            moDispatcher.Execute(eCommand.SimStop)
 
-            While moDispatcher.SimStatus <> eDispState.Idle
+            While moDispatcher.SimStatus <> eDispState.SimStop
 
             End While
 
@@ -2516,8 +2516,8 @@ Partial Public Class FrmMain : Inherits Form
 
             moLoggerMngr.Clear(True)
 
-            moDispatcher.Execute(eCommand.Run)
-            While moDispatcher.SimStatus <> eDispState.Run
+            moDispatcher.Execute(eCommand.SimRun)
+            While moDispatcher.SimStatus <> eDispState.SimRun
 
             End While
         End If

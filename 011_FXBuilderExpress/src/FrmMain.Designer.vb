@@ -131,7 +131,7 @@ Partial Class FrmMain
         Me.moSkinMngr.TabHeaderFont = New System.Drawing.Font("Tahoma", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.moSkinMngr.TabIndex = 4
         Me.moSkinMngr.TextColor = System.Drawing.Color.Red
-        Me.moSkinMngr.Unit = JALBERIO.Common.Units.MeasurementSystem.Inch
+        Me.moSkinMngr.Unit = JALBERIO.Common.Units.MeasurementSystem.Secondary
         '
         'picLogo
         '

@@ -32,7 +32,7 @@ Partial Public Class FrmUnit
     End Property
 
     Private Sub FrmUnit_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If mUnit = MeasurementSystem.ISystem Then
+        If mUnit = MeasurementSystem.Primary Then
             rdMetric.Checked = True
         Else
             rdUS.Checked = True
@@ -58,9 +58,9 @@ Partial Public Class FrmUnit
     ''' </summary>
     Private Sub rdMetric_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdMetric.CheckedChanged
         If rdMetric.Checked Then
-            mUnit = MeasurementSystem.ISystem
+            mUnit = MeasurementSystem.Primary
         Else
-            mUnit = MeasurementSystem.USSystem
+            mUnit = MeasurementSystem.Secondary
         End If
         pEnableDisableInfo()
     End Sub

@@ -179,7 +179,7 @@ namespace CommGalvoZoExpress {
             // ADD_REQUEST_MODE queues calls from other threads instead of running them at once.
             // The queue is drained in _uiTimer_Tick, so _startTimer must follow this.
             _uiInvoker = new UIInvoker(this);
-            _uiInvoker.mode = UIInvoker.Mode.ADD_REQUEST_MODE;
+            _uiInvoker.mode = UIInvoker.Mode.CalledFromOutside;
             
             // run repetitive ui task such as the tooltip popup
             _startTimer();
@@ -197,8 +197,8 @@ namespace CommGalvoZoExpress {
                 _plugInfoToMoreInfo = new Hashtable();
             }
 
-            string plugInIconNoPlugInActive = plugInType.getImagePath((ImageType.ICON_64x64));
-            string plugInIconPlugInActive = plugInType.getImagePath((ImageType.ICON_64x64_GREEN));
+            string plugInIconNoPlugInActive = plugInType.getImagePath((ImageType.ICON));
+            string plugInIconPlugInActive = plugInType.getImagePath((ImageType.ICON_ACTIVE));
 
             PlugInInfoExtended plugInInfoExt = new PlugInInfoExtended();
             
@@ -707,7 +707,7 @@ namespace CommGalvoZoExpress {
             _pendingScanRequestID = -1;
 
             switch(opStatus){
-                case LongOperationResult.COMPLETED:
+                case LongOperationResult.SUCCESS:
                     // On COMPLETED, eventParameters holds the scan's own result, which can itself
                     // be ABORTED when the user stopped it midway.
                     LongOperationResult requestRes = (LongOperationResult)eventParameters;
@@ -716,7 +716,7 @@ namespace CommGalvoZoExpress {
                             progrDetails.actionDescr = STR_SCAN_NETWORK_ABORTED;
                             _uiAddLoggedEvent(LOG_LEVEL_WARNING_MEDIUM, STR_SCAN_NETWORK_ABORTED);
                             break;
-                        case LongOperationResult.COMPLETED:
+                        case LongOperationResult.SUCCESS:
                             progrDetails.actionDescr = STR_SCAN_NETWORK_COMPLETED;
                             _uiAddLoggedEvent(LOG_LEVEL_INFORMATION, STR_SCAN_NETWORK_COMPLETED);
                             break;
@@ -827,7 +827,7 @@ namespace CommGalvoZoExpress {
             uiStatus = UIStatus.IDLE;
             
             switch(operationResult){
-                case LongOperationResult.COMPLETED:
+                case LongOperationResult.SUCCESS:
                     ManagedDevice mDev = (ManagedDevice)result;
                     _updateDeviceIcons(mDev);
 
@@ -962,7 +962,7 @@ namespace CommGalvoZoExpress {
                     string logDescr;
                     bool bOpSucceeded = false;
                     switch(opStatus){
-                        case LongOperationResult.COMPLETED:
+                        case LongOperationResult.SUCCESS:
                             bOpSucceeded = (bool)eventParameters;
                             break;
                     }
@@ -1442,11 +1442,11 @@ namespace CommGalvoZoExpress {
                     logLevel=LOG_LEVEL_WARNING_LOW;
                     logStr = string.Format(STR_PROFILE_CHANGED_FRM1, arg.senderNeuronId);
                     break;
-                case LonPlugInOperationStatus.DEVICE_BECOME_ABSENT:
+                case LonPlugInOperationStatus.DEVICE_ABSENT:
                     logLevel=LOG_LEVEL_WARNING_HIGH;
                     logStr = string.Format(STR_DEVICE_BECOME_ABSENT_FRM1, arg.senderNeuronId);
                     break;
-                case LonPlugInOperationStatus.DEVICE_BECOME_CORRUPTED:
+                case LonPlugInOperationStatus.PROFILE_CORRUPTED:
                     logLevel=LOG_LEVEL_WARNING_HIGH;
                     logStr = string.Format(STR_PROFILE_CORRUPTED_FRM1, arg.senderNeuronId);
                     break;

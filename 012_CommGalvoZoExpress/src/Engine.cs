@@ -487,7 +487,7 @@ namespace CommGalvoZoExpress
 			longOp.progress+=progressListener;
 
 			longOp.execute(new LongOperationWithArgs(this._launchPlugIn), dev);
-			return LongOperationResult.working;	// working!
+			return LongOperationResult.IN_PROGRESS;	// working!
 		}
 		public void abortCurrentAction()
 		{
@@ -505,12 +505,12 @@ namespace CommGalvoZoExpress
 			ManagedDevice mDev=this.launchPlugIn(progrListener,(INetworkDevice)opArgs[0]);
 			if (mDev==null) 
 			{
-				result.opStatus=LongOperationResult.aborted;
+				result.opStatus=LongOperationResult.ABORTED;
 				result.opResult=null;
 			}
 			else
 			{
-				result.opStatus=LongOperationResult.success;
+				result.opStatus=LongOperationResult.SUCCESS;
 				result.opResult=mDev;
 			}
 			return result;

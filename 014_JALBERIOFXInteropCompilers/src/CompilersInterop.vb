@@ -262,7 +262,7 @@ Public Class CompilersInterop
 			ElseIf TypeOf table Is GlobalDescriptorTable Then
 				' Any global descriptor table that is not regular is taken as the variable
 				' one.
-				If CType(table, GlobalDescriptorTable).DescriptorID = eAreaType.RegularArea Then
+				If CType(table, GlobalDescriptorTable).DescriptorID = eAreaType.Fixed_Area Then
 					eaOldRgDescTbl = CType(table, GlobalDescriptorTable)
 				Else
 					eaOldVarDescTbl = CType(table, GlobalDescriptorTable)
@@ -277,7 +277,7 @@ Public Class CompilersInterop
 				displayTbls(i) = CType(dispNVO(i), DisplayArea)
 
 				' Only displays that have a variable area take part in the variable-area pass.
-				If Not dispNVO(i).Area(eAreaType.VariableArea) Is Nothing Then
+				If Not dispNVO(i).Area(eAreaType.Variable_Area) Is Nothing Then
 					ReDim Preserve displayTblsNVO(dispCompiled)
 					displayTblsNVO(dispCompiled) = CType(dispNVO(i), DisplayArea)
 					dispCompiled += 1
@@ -285,8 +285,8 @@ Public Class CompilersInterop
 			Next
 		End If
 
-		descriptorCompiled = ApplicationCompiler.CompileDescriptorsTable(displayTbls, eAreaType.RegularArea)
-		areaCompiled = ApplicationCompiler.CompileAreasTable(displayTbls, eAreaType.RegularArea)
+		descriptorCompiled = ApplicationCompiler.CompileDescriptorsTable(displayTbls, eAreaType.Fixed_Area)
+		areaCompiled = ApplicationCompiler.CompileAreasTable(displayTbls, eAreaType.Fixed_Area)
 		extAppSizeDescSec = descriptorCompiled.Length * DESCRIPTOR_SIZE
 
 		' Update the reference of the area for the descriptor table
@@ -349,7 +349,7 @@ Public Class CompilersInterop
 			' existing one is extended the same way as the fixed area.
 			If eaGblVarArea Is Nothing Then
 				' Compile Global Area need a array
-				NVOGlobalInfo(0) = ApplicationCompiler.CompileGlobalArea(displayTblsNVO, eAreaType.VariableArea)
+				NVOGlobalInfo(0) = ApplicationCompiler.CompileGlobalArea(displayTblsNVO, eAreaType.Variable_Area)
 				globalDsc = ApplicationCompiler.CompileGlobalDescriptorsTable(NVOGlobalInfo)
 
 				' Update the Descriptor table with new information
@@ -393,8 +393,8 @@ Public Class CompilersInterop
 				' ************************************
 				' *** COMPILE THE DISPLAY AREA VAR ***
 				' ************************************
-				displayDscNVO = ApplicationCompiler.CompileDescriptorsTable(displayTblsNVO, eAreaType.VariableArea)
-				areasTblsNVO = ApplicationCompiler.CompileAreasTable(displayTblsNVO, eAreaType.VariableArea)
+				displayDscNVO = ApplicationCompiler.CompileDescriptorsTable(displayTblsNVO, eAreaType.Variable_Area)
+				areasTblsNVO = ApplicationCompiler.CompileAreasTable(displayTblsNVO, eAreaType.Variable_Area)
 
 				extAppSizeDescSec = displayDscNVO.Length * DESCRIPTOR_SIZE
 

@@ -216,7 +216,7 @@ namespace JALBERIO.FX.AddressBooks
             else if (string.Compare(serviceID, WEB_SERVICE_ID) == 0)
                 eRet = eServiceType.Web;
             else if (string.Compare(serviceID, PRINTER_SERVICE_ID) == 0)
-                eRet = eServiceType.File;
+                eRet = eServiceType.Printer;
             return eRet;
         }
     }

@@ -49,7 +49,7 @@ namespace JALBERIO.FX.AddressBooks
                 PropertyTypes p = PropertyTypes.PEOPLE;
                 if (meServiceType == eServiceType.Fax || meServiceType == eServiceType.Sms)
                     p = PropertyTypes.BINDABLE;
-                else if (meServiceType == eServiceType.Email || meServiceType == eServiceType.File
+                else if (meServiceType == eServiceType.Email || meServiceType == eServiceType.Printer
                     || meServiceType == eServiceType.Web)
                     p = PropertyTypes.PEOPLE;
                 return p;

@@ -48,39 +48,39 @@ Public Class ExpressSkinDataProvider
         Dim devProfile As IDeviceProfile
         ' An unhandled level or request type shows a message box and returns Nothing.
         Select Case refUri.Level
-            Case APDRefUri.APDRequestLevel.NETWORK_LEVEL
+            Case APDRefUri.APDRequestLevel.Network
                 ' Convert.ToInt16 throws OverflowException for indexes outside the Int16 range.
                 iIndex = Convert.ToInt16(refUri.Index)
-                If refUri.Type = APDRefUri.APDRequestType.APD_DATA Then
+                If refUri.Type = APDRefUri.APDRequestType.CpPoint Then
                     myItem = _retrieveItemFromNetwork(_app.NetworkProfile, JALBERIO.FX.eVarType.NETWORK_ITEM, iIndex, Nothing)
-                ElseIf refUri.Type = APDRefUri.APDRequestType.APD_INTERNALDATA Then
+                ElseIf refUri.Type = APDRefUri.APDRequestType.CpFieldPoint Then
                     aSubIndexes = _convertArray(refUri.SubIndexes)
                     myItem = _retrieveItemFromNetwork(_app.NetworkProfile, JALBERIO.FX.eVarType.NETWORK_ITEM, iIndex, aSubIndexes)
                 Else
                     MsgBox("ExpressSkinDataProvider_retrieveItem: network item type to manage")
                 End If
 
-            Case APDRefUri.APDRequestLevel.DEVICE_LEVEL
+            Case APDRefUri.APDRequestLevel.Device
                 iDev = Convert.ToInt16(refUri.DeviceIndex)
                 devProfile = _retrieveDeviceProfile(_app.DeviceApplications, iDev)
                 iIndex = Convert.ToInt16(refUri.Index)
-                If refUri.Type = APDRefUri.APDRequestType.APD_DATA Then
+                If refUri.Type = APDRefUri.APDRequestType.CpPoint Then
                     myItem = _retrieveItemFromDeviceProfile(devProfile, iIndex, Nothing)
-                ElseIf refUri.Type = APDRefUri.APDRequestType.APD_INTERNALDATA Then
+                ElseIf refUri.Type = APDRefUri.APDRequestType.CpFieldPoint Then
                     aSubIndexes = _convertArray(refUri.SubIndexes)
                     myItem = _retrieveItemFromDeviceProfile(devProfile, iIndex, aSubIndexes)
                 Else
                     MsgBox("ExpressSkinDataProvider_retrieveItem: device item type to manage")
                 End If
 
-            Case APDRefUri.APDRequestLevel.OBJECT_LEVEL
+            Case APDRefUri.APDRequestLevel.Object
                 iDev = Convert.ToInt16(refUri.DeviceIndex)
                 Dim iObj As Int16 = Convert.ToInt16(refUri.ObjectIndex)
                 appObj = _retrieveAppObject(_app.DeviceApplications, iDev, iObj)
                 iIndex = Convert.ToInt16(refUri.Index)
-                If refUri.Type = APDRefUri.APDRequestType.OBJ_DYN_CP_DATA Then
+                If refUri.Type = APDRefUri.APDRequestType.CpPoint Then
                     myItem = _retrieveItemFromAppObj(appObj, iIndex, Nothing)
-                ElseIf refUri.Type = APDRefUri.APDRequestType.OBJ_DYN_CP_INTERNAL_DATA Then
+                ElseIf refUri.Type = APDRefUri.APDRequestType.CpFieldPoint Then
                     aSubIndexes = _convertArray(refUri.SubIndexes)
                     myItem = _retrieveItemFromAppObj(appObj, iIndex, aSubIndexes)
                 Else
@@ -270,19 +270,19 @@ Public Class ExpressSkinDataProvider
         Get
             ' Any other stored value falls through and returns the default of MeasurementSystem.
             Select Case _eUoMSet
-                Case JALBERIO.Common.UoM.MeasureSystem.METRIC
-                    Return JALBERIO.Common.Units.MeasurementSystem.METRIC
-                Case JALBERIO.Common.UoM.MeasureSystem.IMPERIAL
-                    Return JALBERIO.Common.Units.MeasurementSystem.IMPERIAL
+                Case JALBERIO.Common.UoM.MeasureSystem.SI
+                    Return JALBERIO.Common.Units.MeasurementSystem.Primary
+                Case JALBERIO.Common.UoM.MeasureSystem.US
+                    Return JALBERIO.Common.Units.MeasurementSystem.Secondary
             End Select
         End Get
         Set(ByVal Value As JALBERIO.Common.UoM.eMeasureSystem)
 
             Select Case Value
-                Case JALBERIO.Common.Units.MeasurementSystem.METRIC
-                    _eUoMSet = JALBERIO.Common.UoM.MeasureSystem.METRIC
-                Case JALBERIO.Common.Units.MeasurementSystem.IMPERIAL
-                    _eUoMSet = JALBERIO.Common.UoM.MeasureSystem.IMPERIAL
+                Case JALBERIO.Common.Units.MeasurementSystem.Primary
+                    _eUoMSet = JALBERIO.Common.UoM.MeasureSystem.SI
+                Case JALBERIO.Common.Units.MeasurementSystem.Secondary
+                    _eUoMSet = JALBERIO.Common.UoM.MeasureSystem.US
             End Select
 
             ' Every cached variable is switched, so all values shown afterwards use the new

@@ -8,7 +8,7 @@ Imports JALBERIO.Skin.RefUri
 ''' </summary>
 Public MustInherit Class SkinVariable
     Private _sID As String
-    Protected _eUoMSet As MeasureSystem = MeasureSystem.International
+    Protected _eUoMSet As MeasureSystem = MeasureSystem.SI
 
     Public Sub New(ByVal id As String)
         _sID = id
@@ -113,7 +113,7 @@ Public Class ItemSkinVariable
     Public ReadOnly Property OriginalValue() As IValue
         Get
             If TypeOf _item.Value Is INumericValue Then
-                CType(_item.Value, INumericValue).System = MeasureSystem.International
+                CType(_item.Value, INumericValue).System = MeasureSystem.SI
             End If
             Return _item.Value
         End Get

@@ -139,7 +139,7 @@ namespace JALBERIO.PlugIns
 		/// </summary>
 		public void rescanAllPlugIn()
 		{
-			pOperationStatus = LongOperationResult.inProgress;
+			pOperationStatus = LongOperationResult.IN_PROGRESS;
 			fireProgress(0, STR_RESCAN_STARTED);
 			// Every rescan starts by unloading all earlier domains, so info objects handed out
 			// before become unusable and calls through them fail.

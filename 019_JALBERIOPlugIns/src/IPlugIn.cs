@@ -6,8 +6,8 @@ namespace JALBERIO.PlugIns
 {
     public enum ImageType {ICON, PREVIEW, BIG_IMAGE, ICON_ACTIVE,
         // Members the callers use under these names.
-        small = ICON, preview = PREVIEW, big = BIG_IMAGE, small_active = ICON_ACTIVE,
-        ICON_64x64 = ICON, ICON_64x64_GREEN = ICON_ACTIVE}
+        
+        }
     /// <summary>
     /// A launched plug-in with its own main form; canClose tells the host whether it may be closed
     /// now.

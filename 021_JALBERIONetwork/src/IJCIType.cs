@@ -19,16 +19,6 @@ namespace JALBERIO.Network
         UNKNOWN,
         UNSUPPORTED,
         Array,
-        DOUBLE = NUMERIC,
-        Basic = NUMERIC,
-        Numeric = NUMERIC,
-        ENUM_STATE = ENUM,
-        Enum = ENUM,
-        MUTABLE = TEXTUAL,
-        Text = TEXTUAL,
-        Textual = TEXTUAL,
-        Structure = STRUCT,
-        Unknown = UNKNOWN
     }
 
     /// <summary>

@@ -4,8 +4,4 @@
 Public Enum SpecialMode
     Read = 0
     Write = 1
-
-    ' Members the callers use under these names.
-    NOT_EDITABLE = Read
-    OVERRIDE = Write
 End Enum

@@ -18,8 +18,6 @@ Public Interface ISessionSerializer
         ''' Open treats any value other than Save as Load.
         ''' </summary>
         Save = 1
-        Read = Load
-        Write = Save
     End Enum
 
 

@@ -73,7 +73,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 
             // Echo skips the key check, and the call returns only after the engine has run this
             // request. Callers get the key only once that round trip completes.
-            blockingNOP(_exclusiveModeKey, NOPDeepth.Echo);
+            blockingNOP(_exclusiveModeKey, NOPDeepth.QUEUE_ONLY);
 
             return _exclusiveModeKey;
         }
@@ -204,7 +204,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
         {
             // Echo and ProtocolStack_level are allowed with any key. Deeper levels require the
             // current exclusive key.
-            if (deepth != NOPDeepth.ProtocolStack_level && deepth != NOPDeepth.Echo)  _checkRights(exclusiveAccessKey);
+            if (deepth != NOPDeepth.TOUCH_ENGINE && deepth != NOPDeepth.QUEUE_ONLY)  _checkRights(exclusiveAccessKey);
 
             // This call waits for completion. It blocks until earlier requests from this client on
             // the engine have been processed.
@@ -217,7 +217,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
             _checkIfStandardMode();
             // Passes the current key, which is always -1 here because standard mode was just
             // checked.
-            blockingNOP(_exclusiveModeKey, NOPDeepth.Echo);
+            blockingNOP(_exclusiveModeKey, NOPDeepth.QUEUE_ONLY);
         }
 
         //----------------------------------------------------------------------
@@ -231,7 +231,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
         public long asynchNOP(AsynchRequestEvent result, NOPDeepth deepth)
         {
             // Unlike the blocking form, deeper levels need standard mode here rather than a key.
-            if (deepth != NOPDeepth.ProtocolStack_level && deepth != NOPDeepth.Echo)  _checkIfStandardMode();
+            if (deepth != NOPDeepth.TOUCH_ENGINE && deepth != NOPDeepth.QUEUE_ONLY)  _checkIfStandardMode();
 
             // Returns the request ID at once. The result is delivered to 'result' on completion,
             // and the ID can be passed to cancelRequest.
@@ -286,15 +286,15 @@ namespace JALBERIO.Network.LON.LoomWrapper
 
             switch (deepth)
             {
-                case NOPDeepth.Echo:
+                case NOPDeepth.QUEUE_ONLY:
                     break;
-                case NOPDeepth.CommunicationProcessor_level:
+                case NOPDeepth.TOUCH_NETWORK:
                     // An exception thrown here reaches the caller through the engine.
                     throw new Exception("Not supported for a NetworkInterface");
 
                 //both implies:
-                case NOPDeepth.Enhanced_LON_NOP:
-                case NOPDeepth.ProtocolStack_level:
+                case NOPDeepth.TOUCH_DEVICE:
+                case NOPDeepth.TOUCH_ENGINE:
                     _loomClient.NOP();
                     break;
 

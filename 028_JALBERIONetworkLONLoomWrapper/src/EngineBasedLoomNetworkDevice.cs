@@ -327,13 +327,13 @@ namespace JALBERIO.Network.LON.LoomWrapper
 			NOPDeepth deepth = (NOPDeepth)args[0];
 			switch(deepth)
 			{
-				case NOPDeepth.None:
+				case NOPDeepth.QUEUE_ONLY:
 					break;
-				case NOPDeepth.Ping:
-				case NOPDeepth.Internal:
+				case NOPDeepth.TOUCH_DEVICE:
+				case NOPDeepth.TOUCH_NETWORK:
 					loomDevice.ping();
 					break;
-				case NOPDeepth.Native:
+				case NOPDeepth.TOUCH_ENGINE:
 					loomDevice.NOP();
 					break;
 				default:
@@ -380,7 +380,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 			if(progress != null)loomDevice.progress -= progress;
 			// The native boolean is mapped to Success or Failure; exceptions propagate to the
 			// engine caller.
-			return res ? LongOperationResult.Success : LongOperationResult.Failure;
+			return res ? LongOperationResult.SUCCESS : LongOperationResult.FAILED;
 		}
 
 		private object _getStatusService()

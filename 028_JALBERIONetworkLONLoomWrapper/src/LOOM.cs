@@ -204,7 +204,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                          _typeIndex == SNVT_str_int ||
                          _typeIndex == SNVT_char_asc))
                     {
-                        tc = TypeCategory.MUTABLE;
+                        tc = TypeCategory.TEXTUAL;
                     }
                     else
                         if (_bReducedTypeInfo)
@@ -225,11 +225,11 @@ namespace JALBERIO.Network.LON.LoomWrapper
                             {
                                 if (_nlxValue[0].Enums == null) //NumericRange
                                 {
-                                    tc = TypeCategory.DOUBLE;
+                                    tc = TypeCategory.NUMERIC;
                                 }
                                 else
                                 {
-                                    tc = TypeCategory.ENUM_STATE;
+                                    tc = TypeCategory.ENUM;
                                 }
                             }
                         }
@@ -244,10 +244,10 @@ namespace JALBERIO.Network.LON.LoomWrapper
 			{
 				switch (_fieldType)
 				{
-					case (NLX.Converter.FieldType.CP):
-						return NetworkVarType.CONFIGURATION_PROPERTY;
+					case (NLX.Converter.FieldType.CpT):
+						return NetworkVarType.CP;
 					case (NLX.Converter.FieldType.Nv):
-						return NetworkVarType.NETWORK_VARIABLE;
+						return NetworkVarType.NV;
 					default:
 						throw new Exception ("CODE ERROR");
 				}
@@ -338,9 +338,9 @@ namespace JALBERIO.Network.LON.LoomWrapper
                 if (field.Items !=null)         //complex struct type
                     tc = TypeCategory.STRUCT;
                 else if (field.Enums != null)   //state list scalar
-                    tc = TypeCategory.ENUM_STATE;
+                    tc = TypeCategory.ENUM;
                 else                            //number scalar
-                    tc = TypeCategory.DOUBLE;
+                    tc = TypeCategory.NUMERIC;
 
                 return tc;
             }
@@ -429,7 +429,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                 // A configuration property whose size is inherited can only be decoded when the
                 // network variable it belongs to is known. nvLonIndex is -1 when that variable is
                 // unknown, and then the plain lookup is used instead.
-                if (_fieldType == NLX.Converter.FieldType.CP &&
+                if (_fieldType == NLX.Converter.FieldType.CpT &&
                     isCPSizeInherited(_typeScope, _typeIndex) && 
                     _nvLonIndex != -1)
                 {
@@ -697,7 +697,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 		public IJCIValue createInstance (string valueAsString)
 		{
             // Textual types skip the converter and are encoded directly from the string.
-            if (this.category == TypeCategory.MUTABLE)
+            if (this.category == TypeCategory.TEXTUAL)
             {
                 byte[] rawData = NLXSynchroValue.MakeRawDataForTextual(valueAsString, this.typeIndex);
                 return new NLXValue(this, rawData);
@@ -709,7 +709,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 		{
 			get 
 			{ 
-				if (this.category == TypeCategory.DOUBLE)
+				if (this.category == TypeCategory.NUMERIC)
 				{
 					return this.createInstance (_nlxSynchroValue.getMaxForField (null).ToString());
 				}
@@ -722,7 +722,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
         {
 			get 
 			{ 
-				if (this.category == TypeCategory.DOUBLE)
+				if (this.category == TypeCategory.NUMERIC)
 				{
 					return this.createInstance (_nlxSynchroValue.getMinForField (null).ToString());
 				}
@@ -763,7 +763,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 		{
 			get 
 			{
-				if (category != TypeCategory.ENUM_STATE) //root
+				if (category != TypeCategory.ENUM) //root
 					return null;
 				return new NLXEnumStateCollection (this, null);
 			}
@@ -855,7 +855,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 		{
 			get 
 			{ 
-				if (category == TypeCategory.DOUBLE)
+				if (category == TypeCategory.NUMERIC)
 					return createInstance (_rootType._nlxSynchroValue.getMaxForField (_indexes).ToString());
 				else
 					return null;
@@ -866,7 +866,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 		{
 			get
 			{
-				if (category == TypeCategory.DOUBLE)
+				if (category == TypeCategory.NUMERIC)
 					return createInstance (_rootType._nlxSynchroValue.getMinForField (_indexes).ToString());
 				else
 					return null;
@@ -877,7 +877,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 		{
 			get 
 			{ 
-				if (category != TypeCategory.ENUM_STATE)
+				if (category != TypeCategory.ENUM)
 					return null;
 				return new NLXEnumStateCollection (_rootType, _indexes);
 			}
@@ -978,7 +978,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 
 		public double ToNumeric()
 		{
-			if (_type.category != TypeCategory.DOUBLE)
+			if (_type.category != TypeCategory.NUMERIC)
 				throw new Exception ("ToNumeric method not supported.\nOnly numeric type can be converted to double.");
 
 			// Reads the shared decoded value, which holds whatever bytes were decoded last on this
@@ -1058,7 +1058,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 				        theDetails[5,0] = NLXType.STR_NOTYPEINFO; 
 				        theDetails[5,1] = NLXType.STR_NOTYPEINFO_DETAILS; 
                         break;
-                    case (TypeCategory.MUTABLE):
+                    case (TypeCategory.TEXTUAL):
                         theDetails = new string[7, 2];
                         theDetails[0,0] = NLXType.STR_NAME; 
                         theDetails[0,1] = NLXSynchroValue.MakeStringSNVTName (_type._nlxSynchroValue.typeIndex); 
@@ -1077,7 +1077,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                         theDetails[6,1] = AsciiByteConverter.bytes2HexAscii (rawData); 
                         break;
 
-                    case (TypeCategory.DOUBLE):
+                    case (TypeCategory.NUMERIC):
                         theDetails = new string[8,2];
                         // Row 0 holds the field name and row 1 the type index. Their labels are
                         // set after the other rows.
@@ -1102,7 +1102,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
                         theDetails[0,0] = NLXType.STR_SNVT_TYPE; 
                         theDetails[1,0] = NLXType.STR_TYPE_INDEX; 
                         break;
-                    case (TypeCategory.ENUM_STATE):
+                    case (TypeCategory.ENUM):
                         theDetails = new string[5,2];
                         field = _type._nlxSynchroValue._nlxValue[0];
                         theDetails[0,0] = NLXType.STR_SNVT_TYPE; 

@@ -92,7 +92,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
         protected override IJCIType createType()
         {
             // applicable for bool only
-            return new NLXType(NLX.Converter.FieldType.ftBool, TypeIndex, null, 0, _rawDataLength);
+            return new NLXType(NLX.Converter.FieldType.Nv, TypeIndex, null, 0, _rawDataLength);
         }
 
     }

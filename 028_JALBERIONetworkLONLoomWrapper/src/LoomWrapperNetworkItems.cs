@@ -524,7 +524,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
         /// <param name="netVar"> the poresent object</param>
         /// <param name="measurementSystemIndex"> the measurement system index to be used by converter</param>
         public LoomLonNV(BelraVexNetworkVariable netVar, int measurementSystemIndex)
-            : base(FieldType.eVariable, netVar.id, (int)netVar.classId, measurementSystemIndex)
+            : base(FieldType.Nv, netVar.id, (int)netVar.classId, measurementSystemIndex)
         {
             _netVar = netVar;
         }
@@ -842,7 +842,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
         /// <param name="cp"></param>
         /// <param name="measurementSystemIndex"></param>
         public LoomLonCP(BelraVexConfiguration cp, string programID, int measurementSystemIndex)
-            : base(FieldType.eConfig, programID, cp.typeScope, cp.id, (int)cp.classId, measurementSystemIndex)
+            : base(FieldType.CpT, programID, cp.typeScope, cp.id, (int)cp.classId, measurementSystemIndex)
         {
             _cp = cp;
         }

@@ -37,7 +37,7 @@ return _rootType._nlxSynchroValue.getValueAsString(_rawData, _indexes, true);
 		{
 			// Only Basic fields convert; enum, array and structured fields throw here rather than
 			// returning a number.
-			if(VarType.category != JALBERIO.Network.TypeCategory.Basic) throw new Exception("ToNumeric method not supported.\nOnly numeric type can be converted to double.");
+			if(VarType.category != JALBERIO.Network.TypeCategory.NUMERIC) throw new Exception("ToNumeric method not supported.\nOnly numeric type can be converted to double.");
                 NLX.Converter.StructuredValue sval = _rootType._nlxSynchroValue.getStructuredValue(_rawData, _indexes);
 			double val = NLXSynchroValue.FieldToDouble(sval);
 			return val;
@@ -79,12 +79,12 @@ return _rootType._nlxSynchroValue.getValueAsString(_rawData, _indexes, true);
 						details[1, 0] = "TypeIndex";
 						details[2, 0] = "Direction";
 						break;
-					case JALBERIO.Network.TypeCategory.Unknown:
+					case JALBERIO.Network.TypeCategory.UNKNOWN:
                			details = new string[1,2];
 						details[0,0] = "No type info";
 						details[0,1] = "verify your catalog settings";
 						break;
-					case JALBERIO.Network.TypeCategory.Basic: /* LonBasic */
+					case JALBERIO.Network.TypeCategory.NUMERIC: /* LonBasic */
 						details = new string[8,2];
 						details[3, 0] = 	"Value";
                         NLX.Converter.StructuredValue sval = _rootType._nlxSynchroValue.getStructuredValue(_rawData, _indexes);
@@ -111,7 +111,7 @@ return _rootType._nlxSynchroValue.getValueAsString(_rawData, _indexes, true);
 						else
 							details[3, 1] = "No value";
 						break;
-					case JALBERIO.Network.TypeCategory.Enum:
+					case JALBERIO.Network.TypeCategory.ENUM:
 						details = new string[5,2];
 						NLX.Converter.StructuredValue sv = _rootType._nlxSynchroValue.getStructuredValue(_rawData, _indexes);
 						details[0,0] = "Name";

@@ -37,7 +37,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 
         protected virtual IJCIType createType()
         {
-            return new NLXType(_bConfigProperty ? NLX.Converter.FieldType.CP : NLX.Converter.FieldType.Nv,
+            return new NLXType(_bConfigProperty ? NLX.Converter.FieldType.CpT : NLX.Converter.FieldType.Nv,
                 TypeIndex, null, 0, _rawDataLength);
         }
 
@@ -172,7 +172,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 
         protected override IJCIType createType()
         {
-            return new NLXType(NLX.Converter.FieldType.CP, TypeIndex, _programID, _typeScope, _rawDataLength, _nvLonIndex, _nvTypeIndex);
+            return new NLXType(NLX.Converter.FieldType.CpT, TypeIndex, _programID, _typeScope, _rawDataLength, _nvLonIndex, _nvTypeIndex);
         }
 
         public ILonNVs NVs { get { return _nvs; } }

@@ -125,26 +125,26 @@ namespace JALBERIO.FXCommProBacNet.UI.Application
             ComboBoxItem Messages = new ComboBoxItem("cmbLogger", "");
             Messages.Name = "cmbLogger";
             _logger.SetControlReference(Messages);
-            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(Messages, eDimension.NinetyFive));
+            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(Messages, eDimension.Percentage_95));
 
             ButtonItem btnSave = new ButtonItem();
             btnSave.Image = Resources.save;
             btnSave.Click += new System.EventHandler(this.btnSave_Click);
-            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(btnSave, eDimension.Five));
+            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(btnSave, eDimension.Percentage__5));
 
             ButtonItem btnClear = new ButtonItem();
             btnClear.Image = Resources.trash;
             btnClear.Click += new System.EventHandler(this.btnClear_Click);
-            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(btnClear, eDimension.Five));
+            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(btnClear, eDimension.Percentage__5));
 
             // Each call adds one panel to the layout, with the given width share; the item shares
             // inside it add up to 100, for example 95 + 5 + 5 would not.
-            _AddStatusBarToLayoutManager(StatusBarControlsList, eDimension.Forty);
+            _AddStatusBarToLayoutManager(StatusBarControlsList, eDimension.Percentage_40);
 
 
             // This panel is added with no items.
             StatusBarControlsList = new List<KeyValuePair<BaseItem, eDimension>>();
-            _AddStatusBarToLayoutManager(StatusBarControlsList, eDimension.Fifteen);
+            _AddStatusBarToLayoutManager(StatusBarControlsList, eDimension.Percentage_15);
 
 
             StatusBarControlsList = new List<KeyValuePair<BaseItem, eDimension>>();
@@ -153,15 +153,15 @@ namespace JALBERIO.FXCommProBacNet.UI.Application
             lbWorkerReadName.Name = "lbWorkerPbarName";
             lbWorkerReadName.PaddingLeft = 10;
             lbWorkerReadName.PaddingRight = 10;
-            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(lbWorkerReadName, eDimension.Forty));
+            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(lbWorkerReadName, eDimension.Percentage_40));
 
             ProgressBarItem pbReadWork = new ProgressBarItem();
             pbReadWork.Name = "wpbStatus";
             pbReadWork.Step = 1;
             pbReadWork.TextVisible = true;
-            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(pbReadWork, eDimension.Sixty));
+            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(pbReadWork, eDimension.Percentage_60));
 
-            _AddStatusBarToLayoutManager(StatusBarControlsList, eDimension.Fifteen);
+            _AddStatusBarToLayoutManager(StatusBarControlsList, eDimension.Percentage_15);
 
             StatusBarControlsList = new List<KeyValuePair<BaseItem, eDimension>>();
             LabelItem lbStatus = new LabelItem(StatusBarPanel.eConnectionIconPanel.ToString(), BACnetResourcesManager.Instance().GetString("STATUS_NOTCONNECTED"));
@@ -169,9 +169,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Application
             lbStatus.PaddingRight = 5;
             lbStatus.Icon = Resources.Ball_Red;
             lbStatus.Text = BACnetResourcesManager.Instance().GetString("STATUS_NOTCONNECTED");
-            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(lbStatus, eDimension.Fifty));
+            StatusBarControlsList.Add(new KeyValuePair<BaseItem, eDimension>(lbStatus, eDimension.Percentage_50));
 
-            _AddStatusBarToLayoutManager(StatusBarControlsList, eDimension.SixtyFive);
+            _AddStatusBarToLayoutManager(StatusBarControlsList, eDimension.Percentage_65);
 
             // The flag must be set before the thread starts, or the poll loop would exit at once.
             _bUpdateNetCongestionBar = true;

@@ -318,19 +318,6 @@ namespace JALBERIO.BACnet.Core
         String,
         Enum,
         Float,
-        // Members the callers use under these names.
-        BACNET_BOOL = UInt8,
-        Bit = UInt8,
-        Byte = UInt8,
-        BACNET_INT = UInt16,
-        Short = UInt16,
-        BACNET_UINT = UInt32,
-        Integer = UInt32,
-        BACNET_STRING = String,
-        BACNET_ENUM = Enum,
-        Enumerated = Enum,
-        BACNET_FLOAT = Float,
-        Real = Float,
     }
 
     /// <summary>
@@ -349,25 +336,5 @@ namespace JALBERIO.BACnet.Core
         MSA,
         VA,
         SVA,
-        // Members the callers use under these names.
-        Const = Constant,
-        Inhibit = HwFlagsConstant,
-        PropHwObjFlags = HwFlagsConstant,
-        EventFlags = EventFlagsConstant,
-        PropEventStampsHwObjRef = EventFlagsConstant,
-        ObjectIdentifier = ObjectIdConstant,
-        PropObjectID = ObjectIdConstant,
-        ObjectIdentifierWithSubRef = ObjectPropertyIdConstant,
-        PropObjectIDListObjRef = ObjectPropertyIdConstant,
-        Reference = FXReference,
-        PropRef = FXReference,
-        StartApplication = SA,
-        PropSA = SA,
-        States = MSA,
-        PropMSA = MSA,
-        TransitionsNotificationPrio = VA,
-        PropNotificationPrio = VA,
-        StartTime = SVA,
-        PropSVA = SVA
     }
 }

@@ -26,11 +26,6 @@ namespace JALBERIO.BACnet.Core
         SegmentedTransmit,
         SegmentedReceive,
         NoSegmentation,
-        // Members the callers use under these names.
-        SEGMENTED_BOTH = SegmentedBoth,
-        SEGMENTATION_BOTH = SegmentedBoth,
-        SEGMENTED_TRANSMIT = SegmentedTransmit,
-        SEGMENTATION_TRANSMIT = SegmentedTransmit,
     }
 
     /// <summary>
@@ -56,6 +51,5 @@ namespace JALBERIO.BACnet.Core
         BackupInProgress,
         // Members the callers use under these names.
         NON_JALBERIO,
-        NON_OPERATIONAL = NonOperational,
     }
 }

@@ -63,8 +63,6 @@ namespace JALBERIO.BACnet.Core
         utcTimeSynchronization=36,
         whoHas=33,
         whoIs=34,
-        // Members the callers use under these names.
-        READ_PROPERTY_MULTIPLE = readPropertyMultiple,
     }
 
     public enum eBACnetFileAccessMethod
@@ -84,8 +82,5 @@ namespace JALBERIO.BACnet.Core
         ZippedApplication = 200,
         PullP2P = 138,
         PushP2P = 139,
-        // Members the callers use under these names.
-        Bacoem10 = Application,
-        Bacoem11 = ZippedApplication,
     }
 }

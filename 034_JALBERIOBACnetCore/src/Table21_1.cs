@@ -18,7 +18,5 @@ namespace JALBERIO.BACnet.Core
         Busy,
         Initialization,
         Working,
-        // Members the callers use under these names.
-        EBFX_STATUS_READY = Idle,
     }
 }

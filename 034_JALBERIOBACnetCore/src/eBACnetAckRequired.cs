@@ -16,8 +16,5 @@ namespace JALBERIO.BACnet.Core
 		/// </summary>
 		NotRequired = 0x00,
         Required	= 0x80,
-		// Members the callers use under these names.
-		NO_ACK_REQUIRED = NotRequired,
-		ACK_REQUIRED = Required
 	}
 }

@@ -13,8 +13,5 @@ namespace JALBERIO.BACnet.Core
 		/// </summary>
 		Holiday = 1,
 		Alternate = 2,
-		// Members the callers use under these names.
-		EXCEPTION_DAY = Holiday,
-		ALTERNATIVE_DAY = Alternate
 	}
 }

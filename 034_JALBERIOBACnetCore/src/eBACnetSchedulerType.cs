@@ -10,11 +10,5 @@ namespace JALBERIO.BACnet.Core
 		/// room for future types.
 		/// </summary>
 		Unknown=255, //Heuristic type: can't tell what type the scheduler is
-		// Members the callers use under these names.
-		kEvent = OnOff,
-		kState = WeeklyOccupancy,
-		kValue = Calendar,
-		EXCEPTION_DAY = Calendar,
-		kUnknown = Unknown,
 	}
 }

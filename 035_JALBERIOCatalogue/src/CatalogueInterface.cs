@@ -18,7 +18,6 @@ namespace JALBERIO.Catalogue
 	{
 		LON, N2, BACNET,
 		Unknown,
-		UNKNOWN = Unknown
 	}
 
 	public delegate void Updated();
@@ -98,14 +97,6 @@ namespace JALBERIO.Catalogue
 		PDF_DOCUMENTATION = WORD_DOCUMENTATION + 1,
 		IMAGE = PDF_DOCUMENTATION + 1
 		,
-		Skin = SKIN_COMPILED,
-		DevDepUoMTable = DEV_DEP_UOM,
-		DevIndUoMTable = DEV_IND_UOM,
-		Documentation = WORD_DOCUMENTATION,
-		HTML = WORD_DOCUMENTATION,
-		Pdf = PDF_DOCUMENTATION,
-		PDF = PDF_DOCUMENTATION,
-		Image = IMAGE,
 	}
 	public interface IMedia
 	{

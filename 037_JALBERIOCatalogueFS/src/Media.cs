@@ -37,32 +37,32 @@ namespace JALBERIO.Catalogue.FS
 
 			//populate Skin IMedia
 			string skc = findSkinFile(path);
-			medias[0] = new Media(skc, EMediaSubType.Skin);
+			medias[0] = new Media(skc, EMediaSubType.SKIN_COMPILED);
 
 			//populate Development (dependets) UoMTable
 			string devDepUoM = findDevDepUoMTable(path);
 			if(devDepUoM != null)
-				medias[1] = new Media(devDepUoM, EMediaSubType.DevDepUoMTable);
+				medias[1] = new Media(devDepUoM, EMediaSubType.DEV_DEP_UOM);
 
 			//populate Development (independent) UoMTable
 			string devIndUoM = findDevIndUoMTable(path);
 			if(devIndUoM != null)
-				medias[2] = new Media(devIndUoM, EMediaSubType.DevIndUoMTable);
+				medias[2] = new Media(devIndUoM, EMediaSubType.DEV_IND_UOM);
 
 			//populate Html 
 			string doc = findDocumentation(path, "doc");
 			if(doc != null)
-				medias[3] = new Media(doc, EMediaSubType.Documentation);
+				medias[3] = new Media(doc, EMediaSubType.WORD_DOCUMENTATION);
 
 			//populate Pdf
 			string pdf = findDocumentation(path, "pdf");
 			if(pdf != null)
-				medias[4] = new Media(pdf, EMediaSubType.Pdf);
+				medias[4] = new Media(pdf, EMediaSubType.PDF_DOCUMENTATION);
 
 			//populate image
 			string image = FindImage(path, System.IO.Path.GetFileName(path));
 			if(image != null)
-				medias[5] = new Media(image, EMediaSubType.Image);
+				medias[5] = new Media(image, EMediaSubType.IMAGE);
 
 			// This collection holds typed slots, so the indexer maps each subtype to its own slot.
 			this.bOmogeneous = false;
@@ -236,19 +236,19 @@ namespace JALBERIO.Catalogue.FS
 					// null.
 					switch(subType)
 					{
-						case EMediaSubType.Skin:
+						case EMediaSubType.SKIN_COMPILED:
 							m = medias[0];
 							break;
-						case EMediaSubType.DevDepUoMTable:
+						case EMediaSubType.DEV_DEP_UOM:
 							m = medias[1];
 							break;
-						case EMediaSubType.DevIndUoMTable:
+						case EMediaSubType.DEV_IND_UOM:
 							m = medias[2];
 							break;
-						case EMediaSubType.Documentation:
+						case EMediaSubType.WORD_DOCUMENTATION:
 							m = medias[3];
 							break;
-						case EMediaSubType.Pdf:
+						case EMediaSubType.PDF_DOCUMENTATION:
 							m = medias[4];
 							break;
 						default:

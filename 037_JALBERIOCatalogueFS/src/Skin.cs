@@ -49,12 +49,12 @@ namespace JALBERIO.Catalogue.FS
             {
                 // PDF takes precedence over HTML, only the first match is used, and null means
                 // neither exists.
-                IMedias mediaDocs = Medias[EMediaSubType.PDF];
+                IMedias mediaDocs = Medias[EMediaSubType.PDF_DOCUMENTATION];
                 if (mediaDocs != null && mediaDocs.Count > 0)
                     return mediaDocs[0].FullPath;
                 else
                 {
-                    mediaDocs = Medias[EMediaSubType.HTML];
+                    mediaDocs = Medias[EMediaSubType.WORD_DOCUMENTATION];
                     if (mediaDocs != null && mediaDocs.Count > 0)
                         return mediaDocs[0].FullPath;
                     else return null;
@@ -120,7 +120,7 @@ namespace JALBERIO.Catalogue.FS
 
         public EProtocol Protocol
         {
-            get { return EProtocol.UNKNOWN; }
+            get { return EProtocol.Unknown; }
         }
 
         

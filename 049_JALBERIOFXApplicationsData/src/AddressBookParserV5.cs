@@ -23,7 +23,7 @@ namespace JALBERIO.FX.Applications.Data
 		{
 			get
 			{
-				return eApdSectionID.Section_Addressbook;
+				return eApdSectionID.AddressBook;
 			}
 		}
 

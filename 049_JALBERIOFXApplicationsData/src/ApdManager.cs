@@ -534,28 +534,28 @@ namespace JALBERIO.FX.Applications.Data
             {
                 // Find is assumed to return a parser for every section and version; a null result
                 // throws on Parse.
-                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.Project, oVersion);
+                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.ApplicationHeader, oVersion);
                 oParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
             }
 
             // Process the key [ProjectProfile]
             if (oBuilder.QueryInterface<INetworkProfileBuilder>() != null)
             {
-                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.ProjectProfile, oVersion);
+                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.NetworkProfile, oVersion);
                 oParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
             }
 
             // Process the key [N2Devices]
             if (oBuilder.QueryInterface<IN2ProfileBuilder>() != null)
             {
-                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.N2Devices, oVersion);
+                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.N2Profile, oVersion);
                 oParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
             }
 
             // Process the key [LON_PROFILE]
             if (oBuilder.QueryInterface<ILONProfileBuilder>() != null)
             {
-                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.LonProfile, oVersion);
+                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.LONProfile, oVersion);
                 oParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
             }
 
@@ -579,14 +579,14 @@ namespace JALBERIO.FX.Applications.Data
             // Process the key [HomeAutomation]
             if (oBuilder.QueryInterface<IDeviceAppsBuilder>() != null)
             {
-                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.HomeAutomation, oVersion);
+                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.DeviceApplications, oVersion);
                 oParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
             }
            
             // Process the key [Addressbook]
             if (oBuilder.QueryInterface<IAddressBookBuilder>() != null)
             {
-                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.Addressbook, oVersion);
+                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.AddressBook, oVersion);
                 oParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
             }
 
@@ -608,7 +608,7 @@ namespace JALBERIO.FX.Applications.Data
             // Process the key [xEventsInformation]
             if (oBuilder.QueryInterface<IEventsBuilder>() != null)
             {
-                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.EventsInformation, oVersion);
+                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.Events, oVersion);
                 oParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
             }
 
@@ -638,7 +638,7 @@ namespace JALBERIO.FX.Applications.Data
             {
                 // DoCreateBuilder registers no IFwDatabaseBuilder, so this section runs only in
                 // overrides that add one.
-                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.FwDatabaseTemplate, oVersion);
+                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.Export, oVersion);
                 oParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
             }
         }

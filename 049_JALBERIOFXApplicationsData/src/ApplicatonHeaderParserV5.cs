@@ -30,7 +30,7 @@ namespace JALBERIO.FX.Applications.Data
 		{
 			get
 			{
-				return eApdSectionID.Section_ApplicationHeader;
+				return eApdSectionID.ApplicationHeader;
 			}
 		}
 

@@ -338,7 +338,7 @@ namespace JALBERIO.FX.Applications.Data
 			// return a parser for that section ID and version, because a null here throws.
 			if (oBuilder.QueryInterface<IApplicationHeaderBuilder>() != null)
 			{
-				oSectionParser = ParserRegistry.GetInstance().Find(eApdSectionID.FXAPPLICATIONHEADER, oVersion);
+				oSectionParser = ParserRegistry.GetInstance().Find(eApdSectionID.ApplicationHeader, oVersion);
 				oSectionParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
 			}
 
@@ -346,14 +346,14 @@ namespace JALBERIO.FX.Applications.Data
 			oSectionParser = null;
 			if (oBuilder.QueryInterface<INetworkProfileBuilder>() != null)
 			{
-				oSectionParser = ParserRegistry.GetInstance().Find(eApdSectionID.PROFILE, oVersion);
+				oSectionParser = ParserRegistry.GetInstance().Find(eApdSectionID.NetworkProfile, oVersion);
 				oSectionParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
 			}
 			// Parse for conditions group data
 			oSectionParser = null;
 			if (oBuilder.QueryInterface<IConditionsBuilder>() != null)
 			{
-				oSectionParser = ParserRegistry.GetInstance().Find(eApdSectionID.CONDITIONS, oVersion);
+				oSectionParser = ParserRegistry.GetInstance().Find(eApdSectionID.Conditions, oVersion);
 				oSectionParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
 			}
 		}
@@ -365,14 +365,14 @@ namespace JALBERIO.FX.Applications.Data
 			oSectionParser = null;
 			if (oBuilder.QueryInterface<ITemplateInfoBuilder>() != null)
 			{
-				oSectionParser = ParserRegistry.GetInstance().Find(eApdSectionID.TEMPLATEINFO, oVersion);
+				oSectionParser = ParserRegistry.GetInstance().Find(eApdSectionID.Template, oVersion);
 				oSectionParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
 			}
 			// Parse for conditions group data
 			oSectionParser = null;
 			if (oBuilder.QueryInterface<IConditionsBuilder>() != null)
 			{
-				oSectionParser = ParserRegistry.GetInstance().Find(eApdSectionID.CONDITIONS, oVersion);
+				oSectionParser = ParserRegistry.GetInstance().Find(eApdSectionID.Conditions, oVersion);
 				oSectionParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
 			}
 		}

@@ -27,7 +27,7 @@ namespace JALBERIO.FX.Applications.Data
 		{
 			get
 			{
-				return eApdSectionID.Section_BacNetProfile;
+				return eApdSectionID.BACnetProfile;
 			}
 		}
 

@@ -216,7 +216,7 @@ namespace JALBERIO.FX.Applications.Data
 
             if (oBuilder.QueryInterface<INetworkProfileBuilder>() != null)
             {
-                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.ApplicationProfile, oVersion);
+                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.NetworkProfile, oVersion);
                 oParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
             }
 
@@ -235,7 +235,7 @@ namespace JALBERIO.FX.Applications.Data
 
             if (oBuilder.QueryInterface<IFwDatabaseBuilder>() != null)
             {
-                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.FwDatabaseProfile, oVersion);
+                oParser = ParserRegistry.GetInstance().Find(eApdSectionID.Export, oVersion);
                 oParser.Parse(oXPathDocument, oBuilder, oParseContext, oParseEventHandler);
             }
         }

@@ -36,7 +36,7 @@ namespace JALBERIO.FX.Applications.Data
                 m_Format = m_Application.FwDatabase.DBFormat;
                 // The N2 protocol profile is read when the object is created; ProtocolProfile
                 // casts it and yields null if it is not an IN2FXProfile.
-                m_Protocol = m_Application.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2Profile);
+                m_Protocol = m_Application.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2Open);
                 m_Database = m_Application.FwDatabase;
                 _deviceApplications = m_Application.DeviceApplications;
 
@@ -182,7 +182,7 @@ namespace JALBERIO.FX.Applications.Data
         /// </summary>
         public ICommProApplicationN2 BuildCommProApplicationN2(byte[] apdFileStream)
         {
-            ICommProApplication app = _loadApplication(apdFileStream, eProtocolProfiles.N2Profile);
+            ICommProApplication app = _loadApplication(apdFileStream, eProtocolProfiles.N2Open);
             return (ICommProApplicationN2)app;
         }
 
@@ -196,7 +196,7 @@ namespace JALBERIO.FX.Applications.Data
 
         public ICommProApplicationBACnet BuildCommProApplicationBACnet(byte[] apdFileStream)
         {
-            ICommProApplication app = _loadApplication(apdFileStream, eProtocolProfiles.BACnetProfile);
+            ICommProApplication app = _loadApplication(apdFileStream, eProtocolProfiles.BACnet);
             return (ICommProApplicationBACnet)app;
         }
 
@@ -227,7 +227,7 @@ namespace JALBERIO.FX.Applications.Data
 
             // The stream is not disposed here.
             stream = new MemoryStream(apdFileStream);
-            if (eProtocol == eProtocolProfiles.BACnetProfile)
+            if (eProtocol == eProtocolProfiles.BACnet)
             {
                 apdManager = new CommProApdManagerBase();
                 app = new CommProApplicationBACnet(apdManager.LoadApplication(stream,
@@ -268,7 +268,7 @@ namespace JALBERIO.FX.Applications.Data
             XmlElement root = oApd.DocumentElement;
             // Commissioning values are written back only for the DCM format; other formats save
             // just the network profile.
-            if (app.CDBFormat == eCDBApplicationFormat.DCM)
+            if (app.CDBFormat == eCDBApplicationFormat.Distributed)
             {
                 // Slave apps are matched to SlaveConfigurations children by position, so the order
                 // of DeviceApplications must follow the file.
@@ -278,7 +278,7 @@ namespace JALBERIO.FX.Applications.Data
                     XmlElement XmlDevice = null;
                     XmlElement XmlDeviceNode = null;
 
-                    if (deviceApp.Device.DeviceType == JALBERIO.Common.Devices.eDeviceType.Device)
+                    if (deviceApp.Device.DeviceType == JALBERIO.Common.Devices.eDeviceType.MASTER)
                     {
                         XmlDevice = (XmlElement)root.SelectSingleNode("AppObjects/O_Macro/I_AppObject");
                         XmlDeviceNode = (XmlElement)XmlDevice.SelectSingleNode("InReferences");

@@ -134,7 +134,7 @@ namespace JALBERIO.FX.Applications.Data
             {
                 // Standard links join two global keys; any other mode is an index-based link
                 // inside the link's container.
-                if (oLinkInfo.Mode == LinkInfo.eMode.Standard)
+                if (oLinkInfo.Mode == LinkInfo.eMode.KeyBased)
                 {
                     oDevAppsBuilder.AddLink(oLinkInfo.SourceKey, oLinkInfo.TargetKey, null);
                 }

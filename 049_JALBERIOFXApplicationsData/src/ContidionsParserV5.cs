@@ -46,7 +46,7 @@ namespace JALBERIO.FX.Applications.Data
 		{
 			get
 			{
-				return eApdSectionID.Section_Conditions;
+				return eApdSectionID.Conditions;
 			}
 		}
 

@@ -20,7 +20,7 @@ namespace JALBERIO.FX.Applications.Data
 
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.DeviceApps; }
+            get { return eApdSectionID.DeviceApplications; }
         }
 
         public Version FromVersion
@@ -115,7 +115,7 @@ namespace JALBERIO.FX.Applications.Data
 
                 // A non-standard link is added relative to its container handle. Device-level
                 // Connections pass a null container.
-                if (oLinkInfo.Mode == LinkInfo.eMode.Standard)
+                if (oLinkInfo.Mode == LinkInfo.eMode.KeyBased)
                     oDevAppsBuilder.AddLink(oLinkInfo.SourceKey, oLinkInfo.TargetKey, oGraphicPath);
                 else
                     oDevAppsBuilder.AddIndexBaseLink(oLinkInfo.HandleContainer, oLinkInfo.SourceKey, oLinkInfo.TargetKey, oGraphicPath);

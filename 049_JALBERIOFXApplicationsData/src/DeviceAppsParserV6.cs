@@ -450,7 +450,7 @@ namespace JALBERIO.FX.Applications.Data
 					oValue = oType.CreateValue( strValue );
 				}
 
-				oDevAppsBuilder.AddDeviceItem( oHandleDevApp, strKey, strName, eDirection.I, bPermanent, oType, oValue, bIsUIVisible,	oGLocation, nGPresentationOrder );
+				oDevAppsBuilder.AddDeviceItem( oHandleDevApp, strKey, strName, eDirection.Input, bPermanent, oType, oValue, bIsUIVisible,	oGLocation, nGPresentationOrder );
 			}
 			oInputIt = null;
 
@@ -481,7 +481,7 @@ namespace JALBERIO.FX.Applications.Data
 				}
 
 				// Outputs are never permanent and carry no initial value.
-				oDevAppsBuilder.AddDeviceItem(oHandleDevApp, strKey, strName, eDirection.O, false, oType, null, bIsUIVisible, oGLocation, nGPresentationOrder);
+				oDevAppsBuilder.AddDeviceItem(oHandleDevApp, strKey, strName, eDirection.Output, false, oType, null, bIsUIVisible, oGLocation, nGPresentationOrder);
 			}
 		}
 	

@@ -58,7 +58,7 @@ namespace JALBERIO.FX.Applications.Data
 			string strMyKey						= "D" + nTotalCounter.ToString(); // D1 고정 .
 			// The root device is added with a null parent and address 0; every later device hangs
 			// under it.
-			oParentDeviceHandle = oNetworkStructureBuilder.AddDevice( oParentDeviceHandle, eNetworkDeviceType.Device, strMyKey, 0x00 );
+			oParentDeviceHandle = oNetworkStructureBuilder.AddDevice( oParentDeviceHandle, eNetworkDeviceType.FXDevice, strMyKey, 0x00 );
 
 			pParseGateways(oNetworkStructureBuilder, oNavigatorRoot, oParentDeviceHandle);
 
@@ -83,7 +83,7 @@ namespace JALBERIO.FX.Applications.Data
 				// Convert.ToByte accepts 0 to 255 only; a larger address throws OverflowException.
 				byte n2Address			= Convert.ToByte( strN2Address );
 
-				IHandle<INetworkDevice> oSlaveDevHandle = oNetworkStructureBuilder.AddDevice( oParentDeviceHandle, eNetworkDeviceType.Device, strKey, n2Address );
+				IHandle<INetworkDevice> oSlaveDevHandle = oNetworkStructureBuilder.AddDevice( oParentDeviceHandle, eNetworkDeviceType.FXDevice, strKey, n2Address );
 
 				// 7.1 Network slave Device에 AppObject안에 있는 애플리케이션을 계층구조에 추가
 				XPathNavigator oNavigatorAppObjects1 = oSlaveConfigurationIt.Current.SelectSingleNode( "AppObjects/O_Macro/I_Configuration/AppObjects" );
@@ -135,7 +135,7 @@ namespace JALBERIO.FX.Applications.Data
 							string strN2Address = Utility.GetXmlElementValue( oNavigatorAttributes, "PhisicalAddress" );// GetXmlElementValue
 							byte n2Address = Convert.ToByte( strN2Address );
 
-							oNetworkStructureBuilder.AddDevice( oParentDeviceHandle, eNetworkDeviceType.NRMSensor, strMyKey, n2Address );
+							oNetworkStructureBuilder.AddDevice( oParentDeviceHandle, eNetworkDeviceType.RoomSensor, strMyKey, n2Address );
 						}
 						break;
 
@@ -145,7 +145,7 @@ namespace JALBERIO.FX.Applications.Data
 							string strN2Address = Utility.GetXmlElementValue( oNavigatorAttributes, "N2_Address" );// GetXmlElementValue
 							byte n2Address = Convert.ToByte( strN2Address );
 							
-							oNetworkStructureBuilder.AddDevice( oParentDeviceHandle, eNetworkDeviceType.XT9100, strMyKey, n2Address );
+							oNetworkStructureBuilder.AddDevice( oParentDeviceHandle, eNetworkDeviceType.XtXp, strMyKey, n2Address );
 						}
 						break;
 					}
@@ -168,7 +168,7 @@ namespace JALBERIO.FX.Applications.Data
 				{
 					// Only PC displays become network devices; they get no key and a fixed address
 					// of 1.
-					oNetworkStructureBuilder.AddDevice( oParentDeviceHandle, eNetworkDeviceType.Display, null, 1 );
+					oNetworkStructureBuilder.AddDevice( oParentDeviceHandle, eNetworkDeviceType.RemoteDisplay, null, 1 );
 				}
 			}
 		}

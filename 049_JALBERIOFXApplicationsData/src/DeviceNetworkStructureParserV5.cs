@@ -45,7 +45,7 @@ namespace JALBERIO.FX.Applications.Data
 				if ( eType == eFXDisplayMode.PC )
 				{
 					oNetworkStructureBuilder.AddDevice( oParentDeviceHandle,
-						eNetworkDeviceType.Display, null, 1 );
+						eNetworkDeviceType.RemoteDisplay, null, 1 );
 				}
 			}
 		}

@@ -16,7 +16,7 @@ namespace JALBERIO.FX.Applications.Data
 
 		public eApdSectionID ApdSectionID
 		{
-			get { return eApdSectionID.eApdDeviceNetworkStructure; }
+			get { return eApdSectionID.DeviceNetworkStructure; }
 		}
 
 		public Version FromVersion

@@ -199,7 +199,7 @@ namespace JALBERIO.FX.Applications.Data
          }
       
          // Any mode other than eLocale is treated as remote.
-         if (DisplayMode == eFXDisplayMode.eLocale)
+         if (DisplayMode == eFXDisplayMode.Local)
          {
             oDisplaysToUse.Locale = oDisplayApplication;
          }else

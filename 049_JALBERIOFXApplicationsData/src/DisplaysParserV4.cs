@@ -17,7 +17,7 @@ namespace JALBERIO.FX.Applications.Data
 
 		public eApdSectionID ApdSectionID
 		{
-			get { return eApdSectionID.eApdDisplays; }
+			get { return eApdSectionID.Displays; }
 		}
 
 		public virtual Version FromVersion

@@ -105,7 +105,7 @@ namespace JALBERIO.FX.Applications.Data
                foreach (IDeviceApplication oDeviceApp in oDevApps)
                {
                   m_oKeyRetriever.LoadDeviceProfile(oDeviceApp.Profile);
-                  m_oKeyRetriever.LoadAppObjects(oDeviceApp.AppObjects, eKeyRetrieverParts.fxlocalbusObjects);
+                  m_oKeyRetriever.LoadAppObjects(oDeviceApp.AppObjects, eKeyRetrieverParts.All);
                }
                INetworkProfileBuilder oNetProfReader = oUnknownBuilder.QueryInterface<INetworkProfileBuilder>();
                if (oNetProfReader != null)

@@ -20,7 +20,7 @@ namespace JALBERIO.FX.Applications.Data
 
 		public eApdSectionID ApdSectionID
 		{
-			get { return eApdSectionID.eApdEvents; }
+			get { return eApdSectionID.Events; }
 		}
 
 		public Version FromVersion
@@ -114,11 +114,11 @@ namespace JALBERIO.FX.Applications.Data
 				// key and acknowledge flag instead.
 				switch (eEventType)
 				{
-				case eEventType.System:
+				case eEventType.System_event:
 					hLogicEvent = oEventsBuilder.AddSystemEvent(strNewDevAppKey, strName, strDeviceID, strDeviceFwVer, oNotifPriotList, bSendToUi, bBroadcast);
 					break;
 				
-				case eEventType.User:
+				case eEventType.Logic_event:
 					hLogicEvent = oEventsBuilder.AddLogicEvent(strNewDevAppKey, strName, strItemKeyNF, oNotifPriotList, bSendToUi, bBroadcast, bAckRequest);
 					break;
 				}
@@ -154,16 +154,16 @@ namespace JALBERIO.FX.Applications.Data
 		/// </summary>
 		protected eEventType pGetEventTypeFromString(String strEventType)
 		{
-			eEventType eEventType = eEventType.User;
+			eEventType eEventType = eEventType.Logic_event;
 
 			switch (strEventType)
 			{
 			case "User":
-				eEventType = eEventType.User;
+				eEventType = eEventType.Logic_event;
 				break;
 
 			case "System":
-				eEventType = eEventType.System;
+				eEventType = eEventType.System_event;
 				break;
 
 			default:

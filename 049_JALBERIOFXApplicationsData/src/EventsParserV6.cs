@@ -19,7 +19,7 @@ namespace JALBERIO.FX.Applications.Data
 
 		public eApdSectionID ApdSectionID
 		{
-			get { return eApdSectionID.eApdEvents; }
+			get { return eApdSectionID.Events; }
 		}
 
 		public Version FromVersion
@@ -107,11 +107,11 @@ namespace JALBERIO.FX.Applications.Data
 				IHandle<ILogicEvent> hLogicEvent = null;
 				switch (eEventType)
 				{
-				case eEventType.System:
+				case eEventType.System_event:
 					hLogicEvent = oEventsBuilder.AddSystemEvent(strDevAppKey, strName, strDeviceID, strDeviceFwVer, oNotifPriotList, bSendToUi, bBroadcast);
 					break;
 
-				case eEventType.User:
+				case eEventType.Logic_event:
 					hLogicEvent = oEventsBuilder.AddLogicEvent(strDevAppKey, strName, strItemKeyNF, oNotifPriotList, bSendToUi, bBroadcast, bAckRequest);
 					break;
 				}
@@ -143,16 +143,16 @@ namespace JALBERIO.FX.Applications.Data
 
 		protected eEventType pGetEventTypeFromString(String strEventType)
 		{
-			eEventType eReturnValue = eEventType.User;
+			eEventType eReturnValue = eEventType.Logic_event;
 
 			switch (strEventType)
 			{
 			case "User":
-				eReturnValue = eEventType.User;
+				eReturnValue = eEventType.Logic_event;
 				break;
 
 			case "System":
-				eReturnValue = eEventType.System;
+				eReturnValue = eEventType.System_event;
 				break;
 
 			default:

@@ -18,7 +18,7 @@ namespace JALBERIO.FX.Applications.Data
 
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.EXPORT; }
+            get { return eApdSectionID.Export; }
         }
 
         /// <summary>
@@ -154,12 +154,12 @@ namespace JALBERIO.FX.Applications.Data
                 case JALBERIO.Common.Application.Compiler.eDBTable.END_OF_LIST:
                     throw new FileFormatException("Export section has an invalid format");
 
-                case JALBERIO.Common.Application.Compiler.eDBTable.HEADER_OF_APPLICATION:
+                case JALBERIO.Common.Application.Compiler.eDBTable.Header:
                     // The header stream holds two tables. The first 40 hex characters are the
                     // application header and the rest is the BAS config section. A stream shorter
                     // than 40 characters makes Substring throw ArgumentOutOfRangeException.
-                    oFwDBBuilder.AddTable(JALBERIO.Common.Application.Compiler.eDBTable.HEADER_OF_APPLICATION, sHexStream.Substring(0, 40));
-                    oFwDBBuilder.AddTable(JALBERIO.Common.Application.Compiler.eDBTable.BAS_CONFIG_SECTION, sHexStream.Substring(40));
+                    oFwDBBuilder.AddTable(JALBERIO.Common.Application.Compiler.eDBTable.Header, sHexStream.Substring(0, 40));
+                    oFwDBBuilder.AddTable(JALBERIO.Common.Application.Compiler.eDBTable.Pointers, sHexStream.Substring(40));
                     break;
 
                 default:
@@ -174,9 +174,9 @@ namespace JALBERIO.FX.Applications.Data
 
             switch (oDBTableType)
             {
-                case JALBERIO.Common.Application.Compiler.eDBTable.HEADER_OF_APPLICATION:
-                    oFwDBBuilder.AddTable(JALBERIO.Common.Application.Compiler.eDBTable.HEADER_OF_APPLICATION, sHexStream.Substring(0, 40));
-                    oFwDBBuilder.AddTable(JALBERIO.Common.Application.Compiler.eDBTable.BAS_CONFIG_SECTION, sHexStream.Substring(40));
+                case JALBERIO.Common.Application.Compiler.eDBTable.Header:
+                    oFwDBBuilder.AddTable(JALBERIO.Common.Application.Compiler.eDBTable.Header, sHexStream.Substring(0, 40));
+                    oFwDBBuilder.AddTable(JALBERIO.Common.Application.Compiler.eDBTable.Pointers, sHexStream.Substring(40));
                     break;
 
                 // In the intermediate format, a description that is not a known table is treated
@@ -262,25 +262,25 @@ namespace JALBERIO.FX.Applications.Data
             switch (sDesLower)
             {
                 case ("header of application"):
-                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.HEADER_OF_APPLICATION;
+                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.Header;
                     break;
                 case ("objects table"):
-                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.OBJECT_TABLE;
+                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.Objects;
                     break;
                 case ("nv definition table"):
-                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.NV_DEFINITION_TABLE;
+                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.NV;
                     break;
                 case ("cp definition table"):
-                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.CP_DEFINITION_TABLE;
+                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.CP;
                     break;
                 case ("n2 points table"):
-                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.N2_POINTS_TABLE;
+                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.N2;
                     break;
                 case ("lon table"):
-                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.LON_TABLE;
+                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.LON;
                     break;
                 case ("cp values table"):
-                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.CP_VALUES_TABLE;
+                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.CPValues;
                     break;
                 // "remote display", "local display" and "mc/slaves displays table" all map to the
                 // same table type.
@@ -300,22 +300,22 @@ namespace JALBERIO.FX.Applications.Data
                     oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.RESOURCE_TABLE;
                     break;
                 case ("events table"):
-                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.EVENTS_TABLE;
+                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.Events;
                     break;
                 case ("mc/slaves displays table"):
                     oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.MC_SLAVES_DISPLAYS_TABLE;
                     break;
                 case ("bacnet table"):
-                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.BACNET_TABLE;
+                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.BACnet;
                     break;
                 case ("slave application table"):
                     oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.SLAVE_APPLICATION_TABLE;
                     break;
                 case ("trends table"):
-                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.TRENDS_TABLE;
+                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.Trends;
                     break;
                 case "web table":
-                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.WEB_TABLE;
+                    oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.Web;
                     break;
                 default:
                     oDBTableType = JALBERIO.Common.Application.Compiler.eDBTable.END_OF_LIST;

@@ -15,7 +15,7 @@ namespace JALBERIO.FX.Applications.Data
     {
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.EXPORT; }
+            get { return eApdSectionID.Export; }
         }
 
         public Version FromVersion

@@ -70,8 +70,8 @@ namespace JALBERIO.FX.Applications.Data
          // Address assignment throws.
          switch (DeviceType)
          {
-            case eGwDeviceType.eN2Gw:  oGatewayDevice = m_oDeviceFactory.CreateN2GatewayDevice(strKey, strName, m_strMasterDeviceID, m_strMasterDeviceFwVer); break;
-            case eGwDeviceType.eStargate: oGatewayDevice = m_oDeviceFactory.CreateSys91GatewayDevice(strSubType, strKey, strName); break;
+            case eGwDeviceType.N2Open:  oGatewayDevice = m_oDeviceFactory.CreateN2GatewayDevice(strKey, strName, m_strMasterDeviceID, m_strMasterDeviceFwVer); break;
+            case eGwDeviceType.Sys91: oGatewayDevice = m_oDeviceFactory.CreateSys91GatewayDevice(strSubType, strKey, strName); break;
          }
          oGatewayDevice.Address = nAddress;
          m_oGatewayDeviceList.Add(oGatewayDevice);

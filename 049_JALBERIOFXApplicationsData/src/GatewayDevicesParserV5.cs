@@ -13,7 +13,7 @@ namespace JALBERIO.FX.Applications.Data
     {
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.GATEWAY_DEVICES; }
+            get { return eApdSectionID.GatewayDevices; }
         }
 
         public Version FromVersion
@@ -76,11 +76,11 @@ namespace JALBERIO.FX.Applications.Data
                 // entire element to the builder as an XmlNode.
                 switch (eGwType)
                 {
-                    case eGwDeviceType.N2:
+                    case eGwDeviceType.N2Open:
                         ptParseN2GatewayPoints(oIteratorGwDevice.Current, oHandleGwDevice, oGwDevicesBuilder);
 
                         break;
-                    case eGwDeviceType.SYS91:
+                    case eGwDeviceType.Sys91:
                         String strXmlStream = oIteratorGwDevice.Current.OuterXml;
                         System.Xml.XmlNode oNode = Utility.BuildXmlNodeFromXmlStream(strXmlStream);
                         oGwDevicesBuilder.UpdateSys91GatewayDevice(oHandleGwDevice, oNode);
@@ -128,11 +128,11 @@ namespace JALBERIO.FX.Applications.Data
             // It is the equivalent of the "Microsoft.VisualBasic.Strings.StrComp(strGatewayType, "Sys91", CompareMethod.Text)" function call
             if (String.Compare(strGatewayType, "Sys91", true) == 0)
             {
-                return eGwDeviceType.SYS91;
+                return eGwDeviceType.Sys91;
             }
             else if (String.Compare(strGatewayType, "N2Open", true) == 0)
             {
-                return eGwDeviceType.N2;
+                return eGwDeviceType.N2Open;
             }
             else
             {

@@ -17,7 +17,7 @@ namespace JALBERIO.FX.Applications.Data
 
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.HW_RESOURCES; }
+            get { return eApdSectionID.HwResources; }
         }
 
         public Version FromVersion

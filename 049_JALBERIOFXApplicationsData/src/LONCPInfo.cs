@@ -15,7 +15,7 @@ namespace JALBERIO.FX.Applications.Data
 		{
 			// Setting default values
 			m_bIsPermanent = true;
-			m_eDirection = eDirection.bdInput;
+			m_eDirection = eDirection.Input;
 
 			// Parameters
 			m_strName = strName;

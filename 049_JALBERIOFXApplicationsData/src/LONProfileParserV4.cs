@@ -18,7 +18,7 @@ namespace JALBERIO.FX.Applications.Data
 
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.LON_PROFILE; }
+            get { return eApdSectionID.LONProfile; }
         }
 
         public Version FromVersion

@@ -16,7 +16,6 @@ namespace JALBERIO.FX.Applications.Data
 		internal enum eMode
 		{
 			KeyBased,
-			Standard = KeyBased,
 			IndexBased
 		}
 

@@ -15,7 +15,7 @@ namespace JALBERIO.FX.Applications.Data
 
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.N2_PROFILE; }
+            get { return eApdSectionID.N2Profile; }
         }
 
         public Version FromVersion
@@ -88,20 +88,20 @@ namespace JALBERIO.FX.Applications.Data
             // Int32.Parse throws for a missing or non-numeric ID.
             Int32 iRegionID = Int32.Parse(strRegionID);
 
-            eN2Type eN2TypeID = eN2Type.AI;
+            eN2Type eN2TypeID = eN2Type.Region_1;
 
             // Any numeric ID that is not listed here falls back to eN2Type.AI without raising an
             // error. For example, ID 8 becomes an AI region.
             switch (iRegionID)
             {
-                case 1: eN2TypeID = eN2Type.AI; break;
-                case 2: eN2TypeID = eN2Type.AO; break;
-                case 3: eN2TypeID = eN2Type.BI; break;
-                case 4: eN2TypeID = eN2Type.BO; break;
-                case 5: eN2TypeID = eN2Type.AV; break;
-                case 6: eN2TypeID = eN2Type.BV; break;
-                case 7: eN2TypeID = eN2Type.MV; break;
-                case 100: eN2TypeID = eN2Type.CUSTOM; break;
+                case 1: eN2TypeID = eN2Type.Region_1; break;
+                case 2: eN2TypeID = eN2Type.Region_2; break;
+                case 3: eN2TypeID = eN2Type.Region_3; break;
+                case 4: eN2TypeID = eN2Type.Region_4; break;
+                case 5: eN2TypeID = eN2Type.Region_5; break;
+                case 6: eN2TypeID = eN2Type.Region_6; break;
+                case 7: eN2TypeID = eN2Type.Region_7; break;
+                case 100: eN2TypeID = eN2Type.Record; break;
             }
 
             return eN2TypeID;

@@ -68,7 +68,7 @@ namespace JALBERIO.FX.Applications.Data
         {
             // Permanent items are stored in the profile and others are dynamic, so only permanent
             // items keep the given value.
-            eStorageType StorageType = bPermanent ? eStorageType.Profile : eStorageType.Dynamic;
+            eStorageType StorageType = bPermanent ? eStorageType.Permanent : eStorageType.Volatile;
             INetworkItem oNetworkItem = m_oProfileFactory.CreateNetworkItem(StorageType, strName, oType, Direction);
             oNetworkItem.Key = strKey;
 

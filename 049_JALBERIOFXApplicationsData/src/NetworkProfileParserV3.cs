@@ -13,7 +13,7 @@ namespace JALBERIO.FX.Applications.Data
 
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.NETWORK_PROFILES; }
+            get { return eApdSectionID.NetworkProfile; }
         }
 
         public Version FromVersion

@@ -17,7 +17,7 @@ namespace JALBERIO.FX.Applications.Data
         #region ISectionParser Members
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.NetworkProfileSection; }
+            get { return eApdSectionID.NetworkProfile; }
         }
 
         public System.Version FromVersion
@@ -69,8 +69,8 @@ namespace JALBERIO.FX.Applications.Data
                 // Only the exact string "In" gives an inbound point. A missing attribute, or any
                 // other spelling or casing, gives Out.
                 eDirection eItemDirection = (oXPathNodeIterator.Current.GetAttribute("Direction", "") == "In")
-                    ? eDirection.In
-                    : eDirection.Out;
+                    ? eDirection.Input
+                    : eDirection.Output;
 
                 // Only "1" marks the point as permanent. "true" or a missing attribute count as
                 // not permanent.

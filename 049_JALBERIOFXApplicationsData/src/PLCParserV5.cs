@@ -78,13 +78,13 @@ namespace JALBERIO.FX.Applications.Data
 			switch (strPLCType)
 			{
 				case "1":
-					return Objects.ePLCType.ptAssembly;
+					return Objects.ePLCType.PLC_Ladder;
 				case "2":
-					return Objects.ePLCType.ptFunction;
+					return Objects.ePLCType.PLC_IL;
 				case "3":
-					return Objects.ePLCType.ptBlock;
+					return Objects.ePLCType.PLC_FSM;
 				default:
-					return Objects.ePLCType.ptUnknown;
+					return Objects.ePLCType.PLC_NONE;
 			}
 		}
 

@@ -18,7 +18,7 @@ namespace JALBERIO.FX.Applications.Data
         #region ISectionParser Members
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.ServicesSection; }
+            get { return eApdSectionID.Services; }
         }
 
         public System.Version FromVersion
@@ -59,10 +59,10 @@ namespace JALBERIO.FX.Applications.Data
                 {
                     do
                     {
-                        eServiceType eServiceType = eServiceType.None;
+                        eServiceType eServiceType = eServiceType.Unknown;
                         eServiceType = JALBERIO.Common.Items.Converter.GetServiceType(oServicesAreaNavigator.Name);
 
-                        if (eServiceType != eServiceType.None)
+                        if (eServiceType != eServiceType.Unknown)
                         {
                             string strDefaultMessage = Utility.GetXmlElementValue(oServicesAreaNavigator, "DefaultMessage");
                             if (!string.IsNullOrEmpty(strDefaultMessage))

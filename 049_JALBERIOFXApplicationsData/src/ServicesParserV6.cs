@@ -18,7 +18,7 @@ namespace JALBERIO.FX.Applications.Data
         #region ISectionParser Members
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.ServicesSection; }
+            get { return eApdSectionID.Services; }
         }
 
         public System.Version FromVersion

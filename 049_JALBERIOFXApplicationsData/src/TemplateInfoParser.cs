@@ -19,7 +19,7 @@ namespace JALBERIO.FX.Applications.Data
         #region ISectionParser Members
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.TemplateInfoSection; }
+            get { return eApdSectionID.Template; }
         }
 
         public System.Version FromVersion

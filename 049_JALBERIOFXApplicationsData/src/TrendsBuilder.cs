@@ -134,7 +134,7 @@ namespace JALBERIO.FX.Applications.Data
                     foreach (IDeviceApplication oDeviceApp in oUnknownBuilder.QueryInterface<IDeviceAppsBuilder>().GetDeviceApplications())
                     {
                         m_oKeyRetriever.LoadDeviceProfile(oDeviceApp.Profile);
-                        m_oKeyRetriever.LoadAppObjects(oDeviceApp.AppObjects, eKeyRetrieverParts.IndirectReference);
+                        m_oKeyRetriever.LoadAppObjects(oDeviceApp.AppObjects, eKeyRetrieverParts.All);
                     }
                     INetworkProfileBuilder oNetworkProfileBuilder = oUnknownBuilder.QueryInterface<INetworkProfileBuilder>();
                     if (oNetworkProfileBuilder != null)

@@ -24,7 +24,7 @@ namespace JALBERIO.FX.Applications.Data
         #region ISectionParser Members
         public eApdSectionID ApdSectionID
         {
-            get { return eApdSectionID.TrendsSection; }
+            get { return eApdSectionID.Trends; }
         }
 
         public System.Version FromVersion

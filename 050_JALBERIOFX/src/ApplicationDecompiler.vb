@@ -334,7 +334,7 @@ Namespace JALBERIO.FX
 
             Else
                 ' leggo standalone e nvrams
-                If cdbFormat = Common.Types.eCDBApplicationFormat.STAND_ALONE Then
+                If cdbFormat = Common.Types.eCDBApplicationFormat.Standalone Then
                     ' In stand-alone format, the result is the control area followed by at most
                     ' one display area.
                     res.Add(_loadControlAppArea(el))
@@ -476,7 +476,7 @@ Namespace JALBERIO.FX
                 ' there are none.
                 If oXmlNode.Name = XML_ELEM_EXPORT_DISPLAY Then
                     binary = ExportManager.HexToByte(oXmlNode.FirstChild.Value)
-                    res = pCreateArea(binary, oXmlNode.Attributes(XML_ATT_DESCRIPTION).FirstChild.Value, Common.Types.eCDBApplicationFormat.STAND_ALONE)
+                    res = pCreateArea(binary, oXmlNode.Attributes(XML_ATT_DESCRIPTION).FirstChild.Value, Common.Types.eCDBApplicationFormat.Standalone)
                 End If
             Next
 
@@ -569,7 +569,7 @@ Namespace JALBERIO.FX
                     index += 1
                 Next
 
-            ElseIf cdbFormat = Common.Types.eCDBApplicationFormat.STAND_ALONE Then
+            ElseIf cdbFormat = Common.Types.eCDBApplicationFormat.Standalone Then
                 Dim index As Integer = 1
                 Dim newNodeName As String
 

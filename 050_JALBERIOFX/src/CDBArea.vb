@@ -95,13 +95,13 @@ Namespace JALBERIO.FX
                 Case eCDBApplicationTable.StandaloneHeader, _
                      eCDBApplicationTable.DistributedHeader
                     table = New CDBHeaderTable(tableArea, FwCode, Description, type)
-                Case eCDBApplicationTable.ExtendedHeaderTable
+                Case eCDBApplicationTable.ExtendedHeader
                     table = New ExtendedHeaderTable(tableArea, FwCode, Description, type)
-                Case eCDBApplicationTable.DescriptorsHeaderTable
+                Case eCDBApplicationTable.DescriptorHeader
                     table = New DescriptorHeaderTable(tableArea, FwCode, Description, type)
-                Case eCDBApplicationTable.AreaDescriptorTable
+                Case eCDBApplicationTable.AreaDescriptor
                     table = New AreaDescriptorTable(tableArea, FwCode, Description, type)
-                Case eCDBApplicationTable.GlobalDescriptorTable
+                Case eCDBApplicationTable.GlobalDescriptor
                     table = New GlobalDescriptorTable(tableArea, FwCode, Description, type)
                 Case eCDBApplicationTable.CPsValuesTable
                     table = New CDBCpValueTable(tableArea, FwCode, Description, type)

@@ -13,14 +13,6 @@ Public Class ExportManager
         DistribNVSupply = 24
         DistribCPSupply
         DistribLocalLink
-
-        ' Members the callers use under these names.
-        DevRead = NVISupply
-        CPValue = CPSupply
-        FRAMEWORK_CP = CPSupply
-        FRAMEWORK_CP_NV_DTC = NVISupply
-        FRAMEWORK_OBJECT = OutputSupply
-        PreviousItem = OutputSupply
     End Enum
 
     Public Enum eDisplayRefType

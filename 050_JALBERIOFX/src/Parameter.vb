@@ -70,25 +70,25 @@ Public Class Parameter
 
     Public ReadOnly Property ParameterType() As ePropertyType Implements IParameter.ParameterType
         Get
-            Dim propType As ePropertyType = ePropertyType.Propriatary
+            Dim propType As ePropertyType = ePropertyType.Float
             ' NumericID 4004 is reported as ConcertStatus before any special-type check. Type must
             ' be an AbstractType or the cast throws.
             If DirectCast(Me.Type, AbstractType).NumericID = 4004 Then
-                propType = ePropertyType.ConcertStatus
+                propType = ePropertyType.Integer
             Else
                 Select Case SNVTTypeBuilder.GetSpecialType(CType(Me.Type, IType))
                     Case eSpecialType.Enumeration
-                        propType = ePropertyType.Enumerations
+                        propType = ePropertyType.Enumeration
                     Case eSpecialType.Numeric
                         ' A numeric type with B_Coef 0 counts as ConcertStatus; any other
                         ' coefficient gives Propriatary.
                         If DirectCast(Me.Type, NumericType).B_Coef = 0 Then
-                            propType = ePropertyType.ConcertStatus
+                            propType = ePropertyType.Integer
                         Else
-                            propType = ePropertyType.Propriatary
+                            propType = ePropertyType.Float
                         End If
                     Case Else
-                        propType = ePropertyType.Propriatary
+                        propType = ePropertyType.Float
                 End Select
             End If
             Return propType
@@ -171,7 +171,7 @@ Public Class Parameter
 
     Public Overrides ReadOnly Property Direction As JALBERIO.Common.Items.eDirection
         Get
-            Return JALBERIO.Common.Items.eDirection.SNVTout
+            Return JALBERIO.Common.Items.eDirection.Output
         End Get
     End Property
 

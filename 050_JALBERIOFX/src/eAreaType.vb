@@ -5,11 +5,5 @@ Namespace JALBERIO.FX
   Public Enum eAreaType
     Fixed_Area
     Variable_Area
-
-    ' Members the callers use under these names.
-    GlbFixArea = Fixed_Area
-    GlbVarArea = Variable_Area
-    RegularArea = Fixed_Area
-    VariableArea = Variable_Area
   End Enum
 End Namespace

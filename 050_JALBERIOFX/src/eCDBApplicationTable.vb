@@ -31,17 +31,6 @@ Namespace JALBERIO.FX
     <EnumAttribute("AreaTable")> AreaTable
 
     ' Members the callers use under these names.
-    ExtendedHeaderTable = ExtendedHeader
-    DescriptorsHeaderTable = DescriptorHeader
-    AreaDescriptorTable = AreaDescriptor
-    GlobalDescriptorTable = GlobalDescriptor
-    Header = StandaloneHeader
-    PointerTable = StandalonePointers
-    CPValuesTable = CPsValuesTable
-    CPVals = CPsValuesTable
-    N2 = N2CrossTable
-    LON = LONCrossTable
-    GenericDescriptorTable = DescriptorHeader
     ExtLibraryTable = 21
     ExtComTable = 22
     ExtApplicationTable = 23

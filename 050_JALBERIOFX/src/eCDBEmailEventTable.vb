@@ -5,10 +5,6 @@ Namespace JALBERIO.FX
   Public Enum eCDBEmailEventTable
     EmailEventHeader
     EmailEventDescriptors
-
-    ' Members the callers use under these names.
-    DestinationTable = EmailEventHeader
-    MessageTable = EmailEventDescriptors
   End Enum
 
 End Namespace

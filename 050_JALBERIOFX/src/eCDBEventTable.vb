@@ -6,12 +6,6 @@ Namespace JALBERIO.FX
     EventHeader
     EventDescriptors
     EventDescriptionTable
-
-    ' Members the callers use under these names.
-    EventHeaderTable = EventHeader
-    EventsHeader = EventHeader
-    EventDescriptionTables = EventDescriptionTable
-    Events = EventDescriptionTable
   End Enum
 
 End Namespace

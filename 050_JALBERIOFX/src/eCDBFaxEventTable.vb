@@ -5,10 +5,6 @@ Namespace JALBERIO.FX
   Public Enum eCDBFaxEventTable
     FaxEventHeader
     FaxEventDescriptors
-
-    ' Members the callers use under these names.
-    DestinationTable = FaxEventHeader
-    MessageTable = FaxEventDescriptors
   End Enum
 
 End Namespace

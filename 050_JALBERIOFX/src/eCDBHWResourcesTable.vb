@@ -7,11 +7,6 @@ Namespace JALBERIO.FX
     ResourcesDescriptors
     FieldDescription
     ResourcesCFG
-
-    ' Members the callers use under these names.
-    ResourcesCfgHeader = ResourcesHeader
-    ResourcesList = ResourcesDescriptors
-    ResourcesConfig = ResourcesCFG
   End Enum
 
 End Namespace

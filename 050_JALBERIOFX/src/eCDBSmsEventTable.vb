@@ -5,9 +5,5 @@ Namespace JALBERIO.FX
   Public Enum eCDBSmsEventTable
     SmsEventHeader
     SmsEventDescriptors
-
-    ' Members the callers use under these names.
-    DestinationTable = SmsEventHeader
-    MessageTable = SmsEventDescriptors
   End Enum
 End Namespace

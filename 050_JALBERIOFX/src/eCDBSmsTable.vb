@@ -10,12 +10,5 @@ Namespace JALBERIO.FX
     SmsOutcomingEvent
     SmsStringSection
     SmsVariableInfo
-
-    ' Members the callers use under these names.
-    TableTypeNumber = SmsHeader
-    SectionsOffset = SmsDescriptors
-    InOurRes = SmsInOutResourceSection
-    TelephonySection = SmsOutcomingEvent
-    SmsDynamicInfo = SmsVariableInfo
   End Enum
 End Namespace

@@ -10,18 +10,5 @@ Namespace JALBERIO.FX
     TrendEventNotification
     TrendStartStopConditions
     TrendEventParameter
-
-    ' Members the callers use under these names.
-    HeaderTable = TrendHeader
-    TrendInfo = TrendHeader
-    SectionsOffset = TrendDescriptors
-    TrendsVariablesInfo = TrendVariablesInfo
-    TrendVariableInfo = TrendVariablesInfo
-    TableC = TrendStringSection
-    EventTrendSection = TrendEventNotification
-    StartStopConditions = TrendStartStopConditions
-    StartStopCondVar = TrendStartStopConditions
-    TableF = TrendEventParameter
-    [Event] = TrendEventParameter
   End Enum
 End Namespace

@@ -5,9 +5,5 @@ Namespace JALBERIO.FX
   Public Enum eCDBWebEventTable
     WebEventHeader
     WebEventDescriptors
-
-    ' Members the callers use under these names.
-    DestinationTable = WebEventHeader
-    MessageTable = WebEventDescriptors
   End Enum
 End Namespace

@@ -12,13 +12,6 @@ Namespace JALBERIO.FX
     SimShutdown
 
     ' Members the callers use under these names.
-    CMD_RUN = SimRun
-    CMD_STEP = SimStep
-    CMD_STOP = SimStop
-    Run = SimRun
-    [Step] = SimStep
-    [Stop] = SimStop
-    Halt = SimStop
     CMD_OBJPROC = 7
     Pause = 8
   End Enum

@@ -7,8 +7,5 @@ Namespace JALBERIO.FX
     DDB
     SDB
     ADB
-
-    ' Members the callers use under these names.
-    eBlockCDB = CDB
   End Enum
 End Namespace

@@ -7,11 +7,6 @@ Namespace JALBERIO.FX
     Digital
 
     ' Members the callers use under these names.
-    AnalogPort = Analog
-    DigitalPort = Digital
-    DIPort = Digital
-    DI = Digital
-    Binary = Digital
     Input = 2
     kFBlock = 3
   End Enum

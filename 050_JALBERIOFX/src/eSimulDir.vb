@@ -8,10 +8,6 @@ Namespace JALBERIO.FX
     InpOut
 
     ' Members the callers use under these names.
-    InputOutput = InpOut
-    DIRECTION_TO_SIM = Input
-    DIRECTION_FROM_SIM = Output
-    OnLine = InpOut
     NOT_DEFINED = 4
   End Enum
 End Namespace

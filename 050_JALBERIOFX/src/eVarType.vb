@@ -7,10 +7,6 @@ Namespace JALBERIO.FX
     CP
 
     ' Members the callers use under these names.
-    DEVICE_NV = NV
-    DEVICE_CP = CP
-    Volatile = NV
-    Persistant = CP
     NETWORK_ITEM = 2
     UNDEFINED = 3
   End Enum

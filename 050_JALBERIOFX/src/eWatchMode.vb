@@ -7,9 +7,6 @@ Namespace JALBERIO.FX
     InstantWatching
 
     ' Members the callers use under these names.
-    Normal = Monitoring
-    Query = InstantWatching
-    weWatchModeRunning = InstantWatching
     Add = 2
     HighPriorityItemFired = 3
     NormalUpdated = 4

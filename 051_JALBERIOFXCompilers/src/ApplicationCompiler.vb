@@ -123,7 +123,7 @@ Namespace JALBERIO.FX.Compilers
             'CpValues Table
             cpValuesTable = CompileCPValues(CType(devApp.Profile, DeviceProfile))
             If (Not cpValuesTable Is Nothing) Then
-                ContAppArea.AddTable(cpValuesTable.Area, cpValuesTable.Description, eCDBApplicationTable.CPValuesTable)
+                ContAppArea.AddTable(cpValuesTable.Area, cpValuesTable.Description, eCDBApplicationTable.CPsValuesTable)
             End If
 
             ' Objects table
@@ -132,14 +132,14 @@ Namespace JALBERIO.FX.Compilers
 
             ' Build the pointers table
             pointersTable = CompilePointers(objsTable, ntTable, cpTable, cpValuesTable)
-            ContAppArea.AddTable(pointersTable.Area, pointersTable.Description, eCDBApplicationTable.PointerTable)
+            ContAppArea.AddTable(pointersTable.Area, pointersTable.Description, eCDBApplicationTable.StandalonePointers)
 
             ' Calculate total table size
             tableSize = _TablesSize(objsTable, ntTable, cpTable)
 
             ' Build Header
             headerTable = CompileHeader(tableSize, CShort(Val("&H" + devApp.Device.FamilyID)))
-            ContAppArea.AddTable(headerTable.Area, headerTable.Description, eCDBApplicationTable.Header)
+            ContAppArea.AddTable(headerTable.Area, headerTable.Description, eCDBApplicationTable.StandaloneHeader)
 
             'Header checksum definition
             headerTable.UpdateChecksum(CalculateChecksum(ContAppArea))
@@ -195,7 +195,7 @@ Namespace JALBERIO.FX.Compilers
             ' zero.
             bytAppnAddPtr.CopyTo(bytHeader, iIndex)
 
-            cdbHeader = New CDBHeaderTable(bytHeader, -1, HEADER_TABLE, eCDBApplicationTable.Header)
+            cdbHeader = New CDBHeaderTable(bytHeader, -1, HEADER_TABLE, eCDBApplicationTable.StandaloneHeader)
             Return cdbHeader
         End Function
 
@@ -233,7 +233,7 @@ Namespace JALBERIO.FX.Compilers
                 bytPtr.CopyTo(bytCDBPtr, 10)
             End If
 
-            pointersTable = New CDBApplicationTable(bytCDBPtr, -1, POINTERS_TABLE, eCDBApplicationTable.PointerTable)
+            pointersTable = New CDBApplicationTable(bytCDBPtr, -1, POINTERS_TABLE, eCDBApplicationTable.StandalonePointers)
             Return pointersTable
         End Function
 
@@ -391,7 +391,7 @@ Namespace JALBERIO.FX.Compilers
 
             ' The size sums Type.Length over all CPs, connected or not, but only connected CPs are
             ' written, so any remainder stays zero.
-            shTableSize = _getTableSize(profile, eCDBApplicationTable.CPValuesTable)
+            shTableSize = _getTableSize(profile, eCDBApplicationTable.CPsValuesTable)
 
             If shTableSize > 0 Then
                 iCurrDim = 0
@@ -427,7 +427,7 @@ Namespace JALBERIO.FX.Compilers
                     End If
                 Next
 
-                cpValsTab = New CDBCpValueTable(bytTable, -1, CP_VALUE_TABLE, eCDBApplicationTable.CPValuesTable)
+                cpValsTab = New CDBCpValueTable(bytTable, -1, CP_VALUE_TABLE, eCDBApplicationTable.CPsValuesTable)
             End If
 
             Return cpValsTab
@@ -682,12 +682,12 @@ Namespace JALBERIO.FX.Compilers
                 ' The array holding every area is compiled with GlbFixArea, so it takes the
                 ' GlobalFixedArea id and description; the subset takes GlobalVariableArea.
                 ' CompileGlobalDescriptorsTable tells them apart by those description strings.
-                GlblVarArea(intAreaIndex) = CompileGlobalArea(VarGlblAreas, eAreaType.GlbFixArea)
+                GlblVarArea(intAreaIndex) = CompileGlobalArea(VarGlblAreas, eAreaType.Fixed_Area)
                 intAreaIndex += 1
             End If
 
             If Not FixGlblAreas Is Nothing Then
-                GlblVarArea(intAreaIndex) = CompileGlobalArea(FixGlblAreas, eAreaType.GlbVarArea)
+                GlblVarArea(intAreaIndex) = CompileGlobalArea(FixGlblAreas, eAreaType.Variable_Area)
             End If
 
             If Not GlblVarArea Is Nothing Then
@@ -715,7 +715,7 @@ Namespace JALBERIO.FX.Compilers
             Dim bytLocalOffSet() As Byte
             Dim GlobalDescTable As DescriptorHeaderTable
 
-            If areaType = eAreaType.GlbFixArea Then
+            If areaType = eAreaType.Fixed_Area Then
                 chkGBArea = New GlobalArea(GLOBAL_FIXED_AREA_ID, "GlobalFixedArea")
             Else
                 chkGBArea = New GlobalArea(GLOBAL_VARIABLE_AREA_ID, "GlobalVariableArea")
@@ -726,7 +726,7 @@ Namespace JALBERIO.FX.Compilers
             ' length and checksum need all the other tables.
             shAreaLen = 8
             ReDim bytLocalOffSet(shAreaLen - 1)
-            GlobalDescTable = New DescriptorHeaderTable(bytLocalOffSet, -1, "DescriptorHeader", eCDBApplicationTable.GenericDescriptorTable)
+            GlobalDescTable = New DescriptorHeaderTable(bytLocalOffSet, -1, "DescriptorHeader", eCDBApplicationTable.DescriptorHeader)
 
             chkGBArea.AddTable(GlobalDescTable)
 
@@ -798,7 +798,7 @@ Namespace JALBERIO.FX.Compilers
                 ExportManager.SwapBytes(bytOffset).CopyTo(bytDescriptor, 6)
 
                 iAreaPtr += iAreaLen
-                descTable = New GlobalDescriptorTable(bytDescriptor, -1, "GlobalDescriptor", eCDBApplicationTable.GlobalDescriptorTable)
+                descTable = New GlobalDescriptorTable(bytDescriptor, -1, "GlobalDescriptor", eCDBApplicationTable.GlobalDescriptor)
                 descriptorsTbls(i) = descTable
             Next
 
@@ -833,7 +833,7 @@ Namespace JALBERIO.FX.Compilers
                 ExportManager.SwapBytes(bytOffset).CopyTo(bytDescriptor, 6)
 
                 iAreaPtr += iAreaLen
-                descTable = New AreaDescriptorTable(bytDescriptor, -1, "AreaDescriptor", eCDBApplicationTable.AreaDescriptorTable)
+                descTable = New AreaDescriptorTable(bytDescriptor, -1, "AreaDescriptor", eCDBApplicationTable.AreaDescriptor)
                 descriptorsTbls(i) = descTable
             Next
 
@@ -1131,7 +1131,7 @@ Namespace JALBERIO.FX.Compilers
             Select Case tableType
                 Case eCDBApplicationTable.CPsTable
 
-                Case eCDBApplicationTable.CPValuesTable
+                Case eCDBApplicationTable.CPsValuesTable
                     If (Not devProfile.CPs Is Nothing) Then
                         For Each cp In devProfile.CPs
                             shTableSize += cp.Type.Length
@@ -1176,11 +1176,11 @@ Namespace JALBERIO.FX.Compilers
                         If ndeNV.IsConnected And Not ndeNV.Type Is Nothing Then
                             ' The reference carries the NV's ExportIndex with sub-index -1; struct
                             ' fields use their Offset instead.
-                            _supplyInputs(ndeNV, ExportManager.eRefType.DevRead, ndeNV.ExportIndex, -1, ndeNV.Type.TypeInfo.Factor)
+                            _supplyInputs(ndeNV, ExportManager.eRefType.NVISupply, ndeNV.ExportIndex, -1, ndeNV.Type.TypeInfo.Factor)
                         End If
 
                         'supply each field of a struct
-                        _supplyWithFields(ndeNV, ExportManager.eRefType.DevRead)
+                        _supplyWithFields(ndeNV, ExportManager.eRefType.NVISupply)
                     End If
                 Next
             End If
@@ -1190,11 +1190,11 @@ Namespace JALBERIO.FX.Compilers
                 ' Struct fields are supplied below whether or not the CP itself is connected.
                 For Each ndeCP In profile.CPs
                     If ndeCP.IsConnected Then
-                        _supplyInputs(ndeCP, ExportManager.eRefType.CPValue, ndeCP.ExportIndex, -1, ndeCP.Type.TypeInfo.Factor)
+                        _supplyInputs(ndeCP, ExportManager.eRefType.CPSupply, ndeCP.ExportIndex, -1, ndeCP.Type.TypeInfo.Factor)
                     End If
 
                     'supply each field of a struct
-                    _supplyWithFields(ndeCP, ExportManager.eRefType.CPValue)
+                    _supplyWithFields(ndeCP, ExportManager.eRefType.CPSupply)
                 Next
             End If
 
@@ -1219,7 +1219,7 @@ Namespace JALBERIO.FX.Compilers
                         For Each outp In obj.Outputs
                             If outp.Connected Then
                                 objOut = JALBERIO.FX.Objects.Connector.GetOutputSource(outp)
-                                _supplyInputs(outp, ExportManager.eRefType.PreviousItem, _
+                                _supplyInputs(outp, ExportManager.eRefType.OutputSupply, _
                                     objOut.ContainerObject.ExecOrder, objOut.Index, objOut.Type.TypeInfo.Factor)
                             End If
                         Next
@@ -1387,7 +1387,7 @@ Namespace JALBERIO.FX.Compilers
                 srcBlck = CType(srcLnk.ContainerObject, AppObject)
                 ' Output NVs reference the object and output that drive them, so ExecOrder must
                 ' already be set.
-                bytLnks = ExportManager.BuildItemReference(ExportManager.eRefType.PreviousItem, _
+                bytLnks = ExportManager.BuildItemReference(ExportManager.eRefType.OutputSupply, _
                     srcBlck.ExecOrder, srcLnk.Index)
                 bytAttr = eAttribs.GROV
 
@@ -1475,7 +1475,7 @@ Namespace JALBERIO.FX.Compilers
             Dim shCurrAreaLen, i As Integer
 
             extAppArea = New ExtendedArea(EXTENDED_AREA_ID, "ExtendedArea")
-            extHeader = New ExtendedHeaderTable(bytOffsetNLen, 0, "ExtendedHeader", eCDBApplicationTable.ExtendedHeaderTable)
+            extHeader = New ExtendedHeaderTable(bytOffsetNLen, 0, "ExtendedHeader", eCDBApplicationTable.ExtendedHeader)
             extAppArea.AddTable(extHeader)
 
             ' Init the len with the cks and the len in the header (4 byte)
@@ -1522,7 +1522,7 @@ Namespace JALBERIO.FX.Compilers
             ' Init globalHeader to calculate the checkSum
             shAreaLen = 8
             ReDim bytAppArea(shAreaLen - 1)
-            globalHeader = New DescriptorHeaderTable(bytAppArea, -1, "GlobalHeader", eCDBApplicationTable.GenericDescriptorTable)
+            globalHeader = New DescriptorHeaderTable(bytAppArea, -1, "GlobalHeader", eCDBApplicationTable.DescriptorHeader)
             globalDescsArea.AddTable(globalHeader)
 
             descriptorsTbls = CompileGlobalDescriptorsTable(globalAreas)

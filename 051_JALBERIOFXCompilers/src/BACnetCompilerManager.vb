@@ -49,7 +49,7 @@ Public Class BACnetCompilerManager
                     ' OBJECT_NAME, OBJECT_TYPE and OBJECT_IDENTIFIER are skipped here because the
                     ' object constructor above already receives the name, type and identifier, so
                     ' emitting them again would duplicate them.
-                    If compileQual.ToBeCompiled AndAlso bacnetProp.BACnetPropertyIdentifier <> Convert.ToInt32(eBACnetPropertyIdentifier.OBJECT_NAME) AndAlso bacnetProp.BACnetPropertyIdentifier <> Convert.ToInt32(eBACnetPropertyIdentifier.OBJECT_TYPE) AndAlso bacnetProp.BACnetPropertyIdentifier <> Convert.ToInt32(eBACnetPropertyIdentifier.OBJECT_IDENTIFIER) Then
+                    If compileQual.ToBeCompiled AndAlso bacnetProp.BACnetPropertyIdentifier <> Convert.ToInt32(eBACnetPropertyIdentifier.ObjectName) AndAlso bacnetProp.BACnetPropertyIdentifier <> Convert.ToInt32(eBACnetPropertyIdentifier.ObjectType) AndAlso bacnetProp.BACnetPropertyIdentifier <> Convert.ToInt32(eBACnetPropertyIdentifier.ObjectIdentifier) Then
                         Select Case bacnetProp.CompileQualifiers.ReferenceType
                             Case BACnetPropertyReferenceType.Constant
                                 propValue = bacnetProp.Value.Value
@@ -60,7 +60,7 @@ Public Class BACnetCompilerManager
                                     If Not idp.ApplicationOverride Then propValue = bacnetProp.Value.Default
                                 End If
                                 cp = New BACnetCompilerPropConst(Convert.ToUInt16(compileQual.CDBOrder), Convert.ToUInt16(compileQual.Length), propValue, _getPropertyValueType(compileQual.ValueType))
-                            Case BACnetPropertyReferenceType.ObjectIdentifier
+                            Case BACnetPropertyReferenceType.ObjectIdConstant
                                 ' Max values mark "no object linked". They are kept when
                                 ' BACnetObject is Nothing.
                                 objectInstance = UInt32.MaxValue
@@ -74,7 +74,7 @@ Public Class BACnetCompilerManager
                                     objectType = Convert.ToUInt16(cItem.BACnetObject.Type)
                                 End If
                                 cp = New BACnetCompilerPropObjectID(Convert.ToUInt16(compileQual.CDBOrder), objectType, objectInstance)
-                            Case BACnetPropertyReferenceType.ObjectIdentifierWithSubRef
+                            Case BACnetPropertyReferenceType.ObjectPropertyIdConstant
                                 objectInstance = UInt32.MaxValue
                                 objectType = UInt16.MaxValue
                                 Dim objProp As IFXBACnetObjectProperty = CType(bacnetProp, IFXBACnetObjectProperty)
@@ -86,23 +86,23 @@ Public Class BACnetCompilerManager
                                 End If
                                 ' The sub-reference is always PRESENT_VALUE, whatever property the
                                 ' linked object exposes.
-                                cp = New BACnetCompilerPropObjectIDListObjRef(Convert.ToUInt16(compileQual.CDBOrder), Convert.ToUInt16(objectType), Convert.ToUInt32(objectInstance), Convert.ToUInt16(eBACnetPropertyIdentifier.PRESENT_VALUE))
-                            Case BACnetPropertyReferenceType.EventFlags
+                                cp = New BACnetCompilerPropObjectIDListObjRef(Convert.ToUInt16(compileQual.CDBOrder), Convert.ToUInt16(objectType), Convert.ToUInt32(objectInstance), Convert.ToUInt16(eBACnetPropertyIdentifier.PresentValue))
+                            Case BACnetPropertyReferenceType.EventFlagsConstant
                                 'get OBJECT-PROPERTY-REFERENCE
-                                Dim opRefProp As IFXBACnetObjectProperty = CType(bacnetProp.Parent.GetPropertyById(eBACnetPropertyIdentifier.OBJECT_PROPERTY_REFERENCE), IFXBACnetObjectProperty)
+                                Dim opRefProp As IFXBACnetObjectProperty = CType(bacnetProp.Parent.GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference), IFXBACnetObjectProperty)
                                 Dim opRefObj As IFXBACnetObject = opRefProp.BACnetObject
-                                Dim itemProperty As IFXBACnetItemProperty = CType(opRefObj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE), IFXBACnetItemProperty)
+                                Dim itemProperty As IFXBACnetItemProperty = CType(opRefObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue), IFXBACnetItemProperty)
                                 Dim e As IFXBACnetEvent = CType(itemProperty.Item, IFXBACnetEvent)
 
                                 ' EVENT_ENABLE and NOTIFY_TYPE come from the object being
                                 ' compiled, not the referenced one. Each value must fit in 0..255.
-                                Dim ei As Byte = Convert.ToByte(bacnetObj.GetPropertyById(eBACnetPropertyIdentifier.EVENT_ENABLE).Value.Value)
-                                Dim ack As Byte = Convert.ToByte(bacnetObj.GetPropertyById(eBACnetPropertyIdentifier.NOTIFY_TYPE).Value.Value)
+                                Dim ei As Byte = Convert.ToByte(bacnetObj.GetPropertyById(eBACnetPropertyIdentifier.EventEnable).Value.Value)
+                                Dim ack As Byte = Convert.ToByte(bacnetObj.GetPropertyById(eBACnetPropertyIdentifier.NotifyType).Value.Value)
                                 Dim et As Byte = Convert.ToByte(e.AckRequired)
                                 cp = New BACnetCompilerPropEventFlags(Convert.ToUInt16(compileQual.CDBOrder), ei, et, ack)
-                            Case BACnetPropertyReferenceType.Inhibit
+                            Case BACnetPropertyReferenceType.HwFlagsConstant
                                 Dim o As Boolean = False
-                                Dim inhibit As FXBACnetProperty = bacnetObj.GetPropertyById(eBACnetPropertyIdentifier.OUT_OF_SERVICE)
+                                Dim inhibit As FXBACnetProperty = bacnetObj.GetPropertyById(eBACnetPropertyIdentifier.OutOfService)
                                 ' Nonzero means true: a value of "1" gives -1 and so True, while
                                 ' "0" gives False. The value must be numeric text or Convert
                                 ' throws. With no linked item the flag stays False whatever the
@@ -111,23 +111,23 @@ Public Class BACnetCompilerManager
                                     o = True
                                 End If
                                 cp = New BACnetCompilerPropHwObjFlags(Convert.ToUInt16(compileQual.CDBOrder), o)
-                            Case BACnetPropertyReferenceType.StartApplication
+                            Case BACnetPropertyReferenceType.SA
                                 propValue = bacnetProp.Value.Value
                                 If TypeOf bacnetProp Is IFXBACnetDeviceProperty Then
                                     idp = CType(bacnetProp, IFXBACnetDeviceProperty)
                                     If Not idp.ApplicationOverride Then propValue = bacnetProp.Value.Default
                                 End If
                                 cp = New BACnetCompilerPropSA(Convert.ToUInt16(compileQual.CDBOrder), propValue)
-                            Case BACnetPropertyReferenceType.StartTime
+                            Case BACnetPropertyReferenceType.SVA
                                 cp = New BACnetCompilerPropSVA(Convert.ToUInt16(compileQual.CDBOrder), bacnetProp.Value.Value, Convert.ToUInt16(compileQual.Length))
-                            Case BACnetPropertyReferenceType.States
+                            Case BACnetPropertyReferenceType.MSA
                                 Dim foProp As IFXBACnetStatesProperty = CType(bacnetProp, IFXBACnetStatesProperty)
                                 Dim states As New List(Of KeyValuePair(Of Byte, String))
                                 ' Each state value must fit in 0..255 or Convert throws. States
                                 ' are kept in the order the property lists them.
                                 states.AddRange(foProp.States.Select(Function(st) New KeyValuePair(Of Byte, String)(System.Convert.ToByte(st.Value), st.Name)))
                                 cp = New BACnetCompilerPropMSA(Convert.ToUInt16(compileQual.CDBOrder), states)
-                            Case BACnetPropertyReferenceType.TransitionsNotificationPrio
+                            Case BACnetPropertyReferenceType.VA
                                 If TypeOf bacnetProp Is IFXBACnetStatesProperty Then
                                     Dim notifPrioProp As IFXBACnetStatesProperty = CType(bacnetProp, IFXBACnetStatesProperty)
                                     ' At least two states are required. The first and second
@@ -143,7 +143,7 @@ Public Class BACnetCompilerManager
                                     cp = New BACnetCompilerPropVA(Convert.ToUInt16(compileQual.CDBOrder), propValue, _getPropertyValueType(compileQual.ValueType))
                                 End If
 
-                            Case BACnetPropertyReferenceType.Reference
+                            Case BACnetPropertyReferenceType.FXReference
                                 Dim referencedLocation As Byte = 0
                                 Dim referencedOffset As String = "0000"
                                 Dim commandable As Boolean = False
@@ -211,12 +211,12 @@ Public Class BACnetCompilerManager
         ''' </summary>
         Private Function _getPropertyValueType(ByVal valueType As BACnetTypes) As eDataType
             Select Case valueType
-                Case BACnetTypes.Bit : Return eDataType.UInt8
-                Case BACnetTypes.Byte : Return eDataType.UInt8
-                Case BACnetTypes.Short : Return eDataType.UInt16
-                Case BACnetTypes.Integer : Return eDataType.UInt32
-                Case BACnetTypes.Real : Return eDataType.Float
-                Case BACnetTypes.Enumerated : Return eDataType.UInt8
+                Case BACnetTypes.UInt8 : Return eDataType.UInt8
+                Case BACnetTypes.UInt8 : Return eDataType.UInt8
+                Case BACnetTypes.UInt16 : Return eDataType.UInt16
+                Case BACnetTypes.UInt32 : Return eDataType.UInt32
+                Case BACnetTypes.Float : Return eDataType.Float
+                Case BACnetTypes.Enum : Return eDataType.UInt8
                 Case Else
                     Throw New Exception("Property type not managed")
             End Select

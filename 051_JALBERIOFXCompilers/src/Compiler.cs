@@ -143,7 +143,7 @@ namespace JALBERIO.FX.Compilers
                 case eLogFormat.Xml:
                     oLogger = new XmlLogger(m_TranslatedDB);
                     break;
-                case eLogFormat.Text:
+                case eLogFormat.Txt:
                     oLogger = new TxtLogger(m_TranslatedDB);
                     break;
                 // Any other log format leaves oLogger null, and the call below throws

@@ -243,7 +243,7 @@ namespace JALBERIO.FX.Compilers
         /// </summary>
         public virtual void TranslateN2()
         {
-            DBTable table = pExecuteTranslation(eDBTable.E_DB_N2IDTABLE, m_application);
+            DBTable table = pExecuteTranslation(eDBTable.N2, m_application);
             SetTableInDatabase(table);
         }
 
@@ -307,7 +307,7 @@ namespace JALBERIO.FX.Compilers
         protected virtual void AddTranslators()
         {
             //Communication Translation
-            m_TableTranslators.Add(eDBTable.E_DB_N2IDTABLE, new N2Translator(m_fwDb, eDBTable.E_DB_N2IDTABLE));
+            m_TableTranslators.Add(eDBTable.N2, new N2Translator(m_fwDb, eDBTable.N2));
             m_TableTranslators.Add(eDBTable.E_DB_LONIDTABLE, new LONTranslator(m_fwDb));
 
             //Objects Translation
@@ -444,7 +444,7 @@ namespace JALBERIO.FX.Compilers
             long progID = 0;
             string programID = progID.ToString("X16");
 
-            ILONProfile oProfile = m_application.NetworkProfile.GetProtocolProfile(eProtocolProfiles.LONWorksApplicationLayer) as ILONProfile;
+            ILONProfile oProfile = m_application.NetworkProfile.GetProtocolProfile(eProtocolProfiles.LON) as ILONProfile;
             if (oProfile != null)
             {
                 // When a LON profile exists, its ProgramID uses ToString formatting rather than

@@ -134,7 +134,7 @@ Public Class LONCompiler
             aTableWord.CopyTo(aTable, LON_HEADER_STANDARD + nvCount + nCPHi)
         Next
         'DESCRIPTION: Create CDBApplicationTable
-        Return New CDBApplicationTable(aTable, eProfileType.NONE, LON_TABLE, eCDBApplicationTable.LON)
+        Return New CDBApplicationTable(aTable, eProfileType.NONE, LON_TABLE, eCDBApplicationTable.LONCrossTable)
     End Function
 
     Private Function pCompileTableExtended(ByVal profile As LONProfile, ByVal cpCount As Integer, ByVal nvCount As Integer) As CDBApplicationTable
@@ -224,7 +224,7 @@ Public Class LONCompiler
             aTableWord.CopyTo(aTable, LON_HEADER_EXTENDED + nvCount * 2 + nCPHi)
         Next
         'DESCRIPTION: Create CDBApplicationTable
-        Return New CDBApplicationTable(aTable, eProfileType.NONE, LON_TABLE, eCDBApplicationTable.LON)
+        Return New CDBApplicationTable(aTable, eProfileType.NONE, LON_TABLE, eCDBApplicationTable.LONCrossTable)
     End Function
 
     ''' <summary>

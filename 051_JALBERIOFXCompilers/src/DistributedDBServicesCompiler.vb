@@ -86,11 +86,11 @@ Namespace JALBERIO.FX.Compilers
             ' Event Header Table
             ' Destination Table
             Dim sTable As CDBSmsEventTable = New CDBSmsEventTable(destination, CDBTable.VARIABLE_LENGTH, _
-                                                                   "", eCDBSmsEventTable.DestinationTable)
+                                                                   "", eCDBSmsEventTable.SmsEventHeader)
             smsEventsArea.AddTable(sTable)
 
             ' DESCRIPTION TABLES
-            sTable = New CDBSmsEventTable(destinationTable, CDBTable.VARIABLE_LENGTH, "", eCDBSmsEventTable.MessageTable)
+            sTable = New CDBSmsEventTable(destinationTable, CDBTable.VARIABLE_LENGTH, "", eCDBSmsEventTable.SmsEventDescriptors)
             smsEventsArea.AddTable(sTable)
 
             ' 3] Return 
@@ -124,7 +124,7 @@ Namespace JALBERIO.FX.Compilers
             For Each devEvent In moEvents
                 For Each item In devEvent.States
                     If Not item.Treatments Is Nothing Then
-                        itemInState = item.Treatments(eServiceType.Mail)
+                        itemInState = item.Treatments(eServiceType.Email)
                         If Not itemInState Is Nothing Then
                             miNoOfMessages = miNoOfMessages + 1
                             ' CByte throws OverflowException if ExportIndex or the state value is
@@ -175,11 +175,11 @@ Namespace JALBERIO.FX.Compilers
 
                 ' 2] create the header table
                 Dim mcdbTable As CDBEmailEventTable = New CDBEmailEventTable(mareaNoOfDest, CDBTable.VARIABLE_LENGTH, _
-                                                                             "", eCDBEmailEventTable.DestinationTable)
+                                                                             "", eCDBEmailEventTable.EmailEventHeader)
                 mcdbEventArea.AddTable(mcdbTable)
 
                 ' 3] create the Description area
-                mcdbTable = New CDBEmailEventTable(totalMessagesTable, CDBTable.VARIABLE_LENGTH, "", eCDBEmailEventTable.MessageTable)
+                mcdbTable = New CDBEmailEventTable(totalMessagesTable, CDBTable.VARIABLE_LENGTH, "", eCDBEmailEventTable.EmailEventDescriptors)
                 mcdbEventArea.AddTable(mcdbTable)
 
                 CompileMailEventArea = mcdbEventArea
@@ -247,9 +247,9 @@ Namespace JALBERIO.FX.Compilers
                 ' The count header is built only when at least one fax message exists.
                 fareaNoOfDest = ExportManager.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(miNoOfMessages)))
                 Dim cdbFaxTable As CDBFaxEventTable = New CDBFaxEventTable(fareaNoOfDest, CDBTable.VARIABLE_LENGTH, _
-                                                                           "", eCDBFaxEventTable.DestinationTable)
+                                                                           "", eCDBFaxEventTable.FaxEventHeader)
                 FaxEventsArea.AddTable(cdbFaxTable)
-                cdbFaxTable = New CDBFaxEventTable(totalMessagesTable, CDBTable.VARIABLE_LENGTH, "", eCDBFaxEventTable.MessageTable)
+                cdbFaxTable = New CDBFaxEventTable(totalMessagesTable, CDBTable.VARIABLE_LENGTH, "", eCDBFaxEventTable.FaxEventDescriptors)
                 FaxEventsArea.AddTable(cdbFaxTable)
                 Return FaxEventsArea
             Else
@@ -308,10 +308,10 @@ Namespace JALBERIO.FX.Compilers
                 ' 6]Create the Web event area object and return to the calling method.
                 WebEventsArea = New WebEventArea(WEB_AREA_IDX, WEB_AREA_DESC)
                 Dim cdbWebTable As CDBWebEventTable = New CDBWebEventTable(wareaNoOfDest, CDBTable.VARIABLE_LENGTH, _
-                                                                           "", eCDBWebEventTable.DestinationTable)
+                                                                           "", eCDBWebEventTable.WebEventHeader)
                 WebEventsArea.AddTable(cdbWebTable)
                 ' 7]Bring the description tables and add to the Web event area
-                cdbWebTable = New CDBWebEventTable(totalMessagesTable, CDBTable.VARIABLE_LENGTH, "", eCDBWebEventTable.MessageTable)
+                cdbWebTable = New CDBWebEventTable(totalMessagesTable, CDBTable.VARIABLE_LENGTH, "", eCDBWebEventTable.WebEventDescriptors)
                 WebEventsArea.AddTable(cdbWebTable)
             Else
                 Return Nothing
@@ -381,11 +381,11 @@ Namespace JALBERIO.FX.Compilers
 
                 ' 7] Build the header tables and add to the Event area    
                 Dim cdbTable As CDBPrinterEventTable = New CDBPrinterEventTable(parea_No_Of_Dest, CDBTable.VARIABLE_LENGTH, _
-                                                                               "", eCDBPrinterEventTable.DestinationTable)
+                                                                               "", eCDBPrinterEventTable.WebEventHeader)
                 cdbEventArea.AddTable(cdbTable)
 
                 ' 8] Bring the description tables and add to the Event area
-                cdbTable = New CDBPrinterEventTable(totalMessagesTable, CDBTable.VARIABLE_LENGTH, "", eCDBPrinterEventTable.MessageTable)
+                cdbTable = New CDBPrinterEventTable(totalMessagesTable, CDBTable.VARIABLE_LENGTH, "", eCDBPrinterEventTable.WebEventDescriptors)
                 cdbEventArea.AddTable(cdbTable)
 
                 CompilePrinterEventArea = cdbEventArea

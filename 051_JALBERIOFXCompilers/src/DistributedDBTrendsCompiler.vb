@@ -48,7 +48,7 @@ Namespace JALBERIO.FX.Compilers
             moTrendsArea = New TrendsArea(DISTRIBUTED_DB_TREND_AREA_ID, TREND_AREA_DESCRIPTION)
 
             ' Build the trend header table and add it to the trend area
-            moHeaderTable = New CDBTrendsTable(lsHeader, CDBTable.VARIABLE_LENGTH, "", eCDBTrendTable.HeaderTable)
+            moHeaderTable = New CDBTrendsTable(lsHeader, CDBTable.VARIABLE_LENGTH, "", eCDBTrendTable.TrendHeader)
             ' The header is added while still all zero and filled in at the end, because bytes 4
             ' and 5 need the lengths of tables compiled after it.
             moTrendsArea.AddTable(moHeaderTable)
@@ -133,7 +133,7 @@ Namespace JALBERIO.FX.Compilers
                 liVariableInfoOffset += 8
             Next
 
-            pCompileTrendedVarsInfo = New CDBTrendsTable(lsVarInfoTable, CDBTable.VARIABLE_LENGTH, "", eCDBTrendTable.TrendVariableInfo)
+            pCompileTrendedVarsInfo = New CDBTrendsTable(lsVarInfoTable, CDBTable.VARIABLE_LENGTH, "", eCDBTrendTable.TrendVariablesInfo)
         End Function
 
 
@@ -170,7 +170,7 @@ Namespace JALBERIO.FX.Compilers
                 End If
             Next
 
-            Return New CDBTrendsTable(lsTrendCondTable, CDBTable.VARIABLE_LENGTH, "", eCDBTrendTable.StartStopCondVar)
+            Return New CDBTrendsTable(lsTrendCondTable, CDBTable.VARIABLE_LENGTH, "", eCDBTrendTable.TrendStartStopConditions)
         End Function
 
     End Class

@@ -47,7 +47,7 @@ Namespace JALBERIO.FX.Compilers
             lsHeader(0) = &H1S
             ' CType to Byte throws OverflowException for more than 255 events.
             lsHeader(1) = CType(_Events.Count, Byte)
-            Dim cdbEHeader As New CDBEventTable(lsHeader, CDBTable.VARIABLE_LENGTH, "Event Header", eCDBEventTable.EventHeaderTable)
+            Dim cdbEHeader As New CDBEventTable(lsHeader, CDBTable.VARIABLE_LENGTH, "Event Header", eCDBEventTable.EventHeader)
             lcdbEventsArea.AddTable(cdbEHeader)
             lcdbEventsArea.AddTable(CreateEventDecriptorsTable(_Events, _services))
             lcdbEventsArea.AddTable(NewEventsCompiler.CreateEventDecriptionTables(_Events, _services))

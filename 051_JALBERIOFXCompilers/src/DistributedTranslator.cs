@@ -109,17 +109,17 @@ namespace JALBERIO.FX.Compilers
             TranslateArrayStruct();
             TranslateDeviceAddress();
             // N2 tables are built for every protocol profile except pure BACnet.
-            if (m_application.NetworkProfile.UsedProtocolsFlag != JALBERIO.Common.Network.eProtocolProfiles.BACNet)
+            if (m_application.NetworkProfile.UsedProtocolsFlag != JALBERIO.Common.Network.eProtocolProfiles.BACnet)
             {
                 TranslateN2();
             }
 
-            if (m_application.NetworkProfile.UsedProtocolsFlag == JALBERIO.Common.Network.eProtocolProfiles.LonWorks)
+            if (m_application.NetworkProfile.UsedProtocolsFlag == JALBERIO.Common.Network.eProtocolProfiles.LON)
             {
                 TranslateLON();
             }
 
-            if (m_application.NetworkProfile.UsedProtocolsFlag == JALBERIO.Common.Network.eProtocolProfiles.BACNet)
+            if (m_application.NetworkProfile.UsedProtocolsFlag == JALBERIO.Common.Network.eProtocolProfiles.BACnet)
             {
                 TranslateBACnet();
             }
@@ -198,7 +198,7 @@ namespace JALBERIO.FX.Compilers
             foreach (var de in m_application.DeviceApplications)
             {
                 keyR.LoadDeviceProfile(de.Profile);
-                keyR.LoadAppObjects(de.AppObjects, eKeyRetrieverParts.Trends);
+                keyR.LoadAppObjects(de.AppObjects, eKeyRetrieverParts.All);
             }
 
             AreaTranslator translator = new DistrubitedTrendsAreaTranslator(m_fwDb, m_CompilingDictionary, keyR);
@@ -236,9 +236,9 @@ namespace JALBERIO.FX.Compilers
             }
 
             // BACnet
-            if (m_fwDb.GetArea(eDBArea.CrossReference).GetTable(eDBTable.BacnetTable).Size > 0)
+            if (m_fwDb.GetArea(eDBArea.CrossReference).GetTable(eDBTable.BACnet).Size > 0)
             {
-                bacnetTable = pTranslateSingleDescriptor(BACNET_TABLE_ID, controlCode, ref offset, m_fwDb.GetArea(eDBArea.CrossReference).GetTable(eDBTable.BacnetTable).Size);
+                bacnetTable = pTranslateSingleDescriptor(BACNET_TABLE_ID, controlCode, ref offset, m_fwDb.GetArea(eDBArea.CrossReference).GetTable(eDBTable.BACnet).Size);
             }
 
             // Each DevApp
@@ -250,7 +250,7 @@ namespace JALBERIO.FX.Compilers
                 // A standard-format device is placed whole. A distributed one places only its
                 // control area, because its displays get their own descriptors below.
                 int tableSize = 0;
-                if (db.DBFormat == eCDBApplicationFormat.Standard)
+                if (db.DBFormat == eCDBApplicationFormat.Standalone)
                 {
                     tableSize = (int)db.Size;
                 }
@@ -463,7 +463,7 @@ namespace JALBERIO.FX.Compilers
         {
             BACnetTranslator translator = new BACnetTranslator(m_fwDb, m_CompilingDictionary);
             DBArea bacnetArea = translator.Translate(m_application);
-            DBTable bacnetTable = (DBTable)bacnetArea.GetTable(eDBTable.BacnetTable);
+            DBTable bacnetTable = (DBTable)bacnetArea.GetTable(eDBTable.BACnet);
             bacnetTable.ParifyLength();
             SetTableInDatabase(bacnetTable);
         }
@@ -544,12 +544,12 @@ namespace JALBERIO.FX.Compilers
             m_numAreas = 1; // Control Area
 
             // Tested as a flag, while TranslateN2 runs for any profile that is not pure BACnet.
-            if ((m_application.NetworkProfile.UsedProtocolsFlag & JALBERIO.Common.Network.eProtocolProfiles.N2) == JALBERIO.Common.Network.eProtocolProfiles.N2)
+            if ((m_application.NetworkProfile.UsedProtocolsFlag & JALBERIO.Common.Network.eProtocolProfiles.N2Open) == JALBERIO.Common.Network.eProtocolProfiles.N2Open)
             {
                 m_numAreas++; // N2Extended
             }
 
-            if ((m_application.NetworkProfile.UsedProtocolsFlag & JALBERIO.Common.Network.eProtocolProfiles.BACNet) == JALBERIO.Common.Network.eProtocolProfiles.BACNet)
+            if ((m_application.NetworkProfile.UsedProtocolsFlag & JALBERIO.Common.Network.eProtocolProfiles.BACnet) == JALBERIO.Common.Network.eProtocolProfiles.BACnet)
             {
                 m_numAreas++; // BACnet
             }

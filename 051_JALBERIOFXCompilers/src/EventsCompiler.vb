@@ -70,7 +70,7 @@ Namespace JALBERIO.FX.Compilers
             lsHeader(1) = CByte(events.Count)
             Dim cdbEHeader As CDBEventTable = New CDBEventTable(lsHeader, _
                                                                 CDBTable.VARIABLE_LENGTH, "Event Header", _
-                                                                eCDBEventTable.EventHeaderTable)
+                                                                eCDBEventTable.EventHeader)
             lcdbEventsArea.AddTable(cdbEHeader)
 
             ' Create the Event Descriptors Table
@@ -114,7 +114,7 @@ Namespace JALBERIO.FX.Compilers
 
             For Each logicEvent In eCollection
 
-                If logicEvent.Type = eEventType.Boolean Or logicEvent.Type = eEventType.Multistate Then
+                If logicEvent.Type = eEventType.Logic_event Or logicEvent.Type = eEventType.Logic_event Then
                     ' Create the first table for the current Event description.
                     If (logicEvent.States.Count <= Byte.MaxValue) Then
                         ' Add 1 Byte for the table size and two bytes for each state of the event
@@ -126,7 +126,7 @@ Namespace JALBERIO.FX.Compilers
                         ' one-byte table replaces everything built so far.
                         MsgBox("Export failed,for each variables under event is possible enable at the most 255 states")
                         ReDim lsEventTable(0)
-                        Return New CDBEventTable(lsEventTable, CDBTable.VARIABLE_LENGTH, "Event description tables", eCDBEventTable.EventDescriptionTables)
+                        Return New CDBEventTable(lsEventTable, CDBTable.VARIABLE_LENGTH, "Event description tables", eCDBEventTable.EventDescriptionTable)
                     End If
 
                     ' LOOP 1] Move through all states and their treatments 
@@ -164,7 +164,7 @@ Namespace JALBERIO.FX.Compilers
                 End If
             Next
 
-            Return New CDBEventTable(lsEventTable, CDBTable.VARIABLE_LENGTH, "Event description tables", eCDBEventTable.EventDescriptionTables)
+            Return New CDBEventTable(lsEventTable, CDBTable.VARIABLE_LENGTH, "Event description tables", eCDBEventTable.EventDescriptionTable)
 
         End Function
 

@@ -348,13 +348,13 @@ Public Class ExportGenerator
                         ' A sub-index of -1 references the whole item; struct fields pass their
                         ' own offset through pSupplyWithFields instead.
                         pSupplyInputs(oDevNV, _
-                                      ExportManager.eRefType.FRAMEWORK_CP_NV_DTC, _
+                                      ExportManager.eRefType.NVISupply, _
                                       oDevNV.ExportIndex, _
                                       -1, _
                                       oDevNV.Type.TypeInfo.Factor)
                     End If
                     ' Struct fields are wired even when the parent NV itself is not connected.
-                    pSupplyWithFields(oDevNV, ExportManager.eRefType.FRAMEWORK_CP_NV_DTC)
+                    pSupplyWithFields(oDevNV, ExportManager.eRefType.NVISupply)
                 End If
             Next
         End If
@@ -363,12 +363,12 @@ Public Class ExportGenerator
             For Each oDevCP In profile.CPs
                 If oDevCP.IsConnected Then
                     pSupplyInputs(oDevCP, _
-                                  ExportManager.eRefType.FRAMEWORK_CP, _
+                                  ExportManager.eRefType.CPSupply, _
                                   oDevCP.ExportIndex, _
                                   -1, _
                                   oDevCP.Type.TypeInfo.Factor)
                 End If
-                pSupplyWithFields(oDevCP, ExportManager.eRefType.FRAMEWORK_CP)
+                pSupplyWithFields(oDevCP, ExportManager.eRefType.CPSupply)
             Next
         End If
 
@@ -390,7 +390,7 @@ Public Class ExportGenerator
                             ' ExecOrder and output index, not outItem itself.
                             outSource = JALBERIO.FX.Objects.Connector.GetOutputSource(outItem)
                             pSupplyInputs(outItem, _
-                                          ExportManager.eRefType.FRAMEWORK_OBJECT, _
+                                          ExportManager.eRefType.OutputSupply, _
                                           outSource.ContainerObject.ExecOrder, _
                                           outSource.Index, _
                                           outSource.Type.TypeInfo.Factor)
@@ -431,7 +431,7 @@ Public Class ExportGenerator
                     objDim += CShort(CType(oNativeObj, AppObject).FWDimension.CDB)
                 ElseIf TypeOf oApp Is MacroObject Then
                     Dim oBlkObj As MacroObject = CType(oApp, MacroObject)
-                    objDim += oBlkObj.CalculateDimension(eFWDBType.eBlockCDB)
+                    objDim += oBlkObj.CalculateDimension(eFWDBType.CDB)
                 End If
             Next
 
@@ -502,7 +502,7 @@ Public Class ExportGenerator
         Else
             Dim outputSrc As Output = JALBERIO.FX.Objects.Connector.GetOutputSource(devNV)
             Dim oParentObj As AppObject = CType(outputSrc.ContainerObject, AppObject)
-            abObjID = ExportManager.BuildItemReference(ExportManager.eRefType.FRAMEWORK_OBJECT, _
+            abObjID = ExportManager.BuildItemReference(ExportManager.eRefType.OutputSupply, _
                                            oParentObj.ExecOrder, _
                                            outputSrc.Index)
 

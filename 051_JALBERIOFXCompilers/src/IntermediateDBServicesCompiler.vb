@@ -98,8 +98,8 @@ Namespace JALBERIO.FX.Compilers
             ' it.
             baSectionArray(0) = CByte(iSectionOffsetCounter)
             baSectionTable = New Byte(4 * iSectionOffsetCounter - 1) {}
-            oSmsArea.AddTable(New CDBSmsTable(baSectionArray, -1, String.Empty, eCDBSmsTable.TableTypeNumber))
-            oSmsArea.AddTable(New CDBSmsTable(baSectionTable, -1, String.Empty, eCDBSmsTable.SectionsOffset))
+            oSmsArea.AddTable(New CDBSmsTable(baSectionArray, -1, String.Empty, eCDBSmsTable.SmsHeader))
+            oSmsArea.AddTable(New CDBSmsTable(baSectionTable, -1, String.Empty, eCDBSmsTable.SmsDescriptors))
 
             ' In/Out Resources Section
             iSectionStartingOffset = DIM_SMS_HEADER + 4 * iSectionOffsetCounter
@@ -201,7 +201,7 @@ Namespace JALBERIO.FX.Compilers
             ' is where pBuildSmsVariableInfo writes the first 36-byte descriptor.
             baStringOffset.CopyTo(baInOutResArea, 6)
 
-            Return New CDBSmsTable(baInOutResArea, -1, String.Empty, eCDBSmsTable.InOurRes)
+            Return New CDBSmsTable(baInOutResArea, -1, String.Empty, eCDBSmsTable.SmsInOutResourceSection)
 
         End Function
         ' *************************************************************************************************
@@ -330,7 +330,7 @@ Namespace JALBERIO.FX.Compilers
                 baTempDescriptorContainer.CopyTo(baOutEventTemplate, DIM_SMS_OUT_EVENT_HEADER)
             End If
 
-            Return New CDBSmsTable(baOutEventTemplate, -1, String.Empty, eCDBSmsTable.TelephonySection)
+            Return New CDBSmsTable(baOutEventTemplate, -1, String.Empty, eCDBSmsTable.SmsOutcomingEvent)
         End Function
 
         ' *************************************************************************************************
@@ -506,7 +506,7 @@ Namespace JALBERIO.FX.Compilers
             Next
 
             ' Build full string table
-            Return New CDBSmsTable(baVariablesInfo, -1, String.Empty, eCDBSmsTable.SmsDynamicInfo)
+            Return New CDBSmsTable(baVariablesInfo, -1, String.Empty, eCDBSmsTable.SmsVariableInfo)
 
         End Function
 

@@ -78,7 +78,7 @@ Namespace JALBERIO.FX.Compilers
             moTrendsArea = New TrendsArea(INTERMEDIATE_DB_TREND_AREA_ID, TREND_AREA_DESCRIPTION)
 
             'Create trend header table
-            moHeaderTable = New CDBTrendsTable(baTrendHeader, -1, String.Empty, eCDBTrendTable.TrendInfo)
+            moHeaderTable = New CDBTrendsTable(baTrendHeader, -1, String.Empty, eCDBTrendTable.TrendHeader)
             moTrendsArea.AddTable(moHeaderTable)
 
             ' Compile Sections
@@ -94,7 +94,7 @@ Namespace JALBERIO.FX.Compilers
 
             'Set up section array
             baSectionTable = New Byte(4 * iSectionOffsetCounter - 1) {}
-            oSectionArray = New CDBTrendsTable(baSectionTable, -1, String.Empty, eCDBTrendTable.SectionsOffset)
+            oSectionArray = New CDBTrendsTable(baSectionTable, -1, String.Empty, eCDBTrendTable.TrendDescriptors)
             moTrendsArea.AddTable(oSectionArray)
 
             ' Total size of header table
@@ -170,7 +170,7 @@ Namespace JALBERIO.FX.Compilers
 
             ' The section content is exactly what CompileTreatmentsDescriptor returns.
             baSectionArray = CompileTreatmentsDescriptor()
-            Return New CDBTrendsTable(baSectionArray, -1, String.Empty, eCDBTrendTable.EventTrendSection)
+            Return New CDBTrendsTable(baSectionArray, -1, String.Empty, eCDBTrendTable.TrendEventNotification)
         End Function
 
         ' *************************************************************************************************
@@ -212,7 +212,7 @@ Namespace JALBERIO.FX.Compilers
             Next
             baVarInforHeader.CopyTo(baStreamLine, 2)
 
-            Return New CDBTrendsTable(baStreamLine, -1, String.Empty, eCDBTrendTable.TrendsVariablesInfo)
+            Return New CDBTrendsTable(baStreamLine, -1, String.Empty, eCDBTrendTable.TrendVariablesInfo)
         End Function
 
         ' *************************************************************************************************
@@ -244,7 +244,7 @@ Namespace JALBERIO.FX.Compilers
             Next
             baSSCondHeader.CopyTo(baSectionArray, 2)
 
-            Return New CDBTrendsTable(baSectionArray, -1, String.Empty, eCDBTrendTable.StartStopConditions)
+            Return New CDBTrendsTable(baSectionArray, -1, String.Empty, eCDBTrendTable.TrendStartStopConditions)
         End Function
 
 #End Region

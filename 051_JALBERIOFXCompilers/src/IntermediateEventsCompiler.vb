@@ -34,7 +34,7 @@ Namespace JALBERIO.FX.Compilers
             ' CType to Byte throws OverflowException above 255 events, so the area holds at most
             ' 255.
             baEventHeader(1) = CType(_Events.Count, Byte)   'number of events
-            oEventsTable = New CDBEventTable(baEventHeader, -1, "Event Header", eCDBEventTable.EventsHeader)
+            oEventsTable = New CDBEventTable(baEventHeader, -1, "Event Header", eCDBEventTable.EventHeader)
             oEventsArea.AddTable(oEventsTable)
 
             'now build the actual descriptor table

@@ -602,13 +602,13 @@ Namespace JALBERIO.FX.Compilers
             Select Case nTempGtwyType
                 Case eNativeType.FLOAT, eNativeType.DOUBLE, eNativeType.NVO_DPRESS
                     nTempOption += 0
-                Case eNativeType.INT8, eNativeType.UINT8, eNativeType.Binary
+                Case eNativeType.SN1, eNativeType.UN1, eNativeType.Binary
                     nTempOption += 1
-                Case eNativeType.INT16, eNativeType.UINT16
+                Case eNativeType.SN2, eNativeType.UN2
                     nTempOption += 2
-                Case eNativeType.INT32
+                Case eNativeType.SN4
                     nTempOption += 3
-                Case eNativeType.UINT32
+                Case eNativeType.UN4
                     nTempOption += 4
                 Case eNativeType.VarStr, eNativeType.FixStr
                     nTempOption += 5

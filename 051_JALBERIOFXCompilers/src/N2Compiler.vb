@@ -86,7 +86,7 @@ Public Class N2Compiler
                 ' When optimized, only the BI and AI regions are counted; every other type writes
                 ' a zero length and contributes no records.
                 If bOptimized Then
-                    If nTypeDefinition = N2Types.BI Or nTypeDefinition = N2Types.AI Then
+                    If nTypeDefinition = N2Types.Region_2 Or nTypeDefinition = N2Types.MinValue Then
                         oRegion = New N2Region(nTypeDefinition)
                         oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
                         If oRegion IsNot Nothing Then
@@ -117,7 +117,7 @@ Public Class N2Compiler
             ' records stop matching both the header lengths and the buffer size.
             For nTypeDefinition = N2Types.MinValue To N2Types.MaxValue
                 If bOptimized Then
-                    If nTypeDefinition = N2Types.BI Or nTypeDefinition = N2Types.AI Then
+                    If nTypeDefinition = N2Types.Region_2 Or nTypeDefinition = N2Types.MinValue Then
                         oRegion = New N2Region(nTypeDefinition)
                         oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
                         If oRegion IsNot Nothing Then
@@ -156,7 +156,7 @@ Public Class N2Compiler
             Next
         Else
             ' Without a profile the table is the eight-byte header alone, with every length zero.
-            For nTypeDefinition = N2Types.BI To N2Types.CS
+            For nTypeDefinition = N2Types.Region_2 To N2Types.Region_6
                 nRegionLen = 0
                 aTableHead(0) = nRegionLen
                 aTableHead.CopyTo(aWord, nLoop)
@@ -166,7 +166,7 @@ Public Class N2Compiler
             aWord.CopyTo(aTable, 0)
         End If
         'DESCRIPTION: Return the CDBApplicationTable object
-        Return New CDBApplicationTable(aTable, eProfileType.NONE, N2_TABLE, eCDBApplicationTable.N2)
+        Return New CDBApplicationTable(aTable, eProfileType.NONE, N2_TABLE, eCDBApplicationTable.N2CrossTable)
     End Function
 
 
@@ -196,7 +196,7 @@ Public Class N2Compiler
         ReDim aTableHead(0)
         ReDim aWord(2)
         If Not oProfile Is Nothing Then
-            For nTypeDefinition = N2Types.CS To N2Types.BO Step -1
+            For nTypeDefinition = N2Types.Region_6 To N2Types.Region_4 Step -1
                 oRegion = New N2Region(nTypeDefinition)
                 oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
                 If oRegion IsNot Nothing Then
@@ -215,7 +215,7 @@ Public Class N2Compiler
 
             ReDim aTable(i - 1)
             aWord.CopyTo(aTable, 0)
-            For nTypeDefinition = N2Types.CS To N2Types.BO Step -1
+            For nTypeDefinition = N2Types.Region_6 To N2Types.Region_4 Step -1
                 oRegion = New N2Region(nTypeDefinition)
                 oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
                 If oRegion IsNot Nothing Then
@@ -234,7 +234,7 @@ Public Class N2Compiler
             Next
         Else
             ' Without a profile the table is the three zero length bytes alone.
-            For nTypeDefinition = N2Types.CS To N2Types.BO Step -1
+            For nTypeDefinition = N2Types.Region_6 To N2Types.Region_4 Step -1
                 nRegionLen = 0
                 aTableHead(0) = nRegionLen
                 aTableHead.CopyTo(aWord, nLoop)
@@ -245,7 +245,7 @@ Public Class N2Compiler
         End If
 
         'DESCRIPTION: Return the CDBApplicationTable object
-        Return New CDBApplicationTable(aTable, eProfileType.NONE, N2_TABLE, eCDBApplicationTable.N2)
+        Return New CDBApplicationTable(aTable, eProfileType.NONE, N2_TABLE, eCDBApplicationTable.N2CrossTable)
     End Function
     'DESCRIPTION: CompileN2Point
     '             Compiles the item information in a byte array

@@ -68,7 +68,7 @@ Namespace JALBERIO.FX.Compilers
             Dim eventState As JALBERIO.FX.Events.LogicEventState
 
             For Each logicEvent As ILogicEvent In eCollection
-                If logicEvent.Type = JALBERIO.Common.Events.eEventType.LogicEvent Or logicEvent.Type = JALBERIO.Common.Events.eEventType.ValueChangeEvent Then
+                If logicEvent.Type = JALBERIO.Common.Events.eEventType.Logic_event Or logicEvent.Type = JALBERIO.Common.Events.eEventType.ValueChangeEvent Then
                     ' The count is stored in one byte. More than 255 states shows a message box
                     ' and returns a one-byte zero table.
                     If logicEvent.States.Count <= 255 Then
@@ -77,7 +77,7 @@ Namespace JALBERIO.FX.Compilers
                     Else
                         MsgBox("Export failed,for each variables under event is possible enable at the most 255 states")
                         ReDim tempCDBEventTable(DIM_NUMBER_OF_EVENTS - 1)
-                        Return New CDBEventTable(tempCDBEventTable, -1, "Event description tables", eCDBEventTable.Events)
+                        Return New CDBEventTable(tempCDBEventTable, -1, "Event description tables", eCDBEventTable.EventDescriptionTable)
                     End If
 
                     index = 1
@@ -120,7 +120,7 @@ Namespace JALBERIO.FX.Compilers
                 End If
             Next
 
-            Return New CDBEventTable(tempCDBEventTable, -1, "Event description tables", eCDBEventTable.Events)
+            Return New CDBEventTable(tempCDBEventTable, -1, "Event description tables", eCDBEventTable.EventDescriptionTable)
 
         End Function
 
@@ -170,7 +170,7 @@ Namespace JALBERIO.FX.Compilers
 
             If services IsNot Nothing Then
                 For Each service As JALBERIO.FX.Devices.Services.Service In services
-                    If service.Type <> JALBERIO.Common.Services.eServiceType.NoService AndAlso logicEvent.NotificationPriorities IsNot Nothing Then
+                    If service.Type <> JALBERIO.Common.Services.eServiceType.Unknown AndAlso logicEvent.NotificationPriorities IsNot Nothing Then
                         For Each priority As INotificationPriority In logicEvent.NotificationPriorities
                             If priority.ServiceType = service.Type Then
                                 treatment(position) = CByte(CInt(priority.ServiceType) Or (priority.Priority << 4))

@@ -159,7 +159,7 @@ namespace JALBERIO.FX.Compilers
             {
                 switch(oService.Type)
                 {
-                    case eServiceType.Mail:
+                    case eServiceType.Email:
                         pAddMailAreaReferences(oService as IMailService, application.AddressBook, ref index);
                         break;
                     case eServiceType.Fax:
@@ -174,7 +174,7 @@ namespace JALBERIO.FX.Compilers
                     case eServiceType.Web:
                         // The web service also reads the mail service's ISP parameters, so the
                         // MAIL service must exist when WEB is present.
-                        pAddWebAreaReferences(oService as IWebService, application.Services[eServiceType.Mail] as IMailService,ref index);
+                        pAddWebAreaReferences(oService as IWebService, application.Services[eServiceType.Email] as IMailService,ref index);
                         break;
                 }
             }
@@ -191,7 +191,7 @@ namespace JALBERIO.FX.Compilers
 
             // In INTER_VAX format contacts are numbered once here, after all services; in STANDARD
             // format pAddAddressBookReferences numbers them instead, per service.
-            if(m_eCDBApplicationFormat == eCDBApplicationFormat.INTER_VAX)
+            if(m_eCDBApplicationFormat == eCDBApplicationFormat.Distributed)
             {
                 if (application.AddressBook != null)
                 {
@@ -200,7 +200,7 @@ namespace JALBERIO.FX.Compilers
                         foreach (IContact contact in group.Contacts)
                         {
                             contact.ExportIndex = index++;
-                            String  sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildDisplayReference(contact.ExportIndex,eDisplayRefType.APPLICATION));
+                            String  sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildDisplayReference(contact.ExportIndex,eDisplayRefType.ServiceParameter));
                             // Contact keys must be unique across all groups, or Add throws.
                             m_innerDictionary.Add(contact.Key, sEncoded);
                         }
@@ -211,34 +211,34 @@ namespace JALBERIO.FX.Compilers
 
         private void pAddModemAreaReferences(IModemResource iModemResource, ref short index)
         {
-            pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, iModemResource.CardPin);
+            pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, iModemResource.CardPin);
         }
 
         private void pAddWebAreaReferences(IWebService iWebService, IMailService oMailService, ref short index)
         {
-            pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, iWebService.IPAddress);
+            pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, iWebService.IPAddress);
 
             foreach (IParameter iParam in iWebService.AutenticationCouples.NestedParameters)
             {
                 // Each authentication couple must have at least two fields, both IParameter.
-                pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, (IParameter)iParam.Fields[0]);
-                pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, (IParameter)iParam.Fields[1]);
+                pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, (IParameter)iParam.Fields[0]);
+                pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, (IParameter)iParam.Fields[1]);
             }
 
             foreach (IParameter iParam in oMailService.ISPAccesParameter.NestedParameters)
             {
                 // Field 1 of each ISP access entry is itself a parameter with at least two fields.
                 IParameter iSubParam = iParam.Fields[1] as IParameter;
-                pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, (IParameter)iSubParam.Fields[0]);
-                pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, (IParameter)iSubParam.Fields[1]);
+                pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, (IParameter)iSubParam.Fields[0]);
+                pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, (IParameter)iSubParam.Fields[1]);
             }
         }
 
         private void pAddSmsAreaReferences(ISMSService iSMSService, IAddressBook oAddrBook, ref short index)
         {
 
-            pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, iSMSService.Location);
-            if(m_eCDBApplicationFormat == eCDBApplicationFormat.INTER_VAX)
+            pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, iSMSService.Location);
+            if(m_eCDBApplicationFormat == eCDBApplicationFormat.Distributed)
             {
                 // INTER_VAX leaves one index unused after the SMS location.
                 index++;
@@ -246,10 +246,10 @@ namespace JALBERIO.FX.Compilers
 
             pAddAddressBookReferences(iSMSService,oAddrBook, ref index);
 			
-			if(m_eCDBApplicationFormat == eCDBApplicationFormat.INTER_VAX)
+			if(m_eCDBApplicationFormat == eCDBApplicationFormat.Distributed)
             {
 				// The service center is numbered after the address book only in INTER_VAX.
-				pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, iSMSService.ServiceCenter);
+				pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, iSMSService.ServiceCenter);
 			}
         }
 
@@ -261,20 +261,20 @@ namespace JALBERIO.FX.Compilers
         {
 
             // Location
-            pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, iFaxService.Location);
+            pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, iFaxService.Location);
 
             pAddAddressBookReferences(iFaxService,addressBook, ref index);
         }
 
         private void pAddMailAreaReferences(IMailService iMailService, IAddressBook addressBook, ref short index)
         {
-            pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, iMailService.Location);
+            pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, iMailService.Location);
 
             // ISP Username
             foreach(IParameter oParam in iMailService.ISPAccesParameter.NestedParameters)
             {
                 IParameter iUserName = oParam.Fields[0] as IParameter;
-                pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, iUserName);
+                pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, iUserName);
             }
 
             // ISP Password
@@ -283,11 +283,11 @@ namespace JALBERIO.FX.Compilers
                 // Field 2 holds the password; field 1 is the nested couple used by the web
                 // service.
                 IParameter iPassword = oParam.Fields[2] as IParameter;
-                pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, iPassword);
+                pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, iPassword);
             }
 
             pAddAddressBookReferences(iMailService,addressBook, ref index);
-            pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, iMailService.DeliveryFailureAddress);
+            pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, iMailService.DeliveryFailureAddress);
         }
 
         /// <summary>
@@ -306,14 +306,14 @@ namespace JALBERIO.FX.Compilers
                 {
                     foreach (IContact contact in group.Contacts)
                     {
-                        if (m_eCDBApplicationFormat == eCDBApplicationFormat.Standard)
+                        if (m_eCDBApplicationFormat == eCDBApplicationFormat.Standalone)
                         {
                             // In STANDARD format each contact is re-numbered and added for every
                             // service that exports the address book, so a second such service adds
                             // the same contact key again.
                             contact.ExportIndex = index++;
 
-                            String sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildDisplayReference(contact.ExportIndex, eDisplayRefType.APPLICATION));
+                            String sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildDisplayReference(contact.ExportIndex, eDisplayRefType.ServiceParameter));
                             m_innerDictionary.Add(contact.Key, sEncoded);
                         }
 
@@ -322,7 +322,7 @@ namespace JALBERIO.FX.Compilers
                         {
                             // Only contacts with a property for this service type take an index
                             // for it.
-                            pAddSinlgeParameterReference(ref index, eDisplayRefType.APPLICATION, oProperty);
+                            pAddSinlgeParameterReference(ref index, eDisplayRefType.ServiceParameter, oProperty);
                         }
                     }
                 }
@@ -370,7 +370,7 @@ namespace JALBERIO.FX.Compilers
 
         private void pAddSinlgeTrendParameterReference(String sKey, short index, IParameter oParameter)
         {
-            eDisplayRefType refType = eDisplayRefType.READONLYTRENDS;
+            eDisplayRefType refType = eDisplayRefType.TrendParameter;
             String sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildDisplayReference(index, refType));
             // The parameter argument is not used; only the key and the given index reach the
             // reference.
@@ -409,7 +409,7 @@ namespace JALBERIO.FX.Compilers
         public String GetApplicationReference(String Key)
         {
             String retVal = null;
-            if (m_eCDBApplicationFormat == eCDBApplicationFormat.INTER_VAX)
+            if (m_eCDBApplicationFormat == eCDBApplicationFormat.Distributed)
             {
                 m_innerDistributedDictionary.TryGetValue(Key, out retVal);
             }
@@ -541,10 +541,10 @@ namespace JALBERIO.FX.Compilers
         private void pAddNetworkItem(INetworkItem netItem, eCDBApplicationFormat format, 
             short structIndex, short arrayIndex, ref short fieldCounter)
         {
-            eRefType    refType     = eRefType.DISPLAY_FORMAT;
+            eRefType    refType     = eRefType.NVISupply;
             if (netItem.IsPermanent)
             {
-                refType = eRefType.PERMANENT_DISPLAY_FORMAT;
+                refType = eRefType.CPSupply;
             }
 
             // Items with ExportIndex -1 are skipped together with their fields and targets.
@@ -565,7 +565,7 @@ namespace JALBERIO.FX.Compilers
                 }
 
 
-                if (format == eCDBApplicationFormat.INTER_VAX)
+                if (format == eCDBApplicationFormat.Distributed)
                 {
                     if (netItem.Direction == eDirection.Output)
                     {
@@ -604,10 +604,10 @@ namespace JALBERIO.FX.Compilers
                     // intermediate struct nodes get only the display reference.
                     if(netItem.IsLeaf || netItem.Parent == null)
                     {
-                        refType     = eRefType.DISTRIBUTED_FORMAT;;
+                        refType     = eRefType.DistribNVSupply;;
                         if (netItem.IsPermanent)
                         {
-                            refType = eRefType.PERMANENT_DISTRIBUTED_FORMAT;
+                            refType = eRefType.DistribCPSupply;
                         }
 
                         short   objectNumber= netItem.ExportIndex;
@@ -621,12 +621,12 @@ namespace JALBERIO.FX.Compilers
                             // traversal position as field index instead of Offset.
                             if(((netItem.RetrieveRoot().Type as IStructType).IsArray))
                             {
-                                refType     = eRefType.ARRAY_FORMAT;
+                                refType     = eRefType.DistribArraySupply;
                                 objectNumber= arrayIndex;
                             }
                             else
                             {
-                                refType     = eRefType.STRUCT_FORMAT;
+                                refType     = eRefType.DistribStructSupply;
                                 objectNumber= structIndex;
                             }
                         }
@@ -669,7 +669,7 @@ namespace JALBERIO.FX.Compilers
                 if (item.ItemCategory == eItemCategory.COUNTERCP)
                 {
                     short devIndex  = m_deviceItemIndexes[item.Key];
-                    string sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildItemReference(eRefType.PERMANENT_DISPLAY_FORMAT, devIndex, item.Offset));
+                    string sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildItemReference(eRefType.CPSupply, devIndex, item.Offset));
                     m_innerDictionary.Add(item.Key, sEncoded);
                 }
             }
@@ -690,12 +690,12 @@ namespace JALBERIO.FX.Compilers
                         // The output itself must also be an IDeviceItem with an index.
                         IDeviceItem devItem = (IDeviceItem)source;
                         short devIndex = m_deviceItemIndexes[devItem.Key];
-                        string sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildItemReference(eRefType.DISPLAY_FORMAT, devIndex, devItem.Offset));
+                        string sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildItemReference(eRefType.NVISupply, devIndex, devItem.Offset));
                         m_innerDictionary.Add(devItem.Key, sEncoded);
 
                         devItem = (IDeviceItem)source.Targets[0];
                         devIndex = m_deviceItemIndexes[devItem.Key];
-                        sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildItemReference(eRefType.DISPLAY_FORMAT, devIndex, devItem.Offset));
+                        sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildItemReference(eRefType.NVISupply, devIndex, devItem.Offset));
                         m_innerDictionary.Add(devItem.Key, sEncoded);
                     }
                 }
@@ -710,7 +710,7 @@ namespace JALBERIO.FX.Compilers
                 {
                     // Object number is the object's execution order; reordering objects changes
                     // every output reference.
-                    String sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildItemReference(eRefType.APPOBJECT_FORMAT, obj.ExecOrder, (short)oOutput.Index));
+                    String sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildItemReference(eRefType.OutputSupply, obj.ExecOrder, (short)oOutput.Index));
                     (oOutput as ICompilableItem).Reference = sEncoded;
                     m_innerDictionary.Add(oOutput.Key, sEncoded);
                 }

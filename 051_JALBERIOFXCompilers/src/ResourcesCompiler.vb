@@ -35,7 +35,7 @@ Namespace JALBERIO.FX.Compilers
             ' The count is stored in one byte, so more than 255 resources cannot be converted and
             ' the assignment fails.
             header(0) = hwResources.Count
-            cdbTable = New JALBERIO.FX.CDBResTable(header, -1, "", eCDBHWResourcesTable.ResourcesCfgHeader)
+            cdbTable = New JALBERIO.FX.CDBResTable(header, -1, "", eCDBHWResourcesTable.ResourcesHeader)
             hwResourcesArea.AddTable(cdbTable)
 
             hwResourcesArea.AddTable(pCompileResourcesDescriptors(hwResources))
@@ -75,7 +75,7 @@ Namespace JALBERIO.FX.Compilers
                 index += DIM_HW_RES_DESCRIPTOR
             Next
 
-            cdbTable = New JALBERIO.FX.CDBResTable(cdbResDesc, -1, "", eCDBHWResourcesTable.ResourcesList)
+            cdbTable = New JALBERIO.FX.CDBResTable(cdbResDesc, -1, "", eCDBHWResourcesTable.ResourcesDescriptors)
             Return cdbTable
         End Function
 
@@ -100,7 +100,7 @@ Namespace JALBERIO.FX.Compilers
                 index += DIM_HW_RES_OFFSET_TO_DATA_STRUCT
             Next
 
-            cdbTable = New JALBERIO.FX.CDBResTable(cdbFieldDescription, -1, "", eCDBHWResourcesTable.ResourcesList)
+            cdbTable = New JALBERIO.FX.CDBResTable(cdbFieldDescription, -1, "", eCDBHWResourcesTable.ResourcesDescriptors)
             Return cdbTable
         End Function
 
@@ -180,7 +180,7 @@ Namespace JALBERIO.FX.Compilers
             Next
 
             ' rawData is still Nothing when no resource is a modem or RS232.
-            Dim cdbTable As JALBERIO.FX.CDBTable = New JALBERIO.FX.CDBResTable(rawData, -1, "", eCDBHWResourcesTable.ResourcesConfig)
+            Dim cdbTable As JALBERIO.FX.CDBTable = New JALBERIO.FX.CDBResTable(rawData, -1, "", eCDBHWResourcesTable.ResourcesCFG)
             Return cdbTable
         End Function
 

@@ -44,12 +44,12 @@ namespace JALBERIO.FX.Compilers
             if (!m_IsSlave)     // Cuando no es Slave / other..
             {
                 
-                if (m_application.NetworkProfile.UsedProtocolsFlag != eProtocolProfiles.BACNet)
+                if (m_application.NetworkProfile.UsedProtocolsFlag != eProtocolProfiles.BACnet)
                 {
                     base.TranslateN2();
                 }
 
-                if (m_application.NetworkProfile.UsedProtocolsFlag == eProtocolProfiles.LonWorks)
+                if (m_application.NetworkProfile.UsedProtocolsFlag == eProtocolProfiles.LON)
                 {
                     TranslateLON();
                 }

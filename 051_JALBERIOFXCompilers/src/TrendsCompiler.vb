@@ -138,7 +138,7 @@ Namespace JALBERIO.FX.Compilers
                 Next
             ElseIf Not moServices Is Nothing Then
                 For Each service As JALBERIO.FX.Devices.Services.Service In moServices
-                    If service.Type <> JALBERIO.Common.Services.eServiceType.NoService Then
+                    If service.Type <> JALBERIO.Common.Services.eServiceType.Unknown Then
                         bytTreatments(4 + CInt(service.Type) - 1) = CByte(CInt(service.Type) Or (service.DefaultPriority << 4))
                     End If
                 Next
@@ -200,9 +200,9 @@ Namespace JALBERIO.FX.Compilers
 
             For Each trend In moTrends
 
-                If trend.Mode = eTrendMode.Change Then
+                If trend.Mode = eTrendMode.On_Change Then
                     bytTrendInfo(0) = 1
-                ElseIf trend.Mode = eTrendMode.Sample Then
+                ElseIf trend.Mode = eTrendMode.Periodic_Sample Then
                     bytTrendInfo(0) = 2
                 End If
 
@@ -274,7 +274,7 @@ Namespace JALBERIO.FX.Compilers
             Next
 
             'Method's Result
-            Return New CDBTrendsTable(bytTrendEventParams, &HFFFFS, "", eCDBTrendTable.TableF)
+            Return New CDBTrendsTable(bytTrendEventParams, &HFFFFS, "", eCDBTrendTable.TrendEventParameter)
 
         End Function
 
@@ -311,7 +311,7 @@ Namespace JALBERIO.FX.Compilers
             Next
 
             'Method's Result
-            Return New CDBTrendsTable(arrOutput, &HFFFFS, "", eCDBTrendTable.TableC)
+            Return New CDBTrendsTable(arrOutput, &HFFFFS, "", eCDBTrendTable.TrendStringSection)
 
         End Function
 
@@ -406,10 +406,10 @@ Namespace JALBERIO.FX.Compilers
                     bitOptionField(1) = True
                     bitOptionField(0) = True
 
-                Case eTriggerConditionType.DifferentFromValue
+                Case eTriggerConditionType.Different
                     bitOptionField(1) = True
 
-                Case eTriggerConditionType.EqualToValue
+                Case eTriggerConditionType.Equal
                     bitOptionField(0) = True
             End Select
 

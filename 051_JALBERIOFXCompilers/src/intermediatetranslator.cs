@@ -89,8 +89,8 @@ namespace JALBERIO.FX.Compilers
                 // Trends, services, hardware resources, BACnet and displays each come back as one
                 // area that holds a flash part and an EEPROM part, so the two parts are sent to
                 // different parents.
-                archiveArea.AddArea((DBArea)trendsArea.GetArea(eDBArea .FlashTrendsArea));
-                varArea.AddArea((DBArea)trendsArea.GetArea(eDBArea .VariableTrendsEeprom ));
+                archiveArea.AddArea((DBArea)trendsArea.GetArea(eDBArea .TrendsFixedArea));
+                varArea.AddArea((DBArea)trendsArea.GetArea(eDBArea .TrendsVariableArea ));
             }
 
             //Services translation
@@ -103,8 +103,8 @@ namespace JALBERIO.FX.Compilers
 
                 if (servicesArea != null)
                 {
-                    archiveArea.AddArea((DBArea)servicesArea.GetArea(eDBArea.FlashServicesArea));
-                    varArea.AddArea((DBArea)servicesArea.GetArea(eDBArea .VariableServicesEeprom));
+                    archiveArea.AddArea((DBArea)servicesArea.GetArea(eDBArea.SmsFixedDataArea));
+                    varArea.AddArea((DBArea)servicesArea.GetArea(eDBArea .SmsVariableDataArea));
                 }
             }
 
@@ -117,14 +117,14 @@ namespace JALBERIO.FX.Compilers
             // to the database.
             if ((!m_IsSlave) && (hwResourcesArea != null))
             {
-                archiveArea.AddArea((DBArea)hwResourcesArea.GetArea(eDBArea.FlashHwResourcesArea));
-                varArea.AddArea((DBArea)hwResourcesArea.GetArea(eDBArea.VariableHwResourcesEeprom));
+                archiveArea.AddArea((DBArea)hwResourcesArea.GetArea(eDBArea.HwResourcesFixed));
+                varArea.AddArea((DBArea)hwResourcesArea.GetArea(eDBArea.HwResourcesVariable));
             }
 
             // N2 objects and BACnet are exclusive. N2 goes in whenever the used protocol flag is
             // anything other than exactly Bacnet, and BACnet only when it is exactly Bacnet.
             if ((!m_IsSlave) &&
-                (this.m_application.NetworkProfile.UsedProtocolsFlag != eProtocolProfiles.Bacnet))
+                (this.m_application.NetworkProfile.UsedProtocolsFlag != eProtocolProfiles.BACnet))
             {
                 TableTranslator n2Translator = 
                     new N2Translator(this.m_fwDb, eDBTable.FlashN2ObjectsTable);
@@ -151,7 +151,7 @@ namespace JALBERIO.FX.Compilers
                 }
             }
 
-            if ((!m_IsSlave) && (this.m_application.NetworkProfile.UsedProtocolsFlag == eProtocolProfiles.Bacnet))
+            if ((!m_IsSlave) && (this.m_application.NetworkProfile.UsedProtocolsFlag == eProtocolProfiles.BACnet))
             {
                 {
                     AreaTranslator bacnetTranslator =
@@ -160,8 +160,8 @@ namespace JALBERIO.FX.Compilers
                     DBArea bacnetArea = bacnetTranslator.Translate(this.m_application);
                     if (bacnetArea != null)
                     {
-                        archiveArea.AddArea((DBArea)bacnetArea.GetArea(eDBArea.FlashBACnetArea));
-                        varArea.AddArea((DBArea)bacnetArea.GetArea(eDBArea.VariableBACnetEeprom));
+                        archiveArea.AddArea((DBArea)bacnetArea.GetArea(eDBArea.BACnetObjects));
+                        varArea.AddArea((DBArea)bacnetArea.GetArea(eDBArea.BACnetSvcList));
                     }
                 }
             }

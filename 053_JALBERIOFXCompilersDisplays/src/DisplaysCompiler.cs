@@ -119,7 +119,7 @@ namespace JALBERIO.FX.Compilers.Displays
 
 		public StringBuilder GetLog(JALBERIO.Common.Application.Compiler.eLogFormat type)
 		{
-			if (type == eLogFormat.TEXT)
+			if (type == eLogFormat.Txt)
 				return _getTextualLog();
 			else
 				return _getXMLLog();
@@ -168,7 +168,7 @@ namespace JALBERIO.FX.Compilers.Displays
 				_guuid = "00000000";
 			}
 			//8 chars only
-			_headerExport.Append(_charInfos.StringToHex(_guuid, TextCodeEnum.ASCII, false));
+			_headerExport.Append(_charInfos.StringToHex(_guuid, TextCodeEnum.Ascii, false));
 
 			#region Assemble the fixed portion
 			// ok, now let's calculate the distance where the display body will start.
@@ -440,34 +440,34 @@ namespace JALBERIO.FX.Compilers.Displays
 				}
 				if (_textAreaCompiler != null)
 				{
-					pRet.AppendLine(_textAreaCompiler.GetLog(eLogFormat.TEXT).ToString());
+					pRet.AppendLine(_textAreaCompiler.GetLog(eLogFormat.Txt).ToString());
 				}
 				if (_applicationTableCompiler != null)
 				{
-					pRet.AppendLine(_applicationTableCompiler.GetLog(eLogFormat.TEXT).ToString());
+					pRet.AppendLine(_applicationTableCompiler.GetLog(eLogFormat.Txt).ToString());
 				}
 				if (_decodeLogicTableCompiler != null)
 				{
-					pRet.AppendLine(_decodeLogicTableCompiler.GetLog(eLogFormat.TEXT).ToString());
+					pRet.AppendLine(_decodeLogicTableCompiler.GetLog(eLogFormat.Txt).ToString());
 				}
 				if (_blinkTableCompiler != null)
 				{
-					pRet.AppendLine(_blinkTableCompiler.GetLog(eLogFormat.TEXT).ToString());
+					pRet.AppendLine(_blinkTableCompiler.GetLog(eLogFormat.Txt).ToString());
 				}
 				if (_alarmTableCompiler != null)
 				{
-					pRet.AppendLine(_alarmTableCompiler.GetLog(eLogFormat.TEXT).ToString());
+					pRet.AppendLine(_alarmTableCompiler.GetLog(eLogFormat.Txt).ToString());
 				}
 				if (_invalidTablesCompiler != null)
 				{
-					pRet.AppendLine(_invalidTablesCompiler.GetLog(eLogFormat.TEXT).ToString());
+					pRet.AppendLine(_invalidTablesCompiler.GetLog(eLogFormat.Txt).ToString());
 				}
 				if (_contextTableCompiler != null)
 				{
-					pRet.AppendLine(_contextTableCompiler.GetLog(eLogFormat.TEXT).ToString());
+					pRet.AppendLine(_contextTableCompiler.GetLog(eLogFormat.Txt).ToString());
 				}
 				if (_setupTableCompiler != null)
-					pRet.AppendLine(_setupTableCompiler.GetLog(eLogFormat.TEXT).ToString());
+					pRet.AppendLine(_setupTableCompiler.GetLog(eLogFormat.Txt).ToString());
 
 				pRet.AppendLine("COMPLETE STREAM =");
 				// Calling AssembleAreas here rebuilds the header and image, and replaces
@@ -496,34 +496,34 @@ namespace JALBERIO.FX.Compilers.Displays
 				pRet.AppendLine("<TABLES>");
 				if (_textAreaCompiler != null)
 				{
-					pRet.AppendLine(_textAreaCompiler.GetLog(eLogFormat.XML).ToString());
+					pRet.AppendLine(_textAreaCompiler.GetLog(eLogFormat.Xml).ToString());
 				}
 				if (_decodeLogicTableCompiler != null)
 				{
-					pRet.AppendLine(_decodeLogicTableCompiler.GetLog(eLogFormat.XML).ToString());
+					pRet.AppendLine(_decodeLogicTableCompiler.GetLog(eLogFormat.Xml).ToString());
 				}
 				if (_blinkTableCompiler != null)
 				{
-					pRet.AppendLine(_blinkTableCompiler.GetLog(eLogFormat.XML).ToString());
+					pRet.AppendLine(_blinkTableCompiler.GetLog(eLogFormat.Xml).ToString());
 				}
 				if (_alarmTableCompiler != null)
 				{
-					pRet.AppendLine(_alarmTableCompiler.GetLog(eLogFormat.XML).ToString());
+					pRet.AppendLine(_alarmTableCompiler.GetLog(eLogFormat.Xml).ToString());
 				}
 				if (_invalidTablesCompiler != null)
 				{
-					pRet.AppendLine(_invalidTablesCompiler.GetLog(eLogFormat.XML).ToString());
+					pRet.AppendLine(_invalidTablesCompiler.GetLog(eLogFormat.Xml).ToString());
 				}
 				if (_contextTableCompiler != null)
 				{
-					pRet.AppendLine(_contextTableCompiler.GetLog(eLogFormat.XML).ToString());
+					pRet.AppendLine(_contextTableCompiler.GetLog(eLogFormat.Xml).ToString());
 				}
 				if (_applicationTableCompiler != null)
 				{
-					pRet.AppendLine(_applicationTableCompiler.GetLog(eLogFormat.XML).ToString());
+					pRet.AppendLine(_applicationTableCompiler.GetLog(eLogFormat.Xml).ToString());
 				}
 				if (_setupTableCompiler != null)
-					pRet.AppendLine(_setupTableCompiler.GetLog(eLogFormat.XML).ToString());
+					pRet.AppendLine(_setupTableCompiler.GetLog(eLogFormat.Xml).ToString());
 
 				pRet.AppendLine("</TABLES>");
 				pRet.AppendLine("<COMPLETESTREAM>");

@@ -84,7 +84,7 @@ namespace JALBERIO.FX.Devices
         /// anything else gives UNKNOWN.
         /// </summary>
         public static eChannelType GetChannelType(string value) {
-            eChannelType retVal = eChannelType.UNKNOWN;
+            eChannelType retVal = eChannelType.Unknown;
             switch (value) {
                 case "A":
                     retVal = eChannelType.Analog;

@@ -488,7 +488,7 @@ namespace JALBERIO.FX.Devices
         {
             IList<IDisplayTemplate> displayTemplates = null;
             IDisplayTemplate ret = null;
-            if (mode == eFXDisplayMode.LocaleDisplayMode)
+            if (mode == eFXDisplayMode.Local)
                 displayTemplates = _moLocaleDisplays;
             else
                 displayTemplates = _moRemoteDisplays;
@@ -731,7 +731,7 @@ namespace JALBERIO.FX.Devices
         {
             bool retVal = false;
             switch (ProtocolProfile) { 
-                case eProtocolProfiles.N2:
+                case eProtocolProfiles.N2Open:
                     IN2Factory factoryN2 = FactoryRepository.GetFactory<IN2Factory>();
                     IN2Configuration configN2 = factoryN2.CreateN2Configuration();
                     retVal = configN2.IsDeviceSupported(this);

@@ -99,7 +99,7 @@ namespace JALBERIO.FX.Devices
                 DBase.GetInstance().GetMasterDeviceClass(strMasterDeviceID, strMasterDeviceFwVer);
 
             return new GatewayDevice(
-                    eGwDeviceType.N2,
+                    eGwDeviceType.N2Open,
                     null,
                     strKey,
                     strName,

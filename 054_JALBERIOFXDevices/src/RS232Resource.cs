@@ -14,7 +14,7 @@ namespace JALBERIO.FX.Devices
         private const float EXPORT_ID = 3f;
 
         public RS232Resource(string name, IParameters parameters)
-            : base(name, parameters, eResourceType.RS232Resource)
+            : base(name, parameters, eResourceType.RS232)
         {
 
         }

@@ -715,21 +715,21 @@ Namespace JALBERIO.FX.Devices
         Private Function pGetHwEnumType(ByVal hwEnumType As String) As eHwEnumType
             Select Case hwEnumType
                 Case XML_ELEM_DEV_AI_CHANNEL
-                    Return eHwEnumType.AI
+                    Return eHwEnumType.eAIChannel
                 Case XML_ELEM_DEV_AI_SETUP
-                    Return eHwEnumType.AI_SETUP
+                    Return eHwEnumType.eAISetup
                 Case XML_ELEM_DEV_AI_FAN_SETUP
-                    Return eHwEnumType.AI_FAN_SETUP
+                    Return eHwEnumType.eAIFanSetup
                 Case XML_ELEM_DEV_AO_CHANNEL
-                    Return eHwEnumType.AO
+                    Return eHwEnumType.eAOChannel
                 Case XML_ELEM_DEV_AO_SETUP
-                    Return eHwEnumType.AO_SETUP
+                    Return eHwEnumType.eAOSetup
                 Case XML_ELEM_DEV_DI_CHANNEL
-                    Return eHwEnumType.DI
+                    Return eHwEnumType.eDIChannel
                 Case XML_ELEM_DEV_DO_CHANNEL
-                    Return eHwEnumType.DO
+                    Return eHwEnumType.eDOChannel
                 Case XML_ELEM_DEV_SUPP_REFRIGERANT
-                    Return eHwEnumType.SUPPORTED_REFRIGERANT
+                    Return eHwEnumType.eRefrigerant
                 Case XML_ELEM_DEV_DI_LED_COLORS
                     Return eHwEnumType.DI_LED_COLORS
             End Select
@@ -760,13 +760,13 @@ Namespace JALBERIO.FX.Devices
         Private Function pGetServiceType(ByVal serviceID As String) As eServiceType
             Select Case serviceID
                 Case FAX_SERVICE_ID
-                    Return eServiceType.PlainTextFax
+                    Return eServiceType.Fax
                 Case MAIL_SERVICE_ID
-                    Return eServiceType.PlainTextEmail
+                    Return eServiceType.Email
                 Case SMS_SERVICE_ID
-                    Return eServiceType.PlainTextSms
+                    Return eServiceType.Sms
                 Case WEB_SERVICE_ID
-                    Return eServiceType.DynamicWeb
+                    Return eServiceType.Web
                 Case PRINTER_SERVICE_ID
                     Return eServiceType.Printer
             End Select
@@ -778,9 +778,9 @@ Namespace JALBERIO.FX.Devices
         Private Function pGetResourcesType(ByVal ResourceID As String) As eResourceType
             Select Case ResourceID
                 Case MODEM_HW_RESOURCE_ID
-                    Return eResourceType.ModemResource
+                    Return eResourceType.Modem
                 Case RS232_HW_RESOURCE_ID
-                    Return eResourceType.RS232Resource
+                    Return eResourceType.RS232
             End Select
         End Function
 

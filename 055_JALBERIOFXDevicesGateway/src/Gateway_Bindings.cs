@@ -91,11 +91,11 @@ namespace JALBERIO.FX.Devices.Gateway
                     m_oIOMode = WriteModes.GetInstance().GetItem(WriteModes.K_ON_VALUE_CHANGE);
                     break;
                 case BindingTypes.Output:
-                    m_oN2Cmd = N2Commands.GetInstance().GetItem(eProtocolCommand.READ_VALUE);
+                    m_oN2Cmd = N2Commands.GetInstance().GetItem(eProtocolCommand.Read);
                     m_oIOMode = ReadModes.GetInstance().GetItem(ReadModes.K_FAST_POLL);
                     break;
                 case BindingTypes.Attribute:
-                    m_oN2Cmd = N2Commands.GetInstance().GetItem(eProtocolCommand.WRITE_VALUE);
+                    m_oN2Cmd = N2Commands.GetInstance().GetItem(eProtocolCommand.Write);
                     // SNVTType must already be set on the attribute. The built type supplies the
                     // initial value, which is written once at init.
                     IType oTypeTmp = TypeBuilderEx.GetInstance(m_oDbConns.SNVTFile).Build(m_oGwAttribute.SNVTType);

@@ -180,18 +180,18 @@ namespace JALBERIO.FX.Devices.Gateway
             switch (m_nID)
             {
                 case N2Commands.K_WRITE_CMD_ID:
-                    eSupportedN2Cmd = eProtocolCommand.WRITE_VALUE;
+                    eSupportedN2Cmd = eProtocolCommand.Write;
                     break;
 
                 // Override and write-as-override both map to OVERRIDE_VALUE, so converting back to
                 // an ID cannot tell them apart.
                 case N2Commands.K_OVERRIDE_CMD_ID:
                 case N2Commands.K_WRITE_AS_OVERRIDE_CMD_ID:
-                    eSupportedN2Cmd = eProtocolCommand.OVERRIDE_VALUE;
+                    eSupportedN2Cmd = eProtocolCommand.Override;
                     break;
 
                 case N2Commands.K_READ_CMD_ID:
-                    eSupportedN2Cmd = eProtocolCommand.READ_VALUE;
+                    eSupportedN2Cmd = eProtocolCommand.Read;
                     break;
             }   
             

@@ -83,7 +83,7 @@ namespace JALBERIO.FX.Displays
             _selectedUoMSystems = new ObservableSet<eMeasureSystem>();
             // The default primary system is IP. The secondary system changes only when Primary is
             // set.
-            _primaryUoMSystem = eMeasureSystem.eIP;
+            _primaryUoMSystem = eMeasureSystem.US;
             _applicationLogicEvents = new ObservableSet<IApplicationLogicEvent>();
             _applicationLogicEventsNotUI = new ObservableSet<IApplicationLogicEvent>();
             _schedulerContainer = new SchedulerContainer();
@@ -320,30 +320,30 @@ namespace JALBERIO.FX.Displays
 
             switch (capability)
             {
-                case DisplayCapability.eSchedulers:
-                    logicVisible = control.ContainsItem(ItemCategory.eInputs, ItemType.eACNVO) ||
-                                    control.ContainsItem(ItemCategory.eOutputs, ItemType.eACNVO);
-                    numericVisible = control.ContainsItem(ItemCategory.eParameter, ItemType.eACNVO);
+                case DisplayCapability.Schedulers:
+                    logicVisible = control.ContainsItem(ItemCategory.VolatileInput, ItemType.EnumAndNumeric) ||
+                                    control.ContainsItem(ItemCategory.VolatileOutput, ItemType.EnumAndNumeric);
+                    numericVisible = control.ContainsItem(ItemCategory.PermanentInput, ItemType.EnumAndNumeric);
                     break;
                 case DisplayCapability.eEnablingConditions:
-                    logicVisible = control.ContainsItem(ItemCategory.eOutputs, ItemType.eACNVO);
-                    numericVisible = control.ContainsItem(ItemCategory.eParameter, ItemType.eACNVO);
+                    logicVisible = control.ContainsItem(ItemCategory.VolatileOutput, ItemType.EnumAndNumeric);
+                    numericVisible = control.ContainsItem(ItemCategory.PermanentInput, ItemType.EnumAndNumeric);
                     break;
                 case DisplayCapability.eFolders:
-                    logicVisible = control.ContainsItem(ItemCategory.eInputs, ItemType.eACNVO) ||
-                                   control.ContainsItem(ItemCategory.eOutputs, ItemType.eACNVO) ||
-                                   control.ContainsItem(ItemCategory.eVariables, ItemType.eACNVO);
-                    numericVisible = control.ContainsItem(ItemCategory.eInternalParameters, ItemType.eACNVO) ||
-                                     control.ContainsItem(ItemCategory.eParameter, ItemType.eACNVO) ||
-                                     control.ContainsItem(ItemCategory.eSetpoint, ItemType.eACNVO);
+                    logicVisible = control.ContainsItem(ItemCategory.VolatileInput, ItemType.EnumAndNumeric) ||
+                                   control.ContainsItem(ItemCategory.VolatileOutput, ItemType.EnumAndNumeric) ||
+                                   control.ContainsItem(ItemCategory.ObjectOutput, ItemType.EnumAndNumeric);
+                    numericVisible = control.ContainsItem(ItemCategory.DevicePermanentInput, ItemType.EnumAndNumeric) ||
+                                     control.ContainsItem(ItemCategory.PermanentInput, ItemType.EnumAndNumeric) ||
+                                     control.ContainsItem(ItemCategory.DeviceVolatileInput, ItemType.EnumAndNumeric);
                     break;
-                case DisplayCapability.eButtons:
-                    logicVisible = control.ContainsItem(ItemCategory.eInputs, ItemType.eINVC) ||
-                                   control.ContainsItem(ItemCategory.eOutputs, ItemType.eINVC) ||
-                                   control.ContainsItem(ItemCategory.eVariables, ItemType.eINVC);
-                    numericVisible = control.ContainsItem(ItemCategory.eInternalParameters, ItemType.eINVC) ||
-                                     control.ContainsItem(ItemCategory.eParameter, ItemType.eINVC) ||
-                                     control.ContainsItem(ItemCategory.eSetpoint, ItemType.eINVC);
+                case DisplayCapability.Buttons:
+                    logicVisible = control.ContainsItem(ItemCategory.VolatileInput, ItemType.EnumAndNumeric) ||
+                                   control.ContainsItem(ItemCategory.VolatileOutput, ItemType.EnumAndNumeric) ||
+                                   control.ContainsItem(ItemCategory.ObjectOutput, ItemType.EnumAndNumeric);
+                    numericVisible = control.ContainsItem(ItemCategory.DevicePermanentInput, ItemType.EnumAndNumeric) ||
+                                     control.ContainsItem(ItemCategory.PermanentInput, ItemType.EnumAndNumeric) ||
+                                     control.ContainsItem(ItemCategory.DeviceVolatileInput, ItemType.EnumAndNumeric);
                     break;
             }
 
@@ -386,11 +386,11 @@ namespace JALBERIO.FX.Displays
             List<IStatisticInfo> returned = null;
             switch (type)
             {
-                case StatisticType.eApplication:
+                case StatisticType.Application:
                     returned = _getApplicationStatistics();
                     break;
 
-                case StatisticType.eMemory:
+                case StatisticType.Memory:
                     returned = _getMemoryStatistics();
                     break;
 
@@ -593,18 +593,18 @@ namespace JALBERIO.FX.Displays
                 {
                     foreach (IPoint point in page.Points)
                     {
-                        if (point.Type.Id == PointTypeEnum.ePreference)
+                        if (point.Type.Id == PointTypeEnum.Preference)
                         {
                             IPreferenceDataPoint p = (IPreferenceDataPoint)point.DataPoint;
                             if (p.ReferencedItem.CategoryId == DisplayItemCategory.eMeasureSystem)
                             {
                                 switch (uom)
                                 {
-                                    case eMeasureSystem.eIP:
+                                    case eMeasureSystem.US:
                                         p.RenamedStatuses[0].IsSelected = true;
                                         p.RenamedStatuses[1].IsSelected = false;
                                         break;
-                                    case eMeasureSystem.eSI:
+                                    case eMeasureSystem.SI:
                                         p.RenamedStatuses[0].IsSelected = false;
                                         p.RenamedStatuses[1].IsSelected = true;
                                         break;
@@ -738,9 +738,9 @@ namespace JALBERIO.FX.Displays
                             {
                                 if (scheduler.IsActive)
                                 {
-                                    if (scheduler.Type.Id == PointTypeEnum.eSchedulerNet) activeSchedulersCount1++;
-                                    if (scheduler.Type.Id == PointTypeEnum.eSchedulerDuration) activeSchedulersCount2++;
-                                    if (scheduler.Type.Id == PointTypeEnum.eSchedulerDrive) activeSchedulersCount3++;
+                                    if (scheduler.Type.Id == PointTypeEnum.OnOffScheduler) activeSchedulersCount1++;
+                                    if (scheduler.Type.Id == PointTypeEnum.ExceptionDay) activeSchedulersCount2++;
+                                    if (scheduler.Type.Id == PointTypeEnum.WeekScheduler) activeSchedulersCount3++;
                                 }
                             }
                             total += (activeSchedulersCount1 > 0 ? 1 : 0) +
@@ -939,19 +939,19 @@ namespace JALBERIO.FX.Displays
                     returned = _logicPointsCounter < pointsInfo.MaxLogicPoints;
                     break;
 
-                case PointTypeEnum.eFloat:
+                case PointTypeEnum.Float:
                     returned = _floatPointsCounter < pointsInfo.MaxFloatPoints;
                     break;
 
-                case PointTypeEnum.eN1:
+                case PointTypeEnum.N1:
                     returned = _N1PointsCounter < pointsInfo.MaxN1Points;
                     break;
 
-                case PointTypeEnum.eN2:
+                case PointTypeEnum.N2:
                     returned = _N2PointsCounter < pointsInfo.MaxN2Points;
                     break;
 
-                case PointTypeEnum.eN4:
+                case PointTypeEnum.N4:
                     returned = _N4PointsCounter < pointsInfo.MaxN4Points;
                     break;
 
@@ -974,19 +974,19 @@ namespace JALBERIO.FX.Displays
                     _logicPointsCounter++;
                     break;
 
-                case PointTypeEnum.eFloat:
+                case PointTypeEnum.Float:
                     _floatPointsCounter++;
                     break;
 
-                case PointTypeEnum.eN1:
+                case PointTypeEnum.N1:
                     _N1PointsCounter++;
                     break;
 
-                case PointTypeEnum.eN2:
+                case PointTypeEnum.N2:
                     _N2PointsCounter++;
                     break;
 
-                case PointTypeEnum.eN4:
+                case PointTypeEnum.N4:
                     _N4PointsCounter++;
                     break;
 
@@ -1003,19 +1003,19 @@ namespace JALBERIO.FX.Displays
                     _logicPointsCounter--;
                     break;
 
-                case PointTypeEnum.eFloat:
+                case PointTypeEnum.Float:
                     _floatPointsCounter--;
                     break;
 
-                case PointTypeEnum.eN1:
+                case PointTypeEnum.N1:
                     _N1PointsCounter--;
                     break;
 
-                case PointTypeEnum.eN2:
+                case PointTypeEnum.N2:
                     _N2PointsCounter--;
                     break;
 
-                case PointTypeEnum.eN4:
+                case PointTypeEnum.N4:
                     _N4PointsCounter--;
                     break;
 
@@ -1413,7 +1413,7 @@ namespace JALBERIO.FX.Displays
                 info = new StatisticInfo("A", "Memory Used", compiled.Length / 2, Display.MemorySize);
                 returned.Add(info);
 
-                StringBuilder sb = m_oDisplayCompilerWrapper.Object.GetLog(eLogFormat.eXML);
+                StringBuilder sb = m_oDisplayCompilerWrapper.Object.GetLog(eLogFormat.Xml);
 
                 XmlDocument document = new XmlDocument();
                 // With no resolver, external DTDs and entities in the log are not fetched while
@@ -1485,17 +1485,17 @@ namespace JALBERIO.FX.Displays
             info = new StatisticInfo("Points", "Floating values (ex. SNVT_51)", _floatPointsCounter, Display.PointsInfo.MaxFloatPoints);
             returned.Add(info);
 
-            if (Display.SupportsCapability(DisplayCapability.eAccounts))
+            if (Display.SupportsCapability(DisplayCapability.Accounts))
             {
                 info = new StatisticInfo("Accounts", "Accounts", Accounts.Count, Display.AccountsInfo.MaxAccounts);
                 returned.Add(info);
             }
-            if (Display.SupportsCapability(DisplayCapability.eEvents))
+            if (Display.SupportsCapability(DisplayCapability.Events))
             {
                 info = new StatisticInfo("Events", "Events", ApplicationLogicEvents.Count, Display.EventsInfo.MaxEvents);
                 returned.Add(info);
             }
-            if (Display.SupportsCapability(DisplayCapability.eTrends))
+            if (Display.SupportsCapability(DisplayCapability.Trends))
             {
                 info = new StatisticInfo("Trends", "Trends", ApplicationTrends.Count, Display.TrendsInfo.MaxTrends);
                 returned.Add(info);
@@ -1550,7 +1550,7 @@ namespace JALBERIO.FX.Displays
                     PointsInfo pointsInfo = m_oDisplayWrapper.Object.PointsInfo as PointsInfo;
                     if (!netSchedulers)
                     {
-                        PointType type = pointsInfo.GetPointType(PointTypeEnum.eSchedulerNet) as PointType;
+                        PointType type = pointsInfo.GetPointType(PointTypeEnum.OnOffScheduler) as PointType;
                         if (type != null)
                         {
                             pointsInfo.SupportedPointTypes.Remove(type);
@@ -1558,7 +1558,7 @@ namespace JALBERIO.FX.Displays
                     }
                     if (!driveSchedulers)
                     {
-                        PointType type = pointsInfo.GetPointType(PointTypeEnum.eSchedulerDrive) as PointType;
+                        PointType type = pointsInfo.GetPointType(PointTypeEnum.WeekScheduler) as PointType;
                         if (type != null)
                         {
                             pointsInfo.SupportedPointTypes.Remove(type);
@@ -1566,7 +1566,7 @@ namespace JALBERIO.FX.Displays
                     }
                     if (!durationSchedulers)
                     {
-                        PointType type = pointsInfo.GetPointType(PointTypeEnum.eSchedulerDuration) as PointType;
+                        PointType type = pointsInfo.GetPointType(PointTypeEnum.ExceptionDay) as PointType;
                         if (type != null)
                         {
                             pointsInfo.SupportedPointTypes.Remove(type);
@@ -1681,24 +1681,24 @@ namespace JALBERIO.FX.Displays
                             switch (point.Type.Id)
                             {
                                 case PointTypeEnum.eLogic:
-                                case PointTypeEnum.eN1:
-                                case PointTypeEnum.eN2:
-                                case PointTypeEnum.eFloat:
-                                case PointTypeEnum.eN4:
+                                case PointTypeEnum.N1:
+                                case PointTypeEnum.N2:
+                                case PointTypeEnum.Float:
+                                case PointTypeEnum.N4:
                                     ControlDataPoint cp = point.DataPoint as ControlDataPoint;
                                     if (cp.PasswordLevel.Id == iLevel.Id)
                                     {
                                         cp.PasswordLevel = pwLevel;
                                     }
                                     break;
-                                case PointTypeEnum.ePreference:
+                                case PointTypeEnum.Preference:
                                     PreferenceDataPoint pp = point.DataPoint as PreferenceDataPoint;
                                     if (pp.PasswordLevel.Id == iLevel.Id)
                                     {
                                         pp.PasswordLevel = pwLevel;
                                     }
                                     break;
-                                case PointTypeEnum.eSystem:
+                                case PointTypeEnum.System:
                                     SystemDataPoint sp = point.DataPoint as SystemDataPoint;
                                     if (sp.PasswordLevel.Id == iLevel.Id)
                                     {

@@ -261,7 +261,7 @@ namespace JALBERIO.FX.Displays
                 int entryStateId = GetInt(pEl, PagesInfo.A_PAGETYPE_DEFAULT_ENTRYSTATE);
                 IState entryState = entryStates.Find(delegate(IState s) { return s.Value == entryStateId; });
                 pageTypes.Add(new PageType(id, GetInt(pEl, PagesInfo.A_PAGETYPE_FirmwareCode), typeName, GetInt(pEl, PagesInfo.A_PAGETYPE_DEFAULT_ICONID), entryState,
-                                           id == PageTypeEnum.Menu || id == PageTypeEnum.Standard,
+                                           id == PageTypeEnum.MENU_PAGE || id == PageTypeEnum.Normal,
                                            GetBool(pEl, PagesInfo.A_PAGETYPE_CAN_LINK_TO_BUTTON), pEl.GetAttribute(PagesInfo.A_PAGETYPE_BUTTON_ASSOCIATION_NAME),
                                            GetBool(pEl, PagesInfo.A_PAGETYPE_CAN_LINK_TO_LED), pEl.GetAttribute(PagesInfo.A_PAGETYPE_LED_ASSOCIATION_NAME)));
             }
@@ -287,10 +287,10 @@ namespace JALBERIO.FX.Displays
                 object[] par = null;
                 switch ((PointTypeEnum)id)
                 {
-                    case PointTypeEnum.Tn1Point:
-                    case PointTypeEnum.Tn2Point:
-                    case PointTypeEnum.Tn4Point:
-                    case PointTypeEnum.TfloatPoint:
+                    case PointTypeEnum.N1:
+                    case PointTypeEnum.N2:
+                    case PointTypeEnum.N4:
+                    case PointTypeEnum.Float:
                         Dictionary<int, int> functions = new Dictionary<int, int>();
                         foreach (XmlElement fEl in tEl.SelectNodes(PointsInfo.CONVERSION_FUNCTION_NODE))
                         {
@@ -298,7 +298,7 @@ namespace JALBERIO.FX.Displays
                         }
                         par = new object[] { functions };
                         break;
-                    case PointTypeEnum.preferencePoint:
+                    case PointTypeEnum.Preference:
                         ObservableSet<IPreference> preferences = new ObservableSet<IPreference>();
                         foreach (XmlElement pEl in tEl.SelectNodes(PointsInfo.PREFERENCE_NODE))
                         {
@@ -313,7 +313,7 @@ namespace JALBERIO.FX.Displays
                         }
                         par = new object[] { preferences };
                         break;
-                    case PointTypeEnum.systemPoint:
+                    case PointTypeEnum.System:
                         ObservableSet<ISystem> systems = new ObservableSet<ISystem>();
                         foreach (XmlElement sEl in tEl.SelectNodes(PointsInfo.SYSTEM_NODE))
                         {
@@ -323,17 +323,17 @@ namespace JALBERIO.FX.Displays
                         }
                         par = new object[] { systems };
                         break;
-                    case PointTypeEnum.SchedulerType:
+                    case PointTypeEnum.OnOffScheduler:
                         par = new object[] { BuildStates(tEl, PointsInfo.STATE_NODE) };
                         break;
-                    case PointTypeEnum.OccSchedulerType:
+                    case PointTypeEnum.WeekScheduler:
                         par = new object[] { BuildStates(tEl, PointsInfo.STATE_NODE), BuildStates(tEl, PointsInfo.GROUP_NODE) };
                         break;
-                    case PointTypeEnum.CalendarSchedulerType:
+                    case PointTypeEnum.ExceptionDay:
                         par = new object[] { BuildStates(tEl, PointsInfo.STATE_NODE), BuildNames(tEl.GetAttribute(PointsInfo.A_MONTHS_NAME)), BuildNames(tEl.GetAttribute(PointsInfo.A_DAYS_NAME)) };
                         break;
-                    case PointTypeEnum.EventTime:
-                    case PointTypeEnum.EventDate:
+                    case PointTypeEnum.Time:
+                    case PointTypeEnum.Date:
                         Dictionary<int, string> formats = new Dictionary<int, string>();
                         foreach (XmlElement fEl in tEl.SelectNodes(PointsInfo.FORMAT_NODE))
                         {

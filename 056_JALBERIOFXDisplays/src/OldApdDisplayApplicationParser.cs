@@ -793,8 +793,8 @@ namespace JALBERIO.FX.Displays
 			OldApdStatisticAnalyzer statisticAnal = new OldApdStatisticAnalyzer(_displayEl, _oldDisplayMapper);
 
 			IDictionary<NumericRepresentations, eMeasureSystem> sysDict = statisticAnal.GetUoMSystems();
-			eMeasureSystem primarySys = sysDict[NumericRepresentations.primary];
-			eMeasureSystem secondarySys = sysDict[NumericRepresentations.secondary];
+			eMeasureSystem primarySys = sysDict[NumericRepresentations.Primary];
+			eMeasureSystem secondarySys = sysDict[NumericRepresentations.Secondary];
 
 			dispAppl.SelectedUoMSystems.Add(primarySys);
 			dispAppl.SelectedUoMSystems.Add(secondarySys);

@@ -65,12 +65,12 @@ namespace JALBERIO.FX.Displays
                 switch (priValue)
                 {
                     case eMeasureSystem.SI:
-                        secValue = eMeasureSystem.US_Eng;
+                        secValue = eMeasureSystem.US;
                         break;
-                    case eMeasureSystem.US_Eng:
+                    case eMeasureSystem.US:
                         secValue = eMeasureSystem.SI;
                         break;
-                    case eMeasureSystem.UK_Eng:
+                    case eMeasureSystem.UK:
                         secValue = eMeasureSystem.SI;
                         break;
                 }

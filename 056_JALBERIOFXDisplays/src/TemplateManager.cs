@@ -128,7 +128,7 @@ namespace JALBERIO.FX.Displays
                 // System folders such as event alerts are not written. They are rebuilt from the
                 // control logic when a template is loaded.
                 if (f.Type.Id == FolderTypeEnum.Menu ||
-                   f.Type.Id == FolderTypeEnum.Standard)
+                   f.Type.Id == FolderTypeEnum.Normal)
                 {
                     this.SortPageIPs(f);
                     XmlNode folderNode = CreateFolderNode(doc, foldersNode , f);
@@ -396,8 +396,8 @@ namespace JALBERIO.FX.Displays
             if (task.Target is Page)
             {
                 Page p = task.Target as Page;
-                isInactive = (p.Type.Id == PageTypeEnum.Menu ||
-                              p.Type.Id == PageTypeEnum.Standard);
+                isInactive = (p.Type.Id == PageTypeEnum.MENU_PAGE ||
+                              p.Type.Id == PageTypeEnum.Normal);
             }
             return (isInactive);
 
@@ -431,8 +431,8 @@ namespace JALBERIO.FX.Displays
             if (ledCond.Source is Page)
             {
                 Page p = ledCond.Source as Page;
-                valid = p.Type.Id == PageTypeEnum.Menu ||
-                        p.Type.Id == PageTypeEnum.Standard;
+                valid = p.Type.Id == PageTypeEnum.MENU_PAGE ||
+                        p.Type.Id == PageTypeEnum.Normal;
             }
              
             return valid;

@@ -264,7 +264,7 @@ namespace JALBERIO.FX.Displays.PlugInManager
                 // Each entry is written as "Name;Value;MaxValue|". For example, two tree entries
                 // give "A;3;10|B;0;5|".
                 StringBuilder strb = new StringBuilder();
-                foreach (IStatisticInfo itemInfo in dispApp.GetStatisticInfos(StatisticType.Tree))
+                foreach (IStatisticInfo itemInfo in dispApp.GetStatisticInfos(StatisticType.Application))
                 {
                     strb.Append(itemInfo.Name);
                     strb.Append(";");
@@ -275,7 +275,7 @@ namespace JALBERIO.FX.Displays.PlugInManager
                 }
 
                 // The break means at most one display entry is appended after the tree entries.
-                foreach (IStatisticInfo itemInfo in dispApp.GetStatisticInfos(StatisticType.Display))
+                foreach (IStatisticInfo itemInfo in dispApp.GetStatisticInfos(StatisticType.Memory))
                 {
                     strb.Append(itemInfo.Name);
                     strb.Append(";");

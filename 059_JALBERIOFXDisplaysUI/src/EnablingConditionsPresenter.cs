@@ -295,8 +295,8 @@ namespace JALBERIO.FX.Displays.UI
         {
             IApplicationItem item = null;
             IPointPageSelector itemSelector = PointPageSelector.GetDialog();
-            var selMode = PointPageSelector.GetSelectionMode(mApplication, WorkMode.Edit);
-            itemSelector.SetContent(mApplication, selMode, WorkMode.Edit);
+            var selMode = PointPageSelector.GetSelectionMode(mApplication, WorkMode.EnablingConditions);
+            itemSelector.SetContent(mApplication, selMode, WorkMode.EnablingConditions);
 
             if (ec != null && ec.RelatedApplicationItem != null)
             {

@@ -289,7 +289,7 @@ namespace JALBERIO.FX.Displays.UI
                     break;
                 case CommandType.MenuPageAdd:
                     // A menu page can be added only from a base page or a base folder.
-                    e.CanExecute = ((e.Page != null && e.Page.Type.Id == PageTypeEnum.Standard) || (e.Folder != null && e.Folder.Type.Id == FolderTypeEnum.Standard));
+                    e.CanExecute = ((e.Page != null && e.Page.Type.Id == PageTypeEnum.Normal) || (e.Folder != null && e.Folder.Type.Id == FolderTypeEnum.Normal));
                     break;
 
             }
@@ -401,7 +401,7 @@ namespace JALBERIO.FX.Displays.UI
             if (e.Folder != null)
             {
                 //Only base folder should be copied
-                if ((e.Folder.Type.Id == FolderTypeEnum.Standard) && (e.CommandType == CommandType.Copy))
+                if ((e.Folder.Type.Id == FolderTypeEnum.Normal) && (e.CommandType == CommandType.Copy))
                     e.CanExecute = true;
                 else
                     e.CanExecute = false;
@@ -412,7 +412,7 @@ namespace JALBERIO.FX.Displays.UI
             if (e.Page != null)
             {
                 //menu page should not be copied
-                if (e.Page.Type.Id == PageTypeEnum.Menu)
+                if (e.Page.Type.Id == PageTypeEnum.MENU_PAGE)
                     e.CanExecute = false;                
                 else
                 {
@@ -463,7 +463,7 @@ namespace JALBERIO.FX.Displays.UI
             {
                 e.CanExecute = e.Folder.Type.CanBeRemoved;               
             }
-            else if (e.Page != null && e.Page.Type.Id != PageTypeEnum.Menu)
+            else if (e.Page != null && e.Page.Type.Id != PageTypeEnum.MENU_PAGE)
             {
                 IFolder folder = FindFolder(e.Page);
                 if (folder == null)
@@ -600,10 +600,10 @@ namespace JALBERIO.FX.Displays.UI
             mPageEditor.Designer.Page = page;
             mPageEditor.Enabled = true;
             // [FX 45084] Prevent Timeout/Delay controls from showing up for pages which campatibility doesn't support it
-            bool visible = (page.Type.Id == PageTypeEnum.Menu) ? 
+            bool visible = (page.Type.Id == PageTypeEnum.MENU_PAGE) ? 
                 mApplication.Display.SupportsMenus : mApplication.Display.PagesInfo.SupportedTimeouts.Count > 0;
             mPageEditor.SetTimoutVisible(visible);
-            String caption = (page.Type.Id == PageTypeEnum.Menu) ? 
+            String caption = (page.Type.Id == PageTypeEnum.MENU_PAGE) ? 
                         "Main Menu Timeout" : 
                         "Timeout";            
             mPageEditor.SetMenuCaption(caption);
@@ -674,7 +674,7 @@ namespace JALBERIO.FX.Displays.UI
             // elsewhere.
             IFolder folder = FindFolder(page);
             eCloningMode mode = eCloningMode.Deep;
-            if (mCopyItem.CutMode) mode = eCloningMode.ReferenceCloning;
+            if (mCopyItem.CutMode) mode = eCloningMode.Shallow;
             IPage newPage = null;
             if (page != null)
                 newPage = (IPage)page.Copy(mode);
@@ -724,7 +724,7 @@ namespace JALBERIO.FX.Displays.UI
         {
             IFolder folder = mCopyItem.Source as IFolder;
             eCloningMode mode = eCloningMode.Deep;
-            if (mCopyItem.CutMode) mode = eCloningMode.ReferenceCloning;
+            if (mCopyItem.CutMode) mode = eCloningMode.Shallow;
             IFolder newFolder = (IFolder)folder.Copy(mode);
             mApplication.Folders.Add(newFolder);
             e.SetTargetFolder(newFolder);

@@ -277,7 +277,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
                             _listedNodeFlag |= NodeCategories.LogicItems;
 
                         // do not show output of an object here (even permanent input may have a permanent output)
-                        if (i.Direction == eDirection.In)
+                        if (i.Direction == eDirection.Input)
                         {
                             // The flag records that at least one permanent input is an explicit
                             // IDeviceCP.
@@ -293,7 +293,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
 
                         // Both direction checks are plain ifs, not else-if. An item is filed under
                         // inputs or under outputs depending on its direction.
-                        if (i.Direction == eDirection.Out)
+                        if (i.Direction == eDirection.Output)
                         {
                             TreeNode newNode = m_NodeFactory.CreateTreeNode(i);
                             outputsNode.Nodes.Add(newNode);
@@ -314,13 +314,13 @@ namespace JALBERIO.FX.Displays.UI.Controls
                         if (i.Type is IEnumType)
                             _listedNodeFlag |= NodeCategories.LogicItems;
 
-                        if (i.Direction == eDirection.In)
+                        if (i.Direction == eDirection.Input)
                         {
                             TreeNode newNode = m_NodeFactory.CreateTreeNode(i);
                             volatileInputsNode.Nodes.Add(newNode);
                         }
 
-                        if (i.Direction == eDirection.Out)
+                        if (i.Direction == eDirection.Output)
                         {
                             TreeNode newNode = m_NodeFactory.CreateTreeNode(i);
                             outputsNode.Nodes.Add(newNode);
@@ -345,7 +345,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
                         if (ob.Type is IEnumType)
                             _listedNodeFlag |= NodeCategories.LogicItems;
 
-                        if (ob.Direction == eDirection.Out)
+                        if (ob.Direction == eDirection.Output)
                         {
                             string refname = mApplication.ControlApplication.GetAssemblyName(ob);
                             TreeNode newNode = m_NodeFactory.CreateTreeNode(refname, ob);

@@ -114,7 +114,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
 			// MaxLength is not changed.
 			if (m_TextLength > 0) {
 				var len = m_TextLength;
-				if (e.Event.VisualizationModality == EventsDisplayMode.StatesBased)
+				if (e.Event.VisualizationModality == EventsDisplayMode.StateName)
 					len = m_StateLength;
 				var t = dgvStates.Tag as DisplayTextboxDto;
 				if (t != null)

@@ -123,8 +123,5 @@ namespace JALBERIO.FX.Displays.UI.Controls
         LedAssociation,
         EnablingConditions,
         FoldersAndPagesReplace,
-
-        // Members the callers use under these names.
-        Edit = EnablingConditions,
     }
 }

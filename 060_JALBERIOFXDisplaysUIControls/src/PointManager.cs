@@ -80,7 +80,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
                     return EditDateTimePoint(pointToEdit);
 
                 case PointTypeEnum.Preference:
-                case PointTypeEnum.Enumeration:
+                case PointTypeEnum.Enum:
                     {
                         return EditEnumOrPreferencePoint(pointToEdit);
                     }
@@ -317,7 +317,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
                     mSupportedPointMask |= PointTypes.IconAndImages;
 
                 // Memory is not listed, so a Memory type alone does not enable Control.
-                if (pointType.Id == PointTypeEnum.Enumeration
+                if (pointType.Id == PointTypeEnum.Enum
                     || pointType.Id == PointTypeEnum.N1
                     || pointType.Id == PointTypeEnum.N2
                     || pointType.Id == PointTypeEnum.Float

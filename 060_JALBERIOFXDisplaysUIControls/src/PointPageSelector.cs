@@ -227,15 +227,15 @@ namespace JALBERIO.FX.Displays.UI.Controls
             {
                 case WorkMode.FoldersAndPages:
                 case WorkMode.FoldersAndPagesReplace:
-                    capability = DisplayCapability.Navigation;
+                    capability = DisplayCapability.Pages;
                     break;
 
                 case WorkMode.ButtonAssociation:
-                    capability = DisplayCapability.Button;
+                    capability = DisplayCapability.Buttons;
                     break;
 
                 case WorkMode.LedAssociation:
-                    capability = DisplayCapability.Led;
+                    capability = DisplayCapability.Leds;
                     break;
                 case WorkMode.EnablingConditions:
                     capability = DisplayCapability.EnableConditions;
@@ -249,9 +249,9 @@ namespace JALBERIO.FX.Displays.UI.Controls
 
             // Only the ApplicationPoint and DevicePoint profile flags are mapped. If neither is
             // present, the result stays None.
-            if((supportedType & ProfileTypes.ApplicationPoint) > 0)
+            if((supportedType & ProfileTypes.ApplicationProfile) > 0)
                     selectionMode |= PointPageSelectionModes.ApplicationPoint;
-            if ((supportedType & ProfileTypes.DevicePoint) > 0)
+            if ((supportedType & ProfileTypes.DeviceProfile) > 0)
                 selectionMode |= PointPageSelectionModes.DevicePoint;
             
             return selectionMode;

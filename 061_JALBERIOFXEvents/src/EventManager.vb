@@ -171,7 +171,7 @@ Public MustInherit Class EventManager
             Case FAX_SERVICE_ID
                 Return eServiceType.Fax
             Case MAIL_SERVICE_ID
-                Return eServiceType.Mail
+                Return eServiceType.Email
             Case SMS_SERVICE_ID
                 Return eServiceType.SMS
             Case PRINTER_SERVICE_ID
@@ -184,7 +184,7 @@ Public MustInherit Class EventManager
         Select Case serviceType
             Case eServiceType.Fax
                 Return FAX_SERVICE_ID
-            Case eServiceType.Mail
+            Case eServiceType.Email
                 Return MAIL_SERVICE_ID
             Case eServiceType.SMS
                 Return SMS_SERVICE_ID

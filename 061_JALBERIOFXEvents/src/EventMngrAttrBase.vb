@@ -66,8 +66,8 @@ Public Class EventMngrAttrBase
         Dim sendUI As Boolean
         Dim ackRequired As Boolean
 
-        Dim typeSystem As String = EnumStringConverter.EnumToString(Of eEventType)(eEventType.System)
-        Dim typeLogic As String = EnumStringConverter.EnumToString(Of eEventType)(eEventType.Logic)
+        Dim typeSystem As String = EnumStringConverter.EnumToString(Of eEventType)(eEventType.System_event)
+        Dim typeLogic As String = EnumStringConverter.EnumToString(Of eEventType)(eEventType.Logic_event)
 
         ' Attributes are read before child elements because innerBuildStates needs eventType to
         ' choose the state list and classes.
@@ -89,9 +89,9 @@ Public Class EventMngrAttrBase
                     ' Only the System and Logic strings are matched. Any other value leaves
                     ' eventType at its default.
                     If (attr.Value = typeSystem) Then
-                        eventType = eEventType.System
+                        eventType = eEventType.System_event
                     ElseIf (attr.Value = typeLogic) Then
-                        eventType = eEventType.Logic
+                        eventType = eEventType.Logic_event
                     End If
             End Select
         Next
@@ -108,11 +108,11 @@ Public Class EventMngrAttrBase
         Next
 
         Select Case eventType
-            Case eEventType.Logic
+            Case eEventType.Logic_event
                 result = New UserLogicEvent(name, key, priorities, states)
-            Case eEventType.System
+            Case eEventType.System_event
                 result = New SystemEvent(name, XML_SYSEVENT_ID, priorities, states)
-            Case eEventType.Trend
+            Case eEventType.Trend_system_event
                 result = New TrendEvent(name, XML_SYSEVENT_ID, priorities, states)
         End Select
         result.Broadcast = broadcast
@@ -164,9 +164,9 @@ Public Class EventMngrAttrBase
         Dim disp As String = Nothing
 
         Select Case eventType
-            Case eEventType.Logic, eEventType.System
+            Case eEventType.Logic_event, eEventType.System_event
                 result = New List(Of ILogicEventState)
-            Case eEventType.Trend
+            Case eEventType.Trend_system_event
                 result = New List(Of ITrendEventState)
         End Select
 
@@ -200,11 +200,11 @@ Public Class EventMngrAttrBase
 
 
                 Select Case eventType
-                    Case eEventType.Logic
+                    Case eEventType.Logic_event
                         result.Add(New LogicEventState(name, disp, [value], treats))
-                    Case eEventType.System
+                    Case eEventType.System_event
                         result.Add(New SystemEventState(name, disp, [value], treats, False))
-                    Case eEventType.Trend
+                    Case eEventType.Trend_system_event
                         result.Add(New TrendEventState(name, disp, [value], treats))
                 End Select
 

@@ -74,9 +74,9 @@ Public Class EventMngrNodeBase
                 ' or Logic.
                 If n.Name = XML_ELEM_SYSTEM_EVENT Then
                     sysMngr = New SysEventMngrNodeBase
-                    event1 = innerBuildEvent(n, eEventType.System)
+                    event1 = innerBuildEvent(n, eEventType.System_event)
                 ElseIf n.Name = XML_ELEM_EVENT Then
-                    event1 = innerBuildEvent(n, eEventType.Logic)
+                    event1 = innerBuildEvent(n, eEventType.Logic_event)
                 End If
 
                 event1.Broadcast = broadcast
@@ -123,13 +123,13 @@ Public Class EventMngrNodeBase
         Next
 
         Select Case eventType
-            Case eEventType.System
+            Case eEventType.System_event
                 ' System and Trend events take no priorities here, so a Priorities element is
                 ' parsed but kept only for Logic events.
                 Return New SystemEvent(name, key, Nothing, states)
-            Case eEventType.Trend
+            Case eEventType.Trend_system_event
                 Return New TrendEvent(name, key, Nothing, states)
-            Case eEventType.Logic
+            Case eEventType.Logic_event
                 Return New UserLogicEvent(name, key, priorities, states)
             Case Else
                 Return Nothing
@@ -182,11 +182,11 @@ Public Class EventMngrNodeBase
         Dim disp As String = Nothing
 
         Select Case eventType
-            Case eEventType.System
+            Case eEventType.System_event
                 result = New List(Of ILogicEventState)
-            Case eEventType.Logic
+            Case eEventType.Logic_event
                 result = New List(Of ILogicEventState)
-            Case eEventType.Trend
+            Case eEventType.Trend_system_event
                 result = New List(Of ITrendEventState)
         End Select
 
@@ -220,15 +220,15 @@ Public Class EventMngrNodeBase
 
 
                 Select Case eventType
-                    Case eEventType.System
+                    Case eEventType.System_event
                         ' System and Trend states fall back to Name for the display name. Logic
                         ' states keep Nothing.
                         If disp Is Nothing Then disp = name
                         state = New SystemEventState(name, disp, [value], treats, hidden)
                         result.Add(state)
-                    Case eEventType.Logic
+                    Case eEventType.Logic_event
                         result.Add(New LogicEventState(name, disp, [value], treats))
-                    Case eEventType.Trend
+                    Case eEventType.Trend_system_event
                         If disp Is Nothing Then disp = name
                         ' Trend states drop any Treats that were read.
                         state = New TrendEventState(name, disp, [value])

@@ -292,7 +292,7 @@ Public Class SysEventMngrAttrBase
       'Find the status node from the config file
       For Each evStateNode In statesNode.ChildNodes
         'Parse the state Node
-        If systemEvent.Type = eEventType.State Then
+        If systemEvent.Type = eEventType.System_event Then
           attributeCollection = evStateNode.Attributes.GetNamedItem("Name")
           parameterTestName = attributeCollection.Value
         End If

@@ -41,7 +41,7 @@ Public Class SysEventMngrNodeBase
   Public Function BuildSystemEvent(ByVal eventSettings As XmlElement) As SystemEvent
     Dim eventNode As XmlNode = eventSettings.SelectSingleNode(String.Format("{0}{1}{2}", XML_ELEM_SYSTEM_EVENTS, "/", XML_ELEM_CONFIG_EVENT))
     ' The event type is passed explicitly here, unlike the attribute-based variant.
-    Dim sysEvent As SystemEvent = DirectCast(innerBuildEvent(eventNode, eEventType.State), SystemEvent)
+    Dim sysEvent As SystemEvent = DirectCast(innerBuildEvent(eventNode, eEventType.System_event), SystemEvent)
 
     Return sysEvent
   End Function
@@ -57,7 +57,7 @@ Public Class SysEventMngrNodeBase
     paramBuilder = New Common.ParameterBuilder()
 
     trendEventEl = trendSettings.SelectSingleNode(XML_ELEM_TREND_EVENT)
-    trendEvent = DirectCast(innerBuildEvent(trendEventEl, eEventType.Trend), TrendEvent)
+    trendEvent = DirectCast(innerBuildEvent(trendEventEl, eEventType.Trend_system_event), TrendEvent)
 
     stateNd = trendEventEl.SelectSingleNode(XML_ELEM_EVENT_STATES)
     'Build parameters for each trend event state
@@ -122,7 +122,7 @@ Public Class SysEventMngrNodeBase
       'find the status node from the config file
       For Each evStateNode In statesNode.ChildNodes
         'parse the state Node
-        If systemEvent.Type = eEventType.State Then
+        If systemEvent.Type = eEventType.System_event Then
           stateName = evStateNode.SelectSingleNode("Name")
           parameterName = stateName.FirstChild.Value
           ' Integer.Parse uses the current culture and throws on empty or non-numeric text. The

@@ -25,7 +25,7 @@ namespace JALBERIO.FX.Events
         {
 			// This runs after the base constructor, so the type set there to UserEvent is
 			// replaced.
-			m_eEventType = eEventType.SystemEvent;
+			m_eEventType = eEventType.System_event;
         }
 
 		/// <summary>
@@ -34,7 +34,7 @@ namespace JALBERIO.FX.Events
 		public SystemEvent(string name, string strID, INotificationPriority[] priorities, IEnumerable<ILogicEventState> states)
             : base(name, strID, priorities, states)
         {
-			m_eEventType = eEventType.SystemEvent;
+			m_eEventType = eEventType.System_event;
         }
 
 		#endregion //Constructor

@@ -24,7 +24,7 @@ namespace JALBERIO.FX.Events
 		{
 			// Overrides the SystemEvent type set by the base constructor; trend events also keep
 			// AckRequired always false.
-			this.m_eEventType = eEventType.TrendEvent;
+			this.m_eEventType = eEventType.Trend_system_event;
 		}
 
 		/// <summary>
@@ -33,7 +33,7 @@ namespace JALBERIO.FX.Events
 		public TrendEvent(string strName, string strID, INotificationPriority[] oPriorityList, IEnumerable<ILogicEventState> oStateList)
 			: base(strName, strID, oPriorityList, oStateList)
 		{
-			this.m_eEventType = eEventType.TrendEvent;
+			this.m_eEventType = eEventType.Trend_system_event;
 		}
 
 		#endregion // Constructor

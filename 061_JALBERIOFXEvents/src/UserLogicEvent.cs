@@ -35,7 +35,7 @@ namespace JALBERIO.FX.Events
 				// does not change this event.
 				this.m_oStateList = new List<ILogicEventState>(oStateList);
 			}
-			m_eEventType = eEventType.UserEvent;
+			m_eEventType = eEventType.Logic_event;
 		}
 
 		#endregion //Constructor

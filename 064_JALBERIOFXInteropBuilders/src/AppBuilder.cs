@@ -27,7 +27,7 @@ namespace JALBERIO.FX.Interop.Builders
         public static object Build(JalberioDBFaces.IProfile oVbProfile, JalberioDBFaces.IDevices oVbDevices, string strUnitSystem, string strFXBuilderRootDir, bool bCheckLimits)
         {
             string sProgName = null;
-            MeasureSystem oUnitSystem = MeasureSystem.Metric;
+            MeasureSystem oUnitSystem = MeasureSystem.SI;
 
             // Any unit system other than exactly "US" falls back to metric.
             if (strUnitSystem == "US")

@@ -181,7 +181,7 @@ namespace JALBERIO.FX.Interop.Builders
                         {
                             // Non-explicit inputs get no value here. Only their type, key and
                             // available types are set.
-                            oNV = new DeviceNV(strName, eDirection.In, oType, false);
+                            oNV = new DeviceNV(strName, eDirection.Input, oType, false);
                             oNV.Key = oImport.ExtendedKey;
                             oNV.AvailableTypes = aAvailableTypes;
                             m_oDictionary.Add(oNV.Key, oNV);
@@ -210,7 +210,7 @@ namespace JALBERIO.FX.Interop.Builders
                     oType = m_oTypeBuilder.Build(strTypeID);
                     // Outputs are always built as output NVs. Links are not wired here;
                     // DevProfileBuilder wires them.
-                    oNV = new DeviceNV(strName, eDirection.Out, oType, false);
+                    oNV = new DeviceNV(strName, eDirection.Output, oType, false);
                     oNV.Key = oExport.ExtendedKey;
                     oNV.AvailableTypes = aAvailableTypes;
                     m_oDictionary.Add(oNV.Key, oNV);
@@ -340,14 +340,14 @@ namespace JALBERIO.FX.Interop.Builders
         private eDirection pTranslateDirection(eDIRECTION Direction)
         {
             // Any direction other than input or output maps to UNKNOWN.
-            eDirection eDir = eDirection.Unknown;
+            eDirection eDir = eDirection.Undefined;
             switch (Direction)
             {
                 case eDIRECTION.eDIRECTION_INPUT:
-                    eDir = eDirection.In;
+                    eDir = eDirection.Input;
                     break;
                 case eDIRECTION.eDIRECTION_OUTPUT:
-                    eDir = eDirection.Out;
+                    eDir = eDirection.Output;
                     break;
             }
             return eDir;

@@ -71,7 +71,7 @@ namespace JALBERIO.FX.Network
 		{
 			get
 			{
-				return eNetworkDeviceType.FX_DEVICE;
+				return eNetworkDeviceType.FXDevice;
 			}
 		}
 

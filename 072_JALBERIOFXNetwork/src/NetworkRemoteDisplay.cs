@@ -55,7 +55,7 @@ namespace JALBERIO.FX.Network
 		{
 			get
 			{
-				return eNetworkDeviceType.REMOTE_DISPLAY;
+				return eNetworkDeviceType.RemoteDisplay;
 			}
 		}
 

@@ -26,7 +26,7 @@ namespace JALBERIO.FX.Network
 				oAllFxDevices.Add(m_oRootDevice);
 				foreach (INetworkDevice oDev in m_oRootDevice.LocalBusDevices)
 				{
-					if (oDev.DeviceType == eNetworkDeviceType.FX_DEVICE)
+					if (oDev.DeviceType == eNetworkDeviceType.FXDevice)
 					{
 						oAllFxDevices.Add(oDev as INetworkFXDevice);
 					}

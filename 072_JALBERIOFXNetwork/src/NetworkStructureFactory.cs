@@ -18,19 +18,19 @@ namespace JALBERIO.FX.Network
 
 			switch (eDeviceType)
 			{
-				case eNetworkDeviceType.FX_DEVICE:
+				case eNetworkDeviceType.FXDevice:
 					oDevice = new NetworkFXDevice(oParentDevice, strReferenceKey);
 					break;
-				case eNetworkDeviceType.GATEWAY:
+				case eNetworkDeviceType.Gateway:
 					oDevice = new GatewayNetworkDevice(oParentDevice, strReferenceKey);
 					break;
-				case eNetworkDeviceType.XT_XP:
+				case eNetworkDeviceType.XtXp:
 					oDevice = new XtXpDevice(oParentDevice, strReferenceKey);
 					break;
-				case eNetworkDeviceType.ROOM_SENSOR:
+				case eNetworkDeviceType.RoomSensor:
 					oDevice = new RoomSensorDevice(oParentDevice, strReferenceKey);
 					break;
-				case eNetworkDeviceType.REMOTE_DISPLAY:
+				case eNetworkDeviceType.RemoteDisplay:
 					oDevice = new NetworkRemoteDisplay(oParentDevice);
 					break;
 			}
@@ -50,22 +50,22 @@ namespace JALBERIO.FX.Network
 
 			switch (eDeviceType)
 			{
-				case eNetworkDeviceType.FX_DEVICE:
+				case eNetworkDeviceType.FXDevice:
 					// Devices built from bound objects keep whatever address the object supplies
 					// and skip the setter. An object of the wrong type becomes null through the
 					// cast.
 					oDevice = new NetworkFXDevice(oParentDevice, oBoundObject as IDeviceApplication);
 					break;
-				case eNetworkDeviceType.GATEWAY:
+				case eNetworkDeviceType.Gateway:
 					oDevice = new GatewayNetworkDevice(oParentDevice, oBoundObject as IGatewayDevice);
 					break;
-				case eNetworkDeviceType.XT_XP:
+				case eNetworkDeviceType.XtXp:
 					oDevice = new XtXpDevice(oParentDevice, oBoundObject as IAppObject);
 					break;
-				case eNetworkDeviceType.ROOM_SENSOR:
+				case eNetworkDeviceType.RoomSensor:
 					oDevice = new RoomSensorDevice(oParentDevice, oBoundObject as IAppObject);
 					break;
-				case eNetworkDeviceType.REMOTE_DISPLAY:
+				case eNetworkDeviceType.RemoteDisplay:
 					oDevice = new NetworkRemoteDisplay(oParentDevice, oBoundObject as IDeviceApplication);
 					break;
 			}

@@ -126,7 +126,7 @@ Namespace JALBERIO.FX.Objects
         ''' </summary>
         Public Overrides ReadOnly Property Direction() As JALBERIO.Common.Items.eDirection
             Get
-                Return JALBERIO.Common.Items.eDirection.INTERNAL
+                Return JALBERIO.Common.Items.eDirection.Undefined
             End Get
         End Property
 

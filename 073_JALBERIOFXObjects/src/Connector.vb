@@ -63,7 +63,7 @@ Namespace JALBERIO.FX.Objects
                     targetNode = tempNode.SelectSingleNode(XML_ELEM_CONN_TARGET)
                     nidx = CShort(targetNode.SelectSingleNode(XML_ELEM_CONN_INDEX).FirstChild.Value)
                     niSubidx = CShort(targetNode.SelectSingleNode(XML_ELEM_CONN_SUBINDEX).FirstChild.Value)
-                    trgItem = CType(pGetConnectedItem(objs, JALBERIO.Common.Items.eDirection.INPUT_, nidx, niSubidx), ITarget)
+                    trgItem = CType(pGetConnectedItem(objs, JALBERIO.Common.Items.eDirection.Input, nidx, niSubidx), ITarget)
 
                     ' A connection is recorded only when both ends resolve. Both sides are
                     ' updated, so the link can be walked either way.
@@ -199,7 +199,7 @@ Namespace JALBERIO.FX.Objects
             ' pGetConnectedNode.
             Dim oAppObject As AppObject = CType(objs.Item(objIndex), AppObject)
             Dim oBaseItem As BaseItem
-            If dir = JALBERIO.Common.Items.eDirection.INPUT_ Then
+            If dir = JALBERIO.Common.Items.eDirection.Input Then
                 oBaseItem = CType(oAppObject.Inputs.Item(CInt(itemIndex)), BaseItem)
             Else
                 oBaseItem = CType(oAppObject.Outputs.Item(CInt(itemIndex)), BaseItem)

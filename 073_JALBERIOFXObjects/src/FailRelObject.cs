@@ -66,7 +66,7 @@ namespace JALBERIO.FX.Objects
 		/// <summary>
 		/// Defines direction of the hardware element
 		/// </summary>
-		public override eDirection Direction	{	get	{	return eDirection.Out;	}	}
+		public override eDirection Direction	{	get	{	return eDirection.Output;	}	}
 
 		/// <summary>
 		/// Defines type of supported signal

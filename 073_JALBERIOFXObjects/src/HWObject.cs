@@ -234,7 +234,7 @@ namespace JALBERIO.FX.Objects
 		{
 			get
 			{
-				eChannelType eSignalType = eChannelType.UnKnown;
+				eChannelType eSignalType = eChannelType.Unknown;
 
 				// Every firmware ID listed in this class must appear here; an unlisted ID throws,
 				// and every caller that builds setup names or channel setups goes through this
@@ -362,13 +362,13 @@ namespace JALBERIO.FX.Objects
 
 			// Evaluating SupportedSignal here throws for an unrecognized firmware ID, so name
 			// lookup requires a known ID.
-			if ((this.Direction == eDirection.Out) && (this.SupportedSignal == eChannelType.AnalogType))
+			if ((this.Direction == eDirection.Output) && (this.SupportedSignal == eChannelType.AnalogType))
 				sDeviceDependent = "AOSetup";
-			else if ((this.Direction == eDirection.In) && (this.SupportedSignal == eChannelType.AnalogType))
+			else if ((this.Direction == eDirection.Input) && (this.SupportedSignal == eChannelType.AnalogType))
 				sDeviceDependent = "AISetup";
-			else if ((this.Direction == eDirection.Out) && (this.SupportedSignal == eChannelType.DigitalType))
+			else if ((this.Direction == eDirection.Output) && (this.SupportedSignal == eChannelType.DigitalType))
 				sDeviceDependent = "DOSetup";
-			else if ((this.Direction == eDirection.In) && (this.SupportedSignal == eChannelType.DigitalType))
+			else if ((this.Direction == eDirection.Input) && (this.SupportedSignal == eChannelType.DigitalType))
 				sDeviceDependent = "DISetup";
 
 			// The first HWAttribute whose DeviceDependent tag matches wins; its name becomes the
@@ -412,11 +412,11 @@ namespace JALBERIO.FX.Objects
 		private eDirection pGetDirection(string category)
 		{
 			if (category == CATEGORY_INPUTS)	
-				return eDirection.In;
+				return eDirection.Input;
 			else if (category == CATEGORY_OUTPUTS)
-				return eDirection.Out;
+				return eDirection.Output;
 			else
-				return eDirection.None;
+				return eDirection.Undefined;
 		}
 
 		#endregion
@@ -446,7 +446,7 @@ namespace JALBERIO.FX.Objects
 				// matches and the setup type keeps its default enum value.
 				switch (oDirection)
 				{
-					case eDirection.In: 
+					case eDirection.Input: 
 					{
 						switch (eChannelType)
 						{
@@ -461,7 +461,7 @@ namespace JALBERIO.FX.Objects
 						break;
 					}
 
-					case eDirection.Out:
+					case eDirection.Output:
 					{
 						switch (eChannelType)
 						{

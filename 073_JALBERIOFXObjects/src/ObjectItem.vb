@@ -596,7 +596,7 @@ Namespace JALBERIO.FX.Objects
         End Property
         Public Overrides ReadOnly Property Direction() As JALBERIO.Common.Items.eDirection
             Get
-                Return JALBERIO.Common.Items.eDirection.Out
+                Return JALBERIO.Common.Items.eDirection.Output
             End Get
         End Property
 
@@ -716,7 +716,7 @@ Namespace JALBERIO.FX.Objects
                 ofwType = JALBERIO.Common.Objects.eFwDBType.EepromOrBackup
             End If
 
-            Return New FWObjectItemDesc(ExecID, 0, JALBERIO.Common.Items.eDirection.Out, RamOffset, Size, CType(ofwType, eFWDBType))
+            Return New FWObjectItemDesc(ExecID, 0, JALBERIO.Common.Items.eDirection.Output, RamOffset, Size, CType(ofwType, eFWDBType))
         End Function
 
 

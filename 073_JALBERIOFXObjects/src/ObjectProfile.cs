@@ -48,17 +48,17 @@ namespace JALBERIO.FX.Objects
         /// </summary>
         public void Add(Items.ObjectItem oObjNode)
         {
-            if (oObjNode.Direction == eDirection.In)
+            if (oObjNode.Direction == eDirection.Input)
             {
                 IInput oInput = (IInput)oObjNode;
                 this.moInputs.Add(oInput);
             }
-            else if (oObjNode.Direction == eDirection.Out)
+            else if (oObjNode.Direction == eDirection.Output)
             {
                 IOutput oOuput = (IOutput)oObjNode;
                 this.moOutputs.Add(oOuput);
             }
-            else if (oObjNode.Direction == eDirection.Att)
+            else if (oObjNode.Direction == eDirection.Undefined)
             {
                 IAttribute oAttr = (IAttribute)oObjNode;
                 this.moAttributes.Add(oAttr);

@@ -351,7 +351,7 @@ Namespace JALBERIO.FX.Objects
                     ' Starting at 6 with BIT a, INT k, WRD w, a goes to byte 6 and w to byte 7.
                     Select Case tmpPLCIntVar.IntVarType
 
-                        Case eIntVarType.INT
+                        Case eIntVarType.Int_Constant
                             mainBit = True
                             tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFC, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)
                             ' An INT variable must be a PLCIntConstVar, otherwise
@@ -360,14 +360,14 @@ Namespace JALBERIO.FX.Objects
                             tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}", tmpGroupVarStr, Hex(CType(tmpPLCIntVar, PLCIntConstVar).Value), vbTab, vbTab, ";")
                             sw.WriteLine(tmpGroupVarStr)
 
-                        Case eIntVarType.BIT
+                        Case eIntVarType.Int_Bit
                             tmpByte(0) = CType(iOutByte, Byte)
                             newByteHex = ExportManager.ByteToHex1(tmpByte)
                             tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFI, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)
                             tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}{5}{6}", tmpGroupVarStr, newByteHex, ".", CType(0, String), vbTab, vbTab, ";")
                             sw.WriteLine(tmpGroupVarStr)
 
-                        Case eIntVarType.BITFIELD
+                        Case eIntVarType.Int_Bitfield
                             tmpByte(0) = CType(iOutByte, Byte)
                             newByteHex = ExportManager.ByteToHex1(tmpByte)
                             tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFC, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)
@@ -387,7 +387,7 @@ Namespace JALBERIO.FX.Objects
                             Next
 
 
-                        Case eIntVarType.WRD
+                        Case eIntVarType.Int_Byte
                             tmpByte(0) = CType(iOutByte, Byte)
                             newByteHex = ExportManager.ByteToHex1(tmpByte)
                             tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFB, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)

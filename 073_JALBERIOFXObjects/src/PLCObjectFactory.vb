@@ -282,19 +282,19 @@ Namespace JALBERIO.FX.Objects
                     type = node.SelectSingleNode(XML_ELEM_PLC_ITEM_VAR_TYPE).FirstChild.Value
 
                     Select Case type
-                        Case eIntVarType.INTERNAL_VAR_BIT_CONSTANT
+                        Case eIntVarType.Int_Constant
                             oPlcIntVar = New PLCIntConstVar(node.Name, node.SelectSingleNode(XML_ELEM_PLC_ITEM_VALUE).FirstChild.Value)
 
-                        Case eIntVarType.INTERNAL_VAR_BIT
+                        Case eIntVarType.Int_Bit
                             oPlcIntVar = New PLCIntBitVar(node.Name)
 
-                        Case eIntVarType.INTERNAL_VAR_BITFIELD
+                        Case eIntVarType.Int_Bitfield
                             ' A bitfield variable requires a Bits element, because pLoadBits reads
                             ' its children.
                             oBits = pLoadBits(node.SelectSingleNode(XML_ELEM_PLC_ITEM_BITS))
                             oPlcIntVar = New PLCIntBitfieldVar(node.Name, oBits)
 
-                        Case eIntVarType.INTERNAL_VAR_BYTE
+                        Case eIntVarType.Int_Byte
                             oPlcIntVar = New PLCIntByteVar(node.Name)
                     End Select
 

@@ -151,7 +151,7 @@ Namespace JALBERIO.FX.Objects
                 For intIndex3 = 0 To NumDIs - 1
                     xATT3 = pLoadAtts(filename, XML_ELEM_OBJ_DI)
                     sName = XPPOINT_NAME_BINARY & msNameIndex.ToString & XPPOINT_NAME_VALUE
-                    xDI = New XPInputPoint(sName, xATT3, msTypeID, ePortType.Binary, moTypeBuilder, msName)
+                    xDI = New XPInputPoint(sName, xATT3, msTypeID, ePortType.Digital, moTypeBuilder, msName)
                     xDI.ObjIndex = intIndex3 + 1
                     moInputs.Add(xDI)
                     moPoints.Add(xDI)
@@ -163,7 +163,7 @@ Namespace JALBERIO.FX.Objects
                 For intIndex4 = 0 To NumDOs - 1
                     xATT4 = pLoadAtts(filename, XML_ELEM_OBJ_DO)
                     sName = XPPOINT_NAME_BINARY & msNameIndex.ToString & XPPOINT_NAME_VALUE
-                    xDO = New XPOutputPoint(sName, xATT4, msCompList, ePortType.Binary, msName)
+                    xDO = New XPOutputPoint(sName, xATT4, msCompList, ePortType.Digital, msName)
                     xDO.ObjIndex = intIndex4 + 1
                     moOutputs.Add(xDO)
                     moPoints.Add(xDO)

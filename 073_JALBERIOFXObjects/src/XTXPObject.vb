@@ -504,7 +504,7 @@ Namespace JALBERIO.FX.Objects
             Dim bPresc As Byte
 
             For Each oDI In Me.ExpModules(0).XPInputPoints
-                If oDI.PointType = ePortType.DI Then
+                If oDI.PointType = ePortType.Digital Then
                     prescaler = oDI.PointAttributes.Item("Prescaler")
                     bPresc = CByte(prescaler.Value.ToSingle)
                     result(j) = bPresc

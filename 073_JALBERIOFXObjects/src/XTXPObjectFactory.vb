@@ -669,16 +669,6 @@ Namespace JALBERIO.FX.Objects
         Int_Bit = 4
         Int_Byte = 5
         Int_Bitfield = 8
-
-        ' Members the callers use under these names.
-        INT = Int_Constant
-        BIT = Int_Bit
-        BITFIELD = Int_Bitfield
-        WRD = Int_Byte
-        INTERNAL_VAR_BIT_CONSTANT = Int_Constant
-        INTERNAL_VAR_BIT = Int_Bit
-        INTERNAL_VAR_BITFIELD = Int_Bitfield
-        INTERNAL_VAR_BYTE = Int_Byte
     End Enum
 
     Public Enum eLinkElementType As Integer

@@ -120,7 +120,7 @@ Namespace JALBERIO.FX.Profiles
      			If (isPermanent) Then
 		     		basicInfoElems(0) = "Key="  & item.PointKey
 		     		basicInfoElems(1) = "Name=" & item.Name
-		     		basicInfoElems(2) = "Direction=" & IIf(item.Direction=eDirection.In,"In","Out")
+		     		basicInfoElems(2) = "Direction=" & IIf(item.Direction=eDirection.Input,"In","Out")
 		     		' Type is stored as the numeric ID, and the loader passes that text straight
 		     		' to moSNVTTypeBuilder.Build.
 		     		basicInfoElems(3) = "Type=" & item.Type.NumericID
@@ -134,7 +134,7 @@ Namespace JALBERIO.FX.Profiles
 		     		basicInfoElems = New String(3) {}
 		     		basicInfoElems(0) = "Key="  & item.PointKey
 		     		basicInfoElems(1) = "Name=" & item.Name
-		     		basicInfoElems(2) = "Direction=" & IIf(item.Direction=eDirection.In,"In","Out")
+		     		basicInfoElems(2) = "Direction=" & IIf(item.Direction=eDirection.Input,"In","Out")
 		     		basicInfoElems(3) = "Type=" & item.Type.NumericID
      		     	node = XMLUtility.AddNode(doc,mainNode,XML_POINTS,Nothing,basicInfoElems)
      		     End If
@@ -281,9 +281,9 @@ Namespace JALBERIO.FX.Profiles
 		     	If (checker Is Nothing)	Then
 		     		' Only the exact text "In" makes an input; any other Direction becomes Out.
 		     		If (direction="In") Then
-						item = New NetworkNV(pointName, itemType, eDirection.In)
+						item = New NetworkNV(pointName, itemType, eDirection.Input)
 					Else
-						item = new NetworkNV(pointName, itemType, eDirection.Out)
+						item = new NetworkNV(pointName, itemType, eDirection.Output)
 			     	End If
 			     	nvN+=1
 			     	' The stored Key goes to PointKey. Key itself is regenerated from the NV

@@ -68,7 +68,7 @@ Namespace JALBERIO.FX.Profiles
 			Dim item as DeviceItem = Nothing
 			Dim exportIndexNd as XmlNode, keyNd as XmlNode, typeItem As XmlNode, snvtNd As XmlNode
 			Dim sValue As String = ""
-		    Dim vartype As eVarType = 0, direction As eDirection = eDirection.Out, exportIndex As short = -1, itemType As JALBERIO.Common.Types.Type = Nothing, itemValue As Value = Nothing
+		    Dim vartype As eVarType = 0, direction As eDirection = eDirection.Output, exportIndex As short = -1, itemType As JALBERIO.Common.Types.Type = Nothing, itemValue As Value = Nothing
 			
 		 	' Only the presence of IsDisplayable counts; its value is never read.
 		 	If (itemNode.Attributes(XML_ATTR_IS_DISPLAYABLE) IsNot Nothing) Then isDisplayable = True
@@ -78,7 +78,7 @@ Namespace JALBERIO.FX.Profiles
 			' A Type child makes the item an input, and only the text "CP" makes it a CP. Without
 			' Type, the item is an output NV.
 			If (Not typeItem Is Nothing) Then
-				direction = eDirection.In
+				direction = eDirection.Input
 				If typeItem.FirstChild.Value = INPUT_TYPE_CP Then vartype = eVarType.CP
 			End If
 				

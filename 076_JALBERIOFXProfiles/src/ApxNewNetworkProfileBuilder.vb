@@ -96,9 +96,9 @@ Namespace JALBERIO.FX.Profiles
      			If (checker Is Nothing)	Then
      				' Only the exact text "In" makes an input; any other Direction becomes Out.
      				If (direction="In") Then
-						item = New NetworkNV(pointName, itemType, eDirection.In)
+						item = New NetworkNV(pointName, itemType, eDirection.Input)
 					Else
-	     				item = new NetworkNV(pointName, itemType, eDirection.Out)
+	     				item = new NetworkNV(pointName, itemType, eDirection.Output)
 	    	 		End If
 	    	 		nvN+=1
 					item.Key=itemKey

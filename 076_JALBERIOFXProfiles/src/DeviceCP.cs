@@ -60,7 +60,7 @@ namespace JALBERIO.FX.Profiles
         }
 
         public override eDirection Direction
-        { get { return eDirection.In; } }
+        { get { return eDirection.Input; } }
 
         public IValue DefaultValue { get { return moDefVal; } }
 

@@ -98,7 +98,7 @@ namespace JALBERIO.FX.Profiles
                 if (IsConnected)
                 {
                     //CPs are producers in cross connections
-                    if (this.Direction == eDirection.In)
+                    if (this.Direction == eDirection.Input)
                     {
                         retValue = true;
                     }

@@ -92,7 +92,7 @@ namespace JALBERIO.FX.Profiles
         { Value = moDefVal;}
         
         public override eDirection Direction
-        { get { return eDirection.In; } }
+        { get { return eDirection.Input; } }
 
         public override bool IsPermanent
         { get { return true; } }

@@ -69,7 +69,7 @@ namespace JALBERIO.FX.Profiles
                 }
                 else if (value is IN2FXProfile)
                 {
-                    this.m_ProtocolProfilesMap.Add(eProtocolProfiles.N2FX, value);
+                    this.m_ProtocolProfilesMap.Add(eProtocolProfiles.N2Open, value);
                 }
                 else
                 {
@@ -95,9 +95,9 @@ namespace JALBERIO.FX.Profiles
             get
             {
                 eProtocolProfiles usedProtocols = eProtocolProfiles.None;
-                if (this.m_ProtocolProfilesMap.ContainsKey(eProtocolProfiles.N2FX))
+                if (this.m_ProtocolProfilesMap.ContainsKey(eProtocolProfiles.N2Open))
                 {
-                    usedProtocols |= eProtocolProfiles.N2FX;
+                    usedProtocols |= eProtocolProfiles.N2Open;
                 }
                 if (this.m_ProtocolProfilesMap.ContainsKey(eProtocolProfiles.LON))
                 {

@@ -108,17 +108,17 @@ Namespace JALBERIO.FX.Profiles
             If typeNode Is Nothing Then
                 ' if the Type of the device item is not specified in the 
                 ' xml definition file , Then consider it as a 'Network Variable'
-                itemType = eVarType.DEVICE_NV
+                itemType = eVarType.NV
                 ' With no Type element the item is an output network variable. With Type "NV" it
                 ' is an input network variable.
                 direction = eDirection.OutPut
             Else
                 typeStr = typeNode.FirstChild.Value
                 If typeStr = INPUT_TYPE_NV Then
-                    itemType = eVarType.DEVICE_NV
+                    itemType = eVarType.NV
                     direction = eDirection.InPut
                 ElseIf typeStr = INPUT_TYPE_CP Then
-                    itemType = eVarType.DEVICE_CP
+                    itemType = eVarType.CP
                 End If
             End If
 
@@ -147,7 +147,7 @@ Namespace JALBERIO.FX.Profiles
             End If
 
             Select Case itemType
-                Case eVarType.DEVICE_NV
+                Case eVarType.NV
                     item = New DeviceNV(itemName, direction, dataType, isMandatory)
 
                     ' The invalid value is applied only when SNVT gave a data type.
@@ -156,7 +156,7 @@ Namespace JALBERIO.FX.Profiles
                         DirectCast(item, StructItem).ResetToInvalid()
                     End If
 
-                Case eVarType.DEVICE_CP
+                Case eVarType.CP
                     ' A stored value that fails to parse falls back to the type's default. With no
                     ' stored string, the value stays Nothing.
                     currentValStr = pGetStringValue(itemNode)

@@ -74,13 +74,13 @@ namespace JALBERIO.FX.Profiles.BACnet
 					// Event enrollments point to their monitored object through the
 					// object-property reference; the other parent types use the object-id
 					// reference.
-					if (typeToSearch == eBACnetObjectTypes.OT_EVENT_ENROLLMENT)
+					if (typeToSearch == eBACnetObjectTypes.EventEnrollment)
 					{
-						p = eBACnetPropertyIdentifier.PI_OBJECT_PROPERTY_REFERENCE;
+						p = eBACnetPropertyIdentifier.ObjectPropertyReference;
 					}
 					else
 					{
-						p = eBACnetPropertyIdentifier.PI_OBJECT_ID_REF;
+						p = eBACnetPropertyIdentifier.ListOfObjectPropertyReferences;
 					}
 
 					objId = Convert.ToInt32(item.GetPropertyById(p).Value.Value);
@@ -117,7 +117,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 					cont++;
 				}
 			} while (!isValid);
-			obj.GetPropertyById(eBACnetPropertyIdentifier.PI_OBJECT_NAME).Value.Value = str;
+			obj.GetPropertyById(eBACnetPropertyIdentifier.ObjectName).Value.Value = str;
 		}
 
 		/// <summary>
@@ -140,7 +140,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 			}
 
 			while (!isValid);
-			obj.GetPropertyById(eBACnetPropertyIdentifier.PI_OBJECT_IDENTIFIER).Value.Value = cont.ToString();
+			obj.GetPropertyById(eBACnetPropertyIdentifier.ObjectIdentifier).Value.Value = cont.ToString();
 		}
 
 		/// <summary>
@@ -232,7 +232,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 			if (this._IsValidObjectName(name,obj))
 			{
 				((BACnetObject)obj).ObjectName.Value = name;
-				obj.GetPropertyById(eBACnetPropertyIdentifier.PI_OBJECT_NAME).Value.Value = name;
+				obj.GetPropertyById(eBACnetPropertyIdentifier.ObjectName).Value.Value = name;
 				return true;
 			}
 			else
@@ -262,32 +262,32 @@ namespace JALBERIO.FX.Profiles.BACnet
 
 			switch (obj.Type)
 			{
-				case eBACnetObjectTypes.OT_ANALOG_INPUT:
-				case eBACnetObjectTypes.OT_ANALOG_OUTPUT:
-				case eBACnetObjectTypes.OT_BINARY_INPUT:
-				case eBACnetObjectTypes.OT_BINARY_OUTPUT:
-					info = (((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PI_PRESENT_VALUE)).
+				case eBACnetObjectTypes.AI:
+				case eBACnetObjectTypes.AO:
+				case eBACnetObjectTypes.BI:
+				case eBACnetObjectTypes.BO:
+					info = (((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue)).
 						Item as IFXBACnetItemExt).ObjectInfo;
 					objName = info.ObjectName;
 					objDesc = info.ObjectName;
 					break;
-				case eBACnetObjectTypes.OT_ANALOG_VALUE:
-					item = ((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PI_PRESENT_VALUE)).Item;
+				case eBACnetObjectTypes.AV:
+					item = ((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue)).Item;
 					objName = item.Name;
 					objDesc = objName;
 					break;
-				case eBACnetObjectTypes.OT_BINARY_VALUE:
-				case eBACnetObjectTypes.OT_MULTISTATE_VALUE:
-					item = ((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PI_PRESENT_VALUE)).Item;
+				case eBACnetObjectTypes.BV:
+				case eBACnetObjectTypes.MSV:
+					item = ((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue)).Item;
 					// Event enrollment is checked before schedule, so an object referenced by both
 					// gets the "EE_" prefix and the name of the event's related item.
-					if (BelongsToObject(eBACnetObjectTypes.OT_EVENT_ENROLLMENT, obj.Identifier, obj.Type))
+					if (BelongsToObject(eBACnetObjectTypes.EventEnrollment, obj.Identifier, obj.Type))
 					{
 						isPrefix = true;
 						preSuffix = "EE_";
 						objName = ((IFXBACnetEvent)item).RelatedItem.Name;
 					}
-					else if (BelongsToObject(eBACnetObjectTypes.OT_SCHEDULE, obj.Identifier, obj.Type))
+					else if (BelongsToObject(eBACnetObjectTypes.Schedule, obj.Identifier, obj.Type))
 					{
 						isPrefix = true;
 						preSuffix = "SCH_"; 
@@ -299,16 +299,16 @@ namespace JALBERIO.FX.Profiles.BACnet
 					}
 					objDesc = objName;
 					break;
-				case eBACnetObjectTypes.OT_EVENT_ENROLLMENT:
-					oAux = ((IFXBACnetObjectProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PI_OBJECT_PROPERTY_REFERENCE)).BACnetObject;
-					item = ((IFXBACnetItemProperty)oAux.GetPropertyById(eBACnetPropertyIdentifier.PI_PRESENT_VALUE)).Item;
+				case eBACnetObjectTypes.EventEnrollment:
+					oAux = ((IFXBACnetObjectProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference)).BACnetObject;
+					item = ((IFXBACnetItemProperty)oAux.GetPropertyById(eBACnetPropertyIdentifier.PresentValue)).Item;
 					objName = item.Name;
 					objDesc = item.Name;
 					break;
-				case eBACnetObjectTypes.OT_NOTIFICATION_CLASS:
+				case eBACnetObjectTypes.NotificationClass:
 					// An ack-required value of 128 selects the "NC_AckRequired" name; any other
 					// value gives "NC_AckNotRequired".
-					if (Convert.ToInt32(obj.GetPropertyById(eBACnetPropertyIdentifier.PI_ACK_REQUIRED).Value.Value) == 128)
+					if (Convert.ToInt32(obj.GetPropertyById(eBACnetPropertyIdentifier.AckRequired).Value.Value) == 128)
 					{
 						objName = "NC_AckRequired";
 					}
@@ -318,11 +318,11 @@ namespace JALBERIO.FX.Profiles.BACnet
 					}
 					objDesc = objName;
 					break;
-				case eBACnetObjectTypes.OT_CALENDAR:
-					info = (((IFXBACnetItemExt)((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PI_PRESENT_VALUE)).Item).ObjectInfo);
+				case eBACnetObjectTypes.Calendar:
+					info = (((IFXBACnetItemExt)((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue)).Item).ObjectInfo);
 					// A forward-reference value of 1 marks the calendar as holiday ("_Hday"); any
 					// other value is treated as alternate.
-					if(Convert.ToInt32(obj.GetPropertyById(eBACnetPropertyIdentifier.PI_FORWARD_REFERENCE).Value.Value)== 1)									
+					if(Convert.ToInt32(obj.GetPropertyById(eBACnetPropertyIdentifier.CalendarType).Value.Value)== 1)									
 					{
 						preSuffix = "_Hday";
 					}else
@@ -333,9 +333,9 @@ namespace JALBERIO.FX.Profiles.BACnet
 					objName = info.ObjectName;
 					objDesc = objName;
 					break;
-				case eBACnetObjectTypes.OT_SCHEDULE:
-					info = (((IFXBACnetItemExt)((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PI_PRESENT_VALUE)).Item).ObjectInfo);					
-					item = ((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PI_WEEKLY_SCHEDULE)).Item;
+				case eBACnetObjectTypes.Schedule:
+					info = (((IFXBACnetItemExt)((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue)).Item).ObjectInfo);					
+					item = ((IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.WeeklySchedule)).Item;
 
 					// The schedule is "_Alt" only when its weekly-schedule item is the alternate
 					// event referenced by the scheduler info. A null item gives "_Nrml".
@@ -433,8 +433,8 @@ namespace JALBERIO.FX.Profiles.BACnet
 			} while (!isValid);
 			// The name gets the deduplicated value, while the description keeps the text from
 			// before deduplication.
-			obj.GetPropertyById(eBACnetPropertyIdentifier.PI_OBJECT_NAME).Value.Value = objDesc;
-			obj.GetPropertyById(eBACnetPropertyIdentifier.PI_DESCRIPTION).Value.Value = objDescFirst;
+			obj.GetPropertyById(eBACnetPropertyIdentifier.ObjectName).Value.Value = objDesc;
+			obj.GetPropertyById(eBACnetPropertyIdentifier.Description).Value.Value = objDescFirst;
 		}
 
 		/// <summary>
@@ -468,7 +468,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 			if (_IsValidObjectIdentifier(id, obj.Type))
 			{
 				((BACnetObject)obj).ObjectIdentifier.Value = id.ToString();
-				obj.GetPropertyById(eBACnetPropertyIdentifier.PI_OBJECT_IDENTIFIER).Value.Value = id.ToString();
+				obj.GetPropertyById(eBACnetPropertyIdentifier.ObjectIdentifier).Value.Value = id.ToString();
 				return true;
 			}
 			else

@@ -154,23 +154,23 @@ namespace JALBERIO.FX.Profiles.BACnet
                     switch (obj.Type)
                     {
                         // item mapped on "present value" property 
-                        case eBACnetObjectTypes.ANALOG_INPUT:
-                        case eBACnetObjectTypes.ANALOG_OUTPUT:
-                        case eBACnetObjectTypes.BINARY_INPUT:
-                        case eBACnetObjectTypes.BINARY_OUTPUT:
+                        case eBACnetObjectTypes.AI:
+                        case eBACnetObjectTypes.AO:
+                        case eBACnetObjectTypes.BI:
+                        case eBACnetObjectTypes.BO:
                         case eBACnetObjectTypes.Calendar:
                         case eBACnetObjectTypes.Schedule:
-                            fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as FXBACnetProperty;
+                            fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as FXBACnetProperty;
                             everyThingSynchronized = _synchronizeItem(fxBacProperty, true, false);
                             if (obj.Type == eBACnetObjectTypes.Schedule)
                             {
-                                fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE) as FXBACnetProperty;
+                                fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.WeeklySchedule) as FXBACnetProperty;
                                 everyThingSynchronized = everyThingSynchronized && _synchronizeItem(fxBacProperty, false, false);
 
                                 // The object that the schedule references is looked up by the
                                 // number held in this property and by the type stored on the
                                 // property.
-                                objRefProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES) as FXBACnetProperty;
+                                objRefProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.ListOfObjectPropertyReferences) as FXBACnetProperty;
 
                                 IFXBACnetObject objRef = profile.GetObject(Convert.ToInt32(objRefProperty.Value.Value), (objRefProperty as FXBACnetObjectProperty).ObjType);
 
@@ -184,7 +184,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 
                                     if (objRef != null)
                                     {
-                                        fxBacProperty = objRef.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as FXBACnetProperty;
+                                        fxBacProperty = objRef.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as FXBACnetProperty;
                                         // The result is ignored here; the referenced object is
                                         // checked on its own when the enumeration reaches it.
                                         _synchronizeItem(fxBacProperty, true, false);
@@ -195,8 +195,8 @@ namespace JALBERIO.FX.Profiles.BACnet
                             }
                             break;
 
-                        case eBACnetObjectTypes.ANALOG_VALUE:
-                            fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as FXBACnetProperty;
+                        case eBACnetObjectTypes.AV:
+                            fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as FXBACnetProperty;
                             everyThingSynchronized = _synchronizeItem(fxBacProperty, false, false);
                             if (everyThingSynchronized)
                             {
@@ -208,8 +208,8 @@ namespace JALBERIO.FX.Profiles.BACnet
                             break;
 
                         // synchronize boolean state
-                        case eBACnetObjectTypes.BINARY_VALUE:
-                            fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as FXBACnetProperty;
+                        case eBACnetObjectTypes.BV:
+                            fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as FXBACnetProperty;
                             // A binary value that belongs to a schedule is skipped here; the flag
                             // stays true and the schedule handling links it.
                             bool isBelonging = (profile as BACnetProfile).BelongsToObject(eBACnetObjectTypes.Schedule, obj.Identifier, obj.Type);
@@ -229,13 +229,13 @@ namespace JALBERIO.FX.Profiles.BACnet
                             break;
 
                         // synchronize multi state
-                        case eBACnetObjectTypes.MULTI_STATE_VALUE:
-                            fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as FXBACnetProperty;
+                        case eBACnetObjectTypes.MSV:
+                            fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as FXBACnetProperty;
 
                             // Multi-state values referenced by an event enrollment or by a
                             // schedule are linked through those objects, so they are not checked
                             // here.
-                            bool isBelongingToSchedule = (profile as BACnetProfile).BelongsToObject(eBACnetObjectTypes.EVENT_ENROLLMENT, obj.Identifier, obj.Type);
+                            bool isBelongingToSchedule = (profile as BACnetProfile).BelongsToObject(eBACnetObjectTypes.EventEnrollment, obj.Identifier, obj.Type);
                             isBelongingToSchedule = isBelongingToSchedule || (profile as BACnetProfile).BelongsToObject(eBACnetObjectTypes.Schedule, obj.Identifier, obj.Type);
 
                             if (isBelongingToSchedule == false)
@@ -249,13 +249,13 @@ namespace JALBERIO.FX.Profiles.BACnet
                             }
                             break;
 
-                        case eBACnetObjectTypes.EVENT_ENROLLMENT:
-                            fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.OBJECT_PROPERTY_REFERENCE) as FXBACnetProperty;
+                        case eBACnetObjectTypes.EventEnrollment:
+                            fxBacProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference) as FXBACnetProperty;
                             // step 1 : reference item must be synchronized
-                            IFXBACnetObject schedule = profile.GetObject(Convert.ToInt32(fxBacProperty.Value.Value), eBACnetObjectTypes.MULTI_STATE_VALUE);
+                            IFXBACnetObject schedule = profile.GetObject(Convert.ToInt32(fxBacProperty.Value.Value), eBACnetObjectTypes.MSV);
                             if (schedule != null)
                             {
-                                refProperty = schedule.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as FXBACnetProperty;
+                                refProperty = schedule.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as FXBACnetProperty;
                                 everyThingSynchronized = _synchronizeItem(refProperty, false, true);
                                 if (everyThingSynchronized)
                                     (fxBacProperty as IFXBACnetObjectProperty).BACnetObject = schedule;
@@ -318,7 +318,7 @@ namespace JALBERIO.FX.Profiles.BACnet
             // device.
             IFXBACnetObject device = profile.FXBACnetObjs[0];
             profile.RenameObject(appName, device);
-            device.GetPropertyById(eBACnetPropertyIdentifier.MODEL_NAME).Value.Value = deviceName;
+            device.GetPropertyById(eBACnetPropertyIdentifier.ModelName).Value.Value = deviceName;
             device.UpdateProperties(_bacItemsSup);
 
             // Two file objects are added with file ids 199 and 200.
@@ -405,23 +405,23 @@ namespace JALBERIO.FX.Profiles.BACnet
             int counter128 = 0;
             int counter0 = 0;
 
-            nc128 = _retriveNotificationClass(profile, eBACnetAckRequired.ACK_REQUIRED);
-            nc0 = _retriveNotificationClass(profile, eBACnetAckRequired.NO_ACK_REQUIRED);
+            nc128 = _retriveNotificationClass(profile, eBACnetAckRequired.Required);
+            nc0 = _retriveNotificationClass(profile, eBACnetAckRequired.NotRequired);
 
             do
             {
                 everyThingSynchronized = true;
                 foreach (IFXBACnetObject obj in profile.FXBACnetObjs)
                 {
-                    if (obj.Type == eBACnetObjectTypes.EVENT_ENROLLMENT)
+                    if (obj.Type == eBACnetObjectTypes.EventEnrollment)
                     {
-                        evEnrRef = obj.GetPropertyById(eBACnetPropertyIdentifier.OBJECT_PROPERTY_REFERENCE) as FXBACnetProperty;
-                        evEnrRef2 = obj.GetPropertyById(eBACnetPropertyIdentifier.NOTIFICATION_CLASS) as FXBACnetProperty;
-                        objRef = profile.GetObject(Convert.ToInt32(evEnrRef.Value.Value), eBACnetObjectTypes.MULTI_STATE_VALUE);
+                        evEnrRef = obj.GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference) as FXBACnetProperty;
+                        evEnrRef2 = obj.GetPropertyById(eBACnetPropertyIdentifier.NotificationClass) as FXBACnetProperty;
+                        objRef = profile.GetObject(Convert.ToInt32(evEnrRef.Value.Value), eBACnetObjectTypes.MSV);
 
                         // Runs after _synchronize, so each surviving enrollment's referenced
                         // multi-state value is expected to exist and to be linked to an event.
-                        fxEnrollment = (objRef.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as IFXBACnetItemProperty).Item as IFXBACnetEvent;
+                        fxEnrollment = (objRef.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as IFXBACnetItemProperty).Item as IFXBACnetEvent;
 
                         if (fxEnrollment.AckRequired == true)
                         {
@@ -431,8 +431,8 @@ namespace JALBERIO.FX.Profiles.BACnet
                             if (nc128 != null) (evEnrRef2 as IFXBACnetObjectProperty).BACnetObject = nc128;
                             else
                             {
-                                nc128 = (IFXBACnetObject)_getObject(eBACnetObjectTypes.NOTIFICATION_CLASS);
-                                (nc128.GetPropertyById(eBACnetPropertyIdentifier.ACK_REQUIRED)).Value.Value = Convert.ToString((int)eBACnetAckRequired.ACK_REQUIRED);
+                                nc128 = (IFXBACnetObject)_getObject(eBACnetObjectTypes.NotificationClass);
+                                (nc128.GetPropertyById(eBACnetPropertyIdentifier.AckRequired)).Value.Value = Convert.ToString((int)eBACnetAckRequired.Required);
                                 (evEnrRef2 as IFXBACnetObjectProperty).BACnetObject = nc128;
                                 // Adding a class changes the collection under enumeration, so the
                                 // pass breaks and starts over. On the restart the new class is
@@ -449,8 +449,8 @@ namespace JALBERIO.FX.Profiles.BACnet
                             if (nc0 != null) (evEnrRef2 as IFXBACnetObjectProperty).BACnetObject = nc0;
                             else
                             {
-                                nc0 = (IFXBACnetObject)_getObject(eBACnetObjectTypes.NOTIFICATION_CLASS);
-                                (nc0.GetPropertyById(eBACnetPropertyIdentifier.ACK_REQUIRED)).Value.Value = Convert.ToString((int)eBACnetAckRequired.NO_ACK_REQUIRED);
+                                nc0 = (IFXBACnetObject)_getObject(eBACnetObjectTypes.NotificationClass);
+                                (nc0.GetPropertyById(eBACnetPropertyIdentifier.AckRequired)).Value.Value = Convert.ToString((int)eBACnetAckRequired.NotRequired);
                                 (evEnrRef2 as IFXBACnetObjectProperty).BACnetObject = nc0;
                                 profile.AddObject(nc0);
                                 profile.UpdateMappedObject(nc0);
@@ -495,8 +495,8 @@ namespace JALBERIO.FX.Profiles.BACnet
                 {
                     if (obj.Type == eBACnetObjectTypes.Schedule)
                     {
-                        itemProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE) as IFXBACnetItemProperty;
-                        presentValueProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as IFXBACnetItemProperty;
+                        itemProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.WeeklySchedule) as IFXBACnetItemProperty;
+                        presentValueProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as IFXBACnetItemProperty;
                         // The schedule's present value must hold an extended item whose object
                         // info is scheduler info; this comes from the extended linking in
                         // _synchronize.
@@ -506,7 +506,7 @@ namespace JALBERIO.FX.Profiles.BACnet
                         // key, builds related objects and alternate schedules.
                         if (itemProperty.Item.Key == schedulerInfo.RefInputKey)
                         {
-                            exceptionObjProp = obj.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES) as IFXBACnetObjectProperty;
+                            exceptionObjProp = obj.GetPropertyById(eBACnetPropertyIdentifier.ListOfObjectPropertyReferences) as IFXBACnetObjectProperty;
                             if (exceptionObjProp.BACnetObject == null)
                             {
                                 // Build related item
@@ -527,9 +527,9 @@ namespace JALBERIO.FX.Profiles.BACnet
                                     // create new object because informations stored in database impose it
                                     altObj = (IFXBACnetObject)_getObject(eBACnetObjectTypes.Schedule);
                                     
-                                    calendarInputProperty = altObj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as IFXBACnetItemProperty;
+                                    calendarInputProperty = altObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as IFXBACnetItemProperty;
                                     calendarInputProperty.Item = presentValueProperty.Item;
-                                    calendarOutputProperty = altObj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE) as IFXBACnetItemProperty;
+                                    calendarOutputProperty = altObj.GetPropertyById(eBACnetPropertyIdentifier.WeeklySchedule) as IFXBACnetItemProperty;
                                     calendarOutputProperty.Item = ((IBACnetItemsSupplier)_bacItemsSup).FXBACnetItems[schedulerInfo.RefAlternateEventKey];
                                     profile.AddObject(altObj);
                                     profile.UpdateMappedObject(altObj);
@@ -541,7 +541,7 @@ namespace JALBERIO.FX.Profiles.BACnet
                                     // In this case we need to erase the linked properties 
                                     if (schedulerInfo.IsRefExceptionDayConnected == false || String.IsNullOrEmpty(schedulerInfo.RefAlternateEventKey) == true)
                                     {
-                                        exceptionObjProp = altObj.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES) as IFXBACnetObjectProperty;
+                                        exceptionObjProp = altObj.GetPropertyById(eBACnetPropertyIdentifier.ListOfObjectPropertyReferences) as IFXBACnetObjectProperty;
                                         profile.RemoveObject(exceptionObjProp.BACnetObject);
                                         profile.RemoveObject(altObj);
                                         everyThingSynchronized = false;
@@ -554,20 +554,20 @@ namespace JALBERIO.FX.Profiles.BACnet
                                     // The alternate schedule drives the same related object as the
                                     // main schedule, which is built from the main schedule obj
                                     // here.
-                                    exceptionObjProp = altObj.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES) as IFXBACnetObjectProperty;
+                                    exceptionObjProp = altObj.GetPropertyById(eBACnetPropertyIdentifier.ListOfObjectPropertyReferences) as IFXBACnetObjectProperty;
                                     if (exceptionObjProp.BACnetObject == null)
                                         exceptionObjProp.BACnetObject = _buildScheduleRelatedObject(profile, obj);
                                 }
                             }
                         }
 
-                        calendarProp = obj.GetPropertyById(eBACnetPropertyIdentifier.EXCEPTION_CALENDAR) as IFXBACnetObjectProperty;
-                        altCalendarProp = obj.GetPropertyById(eBACnetPropertyIdentifier.ALTERNATE_CALENDAR) as IFXBACnetObjectProperty;
+                        calendarProp = obj.GetPropertyById(eBACnetPropertyIdentifier.HolidayCalendar) as IFXBACnetObjectProperty;
+                        altCalendarProp = obj.GetPropertyById(eBACnetPropertyIdentifier.AlternateCalendar) as IFXBACnetObjectProperty;
 
                         // relate 1  to calendars if necessary
                         if (itemProperty.Item.Key == schedulerInfo.RefInputKey && schedulerInfo.IsRefExceptionDayConnected == true)
                         {
-                            calendar = _retriveCalendar(profile, eBACnetCalendarType.EXCEPTION_DAY);
+                            calendar = _retriveCalendar(profile, eBACnetCalendarType.Holiday);
                             if (calendar != null)
                                 calendarProp.BACnetObject = calendar;
                             else
@@ -584,7 +584,7 @@ namespace JALBERIO.FX.Profiles.BACnet
                         // relate 2 to calendar2 if necessary
                         if (itemProperty.Item.Key == schedulerInfo.RefAlternateEventKey && schedulerInfo.IsRefExceptionDayConnected == true)
                         {
-                            calendar2 = _retriveCalendar(profile, eBACnetCalendarType.ALTERNATIVE_DAY);
+                            calendar2 = _retriveCalendar(profile, eBACnetCalendarType.Alternate);
                             if (calendar2 != null)
                                 altCalendarProp.BACnetObject = calendar2;
                             else
@@ -607,7 +607,7 @@ namespace JALBERIO.FX.Profiles.BACnet
         {
             foreach (IFXBACnetObject obj in profile.FXBACnetObjs)
             {
-                if (obj.Type == eBACnetObjectTypes.NOTIFICATION_CLASS && Convert.ToInt32(obj.GetPropertyById(eBACnetPropertyIdentifier.ACK_REQUIRED).Value.Value) == (int)ackMode)
+                if (obj.Type == eBACnetObjectTypes.NotificationClass && Convert.ToInt32(obj.GetPropertyById(eBACnetPropertyIdentifier.AckRequired).Value.Value) == (int)ackMode)
                     return obj;
             }
 
@@ -626,7 +626,7 @@ namespace JALBERIO.FX.Profiles.BACnet
             {
                 if (obj.Type == eBACnetObjectTypes.Schedule)
                 {
-                    itemProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE) as IFXBACnetItemProperty;
+                    itemProperty = obj.GetPropertyById(eBACnetPropertyIdentifier.WeeklySchedule) as IFXBACnetItemProperty;
                     if (itemProperty.Item.Key == schedulerInfo.RefAlternateEventKey)
                         return obj;
                 }
@@ -642,7 +642,7 @@ namespace JALBERIO.FX.Profiles.BACnet
         {
             foreach (IFXBACnetObject obj in profile.FXBACnetObjs)
             {
-                if (obj.Type == eBACnetObjectTypes.Calendar && Convert.ToInt32(obj.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE).Value.Value) == (int)calendarType)
+                if (obj.Type == eBACnetObjectTypes.Calendar && Convert.ToInt32(obj.GetPropertyById(eBACnetPropertyIdentifier.CalendarType).Value.Value) == (int)calendarType)
                     return obj;
             }
 
@@ -657,20 +657,20 @@ namespace JALBERIO.FX.Profiles.BACnet
             IFXBACnetObjectProperty scheduleInputProp = null;
 
             // Build related item
-            scheduleInputProp = schedule.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES) as IFXBACnetObjectProperty;
+            scheduleInputProp = schedule.GetPropertyById(eBACnetPropertyIdentifier.ListOfObjectPropertyReferences) as IFXBACnetObjectProperty;
             relatedObject = scheduleInputProp.BACnetObject;
 
             if (relatedObject == null)
             {
-                scheduleOutputProp = schedule.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as IFXBACnetItemProperty;
+                scheduleOutputProp = schedule.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as IFXBACnetItemProperty;
                 // An enum with at most three states gets a binary value; larger enums get a
                 // multi-state value. The present value must be a network item with an enum type.
-                if (((scheduleOutputProp.Item as IFXBACnetNetworkItem).Type as IEnumType).States.Count <= 3) relatedObject = (IFXBACnetObject)_getObject(eBACnetObjectTypes.BINARY_VALUE);
-                else relatedObject = (IFXBACnetObject)_getObject(eBACnetObjectTypes.MULTI_STATE_VALUE);
-                (relatedObject.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as IFXBACnetItemProperty).Item = scheduleOutputProp.Item;
+                if (((scheduleOutputProp.Item as IFXBACnetNetworkItem).Type as IEnumType).States.Count <= 3) relatedObject = (IFXBACnetObject)_getObject(eBACnetObjectTypes.BV);
+                else relatedObject = (IFXBACnetObject)_getObject(eBACnetObjectTypes.MSV);
+                (relatedObject.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as IFXBACnetItemProperty).Item = scheduleOutputProp.Item;
                 // The key is also written as the property value so later key-based linking finds
                 // the same item.
-                relatedObject.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE).Value.Value = scheduleOutputProp.Item.Key;
+                relatedObject.GetPropertyById(eBACnetPropertyIdentifier.PresentValue).Value.Value = scheduleOutputProp.Item.Key;
                 relatedObject.UpdateProperties(_bacItemsSup);
                 profile.AddObject(relatedObject);
             }
@@ -697,7 +697,7 @@ namespace JALBERIO.FX.Profiles.BACnet
                 var schedulerInfo = objectInfo as IFXSchedulerObjectInfo;
                 if (schedulerInfo != null)
                 {
-                    if (schedulerInfo.Type == eBACnetSchedulerType.EXCEPTION_DAY)
+                    if (schedulerInfo.Type == eBACnetSchedulerType.Calendar)
                     {
                         // The indexers throw if the scheduler info names keys that are missing
                         // from FXBACnetItems.
@@ -712,15 +712,15 @@ namespace JALBERIO.FX.Profiles.BACnet
             calendar = (IFXBACnetObject)_getObject(eBACnetObjectTypes.Calendar);
 
             // Link the present value property
-            calendarOutputProperty = calendar.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as IFXBACnetItemProperty;
+            calendarOutputProperty = calendar.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as IFXBACnetItemProperty;
             calendarOutputProperty.Item = output;
 
             // Link the date List property
-            calendarInputProperty = calendar.GetPropertyById(eBACnetPropertyIdentifier.DATE_LIST) as IFXBACnetItemProperty;
+            calendarInputProperty = calendar.GetPropertyById(eBACnetPropertyIdentifier.DateList) as IFXBACnetItemProperty;
             calendarInputProperty.Item = input;
 
             // Set the calendar type
-            calendar.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE).Value.Value = Convert.ToInt32(eBACnetCalendarType.EXCEPTION_DAY).ToString();
+            calendar.GetPropertyById(eBACnetPropertyIdentifier.CalendarType).Value.Value = Convert.ToInt32(eBACnetCalendarType.Holiday).ToString();
 
             profile.AddObject(calendar);
             profile.UpdateMappedObject(calendar);
@@ -729,15 +729,15 @@ namespace JALBERIO.FX.Profiles.BACnet
             calendar2 = (IFXBACnetObject)_getObject(eBACnetObjectTypes.Calendar);
             
             // Link the present value property
-            calendarOutputProperty = calendar2.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE) as IFXBACnetItemProperty;
+            calendarOutputProperty = calendar2.GetPropertyById(eBACnetPropertyIdentifier.PresentValue) as IFXBACnetItemProperty;
             calendarOutputProperty.Item = output;
 
             // Link the date List property
-            calendarInputProperty = calendar2.GetPropertyById(eBACnetPropertyIdentifier.DATE_LIST) as IFXBACnetItemProperty;
+            calendarInputProperty = calendar2.GetPropertyById(eBACnetPropertyIdentifier.DateList) as IFXBACnetItemProperty;
             calendarInputProperty.Item = input;
 
             // Set the calendar type
-            calendar2.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE).Value.Value = Convert.ToInt32(eBACnetCalendarType.ALTERNATIVE_DAY).ToString();
+            calendar2.GetPropertyById(eBACnetPropertyIdentifier.CalendarType).Value.Value = Convert.ToInt32(eBACnetCalendarType.Alternate).ToString();
 
             profile.AddObject(calendar2);
             profile.UpdateMappedObject(calendar2);
@@ -863,7 +863,7 @@ namespace JALBERIO.FX.Profiles.BACnet
             }
 
             IFXBACnetObject device = profile.FXBACnetObjs[0];
-            _synchronize(profile, device.Name, device.GetPropertyById(eBACnetPropertyIdentifier.MODEL_NAME).Value.Value);
+            _synchronize(profile, device.Name, device.GetPropertyById(eBACnetPropertyIdentifier.ModelName).Value.Value);
             return profile;
         }
 

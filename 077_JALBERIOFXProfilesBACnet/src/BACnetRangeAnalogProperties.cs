@@ -230,7 +230,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 			_isExplicitLink = true;
 			_isMandatoryLink = true;
 			Value.Value = UNDEFINED_ID;
-			_objType = eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE;
+			_objType = eBACnetObjectTypes.MSV;
 		}
 	}
 
@@ -269,7 +269,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 		public ListOfObjectPropertyReferences(BACnetProperty bacnetProp) : base(bacnetProp)
 		{
 			Value.Value = UNDEFINED_ID;
-			_objType = eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE;
+			_objType = eBACnetObjectTypes.MSV;
 		}
 	}
 

@@ -37,7 +37,7 @@ namespace JALBERIO.FX.Profiles.BACnet
             : base(obj)
         {
             _refOutputKey = refOutputKey;
-            _refDisableKey = ConnectionParser.GetConnectedNetworkItemKey(obj, DISABLE_INP_INDX, eDirection.ePointingToAssociate);
+            _refDisableKey = ConnectionParser.GetConnectedNetworkItemKey(obj, DISABLE_INP_INDX, eDirection.Input);
             _maxOutput = ((IAttribute)obj.Attributes[MAX_OUTPUT_ATT_INDX]).Value.Serialize();
             _minOutput = ((IAttribute)obj.Attributes[MIN_OUTPUT_ATT_INDX]).Value.Serialize();
             _unitType = (INumericType)TypeBuilder.GetInstance().Build((((IEnumValue)((IAttribute)obj.Attributes[UNITS_ATT_INDX]).Value).ToNumeric()).ToString());

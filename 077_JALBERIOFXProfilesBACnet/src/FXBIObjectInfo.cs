@@ -71,11 +71,11 @@ namespace JALBERIO.FX.Profiles.BACnet
       
       // The remote-value input is followed into field 1 (state) of the linked item, in the
       // pointing-to direction.
-      _refInputKey = ConnectionParser.GetConnectedNetworkItemKey(obj, REMOTE_VALUE_INP_INDX, STATE_FIELD_INP_INDX, eDirection.ePointingToAssociate);
+      _refInputKey = ConnectionParser.GetConnectedNetworkItemKey(obj, REMOTE_VALUE_INP_INDX, STATE_FIELD_INP_INDX, eDirection.Input);
 
       // Polarity is looked up in the pointed-from direction, the opposite of the remote-value
       // lookup just above.
-      _refPolarityKey = ConnectionParser.GetConnectedNetworkItemKey(obj, POLARITY_INP_INDX, eDirection.ePointedFromAssociate);
+      _refPolarityKey = ConnectionParser.GetConnectedNetworkItemKey(obj, POLARITY_INP_INDX, eDirection.Output);
 
       // The polarity is kept as a serialized string, so readers get text rather than a typed
       // value.

@@ -74,23 +74,23 @@ namespace JALBERIO.FX.Profiles.BACnet
       eBACnetSchedulerType eSchedulerType = ((IFXSchedulerObjectInfo) this).Type;
 		  switch (eSchedulerType)
 		  {
-          case eBACnetSchedulerType.kEvent:
+          case eBACnetSchedulerType.OnOff:
               #region Event Scheduler
               _refOutputKey = refOutputKey;
 
-              _refAlternateEventKey = ConnectionParser.GetConnectedNetworkItemKey(obj, ALTERNATE_EVENT_INP_INDX, eDirection.ePointingToAssociate);
+              _refAlternateEventKey = ConnectionParser.GetConnectedNetworkItemKey(obj, ALTERNATE_EVENT_INP_INDX, eDirection.Input);
 
               _exceptionDayConnected = ConnectionParser.IsConnectedToCalendar(obj.Inputs[EXCEPTION_DAY_ONOFF_INP_INDX]);
               #endregion
               break;
 
-          case eBACnetSchedulerType.kState:
+          case eBACnetSchedulerType.WeeklyOccupancy:
               #region State Scheduler
               // Output field 0 (current state) of the linked item, followed in the pointed-from
               // direction.
-              _refOutputKey = ConnectionParser.GetConnectedNetworkItemKey(obj, OUTPUT_OUT_INDX, CURRENT_STATE_FIELD_OUT_INDX, eDirection.ePointedFromAssociate);
+              _refOutputKey = ConnectionParser.GetConnectedNetworkItemKey(obj, OUTPUT_OUT_INDX, CURRENT_STATE_FIELD_OUT_INDX, eDirection.Output);
 
-              _refAlternateEventKey = ConnectionParser.GetConnectedNetworkItemKey(obj, ALTERNATE_EVENT_INP_INDX, eDirection.ePointingToAssociate);
+              _refAlternateEventKey = ConnectionParser.GetConnectedNetworkItemKey(obj, ALTERNATE_EVENT_INP_INDX, eDirection.Input);
 
               _exceptionDayConnected = ConnectionParser.IsConnectedToCalendar(obj.Inputs[EXCEPTION_DAY_WEEK_INP_INDX]);
               #endregion
@@ -98,7 +98,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 
           // A value scheduler leaves the alternate-event key empty and exception-day connected
           // false.
-          case eBACnetSchedulerType.kValue:
+          case eBACnetSchedulerType.Calendar:
               #region Value Scheduler
               _refOutputKey = refOutputKey;
               #endregion
@@ -106,7 +106,7 @@ namespace JALBERIO.FX.Profiles.BACnet
 
           // The Type getter never returns kUnknown, so in practice unmanaged ids fail there
           // instead.
-          case eBACnetSchedulerType.kUnknown:
+          case eBACnetSchedulerType.Unknown:
               throw new ApplicationException("Invalid scheduler type");
       }
 
@@ -135,11 +135,11 @@ namespace JALBERIO.FX.Profiles.BACnet
           switch (((IFXObjectInfo)this).ObjectId)
           {
               case "1101":
-                  return eBACnetSchedulerType.kEvent;
+                  return eBACnetSchedulerType.OnOff;
               case "1100":
-                  return eBACnetSchedulerType.kState;
+                  return eBACnetSchedulerType.WeeklyOccupancy;
               case "1103":
-                  return eBACnetSchedulerType.kValue;
+                  return eBACnetSchedulerType.Calendar;
           }
           // Any other id is rejected, including when called from the constructor.
           throw new Exception("Scheduler not managed");

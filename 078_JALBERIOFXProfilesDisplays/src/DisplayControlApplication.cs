@@ -177,13 +177,13 @@ namespace JALBERIO.FX.Profiles.Displays
             switch (cat)
             {
                 case ItemCategory.VolatileInput:
-                    searchList = _volatiles.FindAll((IApplicationItem item) => item.Direction == eDirection.In);
+                    searchList = _volatiles.FindAll((IApplicationItem item) => item.Direction == eDirection.Input);
                     break;
                 case ItemCategory.PermanentInput:
                     searchList = _permanents;
                     break;
                 case ItemCategory.VolatileOutput:
-                    searchList = _volatiles.FindAll((IApplicationItem item) => item.Direction == eDirection.Out);
+                    searchList = _volatiles.FindAll((IApplicationItem item) => item.Direction == eDirection.Output);
                     break;
                 case ItemCategory.DeviceVolatileInput:
                     searchList = _concatDeviceItems(ItemCategory.DeviceVolatileInput);

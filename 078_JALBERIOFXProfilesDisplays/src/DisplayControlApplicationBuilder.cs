@@ -276,7 +276,7 @@ namespace JALBERIO.FX.Profiles.Displays
                     switch (ev.Type)
                     {
                         case JALBERIO.Common.Events.eEventType.File:
-                        case JALBERIO.Common.Events.eEventType.Logic:
+                        case JALBERIO.Common.Events.eEventType.Logic_event:
                             LogicEvent le1 = new LogicEvent(ev);
                             if (ev.SendUI)
                             {
@@ -290,11 +290,11 @@ namespace JALBERIO.FX.Profiles.Displays
                         // Macro, System, Time and Trend events are dropped from the display view.
                         case JALBERIO.Common.Events.eEventType.Macro:
                             break;
-                        case JALBERIO.Common.Events.eEventType.System:
+                        case JALBERIO.Common.Events.eEventType.System_event:
                             break;
-                        case JALBERIO.Common.Events.eEventType.Time:
+                        case JALBERIO.Common.Events.eEventType.Time_event:
                             break;
-                        case JALBERIO.Common.Events.eEventType.Trend:
+                        case JALBERIO.Common.Events.eEventType.Trend_system_event:
                             break;
                     }
 
@@ -382,19 +382,19 @@ namespace JALBERIO.FX.Profiles.Displays
                     JALBERIO.Common.Types.eSchedulerType sType = applItem.Type.TypeInfo.SchedulerType;
 
                     // Items with a scheduler type not listed below are dropped silently.
-                    if (sType == JALBERIO.Common.Types.eSchedulerType.None)
+                    if (sType == JALBERIO.Common.Types.eSchedulerType.NoScheduler)
                     {
                         permanentsList1.Add(applItem);
                     }
-                    else if (applItem.Type.TypeInfo.SchedulerType == JALBERIO.Common.Types.eSchedulerType.EventSchedulerFull)// calendar scheduler
+                    else if (applItem.Type.TypeInfo.SchedulerType == JALBERIO.Common.Types.eSchedulerType.Calendar)// calendar scheduler
                     {
                         eventSchedulers.Add(applItem);
                     }
-                    else if (sType == JALBERIO.Common.Types.eSchedulerType.WeekSchedulerNotOverride || sType == JALBERIO.Common.Types.eSchedulerType.WeekSchedulerOverride) // week scheduler
+                    else if (sType == JALBERIO.Common.Types.eSchedulerType.WeekOccupancy || sType == JALBERIO.Common.Types.eSchedulerType.WeekOccupancyAlternate) // week scheduler
                     {
                         weekSchedulers.Add(applItem);
                     }
-                    else if (sType == JALBERIO.Common.Types.eSchedulerType.OnOffSchedulerNotOverride || sType == JALBERIO.Common.Types.eSchedulerType.OnOffSchedulerOverride) // onoff scheduler
+                    else if (sType == JALBERIO.Common.Types.eSchedulerType.OnOff || sType == JALBERIO.Common.Types.eSchedulerType.OnOffAlternate) // onoff scheduler
                     {
                         onOffSchedulers.Add(applItem);
                     }
@@ -406,7 +406,7 @@ namespace JALBERIO.FX.Profiles.Displays
                 foreach (JALBERIO.Common.Items.IApplicationItem applItem2 in profile.VolatilesItems)
                 {
                     // Outputs are read-only and inputs writable.
-                    applItem2.ReadOnly = (applItem2.Direction == JALBERIO.Common.Items.eDirection.Out);
+                    applItem2.ReadOnly = (applItem2.Direction == JALBERIO.Common.Items.eDirection.Output);
                     volatilesList1.Add(applItem2);
                 }
                 ctrApp.SetVolatiles(volatilesList1);

@@ -216,7 +216,7 @@ namespace JALBERIO.FX.Profiles.Displays
                         var targets = (item as JALBERIO.Common.Items.ISource).Targets;
                         //this condition removes items not connected from the client
                         //however, this might have some side effect on certain devices not having source or targets
-                        if (item.Direction == JALBERIO.Common.Items.eDirection.In && source != null && source is JALBERIO.Common.Items.IDeviceItem)
+                        if (item.Direction == JALBERIO.Common.Items.eDirection.Input && source != null && source is JALBERIO.Common.Items.IDeviceItem)
                         {
                             _volatiles.Add(item);
                         }
@@ -254,7 +254,7 @@ namespace JALBERIO.FX.Profiles.Displays
             // scheduler types.
             int triggerNumID = cp.Type.NumericID;
             JALBERIO.Common.Types.eSchedulerType sType = cp.Type.TypeInfo.SchedulerType;
-            if (sType == JALBERIO.Common.Types.eSchedulerType.None)
+            if (sType == JALBERIO.Common.Types.eSchedulerType.NoScheduler)
             {
                 _permanents.Add(cp);
             }
@@ -262,15 +262,15 @@ namespace JALBERIO.FX.Profiles.Displays
             {
                 if (cp.ItemCategory == JALBERIO.Common.Items.eItemCategory.ParametricPermanent)//not Change Points
                 {
-                    if (sType == JALBERIO.Common.Types.eSchedulerType.EventSchedulerFull)//Calendar scheduler event
+                    if (sType == JALBERIO.Common.Types.eSchedulerType.Calendar)//Calendar scheduler event
                     {
                         _calendarSchedulers.Add(cp);
                     }
-                    else if (sType == JALBERIO.Common.Types.eSchedulerType.WeekSchedulerNotOverride || sType == JALBERIO.Common.Types.eSchedulerType.WeekSchedulerOverride)
+                    else if (sType == JALBERIO.Common.Types.eSchedulerType.WeekOccupancy || sType == JALBERIO.Common.Types.eSchedulerType.WeekOccupancyAlternate)
                     {
                         _weekSchedulers.Add(cp);
                     }
-                    else if (sType == JALBERIO.Common.Types.eSchedulerType.OnOffSchedulerNotOverride || sType == JALBERIO.Common.Types.eSchedulerType.OnOffSchedulerOverride)
+                    else if (sType == JALBERIO.Common.Types.eSchedulerType.OnOff || sType == JALBERIO.Common.Types.eSchedulerType.OnOffAlternate)
                     {
                         _onOffSchedulers.Add(cp);
                     }

@@ -39,14 +39,6 @@ namespace JALBERIO.FX.Profiles.Displays
         DeviceVolatileInput = 3,
         DevicePermanentInput = 4,
         ObjectOutput = 5,
-
-        // Members the display application (056) uses under these names.
-        eInputs = VolatileInput,
-        eOutputs = VolatileOutput,
-        eParameter = PermanentInput,
-        eSetpoint = DeviceVolatileInput,
-        eInternalParameters = DevicePermanentInput,
-        eVariables = ObjectOutput,
     }
 
     /// <summary>
@@ -62,9 +54,5 @@ namespace JALBERIO.FX.Profiles.Displays
         Enum = 1,
         Numeric = 2,
         EnumAndNumeric = 3,
-
-        // Members the display application (056) uses under these names: any item of the category.
-        eACNVO = EnumAndNumeric,
-        eINVC = EnumAndNumeric
     }
 }

@@ -29,10 +29,10 @@ namespace JALBERIO.FX.Profiles.Displays
                 case JALBERIO.Common.Events.eEventType.File:                    
                     _key = _event.EventKey;
                     break;
-                case JALBERIO.Common.Events.eEventType.Logic:
+                case JALBERIO.Common.Events.eEventType.Logic_event:
                     _key = _event.EventKey;
                     break;
-                case JALBERIO.Common.Events.eEventType.System:
+                case JALBERIO.Common.Events.eEventType.System_event:
                     _key = _event.EventKey;
                     break;
                 default:
@@ -50,7 +50,7 @@ namespace JALBERIO.FX.Profiles.Displays
                 List<JALBERIO.Common.Events.ILogicEventState> states = new List<JALBERIO.Common.Events.ILogicEventState>();
 
                 //INET-10087.
-                if (_event.Type == JALBERIO.Common.Events.eEventType.System)
+                if (_event.Type == JALBERIO.Common.Events.eEventType.System_event)
                 {
                     //Fill out all _Event.States. Hide nothing.
                     foreach (JALBERIO.Common.Events.ITrendEventState state in _event.States)

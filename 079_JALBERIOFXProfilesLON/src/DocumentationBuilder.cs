@@ -60,8 +60,8 @@ namespace JALBERIO.FX.Profiles.LON {
 				// The bold setting applies to the text inserted next, here the title cell.
 				doc.FontBold = Convert.ToInt32( true );
 				WordCell cell = table.Cell( 1, 1 );
-				cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
-				cell.Range.BaselineAlignment = WdBaselineAlignment.wdBaselineAlignCenter;
+				cell.Range.Alignment = WdAlignment.Center;
+				cell.Range.BaselineAlignment = WdBaselineAlignment.Center;
 				cell.Range.Text = "LON View";
 				cell.BackgroundColor = Color.LightGray;
 				Cursor.Current = Cursors.WaitCursor;
@@ -91,8 +91,8 @@ namespace JALBERIO.FX.Profiles.LON {
 				row = 1;
 				for( i = 0; i < _titleNV.Length; i++ ) {
 					cell = table.Cell( row, i + 1 );
-					cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
-					cell.Range.BaselineAlignment = WdBaselineAlignment.wdBaselineAlignCenter;
+					cell.Range.Alignment = WdAlignment.Center;
+					cell.Range.BaselineAlignment = WdBaselineAlignment.Center;
 					cell.Range.Text = _titleNV[i];
 					cell.BackgroundColor = Color.LightGray;
 					Cursor.Current = Cursors.WaitCursor;
@@ -130,17 +130,17 @@ namespace JALBERIO.FX.Profiles.LON {
 						table.InsertRow();
 						row += 1;
 						cell = table.Cell( row, 1 );
-						cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
+						cell.Range.Alignment = WdAlignment.Left;
 
 						cell.Range.Text = ( (ILONNetworkItem)_profile.NVItems[i] ).Name;
 
 						cell = table.Cell( row, 2 );
-						cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
+						cell.Range.Alignment = WdAlignment.Left;
 
 						cell.Range.Text = ( (ILONNetworkItem)_profile.NVItems[i] ).Direction == eDirection.Input ? "Input" : "Output";
 
 						cell = table.Cell( row, 3 );
-						cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
+						cell.Range.Alignment = WdAlignment.Left;
 
 						// Type.ToString is called before the null check on the next line, so a
 						// null Type throws here.
@@ -151,7 +151,7 @@ namespace JALBERIO.FX.Profiles.LON {
 						// must contain that key.
 						if( ( (ILONNetworkItem)_profile.NVItems[i] ).Type != null && ( (ILONNetworkItem)_profile.NVItems[i] ).Type is INumericType ) {
 							cell = table.Cell( row, 4 );
-							cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
+							cell.Range.Alignment = WdAlignment.Center;
 
 							INumericType nt = (INumericType)( (ILONNetworkItem)_profile.NVItems[i] ).Type;
 							cell.Range.Text = nt.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
@@ -161,25 +161,25 @@ namespace JALBERIO.FX.Profiles.LON {
 						// leaves one of columns 5 and 6 empty.
 						if( ( (ILONNetworkItem)_profile.NVItems[i] ).Direction == eDirection.Output ) {
 							cell = table.Cell( row, 5 );
-							cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
+							cell.Range.Alignment = WdAlignment.Left;
 
 							cell.Range.Text = Convert.ToString( _profile.NVItems[i].HasCOV );
 						}
 
 						if( ( (ILONNetworkItem)_profile.NVItems[i] ).Direction == eDirection.Input ) {
 							cell = table.Cell( row, 6 );
-							cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
+							cell.Range.Alignment = WdAlignment.Left;
 
 							cell.Range.Text = Convert.ToString( _profile.NVItems[i].HasHeartBeat );
 						}
 
 						cell = table.Cell( row, 7 );
-						cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
+						cell.Range.Alignment = WdAlignment.Center;
 
 						cell.Range.Text = Convert.ToString( ( (LONNetworkNV)_profile.NVItems[i] ).LONIndex );
 
 						cell = table.Cell( row, 8 );
-						cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
+						cell.Range.Alignment = WdAlignment.Left;
 
 						cell.Range.Text = ( (ILONNetworkItem)_profile.NVItems[i] ).SelfDocumentation;
 					}
@@ -211,8 +211,8 @@ namespace JALBERIO.FX.Profiles.LON {
 
 				for( i = 0; i < _titleCP.Length; i++ ) {
 					cell = table.Cell( row, i + 1 );
-					cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
-					cell.Range.BaselineAlignment = WdBaselineAlignment.wdBaselineAlignCenter;
+					cell.Range.Alignment = WdAlignment.Center;
+					cell.Range.BaselineAlignment = WdBaselineAlignment.Center;
 					cell.Range.Text = _titleCP[i];
 					cell.BackgroundColor = Color.LightGray;
 					Cursor.Current = Cursors.WaitCursor;
@@ -243,7 +243,7 @@ namespace JALBERIO.FX.Profiles.LON {
 						table.InsertRow();
 						row += 1;
 						cell = table.Cell( row, 1 );
-						cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
+						cell.Range.Alignment = WdAlignment.Left;
 
 						cell.Range.Text = ( (ILONNetworkItem)_profile.CPItems[i] ).Name;
 
@@ -252,23 +252,23 @@ namespace JALBERIO.FX.Profiles.LON {
 						// Numeric defaults are right aligned. Enum defaults are shown as "number,
 						// text". Anything else, including null, is shown as "-".
 						if( ( (ILONNetworkItem)_profile.CPItems[i] ).Value != null && ( (ILONNetworkItem)_profile.CPItems[i] ).Value is NumericValue ) {
-							cell.Range.Alignment = WdAlignment.wdAlignParagraphRight;
+							cell.Range.Alignment = WdAlignment.Right;
 
 							cell.Range.Text = Convert.ToString( ( (NumericValue)( (ILONNetworkItem)_profile.CPItems[i] ).Value ).ToNumeric( ) );
 						}
 						else if( ( (ILONNetworkItem)_profile.CPItems[i] ).Value != null && ( (ILONNetworkItem)_profile.CPItems[i] ).Value is EnumValue ) {
-							cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
+							cell.Range.Alignment = WdAlignment.Left;
 
 							cell.Range.Text = Convert.ToString( ( (EnumValue)( (ILONNetworkItem)_profile.CPItems[i] ).Value ).ToNumeric() ) + ", " + ( (EnumValue)( (ILONNetworkItem)_profile.CPItems[i] ).Value ).ToString();
 						}
 						else {
-							cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
+							cell.Range.Alignment = WdAlignment.Center;
 
 							cell.Range.Text = "-";
 						}
 
 						cell = table.Cell( row, 3 );
-						cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
+						cell.Range.Alignment = WdAlignment.Left;
 
 						// As in the NV table, a null Type throws here before the numeric check
 						// below.
@@ -276,19 +276,19 @@ namespace JALBERIO.FX.Profiles.LON {
 
 						if( ( (ILONNetworkItem)_profile.CPItems[i] ).Type != null && ( (ILONNetworkItem)_profile.CPItems[i] ).Type is INumericType ) {
 							cell = table.Cell( row, 4 );
-							cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
+							cell.Range.Alignment = WdAlignment.Center;
 
 							INumericType nt = (INumericType)( (ILONNetworkItem)_profile.CPItems[i] ).Type;
 							cell.Range.Text = nt.UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
 						}
 
 						cell = table.Cell( row, 5 );
-						cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
+						cell.Range.Alignment = WdAlignment.Center;
 
 						cell.Range.Text = Convert.ToString( ( (LONNetworkCP)_profile.CPItems[i] ).LONIndex );
 
 						cell = table.Cell( row, 6 );
-						cell.Range.Alignment = WdAlignment.wdAlignParagraphLeft;
+						cell.Range.Alignment = WdAlignment.Left;
 
 						cell.Range.Text = ( (ILONNetworkItem)_profile.CPItems[i] ).SelfDocumentation;
 					}

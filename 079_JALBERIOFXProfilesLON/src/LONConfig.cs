@@ -110,7 +110,7 @@ namespace JALBERIO.FX.Profiles.LON
 		{
 			XmlNode oDeviceNode = this.m_oXmlDoc.SelectSingleNode("Capabilities/Devices/Device[@Name='" + strDeviceName + "']");
 			if( oDeviceNode == null )
-				throw new LONProfileException( LONProfileException.eLONProfileExceptionType.eXmlConfigFileError );
+				throw new LONProfileException( LONProfileException.eLONProfileExceptionType.DeviceUnknown );
 													   
 			return oDeviceNode.Attributes["ProgramIDSuffix"].Value;
 		}
@@ -127,7 +127,7 @@ namespace JALBERIO.FX.Profiles.LON
 			switch ( strType )
 			{
 				case "MasterDisplay":
-					eType = eLONCardType.MDL15; 
+					eType = eLONCardType.MasterDisplay; 
 					break;
 
 				case "FX05":
@@ -147,11 +147,11 @@ namespace JALBERIO.FX.Profiles.LON
 						break;
 
 				case "FXGeneric":
-						eType = eLONCardType.FX_GENERIC; 
+						eType = eLONCardType.FXGeneric; 
 						break;					
 				
 				default:
-						throw new LONProfileException( LONProfileException.eLONProfileExceptionType.eInvalidLonCardType );
+						throw new LONProfileException( LONProfileException.eLONProfileExceptionType.LONCardTypeNotSupported );
 			}
 						
 			return eType;
@@ -278,11 +278,11 @@ namespace JALBERIO.FX.Profiles.LON
 		{	
 			// Limited is the default; extended needs a CrossTable element with Extended equal to
 			// "1", and that element must then carry the attribute.
-			eCrossTable eResult = eCrossTable.CROSS_TABLE_LIMITED;
+			eCrossTable eResult = eCrossTable.Standard;
 			XmlNode oLONCardNode= this.pGetLONCardXmlNode (strDeviceName);
 			XmlNode oCT = oLONCardNode.SelectSingleNode( CROSS_TABLE );
 			if ( oCT != null && oCT.Attributes["Extended"].Value == "1" )
-				eResult = eCrossTable.CROSS_TABLE_EXTENDED;
+				eResult = eCrossTable.Extended;
 			return eResult;
 		}
 
@@ -401,11 +401,11 @@ namespace JALBERIO.FX.Profiles.LON
 
 			IType oType = TypeBuilder.GetInstance().Build( strSnvt );
 			
-			eDirection eDir = eDirection.eInput;
+			eDirection eDir = eDirection.Input;
 			// Any direction text other than "Input" exactly, including different casing, is
 			// treated as output.
 			if( strDirA != "Input" )
-				eDir = eDirection.eOUTPUT;
+				eDir = eDirection.Output;
 			
 			ILONNetworkItem oLONItem;
 

@@ -100,7 +100,7 @@ namespace JALBERIO.FX.Profiles.LON
             // profile behind.
             if (netProfile == null)
             {
-                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.FACTORY_PROFILE_NULL_EXCEPTION);
+                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.ArgumentNull);
             }
 
             // Plugin mode stays unknown and self-doc, CP file and location stay empty; callers
@@ -181,7 +181,7 @@ namespace JALBERIO.FX.Profiles.LON
         public ILONNetworkItem CreateLONNetworkItem(String strName, int nLONIndex, String strSelfDoc, ILONFunctionalBlock oFunctionalBlock, Boolean bIsSystem, Boolean bIsPermanent, eDirection Direction, IType oType, string strRawValue, INetworkItem oLinkedNetworkItem)
         {
             // Always built with metric units, whatever measure system the profile uses.
-            LONNetworkItemFactory lonNetworkItemBuilder = new LONNetworkItemFactory(eMeasureSystem.Metric);
+            LONNetworkItemFactory lonNetworkItemBuilder = new LONNetworkItemFactory(eMeasureSystem.SI);
 
             // Items with no linked network item are built as unlinked NVs.
             bool isUnlinkedNV = oLinkedNetworkItem == null;

@@ -97,7 +97,7 @@ namespace JALBERIO.FX.Profiles.LON
 				functionalBlock = profile.GetFunctionalBlockFromKey(Convert.ToInt64(functionalBlockKey));
 
 			JALBERIO.Common.Network.LON.ILONNetworkItem item;
-			if(profile.Type == JALBERIO.Common.Network.LON.eLONProfileType.LON) 
+			if(profile.Type == JALBERIO.Common.Network.LON.eLONProfileType.FastMap) 
 			{	
 				// In LON profiles an item without a PointKey is unbound and goes on the network.
 				// Other profiles pass false, so only IsSystem decides OnTheNetwork.
@@ -154,7 +154,7 @@ namespace JALBERIO.FX.Profiles.LON
 			else
 			{
 				if ( !isSystem )
-					item = new LONNetworkCP(JALBERIO.Common.Network.LON.eLONApplicability.LocalDevice, JALBERIO.Common.Network.LON.eLONScopeCP.LocalUnviolatable);
+					item = new LONNetworkCP(JALBERIO.Common.Network.LON.eLONApplicability.FunctionalBlock, JALBERIO.Common.Network.LON.eLONScopeCP.LocalUnviolatable);
 				else
 					item = new LONNetworkTuningCP();
 
@@ -196,15 +196,15 @@ namespace JALBERIO.FX.Profiles.LON
 					// devices; every other type applies to class members.
 					if ( type.NumericID == Convert.ToInt32( "49" ) ||
 						type.NumericID == Convert.ToInt32( "52" ) )
-						item.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.AllDevices;
+						item.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.Device;
 					else
-						item.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.ClassMembers;
+						item.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.NetworkVariable;
 
 					((LONNetworkCP)item).Scope = JALBERIO.Common.Network.LON.eLONScopeCP.Standard;
 				}
 				else if(item is LONNetworkCP)
 				{
-					item.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.LocalDevice;
+					item.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.FunctionalBlock;
 					((LONNetworkCP)item).Scope = JALBERIO.Common.Network.LON.eLONScopeCP.LocalUnviolatable;
 				}
 			}
@@ -243,7 +243,7 @@ namespace JALBERIO.FX.Profiles.LON
 
 			switch(profile.Type) 
 			{
-				case JALBERIO.Common.Network.LON.eLONProfileType.MNL:
+				case JALBERIO.Common.Network.LON.eLONProfileType.FixedMap:
 					attribute = element.Attributes.Append( xmlDocument.CreateAttribute( ATTRIBUTE_SELFDOC ) ); 
 					attribute.Value = item.SelfDocumentation;
 
@@ -253,7 +253,7 @@ namespace JALBERIO.FX.Profiles.LON
 					attribute = element.Attributes.Append( xmlDocument.CreateAttribute( ATTRIBUTE_SNVT ) );
 					attribute.Value = Convert.ToString(item.Type.NumericID);
 					break;
-				case JALBERIO.Common.Network.LON.eLONProfileType.MNLOnly:
+				case JALBERIO.Common.Network.LON.eLONProfileType.BackwardCompatibility:
 					attribute = element.Attributes.Append( xmlDocument.CreateAttribute( ATTRIBUTE_SELFDOC ) ); 
 					attribute.Value = item.SelfDocumentation;
 
@@ -263,7 +263,7 @@ namespace JALBERIO.FX.Profiles.LON
 					attribute = element.Attributes.Append( xmlDocument.CreateAttribute( ATTRIBUTE_SNVT ) );
 					attribute.Value = Convert.ToString(item.Type.NumericID);
 					break;
-				case JALBERIO.Common.Network.LON.eLONProfileType.LON:
+				case JALBERIO.Common.Network.LON.eLONProfileType.FastMap:
 					attribute = element.Attributes.Append( element.OwnerDocument.CreateAttribute( ATTRIBUTE_SELFDOC ) );
 					// The CP builder runs Utility.AssignResourceIndex over the whole profile on
 					// every call.
@@ -409,13 +409,13 @@ namespace JALBERIO.FX.Profiles.LON
 			string ret = Convert.ToString( Convert.ToInt32( item.Applicability ) ) + CP_SELFDOC_SEPARATOR;
 			switch(item.Applicability)
 			{
-				case JALBERIO.Common.Network.LON.eLONApplicability.AllDevices: ret += CP_SELFDOC_SEPARATOR;
+				case JALBERIO.Common.Network.LON.eLONApplicability.Device: ret += CP_SELFDOC_SEPARATOR;
 					break;
-				case JALBERIO.Common.Network.LON.eLONApplicability.LocalDevice:
+				case JALBERIO.Common.Network.LON.eLONApplicability.FunctionalBlock:
 					int index = profile.GetFunctionalBlockIndex(item.FunctionalBlock.Key);
 					ret += (Convert.ToString(index) + CP_SELFDOC_SEPARATOR);
 					break;
-				case JALBERIO.Common.Network.LON.eLONApplicability.ClassMembers:
+				case JALBERIO.Common.Network.LON.eLONApplicability.NetworkVariable:
 					if(item is LONNetworkTuningCP)
 					{
 						int memberIndex = -1;

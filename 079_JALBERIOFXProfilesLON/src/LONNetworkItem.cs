@@ -31,7 +31,7 @@ namespace JALBERIO.FX.Profiles.LON
         private string _selfDocumentation = "";
         private IType _type;
         private IValue _value;
-        private eDirection _direction = eDirection.None;
+        private eDirection _direction = eDirection.Undefined;
         private eLONApplicability _applicability;
 
         private bool _isPermanent;

@@ -47,7 +47,7 @@ namespace JALBERIO.FX.Profiles.LON
 
             if (oXmlNode == null)
             {
-                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.ecToBeDiscovered);
+                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.ArgumentNull);
             }
 
             // read the network variable information from the xml definition
@@ -69,22 +69,22 @@ namespace JALBERIO.FX.Profiles.LON
             // items are required to have names and SNVTs
             if (strName == "")
             {
-                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.ecNameNotSpecifiedInXmlDefinition);
+                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.NameAttributeEmpty);
             }
             // Storage class is compared without case, so "nv" and "Cp" are accepted.
             if (strStorageClass.ToUpper() != "NV" && strStorageClass.ToUpper() != "CP") 
             {
-                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.ecInvalidStorageClass);
+                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.StorageClassNotSupported);
             }
             // Direction is checked only for NVs; a CP may have any or no direction, and is always
             // forced to FromNetwork below.
             if (strDirection.ToUpper() != "INPUT" && strDirection.ToUpper() != "OUTPUT" && strStorageClass.ToUpper() == "NV")
             {
-                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.ecInvalidDirection);
+                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.DirectionNotSupported);
             }
             if (strSNVT == "")
             {
-                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.ecTypeNotSpecifiedInXmlDefinition);
+                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.SNVTTypeAttributeEmpty);
             }
             if (string.IsNullOrEmpty(strLonIndex))
             {
@@ -116,7 +116,7 @@ namespace JALBERIO.FX.Profiles.LON
                                                     strSelfDoc,
                                                     TypeBuilder.GetInstance().Build(strSNVT),
                                                     strRawValue,
-                                                    ((strDirection.ToUpper() == "OUTPUT") ? eDirection.ToNetwork : eDirection.FromNetwork),
+                                                    ((strDirection.ToUpper() == "OUTPUT") ? eDirection.Output : eDirection.Input),
                                                     ((strStorageClass.ToUpper() == "NV") ? false : true),
                                                     ((strIsSystem == "1") ? true : false),
                                                     (string.IsNullOrEmpty(strPointKey)),
@@ -129,14 +129,14 @@ namespace JALBERIO.FX.Profiles.LON
                                                     strSelfDoc,
                                                     TypeBuilder.GetInstance().Build(strSNVT),
                                                     strRawValue,
-                                                    ((strDirection.ToUpper() == "OUTPUT") ? eDirection.ToNetwork : eDirection.FromNetwork),
+                                                    ((strDirection.ToUpper() == "OUTPUT") ? eDirection.Output : eDirection.Input),
                                                     ((strStorageClass.ToUpper() == "NV") ? false : true),
                                                     ((strIsSystem == "1") ? true : false),
                                                     false,
                                                     System.Convert.ToInt32(strLonIndex),
                                                     oFuncBlock);
 
-                if ((oNetItem is ILONNetworkNV) && (oNetItem.Direction == eDirection.FromNetwork))
+                if ((oNetItem is ILONNetworkNV) && (oNetItem.Direction == eDirection.Input))
                 {
                     ((ILONNetworkNV)oNetItem).HasHeartBeat = bReceiveHeartBeat;
                 }
@@ -199,7 +199,7 @@ namespace JALBERIO.FX.Profiles.LON
                     }
                 }
 
-                oNetItem.Direction = eDirection.FromNetwork;
+                oNetItem.Direction = eDirection.Input;
             }
           
             oNetItem.IsSystemVariable = bIsSystem;

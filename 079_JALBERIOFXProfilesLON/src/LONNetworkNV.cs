@@ -17,7 +17,7 @@ namespace JALBERIO.FX.Profiles.LON
 		/// <summary>
 		/// New NVs use the vertical-bar separator until another is set.
 		/// </summary>
-		private eSelfDocumentationSeparator _selfDocumentationSeparator = eSelfDocumentationSeparator.U7VerticalBar;
+		private eSelfDocumentationSeparator _selfDocumentationSeparator = eSelfDocumentationSeparator.ProfileDefined;
 
 
 

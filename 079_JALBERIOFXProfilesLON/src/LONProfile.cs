@@ -168,7 +168,7 @@ namespace JALBERIO.FX.Profiles.LON
 		#region IProtocolProfile Members
 		eProtocolProfiles IProtocolProfile.Type
 		{
-			get { return eProtocolProfiles.LONProfiles; }	    
+			get { return eProtocolProfiles.LON; }	    
 		}
 		#endregion
 

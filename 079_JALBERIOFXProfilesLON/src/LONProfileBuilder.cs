@@ -445,8 +445,8 @@ namespace JALBERIO.FX.Profiles.LON
                             break;
                         }
                     }
-                    if (linkedOnTheNetwork) item.Applicability = eLONApplicability.Active;
-                    else item.Applicability = eLONApplicability.Passive;
+                    if (linkedOnTheNetwork) item.Applicability = eLONApplicability.NetworkVariable;
+                    else item.Applicability = eLONApplicability.Device;
                 }
             }
 
@@ -478,7 +478,7 @@ namespace JALBERIO.FX.Profiles.LON
             {
                 if (networkProfile.NetworkItems[i].IsPermanent)
                 {
-                    LONNetworkCP cp = new LONNetworkCP(eLONApplicability.Planned, eLONScopeCP.LocalDevice);
+                    LONNetworkCP cp = new LONNetworkCP(eLONApplicability.Planned, eLONScopeCP.UserSPID);
                     cp.OnTheNetwork = true;
                     cp.Direction = networkProfile.NetworkItems[i].Direction;
                     cp.IsPermanent = networkProfile.NetworkItems[i].IsPermanent;

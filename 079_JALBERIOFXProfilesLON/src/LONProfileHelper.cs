@@ -143,7 +143,7 @@ namespace JALBERIO.FX.Profiles.LON
         /// associated to send_heart_beat.</returns>
         public ILONTuningCP GetSendHeartBeatVariable()
         {
-            return pGetLONTuningCP(eLONTuningCPIndex.CPINX_SEND_HEARTBEAT);
+            return pGetLONTuningCP(eLONTuningCPIndex.SendHeartBeat);
         }
 
         /// <summary>
@@ -158,7 +158,7 @@ namespace JALBERIO.FX.Profiles.LON
         /// associated to rec_heart_beat.</returns>
         public ILONTuningCP GetReceiveHeartBeatVariable()
         {
-            return pGetLONTuningCP(eLONTuningCPIndex.CPINX_RECEIVE_HEARTBEAT);
+            return pGetLONTuningCP(eLONTuningCPIndex.ReceiveHeartBeat);
         }
 
         /// <summary>
@@ -173,7 +173,7 @@ namespace JALBERIO.FX.Profiles.LON
         /// associated to min_send_time.</returns>
         public ILONTuningCP GetMinSendTimeVariable()
         {
-            return pGetLONTuningCP(eLONTuningCPIndex.CPINX_MINSENDTIME);
+            return pGetLONTuningCP(eLONTuningCPIndex.MinSendTime);
         }
 
         /// <summary>
@@ -269,7 +269,7 @@ namespace JALBERIO.FX.Profiles.LON
             // A unique name can only be derived from the linked application item, so an item
             // without one is rejected.
             if (networkItem.NetworkItem == null)
-                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.InvalidArgument);
+                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.ArgumentNull);
 
             ILONNetworkItem oLonItem = null;
             string lonName = networkItem.NetworkItem.CompleteName;
@@ -701,7 +701,7 @@ namespace JALBERIO.FX.Profiles.LON
             if (oLonNV.IsSystemVariable)
             {
                 ILONDeviceCaps oLonDevCaps = m_oLONProfile.DeviceCapabilities;
-                foreach (ILONNetworkNV sysNV in oLonDevCaps.GetSystemNVs(JALBERIO.Common.UoM.eMeasureSystem.Internal))
+                foreach (ILONNetworkNV sysNV in oLonDevCaps.GetSystemNVs(JALBERIO.Common.UoM.eMeasureSystem.SI))
                 {
                     if (sysNV.Type.NumericID == oLonNV.Type.NumericID)
                     {
@@ -736,20 +736,20 @@ namespace JALBERIO.FX.Profiles.LON
 
             switch (item.Applicability)
             {
-                case eLONApplicability.ApplicabilityNone:
+                case eLONApplicability.Device:
                     // With no applicability, the selector field is empty, which gives two commas
                     // in a row.
                     cpSelfDoc += CP_SELFDOC_SEPARATOR;
                     break;
 
-                case eLONApplicability.ApplicabilityFunctionalBlock:
+                case eLONApplicability.FunctionalBlock:
                     // FunctionalBlock is dereferenced without a check, so this applicability
                     // requires a functional block to be set.
                     int nFunctionalBlockIndex = m_oLONProfile.FunctionalBlocks.GetFunctionalBlockIndex(item.FunctionalBlock.Key);
                     cpSelfDoc += Convert.ToString(nFunctionalBlockIndex) + CP_SELFDOC_SEPARATOR;
                     break;
 
-                case eLONApplicability.ApplicabilitySelected:
+                case eLONApplicability.NetworkVariable:
                     if (item is ILONTuningCP)
                     {
                         //Get the position in lon item in the profile
@@ -823,7 +823,7 @@ namespace JALBERIO.FX.Profiles.LON
                 ILONTuningCP cp = (ILONTuningCP)oLonItem;
                 // A COV is a tuning CP with Global scope and resource index 27. A tuning CP with
                 // index 27 and another scope does not qualify.
-                if ((((ILONNetworkCP)cp).Scope == eLONScopeCP.Global && ((ILONNetworkCP)cp).ResourceIndex == 27))
+                if ((((ILONNetworkCP)cp).Scope == eLONScopeCP.Standard && ((ILONNetworkCP)cp).ResourceIndex == 27))
                     return true;
             }
             return false;
@@ -878,7 +878,7 @@ namespace JALBERIO.FX.Profiles.LON
                 ILONTuningCP cp = (ILONTuningCP)oLonItem;
                 // Receive heartbeat is recognised by Global scope and resource index 48 on a
                 // tuning CP.
-                if ((((ILONNetworkCP)cp).Scope == eLONScopeCP.Global && ((ILONNetworkCP)cp).ResourceIndex == 48))
+                if ((((ILONNetworkCP)cp).Scope == eLONScopeCP.Standard && ((ILONNetworkCP)cp).ResourceIndex == 48))
                     return true;
             }
             return false;
@@ -899,7 +899,7 @@ namespace JALBERIO.FX.Profiles.LON
                 ILONTuningCP cp = (ILONTuningCP)oLonItem;
                 // Minimum send time is recognised by Global scope and resource index 52 on a
                 // tuning CP.
-                if ((((ILONNetworkCP)cp).Scope == eLONScopeCP.Global && ((ILONNetworkCP)cp).ResourceIndex == 52))
+                if ((((ILONNetworkCP)cp).Scope == eLONScopeCP.Standard && ((ILONNetworkCP)cp).ResourceIndex == 52))
                     return true;
             }
             return false;
@@ -917,7 +917,7 @@ namespace JALBERIO.FX.Profiles.LON
             // Both units are looked up by measure system on the type and cast to IPhysicalUnit;
             // the cast throws if the unit for either system is not a physical unit.
             JALBERIO.Common.UoM.IPhysicalUnit oPhysUnitFrom = (JALBERIO.Common.UoM.IPhysicalUnit)type.UnitsOfMeasures[measureSystem].Unit;
-            JALBERIO.Common.UoM.IPhysicalUnit oPhysUnitTo = (JALBERIO.Common.UoM.IPhysicalUnit)type.UnitsOfMeasures[JALBERIO.Common.UoM.eMeasureSystem.Internal].Unit;
+            JALBERIO.Common.UoM.IPhysicalUnit oPhysUnitTo = (JALBERIO.Common.UoM.IPhysicalUnit)type.UnitsOfMeasures[JALBERIO.Common.UoM.eMeasureSystem.SI].Unit;
 
             double dSiBaseUnitValue = oPhysUnitFrom.ConvertToBaseSIUnit(value);
             double dReturnValue = oPhysUnitTo.ConvertFromBaseSIUnit(dSiBaseUnitValue);
@@ -1029,7 +1029,7 @@ namespace JALBERIO.FX.Profiles.LON
             {
                 // A match needs Global scope as well as the enum value as resource index. The
                 // first match in CP order is returned.
-                if (((ILONNetworkCP)oILonTCPTunningList[iIndex]).Scope == eLONScopeCP.Global
+                if (((ILONNetworkCP)oILonTCPTunningList[iIndex]).Scope == eLONScopeCP.Standard
                     && ((ILONNetworkCP)oILonTCPTunningList[iIndex]).ResourceIndex == (int)LONTuningCPIndex)
                 {
                     return oILonTCPTunningList[iIndex];

@@ -102,9 +102,9 @@ namespace JALBERIO.FX.Profiles.LON
 
 					// Heartbeat is counted on inputs only and change-of-value on outputs only; the
 					// other pairing is not counted.
-					if( oNV.Direction == eDirection.eInput && oNV.HasHeartBeat )
+					if( oNV.Direction == eDirection.Input && oNV.HasHeartBeat )
 						nNumRxHbtNVIs++;
-					if( oNV.Direction == eDirection.eOUTPUT && oNV.HasCOV )
+					if( oNV.Direction == eDirection.Output && oNV.HasCOV )
 						m_nNumCovNVOs ++ ;
 				}				
 			}

@@ -37,7 +37,7 @@ namespace JALBERIO.FX.Profiles.LON
         public LONProgramID()
         {
             //intialize the member variables to default values
-            _format = eSPIDFormat.Format9;
+            _format = eSPIDFormat.Development;
             _manufacturer = 0x11;//default manufacturer ID
             _deviceClass = new Byte[2] { 0x06, 0x00 };//default device class
             _usage = 0x04;
@@ -77,7 +77,7 @@ namespace JALBERIO.FX.Profiles.LON
             else
             {
                 //throw new exception for invalid programID
-                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.InvalidProgramID);
+                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.ProgramIDNotValid);
             }
         }
         #endregion
@@ -163,7 +163,7 @@ namespace JALBERIO.FX.Profiles.LON
             string programID;
             // Any format other than Format8 is written as "9", so the first digit is only ever 8
             // or 9.
-            programID = (this.Format == eSPIDFormat.Format8) ? "8" : "9";
+            programID = (this.Format == eSPIDFormat.Standard) ? "8" : "9";
             // X5 pads to five digits, so 0x11 gives "00011"; a manufacturer above 0xFFFFF would
             // give more digits and break the 16-digit layout.
             programID += this.Manufacturer.ToString("X5");
@@ -188,15 +188,15 @@ namespace JALBERIO.FX.Profiles.LON
         {
             if (spid == "8")
             {
-                this.Format = eSPIDFormat.Format8;
+                this.Format = eSPIDFormat.Standard;
             }
             else if (spid == "9")
             {
-                this.Format = eSPIDFormat.Format9;
+                this.Format = eSPIDFormat.Development;
             }
             else
             {
-                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.InvalidProgramIDFormat);
+                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.SPIDFormatNotSupported);
             }
         }
 

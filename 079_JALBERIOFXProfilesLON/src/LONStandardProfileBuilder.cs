@@ -14,7 +14,7 @@ namespace JALBERIO.FX.Profiles.LON
     {
         #region Private Fields
         private string m_strDeviceName = "";
-        private eMeasureSystem m_eMeasureSystem = eMeasureSystem.IP;
+        private eMeasureSystem m_eMeasureSystem = eMeasureSystem.US;
         #endregion
 
         #region Consructor
@@ -56,7 +56,7 @@ namespace JALBERIO.FX.Profiles.LON
             // instead.
             if (strFileName == "")
             {
-                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.ProfileNameEmpty);
+                throw new LONProfileException(LONProfileException.eLONProfileExceptionType.FilenameEmpty);
             }
 
             // The same file is read twice: the standard profile takes the file's items, and the

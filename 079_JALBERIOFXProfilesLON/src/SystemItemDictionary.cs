@@ -76,8 +76,8 @@ namespace JALBERIO.FX.Profiles.LON
 
                         // Only the exact, case-sensitive text "Input" gives an input; any other
                         // value, "input" included, becomes an output.
-                        eDirection  eDir                      =   eDirection.Direction_Input;
-                        if(strDirection!="Input") eDir         =   eDirection.Direction_Output;
+                        eDirection  eDir                      =   eDirection.Input;
+                        if(strDirection!="Input") eDir         =   eDirection.Output;
 
                         // bPermanent tells the factory to build a CP rather than an NV; an empty
                         // FuncBlockKey is still passed to the finder.

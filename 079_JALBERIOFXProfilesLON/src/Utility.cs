@@ -355,22 +355,22 @@ namespace JALBERIO.FX.Profiles.LON
             {
                 //Shared variables included '#' and '|' as separators between MI and functional block
                 //Parse shared nvs
-                if (selfDoc.IndexOf(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Shared)) != -1 ||
-                    selfDoc.IndexOf(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Private)) != -1)
+                if (selfDoc.IndexOf(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Manufacturer)) != -1 ||
+                    selfDoc.IndexOf(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.ProfileDefined)) != -1)
                 {
                     string[] arrParsedSelfDoc;
                     // If both separators are present, Shared wins. MemberIndex is read from the
                     // second split part, so "@1#4" gives 4. A trailing ";alias" makes
                     // Convert.ToInt32 throw.
-                    if (selfDoc.IndexOf(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Shared)) != -1)
+                    if (selfDoc.IndexOf(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Manufacturer)) != -1)
                     {
-                        arrParsedSelfDoc = selfDoc.Split(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Shared));
-                        item.SelfDocumentationSeparator = JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Shared;
+                        arrParsedSelfDoc = selfDoc.Split(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Manufacturer));
+                        item.SelfDocumentationSeparator = JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Manufacturer;
                     }
                     else
                     {
-                        arrParsedSelfDoc = selfDoc.Split(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Private));
-                        item.SelfDocumentationSeparator = JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Private;
+                        arrParsedSelfDoc = selfDoc.Split(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.ProfileDefined));
+                        item.SelfDocumentationSeparator = JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.ProfileDefined;
                     }
 
                     item.MemberIndex = Convert.ToInt32(arrParsedSelfDoc[1]);

@@ -70,8 +70,8 @@ namespace JALBERIO.FX.Profiles.N2
                 oWordDocument.FontBold = Convert.ToInt32(true);
                 Cursor.Current = System.Windows.Forms.Cursors.WaitCursor;
                 WordCell oWordCell = oWordTable.Cell(1, 1);
-                oWordCell.Range.Alignment = WdAlignment.wdAlignCenter ;
-                oWordCell.Range.BaselineAlignment  = WdBaselineAlignment.wdBaselineAlignCenter;
+                oWordCell.Range.Alignment = WdAlignment.Center ;
+                oWordCell.Range.BaselineAlignment  = WdBaselineAlignment.Center;
                 oWordCell.Range.Text = "N2Open View";
                 oWordCell.BackgroundColor = System.Drawing.Color.LightGray;
                 oWordApplication.SetPercentage(5);
@@ -96,8 +96,8 @@ namespace JALBERIO.FX.Profiles.N2
                 for (int iTitleId = 0; iTitleId < _title.Length; iTitleId++)
                 {
                     oWordCell = oWordTable.Cell(iCurrentRow, iTitleId + 1);
-                    oWordCell.Range.Alignment = WdAlignment.wdAlignCenter;
-                    oWordCell.Range.BaselineAlignment = WdBaselineAlignment.wdBaselineAlignCenter;
+                    oWordCell.Range.Alignment = WdAlignment.Center;
+                    oWordCell.Range.BaselineAlignment = WdBaselineAlignment.Center;
                     oWordCell.Range.Text = _title[iTitleId];
                     oWordCell.BackgroundColor = System.Drawing.Color.LightGray;
                 }
@@ -149,30 +149,30 @@ namespace JALBERIO.FX.Profiles.N2
                             oWordTable.InsertRow();
                             iCurrentRow++;
                             oWordCell = oWordTable.Cell(iCurrentRow, 1);
-                            oWordCell.Range.Alignment = WdAlignment.wdAlignLeft;
+                            oWordCell.Range.Alignment = WdAlignment.Left;
                             oWordCell.Range.Text = oRegion.Name;
 
                             oWordCell = oWordTable.Cell(iCurrentRow, 2);
-                            oWordCell.Range.Alignment = WdAlignment.wdAlignCenter;
+                            oWordCell.Range.Alignment = WdAlignment.Center;
                             oWordCell.Range.Text = Convert.ToString(oPoint.PRNNumber);
 
                             oWordCell = oWordTable.Cell(iCurrentRow, 3);
-                            oWordCell.Range.Alignment = WdAlignment.wdAlignLeft;
+                            oWordCell.Range.Alignment = WdAlignment.Left;
                             // Any direction other than Input is written as Output.
                             oWordCell.Range.Text = (oPoint.Item.Direction == eDirection.Input) ? "Input" : "Output";
 
                             oWordCell = oWordTable.Cell(iCurrentRow, 4);
-                            oWordCell.Range.Alignment = WdAlignment.wdAlignJustify;
+                            oWordCell.Range.Alignment = WdAlignment.Justify;
                             oWordCell.Range.Text = oPoint.LongName;
 
                             oWordCell = oWordTable.Cell(iCurrentRow, 5);
-                            oWordCell.Range.Alignment = WdAlignment.wdAlignLeft;
+                            oWordCell.Range.Alignment = WdAlignment.Left;
                             oWordCell.Range.Text = oPoint.ShortName;
 
                             oWordCell = oWordTable.Cell(iCurrentRow, 6);
                             if (oPoint.Item.Value != null && oPoint.Item.Value is NumericValue)
                             {
-                                oWordCell.Range.Alignment = WdAlignment.wdAlignRight;
+                                oWordCell.Range.Alignment = WdAlignment.Right;
                                 NumericValue oNumericValue = (NumericValue)oPoint.Item.Value;
                                 // This sets the measure system on the value object held by the
                                 // point, so that setting stays on the profile after the export.
@@ -182,14 +182,14 @@ namespace JALBERIO.FX.Profiles.N2
                             }
                             else if (oPoint.Item.Value != null && oPoint.Item.Value is EnumValue)
                             {
-                                oWordCell.Range.Alignment = WdAlignment.wdAlignLeft;
+                                oWordCell.Range.Alignment = WdAlignment.Left;
                                 // An enum default is written as its numeric code followed by its
                                 // text, separated by a comma.
                                 oWordCell.Range.Text = Convert.ToString(((EnumValue)oPoint.Item.Value).ToNumeric()) + ", " + ((EnumValue)oPoint.Item.Value).ToString();
                             }
                             else
                             {
-                                oWordCell.Range.Alignment = WdAlignment.wdAlignCenter;
+                                oWordCell.Range.Alignment = WdAlignment.Center;
                                 oWordCell.Range.Text = "-";
                             }
 
@@ -198,7 +198,7 @@ namespace JALBERIO.FX.Profiles.N2
                             if (oPoint.Item.Type != null && oPoint.Item.Type is INumericType)
                             {
                                 oWordCell = oWordTable.Cell(iCurrentRow, 7);
-                                oWordCell.Range.Alignment = WdAlignment.wdAlignCenter;
+                                oWordCell.Range.Alignment = WdAlignment.Center;
                                 INumericType oNumericType = (INumericType)oPoint.Item.Type;
                                 // Throws if the type has no unit entry for the chosen measure
                                 // system, which aborts the whole export with that message.

@@ -33,12 +33,12 @@ namespace JALBERIO.FX.Profiles.N2
             {
                 bool bUsingCOS = false;
                 IN2Region oRegion = null;
-                m_oDictRegions.TryGetValue(eN2Type.AnalogInput, out oRegion);
+                m_oDictRegions.TryGetValue(eN2Type.Region_1, out oRegion);
                 if (oRegion != null && oRegion.NumberOfPoints > 0)
                     bUsingCOS = true;
                 else
                 {
-                    m_oDictRegions.TryGetValue(eN2Type.BinaryInput, out oRegion);
+                    m_oDictRegions.TryGetValue(eN2Type.Region_2, out oRegion);
                     if (oRegion != null && oRegion.NumberOfPoints > 0)
                         bUsingCOS = true;
                 }

@@ -28,7 +28,7 @@ namespace JALBERIO.FX.Profiles.N2
         {
             // virtual points region instantiation
 
-            for (int i = 1; i <= (int)eN2Type.BinData; i++)
+            for (int i = 1; i <= (int)eN2Type.Region_7; i++)
             {
                 eN2Type eType = (eN2Type)i;
                 m_oDictRegions.Add(eType, new N2Region(eType));
@@ -38,7 +38,7 @@ namespace JALBERIO.FX.Profiles.N2
         #region IProtocolProfile
         public eProtocolProfiles Type
         { 
-            get { return eProtocolProfiles.N2; }
+            get { return eProtocolProfiles.N2Open; }
         }
         #endregion
 

@@ -221,7 +221,7 @@ namespace JALBERIO.FX.Profiles.N2
                                     // An output item that is not a structure may be exposed in another region supported by the configuration
                                     if ((int)(region.Index) == ((NetworkItem)item).Type.TypeInfo.N2NativeRegion)
                                         couldImport = true;
-                                    else if (item.Direction == eDirection.Out && !(item.Type is IStructType))
+                                    else if (item.Direction == eDirection.Output && !(item.Type is IStructType))
                                     {
                                         XmlConfigurationN2Profile config = XmlConfigurationN2Profile.GetInstance(_deviceName, _firmware);
                                         string[] regionsCompati = config.GetRegionSupportedByItem(item);

@@ -54,25 +54,25 @@ namespace JALBERIO.FX.Profiles.N2
             // m_eRegionID being set first.
             switch (m_eRegionID)
             {
-                case eN2Type.AnalogInput:
+                case eN2Type.Region_1:
                     strRegionDex = K_DEX_REGION_AI;
                     break;
-                case eN2Type.BinaryInput:
+                case eN2Type.Region_2:
                     strRegionDex = K_DEX_REGION_BI;
                     break;
-                case eN2Type.AnalogOutput:
+                case eN2Type.Region_3:
                     strRegionDex = K_DEX_REGION_AO;
                     break;
-                case eN2Type.BinaryOutput:
+                case eN2Type.Region_4:
                     strRegionDex = K_DEX_REGION_BO;
                     break;
-                case eN2Type.AnalogFloat:
+                case eN2Type.Region_5:
                     strRegionDex = K_DEX_REGION_ADF;
                     break;
-                case eN2Type.AnalogInt:
+                case eN2Type.Region_6:
                     strRegionDex = K_DEX_REGION_ADI;
                     break;
-                case eN2Type.BinData:
+                case eN2Type.Region_7:
                     strRegionDex = K_DEX_REGION_BD;
                     break;
             }

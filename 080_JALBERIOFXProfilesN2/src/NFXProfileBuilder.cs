@@ -306,11 +306,11 @@ namespace JALBERIO.FX.Profiles.N2
                 // Compact.
                 if (IsDistribuitedApplicationDevice)
                 {
-                    result = ExportManager.BuildNetworkitemReference(item, eCDBApplicationFormat.eCDBApplicationFormat_New);
+                    result = ExportManager.BuildNetworkitemReference(item, eCDBApplicationFormat.Switch);
                 }
                 else
                 {
-                    result = ExportManager.BuildNetworkitemReference(item, eCDBApplicationFormat.eCDBApplicationFormat_Compact);
+                    result = ExportManager.BuildNetworkitemReference(item, eCDBApplicationFormat.Standalone);
                 }
             }
             else
@@ -651,7 +651,7 @@ namespace JALBERIO.FX.Profiles.N2
             // Calculates the prefix
             if (item is NetworkNV)
             {
-                if (((IApplicationItem)item).Direction == eDirection.NetworkInput)
+                if (((IApplicationItem)item).Direction == eDirection.Input)
                     prefix = "I";
                 else
                     prefix = "O";

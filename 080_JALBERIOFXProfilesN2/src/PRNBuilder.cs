@@ -104,7 +104,7 @@ namespace JALBERIO.FX.Profiles.N2
                     fileOutput.WriteLine("   Job Name           : " + m_strJobName);
                     // Any value other than Metric, including the default enum value, prints as
                     // English.
-                    fileOutput.WriteLine("   Engineering Units  : " + (m_eEngineeringUnits == eMeasureSystem.Metric ? "Metric (Degrees C)" : "English (Degrees F)"));
+                    fileOutput.WriteLine("   Engineering Units  : " + (m_eEngineeringUnits == eMeasureSystem.SI ? "Metric (Degrees C)" : "English (Degrees F)"));
                     fileOutput.WriteLine("   Device Group       : " + m_strDeviceGroup);
                     fileOutput.WriteLine("   Device Name        : " + m_strDeviceName);
                     fileOutput.WriteLine("   Application Group  : " + m_strApplicationGroup);
@@ -148,7 +148,7 @@ namespace JALBERIO.FX.Profiles.N2
 
             if (m_oN2Profile != null) 
             {
-                IN2Region region = m_oN2Profile.GetN2Region(eN2Type.AnalogInput);
+                IN2Region region = m_oN2Profile.GetN2Region(eN2Type.Region_1);
 
                 if (region != null) 
                 {
@@ -185,7 +185,7 @@ namespace JALBERIO.FX.Profiles.N2
 
             if (m_oN2Profile != null) 
             {
-                IN2Region region = m_oN2Profile.GetN2Region(eN2Type.BinaryInput);
+                IN2Region region = m_oN2Profile.GetN2Region(eN2Type.Region_2);
 
                 if (region != null) 
                 {
@@ -221,7 +221,7 @@ namespace JALBERIO.FX.Profiles.N2
 
             if (m_oN2Profile != null) 
             {
-                IN2Region region = m_oN2Profile.GetN2Region(eN2Type.AnalogOutput);
+                IN2Region region = m_oN2Profile.GetN2Region(eN2Type.Region_3);
 
                 if (region != null) 
                 {
@@ -257,7 +257,7 @@ namespace JALBERIO.FX.Profiles.N2
 
             if (m_oN2Profile != null) 
             {
-                IN2Region region = m_oN2Profile.GetN2Region(eN2Type.BinaryOutput);
+                IN2Region region = m_oN2Profile.GetN2Region(eN2Type.Region_4);
 
                 if (region != null) 
                 {
@@ -293,9 +293,9 @@ namespace JALBERIO.FX.Profiles.N2
         /// </summary>
         private void pWriteParameters(StreamWriter fileOutput)
         {
-            IN2Region adfRegion = m_oN2Profile != null ? m_oN2Profile.GetN2Region(eN2Type.AnalogDataEntry) : null;
-            IN2Region adiRegion = m_oN2Profile != null ? m_oN2Profile.GetN2Region(eN2Type.AnalogDataInput) : null;
-            IN2Region bdRegion = m_oN2Profile != null ? m_oN2Profile.GetN2Region(eN2Type.BinaryDataEntry) : null;
+            IN2Region adfRegion = m_oN2Profile != null ? m_oN2Profile.GetN2Region(eN2Type.Region_5) : null;
+            IN2Region adiRegion = m_oN2Profile != null ? m_oN2Profile.GetN2Region(eN2Type.Region_6) : null;
+            IN2Region bdRegion = m_oN2Profile != null ? m_oN2Profile.GetN2Region(eN2Type.Region_7) : null;
 
             fileOutput.WriteLine("PARAMETERS (* Denotes MONITOR ONLY Parameters)");
 

@@ -345,15 +345,15 @@ namespace JALBERIO.FX.Profiles.N2
                     switch (oXmlExportMode.Attributes["Mode"].Value)
                     {
                         case "1":
-                            return eCompileTableMode.Mode_1;
+                            return eCompileTableMode.Standard;
                         case "2":
-                            return eCompileTableMode.Mode_2;
+                            return eCompileTableMode.Extended;
                         case "3":
-                            return eCompileTableMode.Mode_3;
+                            return eCompileTableMode.ExtendedOptimized;
                         case "4":
-                            return eCompileTableMode.Mode_4;
+                            return eCompileTableMode.Full;
                         default:
-                            return eCompileTableMode.Invalid;
+                            return eCompileTableMode.Unknown;
                     }
                 }
                 else

@@ -258,7 +258,7 @@ namespace JALBERIO.FX.Profiles.Skin
             if (_appItem is INetworkItem)
             {
                 guid = (_appItem as INetworkItem).Key;
-                _scope = eSkinItemScope.Internal;
+                _scope = eSkinItemScope.INTERNAL;
             }
             return guid;
 

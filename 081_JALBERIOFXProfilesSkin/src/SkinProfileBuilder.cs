@@ -49,8 +49,8 @@ namespace JALBERIO.FX.Profiles.Skin
                         index = nvIndex++;
 
                     // skins are generated not only from the item's information but from protocol profiles also
-                    if ((np.UsedProtocolsFlag & eProtocolProfiles.N2FX) == eProtocolProfiles.N2FX)
-                        skinItem = new SkinItem(ni, index, false, np.GetProtocolProfile(eProtocolProfiles.N2FX));
+                    if ((np.UsedProtocolsFlag & eProtocolProfiles.N2Open) == eProtocolProfiles.N2Open)
+                        skinItem = new SkinItem(ni, index, false, np.GetProtocolProfile(eProtocolProfiles.N2Open));
                     else
                         skinItem = new SkinItem(ni, index, false);
 

@@ -13,9 +13,6 @@ namespace FXSimulatorEngine
         Normal,
         Firable,
         Fired,
-
-        // Members the callers use under these names.
-        NormalPriority = Normal
     }
 
     public delegate void ClockUpdate(CoreDevice cd);
@@ -77,9 +74,5 @@ namespace FXSimulatorEngine
         /// </summary>
         CorDevObjStopped = 256, // 1 << 8 indicates that the application is stopped
         CorDevHwStopped = 512,   // 1 << 9 indicates that the I/O is stopped
-
-        // Members the callers use under these names.
-        Stopped = CorDevStop,
-        Offline = CorDevOffLine
     };
 }

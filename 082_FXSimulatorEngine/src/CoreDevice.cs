@@ -223,7 +223,7 @@ namespace FXSimulatorEngine
                     case JALBERIO.FX.eCommand.CMD_OBJPROC:
                         rv = (JALBERIO.FX.eErrorCode)pExecute(eLegacyCmd.CMD_OBJPROC);
                         break;
-                    case JALBERIO.FX.eCommand.CMD_STEP:
+                    case JALBERIO.FX.eCommand.SimStep:
                         // The state is set before the threads start or resume, so their first
                         // check already sees Step.
                         CorDevState = eCoreDeviceState.CorDevStep;
@@ -238,9 +238,9 @@ namespace FXSimulatorEngine
                             suspenderHwIo.Resume();
                         }
 
-                        rv = JALBERIO.FX.eErrorCode.NO_ERROR;
+                        rv = JALBERIO.FX.eErrorCode.ERR_NO;
                         break;
-                    case JALBERIO.FX.eCommand.CMD_RUN:
+                    case JALBERIO.FX.eCommand.SimRun:
                         // Threads are started only when neither is alive, because a Thread can be
                         // started once.
                         if (!mthObjProcThd.IsAlive && !mthHwIoThd.IsAlive)
@@ -261,16 +261,16 @@ namespace FXSimulatorEngine
                         // Assigning Run replaces all flags, clearing Stop, ObjStopped and
                         // HwStopped.
                         CorDevState = eCoreDeviceState.CorDevRun;
-                        rv = JALBERIO.FX.eErrorCode.NO_ERROR;
+                        rv = JALBERIO.FX.eErrorCode.ERR_NO;
                         break;
-                    case JALBERIO.FX.eCommand.CMD_STOP:
+                    case JALBERIO.FX.eCommand.SimStop:
                         // A repeated STOP while Stopping is pending leaves the state unchanged.
                         if ((CorDevState & eCoreDeviceState.CorDevStopping) == 0) CorDevState = eCoreDeviceState.CorDevStopping;
-                        rv = JALBERIO.FX.eErrorCode.NO_ERROR;
+                        rv = JALBERIO.FX.eErrorCode.ERR_NO;
                         break;
                     default :
                         // Unhandled commands report success without doing anything.
-                        rv = eErrorCode.NO_ERROR; //FX:TRG01-07
+                        rv = eErrorCode.ERR_NO; //FX:TRG01-07
                         break;
                 }
 

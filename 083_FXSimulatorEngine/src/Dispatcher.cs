@@ -30,14 +30,6 @@ namespace FXSimulatorEngine
         SimRun = 0x00000001,
         SimOffline = 0x00000002,
         SimStateCross = 0x00000003,			//SimStateCross is used when the engine is Halting (so, not true stop) and the GUI is Stopping or when the engine is Stopping and the GUI is Starting
-
-        // Members the callers use under these names.
-        Run = SimRun,
-        Running = SimRun,
-        Idle = SimStop,
-        STOPPED = SimStop,
-        Busy = SimStateCross,
-        Polling = SimOffline
     }
 
     /// <summary>
@@ -329,7 +321,7 @@ namespace FXSimulatorEngine
             // The command runs later on the queue thread, so this result only confirms queuing.
             // Errors from pExecute, such as a failed Halt, never reach the caller.
             this.moCommandQueue.Enqueue(command);
-            return eErrorCode.ERR_ALL_RIGHT;
+            return eErrorCode.ERR_NO;
         }
 
         /// <summary>
@@ -438,7 +430,7 @@ namespace FXSimulatorEngine
             // In running mode, a stopped simulation reads the value at once, pushes it into the
             // output and returns it, without adding a watch entry. Otherwise the entry is handed
             // to the worker thread and null is returned.
-            if (mode == eWatchMode.weWatchModeRunning)
+            if (mode == eWatchMode.InstantWatching)
             {
                 // Only the first core is read.
                 CoreDevice ocd = moCoreDevices.Item(0);
@@ -481,7 +473,7 @@ namespace FXSimulatorEngine
 
             foreach (HWPort item in DevCfg.HWPorts)
             {
-                if (item.Direction == eDirection.dirInput)
+                if (item.Direction == eDirection.Input)
                 { if (item.Type == JALBERIO.Common.Devices.eChannelType.Analog) numBI++; else numAI++; }
                 else
                 { if (item.Type == JALBERIO.Common.Devices.eChannelType.Analog) numBO++; else numAO++; }
@@ -518,31 +510,31 @@ namespace FXSimulatorEngine
             string msg = "";
             switch (Err)
             {
-                case eErrorCode.ERR_APPL_WRONG_FORMAT:
+                case eErrorCode.ERR_APP_FORMAT:
                     msg = "Wrong Application Format";
                     break;
-                case eErrorCode.ERR_APPL_WRONG_LENGTH:
+                case eErrorCode.ERR_APP_LENGTH:
                     msg = "Wrong Application Length";
                     break;
-                case eErrorCode.ERR_WRONG_INITIALIZATION:
+                case eErrorCode.ERR_INITIALIZATION:
                     msg = "Wrong Initialization";
                     break;
-                case eErrorCode.ERR_INVALID_ENVIRONMENT:
+                case eErrorCode.ERR_INVALIDENV:
                     msg = "Invalid Environment";
                     break;
-                case eErrorCode.ERR_WRONG_PARAM:
+                case eErrorCode.ERR_INVPARAM:
                     msg = "Invalid Param";
                     break;
-                case eErrorCode.ERR_WRONG_MEMORY_LENGTH:
+                case eErrorCode.ERR_MEM_LENGTH:
                     msg = "Wrong Memory length";
                     break;
-                case eErrorCode.ERR_WRONG_DATABASE_LENGTH:
+                case eErrorCode.ERR_SDB_LENGTH:
                     msg = "Wrong Database length";
                     break;
-                case eErrorCode.ERR_TOO_MANY_OBJECTS:
+                case eErrorCode.ERR_TOOMANY_OBJ:
                     msg = "Too many objects";
                     break;
-                case eErrorCode.ERR_UNKNOWN_OBJECT:
+                case eErrorCode.ERR_UNKNOWN_OBJ:
                     msg = "Unknown object";
                     break;
                 default:
@@ -600,7 +592,7 @@ namespace FXSimulatorEngine
                 {
                     // Step blocks this thread until the worker brings State back to DispStop, so
                     // later queued commands wait for the step to finish.
-                    case eCommand.Step:
+                    case eCommand.SimStep:
                         // State is set before starting or resuming the worker so its first read
                         // sees DispInitStep.
                         this.State = eDispatcherState.DispInitStep;
@@ -618,22 +610,22 @@ namespace FXSimulatorEngine
                     // Halt does nothing if the worker was never started. The first core error is
                     // returned at once, the remaining cores are not halted, and State stays
                     // unchanged.
-                    case eCommand.Halt:
+                    case eCommand.SimStop:
                         if (this.mthWatchListMng.IsAlive)
                         {
                             foreach (CoreDevice cd in this.moCoreDevices)
                             {
                                 res = cd.Execute(command);
-                                if (res != eErrorCode.ERR_ALL_RIGHT)
+                                if (res != eErrorCode.ERR_NO)
                                     return res;
                             }
                             // Spins until every core reports Stopped or Offline.
-                            pPickUpCorDevState(eCoreDeviceState.Stopped | eCoreDeviceState.Offline);
+                            pPickUpCorDevState(eCoreDeviceState.CorDevStop | eCoreDeviceState.CorDevOffLine);
                             this.State = eDispatcherState.DispStop;
                         }
                         break;
 
-                    case eCommand.Run:
+                    case eCommand.SimRun:
                         // Run does not wait; the worker moves to DispRun by itself.
                         this.State = eDispatcherState.DispInitRun;
                         if (!this.mthWatchListMng.IsAlive)
@@ -643,7 +635,7 @@ namespace FXSimulatorEngine
                         break;
                 }
             }
-            return eErrorCode.ERR_ALL_RIGHT;
+            return eErrorCode.ERR_NO;
         }
 
         /// <summary>
@@ -782,7 +774,7 @@ namespace FXSimulatorEngine
                                     }
 
                                     itm.OutputObj = ioWatchEntry;
-                                    ioWatchEntry.Priority = ePriority.NormalPriority;
+                                    ioWatchEntry.Priority = ePriority.Normal;
                                     ocd.HwWatchList.mtWatchListMtx.WaitOne();
                                     ocd.HwWatchList.Add(ioWatchEntry);
                                     ocd.HwWatchList.mtWatchListMtx.ReleaseMutex();
@@ -792,7 +784,7 @@ namespace FXSimulatorEngine
                                     OutputEntry varWatchEntry;
                                     varWatchEntry = new OutputEntry(cntxt.Index, (UInt16)cntxt.Size);
                                     itm.OutputObj = varWatchEntry;
-                                    varWatchEntry.Priority = ePriority.NormalPriority;
+                                    varWatchEntry.Priority = ePriority.Normal;
                                     ocd.WatchList.mtWatchListMtx.WaitOne();
                                     ocd.WatchList.Add(varWatchEntry);
                                     ocd.WatchList.mtWatchListMtx.ReleaseMutex();
@@ -804,7 +796,7 @@ namespace FXSimulatorEngine
                                                                                                 cntxt.DBType
                                                                                                );
                                     itm.OutputObj = objWatchEntry;
-                                    objWatchEntry.Priority = ePriority.NormalPriority; 
+                                    objWatchEntry.Priority = ePriority.Normal; 
                                     ocd.WatchList.mtWatchListMtx.WaitOne();
                                     ocd.WatchList.Add(objWatchEntry);
                                     ocd.WatchList.mtWatchListMtx.ReleaseMutex();
@@ -878,10 +870,10 @@ namespace FXSimulatorEngine
                     case eDispatcherState.DispStop:
                         foreach (CoreDevice cd in this.moCoreDevices)
                         {
-                            cd.Execute(eCommand.Halt);
+                            cd.Execute(eCommand.SimStop);
                         }
 
-                        pPickUpCorDevState(eCoreDeviceState.Stopped | eCoreDeviceState.Offline);
+                        pPickUpCorDevState(eCoreDeviceState.CorDevStop | eCoreDeviceState.CorDevOffLine);
                         suspenderWatchList.Suspend();
                         break;
 
@@ -903,7 +895,7 @@ namespace FXSimulatorEngine
 
                         foreach (CoreDevice cd in this.moCoreDevices)
                         {
-                            cd.Execute(eCommand.Run);
+                            cd.Execute(eCommand.SimRun);
                         }
                         //cambio stato
                         State = eDispatcherState.DispRun;
@@ -915,12 +907,12 @@ namespace FXSimulatorEngine
 
                         foreach (CoreDevice cd in this.moCoreDevices)
                         {
-                            cd.Execute(eCommand.Step);
+                            cd.Execute(eCommand.SimStep);
                         }
 
                         // DispStep is entered only after every core has finished its step. It then
                         // does one more write and watch pass before DispStop.
-                        pPickUpCorDevState(eCoreDeviceState.Stopped | eCoreDeviceState.Offline);
+                        pPickUpCorDevState(eCoreDeviceState.CorDevStop | eCoreDeviceState.CorDevOffLine);
 
                         State = eDispatcherState.DispStep;
                         break;

@@ -21,7 +21,7 @@ namespace JALBERIO.FX.Trends
         public Common.Trends.ITrendContainer CreateTrendContainer()
         {
             // Without an explicit choice, containers default to the English measurement system.
-            return CreateTrendContainer(eMeasureSystem.English);
+            return CreateTrendContainer(eMeasureSystem.US);
         }
 
         /// <summary>

@@ -83,16 +83,16 @@ namespace JALBERIO.FX.Trends
                 switch (m_eTriggerCondition)
                 {
                     // DontCare is shown with the not-equal sign.
-                    case eTriggerConditionType.DontCare:
+                    case eTriggerConditionType.Different:
                         strOperator = " <> ";
                         break;
                     case eTriggerConditionType.Equal:
                         strOperator = " = ";
                         break;
-                    case eTriggerConditionType.Greater:
+                    case eTriggerConditionType.High:
                         strOperator = " > ";
                         break;
-                    case eTriggerConditionType.Less:
+                    case eTriggerConditionType.Low:
                         strOperator = " < ";
                         break;
                 }

@@ -99,7 +99,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			m_bForceJITCompile = false;
 			// The most recently built instance becomes the one returned by GetInstance.
 			m_oInstance = this;
-			m_eMeasureSystem = MeasureSystem.International;
+			m_eMeasureSystem = MeasureSystem.SI;
 			if (strUnitSystem == "US")
 				m_eMeasureSystem = MeasureSystem.US;
 			DBConnections oDBConnections = new DBConnections(strFXBuilderRootDir);
@@ -119,7 +119,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			bool bFound = false;
 			string strKey = null;
 			m_oInstance = this;
-			m_eMeasureSystem = MeasureSystem.International;
+			m_eMeasureSystem = MeasureSystem.SI;
 			if (strUnitSystem == "US")
 				m_eMeasureSystem = MeasureSystem.US;
 			DBConnections oDBConnections = new DBConnections(strFXBuilderRootDir);
@@ -908,7 +908,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				// then objects.
 				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
-					if (oDevNV.Direction == eDirection.Out)
+					if (oDevNV.Direction == eDirection.Output)
 					{
 						if (pCheckAddToInternalGrid(oDevNV))
 							pAddInternalGridRows(oDevNV, oDevAppGridNode);
@@ -921,7 +921,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				}
 				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
-					if (oDevNV.Direction == eDirection.In)
+					if (oDevNV.Direction == eDirection.Input)
 					{
 						if (pCheckAddToInternalGrid(oDevNV))
 							pAddInternalGridRows(oDevNV, oDevAppGridNode);
@@ -1207,7 +1207,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			bool bFound = false;
 			switch (this.m_ePlugInType) {
 				case PlugInTypes.Master: {
-					if (oDeviceItem.Direction == eDirection.Out)
+					if (oDeviceItem.Direction == eDirection.Output)
 					{
 						if (oDeviceItem.ExternalConnected)
 						{
@@ -1222,7 +1222,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					break;
 				}
 				case PlugInTypes.Slave: {
-					if (oDeviceItem.Direction == eDirection.Out)
+					if (oDeviceItem.Direction == eDirection.Output)
 					{
 						if (!oDeviceItem.ExternalConnected && oDeviceItem is DeviceCP)
 							bFound = true;
@@ -1364,7 +1364,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			// input NVs get their source.
 			foreach (NetworkNV oNetNV in clonedFXApp.NetworkProfile.NVs)
 			{
-				if (oNetNV.Direction == eDirection.Out)
+				if (oNetNV.Direction == eDirection.Output)
 				{
 					if (oNetNV.Targets != null)
 					{
@@ -1406,7 +1406,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			{
 				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
-					if (oDevNV.Direction == eDirection.Out)
+					if (oDevNV.Direction == eDirection.Output)
 					{
 						if (oDevNV.Source != null)
 						{
@@ -1725,7 +1725,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			{
 				// The index is found by key. If the key is missing, RemoveAt(-1) throws.
 				m_oTempFxApp.NetworkProfile.RemoveItem(oOldItem);
-				if (oOldItem.Direction == eDirection.Out)
+				if (oOldItem.Direction == eDirection.Output)
 				{
 					((ISource)oNewItem).Targets.Clear();
 					foreach (ITarget oTarget in ((ISource)oOldItem).Targets)
@@ -1778,7 +1778,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			if (oOldItem is DeviceNV)
 			{
 				oDevApp.Profile.RemoveItem(oOldItem);
-				if (oOldItem.Direction == eDirection.Out)
+				if (oOldItem.Direction == eDirection.Output)
 				{
 					ISource oSource = ((ITarget)oOldItem).Source;
 					((ITarget)oNewItem).Source = null;
@@ -1881,7 +1881,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			SortedList<int, NetworkItem> oNVsOut = new SortedList<int, NetworkItem>();
 			foreach (NetworkItem oNetworkItem in oNetworkProfile.NVs)
 			{
-				if (oNetworkItem.Direction == eDirection.Out)
+				if (oNetworkItem.Direction == eDirection.Output)
 				{
 					// Point keys are one leading character followed by a decimal number, for
 					// example "X12" gives 12. The number sorts the rows, so a duplicate number
@@ -1894,7 +1894,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			SortedList<int, NetworkItem> oCPsOut = new SortedList<int, NetworkItem>();
 			foreach (NetworkItem oNetworkItem in oNetworkProfile.CPs)
 			{
-				if (oNetworkItem.Direction == eDirection.Out)
+				if (oNetworkItem.Direction == eDirection.Output)
 				{
 					strPointKey = oNetworkItem.PointKey.Substring(1, oNetworkItem.PointKey.Length - 1);
 					nNumber = int.Parse(strPointKey);
@@ -1904,7 +1904,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			SortedList<int, NetworkItem> oNVsIN = new SortedList<int, NetworkItem>();
 			foreach (NetworkItem oNetworkItem in oNetworkProfile.NVs)
 			{
-				if (oNetworkItem.Direction == eDirection.In)
+				if (oNetworkItem.Direction == eDirection.Input)
 				{
 					strPointKey = oNetworkItem.PointKey.Substring(1, oNetworkItem.PointKey.Length - 1);
 					nNumber = int.Parse(strPointKey);
@@ -1939,7 +1939,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			if (oNetworkItem is NetworkNV)
 			{
 				oNetworkNV = (NetworkNV)oNetworkItem;
-				if (oNetworkNV.Direction == eDirection.Out)
+				if (oNetworkNV.Direction == eDirection.Output)
 				{
 					if (oNetworkNV.Targets != null)
 					{
@@ -2276,7 +2276,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			EventsCollection oOthersEvents = null;
 			BaseEvent oItemEvent = null;
 			int n = -1;
-			if (oNetworkItem.Direction == eDirection.Out)
+			if (oNetworkItem.Direction == eDirection.Output)
 			{
 				oSource = (ISource)oNetworkItem;
 				foreach (ITarget oCurrentTarget in oSource.Targets)
@@ -2359,7 +2359,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			TrendsCollection oOthersTrends = null;
 			Trend oTrend = null;
 			int n = -1;
-			if (oNetworkItem.Direction == eDirection.Out)
+			if (oNetworkItem.Direction == eDirection.Output)
 			{
 				oSource = (ISource)oNetworkItem;
 				foreach (ITarget oCurrentTarget in oSource.Targets)
@@ -2616,7 +2616,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					oTreeGrid.CurrentNode.BoundItem = oNetNewItem;
 					// Linked device items take the new type as well, so both ends of a link keep
 					// the same type.
-					if (oNetOldItem.Direction == eDirection.Out)
+					if (oNetOldItem.Direction == eDirection.Output)
 					{
 						foreach (ITarget oNetTarget in ((NetworkNV)oNetOldItem).Targets)
 						{
@@ -2646,7 +2646,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 								DeviceItem oDevOldItem = (DeviceItem)oOldSource;
 								// The source device item is rebuilt as an input NV with the new
 								// type.
-								DeviceItem oDevNewItem = new DeviceNV(oDevOldItem.Name, eDirection.In, oCurrType, false);
+								DeviceItem oDevNewItem = new DeviceNV(oDevOldItem.Name, eDirection.Input, oCurrType, false);
 								pReplaceItem(oDevOldItem, oDevNewItem);
 							}
 						}
@@ -2920,7 +2920,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				nNVsNumber = 0;
 				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
-					if (oDevNV.Direction == eDirection.Out)
+					if (oDevNV.Direction == eDirection.Output)
 					{
 						if (((DeviceItem)oDevNV).Source is NetworkItem || ((DeviceItem)oDevNV).Source is DeviceItem)
 						{
@@ -3092,7 +3092,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					// With a shared sample period, every trend of the device takes the period of
 					// the first existing trend. The first trend takes the device default.
 					bSharedSamplePeriod = ((Device)m_oSelectedDevApp.Device).TrendSettings.SelectSingleNode("SharedSamplePeriod").FirstChild.Value == "1";
-					oNewTrend = new Trend(strItemName, JALBERIO.Common.Trends.eTrendMode.Manual, 0);
+					oNewTrend = new Trend(strItemName, JALBERIO.Common.Trends.eTrendMode.Periodic_Sample, 0);
 					oNewTrend.Key = strCurrItemKey;
 					if (bSharedSamplePeriod && m_oTempTrends.Count > 0)
 						oNewTrend.SamplePeriod = m_oTempTrends[0].SamplePeriod;

@@ -54,7 +54,7 @@ namespace JALBERIO.FX.UI.BACnet
             // Any type not listed below throws, so callers must only pass types handled here.
             switch (type)
             {
-                case eBACnetObjectTypes.OBJ_ANALOG_INPUT:
+                case eBACnetObjectTypes.AI:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         // Only extended items carry ObjectInfo; a plain item is skipped here
@@ -67,7 +67,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OBJ_ANALOG_OUTPUT:
+                case eBACnetObjectTypes.AO:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         if (nmvItem is IFXBACnetItemExt && ((IFXBACnetItemExt)nmvItem).ObjectInfo is IFXAOObjectInfo)
@@ -78,7 +78,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OBJ_BINARY_INPUT:
+                case eBACnetObjectTypes.BI:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         if (nmvItem is IFXBACnetItemExt && ((IFXBACnetItemExt)nmvItem).ObjectInfo is IFXBIObjectInfo)
@@ -89,7 +89,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OBJ_BINARY_OUTPUT:
+                case eBACnetObjectTypes.BO:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         if (nmvItem is IFXBACnetItemExt && ((IFXBACnetItemExt)nmvItem).ObjectInfo is IFXBOObjectInfo)
@@ -100,7 +100,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OBJ_ANALOG_VALUE:
+                case eBACnetObjectTypes.AV:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         // This cast assumes every entry in FXBACnetItems is a network item; an
@@ -116,7 +116,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OBJ_BINARY_VALUE:
+                case eBACnetObjectTypes.BV:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         IFXBACnetNetworkItem netItem = (IFXBACnetNetworkItem)nmvItem;
@@ -130,7 +130,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OBJ_MULTI_STATE_VALUE:
+                case eBACnetObjectTypes.MSV:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         IFXBACnetNetworkItem netItem = (IFXBACnetNetworkItem)nmvItem;
@@ -144,7 +144,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OBJ_EVENT_ENROLLMENT:
+                case eBACnetObjectTypes.EventEnrollment:
                     // Events come from their own collection and have no type filter, so every
                     // event is compatible.
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetEvents.Values)
@@ -155,7 +155,7 @@ namespace JALBERIO.FX.UI.BACnet
                             lstIdxItems.Add((IFXBACnetItem)evtItem);
                     }
                     break;
-                case eBACnetObjectTypes.OBJ_CALENDAR:
+                case eBACnetObjectTypes.Calendar:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         // Calendars never add to numTot, so when no calendar is free the message
@@ -169,7 +169,7 @@ namespace JALBERIO.FX.UI.BACnet
                         }
                     }
                     break;
-                case eBACnetObjectTypes.OBJ_SCHEDULE:
+                case eBACnetObjectTypes.Schedule:
                     foreach (IFXBACnetItem nmvItem in _itmSupplier.FXBACnetItems.Values)
                     {
                         if (nmvItem is IFXBACnetItemExt && ((IFXBACnetItemExt)nmvItem).ObjectInfo is IFXSchedulerObjectInfo)
@@ -222,11 +222,11 @@ namespace JALBERIO.FX.UI.BACnet
             // and throws.
             switch (type)
             {
-                case eBACnetObjectTypes.OBJ_ANALOG_INPUT:
-                case eBACnetObjectTypes.OBJ_ANALOG_OUTPUT:
-                case eBACnetObjectTypes.OBJ_BINARY_INPUT:
-                case eBACnetObjectTypes.OBJ_BINARY_OUTPUT:
-                case eBACnetObjectTypes.OBJ_SCHEDULE:
+                case eBACnetObjectTypes.AI:
+                case eBACnetObjectTypes.AO:
+                case eBACnetObjectTypes.BI:
+                case eBACnetObjectTypes.BO:
+                case eBACnetObjectTypes.Schedule:
                     #region Default Object properties
                     // Builds a two-level list: one header row per parent device name, each
                     // directly followed by its items.
@@ -272,9 +272,9 @@ namespace JALBERIO.FX.UI.BACnet
                     }
                     #endregion
                     break;
-                case eBACnetObjectTypes.OBJ_ANALOG_VALUE:
-                case eBACnetObjectTypes.OBJ_BINARY_VALUE:
-                case eBACnetObjectTypes.OBJ_MULTI_STATE_VALUE:
+                case eBACnetObjectTypes.AV:
+                case eBACnetObjectTypes.BV:
+                case eBACnetObjectTypes.MSV:
                     #region Network object properties
                     // The three group headers are created up front in this order and pruned later
                     // if they stay empty.
@@ -341,7 +341,7 @@ namespace JALBERIO.FX.UI.BACnet
                     } while (bEr);
                     #endregion
                     break;
-                case eBACnetObjectTypes.OBJ_EVENT_ENROLLMENT:
+                case eBACnetObjectTypes.EventEnrollment:
                     foreach (IFXBACnetItem iObjI in lstIdxItems)
                     {
                         // Events are listed flat, with no grouping row.

@@ -106,8 +106,8 @@ namespace JALBERIO.FX.UI.BACnet
         {
             // Each row is bound to a property identifier rather than an item; GetValue and
             // GetGridCell cast BoundItem back to that enum.
-            grdMultistateValue.AddRow(new JALBERIOGridRow(null, eBACnetPropertyIdentifier.OBJECT_NAME));
-            grdMultistateValue.AddRow(new JALBERIOGridRow(null, eBACnetPropertyIdentifier.PRESENT_VALUE));
+            grdMultistateValue.AddRow(new JALBERIOGridRow(null, eBACnetPropertyIdentifier.ObjectName));
+            grdMultistateValue.AddRow(new JALBERIOGridRow(null, eBACnetPropertyIdentifier.PresentValue));
         }
 
         #region ITableModel Members
@@ -171,7 +171,7 @@ namespace JALBERIO.FX.UI.BACnet
                 case (int)eUIBACnetPropertiesColumns.Value:
                     // OBJECT_NAME shows plain text; every other property row gets an image cell
                     // showing the related item's image.
-                    if ((eBACnetPropertyIdentifier)oJALBERIOGridRow.BoundItem == eBACnetPropertyIdentifier.OBJECT_NAME)
+                    if ((eBACnetPropertyIdentifier)oJALBERIOGridRow.BoundItem == eBACnetPropertyIdentifier.ObjectName)
                         return new DataGridViewTextBoxCell();
 
                     JALBERIOTextImageCell xJALBERIOTextImageCell = new JALBERIOTextImageCell();
@@ -202,7 +202,7 @@ namespace JALBERIO.FX.UI.BACnet
                 case (int)eUIBACnetPropertiesColumns.Value:
                     // OBJECT_NAME shows the event's own name; other rows show the name of its
                     // related item.
-                    if ((eBACnetPropertyIdentifier)oJALBERIOGridRow.BoundItem == eBACnetPropertyIdentifier.OBJECT_NAME)
+                    if ((eBACnetPropertyIdentifier)oJALBERIOGridRow.BoundItem == eBACnetPropertyIdentifier.ObjectName)
                         return ((IFXBACnetEvent)this._UIEventsManager.CurrentRow.BoundItem).Name;
 
                     return ((IFXBACnetEvent)this._UIEventsManager.CurrentRow.BoundItem).RelatedItem.Name;

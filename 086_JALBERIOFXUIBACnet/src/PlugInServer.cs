@@ -170,10 +170,10 @@ namespace JALBERIO.FX.UI.BACnet
             IFXBACnetObject fatherObj = null;
             foreach(IFXBACnetObject _obj in this.BACnetObjects) 
             {
-                if (_obj.Type == eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT)
-                    fatherObj = ((IFXBACnetObjectProperty)_obj.GetPropertyById(eBACnetPropertyIdentifier.PROP_OBJECT_PROPERTY_REFERENCE)).BACnetObject;
-                else if (_obj.Type == eBACnetObjectTypes.OBJECT_SCHEDULE)
-                    fatherObj = ((IFXBACnetObjectProperty)_obj.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES)).BACnetObject;
+                if (_obj.Type == eBACnetObjectTypes.EventEnrollment)
+                    fatherObj = ((IFXBACnetObjectProperty)_obj.GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference)).BACnetObject;
+                else if (_obj.Type == eBACnetObjectTypes.Schedule)
+                    fatherObj = ((IFXBACnetObjectProperty)_obj.GetPropertyById(eBACnetPropertyIdentifier.ListOfObjectPropertyReferences)).BACnetObject;
 
                 if (fatherObj == obj)
                 {
@@ -191,15 +191,15 @@ namespace JALBERIO.FX.UI.BACnet
             IFXBACnetItemProperty itemProp;
             bool result = false;
 
-            if (obj.Type == eBACnetObjectTypes.OBJECT_SCHEDULE && obj.IsMapped)
+            if (obj.Type == eBACnetObjectTypes.Schedule && obj.IsMapped)
             {
                 //Main Schedule Key
-                itemProp = (IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE);
+                itemProp = (IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.WeeklySchedule);
                 if (itemProp.Item != null)
                     mainKey = itemProp.Item.Key;
 
                 //Alternate Schedule Key
-                itemProp = (IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+                itemProp = (IFXBACnetItemProperty)obj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
                 if (itemProp.Item != null)
                     alternateKey = ((IFXSchedulerObjectInfo)((IFXBACnetItemExt)itemProp.Item).ObjectInfo).RefAlternateEventKey;
 
@@ -241,7 +241,7 @@ namespace JALBERIO.FX.UI.BACnet
                 // Cloned before the device object is added, so the snapshot of a new profile has
                 // no objects while the working profile has one.
                 _clonon = _BACnetProfile.Clone;
-                _BACnetProfile.AddObject(_profMan.CreateObject(eBACnetObjectTypes.OBJECT_DEVICE));
+                _BACnetProfile.AddObject(_profMan.CreateObject(eBACnetObjectTypes.Device));
             }
 
             _profMan.Update(_BACnetProfile, _appName, _devName);

@@ -153,7 +153,7 @@ namespace JALBERIO.FX.UI.BACnet
                 {
                     // The linked event is read from the property's present value; the cast assumes
                     // that property exists and holds an event item.
-                    IFXBACnetEvent oObj = (IFXBACnetEvent)((IFXBACnetItemProperty)oProp.BACnetObject.GetPropertyById(JALBERIO.BACnet.Core.eBACnetPropertyIdentifier.PROP_PRESENT_VALUE)).Item;
+                    IFXBACnetEvent oObj = (IFXBACnetEvent)((IFXBACnetItemProperty)oProp.BACnetObject.GetPropertyById(JALBERIO.BACnet.Core.eBACnetPropertyIdentifier.PresentValue)).Item;
                     foreach (JALBERIOGridRow uiRow in _grdEvents.Rows)
                     {
                         // Matches by reference, so only the same event instance selects a row.

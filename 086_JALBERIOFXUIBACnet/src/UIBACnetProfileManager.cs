@@ -88,7 +88,7 @@ namespace JALBERIO.FX.UI.BACnet
         /// Type and instance of the selected object. They are kept separately so the selection can
         /// be found again after the rows are rebuilt.
         /// </summary>
-        private eBACnetObjectTypes _currentType                   = eBACnetObjectTypes.OBJECT_DEVICE;
+        private eBACnetObjectTypes _currentType                   = eBACnetObjectTypes.Device;
         private int       _currentId                              = 0;
         internal FastMap  CalendarFastMap;
 
@@ -638,7 +638,7 @@ namespace JALBERIO.FX.UI.BACnet
         /// </summary>
         private void _retriveCurrentType()
         {
-            eBACnetObjectTypes oldType          = eBACnetObjectTypes.OBJECT_DEVICE;
+            eBACnetObjectTypes oldType          = eBACnetObjectTypes.Device;
             int oldId                           = 0;
             IBACnetObjTemplate objFound         = null;
 
@@ -691,8 +691,8 @@ namespace JALBERIO.FX.UI.BACnet
 
             // For event enrollment and schedule objects, related objects are also removed from the
             // model. This runs even when RemoveObject failed.
-            if (fxBacObject.Type == eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT ||
-                fxBacObject.Type == eBACnetObjectTypes.OBJECT_SCHEDULE)
+            if (fxBacObject.Type == eBACnetObjectTypes.EventEnrollment ||
+                fxBacObject.Type == eBACnetObjectTypes.Schedule)
             {
                 this.RemoveRelatedObject(fxBacObject);
 
@@ -783,7 +783,7 @@ namespace JALBERIO.FX.UI.BACnet
                             cellStyle.Alignment     = DataGridViewContentAlignment.MiddleCenter;
 
                             // the device object id cannot be changed
-                            if (fxBacObj.Type == eBACnetObjectTypes.OBJECT_DEVICE)
+                            if (fxBacObj.Type == eBACnetObjectTypes.Device)
                                 cellStyle.BackColor   = Color.LightGray;
                             else
                                 cellStyle.ReadOnly    = false;
@@ -892,7 +892,7 @@ namespace JALBERIO.FX.UI.BACnet
                             {
                                 // Calendar cannot be created by the user but still supports
                                 // FastMap and Remove All. Other non-makeable types get no menu.
-                                if (((IBACnetObjTemplate)row).Type == eBACnetObjectTypes.OBJECT_CALENDAR)
+                                if (((IBACnetObjTemplate)row).Type == eBACnetObjectTypes.Calendar)
                                 {
                                     contextItems        = new ToolStripItem[2] {
                                                                       new UIBACnetMenuItem( eMenuItem.FastMap.ToString(),         EnumStringConverter.EnumToString(eMenuItem.FastMap),         null, oJALBERIOGridRow, _cntxtMenu_ItemClick),

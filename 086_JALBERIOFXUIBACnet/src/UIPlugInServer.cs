@@ -129,7 +129,7 @@ namespace JALBERIO.FX.UI.BACnet
                 return;
             }
 
-            if (bacObj.Type == eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT)
+            if (bacObj.Type == eBACnetObjectTypes.EventEnrollment)
                 frm = new FXEventsFrm(uiBacProp, itemList);
             else
                 frm = new FXPointFrm(uiBacProp, itemList, _measureSystem());
@@ -141,7 +141,7 @@ namespace JALBERIO.FX.UI.BACnet
                     ((IUoMDependentObject)bacObj).ResetUnitOfMeausure();
                 }
 
-                if (bacObj.Type == eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT)
+                if (bacObj.Type == eBACnetObjectTypes.EventEnrollment)
                 {
                     item = (IFXBACnetEvent)((FXEventsFrm)frm).FXBACnetEvent;
                     _configureEventEnrollment(bacObj, (IFXBACnetEvent)item);
@@ -150,13 +150,13 @@ namespace JALBERIO.FX.UI.BACnet
                 {
                     item = (IFXBACnetNetworkItem)((FXPointFrm)frm).FXBACnetItem;
 
-                    if (bacObj.Type == eBACnetObjectTypes.OBJECT_SCHEDULE)
+                    if (bacObj.Type == eBACnetObjectTypes.Schedule)
                         _configureSchedule(bacObj, item);
                     else
                     {
                         // The property is made writable only when the network item is received by
                         // the controller.
-                        Boolean @value = (((IFXBACnetNetworkItem)item).Direction == eDirection.FromNetwork);
+                        Boolean @value = (((IFXBACnetNetworkItem)item).Direction == eDirection.Input);
                         _changePropertyValue(bacProp, item, @value);
                     }
                 }
@@ -184,8 +184,8 @@ namespace JALBERIO.FX.UI.BACnet
             Boolean needCreateNClass = true;
             Boolean exceed = false;
 
-            msvPropRef = (IFXBACnetObjectProperty)eeObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_OBJECT_PROPERTY_REFERENCE);
-            nClassPropRef = (IFXBACnetObjectProperty)eeObject.GetPropertyById(eBACnetPropertyIdentifier.NOTIFICATION_CLASS);
+            msvPropRef = (IFXBACnetObjectProperty)eeObject.GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference);
+            nClassPropRef = (IFXBACnetObjectProperty)eeObject.GetPropertyById(eBACnetPropertyIdentifier.NotificationClass);
 
             if (msvPropRef.BACnetObject != null)
                 msvObject = msvPropRef.BACnetObject;
@@ -193,17 +193,17 @@ namespace JALBERIO.FX.UI.BACnet
             {
                 // When no multi-state value is linked, a new one is created only if the MSV limit
                 // allows. Otherwise the event enrollment is left unconfigured.
-                exceed = _exceedLimit(eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE);
+                exceed = _exceedLimit(eBACnetObjectTypes.MSV);
 
                 if (!exceed)
-                    msvObject = _createBACnetObject(eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE);
+                    msvObject = _createBACnetObject(eBACnetObjectTypes.MSV);
                 else
                     UIBACnetProfileManager.ShowExceedLimitMsg("Can't map Event Enrollment because Multistate Value \r\nobjects limit has been reached.");
             }
 
             if (!exceed)
             {
-                bacProp = msvObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+                bacProp = msvObject.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
                 _changePropertyValue(bacProp, fxBacItem, false);
                 _changePropertyValue((FXBACnetProperty)msvPropRef, msvObject);
                 _updateMappedObject(msvObject);
@@ -222,11 +222,11 @@ namespace JALBERIO.FX.UI.BACnet
 
                 foreach (IFXBACnetObject boundObject in BACnetObjects)
                 {
-                    if (boundObject.Type == eBACnetObjectTypes.OBJ_NOTIFICATION_CLASS)
+                    if (boundObject.Type == eBACnetObjectTypes.NotificationClass)
                     {
                         // The stored ACK_REQUIRED value is compared as an integer with the enum
                         // value, so it must be the numeric string written at line 225.
-                        if (Convert.ToInt32(boundObject.GetPropertyById(eBACnetPropertyIdentifier.ACK_REQUIRED).Value.Value) == (Int32)ackReq)
+                        if (Convert.ToInt32(boundObject.GetPropertyById(eBACnetPropertyIdentifier.AckRequired).Value.Value) == (Int32)ackReq)
                         {
                             nClassPropRef.BACnetObject = boundObject;
                             needCreateNClass = false;
@@ -241,8 +241,8 @@ namespace JALBERIO.FX.UI.BACnet
 
                 if (needCreateNClass)
                 {
-                    nClassObject = _createBACnetObject(eBACnetObjectTypes.OBJ_NOTIFICATION_CLASS);
-                    _changePropertyValue(nClassObject.GetPropertyById(eBACnetPropertyIdentifier.ACK_REQUIRED), Convert.ToString((Int32)ackReq));
+                    nClassObject = _createBACnetObject(eBACnetObjectTypes.NotificationClass);
+                    _changePropertyValue(nClassObject.GetPropertyById(eBACnetPropertyIdentifier.AckRequired), Convert.ToString((Int32)ackReq));
                     _changePropertyValue((FXBACnetProperty)nClassPropRef, nClassObject);
                     _updateMappedObject(nClassObject);
                 }
@@ -259,7 +259,7 @@ namespace JALBERIO.FX.UI.BACnet
             FXBACnetProperty fxEMProp = null;
             Boolean createAS = false;
             Boolean exceed = false;
-            IFXBACnetItemProperty fxBacItmProp = (IFXBACnetItemProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+            IFXBACnetItemProperty fxBacItmProp = (IFXBACnetItemProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
             IFXBACnetItemExt fxBacItemExt = (IFXBACnetItemExt)fxBacItem;
             IFXSchedulerObjectInfo objInfo = (IFXSchedulerObjectInfo)fxBacItemExt.ObjectInfo;
 
@@ -280,11 +280,11 @@ namespace JALBERIO.FX.UI.BACnet
                 // limit leaves room.
                 if (!string.IsNullOrEmpty(objInfo.RefAlternateEventKey) && objInfo.IsRefExceptionDayConnected)
                 {
-                    exceed = _exceedLimit(eBACnetObjectTypes.OBJECT_SCHEDULE);
+                    exceed = _exceedLimit(eBACnetObjectTypes.Schedule);
 
                     if (!exceed)
                     {
-                        asObject = _createBACnetObject(eBACnetObjectTypes.OBJECT_SCHEDULE);
+                        asObject = _createBACnetObject(eBACnetObjectTypes.Schedule);
                         createAS = true;
                     }
                     else
@@ -294,7 +294,7 @@ namespace JALBERIO.FX.UI.BACnet
 
             if (!exceed)
             {
-                fxEMProp = fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES);
+                fxEMProp = fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.ListOfObjectPropertyReferences);
                 emObject = _getScheduleRelatedObject(fxBacItem, fxEMProp);
 
                 // Without the BV/MSV related object the mapping is abandoned, and an alternate
@@ -309,7 +309,7 @@ namespace JALBERIO.FX.UI.BACnet
                 else
                 {
                     _changePropertyValue((FXBACnetProperty)fxBacItmProp, fxBacItem);
-                    asProp = fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE);
+                    asProp = fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.WeeklySchedule);
                     _changePropertyValue(asProp, _getItemByKey(objInfo.RefInputKey));
                     _changePropertyValue(fxEMProp, emObject);
                     _updateMappedObject(emObject);
@@ -319,11 +319,11 @@ namespace JALBERIO.FX.UI.BACnet
                     // key.
                     if (createAS)
                     {
-                        asProp = asObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+                        asProp = asObject.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
                         _changePropertyValue(asProp, fxBacItem);
-                        asProp = asObject.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE);
+                        asProp = asObject.GetPropertyById(eBACnetPropertyIdentifier.WeeklySchedule);
                         _changePropertyValue(asProp, _getItemByKey(objInfo.RefAlternateEventKey));
-                        fxEMProp = asObject.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES);
+                        fxEMProp = asObject.GetPropertyById(eBACnetPropertyIdentifier.ListOfObjectPropertyReferences);
                         _changePropertyValue(fxEMProp, emObject);
                         _updateMappedObject(asObject);                        
                     }
@@ -339,11 +339,11 @@ namespace JALBERIO.FX.UI.BACnet
                         // ALTERNATE_EVENT calendar in fxEMObject.
                         foreach (IFXBACnetObject item in BACnetObjects)
                         {
-                            if (item.Type == eBACnetObjectTypes.OBJECT_CALENDAR)
+                            if (item.Type == eBACnetObjectTypes.Calendar)
                             {
-                                if (item.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE).Value.Value == ((Int32)eBACnetCalendarType.EXCEPTION_DAY).ToString())
+                                if (item.GetPropertyById(eBACnetPropertyIdentifier.CalendarType).Value.Value == ((Int32)eBACnetCalendarType.Holiday).ToString())
                                     fxASObject = item;
-                                else if (item.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE).Value.Value == ((Int32)eBACnetCalendarType.ALTERNATIVE_DAY).ToString())
+                                else if (item.GetPropertyById(eBACnetPropertyIdentifier.CalendarType).Value.Value == ((Int32)eBACnetCalendarType.Alternate).ToString())
                                     fxEMObject = item;
                             }
                         }
@@ -378,9 +378,9 @@ namespace JALBERIO.FX.UI.BACnet
                 {
                     foreach (IFXBACnetObject boundObj in BACnetObjects)
                     {
-                        if (boundObj.Type == eBACnetObjectTypes.OBJECT_SCHEDULE && boundObj.IsMapped)
+                        if (boundObj.Type == eBACnetObjectTypes.Schedule && boundObj.IsMapped)
                         {
-                            IFXBACnetItemProperty fxBacItmProp = (IFXBACnetItemProperty)boundObj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE);
+                            IFXBACnetItemProperty fxBacItmProp = (IFXBACnetItemProperty)boundObj.GetPropertyById(eBACnetPropertyIdentifier.WeeklySchedule);
                             IFXBACnetItem fxBacItem = fxBacItmProp.Item;
 
                             if (fxBacItem.Key == objInfo.RefAlternateEventKey)
@@ -406,7 +406,7 @@ namespace JALBERIO.FX.UI.BACnet
             // A SCHEDULE_ALIAS scheduler drives a binary value. Every other scheduler type drives
             // a multi-state value.
             type = ((IFXSchedulerObjectInfo)((IFXBACnetItemExt)fxBacItem).ObjectInfo).Type == eBACnetSchedulerType.OnOff ?  
-                eBACnetObjectTypes.OBJECT_BINARY_VALUE : eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE;
+                eBACnetObjectTypes.BV : eBACnetObjectTypes.MSV;
 
             emObject = ((IFXBACnetObjectProperty)listOfObjPropRefs).BACnetObject;
             exceed = _exceedLimit(type);
@@ -433,7 +433,7 @@ namespace JALBERIO.FX.UI.BACnet
                     "\r\nobjects limit has been reached.");
             else
             {
-                bacProp = emObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+                bacProp = emObject.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
                 _changePropertyValue(bacProp, fxBacItem);
             }
 
@@ -455,14 +455,14 @@ namespace JALBERIO.FX.UI.BACnet
 
                 foreach (IFXBACnetObject boundObj in BACnetObjects)
                 {
-                    if (boundObj.Type == eBACnetObjectTypes.OBJ_NOTIFICATION_CLASS)
+                    if (boundObj.Type == eBACnetObjectTypes.NotificationClass)
                     {
                         tmpObj = boundObj;
                         orphanNC = true;
 
                         foreach (IFXBACnetObject boundObj2 in BACnetObjects)
                         {
-                            if (boundObj2.Type == eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT && ((IFXBACnetObjectProperty)boundObj2.GetPropertyById(eBACnetPropertyIdentifier.NOTIFICATION_CLASS)).BACnetObject == tmpObj)
+                            if (boundObj2.Type == eBACnetObjectTypes.EventEnrollment && ((IFXBACnetObjectProperty)boundObj2.GetPropertyById(eBACnetPropertyIdentifier.NotificationClass)).BACnetObject == tmpObj)
                             {
                                 orphanNC = false;
                                 break;
@@ -488,9 +488,9 @@ namespace JALBERIO.FX.UI.BACnet
             IFXBACnetItemProperty schedProp = null;
             IFXBACnetItemProperty fxAsProp = null;            
 
-            if (fxBacObj.Type == eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT)
+            if (fxBacObj.Type == eBACnetObjectTypes.EventEnrollment)
             {
-                tmpObj = ((IFXBACnetObjectProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_OBJECT_PROPERTY_REFERENCE)).BACnetObject;
+                tmpObj = ((IFXBACnetObjectProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference)).BACnetObject;
                 
                 // The multi-state value is removed together with its event enrollment. The shared
                 // notification class is removed only if no other enrollment still uses it.
@@ -501,23 +501,23 @@ namespace JALBERIO.FX.UI.BACnet
 
                 _checkForOrphanNotificationClass();
             }
-            else if (fxBacObj.Type == eBACnetObjectTypes.OBJECT_SCHEDULE)
+            else if (fxBacObj.Type == eBACnetObjectTypes.Schedule)
             {
 
                 // Only a mapped schedule has a related object and a possible alternate schedule to
                 // remove with it.
                 if (fxBacObj.IsMapped)
                 {
-                    tmpObj = ((IFXBACnetObjectProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES)).BACnetObject;
+                    tmpObj = ((IFXBACnetObjectProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.ListOfObjectPropertyReferences)).BACnetObject;
                     _removeBACnetObject(tmpObj);
-                    schedProp = (IFXBACnetItemProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+                    schedProp = (IFXBACnetItemProperty)fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
                     schedule = (IFXBACnetItemExt)schedProp.Item;
 
                     foreach (IFXBACnetObject boundObj in BACnetObjects)
                     {
-                        if (boundObj.Type == eBACnetObjectTypes.OBJECT_SCHEDULE && boundObj.IsMapped)
+                        if (boundObj.Type == eBACnetObjectTypes.Schedule && boundObj.IsMapped)
                         {
-                            fxAsProp = (IFXBACnetItemProperty)boundObj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE);
+                            fxAsProp = (IFXBACnetItemProperty)boundObj.GetPropertyById(eBACnetPropertyIdentifier.WeeklySchedule);
 
                             // This uses the same key match as _retriveAlternateSchedule. At most
                             // one alternate schedule is removed.
@@ -542,7 +542,7 @@ namespace JALBERIO.FX.UI.BACnet
             {
                 case eBACnetItemType.Hardware:
 
-                    foreach (eBACnetObjectTypes type in new eBACnetObjectTypes[] { eBACnetObjectTypes.OBJECT_ANALOG_INPUT, eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT, eBACnetObjectTypes.OBJECT_BINARY_INPUT, eBACnetObjectTypes.OBJECT_BINARY_OUTPUT })
+                    foreach (eBACnetObjectTypes type in new eBACnetObjectTypes[] { eBACnetObjectTypes.AI, eBACnetObjectTypes.AO, eBACnetObjectTypes.BI, eBACnetObjectTypes.BO })
                     {
                         itemList = _bacnetMappableItems.GetMappableItems(type);
 
@@ -556,7 +556,7 @@ namespace JALBERIO.FX.UI.BACnet
                             if (_isMapableObject(type, fxBacItem) && !exceed)
                             {
                                 bacObj = _createBACnetObject(type);
-                                FXBACnetProperty fxBacProp = bacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+                                FXBACnetProperty fxBacProp = bacObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
                                 _changePropertyValue(fxBacProp, fxBacItem);
                                 _updateMappedObject(bacObj);
                             }
@@ -573,19 +573,19 @@ namespace JALBERIO.FX.UI.BACnet
 
                     break;
                 case eBACnetItemType.Events:
-                    itemList = _bacnetMappableItems.GetMappableItems(eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT);
+                    itemList = _bacnetMappableItems.GetMappableItems(eBACnetObjectTypes.EventEnrollment);
 
                     foreach (IFXBACnetEvent fxBacItem in itemList)
                     {
                         // Each event enrollment also creates a multi-state value in
                         // _configureEventEnrollment, so both limits must have room.
-                        exceed = _exceedLimit(eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT) || _exceedLimit(eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE);
+                        exceed = _exceedLimit(eBACnetObjectTypes.EventEnrollment) || _exceedLimit(eBACnetObjectTypes.MSV);
 
                         // Mappability is tested on the network item found by key, not on the event
                         // item itself.
-                        if (_isMapableObject(eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT, _getItemByKey(((IFXBACnetItem)fxBacItem).Key)) && !exceed)
+                        if (_isMapableObject(eBACnetObjectTypes.EventEnrollment, _getItemByKey(((IFXBACnetItem)fxBacItem).Key)) && !exceed)
                         {
-                            bacObj = _createBACnetObject(eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT);
+                            bacObj = _createBACnetObject(eBACnetObjectTypes.EventEnrollment);
                             _configureEventEnrollment(bacObj, fxBacItem);
                             _updateMappedObject(bacObj);
                         }
@@ -601,7 +601,7 @@ namespace JALBERIO.FX.UI.BACnet
 
                     break;
                 case eBACnetItemType.Calendar:
-                    itemList = _bacnetMappableItems.GetMappableItems(eBACnetObjectTypes.OBJECT_CALENDAR);
+                    itemList = _bacnetMappableItems.GetMappableItems(eBACnetObjectTypes.Calendar);
 
                     // No calendar item means no calendar objects are created.
                     if (itemList.Count == 0)
@@ -614,41 +614,41 @@ namespace JALBERIO.FX.UI.BACnet
                     // EXCEPTION_DAY.
                     IFXBACnetItemExt fxBacItem2 = (IFXBACnetItemExt)itemList[0];
 
-                    if (fxBacItem2 != null && _isMapableObject(eBACnetObjectTypes.OBJECT_CALENDAR, fxBacItem2))
+                    if (fxBacItem2 != null && _isMapableObject(eBACnetObjectTypes.Calendar, fxBacItem2))
                     {
                         String key = fxBacItem2.ObjectInfo.RefOutputKey;
                         FXBACnetProperty bacProp = null;
                         FXBACnetProperty calType = null;
                         String value = String.Empty;
 
-                        bacObj = _createBACnetObject(eBACnetObjectTypes.OBJECT_CALENDAR);
-                        calType = bacObj.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE);
-                        value = Convert.ToInt32(eBACnetCalendarType.ALTERNATIVE_DAY).ToString();
+                        bacObj = _createBACnetObject(eBACnetObjectTypes.Calendar);
+                        calType = bacObj.GetPropertyById(eBACnetPropertyIdentifier.CalendarType);
+                        value = Convert.ToInt32(eBACnetCalendarType.Alternate).ToString();
                         _changePropertyValue(calType, value);
-                        bacProp = bacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+                        bacProp = bacObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
                         _changePropertyValue(bacProp, _getItemByKey(key));
                         _updateMappedObject(bacObj);
 
-                        bacObj = _createBACnetObject(eBACnetObjectTypes.OBJECT_CALENDAR);
-                        calType = bacObj.GetPropertyById(eBACnetPropertyIdentifier.CALENDAR_TYPE);
-                        value = Convert.ToInt32(eBACnetCalendarType.EXCEPTION_DAY).ToString();
+                        bacObj = _createBACnetObject(eBACnetObjectTypes.Calendar);
+                        calType = bacObj.GetPropertyById(eBACnetPropertyIdentifier.CalendarType);
+                        value = Convert.ToInt32(eBACnetCalendarType.Holiday).ToString();
                         _changePropertyValue(calType, value);
-                        bacProp = bacObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+                        bacProp = bacObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
                         _changePropertyValue(bacProp, _getItemByKey(key));
                         _updateMappedObject(bacObj);
                     }
 
                     break;
                 case eBACnetItemType.Schedule:
-                    itemList = _bacnetMappableItems.GetMappableItems(eBACnetObjectTypes.OBJECT_SCHEDULE);
+                    itemList = _bacnetMappableItems.GetMappableItems(eBACnetObjectTypes.Schedule);
 
                     foreach (IFXBACnetItem fxBacItem in itemList)
                     {
-                        exceed = _exceedLimit(eBACnetObjectTypes.OBJECT_SCHEDULE);
+                        exceed = _exceedLimit(eBACnetObjectTypes.Schedule);
 
-                        if (_isMapableObject(eBACnetObjectTypes.OBJECT_SCHEDULE, fxBacItem) && !exceed)
+                        if (_isMapableObject(eBACnetObjectTypes.Schedule, fxBacItem) && !exceed)
                         {
-                            bacObj = _createBACnetObject(eBACnetObjectTypes.OBJECT_SCHEDULE);
+                            bacObj = _createBACnetObject(eBACnetObjectTypes.Schedule);
                             _configureSchedule(bacObj, fxBacItem);
 
                             // _configureSchedule can leave the schedule unmapped when the BV/MSV
@@ -718,7 +718,7 @@ namespace JALBERIO.FX.UI.BACnet
                                 {
                                     // For object links, the item is matched through the present
                                     // value of the linked object.
-                                    if (((IFXBACnetItemProperty)fxBacObjProp.BACnetObject.GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE)).Item.Key == fxBacItem.Key)
+                                    if (((IFXBACnetItemProperty)fxBacObjProp.BACnetObject.GetPropertyById(eBACnetPropertyIdentifier.PresentValue)).Item.Key == fxBacItem.Key)
                                     {
                                         return false;
                                     }

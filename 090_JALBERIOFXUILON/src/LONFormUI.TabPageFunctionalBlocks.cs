@@ -62,7 +62,7 @@ namespace JALBERIO.FX.UI.LON
 				{
 					// This cast holds only for Fixed profiles, so every controller call in this
 					// class sits behind the same type check.
-					if (LONPlugInFormController.Profile.Type == eLONProfileType.Fixed)
+					if (LONPlugInFormController.Profile.Type == eLONProfileType.FastMap)
 					{
 						// Only for Fast Map LON profiles
 						((LONPlugInFormControllerFastMap)LONPlugInFormController).UpdateLongNodeDescription(txtLongNodeDescription, txtShortNodeDescription.Text);
@@ -377,7 +377,7 @@ namespace JALBERIO.FX.UI.LON
 		{
 			if (LONPlugInFormController != null)
 			{
-				if (LONPlugInFormController.Profile.Type == eLONProfileType.Fixed)
+				if (LONPlugInFormController.Profile.Type == eLONProfileType.FastMap)
 				{
 					((LONPlugInFormControllerFastMap)LONPlugInFormController).AddFunctionalBlock(listFunctionalBlock);
 					((LONPlugInFormControllerFastMap)LONPlugInFormController).UpdateLongNodeDescription(txtLongNodeDescription, txtShortNodeDescription.Text);
@@ -389,7 +389,7 @@ namespace JALBERIO.FX.UI.LON
 		{
 			if (LONPlugInFormController != null)
 			{
-				if (LONPlugInFormController.Profile.Type == eLONProfileType.Fixed)
+				if (LONPlugInFormController.Profile.Type == eLONProfileType.FastMap)
 				{
 					// Functional Blocks are visible only for Fast Map
 					((LONPlugInFormControllerFastMap)LONPlugInFormController).EditFunctionalBlock(listFunctionalBlock);
@@ -402,7 +402,7 @@ namespace JALBERIO.FX.UI.LON
 		{
 			if (LONPlugInFormController != null)
 			{
-				if (LONPlugInFormController.Profile.Type == eLONProfileType.Fixed)
+				if (LONPlugInFormController.Profile.Type == eLONProfileType.FastMap)
 				{
 					((LONPlugInFormControllerFastMap)LONPlugInFormController).RemoveFunctionalBlock(listFunctionalBlock);
 					((LONPlugInFormControllerFastMap)LONPlugInFormController).UpdateLongNodeDescription(txtLongNodeDescription, txtShortNodeDescription.Text);
@@ -425,7 +425,7 @@ namespace JALBERIO.FX.UI.LON
 		{
 			if (LONPlugInFormController != null)
 			{
-				if (LONPlugInFormController.Profile.Type == eLONProfileType.Fixed)
+				if (LONPlugInFormController.Profile.Type == eLONProfileType.FastMap)
 				{
 					// Functional Blocks are visible only for Fast Map
 					if (MouseButtons.Right == e.Button)
@@ -448,7 +448,7 @@ namespace JALBERIO.FX.UI.LON
 		 {
 		 	if (LONPlugInFormController != null)
 			{
-				if (LONPlugInFormController.Profile.Type == eLONProfileType.Fixed)
+				if (LONPlugInFormController.Profile.Type == eLONProfileType.FastMap)
 				{
 					((LONPlugInFormControllerFastMap)LONPlugInFormController).UpdateLongNodeDescription(txtLongNodeDescription, ((TextBox)sender).Text);
 				}			

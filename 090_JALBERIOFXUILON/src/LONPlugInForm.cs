@@ -35,7 +35,7 @@ namespace JALBERIO.FX.UI.LON
             Icon = JALBERIO.FX.UI.LON.Resource.LON;
             // Only fixed map mode gets the extra Conversion menu; fast map has no way back, so it
             // shows just the title.
-            if (_profile.Type == eLONProfileType.FIXEDMAP)
+            if (_profile.Type == eLONProfileType.FixedMap)
 			{
                 this.Text = "LON Protocol - (Fixed Map Mode)";
 

@@ -103,7 +103,7 @@ namespace JALBERIO.FX.UI.LON
 
             // A non-LONMark profile is reported with the same ArgumentNull type as a missing
             // profile.
-            if (_profile.Type != eLONProfileType.LONMarkDevice)
+            if (_profile.Type != eLONProfileType.FastMap)
                 throw new LONUIException(LONUIException.eLONUIExceptionExceptionType.ArgumentNull);
 
             _pagePoints = theForm.GetTabPagePoints();

@@ -85,7 +85,7 @@ namespace JALBERIO.FX.UI.LON
             }
 
             // Clase de Control correcta?
-            if(_profile.Type != eLONProfileType.LC)
+            if(_profile.Type != eLONProfileType.FixedMap)
             {
                 throw new LONUIException(LONUIException.eLONUIExceptionExceptionType.ArgumentNull);
             }

@@ -39,7 +39,7 @@ namespace JALBERIO.FX.UI.LON
             _deviceName = deviceName;
             // Any value other than exactly "SI" selects IP units, including null and a different
             // case such as "si".
-            _measureSystem = (measureSystem == "SI" ? JALBERIO.Common.UoM.MeasureSystem.SI : JALBERIO.Common.UoM.MeasureSystem.IP);
+            _measureSystem = (measureSystem == "SI" ? JALBERIO.Common.UoM.MeasureSystem.SI : JALBERIO.Common.UoM.MeasureSystem.US);
         }
 
         /// <summary>
@@ -213,7 +213,7 @@ namespace JALBERIO.FX.UI.LON
             // controller, so theController stays null for that type.
             switch (outLONProfile.Type)
             {
-                case JALBERIO.Common.Network.LON.eLONProfileType.BakwardWithRoomConle:
+                case JALBERIO.Common.Network.LON.eLONProfileType.BackwardCompatibility:
                     theForm = new FrmLONBackwardCompatibility((JALBERIO.FX.Profiles.NetworkProfile)networkProfile, (JALBERIO.FX.Profiles.LON.LONProfile)outLONProfile, _measureSystem, _connections);
                     theForm.Size = new System.Drawing.Size(K_FORM_BACKWARD_COMPATIBILITY_WIDTH, K_FORM_HEIGHT);
                     break;
@@ -271,7 +271,7 @@ namespace JALBERIO.FX.UI.LON
 
             // The backward-compatibility form has no controller, so the clone it edited is
             // returned directly. After a mode switch, theController is the FastMap one.
-            if (outLONProfile.Type == JALBERIO.Common.Network.LON.eLONProfileType.BakwardWithRoomConle) 
+            if (outLONProfile.Type == JALBERIO.Common.Network.LON.eLONProfileType.BackwardCompatibility) 
             {
                 return outLONProfile;
             }

@@ -136,7 +136,7 @@ namespace JALBERIO.FX.UI.LON
             if (txtValue.Visible && _networkItem.Type is NumericType)
             {
                 NumericType type = (NumericType)_networkItem.Type;
-                if (_measureSystem == MeasureSystem.Metric)
+                if (_measureSystem == MeasureSystem.SI)
                     _networkItem.Value = type.CreateValue(Convert.ToDouble(txtValue.Value));
                 else
                     _networkItem.Value = type.CreateValue(Utility.ConvertFromMeasureSystemToInternalValue((eMeasureSystem)_measureSystem, type, Convert.ToDouble(txtValue.Value)));
@@ -312,7 +312,7 @@ namespace JALBERIO.FX.UI.LON
             {
                 lbMeasureValue.Text = ((NumericType)_networkItem.Type).UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
 
-                if (_measureSystem == MeasureSystem.Metric)
+                if (_measureSystem == MeasureSystem.SI)
                     txtValue.Value = Convert.ToDecimal(((NumericValue)_networkItem.Value).ToNumeric());
                 else
                     txtValue.Value = Convert.ToDecimal(Utility.ConvertFromInternalValueToMeasureSystem((eMeasureSystem)_measureSystem, (NumericType)_networkItem.Type, (NumericValue)_networkItem.Value));
@@ -753,7 +753,7 @@ namespace JALBERIO.FX.UI.LON
             // B -1 give 0.1.
             decimal increment = Convert.ToDecimal((type.A_Coef * Math.Pow(10, type.B_Coef)));
             
-            if (_measureSystem == MeasureSystem.Metric)
+            if (_measureSystem == MeasureSystem.SI)
                 txtValue.Increment = increment;
             else
             {

@@ -62,7 +62,7 @@ namespace JALBERIO.FX.UI.LON
         private void OnLoad(object sender, EventArgs e)
         {
             // Every value other than FASTMAP selects the fixed map option.
-            if (_type == eLONProfileType.FASTMAP)
+            if (_type == eLONProfileType.FastMap)
             {
                 this.btnFastMap.Checked = true;
                 this.btnFixedMap.Checked = false;
@@ -113,7 +113,7 @@ namespace JALBERIO.FX.UI.LON
         private void btnFastMap_CheckedChanged(object sender, EventArgs e)
         {
             this.btnConfirm.Enabled = true;
-            _type = eLONProfileType.FASTMAP;
+            _type = eLONProfileType.FastMap;
             // The visibility check keeps the shrink from running twice when CheckedChanged fires
             // more than once. Each shrink must be matched by exactly one grow in the fixed map
             // handler.
@@ -134,7 +134,7 @@ namespace JALBERIO.FX.UI.LON
                 this.btnConfirm.Enabled = false;
             else
                 this.btnConfirm.Enabled = true;
-            this._type = eLONProfileType.FIXEDMAP;
+            this._type = eLONProfileType.FixedMap;
             // This grow mirrors the shrink in the fast map handler and runs only while the group
             // is hidden.
             if (!this.templateGroup.Visible && _isfirstTime)

@@ -45,13 +45,13 @@ namespace JALBERIO.FX.UI.LON
                     }
                     break;
 
-                case JALBERIO.Common.Network.LON.eLONProfileType.FixedMaps:
+                case JALBERIO.Common.Network.LON.eLONProfileType.FixedMap:
                     {
                         syncronizer = new FixedMapSyncronizer(oINetProfile, oLONProfile);
                     }
                     break;
 
-                case JALBERIO.Common.Network.LON.eLONProfileType.BackwardCompatility:
+                case JALBERIO.Common.Network.LON.eLONProfileType.BackwardCompatibility:
                     {
                         syncronizer = new BackwardCompatibilitySyncronizer(oINetProfile, oLONProfile);
                     }
@@ -234,7 +234,7 @@ namespace JALBERIO.FX.UI.LON
             foreach (ILONNetworkNV oILonNV in lstNV4CP)
             {
                 Debug.WriteLine("Syncronized " + oILonNV.Name);
-                LONNetworkCP oLonCP = new LONNetworkCP(JALBERIO.Common.Network.LON.eLONApplicability.Local , JALBERIO.Common.Network.LON.eLONScopeCP.Legacy);
+                LONNetworkCP oLonCP = new LONNetworkCP(JALBERIO.Common.Network.LON.eLONApplicability.FunctionalBlock , JALBERIO.Common.Network.LON.eLONScopeCP.Legacy);
                 oLonCP.OnTheNetwork = false;
                 this.CopyLonItemCommonProperties(oILonNV, oLonCP);
                 // This must follow CopyLonItemCommonProperties, which sets NetworkItem; before
@@ -310,13 +310,13 @@ namespace JALBERIO.FX.UI.LON
                     }
 
                     if (blnActive)
-                        oNetCP.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.Mixed;
+                        oNetCP.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.NetworkVariable;
                     else
-                        oNetCP.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.Shared;
+                        oNetCP.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.Device;
                 }
                 else
                 {
-                    oNetItem.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.Local;
+                    oNetItem.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.FunctionalBlock;
                 }
 
                 oNetItem.SelfDocumentation = oFactory.BuildSelfDocumentation(oNetItem, this.m_oLONProfile);

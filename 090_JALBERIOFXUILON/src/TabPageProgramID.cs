@@ -61,7 +61,7 @@ namespace JALBERIO.FX.UI.LON
                     // "3.07"; a first byte of 0 gives ".00", because "#" prints nothing for zero.
                     string strDeviceClass = deviceClass[0].ToString("#") + "." + deviceClass[1].ToString("0#");
 
-                    if (Profile.ProgramID.Format == eSPIDFormat.LonMarkCertified)
+                    if (Profile.ProgramID.Format == eSPIDFormat.Standard)
                     {
                         btnDevelopMentOrPrototype.Checked = false;
                         btnLonMarkCertified.Checked = true;
@@ -362,11 +362,11 @@ namespace JALBERIO.FX.UI.LON
                 // Development format always uses the 7m self ID variant.
                 if (btnDevelopMentOrPrototype.Checked)
                 {
-                    lonProgramID.Format = eSPIDFormat.StandardDevelopmentWith7mSelfID;
+                    lonProgramID.Format = eSPIDFormat.Development;
                 }
                 else if (btnLonMarkCertified.Checked)
                 {
-                    lonProgramID.Format = eSPIDFormat.LonMarkCertified;
+                    lonProgramID.Format = eSPIDFormat.Standard;
                 }
                 programID.SetProgramID(lonProgramID);
             }

@@ -35,7 +35,7 @@ namespace JALBERIO.FX.UI.N2
           JALBERIO.Common.DBConnections.CreateInstance(Path.GetDirectoryName(Path.GetDirectoryName(Path.GetFullPath(pathnameSVNTS))));
           // Any value other than exactly "SI", including null or a different case, selects IP
           // units.
-          _measureSystem = (measureSystem == "SI" ? MeasureSystem.SI : MeasureSystem.IP);                
+          _measureSystem = (measureSystem == "SI" ? MeasureSystem.SI : MeasureSystem.US);                
         }
 
         #region Public methods

@@ -34,9 +34,6 @@ namespace JALBERIO.FX.WordComponent
           *
           */ 
         Baseline = 3,
-
-        // Members the callers use under these names.
-        wdBaselineAlignCenter = Center,
     }
     #endregion
     #region Word.WdAlignment (Enumeration)
@@ -71,15 +68,6 @@ namespace JALBERIO.FX.WordComponent
           *
           */ 
         Justify = 3,
-
-        // Members the callers use under these names.
-        wdAlignLeft = Left,
-        wdAlignCenter = Center,
-        wdAlignRight = Right,
-        wdAlignJustify = Justify,
-        wdAlignParagraphLeft = Left,
-        wdAlignParagraphCenter = Center,
-        wdAlignParagraphRight = Right,
     }
     #endregion
 

@@ -93,7 +93,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 
             IApplicationCompiler compiler = pGetCompiler(device, oApplication);
             compiler.Compile();
-            IFwDatabase db = (IFwDatabase)compiler.GetResult(eResultFormat.FW);
+            IFwDatabase db = (IFwDatabase)compiler.GetResult(eResultFormat.FwDatabase);
             // The export length is halved, for example an export of length 2000 counts as 1000
             // bytes.
             CDBUsed = db.GetExport().Length / 2;
@@ -101,7 +101,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             
             
             // For CCP devices the display export is not counted.
-            if (devIOM.FxDevice.DeviceType != eDeviceType.CCP)
+            if (devIOM.FxDevice.DeviceType != eDeviceType.L)
             {
                 CDBUsed = CDBUsed + db.GetDisplayExport().Length / 2;
             }
@@ -122,7 +122,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             {
                 switch (oDevice.DeviceType)
                 {
-                    case eDeviceType.X200:
+                    case eDeviceType.H:
                         systemEventBytes += 20;
                         systemEventBytes += 500;
                         systemEventBytes += 40;
@@ -138,7 +138,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                         }
                         break;
 
-                    case eDeviceType.X100:
+                    case eDeviceType.I:
                         systemEventBytes += 25;
                         if (oApplication.DeviceApplications[0].Displays.Locale != null)
                         {
@@ -165,14 +165,14 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             // Any other device type leaves the format as Undefined when the compiler is created.
             switch (oDevice.DeviceType)
             {
-                case eDeviceType.X200:
-                    format = eCDBApplicationFormat.X200_SX_FullVersatility;
+                case eDeviceType.H:
+                    format = eCDBApplicationFormat.Distributed;
                     break;
-                case eDeviceType.X100:
-                    format = eCDBApplicationFormat.INET_SX_FullVersatility;
+                case eDeviceType.I:
+                    format = eCDBApplicationFormat.Intermediate;
                     break;
-                case eDeviceType.CCP:
-                    format = eCDBApplicationFormat.MINI3_SX_FullVersatility;
+                case eDeviceType.L:
+                    format = eCDBApplicationFormat.Standalone;
                     break;
             }
 
@@ -191,14 +191,14 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             {
                 switch (oDevIOM.FxDevice.DeviceType)
                 {
-                    case eDeviceType.X200:
-                        m_format = eCDBApplicationFormat.X200_SX_FullVersatility;
+                    case eDeviceType.H:
+                        m_format = eCDBApplicationFormat.Distributed;
                         break;
-                    case eDeviceType.X100:
-                        m_format = eCDBApplicationFormat.INET_SX_FullVersatility;
+                    case eDeviceType.I:
+                        m_format = eCDBApplicationFormat.Intermediate;
                         break;
-                    case eDeviceType.CCP:
-                        m_format = eCDBApplicationFormat.MINI3_SX_FullVersatility;
+                    case eDeviceType.L:
+                        m_format = eCDBApplicationFormat.Standalone;
                         break;
                 }
 

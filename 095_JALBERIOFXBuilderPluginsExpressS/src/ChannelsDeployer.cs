@@ -363,7 +363,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 						chDir = eChannelDirection.Input;
 						break;
 					case eObjectType.DI:
-						chType = eChannelType.Binary;
+						chType = eChannelType.Digital;
 						chDir = eChannelDirection.Input;
 						break;
 					case eObjectType.AO:
@@ -371,7 +371,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 						chDir = eChannelDirection.Output;
 						break;
 					case eObjectType.DO:
-						chType = eChannelType.Binary;
+						chType = eChannelType.Digital;
 						chDir = eChannelDirection.Output;
 						break;
 				}
@@ -403,7 +403,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 						break;
 					case eObjectType.DI:
 					case eObjectType.DI_IC:
-						chType = eChannelType.Binary;
+						chType = eChannelType.Digital;
 						chDir = eChannelDirection.Input;
 						break;
 					case eObjectType.AO:
@@ -411,7 +411,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 						chDir = eChannelDirection.Output;
 						break;
 					case eObjectType.DO:
-						chType = eChannelType.Binary;
+						chType = eChannelType.Digital;
 						chDir = eChannelDirection.Output;
 						break;
 				}
@@ -728,7 +728,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 					chDir = eChannelDirection.Input;
 					break;
 				case eObjectType.DI:
-					chType = eChannelType.Binary;
+					chType = eChannelType.Digital;
 					chDir = eChannelDirection.Input;
 					break;
 				case eObjectType.AO:
@@ -736,7 +736,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 					chDir = eChannelDirection.Output;
 					break;
 				case eObjectType.DO:
-					chType = eChannelType.Binary;
+					chType = eChannelType.Digital;
 					chDir = eChannelDirection.Output;
 					break;
 			}

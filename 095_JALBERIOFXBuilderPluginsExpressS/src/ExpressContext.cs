@@ -41,7 +41,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         {
             private const string K_DISPLAY_LOCAL = "None";
             private const string K_DISPLAY_REMOTE = "MUI_V3";
-            private const eProtocolProfiles K_PROTOCOL = eProtocolProfiles.N2;
+            private const eProtocolProfiles K_PROTOCOL = eProtocolProfiles.N2Open;
             
             private string m_DisplayLocal;
             private string m_DisplayRemote;
@@ -652,7 +652,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 
             // Save also manually remapped channels.
 
-            MemoryStream mStream = ApxManager.Serialize(m_ApplicationTemplate, eFileFormat.Xml, null, templateSource, true) as MemoryStream;
+            MemoryStream mStream = ApxManager.Serialize(m_ApplicationTemplate, eFileFormat.WCIIaSsc5XP, null, templateSource, true) as MemoryStream;
 
             // Replace remapped connection with new synthed keys.
             // Add to proper list of options original composite key.

@@ -160,7 +160,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                 calibrator.AllignProxyContainerInterfacePoints();
                 //Mech Selector Type Override
                 _executeTypeOverrideOnMechSelector(template as IApplicationTemplate);
-                ApdManager.Save(template, fileName, eFileFormat.Partial, compiler.GetResult(eFileFormat.Partial), tempNode);
+                ApdManager.Save(template, fileName, eFileFormat.WCIIaSsc5XP, compiler.GetResult(eFileFormat.WCIIaSsc5XP), tempNode);
 
                 bRet = true;
             }

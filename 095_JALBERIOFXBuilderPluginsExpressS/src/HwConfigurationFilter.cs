@@ -126,7 +126,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 			{
                 // The name is misleading: this list collects setups the controller itself does NOT
                 // support on analog channels.
-                if (!pCheckSetupSupporting(hwObj, dev.SupportedChannels, direction, eChannelType.ANALOG))
+                if (!pCheckSetupSupporting(hwObj, dev.SupportedChannels, direction, eChannelType.Analog))
                 {
                     supportedSetups.Add(hwObj);
                 }
@@ -142,11 +142,11 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                
 				if (oDevIOM.IOMs != null)
 				{
-                    var channelType = eChannelType.ANALOG;
+                    var channelType = eChannelType.Analog;
 
                     // Module inputs are matched as EXTERNAL_ANALOG_1 channels, outputs as plain
                     // ANALOG.
-                    if(direction == eChannelDirection.INPUT)
+                    if(direction == eChannelDirection.Input)
                         channelType = eChannelType.EXTERNAL_ANALOG_1;
 
 					
@@ -284,7 +284,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             string reason = "";
             DeviceIOMCouple.eValidationIOError errorCode = oDevIOM.ValidateNumberOfChannels(m_Context,setupToIOMSet);
             
-            if (errorCode != DeviceIOMCouple.eValidationIOError.Ok)
+            if (errorCode != DeviceIOMCouple.eValidationIOError.None)
             {
                 // Flags are combined bitwise; each test checks that its whole flag is set, not
                 // just any matching bit.
@@ -399,11 +399,11 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             
             bool result;
 
-            result = pValidateChannelsSetup(oDevIOM, info.AIChannelSetup, eChannelDirection.INPUT, setupToIOMSet , ref reason);
+            result = pValidateChannelsSetup(oDevIOM, info.AIChannelSetup, eChannelDirection.Input, setupToIOMSet , ref reason);
 
 			if (result)
 			{
-                result = pValidateChannelsSetup(oDevIOM, info.AOChannelSetup, eChannelDirection.OUTPUT, setupToIOMSet, ref reason);
+                result = pValidateChannelsSetup(oDevIOM, info.AOChannelSetup, eChannelDirection.Output, setupToIOMSet, ref reason);
 			}
 
 			if (!result)

@@ -36,7 +36,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         private bool _filterProtocol(DeviceIOMCouple oDevIOM, INetworkProfile oNetworkProfile, bool stopAtFirstError)
         {
             bool result = true;
-            if (((int)oNetworkProfile.UsedProtocolsFlag & (int)(eProtocolProfiles.N2)) == (int)(eProtocolProfiles.N2))
+            if (((int)oNetworkProfile.UsedProtocolsFlag & (int)(eProtocolProfiles.N2Open)) == (int)(eProtocolProfiles.N2Open))
             {
                 result = pCheckN2OpenProfile(oDevIOM, oNetworkProfile, stopAtFirstError);
                 if (!result)
@@ -54,7 +54,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                         return false;
                 }
             }
-            if (((int)oNetworkProfile.UsedProtocolsFlag & (int)(eProtocolProfiles.BACNET)) == (int)(eProtocolProfiles.BACNET))
+            if (((int)oNetworkProfile.UsedProtocolsFlag & (int)(eProtocolProfiles.BACnet)) == (int)(eProtocolProfiles.BACnet))
             {
                 result = pCheckBACnetProfile(oDevIOM, oNetworkProfile, stopAtFirstError);
                 if (!result)
@@ -86,7 +86,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                 // called below.
                 oBACnetCfg.BuildObjectsLimit(oDevIOM.FxDevice.Name);
 
-                JALBERIO.FX.Profiles.BACnet.Interfaces.IBACnetProfile oBACnetProfile = oNetworkProfile.GetProtocolProfile(eProtocolProfiles.BACNET) as JALBERIO.FX.Profiles.BACnet.Interfaces.IBACnetProfile;
+                JALBERIO.FX.Profiles.BACnet.Interfaces.IBACnetProfile oBACnetProfile = oNetworkProfile.GetProtocolProfile(eProtocolProfiles.BACnet) as JALBERIO.FX.Profiles.BACnet.Interfaces.IBACnetProfile;
                 // Counts the application's objects per BACnet type. For example, three analog
                 // inputs and one device object give {AI: 3, Device: 1}.
                 Dictionary<eBACnetObjectTypes, Int32> appBACnetObjectsCount = new Dictionary<eBACnetObjectTypes, Int32>();
@@ -106,7 +106,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                     int appCount = appBACnetObjectsCount[objTypes];
                     int maxObjCount = oBACnetCfg.GetObjectLimit((int)objTypes);
                     // The device object is never checked against a limit.
-                    if (objTypes != eBACnetObjectTypes.emBacnetDevice)
+                    if (objTypes != eBACnetObjectTypes.Device)
                     {
                         // Equal counts pass; only exceeding the limit excludes the controller.
                         if (appCount > maxObjCount)
@@ -185,7 +185,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             }
             else
             {
-                IN2FXProfile oN2Profile = oNetworkProfile.GetProtocolProfile(eProtocolProfiles.N2) as IN2FXProfile;
+                IN2FXProfile oN2Profile = oNetworkProfile.GetProtocolProfile(eProtocolProfiles.N2Open) as IN2FXProfile;
                 // Point limits apply per region, so one full region excludes the controller even
                 // when the total is low.
                 foreach (IN2Region region in oN2Profile.Regions)

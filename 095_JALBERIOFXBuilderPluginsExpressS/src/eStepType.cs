@@ -33,7 +33,5 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         /// </summary>
         HwConfiguration = 50,
         GenerateApplication = 60,
-        InterfaceBlocks = Interface,
-        Step4_IO = HwConfiguration,
     }       
 }

@@ -13,9 +13,6 @@ namespace JALBERIO.FxCommProBACnet.Driver
         /// </summary>
         eLoad,
         eSave,
-        // Members the callers use under these names.
-        IN = eLoad,
-        OUT = eSave
     }
 
     public interface ISettings: ICloneable

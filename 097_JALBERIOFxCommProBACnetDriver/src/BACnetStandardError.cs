@@ -127,14 +127,5 @@ namespace JALBERIO.FxCommProBACnet.Driver
         /// Preset in a request before the read, so an entry the reply leaves untouched counts as failed.
         /// </summary>
         SOFTWARE_RESET_FAILURE = -1003,
-
-        // Members the callers use under these names.
-        ERROR_CODE_ACK = Service_Successful,
-        ERROR_CODE_TIMEOUT = Timeout,
-        ERROR_CODE_DEVICE_BUSY = Device_Busy,
-        ERROR_CODE_UNKNOWN_PROPERTY = Unknown_Property,
-        ERROR_CODE_PROPERTY_IS_NOT_AN_ARRAY = Property_is_not_an_array,
-        ERROR_CODE_OPTIONAL_FUNCTIONALITY_NOT_SUPPORTED = Optional_Functionality_Not_Supported,
-        BACNET_ERR_UNKNOWN_ERROR = Jalberio_Unknow_Error
     }
 }

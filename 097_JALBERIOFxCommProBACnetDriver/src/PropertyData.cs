@@ -32,17 +32,6 @@ namespace JALBERIO.FxCommProBACnet.Driver
         LifeSafetyZone,
         Accumulator,
         PulseConverter,
-        // Members the callers use under these names.
-        ANALOG_INPUT = AI,
-        ANALOG_OUTPUT = AO,
-        ANALOG_VALUE = AV,
-        BINARY_INPUT = BI,
-        BINARY_OUTPUT = BO,
-        BINARY_VALUE = BV,
-        CALENDAR = Calendar,
-        MULTI_STATE_INPUT = MSI,
-        MULTI_STATE_OUTPUT = MSO,
-        MULTI_STATE_VALUE = MSV,
       }
 
     /// <summary>
@@ -141,18 +130,5 @@ namespace JALBERIO.FxCommProBACnet.Driver
         InactiveValue = 10003,
         ActiveValue = 10004,
         EventId = 10005,
-        // Members the callers use under these names.
-        PROP_APPLICATION_VERSION = ApplicationSoftwareVersion,
-        PROP_FIRMWARE_REVISION = FirmwareRevision,
-        PROP_MAX_APDU_LENGTH_ACCEPTED = MaxAPDULength,
-        PROP_NUMBER_OF_STATES = NumberOfStates,
-        PROP_OBJECT_NAME = ObjectName,
-        PROP_PRESENT_VALUE = PresentValue,
-        PROP_PROTOCOL_SERVICES_SUPPORTED = ProtocolServicesSupported,
-        PROP_SEGMENTATION_SUPPORTED = SegmentationSupported,
-        PROP_SYSTEM_STATUS = SystemStatus,
-        PROP_UNITS = Units,
-        PROP_FAMILY_ID = FamilyID,
-        PROP_APPLICATION_ID = ApplicationID
     }
 }

@@ -27,7 +27,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc
             _settings       = new BACnetDriverSettings();
             // Loading must precede building the services, because ObjectAccessService is handed
             // the GeneralSettings instance held at this moment.
-            _settings.SerializeData(JALBERIO.FxCommProBACnet.Driver.SerializeMode.IN);
+            _settings.SerializeData(JALBERIO.FxCommProBACnet.Driver.SerializeMode.eLoad);
             _services       = new BACnetServices.BACnetServicesImp(_IBacDocDriver, _settings);
         }
 
@@ -44,7 +44,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc
             // Copy takes the caller's sub-setting objects by reference, then the INI file is
             // rewritten at once.
             _settings.Copy(d);
-            _settings.SerializeData(JALBERIO.FxCommProBACnet.Driver.SerializeMode.OUT);
+            _settings.SerializeData(JALBERIO.FxCommProBACnet.Driver.SerializeMode.eSave);
         }
         
         public int Open(JALBERIO.FxCommProBACnet.Driver.ConnectionType c)

@@ -127,7 +127,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc
         public bool SerializeData(string filename, JALBERIO.FxCommProBACnet.Driver.SerializeMode mode)
         {
             bool ret=false;
-            if(mode == JALBERIO.FxCommProBACnet.Driver.SerializeMode.IN)
+            if(mode == JALBERIO.FxCommProBACnet.Driver.SerializeMode.eLoad)
             {
                 ret = _loadData(filename);                
             }
@@ -396,7 +396,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc
         public bool SerializeData(string filename, JALBERIO.FxCommProBACnet.Driver.SerializeMode mode)
         {
             bool ret=false;
-            if (mode == JALBERIO.FxCommProBACnet.Driver.SerializeMode.IN)
+            if (mode == JALBERIO.FxCommProBACnet.Driver.SerializeMode.eLoad)
             {
                 ret = _loadData(filename);
             }

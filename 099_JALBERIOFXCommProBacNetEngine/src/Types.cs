@@ -68,9 +68,6 @@ namespace JALBERIO.FXCommProBacNet.Engine
         eError,
         eAbort,
         eWritePropertyError,
-        // Members the callers use under these names.
-        SUCCESSFUL = eSuccess,
-        Aborted = eAbort
     }
 
     public enum ReinitializeDeviceType
@@ -128,19 +125,12 @@ namespace JALBERIO.FXCommProBacNet.Engine
         /// </summary>
         Executing,
         Completed,
-        // Members the callers use under these names.
-        NotStarted = eWaiting,
-        Stopped = eStopped,
-        Failed = eError
     }
 
     public enum NetworkStatus
     {
         Online,
         Offline,
-        // Members the callers use under these names.
-        eOnLine = Online,
-        IS_CONNECTED = Online
     };
 
     public enum SessionFileVersion
@@ -168,11 +158,6 @@ namespace JALBERIO.FXCommProBacNet.Engine
         eReadP2PInfos,
         AddBinding,
         RemoveBinding,
-        // Members the callers use under these names.
-        ReadP2PInfo = eReadP2PInfos,
-        DownloadP2PTable = eP2PDownload,
-        UploadP2PTable = eP2PUpload,
-        UploadP2PDiagnostics = eP2PDiagnosticsUpload
     }
 
     public enum SerializeMode

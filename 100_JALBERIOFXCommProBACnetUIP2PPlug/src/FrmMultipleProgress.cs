@@ -238,7 +238,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
 
             switch (State)
             {
-                case ProcedureProgressState.NotStarted://Waiting
+                case ProcedureProgressState.eWaiting://Waiting
                     dgPbar.StringColor = Color.Blue;
                     dgPbar.Value = _rsM.GetTextFromKey(eLocalization.KEY_WAITING);
                     break;
@@ -253,11 +253,11 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
                     dgPbar.StringColor = Color.Green;
                     dgPbar.Value = _rsM.GetTextFromKey(eLocalization.KEY_COMPLETED);
                     break;
-                case ProcedureProgressState.Stopped://Not Update
+                case ProcedureProgressState.eStopped://Not Update
                     dgPbar.StringColor = Color.Red;
                     dgPbar.Value = _rsM.GetTextFromKey(eLocalization.KEY_STOPPED);
                     break;
-                case ProcedureProgressState.Failed://Error
+                case ProcedureProgressState.eError://Error
                     dgPbar.StringColor = Color.Red;
                     dgPbar.Value = _rsM.GetTextFromKey(eLocalization.KEY_ERROR);
                     break;
@@ -280,7 +280,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
         {
             foreach (IP2PControllerInfo controller in _controllerInfos)
             {
-                if (!(controller == null) && controller.NetworkStatus == NetworkStatus.IS_CONNECTED)
+                if (!(controller == null) && controller.NetworkStatus == NetworkStatus.Online)
                 {
                     _DataGridAddRow(controller);
                 }
@@ -346,7 +346,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
                 // _DataGridRowSetProgress picks its row from this field, so it is moved here for
                 // each row and restored after the loop.
                 _deviceIdxInExploring = deviceIdx;
-                _DataGridRowSetProgress(_controllerInfos[deviceIdx], ProcedureProgressState.Stopped, 0);
+                _DataGridRowSetProgress(_controllerInfos[deviceIdx], ProcedureProgressState.eStopped, 0);
             }
 
             _deviceIdxInExploring = previousDeviceIdxInExploring;
@@ -451,7 +451,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
         {
             
 
-            if (e.OperationStatus == OperationStatus.SUCCESSFUL)
+            if (e.OperationStatus == OperationStatus.eSuccess)
             {
                 _exploreOkFlags[_deviceIdxInExploring] = true;
                 IP2PControllerInfo currentController = _controllerInfos[_deviceIdxInExploring];
@@ -462,7 +462,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
                 _exploreOkFlags[_deviceIdxInExploring] = false;
                 string errorReport = _rsM.GetTextFromKey(eLocalization.KEY_P2P_READING_ERROR); 
                 _SetErrorNotes(_deviceIdxInExploring, errorReport);
-                _DataGridRowSetProgress(_controllerInfos[_deviceIdxInExploring], ProcedureProgressState.Failed, 0);
+                _DataGridRowSetProgress(_controllerInfos[_deviceIdxInExploring], ProcedureProgressState.eError, 0);
             }
 
             // The index moves up before the end test; with 3 devices, the third completion makes

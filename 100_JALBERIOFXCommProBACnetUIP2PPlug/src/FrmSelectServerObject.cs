@@ -57,7 +57,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
                 return;
 
             TreeNode deviceNode = new TreeNode(controllerInfo.Name);
-            deviceNode.ImageKey = deviceNode.SelectedImageKey = JALBERIO.BACnet.Core.eBACnetObjectTypes.OBJECT_DEVICE.ToString();
+            deviceNode.ImageKey = deviceNode.SelectedImageKey = JALBERIO.BACnet.Core.eBACnetObjectTypes.Device.ToString();
             _tvServerProfile.Nodes.Add(deviceNode);
 
             foreach (IP2PObjectInfo objInfo in controllerInfo.Objects)

@@ -141,7 +141,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
             this.osProgress.NormalImage = (Image) manager.GetObject("osProgress.NormalImage");
             this.osProgress.PointImage = (Image) manager.GetObject("osProgress.PointImage");
             this.osProgress.Position = 1;
-            this.osProgress.ProgressStyle = DoubleBufferProgressBar.OSProgressStyleConstants.Marquee;
+            this.osProgress.ProgressStyle = DoubleBufferProgressBar.OSProgressStyleConstants.Continuous;
             this.osProgress.ProgressType = DoubleBufferProgressBar.OSProgressTypeConstants.Smooth;
             this.osProgress.Size = new Size(0x1f8, 0x12);
             this.osProgress.TabIndex = 0;

@@ -424,7 +424,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
 
       void _serviceCompletedEvent(object sender, ServiceEventArgs e)
       {
-         if (e.OperationStatus == OperationStatus.Aborted && AbortCompletedEvent != null)
+         if (e.OperationStatus == OperationStatus.eAbort && AbortCompletedEvent != null)
          {
             AbortCompletedEvent(this, new EventArgs());
          }

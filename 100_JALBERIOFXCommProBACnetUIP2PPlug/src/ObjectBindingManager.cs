@@ -377,8 +377,8 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
 
             TreeNode deviceNode = new TreeNode();
             deviceNode.Text = controllerInfo.Name;
-            deviceNode.ImageKey = eBACnetObjectTypes.OBJECT_DEVICE.ToString();
-            deviceNode.SelectedImageKey = eBACnetObjectTypes.OBJECT_DEVICE.ToString();
+            deviceNode.ImageKey = eBACnetObjectTypes.Device.ToString();
+            deviceNode.SelectedImageKey = eBACnetObjectTypes.Device.ToString();
 
             _clientProfile.Nodes.Add(deviceNode);
 
@@ -436,39 +436,39 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
 
             int index = 0;
 
-            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.OBJECT_ANALOG_INPUT.ToString());
-            typeNode = new TreeNode(eBACnetObjectTypes.OBJECT_ANALOG_INPUT.ToString(), index, index);
-            typeNode.Name = eBACnetObjectTypes.OBJECT_ANALOG_INPUT.ToString();
+            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.AI.ToString());
+            typeNode = new TreeNode(eBACnetObjectTypes.AI.ToString(), index, index);
+            typeNode.Name = eBACnetObjectTypes.AI.ToString();
             _categories.Add(typeNode);
 
-            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT.ToString());
-            typeNode = new TreeNode(eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT.ToString(), index, index);
-            typeNode.Name = eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT.ToString();
+            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.AO.ToString());
+            typeNode = new TreeNode(eBACnetObjectTypes.AO.ToString(), index, index);
+            typeNode.Name = eBACnetObjectTypes.AO.ToString();
             _categories.Add(typeNode);
 
-            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.OBJECT_ANALOG_VALUE.ToString());
-            typeNode = new TreeNode(eBACnetObjectTypes.OBJECT_ANALOG_VALUE.ToString(), index, index);
-            typeNode.Name = eBACnetObjectTypes.OBJECT_ANALOG_VALUE.ToString();
+            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.AV.ToString());
+            typeNode = new TreeNode(eBACnetObjectTypes.AV.ToString(), index, index);
+            typeNode.Name = eBACnetObjectTypes.AV.ToString();
             _categories.Add(typeNode);
 
-            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.OBJECT_BINARY_INPUT.ToString());
-            typeNode = new TreeNode(eBACnetObjectTypes.OBJECT_BINARY_INPUT.ToString(), index, index);
-            typeNode.Name = eBACnetObjectTypes.OBJECT_BINARY_INPUT.ToString();
+            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.BI.ToString());
+            typeNode = new TreeNode(eBACnetObjectTypes.BI.ToString(), index, index);
+            typeNode.Name = eBACnetObjectTypes.BI.ToString();
             _categories.Add(typeNode);
 
-            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.OBJECT_BINARY_OUTPUT.ToString());
-            typeNode = new TreeNode(eBACnetObjectTypes.OBJECT_BINARY_OUTPUT.ToString(), index, index);
-            typeNode.Name = eBACnetObjectTypes.OBJECT_BINARY_OUTPUT.ToString();
+            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.BO.ToString());
+            typeNode = new TreeNode(eBACnetObjectTypes.BO.ToString(), index, index);
+            typeNode.Name = eBACnetObjectTypes.BO.ToString();
             _categories.Add(typeNode);
 
-            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.OBJECT_BINARY_VALUE.ToString());
-            typeNode = new TreeNode(eBACnetObjectTypes.OBJECT_BINARY_VALUE.ToString(), index, index);
-            typeNode.Name = eBACnetObjectTypes.OBJECT_BINARY_VALUE.ToString();
+            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.BV.ToString());
+            typeNode = new TreeNode(eBACnetObjectTypes.BV.ToString(), index, index);
+            typeNode.Name = eBACnetObjectTypes.BV.ToString();
             _categories.Add(typeNode);
 
-            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE.ToString());
-            typeNode = new TreeNode(eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE.ToString(), index, index);
-            typeNode.Name = eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE.ToString();
+            index = _clientProfile.ImageList.Images.IndexOfKey(eBACnetObjectTypes.MSV.ToString());
+            typeNode = new TreeNode(eBACnetObjectTypes.MSV.ToString(), index, index);
+            typeNode.Name = eBACnetObjectTypes.MSV.ToString();
             _categories.Add(typeNode);
         }
 

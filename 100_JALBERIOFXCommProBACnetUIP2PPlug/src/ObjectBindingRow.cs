@@ -203,8 +203,8 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin {
             _modeCell = new DataGridViewComboBoxCell();
             _modeCell.DisplayStyle = DataGridViewComboBoxDisplayStyle.ComboBox;
             string[] dirList = new string[] {
-                eP2PDirection.ClientToServer.ToString(),
-                eP2PDirection.ServerToClient.ToString()
+                eP2PDirection.Push.ToString(),
+                eP2PDirection.Pull.ToString()
                 };
             _modeCell.Items.AddRange(dirList);
             if (_binding != null) {

@@ -158,35 +158,35 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
             _objectsImgList = new ImageList();
 
             // Device.
-            _objectsImgList.Images.Add (eBACnetObjectTypes.OBJECT_DEVICE.ToString(),
+            _objectsImgList.Images.Add (eBACnetObjectTypes.Device.ToString(),
                 Properties.Resources.Device);
             
             // Analog input.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_ANALOG_INPUT.ToString(), 
+            _objectsImgList.Images.Add(eBACnetObjectTypes.AI.ToString(), 
                 Properties.Resources.AI);
           
             // Analog output.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT.ToString(),
+            _objectsImgList.Images.Add(eBACnetObjectTypes.AO.ToString(),
                 Properties.Resources.AO);
            
             // Analog value.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_ANALOG_VALUE.ToString(),
+            _objectsImgList.Images.Add(eBACnetObjectTypes.AV.ToString(),
                 Properties.Resources.AV);
            
             // Binary input.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_BINARY_INPUT.ToString(),
+            _objectsImgList.Images.Add(eBACnetObjectTypes.BI.ToString(),
                 Properties.Resources.BI);
          
             // Binary output.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_BINARY_OUTPUT.ToString(),
+            _objectsImgList.Images.Add(eBACnetObjectTypes.BO.ToString(),
                 Properties.Resources.BO);
           
             // Binary value.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_BINARY_VALUE.ToString(),
+            _objectsImgList.Images.Add(eBACnetObjectTypes.BV.ToString(),
                 Properties.Resources.BV);
           
             // Multi-state value.
-            _objectsImgList.Images.Add(eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE.ToString(), 
+            _objectsImgList.Images.Add(eBACnetObjectTypes.MSV.ToString(), 
                 Properties.Resources.MSV);
 
             // Standard texts.
@@ -631,19 +631,19 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
                 case ServiceType.RemoveBinding:
                     break;
 
-                case ServiceType.ReadP2PInfo:
+                case ServiceType.eReadP2PInfos:
                     _NetworkOperationCompleted(e, _NetworkOperation.ReadP2PInfo);
                     break;
 
-                case ServiceType.DownloadP2PTable:
+                case ServiceType.eP2PDownload:
                     _NetworkOperationCompleted(e, _NetworkOperation.DownloadP2PTable);
                     break;
 
-                case ServiceType.UploadP2PTable:
+                case ServiceType.eP2PUpload:
                     _NetworkOperationCompleted(e, _NetworkOperation.UploadP2PTable);
                     break;
 
-                case ServiceType.UploadP2PDiagnostics:
+                case ServiceType.eP2PDiagnosticsUpload:
                     _NetworkOperationCompleted(e, _NetworkOperation.UploadP2PDiagnostics);
                     break;
             }
@@ -1112,7 +1112,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
         private void _ManageReadP2PInfo(ServiceEventArgs e)
         {
              // If error, go away.
-            if (e.OperationStatus != OperationStatus.SUCCESSFUL) return;
+            if (e.OperationStatus != OperationStatus.eSuccess) return;
 
             // Clear details.
             _frmDetails.ClearDetails();
@@ -1135,7 +1135,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
         private void _ManageDownloadEnd(ServiceEventArgs e)
         {
             // Check success.
-            if (e.OperationStatus != OperationStatus.SUCCESSFUL)
+            if (e.OperationStatus != OperationStatus.eSuccess)
             {
                 BACnetResourcesManager resMan = BACnetResourcesManager.Instance();
 
@@ -1165,7 +1165,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
             string msg, title;
             // On failure this returns before either view is reinitialized. The table was already
             // freed by the menu handler before the upload started.
-            if (e.OperationStatus != OperationStatus.SUCCESSFUL)
+            if (e.OperationStatus != OperationStatus.eSuccess)
             {
                 resMan = BACnetResourcesManager.Instance();
 
@@ -1195,7 +1195,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
             // Check success.
             BACnetResourcesManager resMan;
             string msg, title;
-            if (e.OperationStatus != OperationStatus.SUCCESSFUL)
+            if (e.OperationStatus != OperationStatus.eSuccess)
             {
                 resMan = BACnetResourcesManager.Instance();
 

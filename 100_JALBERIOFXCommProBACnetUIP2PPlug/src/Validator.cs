@@ -35,22 +35,22 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin {
         public static bool CheckTypes(IP2PObjectInfo clientObject, IP2PObjectInfo serverObject) {
             bool isValid = true;
             switch (clientObject.Type) {
-                case eBACnetObjectTypes.OBJECT_ANALOG_INPUT:
-                case eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT:
-                case eBACnetObjectTypes.OBJECT_ANALOG_VALUE:
-                    isValid &= (serverObject.Type == eBACnetObjectTypes.OBJECT_ANALOG_INPUT ||
-                                serverObject.Type == eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT ||
-                                serverObject.Type == eBACnetObjectTypes.OBJECT_ANALOG_VALUE);
+                case eBACnetObjectTypes.AI:
+                case eBACnetObjectTypes.AO:
+                case eBACnetObjectTypes.AV:
+                    isValid &= (serverObject.Type == eBACnetObjectTypes.AI ||
+                                serverObject.Type == eBACnetObjectTypes.AO ||
+                                serverObject.Type == eBACnetObjectTypes.AV);
                     break;
-                case eBACnetObjectTypes.OBJECT_BINARY_INPUT:
-                case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT:
-                case eBACnetObjectTypes.OBJECT_BINARY_VALUE:
-                    isValid &= (serverObject.Type == eBACnetObjectTypes.OBJECT_BINARY_INPUT ||
-                                serverObject.Type == eBACnetObjectTypes.OBJECT_BINARY_OUTPUT ||
-                                serverObject.Type == eBACnetObjectTypes.OBJECT_BINARY_VALUE);
+                case eBACnetObjectTypes.BI:
+                case eBACnetObjectTypes.BO:
+                case eBACnetObjectTypes.BV:
+                    isValid &= (serverObject.Type == eBACnetObjectTypes.BI ||
+                                serverObject.Type == eBACnetObjectTypes.BO ||
+                                serverObject.Type == eBACnetObjectTypes.BV);
                     break;
-                case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE:
-                    isValid &= (serverObject.Type == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE);
+                case eBACnetObjectTypes.MSV:
+                    isValid &= (serverObject.Type == eBACnetObjectTypes.MSV);
                     break;
 
                 default:
@@ -68,7 +68,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin {
         /// <returns>True if units compatible.</returns>
         public static bool CheckUnits(IP2PObjectInfo clientObject, IP2PObjectInfo serverObject) {
             bool isValid = true;
-            if (clientObject.Type == eBACnetObjectTypes.OBJECT_ANALOG_INPUT || clientObject.Type == eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT || clientObject.Type == eBACnetObjectTypes.OBJECT_ANALOG_VALUE) {
+            if (clientObject.Type == eBACnetObjectTypes.AI || clientObject.Type == eBACnetObjectTypes.AO || clientObject.Type == eBACnetObjectTypes.AV) {
                 // A units value that is not an integer makes the pair invalid rather than
                 // throwing.
                 try {
@@ -107,7 +107,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin {
         /// <returns>True if both object are not multi state value or have the same number of states.</returns>
         public static bool CheckNumberOfStates(IP2PObjectInfo clientObject, IP2PObjectInfo serverObject) {
             bool isValid = true;
-            if (clientObject.Type == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE && serverObject.Type == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE) {
+            if (clientObject.Type == eBACnetObjectTypes.MSV && serverObject.Type == eBACnetObjectTypes.MSV) {
                 int clientNumState = 0;
                 int serverNumState = 0;
                 foreach (IP2PPropertyInfo prop in clientObject.Properties) {

@@ -16,7 +16,7 @@ namespace JALBERIO.FXCommProN2.Client
 		public static eBaudRate BaudRateFromInt (int intBaudRate)
         {
             // MaxCount is the result when no enumeration name matches.
-            eBaudRate commProBaudRate = eBaudRate.MaxCount;
+            eBaudRate commProBaudRate = eBaudRate.Unknown;
 
             try
             {

@@ -38,11 +38,11 @@ namespace JALBERIO.FXCommProN2.Client
             INetworkItem _item;
             if (isPermanent)
             {
-                _item = _profileFactory.CreateNetworkItem(eStorageType.PERMANENT, name, type, direction);
+                _item = _profileFactory.CreateNetworkItem(eStorageType.Permanent, name, type, direction);
             }
             else
             {
-                _item = _profileFactory.CreateNetworkItem(eStorageType.VOLATILE, name, type, direction);
+                _item = _profileFactory.CreateNetworkItem(eStorageType.Volatile, name, type, direction);
             }
             _item.Key = key;
             _item.ExportIndex = exportIndex;

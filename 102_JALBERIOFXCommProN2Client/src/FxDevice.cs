@@ -728,11 +728,11 @@ namespace JALBERIO.FXCommProN2.Client
             // English.
             if (_networkDevice.Status.UoMSetFlag == true)
             {
-                _measureSystem = JALBERIO.Common.UoM.eMeasureSystem.Metric;
+                _measureSystem = JALBERIO.Common.UoM.eMeasureSystem.SI;
             }
             else
             {
-                _measureSystem = JALBERIO.Common.UoM.eMeasureSystem.English;
+                _measureSystem = JALBERIO.Common.UoM.eMeasureSystem.US;
             }
         }
 

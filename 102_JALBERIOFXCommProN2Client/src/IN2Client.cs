@@ -311,14 +311,6 @@ namespace JALBERIO.FXCommProN2.Client
 		eApplicationIdMismatch,
 		eFamilyIdMismatch,
 		eDeviceInconsistent,
-
-		// Members the callers use under these names.
-		Success = eDeviceSuccessLoaded,
-		DeviceNotFound = eDeviceNotFound,
-		DeviceIdMismatch = eDeviceIdMismatch,
-		ApplicationIdMismatch = eApplicationIdMismatch,
-		FamilyIdMismatch = eFamilyIdMismatch,
-		DeviceInconsistent = eDeviceInconsistent
 	}
 	#endregion
 
@@ -350,16 +342,6 @@ namespace JALBERIO.FXCommProN2.Client
 		DialUpConnection,
 
 		// Members the callers use under these names.
-		NullValue = N2Connection,
-		N2Ethernet = N2Connection,
-		N2Direct = DirectConnection,
-		DirectIP = DirectConnection,
-		DISPLAY = DisplayRemoteConnection,
-		N2NetDisplay = DisplayRemoteConnection,
-		Usb = DisplayRemoteConnection,
-		Modem = DialUpConnection,
-		N2Modem = DialUpConnection,
-		ConnectionType_Modem = DialUpConnection,
 		Ethernet = 4
 	}
 
@@ -382,14 +364,6 @@ namespace JALBERIO.FXCommProN2.Client
 		DirectConnection = 8,
 		DialUp = 10,
 		PassThrough = 12,
-
-		// Members the callers use under these names.
-		N2OPEN = Fast,
-		Default = Fast,
-		OpenNormal = Medium,
-		OpenMedium = DialUp,
-		Long = Slow,
-		NetworkTimeout_10_LowTo = DialUp
 	}
 
 	/// <summary>

@@ -701,12 +701,12 @@ namespace JALBERIO.FXCommProN2.Client
                                 {
                                     // Devices[0] is read without a count check, so an open
                                     // interface with an empty device list throws here.
-                                    if (eachNetIface.Devices[0].PhysicalMedium == N2PhysicalMedium.Directed)
+                                    if (eachNetIface.Devices[0].PhysicalMedium == N2PhysicalMedium.N2oRS485)
                                     {
                                         if (handlerOperationResultEvent != null)
                                             handlerOperationResultEvent(this, wea);
                                     }
-                                    if (eachNetIface.Devices[0].PhysicalMedium == N2PhysicalMedium.IP)
+                                    if (eachNetIface.Devices[0].PhysicalMedium == N2PhysicalMedium.N2oNullModem)
                                     {
                                         if (eachNetIface.IsConnected)
                                         {
@@ -726,12 +726,12 @@ namespace JALBERIO.FXCommProN2.Client
                             {
                                 if (eachNetIface.IsOpened)
                                 {
-                                    if (eachNetIface.Devices[0].PhysicalMedium == N2PhysicalMedium.Directed)
+                                    if (eachNetIface.Devices[0].PhysicalMedium == N2PhysicalMedium.N2oRS485)
                                     {
                                         if (handlerOperationResultEvent != null)
                                             handlerOperationResultEvent(this, wea);
                                     }
-                                    if (eachNetIface.Devices[0].PhysicalMedium == N2PhysicalMedium.IP)
+                                    if (eachNetIface.Devices[0].PhysicalMedium == N2PhysicalMedium.N2oNullModem)
                                     {
                                         if (eachNetIface.IsConnected)
                                         {
@@ -1378,10 +1378,10 @@ namespace JALBERIO.FXCommProN2.Client
 
                     switch (eachIface.Devices[0].PhysicalMedium)
                     {
-                        case N2PhysicalMedium.Directed:
+                        case N2PhysicalMedium.N2oRS485:
                             break;
 
-                        case N2PhysicalMedium.IP:
+                        case N2PhysicalMedium.N2oNullModem:
                             if (Result == ProcedureResult.Success)
                             {
                                 // After a successful download over IP, the link is reopened and
@@ -1392,7 +1392,7 @@ namespace JALBERIO.FXCommProN2.Client
                                 try
                                 {
                                     N2DeviceStatus status = eachIface.Devices[0].ReadStatus();
-                                    if (status.RunMode != N2DeviceStatus.eRunMode.Running)
+                                    if (status.RunMode != N2DeviceStatus.eRunMode.WORKING)
                                     {
                                         StartProtectionTimer(5);
                                         do
@@ -1401,7 +1401,7 @@ namespace JALBERIO.FXCommProN2.Client
                                             {
                                                 status = eachIface.Devices[0].ReadStatus();
                                                 eachIface.Devices[0].Status = status;
-                                                if (status.RunMode == N2DeviceStatus.eRunMode.Running)
+                                                if (status.RunMode == N2DeviceStatus.eRunMode.WORKING)
                                                 {
                                                     KillProtectionTimer();
                                                     break;
@@ -1429,7 +1429,7 @@ namespace JALBERIO.FXCommProN2.Client
 
                         // On switched media the connection is reported as closed after the
                         // download.
-                        case N2PhysicalMedium.Switched:
+                        case N2PhysicalMedium.N2oDialUpModem:
                             if (handlerConnectionStatusChangedEvent != null)
                             {
                                 ConnectionStatusChangedEventArgs csce = new ConnectionStatusChangedEventArgs(eachIface, eConnectionStatusChanged.Closed);

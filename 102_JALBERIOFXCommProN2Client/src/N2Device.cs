@@ -693,7 +693,7 @@ namespace JALBERIO.FXCommProN2.Client
                             if (!pollDevice.UoMSetFlag)
                             {
                                 //The device's UoM flag is not set thus the measurement system is read from the MSX program (via PollDevice)
-                                ((FxDevice)this)._measureSystem = JALBERIO.Common.UoM.eMeasureSystem.English; //0x00 English Units - see FAN5284621
+                                ((FxDevice)this)._measureSystem = JALBERIO.Common.UoM.eMeasureSystem.US; //0x00 English Units - see FAN5284621
                             }
                             else
                             {

@@ -104,19 +104,19 @@ namespace JALBERIO.FXCommProN2.Client
                 switch (line)
                 {
                     case ANALOG_INPUTS_SESSION_BEGINNING:
-                        _BuildRegion((int)eN2Type.Analog_In);
+                        _BuildRegion((int)eN2Type.Region_1);
                         break;
 
                     case BINARY_INPUTS_SESSION_BEGINNING:
-                        _BuildRegion((int)eN2Type.Digital_In);
+                        _BuildRegion((int)eN2Type.Region_2);
                         break;
 
                     case ANALOG_OUTPUTS_SESSION_BEGINNING:
-                        _BuildRegion((int)eN2Type.Analog_Out);
+                        _BuildRegion((int)eN2Type.Region_3);
                         break;
 
                     case BINARY_OUTPUTS_SESSION_BEGINNING:
-                        _BuildRegion((int)eN2Type.Digital_Out);
+                        _BuildRegion((int)eN2Type.Region_4);
                         break;
 
                     // The parameters section holds ADF, ADI and BD points mixed together. They are
@@ -185,21 +185,21 @@ namespace JALBERIO.FXCommProN2.Client
                                         {
                                             case "ADF":
 
-                                                point.SetRegionIndex((int)eN2Type.Analog_DefaultFloating_In);
+                                                point.SetRegionIndex((int)eN2Type.Region_5);
 
                                                 pointsADF.Add(point as ICommProN2Point);
                                                 break;
 
                                             case "ADI":
 
-                                                point.SetRegionIndex((int)eN2Type.Analog_DefaultInteger_In);
+                                                point.SetRegionIndex((int)eN2Type.Region_6);
 
                                                 pointsADI.Add(point as ICommProN2Point);
                                                 break;
 
                                             case "BD":
 
-                                                point.SetRegionIndex((int)eN2Type.Binary_Default_In);
+                                                point.SetRegionIndex((int)eN2Type.Region_7);
 
                                                 pointsBD.Add(point as ICommProN2Point);
                                                 break;
@@ -228,19 +228,19 @@ namespace JALBERIO.FXCommProN2.Client
                                         {
                                             case "ADF":
 
-                                                point.SetRegionIndex((int)eN2Type.Analog_DefaultFloating_In);
+                                                point.SetRegionIndex((int)eN2Type.Region_5);
 
                                                 pointsADF.Add(point as ICommProN2Point);
                                                 break;
 
                                             case "ADI":
-                                                point.SetRegionIndex((int)eN2Type.Analog_DefaultInteger_In);
+                                                point.SetRegionIndex((int)eN2Type.Region_6);
 
                                                 pointsADI.Add(point as ICommProN2Point);
                                                 break;
 
                                             case "BD":
-                                                point.SetRegionIndex((int)eN2Type.Binary_Default_In);
+                                                point.SetRegionIndex((int)eN2Type.Region_7);
 
                                                 pointsBD.Add(point as ICommProN2Point);
                                                 break;
@@ -257,21 +257,21 @@ namespace JALBERIO.FXCommProN2.Client
                         {
                             // Regions are added only when they hold points. This keeps an empty
                             // region out of the profile.
-                            _region = new PRNRegion((int)eN2Type.Analog_DefaultFloating_In, pointsADF);
+                            _region = new PRNRegion((int)eN2Type.Region_5, pointsADF);
                             _regions.Add(_region as ICommProN2Region);
                         }
 
                         //region analog points integer
                         if (pointsADI.Count > 0)
                         {
-                            _region = new PRNRegion((int)eN2Type.Analog_DefaultInteger_In, pointsADI);
+                            _region = new PRNRegion((int)eN2Type.Region_6, pointsADI);
                             _regions.Add(_region as ICommProN2Region);
                         }
 
                         //region binary points
                         if (pointsBD.Count > 0)
                         {
-                            _region = new PRNRegion((int)eN2Type.Binary_Default_In, pointsBD);
+                            _region = new PRNRegion((int)eN2Type.Region_7, pointsBD);
                             _regions.Add(_region as ICommProN2Region);
                         }
 

@@ -26,25 +26,25 @@ namespace JALBERIO.FXCommProN2.Client
 
             switch (_regionIndex)
             {
-                case (int)eN2Type.Analog_In:
+                case (int)eN2Type.Region_1:
                     _regionTag = "AI";
                     break;
-                case (int)eN2Type.Digital_In:
+                case (int)eN2Type.Region_2:
                     _regionTag = "BI";
                     break;
-                case (int)eN2Type.Analog_Out:
+                case (int)eN2Type.Region_3:
                     _regionTag = "AO";
                     break;
-                case (int)eN2Type.Digital_Out:
+                case (int)eN2Type.Region_4:
                     _regionTag = "BO";
                     break;
-                case (int)eN2Type.Analog_DefaultFloating_In:
+                case (int)eN2Type.Region_5:
                     _regionTag = "ADF";
                     break;
-                case (int)eN2Type.Analog_DefaultInteger_In:
+                case (int)eN2Type.Region_6:
                     _regionTag = "ADI";
                     break;
-                case (int)eN2Type.Binary_Default_In:
+                case (int)eN2Type.Region_7:
                     _regionTag = "BD";
                     break;
             }

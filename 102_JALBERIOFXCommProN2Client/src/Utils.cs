@@ -545,16 +545,16 @@ namespace JALBERIO.FXCommProN2.Client
 
             switch (BufferSize)
             {
-                case eBufferLength.BuffLen_32:
+                case eBufferLength.BufferLength_32:
                     iBufferSize = 32;
                     break;
-                case eBufferLength.BuffLen_128:
+                case eBufferLength.BufferLength_128:
                     iBufferSize = 128;
                     break;
-                case eBufferLength.BuffLen_256:
+                case eBufferLength.BufferLength_256:
                     iBufferSize = 256;
                     break;
-                case eBufferLength.BuffLen_512:
+                case eBufferLength.BufferLength_512:
                     iBufferSize = 512;
                     break;
             }
@@ -572,16 +572,16 @@ namespace JALBERIO.FXCommProN2.Client
             switch (iBufLen)
             {
                 case 32:
-                    BufferSize = eBufferLength.BuffLen_32;
+                    BufferSize = eBufferLength.BufferLength_32;
                     break;
                 case 128:
-                    BufferSize = eBufferLength.BuffLen_128;
+                    BufferSize = eBufferLength.BufferLength_128;
                     break;
                 case 256:
-                    BufferSize = eBufferLength.BuffLen_256;
+                    BufferSize = eBufferLength.BufferLength_256;
                     break;
                 case 512:
-                    BufferSize = eBufferLength.BuffLen_512;
+                    BufferSize = eBufferLength.BufferLength_512;
                     break;
             }
             return BufferSize;

@@ -9,7 +9,6 @@ namespace JALBERIO.FXCommProN2.Client
         NoProfile,
 
         // Members the callers use under these names.
-        ProfileMismatch = ApplicationID_Mismatch,
         MismatchedFamilyTypeAndId = 2
     }
 }

@@ -11,8 +11,5 @@ namespace JALBERIO.FXCommProN2.Client
         Unused_002 = 3,
         TrendArea = 4,
         EventArea = 5,
-
-        // Members the callers use under these names.
-        ZippedApplication = ZippedArea
     }
 }

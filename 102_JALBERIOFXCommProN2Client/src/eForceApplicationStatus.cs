@@ -8,9 +8,5 @@ namespace JALBERIO.FXCommProN2.Client
         Stop,
         Start,
         Load,
-
-        // Members the callers use under these names.
-        Application = Start,
-        Bootstrap = Stop
     }
 }

@@ -11,14 +11,5 @@ namespace JALBERIO.FXCommProN2.Client
         Trend = 4,
         Event = 5,
         Firmware = 6,
-
-        // Members the callers use under these names.
-        APPLICATION = Application,
-        COMM = CommProSkin,
-        DESIGN = BuilderExpressSkin,
-        KERNEL = Firmware,
-        FILE_ID_WORDS_APPLICATION = Application,
-        FILE_ID_WORDS_SKIN_COMM_PRO = CommProSkin,
-        FILE_ID_WORDS_SKIN_XPRESS = BuilderExpressSkin
     }
 }

@@ -11,8 +11,5 @@ namespace JALBERIO.FXCommProN2.Client
         KEY_NET_ERROR_FAIL_DISCONNECT,
         KEY_NET_ERROR_FAIL_DIR_CONN,
         KEY_NET_ERROR_FAIL_DIALUP_CONN,
-
-        // Members the callers use under these names.
-        eNetworkError_Connection_Fail = KEY_NET_ERROR_FAIL_CONNECT
     }
 }

@@ -8,9 +8,5 @@ namespace JALBERIO.FXCommProN2.Client
         Permanent = 0,
         Volatile = 1,
         Unknown = 2,
-
-        // Members the callers use under these names.
-        Nonvolatile = Permanent,
-        NotPermanent = Volatile
     }
 }

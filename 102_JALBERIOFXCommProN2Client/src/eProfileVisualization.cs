@@ -7,10 +7,5 @@ namespace JALBERIO.FXCommProN2.Client
     {
         ByRegion = 0,
         ByType = 1,
-
-        // Members the callers use under these names.
-        ByPointType = ByType,
-        GroupByRegion = ByRegion,
-        GroupByType = ByType
     }
 }

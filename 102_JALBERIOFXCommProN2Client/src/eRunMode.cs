@@ -9,12 +9,5 @@ namespace JALBERIO.FXCommProN2.Client
         BUSY,
         INIT,
         WORKING,
-
-        // Members the callers use under these names.
-        Offline = IDLE,
-        Hold = IDLE,
-        Run = WORKING,
-        R = WORKING,
-        Application = WORKING
     }
 }

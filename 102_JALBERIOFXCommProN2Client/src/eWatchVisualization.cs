@@ -9,9 +9,5 @@ namespace JALBERIO.FXCommProN2.Client
         Standard = 1,
         Template = 2,
         Both = 3,
-
-        // Members the callers use under these names.
-        Std = Standard,
-        StandardAndTemplate = Both
     }
 }

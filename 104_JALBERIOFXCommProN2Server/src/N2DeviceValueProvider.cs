@@ -488,35 +488,35 @@ namespace JALBERIO.FXCommProN2.Server
             switch (regionIndex)
             {
                 case 1: // Region No Command 0x73
-                    nType = Common.Types.eN2Type.analog;
+                    nType = Common.Types.eN2Type.Region_1;
                     break;
 
                 case 2: // Region No Command 0x33
-                    nType = Common.Types.eN2Type.binary;
+                    nType = Common.Types.eN2Type.Region_2;
                     break;
 
                 case 3: // Region No Command 0xF7
-                    nType = Common.Types.eN2Type.multi;
+                    nType = Common.Types.eN2Type.Region_3;
                     break;
 
                 case 4: // Region No Command 0x83
-                    nType = Common.Types.eN2Type.pulseAccum;
+                    nType = Common.Types.eN2Type.Region_4;
                     break;
 
                 case 5: // Region No Command 0xD4
-                    nType = Common.Types.eN2Type.genericAccum;
+                    nType = Common.Types.eN2Type.Region_5;
                     break;
 
                 case 6: // Region No Command 0xC7
-                    nType = Common.Types.eN2Type.trend;
+                    nType = Common.Types.eN2Type.Region_6;
                     break;
 
                 case 7:	// Sequence control
-                    nType = Common.Types.eN2Type.sequence;
+                    nType = Common.Types.eN2Type.Region_7;
                     break;
 
                 case 255: // Extended Command 0xB007
-                    nType = Common.Types.eN2Type.extend;
+                    nType = Common.Types.eN2Type.N2_ARRAY;
                     break;
                 default:
                     throw new System.ApplicationException("unexpected region number");

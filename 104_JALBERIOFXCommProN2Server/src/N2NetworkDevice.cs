@@ -128,7 +128,7 @@ namespace JALBERIO.FXCommProN2.Server
         /// <summary>
         /// Buffer length of the device (used for FX devices that can accept messages larger than 255 bytes).
         /// </summary>
-        private eBufferLength _CurrentBufferLength = eBufferLength.standardLenght;
+        private eBufferLength _CurrentBufferLength = eBufferLength.BufferLength_32;
 
         /// <summary>
         /// Initialize a new instance o the N2NetworkDevice

@@ -27,18 +27,6 @@ namespace JALBERIO.FXCommProN2.Server {
             /// Device is operational.
             /// </summary>
             WORKING = 0x03,
-
-            // Members the callers use under these names.
-            Offline = IDLE,
-            Unknown = IDLE,
-            Bootloader = IDLE,
-            APPLICATION = BUSY,
-            DOWNLOAD = BUSY,
-            RESTARTED = INIT,
-            RUN = WORKING,
-            Running = WORKING,
-            Execute = WORKING,
-            Configured = WORKING
         }
         #endregion
 

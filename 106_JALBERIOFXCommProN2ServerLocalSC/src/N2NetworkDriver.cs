@@ -218,7 +218,7 @@ public class N2NetworkDriver: IN2NetworkDriver, IDisposable
 		options = 0;
 		if (comLinks[interfaceIndex].IsConnected)
 		{
-			options = options | NetworkInterfaceOption.N2InterfaceConnected;
+			options = options | NetworkInterfaceOption.IS_CONNECTED;
 		}
 		return 0;
 	}

@@ -119,7 +119,7 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 		{
 			comPort.ReadTimeout = SHORT_AT_CMD_TIMEOUT;
 			rxBuffer = new RxBuffer(this);
-			physicalMedium = N2PhysicalMedium.NONE;
+			physicalMedium = N2PhysicalMedium.N2oRS485;
 		}
 
 		public System.Boolean IsConnected
@@ -196,7 +196,7 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 				if (IsConnected)
 				{
 					escapeN2GWMode();
-					if (physicalMedium == N2PhysicalMedium.MODEM)
+					if (physicalMedium == N2PhysicalMedium.N2oDialUpModem)
 					{
 						hangUp();
 						disableSignalMonitoring();
@@ -206,7 +206,7 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 				}
 				// Reset even when not connected, so a failed Connect does not leave a stale
 				// medium.
-				physicalMedium = N2PhysicalMedium.NONE;
+				physicalMedium = N2PhysicalMedium.N2oRS485;
 				return 0;
 			}
 		}
@@ -388,7 +388,7 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 					if (errorCode == 0)
 					{
 						enableSignalMonitoring();
-						physicalMedium = N2PhysicalMedium.MODEM;
+						physicalMedium = N2PhysicalMedium.N2oDialUpModem;
 					}
 				}
 				if (errorCode == 0)
@@ -397,7 +397,7 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 					comPort.RtsEnable = true;
 					// Set to DIRECT here even after a dial; the final medium is chosen below from
 					// whether signal monitoring is on.
-					physicalMedium = N2PhysicalMedium.DIRECT;
+					physicalMedium = N2PhysicalMedium.N2oNullModem;
 					errorCode = enterN2GWMode();
 				}
 				// A password is sent only when a user is also given.
@@ -413,9 +413,9 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 				{
 					bConnected = true;
 					if (bSignalMonitoringEnabled)
-						physicalMedium = N2PhysicalMedium.MODEM;
+						physicalMedium = N2PhysicalMedium.N2oDialUpModem;
 					else
-						physicalMedium = N2PhysicalMedium.DIRECT;
+						physicalMedium = N2PhysicalMedium.N2oNullModem;
 				}
 				else
 				{
@@ -741,7 +741,7 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 				}
 				else if (f != null)
 				{
-					f(this, new LinkEventArgs(JALBERIO.FXCommProN2.Server.Interfaces.LinkEvent.INT_CHAR_RECEIVED));
+					f(this, new LinkEventArgs(JALBERIO.FXCommProN2.Server.Interfaces.LinkEvent.DATA_AVAILABLE));
 				}
 			}
 			else
@@ -912,7 +912,7 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 				disableSignalMonitoring();
 				bConnected = false;
 				if (f != null)
-					f(this, new LinkEventArgs(JALBERIO.FXCommProN2.Server.Interfaces.LinkEvent.INT_DCD));
+					f(this, new LinkEventArgs(JALBERIO.FXCommProN2.Server.Interfaces.LinkEvent.LINK_DROPPED));
 			}
 		}
 	}

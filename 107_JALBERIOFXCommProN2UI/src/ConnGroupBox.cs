@@ -181,7 +181,7 @@ namespace JALBERIO.FXCommProN2.UI
             // constructor must stay in the same order as that enum's values.
             ConnectionType conntype = (ConnectionType)_cbConnType.SelectedIndex;
 
-            if (conntype == ConnectionType.DISPLAY)
+            if (conntype == ConnectionType.DisplayRemoteConnection)
             {
                 // Display connections always go back to the first baud rate before the list is
                 // locked, so BaudRate reads 0 for them.

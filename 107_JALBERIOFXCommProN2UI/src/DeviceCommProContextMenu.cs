@@ -109,16 +109,16 @@ namespace JALBERIO.FXCommProN2.UI
                 // The loop stops at the first device that qualifies, so the whole selection gets
                 // at most one download entry. Both the IOM and the NCM operation produce an entry
                 // named with the NCM key, and the handler maps both to DownloadStdApplication.
-                if (dev.SupportedOperations.Contains(eKeyDeviceOperation.CM_DEV_DOWNLOAD_IOM_APP)
-                    || dev.SupportedOperations.Contains(eKeyDeviceOperation.CM_DEV_DOWNLOAD_NCM_APP))
+                if (dev.SupportedOperations.Contains(eKeyDeviceOperation.KEY_STD_DOWNLOAD_APPLICATION)
+                    || dev.SupportedOperations.Contains(eKeyDeviceOperation.KEY_FTP_DOWNLOAD_APPLICATION))
                 {
                     // IOM devices get the download entry only when the constructor flag allows it.
                     // Devices of any other family always get it.
                     if (!Utils.IsIOMDevice((dev as IFxDevice).FamilyID) || _enableIomAppDownload)
                     {
                         tsMnu = new ToolStripMenuItem();
-                        tsMnu.Name = eKeyDeviceOperation.CM_DEV_DOWNLOAD_NCM_APP.ToString();
-                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.CM_DEV_DOWNLOAD_NCM_APP.ToString());
+                        tsMnu.Name = eKeyDeviceOperation.KEY_FTP_DOWNLOAD_APPLICATION.ToString();
+                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.KEY_FTP_DOWNLOAD_APPLICATION.ToString());
                         tsMnu.Image = JALBERIO.FXCommProN2.UI.Properties.Resources.Download;
 
                         // The enabled state follows the first selected device only, even when a
@@ -143,8 +143,8 @@ namespace JALBERIO.FXCommProN2.UI
             {
                 // Download entries were already handled by the loop above. Skipping them here
                 // keeps them from being added twice.
-                if (DeviceOperation == eKeyDeviceOperation.CM_DEV_DOWNLOAD_IOM_APP
-                    || DeviceOperation == eKeyDeviceOperation.CM_DEV_DOWNLOAD_NCM_APP)
+                if (DeviceOperation == eKeyDeviceOperation.KEY_STD_DOWNLOAD_APPLICATION
+                    || DeviceOperation == eKeyDeviceOperation.KEY_FTP_DOWNLOAD_APPLICATION)
                     continue;
 
 
@@ -154,19 +154,19 @@ namespace JALBERIO.FXCommProN2.UI
                 switch (DeviceOperation)
                 {
 
-                    case eKeyDeviceOperation.CM_DEV_DOWNLOAD_FW:
+                    case eKeyDeviceOperation.KEY_DOWNLOAD_FW:
                         // Firmware download is offered only for a matched selection and only on a
                         // DirectIP connection. For a mixed selection or another connection type,
                         // the entry is omitted rather than disabled.
                         if (!bAreAllSelectedDevicesMatched)
                             continue;
 
-                        if (_connType != ConnectionType.DirectIP)
+                        if (_connType != ConnectionType.DirectConnection)
                             continue;
 
                         tsMnu = new ToolStripMenuItem();
-                        tsMnu.Name = eKeyDeviceOperation.CM_DEV_DOWNLOAD_FW.ToString();
-                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.CM_DEV_DOWNLOAD_FW.ToString());
+                        tsMnu.Name = eKeyDeviceOperation.KEY_DOWNLOAD_FW.ToString();
+                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.KEY_DOWNLOAD_FW.ToString());
                         tsMnu.Image = JALBERIO.FXCommProN2.UI.Properties.Resources.Download;
 
                         if (_DeviceList[0].NetworkStatus == NetworkStatus.Online)
@@ -176,7 +176,7 @@ namespace JALBERIO.FXCommProN2.UI
 
                         continue;
 
-                    case eKeyDeviceOperation.CM_DEV_UPLOAD_APP:
+                    case eKeyDeviceOperation.KEY_UPLOAD_APPLICATION:
                         // The order of these conditions matters. The consistency check must run
                         // before the FileSystem accesses and IsFileTypeSupportedByWholeDevices,
                         // because that method casts every device to IFxDevice. Upload is limited
@@ -189,8 +189,8 @@ namespace JALBERIO.FXCommProN2.UI
                             continue;
 
                         tsMnu = new ToolStripMenuItem();
-                        tsMnu.Name = eKeyDeviceOperation.CM_DEV_UPLOAD_APP.ToString();
-                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.CM_DEV_UPLOAD_APP.ToString());
+                        tsMnu.Name = eKeyDeviceOperation.KEY_UPLOAD_APPLICATION.ToString();
+                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.KEY_UPLOAD_APPLICATION.ToString());
                         tsMnu.Image = JALBERIO.FXCommProN2.UI.Properties.Resources.Upload;
 
                         if (_DeviceList[0].NetworkStatus == NetworkStatus.Online)
@@ -203,7 +203,7 @@ namespace JALBERIO.FXCommProN2.UI
 
                         continue;
 
-                    case eKeyDeviceOperation.CM_DEV_APP:
+                    case eKeyDeviceOperation.KEY_FORCE_APPLICATION_STATUS:
 
                         // tsMnu is reset so that a run mode other than Hold or Run leaves it null.
                         // Without this, the item left over from a previous case would be added
@@ -245,7 +245,7 @@ namespace JALBERIO.FXCommProN2.UI
                             // mode. Hold offers Start, and Run offers Stop.
                             switch ((_DeviceList[0] as IFxDevice).FxStatus)
                             {
-                                case eRunMode.Hold:
+                                case eRunMode.IDLE:
                                     tsMnu = new ToolStripMenuItem();
                                     tsMnu.Name = eDeviceCtxMenuUiOPerations.KEY_CM_DEV_START_APP.ToString();
                                     tsMnu.Text = Utils.GetTextFromKey(_rsM, eDeviceCtxMenuUiOPerations.KEY_CM_DEV_START_APP.ToString());
@@ -260,7 +260,7 @@ namespace JALBERIO.FXCommProN2.UI
                                     break;
 
 
-                                case eRunMode.Run:
+                                case eRunMode.WORKING:
                                     tsMnu = new ToolStripMenuItem();
                                     tsMnu.Name = eDeviceCtxMenuUiOPerations.KEY_CM_DEV_STOP_APP.ToString();
                                     tsMnu.Text = Utils.GetTextFromKey(_rsM, eDeviceCtxMenuUiOPerations.KEY_CM_DEV_STOP_APP.ToString());
@@ -288,11 +288,11 @@ namespace JALBERIO.FXCommProN2.UI
 
                         continue;
 
-                    case eKeyDeviceOperation.CM_DEV_TREND:
+                    case eKeyDeviceOperation.KEY_TREND_UPLOAD:
 
                         tsMnu = new ToolStripMenuItem();
-                        tsMnu.Name = eKeyDeviceOperation.CM_DEV_TREND.ToString();
-                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.CM_DEV_TREND.ToString());
+                        tsMnu.Name = eKeyDeviceOperation.KEY_TREND_UPLOAD.ToString();
+                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.KEY_TREND_UPLOAD.ToString());
                         tsMnu.Image = JALBERIO.FXCommProN2.UI.Properties.Resources.Upload;
 
                         // Unlike the other entries, this one is always clickable, whatever the
@@ -303,11 +303,11 @@ namespace JALBERIO.FXCommProN2.UI
 
                         continue;
 
-                    case eKeyDeviceOperation.CM_DEV_SEND_TIMESYNCH:
+                    case eKeyDeviceOperation.KEY_TIME_SYNC:
 
                         tsMnu = new ToolStripMenuItem();
-                        tsMnu.Name = eKeyDeviceOperation.CM_DEV_SEND_TIMESYNCH.ToString();
-                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.CM_DEV_SEND_TIMESYNCH.ToString());
+                        tsMnu.Name = eKeyDeviceOperation.KEY_TIME_SYNC.ToString();
+                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.KEY_TIME_SYNC.ToString());
                         tsMnu.Image = JALBERIO.FXCommProN2.UI.Properties.Resources.history;
 
                         // Time sync stays visible but is disabled for offline devices, slave
@@ -326,7 +326,7 @@ namespace JALBERIO.FXCommProN2.UI
 
                     // This case adds no item itself. It only sets a flag, and the graphic
                     // commissioning item is added later at top level, outside the trend group.
-                    case eKeyDeviceOperation.CM_DEV_SHOW_TREND:
+                    case eKeyDeviceOperation.KEY_GRAPHIC_COMMISSIONING:
 
                         // Disabled TREND in the context menu when user selects more than one device
                         if (_bOneDeviceSelected == true && (_DeviceList[0] is IFxDevice) == true && _DeviceList[0].IsExplored == true && !(_DeviceList[0].N2Profile is IPRNCommProN2Profile))
@@ -334,15 +334,15 @@ namespace JALBERIO.FXCommProN2.UI
 
                         continue;
 
-                    case eKeyDeviceOperation.CM_DEV_OPEN_SUBNET:
+                    case eKeyDeviceOperation.KEY_SUBNET_OPEN:
                         // Subnet entries need exactly one master device. With more than one device
                         // selected, they are omitted.
                         if (_bOneDeviceSelected != true || (_DeviceList[0] is IFxMasterDevice) != true)
                             continue;
 
                         tsMnu = new ToolStripMenuItem();
-                        tsMnu.Name = eKeyDeviceOperation.CM_DEV_OPEN_SUBNET.ToString();
-                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.CM_DEV_OPEN_SUBNET.ToString());
+                        tsMnu.Name = eKeyDeviceOperation.KEY_SUBNET_OPEN.ToString();
+                        tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.KEY_SUBNET_OPEN.ToString());
                         tsMnu.Image = JALBERIO.FXCommProN2.UI.Properties.Resources.search;
 
                         if (_DeviceList[0].NetworkStatus == NetworkStatus.Online
@@ -356,20 +356,20 @@ namespace JALBERIO.FXCommProN2.UI
 
                         continue;
 
-                    case eKeyDeviceOperation.CM_DEV_CLOSE_SUBNET:
+                    case eKeyDeviceOperation.KEY_SUBNET_CLOSE:
                         if (_bOneDeviceSelected == true && (_DeviceList[0] is IFxMasterDevice) == true)
                         {
                             tsMnu = new ToolStripMenuItem();
-                            tsMnu.Name = eKeyDeviceOperation.CM_DEV_CLOSE_SUBNET.ToString();
-                            tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.CM_DEV_CLOSE_SUBNET.ToString());
+                            tsMnu.Name = eKeyDeviceOperation.KEY_SUBNET_CLOSE.ToString();
+                            tsMnu.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.KEY_SUBNET_CLOSE.ToString());
                             tsMnu.Image = JALBERIO.FXCommProN2.UI.Properties.Resources.CloseSearch.ToBitmap();
 
                             // Close subnet is enabled only while pass-through is active and the
                             // device is online and in Run or Hold. It mirrors Open subnet, which
                             // needs pass-through to be off.
                             if (_DeviceList[0].NetworkStatus == NetworkStatus.Online
-                                && ((_DeviceList[0] as IFxDevice).FxStatus == eRunMode.Run
-                                    || (_DeviceList[0] as IFxDevice).FxStatus == eRunMode.Hold)
+                                && ((_DeviceList[0] as IFxDevice).FxStatus == eRunMode.WORKING
+                                    || (_DeviceList[0] as IFxDevice).FxStatus == eRunMode.IDLE)
                                 && (_DeviceList[0] as IFxMasterDevice).IsPassThroughEnabled == true)
                                 tsMnu.Click += new EventHandler(ActionDeviceOperationHandler);
                             else
@@ -586,8 +586,8 @@ namespace JALBERIO.FXCommProN2.UI
         private void AddGraphicCommissioningItem()
         {
             ToolStripMenuItem MyItem = new ToolStripMenuItem();
-            MyItem.Name = eKeyDeviceOperation.CM_DEV_SHOW_TREND.ToString();
-            MyItem.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.CM_DEV_SHOW_TREND.ToString());
+            MyItem.Name = eKeyDeviceOperation.KEY_GRAPHIC_COMMISSIONING.ToString();
+            MyItem.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.KEY_GRAPHIC_COMMISSIONING.ToString());
             MyItem.Image = JALBERIO.FXCommProN2.UI.Properties.Resources.Skinstudio.ToBitmap();
 
             if (_DeviceList[0].NetworkStatus == NetworkStatus.Online && _DeviceList[0].IsExplored == true)
@@ -620,7 +620,7 @@ namespace JALBERIO.FXCommProN2.UI
                 {
                     if (!(_DeviceList[0].N2Profile is IPRNCommProN2Profile))
                     {
-                        if (!_DeviceList[0].IsExplored && (_DeviceList[0] as IFxDevice).FxStatus == eRunMode.Run)
+                        if (!_DeviceList[0].IsExplored && (_DeviceList[0] as IFxDevice).FxStatus == eRunMode.WORKING)
                             enabled = true;
                     }
                     else
@@ -743,8 +743,8 @@ namespace JALBERIO.FXCommProN2.UI
             ToolStripMenuItem MyItem = null;
 
             MyItem = new ToolStripMenuItem();
-            MyItem.Name = eKeyDeviceOperation.CM_DEV_ATTACH.ToString();
-            MyItem.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.CM_DEV_ATTACH.ToString());
+            MyItem.Name = eKeyDeviceOperation.KEY_SUBNET_ATTACH_DEVICE.ToString();
+            MyItem.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.KEY_SUBNET_ATTACH_DEVICE.ToString());
             MyItem.Image = JALBERIO.FXCommProN2.UI.Properties.Resources.Attached.ToBitmap();
 
             // Attach needs an online device that is not attached yet and reports itself as
@@ -762,8 +762,8 @@ namespace JALBERIO.FXCommProN2.UI
 
             tsPassthru.Add(MyItem);
             MyItem = new ToolStripMenuItem();
-            MyItem.Name = eKeyDeviceOperation.CM_DEV_DETACH.ToString();
-            MyItem.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.CM_DEV_DETACH.ToString());
+            MyItem.Name = eKeyDeviceOperation.KEY_SUBNET_DETACH_DEVICE.ToString();
+            MyItem.Text = Utils.GetTextFromKey(_rsM, eKeyDeviceOperation.KEY_SUBNET_DETACH_DEVICE.ToString());
             MyItem.Image = JALBERIO.FXCommProN2.UI.Properties.Resources.Detached.ToBitmap();
 
             // Detach needs an online device that is attached, and it is never offered for slave
@@ -797,45 +797,45 @@ namespace JALBERIO.FXCommProN2.UI
                 switch ((eKeyDeviceOperation)Enum.Parse(typeof(eKeyDeviceOperation), MyItem.Name))
                 {
 
-                    case eKeyDeviceOperation.CM_DEV_SEND_TIMESYNCH:
+                    case eKeyDeviceOperation.KEY_TIME_SYNC:
                         _PerformSelectedOperation.Invoke(eUIOperationType.SendTimeSynch);
                         return;
 
-                    case eKeyDeviceOperation.CM_DEV_DOWNLOAD_IOM_APP:
+                    case eKeyDeviceOperation.KEY_STD_DOWNLOAD_APPLICATION:
                         _PerformSelectedOperation.Invoke(eUIOperationType.DownloadStdApplication);
                         return;
-                    case eKeyDeviceOperation.CM_DEV_DOWNLOAD_NCM_APP:
+                    case eKeyDeviceOperation.KEY_FTP_DOWNLOAD_APPLICATION:
                         _PerformSelectedOperation.Invoke(eUIOperationType.DownloadStdApplication);
                         return;
-                    case eKeyDeviceOperation.CM_DEV_UPLOAD_APP:
+                    case eKeyDeviceOperation.KEY_UPLOAD_APPLICATION:
                         _PerformSelectedOperation.Invoke(eUIOperationType.UploadApplication);
                         return;
 
-                    case eKeyDeviceOperation.CM_DEV_SHOW_TREND:
+                    case eKeyDeviceOperation.KEY_GRAPHIC_COMMISSIONING:
                         _PerformSelectedOperation.Invoke(eUIOperationType.GraphicCommissioning);
                         return;
 
-                    case eKeyDeviceOperation.CM_DEV_TREND:
+                    case eKeyDeviceOperation.KEY_TREND_UPLOAD:
                         _PerformSelectedOperation.Invoke(eUIOperationType.UploadTrend);
                         return;
 
-                    case eKeyDeviceOperation.CM_DEV_OPEN_SUBNET:
+                    case eKeyDeviceOperation.KEY_SUBNET_OPEN:
                         _PerformSelectedOperation.Invoke(eUIOperationType.OpenSubNet);
                         return;
 
-                    case eKeyDeviceOperation.CM_DEV_CLOSE_SUBNET:
+                    case eKeyDeviceOperation.KEY_SUBNET_CLOSE:
                         _PerformSelectedOperation.Invoke(eUIOperationType.CloseSubNet);
                         return;
 
-                    case eKeyDeviceOperation.CM_DEV_ATTACH:
+                    case eKeyDeviceOperation.KEY_SUBNET_ATTACH_DEVICE:
                         _PerformSelectedOperation.Invoke(eUIOperationType.AttachDevice);
                         return;
 
-                    case eKeyDeviceOperation.CM_DEV_DETACH:
+                    case eKeyDeviceOperation.KEY_SUBNET_DETACH_DEVICE:
                         _PerformSelectedOperation.Invoke(eUIOperationType.DetachDevice);
                         return;
 
-                    case eKeyDeviceOperation.CM_DEV_DOWNLOAD_FW:
+                    case eKeyDeviceOperation.KEY_DOWNLOAD_FW:
                         _PerformSelectedOperation.Invoke(eUIOperationType.DownloadFw);
                         return;
 

@@ -197,7 +197,7 @@ namespace JALBERIO.FXCommProN2.UI
                     IFxMasterDevice masterDevice = _n2device as IFxMasterDevice;
                     if (masterDevice.IsPassThroughEnabled == true)
                     {
-                        if (masterDevice.FxStatus == eRunMode.Run && masterDevice.FxErrorFlag == false)
+                        if (masterDevice.FxStatus == eRunMode.WORKING && masterDevice.FxErrorFlag == false)
                         {
                             int idxImageOnLinePassthru = graphicsHelper.GetIndexOfImageStatePassthru(ImageList, eDevicesStates.eRunning);
                             SetItemImageStopAnimation(idxImageOnLinePassthru);
@@ -215,7 +215,7 @@ namespace JALBERIO.FXCommProN2.UI
                     }
                     else
                     {
-                        if (masterDevice.FxStatus == eRunMode.Run && masterDevice.FxErrorFlag == false)
+                        if (masterDevice.FxStatus == eRunMode.WORKING && masterDevice.FxErrorFlag == false)
                         {
                             int idxImageOnLine = graphicsHelper.GetIndexOfImageState(masterDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.eRunning);
                             SetItemImageStopAnimation(idxImageOnLine);
@@ -236,7 +236,7 @@ namespace JALBERIO.FXCommProN2.UI
                 {
                     IFxDevice fxDevice = _n2device as IFxDevice;
 
-                    if (fxDevice.FxStatus == eRunMode.Run && fxDevice.FxErrorFlag == false)
+                    if (fxDevice.FxStatus == eRunMode.WORKING && fxDevice.FxErrorFlag == false)
                     {
                         int idxImageOnLine = graphicsHelper.GetIndexOfImageState(fxDevice.NetworkDevice.FamilyID, ImageList, eDevicesStates.eRunning);
                         SetItemImageStopAnimation(idxImageOnLine);

@@ -276,8 +276,8 @@ namespace JALBERIO.FXCommProN2.UI
             _devices = new List<IN2Device>();
             foreach (var dev in selDevs)
             {
-                if (dev.SupportedOperations.Contains(eKeyDeviceOperation.FTPDOWNLOAD) ||
-                    dev.SupportedOperations.Contains(eKeyDeviceOperation.DKDOWNLOAD))
+                if (dev.SupportedOperations.Contains(eKeyDeviceOperation.KEY_FTP_DOWNLOAD_APPLICATION) ||
+                    dev.SupportedOperations.Contains(eKeyDeviceOperation.KEY_STD_DOWNLOAD_APPLICATION))
                 {
                     if (!Utils.IsIOMDevice(((IFxDevice)dev).FamilyID) || _manageIomDevice)
                         _devices.Add(dev);
@@ -539,7 +539,7 @@ namespace JALBERIO.FXCommProN2.UI
         {
             dgDeviceList.Rows.Add();
             int rowIndex = dgDeviceList.Rows.Count - 1;
-            bool ftpSupport = device.SupportedOperations.Contains(eKeyDeviceOperation.FTPDOWNLOAD);
+            bool ftpSupport = device.SupportedOperations.Contains(eKeyDeviceOperation.KEY_FTP_DOWNLOAD_APPLICATION);
 
             if (!_isFirmwareDownload)
                 dgDeviceList.Rows[rowIndex].ContextMenuStrip = _cntxtMenu;
@@ -989,11 +989,11 @@ namespace JALBERIO.FXCommProN2.UI
                             // passed as is.
                             fwFile.fileName = _filesToDownload[device.N2Address][0].FileName;
                             fwFile.bootProtected = false;
-                            selectedFiles.Add(new KeyValuePair<eJalberioFileTypeID, sSelectedFile>(eJalberioFileTypeID.KERNEL, fwFile));
+                            selectedFiles.Add(new KeyValuePair<eJalberioFileTypeID, sSelectedFile>(eJalberioFileTypeID.Firmware, fwFile));
                             // A false result is turned into an IO failure, so that it uses the
                             // same error dialog as a failed check.
                             if (!_client.DownloadFirmware(selectedDevs, selectedFiles))
-                                throw new FirmwareDownloadException(eFirmwareDownloadCheckFailure.IO);
+                                throw new FirmwareDownloadException(eFirmwareDownloadCheckFailure.IOFailure);
                                 
                             _rowDeviceCrossTable.Add(row.Index);
                             break; //inner foreach
@@ -1008,22 +1008,22 @@ namespace JALBERIO.FXCommProN2.UI
                 
                 switch (ex.CheckFailure)
                 {
-                    case eFirmwareDownloadCheckFailure.DeviceFamilyId:
+                    case eFirmwareDownloadCheckFailure.FamilyID_Devices_Mismatch:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_DEV_FAMILYID.ToString());
                         break;
-                    case eFirmwareDownloadCheckFailure.FamilyId:
+                    case eFirmwareDownloadCheckFailure.FamilyID_ByteStream_Mismatch:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_FAMILYID.ToString());
                         break;
-                    case eFirmwareDownloadCheckFailure.CustomerId:
+                    case eFirmwareDownloadCheckFailure.CustomerID_ByteStream_Mismatch:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_CUSTOMERID.ToString());
                         break;
-                    case eFirmwareDownloadCheckFailure.DeviceCustomerId:
+                    case eFirmwareDownloadCheckFailure.CustomerID_Devices_Mismatch:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_DEV_CUSTOMERID.ToString());
                         break;
-                    case eFirmwareDownloadCheckFailure.AppError:
+                    case eFirmwareDownloadCheckFailure.ApplicationError:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_APP_ERROR.ToString());
                         break;
-                    case eFirmwareDownloadCheckFailure.IO:
+                    case eFirmwareDownloadCheckFailure.IOFailure:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_IO.ToString());
                         break;
                 }
@@ -1062,7 +1062,7 @@ namespace JALBERIO.FXCommProN2.UI
                             selectedDevs = new List<IN2Device>();
                             selectedDevs.Add(device);
 
-                            if (device.SupportedOperations.Contains(eKeyDeviceOperation.FTPDOWNLOAD))
+                            if (device.SupportedOperations.Contains(eKeyDeviceOperation.KEY_FTP_DOWNLOAD_APPLICATION))
                             {
                                 selFiles = new List<KeyValuePair<eJalberioFileTypeID, string>>();
                                 // The slot index + 1 gives the file type ID. Slot 0 is
@@ -1093,25 +1093,25 @@ namespace JALBERIO.FXCommProN2.UI
 
                 switch (ex.CheckFailure)
                 {
-                    case AppDownloadCheckFailure.DeviceFamilyId:
+                    case AppDownloadCheckFailure.FamilyID_Devices_Mismatch:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_DEV_FAMILYID.ToString());
                         break;
-                    case AppDownloadCheckFailure.FamilyId:
+                    case AppDownloadCheckFailure.FamilyID_ByteStream_Mismatch:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_FAMILYID.ToString());
                         break;
-                    case AppDownloadCheckFailure.CustomerId:
+                    case AppDownloadCheckFailure.CustomerID_ByteStream_Mismatch:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_CUSTOMERID.ToString());
                         break;
-                    case AppDownloadCheckFailure.DeviceCustomerId:
+                    case AppDownloadCheckFailure.CustomerID_Devices_Mismatch:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_DEV_CUSTOMERID.ToString());
                         break;
-                    case AppDownloadCheckFailure.AppError:
+                    case AppDownloadCheckFailure.ApplicationError:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_APP_ERROR.ToString());
                         break;
-                    case AppDownloadCheckFailure.IO:
+                    case AppDownloadCheckFailure.IOFailure:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_IO.ToString());
                         break;
-                    case AppDownloadCheckFailure.APDVersion:
+                    case AppDownloadCheckFailure.APD_Version_Too_Old:
                         errMsg = Utils.GetTextFromKey(_rsM, eKeyErrMsg.KEY_DWN_PRG_ERR_APD_VERSION.ToString());
                         break;
                 }
@@ -1190,7 +1190,7 @@ namespace JALBERIO.FXCommProN2.UI
             {
                 foreach (eKeyDeviceOperation ops in device.SupportedOperations)
                 {
-                    if (ops == eKeyDeviceOperation.FTPDOWNLOAD)
+                    if (ops == eKeyDeviceOperation.KEY_FTP_DOWNLOAD_APPLICATION)
                     {
                         result = true;
                         break;
@@ -1212,10 +1212,10 @@ namespace JALBERIO.FXCommProN2.UI
             eKeyDownloadingErrors errDescCode;
             switch (DwnResult)
             {
-                case eFirmwareDownloadingResult.NACK:
+                case eFirmwareDownloadingResult.DeviceHasNacked:
                     errDescCode = eKeyDownloadingErrors.KEY_DWN_PRG_ERRS_NACK;
                     break;
-                case eFirmwareDownloadingResult.NOREPLY:
+                case eFirmwareDownloadingResult.DeviceHasNoReplied:
                     errDescCode = eKeyDownloadingErrors.KEY_DWN_PRG_ERRS_NOREPLY;
                     break;
                 default : 
@@ -1234,25 +1234,25 @@ namespace JALBERIO.FXCommProN2.UI
             eKeyDownloadingErrors errDescCode;
             switch (DwnResult)
             {
-                case eDownloadingResult.NACK:
+                case eDownloadingResult.DeviceHasNacked:
                     errDescCode = eKeyDownloadingErrors.KEY_DWN_PRG_ERRS_NACK;
                     break;
-                case eDownloadingResult.NOREPLY:
+                case eDownloadingResult.DeviceHasNoReplied:
                     errDescCode = eKeyDownloadingErrors.KEY_DWN_PRG_ERRS_NOREPLY;
                     break;
-                case eDownloadingResult.DOWNLOAD_COMPLETE_ERR:
+                case eDownloadingResult.DownloadCompleteFailed:
                     errDescCode = eKeyDownloadingErrors.KEY_DWN_PRG_ERRS_COMPLETE_FAIL;
                     break;
-                case eDownloadingResult.DOWNLOAD_REQ_SEQ_ERR:
+                case eDownloadingResult.DownloadRecordSequenceFailed:
                     errDescCode = eKeyDownloadingErrors.KEY_DWN_PRG_ERRS_REC_SEQ_FAIL;
                     break;
-                case eDownloadingResult.DOWNLOAD_REQUEST_ERR:
+                case eDownloadingResult.DownloadRequestFailed:
                     errDescCode = eKeyDownloadingErrors.KEY_DWN_PRG_ERRS_REQUEST_FAIL;
                     break;
-                case eDownloadingResult.NOT_HANDLED:
+                case eDownloadingResult.NotHandledError:
                     errDescCode = eKeyDownloadingErrors.KEY_DWN_PRG_ERRS_NOT_HANDLED;
                     break;
-                case eDownloadingResult.FILESYSTEM_TOO_BIG_ERR:
+                case eDownloadingResult.FileSystemTooBig:
                     errDescCode = eKeyDownloadingErrors.KEY_DWN_PRG_ERRS_FS_TOO_BIG;
                     break;
                 default:
@@ -1492,7 +1492,7 @@ namespace JALBERIO.FXCommProN2.UI
         {
             string fileName = string.Empty;
             AppCompatibleState state = AppCompatibleState.Unknown;
-            eJalberioFileTypeID fileType = eJalberioFileTypeID.APPLICATION;        
+            eJalberioFileTypeID fileType = eJalberioFileTypeID.Application;        
             if (e.RowIndex > -1)
             {
                 if (!_bDownloadStarted)
@@ -1517,17 +1517,17 @@ namespace JALBERIO.FXCommProN2.UI
                                 fileBrowser.Title = "Select a firmware";
                                 fileBrowser.Filter = "Firmware file (*.a37)|*.a37";
                             }
-                            fileType = eJalberioFileTypeID.APPLICATION;
+                            fileType = eJalberioFileTypeID.Application;
                             break;
                         case eKeyColumnHeader.KEY_PROGRESS_BROWSE_COMM_SKIN:
                             fileBrowser.Title = "Select a commissioning skin";
                             fileBrowser.Filter = "Application file (*.skc)|*.skc";
-                            fileType = eJalberioFileTypeID.COMM;
+                            fileType = eJalberioFileTypeID.CommProSkin;
                             break;
                         case eKeyColumnHeader.KEY_PROGRESS_BROWSE_DESIGN_SKIN:
                             fileBrowser.Title = "Select a design skin";
                             fileBrowser.Filter = "Application file (*.skc)|*.skc";
-                            fileType = eJalberioFileTypeID.DESIGN;
+                            fileType = eJalberioFileTypeID.BuilderExpressSkin;
                             break;
                     }
                     if (fileBrowser.ShowDialog() == DialogResult.OK)
@@ -1714,7 +1714,7 @@ namespace JALBERIO.FXCommProN2.UI
                     // The profile is explored only when the device is online and in run mode R.
                     // Otherwise the note shows either the device's error code or a generic
                     // after-download error.
-                    if (dev.NetworkStatus == NetworkStatus.Online && ((IFxDevice)dev).FxStatus == eRunMode.R)
+                    if (dev.NetworkStatus == NetworkStatus.Online && ((IFxDevice)dev).FxStatus == eRunMode.WORKING)
                     {
                         try
                         {
@@ -1730,7 +1730,7 @@ namespace JALBERIO.FXCommProN2.UI
                                     textMsg = Utils.GetTextFromKey(_rsM, eKeyProgressState.KEY_DWN_PRG_STATE_NO_PROFILE.ToString());
                                     msgColor = Color.Black;
                                     break;
-                                case eExploreProfileCheckFailure.ProfileMismatch:
+                                case eExploreProfileCheckFailure.ApplicationID_Mismatch:
                                     textMsg = Utils.GetTextFromKey(_rsM, eKeyProgressState.KEY_DWN_PRG_STATE_PROFILE_MISMATCH.ToString());
                                     break;
                                 default:
@@ -1744,7 +1744,7 @@ namespace JALBERIO.FXCommProN2.UI
                     else
                     {
                         IFxDevice fxDev = dev as IFxDevice;
-                        if (fxDev != null && fxDev.NetworkStatus == NetworkStatus.Online && fxDev.FxStatus == eRunMode.R)
+                        if (fxDev != null && fxDev.NetworkStatus == NetworkStatus.Online && fxDev.FxStatus == eRunMode.WORKING)
                         {
                             // The device is online and in run mode R here, yet it did not pass the
                             // first branch. The note shows its raw error code.
@@ -1823,26 +1823,26 @@ namespace JALBERIO.FXCommProN2.UI
                     switch (appDwnErrCode)
                     {
                         #region DISKDOWNLOAD
-                        case eDownloadingResult.DOWNLOAD_OK:
+                        case eDownloadingResult.DownloadOperationOK:
                             _dataGridRowSetProgress(Dev, eProgressState.DownloadOK, 0);
                             break;
-                        case eDownloadingResult.RESTARTING:
+                        case eDownloadingResult.DeviceRestarting:
                             _dataGridRowSetProgress(Dev, eProgressState.Restarting, 0);
                             break;
-                        case eDownloadingResult.ABORTED_BY_USER:
+                        case eDownloadingResult.DownloadStopped:
                             _dataGridRowSetProgress(Dev, eProgressState.Stopped, 0);
                             break;
-                        case eDownloadingResult.REDIAL_NEEDED:
+                        case eDownloadingResult.WaitForRedial:
                             _dataGridRowSetProgress(Dev, eProgressState.WaitForRedial, 0);
                             break;
-                        case eDownloadingResult.DOWNLOAD_STARTING:
+                        case eDownloadingResult.DownloadRequestOK:
                             _clearNotes(Dev);
                             _dataGridRowSetProgress(Dev, eProgressState.DownloadStarting, 0);
                             break;
-                        case eDownloadingResult.DPY_DOWNLOAD:
+                        case eDownloadingResult.DownloadDpyByteStreamRequest:
                             _dataGridRowSetProgress(Dev, eProgressState.WaitForDpyDownload, 0);
                             break;
-                        case eDownloadingResult.WAIT_FILESYSTEM:
+                        case eDownloadingResult.DownloadFileRequest:
                             _dataGridRowSetProgress(Dev, eProgressState.WaitForFileSystem, 0);
                             break;
                         // Any disk-download code that is not listed is an error. The note shows
@@ -1867,56 +1867,56 @@ namespace JALBERIO.FXCommProN2.UI
                         #region DATAREAD
                         // Codes whose names end in _ERR are shown as ordinary step messages, not
                         // errors. Only unlisted codes reach FWError.
-                        case eFirmwareDownloadingResult.DWNC_UPLOAD_002C:
+                        case eFirmwareDownloadingResult.ExecutingDeviceCalUpload:
                             _dataGridRowSetProgress(Dev, eProgressState.FWExecutingUploadDeviceCal, 0);
                             break;
-                        case eFirmwareDownloadingResult.WFDL_DOWNLOAD_NR:
+                        case eFirmwareDownloadingResult.ExecutingDeviceCalDownload:
                             _dataGridRowSetProgress(Dev, eProgressState.FWExecutingDwnDeviceCal, 0);
                             break;
                         //bug2438
-                        case eFirmwareDownloadingResult.DWNV_WAIT_NR:
+                        case eFirmwareDownloadingResult.DownloadFirmwareFileRequest:
                             _dataGridRowSetProgress(Dev, eProgressState.FWDownloadRequest, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNV_SUCCESS:
+                        case eFirmwareDownloadingResult.DownloadOperationOK:
                             _dataGridRowSetProgress(Dev, eProgressState.FWDownloadOk, 0);
                             break;
-                        case eFirmwareDownloadingResult.WFDL_RESTART_ERR:
+                        case eFirmwareDownloadingResult.DeviceRestarting:
                             _dataGridRowSetProgress(Dev, eProgressState.FWRestarting, 0);
                             break;
-                        case eFirmwareDownloadingResult.DOWNFIRM_ERR_PROCEDURE_NOT_SET:
+                        case eFirmwareDownloadingResult.DeviceHasNotFwProcedure:
                             _dataGridRowSetProgress(Dev, eProgressState.FWProcedureNotDefined, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNK_START:
+                        case eFirmwareDownloadingResult.ExecutingStart:
                             _dataGridRowSetProgress(Dev, eProgressState.FWExecutingStart, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNK_ERASE_ERR:
+                        case eFirmwareDownloadingResult.ExecutingErase:
                             _dataGridRowSetProgress(Dev, eProgressState.FWExecutingErase, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNK_DOWN_KERNEL_ERR:
+                        case eFirmwareDownloadingResult.ExecutingKernelDwn:
                             _dataGridRowSetProgress(Dev, eProgressState.FWExecutingDwnKrn, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNK_DOWNLOAD_KERNEL_PROGRESS_CHANGED:
+                        case eFirmwareDownloadingResult.ExecutingKernelDwnInProgress:
                             _dataGridRowSetProgress(Dev, eProgressState.FWExecutingDwnKrnInProgress, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNK_DOWN_FIRMWARE_ERR:
+                        case eFirmwareDownloadingResult.ExecutingFwDwn:
                             _dataGridRowSetProgress(Dev, eProgressState.FWExecutingDwnFw, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNK_DOWNLOAD_FIRMWARE_PROGRESS_CHANGED:
+                        case eFirmwareDownloadingResult.ExecutingFwDwnInProgress:
                             _dataGridRowSetProgress(Dev, eProgressState.FWExecutingDwnFwInProgress, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNK_REBOOT_ERR:
+                        case eFirmwareDownloadingResult.ExecutingReboot:
                             _dataGridRowSetProgress(Dev, eProgressState.FWExecutingReboot, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNK_T3_ERR:
+                        case eFirmwareDownloadingResult.ExecutingDispCalDwn:
                             _dataGridRowSetProgress(Dev, eProgressState.FWExecutingDwnDispCal, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNK_T3_PROGRESS_CHANGED:
+                        case eFirmwareDownloadingResult.ExecutingDispCalDwnInProgress:
                             _dataGridRowSetProgress(Dev, eProgressState.FWExecutingDwnDispCalInProgress, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNK_FIRMWARE_IMAGE_NF:
+                        case eFirmwareDownloadingResult.KernelFileMissing:
                             _dataGridRowSetProgress(Dev, eProgressState.FWKernelMissing, 0);
                             break;
-                        case eFirmwareDownloadingResult.DWNK_T3_IMAGE_NF:
+                        case eFirmwareDownloadingResult.DispCalMissing:
                             _dataGridRowSetProgress(Dev, eProgressState.FWDispCalMissing, 0);
                             break;
                         // For firmware codes that are not listed, the note is set to the text from

@@ -196,7 +196,7 @@ namespace JALBERIO.FXCommProN2.UI
                     {//check if the interface is DialUp,
                         // and all the parameters needed to use it
 
-                       this.ConnType = ConnectionType.ConnectionType_Modem;
+                       this.ConnType = ConnectionType.DialUpConnection;
                        this.BaudRate = (eBaudRate)((ConnGroupBox)ctrl).BaudRate;
 
                         // Only an exactly empty number is rejected. The dialog then stays open
@@ -308,7 +308,7 @@ namespace JALBERIO.FXCommProN2.UI
             try
             {
                 //comunication speed and time out
-                this._client.SetNetworkParameters(NetworkTimeout.NetworkTimeout_10_LowTo, 5);
+                this._client.SetNetworkParameters(NetworkTimeout.DialUp, 5);
 
                 // Connect blocks only this worker thread, so the wait dialog stays responsive.
                 this._client.Connect(param.Number);
@@ -326,7 +326,7 @@ namespace JALBERIO.FXCommProN2.UI
                     // Only the modem path starts this thread, hence the fixed connection type.
                     // Errors from Close are swallowed so the dial failure still reaches the wait
                     // dialog.
-                    this._client.Close(param.NetworkInterface, ConnectionType.ConnectionType_Modem);
+                    this._client.Close(param.NetworkInterface, ConnectionType.DialUpConnection);
 
                 }
                 catch
@@ -386,7 +386,7 @@ namespace JALBERIO.FXCommProN2.UI
                 // a port-open failure.
                 eNetworkError err = ex.NetworkError;
                 //something wrong!!!
-                if (err == eNetworkError.eNetworkError_Connection_Fail)
+                if (err == eNetworkError.KEY_NET_ERROR_FAIL_CONNECT)
                 {
                     MessageBox.Show(Utils.GetTextFromKey(this._rsM, "KEY_NET_ERROR_CONNECTION_FAIL"),
                         Utils.GetTextFromKey(this._rsM, "KEY_MSGBOX_ERROR"), MessageBoxButtons.OK, MessageBoxIcon.Error);

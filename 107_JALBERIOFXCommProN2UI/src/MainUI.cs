@@ -265,7 +265,7 @@ namespace JALBERIO.FXCommProN2.UI
 			this.Text = this._rsM.GetString("KEY_MAINUI_HEADER");
 			this._bMessageActive = false;
 			this._imgBuilder = new ImageListBuilder();
-			this._layMan = new LayoutManager(this, this._rsM, eWindowsStyle.CaptionOnly, new LayoutManager.ItemClickCallback(MenuOrToolBarItemClicked));
+			this._layMan = new LayoutManager(this, this._rsM, eWindowsStyle.PanelStyle, new LayoutManager.ItemClickCallback(MenuOrToolBarItemClicked));
 
             // The data folder must be known before DBConnections is created from it.
             // _detectXMLDBPath throws when no folder is found.
@@ -548,15 +548,15 @@ namespace JALBERIO.FXCommProN2.UI
                     switch (connForm.ConnType)
                     {
                         case ConnectionType.Ethernet:
-                            this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.Long, 5);
+                            this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.Slow, 5);
                             this._UISessionMngr.ProtectedMode4Settings = true;
                             break;
-                        case ConnectionType.Modem:
-                            this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.OpenMedium, 4);
+                        case ConnectionType.DialUpConnection:
+                            this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.DialUp, 4);
                             this._UISessionMngr.ProtectedMode4Settings = true;
                             break;
                         default:
-                            this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.OpenNormal, 3);
+                            this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.Medium, 3);
                             break;
                     }
 
@@ -567,9 +567,9 @@ namespace JALBERIO.FXCommProN2.UI
                     // Modem add no device here.
                     if (this._client.CurrentN2NetworkInterface.LogicalAddress == null )
                     {
-                        if (connForm.ConnType != ConnectionType.Ethernet && connForm.ConnType != ConnectionType.Modem)
+                        if (connForm.ConnType != ConnectionType.Ethernet && connForm.ConnType != ConnectionType.DialUpConnection)
                         {
-                            if (_connType == ConnectionType.Usb)
+                            if (_connType == ConnectionType.DisplayRemoteConnection)
                             {
                                 RemoteDisplayConnection.FrmMUIFwUpgrading fwUpgrade = new RemoteDisplayConnection.FrmMUIFwUpgrading(_client.CurrentN2NetworkInterface, this._rsM, _client);
                                 fwUpgrade.ShowDialog(this);
@@ -661,7 +661,7 @@ namespace JALBERIO.FXCommProN2.UI
                     this._UILoggerMngr.AddLineToLogger(dev.Name + " " + this._rsM.GetString("KEY_LOGGER_REMOVED") + " ");
                     // With any connection type other than NullValue, removing a device also closes
                     // the connection, without confirmation.
-                    if (this._connType != ConnectionType.NullValue)
+                    if (this._connType != ConnectionType.N2Connection)
                     {
                         bCloseConn_Click(false);
                     }
@@ -685,7 +685,7 @@ namespace JALBERIO.FXCommProN2.UI
 				// when every attempted step threw.
 				bool res = false;
                 // Ethernet and Modem links are disconnected before the interface is closed.
-                if (this._connType == ConnectionType.Ethernet || this._connType == ConnectionType.Modem)
+                if (this._connType == ConnectionType.Ethernet || this._connType == ConnectionType.DialUpConnection)
                 {
                     try
                     {
@@ -933,7 +933,7 @@ namespace JALBERIO.FXCommProN2.UI
                     // Fx devices are explored only in Application run mode. An explored device
                     // whose profile is not PRN-based is reloaded without asking for a file;
                     // otherwise the user picks an .apd or .prn file.
-                    if (dev.FxStatus == JALBERIO.FXCommProN2.Client.eRunMode.Application)
+                    if (dev.FxStatus == JALBERIO.FXCommProN2.Client.eRunMode.WORKING)
                     {
                         //execute automatic explore profile
                         if (dev.IsExplored && !(dev.N2Profile is JALBERIO.FXCommProN2.Client.IPRNCommProN2Profile))
@@ -1169,7 +1169,7 @@ namespace JALBERIO.FXCommProN2.UI
             // timeout with 5 retries and settings protection.
             if (result)
             {
-                this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.Default, 5);
+                this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.Fast, 5);
                 this._UISessionMngr.ProtectedMode4Settings = true;
             }
         }
@@ -1185,15 +1185,15 @@ namespace JALBERIO.FXCommProN2.UI
                 switch (this._client.ConnectionType)
                 {
                     case ConnectionType.Ethernet:
-                        this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.Long, 5);
+                        this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.Slow, 5);
                         this._UISessionMngr.ProtectedMode4Settings = true;
                         break;
-                    case ConnectionType.Modem:
-                        this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.OpenMedium, 4);
+                    case ConnectionType.DialUpConnection:
+                        this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.DialUp, 4);
                         this._UISessionMngr.ProtectedMode4Settings = true;
                         break;
                     default:
-                        this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.OpenNormal, 3);
+                        this._UISessionMngr.ChangeTimeoutAndRetries(NetworkTimeout.Medium, 3);
                         break;
                 }
             }
@@ -1272,7 +1272,7 @@ namespace JALBERIO.FXCommProN2.UI
             else
             {
                 // After discovery, Save Session is enabled only when _connType is NullValue.
-                bool isEnabled = this._connType == ConnectionType.NullValue ? true : false;
+                bool isEnabled = this._connType == ConnectionType.N2Connection ? true : false;
                 this._updateSessionMenuItem(eMnuBarFile.KEY_MNUBAR_SAVE_SESSION, isEnabled);
             }
             JALBERIO.UI.Forms.CloseButtonUtility.Enable(this);
@@ -1367,7 +1367,7 @@ namespace JALBERIO.FXCommProN2.UI
 
                 foreach (JALBERIO.FXCommProN2.Client.ICommProN2Point point in this._client.WatchList)
                 {
-                    if (point.WatchVisualization == eWatchVisualization.Std || point.WatchVisualization == eWatchVisualization.Both)
+                    if (point.WatchVisualization == eWatchVisualization.Standard || point.WatchVisualization == eWatchVisualization.Both)
                     {
                         this._UIWatchMngr.AddWatchToStandardView(point);
                     }
@@ -1637,7 +1637,7 @@ namespace JALBERIO.FXCommProN2.UI
         {
             // When called from btShowConn_Click, _connType still holds the previous connection's
             // type; the new one is assigned only after this call.
-            bool isEnabled = this._connType == ConnectionType.NullValue && this._UINetMngr.DeviceItemNumber != 0 ? true : false ;
+            bool isEnabled = this._connType == ConnectionType.N2Connection && this._UINetMngr.DeviceItemNumber != 0 ? true : false ;
             this._updateSessionMenuItem(eMnuBarFile.KEY_MNUBAR_SAVE_SESSION, isEnabled);
 
             //Disable the Connection Toolbar & Menu Entries
@@ -1986,7 +1986,7 @@ namespace JALBERIO.FXCommProN2.UI
                         // IFxMasterDevice.
                         if (https[0] is JALBERIO.FXCommProN2.Client.IFxMasterDevice)
                         {
-                            this._client.ForceApplicationRunStatus(https[0] as JALBERIO.FXCommProN2.Client.IFxMasterDevice, eForceApplicationStatus.Application);
+                            this._client.ForceApplicationRunStatus(https[0] as JALBERIO.FXCommProN2.Client.IFxMasterDevice, eForceApplicationStatus.Start);
                             this._UILoggerMngr.AddLineToLogger(this._rsM.GetString(KEY_LOGGER_START_APP) + " " + https[0].Name + " ");
                         }
                         break;
@@ -1995,7 +1995,7 @@ namespace JALBERIO.FXCommProN2.UI
                         List<JALBERIO.FXCommProN2.Client.IN2Device> bootstraps = this._UINetMngr.SelectedDevices;
                         if (bootstraps[0] is JALBERIO.FXCommProN2.Client.IFxMasterDevice)
                         {
-                            this._client.ForceApplicationRunStatus(bootstraps[0] as JALBERIO.FXCommProN2.Client.IFxMasterDevice, eForceApplicationStatus.Bootstrap);
+                            this._client.ForceApplicationRunStatus(bootstraps[0] as JALBERIO.FXCommProN2.Client.IFxMasterDevice, eForceApplicationStatus.Stop);
                             this._UILoggerMngr.AddLineToLogger(this._rsM.GetString(KEY_LOGGER_STOP_APP) + " " + bootstraps[0].Name + " ");
                         }
                         break;
@@ -2905,7 +2905,7 @@ namespace JALBERIO.FXCommProN2.UI
             // The logger manager writes its lines into this combo box.
             this._UILoggerMngr.SetControlReference(cmbLogger);
 
-            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(cmbLogger, eDimension.KEY_WIDTH_950));
+            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(cmbLogger, eDimension.Percentage_95));
 
             // button with save Logger Option
             DevComponents.DotNetBar.ButtonItem btnSave = new DevComponents.DotNetBar.ButtonItem();
@@ -2913,16 +2913,16 @@ namespace JALBERIO.FXCommProN2.UI
             btnSave.Tooltip = Utils.GetTextFromKey(this._rsM, KEY_LOGGER_SAVE);
             btnSave.Click += new EventHandler(this.btnSave_Click);
 
-            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(btnSave, eDimension.KEY_WIDTH_50));
+            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(btnSave, eDimension.Percentage__5));
             
             // button with delete Logger Option
             DevComponents.DotNetBar.ButtonItem btnClear = new DevComponents.DotNetBar.ButtonItem();
             btnClear.Image = Properties.Resources.trash;
             btnClear.Tooltip = Utils.GetTextFromKey(this._rsM, KEY_LOGGER_CLEAR);
             btnClear.Click += new EventHandler(this.btnClear_Click);
-            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(btnClear, eDimension.KEY_WIDTH_50));
+            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(btnClear, eDimension.Percentage__5));
 
-            this._AddStatusBarToLayoutManager(li, eDimension.KEY_WIDTH_450);
+            this._AddStatusBarToLayoutManager(li, eDimension.Percentage_45);
 
             // **********************************************************************
             li = new List<KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>>();
@@ -2932,16 +2932,16 @@ namespace JALBERIO.FXCommProN2.UI
             lbWorkerPbarName.Name = "lbWorkerPbarName";
             lbWorkerPbarName.PaddingLeft = 10;
             lbWorkerPbarName.PaddingRight = 10;
-            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(lbWorkerPbarName, eDimension.KEY_WIDTH_400));
+            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(lbWorkerPbarName, eDimension.Percentage_40));
            
             DevComponents.DotNetBar.ProgressBarItem wpbStatus = new DevComponents.DotNetBar.ProgressBarItem();
 			wpbStatus.Name = "wpbStatus";
 			wpbStatus.Step = 1;
 			wpbStatus.TextVisible = true;
 
-            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(wpbStatus, eDimension.KEY_WIDTH_600));
+            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(wpbStatus, eDimension.Percentage_60));
 
-            this._AddStatusBarToLayoutManager(li, eDimension.KEY_WIDTH_250);
+            this._AddStatusBarToLayoutManager(li, eDimension.Percentage_25);
 
 
             // **********************************************************************
@@ -2952,14 +2952,14 @@ namespace JALBERIO.FXCommProN2.UI
             lbStatusConn.PaddingLeft = 5;
             lbStatusConn.PaddingRight = 5;
             lbStatusConn.Icon = Properties.Resources.ball_red;
-            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(lbStatusConn, eDimension.KEY_WIDTH_400));
+            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(lbStatusConn, eDimension.Percentage_40));
 
             DevComponents.DotNetBar.LabelItem lbStatusConnType = new DevComponents.DotNetBar.LabelItem("lbStatusConnType", "          ");
             lbStatusConnType.Name = "lbStatusConnType";
             lbStatusConn.Width = 150;
-            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(lbStatusConnType, eDimension.KEY_WIDTH_600));
+            li.Add(new KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>(lbStatusConnType, eDimension.Percentage_60));
 
-            this._AddStatusBarToLayoutManager(li, eDimension.KEY_WIDTH_250);
+            this._AddStatusBarToLayoutManager(li, eDimension.Percentage_25);
 		}
 
         private void _AddStatusBarToLayoutManager(List<KeyValuePair<DevComponents.DotNetBar.BaseItem, eDimension>> StatusBarControlsList, eDimension StatusBarDimension)

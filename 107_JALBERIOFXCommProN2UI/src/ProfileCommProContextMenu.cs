@@ -72,11 +72,11 @@ namespace JALBERIO.FXCommProN2.UI
 
             switch (ViewMode)
             {
-                case JALBERIO.FXCommProN2.Client.eProfileVisualization.GroupByRegion:
+                case JALBERIO.FXCommProN2.Client.eProfileVisualization.ByRegion:
                     clickedItemText = Utils.GetTextFromKey(_rsM, eProfileCtxMenuUiOPerations.KEY_CM_PRO_GROUPBYREGION.ToString());
                     break;
 
-                case JALBERIO.FXCommProN2.Client.eProfileVisualization.GroupByType:
+                case JALBERIO.FXCommProN2.Client.eProfileVisualization.ByType:
                     clickedItemText = Utils.GetTextFromKey(_rsM, eProfileCtxMenuUiOPerations.KEY_CM_PRO_GROUPBYTYPE.ToString());
                     break;
 

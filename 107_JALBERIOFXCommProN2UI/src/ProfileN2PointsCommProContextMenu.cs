@@ -72,20 +72,20 @@ namespace JALBERIO.FXCommProN2.UI
             {
                 switch (op)
                 {
-                    case eKeyPointOperation.Read:
+                    case eKeyPointOperation.KEY_POINT_READ:
                         AddReadItemToContextMenu();
                         break;
-                    case eKeyPointOperation.Write:
+                    case eKeyPointOperation.KEY_POINT_WRITE:
                         // Write, override and release need a point that is not attached and has a
                         // valid value. Read has neither condition.
                         if (!_SelectedPoint.IsAttached && _SelectedPoint.IsValueValid)
                             AddWriteItemToContextMenu();
                         break;
-                    case eKeyPointOperation.Override:
+                    case eKeyPointOperation.KEY_POINT_OVERRIDE:
                         if (!_SelectedPoint.IsAttached && _SelectedPoint.IsValueValid)
                             AddOverrideItemToContextMenu();
                         break;
-                    case eKeyPointOperation.Release:
+                    case eKeyPointOperation.KEY_POINT_RELEASE:
                         if(!_SelectedPoint.IsAttached && _SelectedPoint.IsValueValid)
                             AddReleaseItemToContextMenu();
                         break;

@@ -211,11 +211,11 @@ namespace JALBERIO.FXCommProN2.UI
             _protectedMode = false;
             _autoScanRangeTo = 255;
             _autoScanRangeFrom = 1;
-            _timeout = _cachedTimeout = NetworkTimeout.N2OPEN;
+            _timeout = _cachedTimeout = NetworkTimeout.Fast;
             _retries = _cachedRetries = 3;
             _devPollRate = 5000;
             _pointPollRate = 5000;
-            _unitOfMeasure = eMeasureSystem.Metric;
+            _unitOfMeasure = eMeasureSystem.SI;
         }
     }
 }

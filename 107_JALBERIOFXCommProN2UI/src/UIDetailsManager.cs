@@ -181,8 +181,8 @@ namespace JALBERIO.FXCommProN2.UI
 		private const string KEY_NO = "KEY_NO";
 
 		//Layout data
-		private const eDimension _WidthPerc							= eDimension.Level_35;
-		private const eDimension _HeightPerc						= eDimension.Level_25;
+		private const eDimension _WidthPerc							= eDimension.Percentage_35;
+		private const eDimension _HeightPerc						= eDimension.Percentage_25;
 
 		// list view
 		private const int LV_DEVICE_BORDER_HDISTANCE = 10;
@@ -361,7 +361,7 @@ namespace JALBERIO.FXCommProN2.UI
 					if (!device.FxErrorFlag)
 					{
 						// Device FX status value
-						if (device.FxStatus == eRunMode.Offline)
+						if (device.FxStatus == eRunMode.IDLE)
 						{
 							string str = Utils.GetTextFromKey(_rsM, "KEY_DETVIEW_APPLICATIONLESS");
 							// An offline run mode means there is no application, so the
@@ -412,15 +412,15 @@ namespace JALBERIO.FXCommProN2.UI
                         {
                             switch (kvp.Key)
                             {
-                                case eJalberioFileTypeID.FILE_ID_WORDS_APPLICATION:
+                                case eJalberioFileTypeID.Application:
                                     sFileID = eLvDeviceDetailsFileTypeID.KEY_DETVIEW_DEVICE_FILEID_APPLICATION.ToString();
                                     break;
 
-                                case eJalberioFileTypeID.FILE_ID_WORDS_SKIN_COMM_PRO:
+                                case eJalberioFileTypeID.CommProSkin:
                                     sFileID = eLvDeviceDetailsFileTypeID.KEY_DETVIEW_DEVICE_FILEID_SKINCOMMPRO.ToString();
                                     break;
 
-                                case eJalberioFileTypeID.FILE_ID_WORDS_SKIN_XPRESS:
+                                case eJalberioFileTypeID.BuilderExpressSkin:
                                     sFileID = eLvDeviceDetailsFileTypeID.KEY_DETVIEW_DEVICE_FILEID_SKINXPRESS.ToString();
                                     break;
 

@@ -345,22 +345,22 @@ namespace JALBERIO.FXCommProN2.UI
             {
                 // Connection types not listed here leave connName empty, so the tab text starts
                 // with the "on" text.
-                case ConnectionType.N2Modem:
+                case ConnectionType.DialUpConnection:
                     {
                         connName = Utils.GetTextFromKey(_rsM, "KEY_CONNFRM_LBENTERNUMBER");
                         break;
                     }
-                case ConnectionType.N2Direct:
+                case ConnectionType.DirectConnection:
                     {
                         connName = Utils.GetTextFromKey(_rsM, "KEY_CONNFRM_CONNTYPE_DIRCONN");
                         break;
                     }
-                case ConnectionType.N2NetDisplay:
+                case ConnectionType.DisplayRemoteConnection:
                     {
                         connName = Utils.GetTextFromKey(_rsM, "KEY_CONNFRM_CONNTYPE_DISPLAY");
                         break;
                     }
-                case ConnectionType.N2Ethernet:
+                case ConnectionType.N2Connection:
                     {
                         connName = Utils.GetTextFromKey(_rsM, "KEY_CONNFRM_CONNTYPE_N2CONN");
                         break;

@@ -116,7 +116,7 @@ namespace JALBERIO.FXCommProN2.UI
             CreateTabControl();
 
             //add windows to the layout manager
-            layMan.AddWindow(eWindowIDs.KEY_WIN_PROFILE_VIEW.ToString(), 1, _TabProfileView, 0, eWindowOrientation.LEFT, eDimension.PERCENTAGE25, eDimension.PERCENTAGE75);
+            layMan.AddWindow(eWindowIDs.KEY_WIN_PROFILE_VIEW.ToString(), 1, _TabProfileView, 0, eWindowOrientation.Horizontal, eDimension.Percentage_25, eDimension.Percentage_75);
 
             //initialize the context menu class
             this._ctxMenu = new ProfileCommProContextMenu(_rsM, new CommProContextMenu.SelectedOperationCallBack(HandleCtxMenuSelectedOperation));
@@ -379,8 +379,8 @@ namespace JALBERIO.FXCommProN2.UI
         {
             //populate the tree view
 
-            _currentViewMode = eProfileVisualization.ByPointType;
-            _currentDevice.ProfileVisualization = eProfileVisualization.ByPointType;
+            _currentViewMode = eProfileVisualization.ByType;
+            _currentDevice.ProfileVisualization = eProfileVisualization.ByType;
             _tvN2Points.ImageList = ilGroupByType;
             
             if (_tvN2Points != null)
@@ -411,7 +411,7 @@ namespace JALBERIO.FXCommProN2.UI
                         // Non-permanent points always go under Attribute, whatever their
                         // direction. A permanent point whose direction is neither Input nor Output
                         // keeps the typeIndex of the previous point, which starts at 0 (Input).
-                        if (point.Permanence == ePermanence.NotPermanent)
+                        if (point.Permanence == ePermanence.Volatile)
                             typeIndex = (int)ePointType.Attribute;
                         else if (point.Direction == eDirection.Input)
                             typeIndex = (int)ePointType.Input;

@@ -116,7 +116,7 @@ namespace JALBERIO.FXCommProN2.UI
             _regionName = "";
             CreateTabControl();
             layMan.AddWindow(eWindowIDs.KEY_WIN_WATCH_VIEW.ToString(), (int)eDockWindowLocations.DOCKED_BOTTOM, _tabWatchView, 1,
-                             eWindowOrientation.Horizontal, eDimension.Percent75, eDimension.Percent75);
+                             eWindowOrientation.Horizontal, eDimension.Percentage_75, eDimension.Percentage_75);
             _uiTemplateMngr = new UIWatchTemplateManager(_tabWatchView, rsm);
         }
 
@@ -699,7 +699,7 @@ namespace JALBERIO.FXCommProN2.UI
                                 }
                                 else
                                 {
-                                    watchCell.Point.WatchVisualization = eWatchVisualization.StandardAndTemplate;
+                                    watchCell.Point.WatchVisualization = eWatchVisualization.Both;
                                     break;
                                 }
                             }
@@ -1556,7 +1556,7 @@ namespace JALBERIO.FXCommProN2.UI
 
             // The icon set depends on the point: nonvolatile points use the attribute image list
             // whatever their direction, and other points use input or output.
-            if (point.Permanence == ePermanence.Nonvolatile)
+            if (point.Permanence == ePermanence.Permanent)
             {
                 wp = new WatchedPointDataRow(_ilBuilder.GetWatchPointImageList(eType.Attribute), _rsm, point);
             }

@@ -172,8 +172,8 @@ namespace JALBERIO.FXCommProN2.UI
             bool lResult = false;
             switch (devFamily)
             {
-                case eFwDeviceFamily.MUI2:
-                case eFwDeviceFamily.MUI3:
+                case eFwDeviceFamily.eFX_Family_MUI2:
+                case eFwDeviceFamily.eFX_Family_MUI3:
                     {
                         lResult = true;
                         break;
@@ -235,40 +235,40 @@ namespace JALBERIO.FXCommProN2.UI
 
             switch (devFamily)
             {
-                case eFwDeviceFamily.FX05:
+                case eFwDeviceFamily.eFX_Family_05:
                     ret = rsM.GetString("GENERIC.FX05");
                     break;
-                case eFwDeviceFamily.FX06:
+                case eFwDeviceFamily.eFX_Family_06:
                     ret = rsM.GetString("GENERIC.FX06");
                     break;
-                case eFwDeviceFamily.FX07:
+                case eFwDeviceFamily.eFX_Family_07:
                     ret = rsM.GetString("GENERIC.FX07");
                     break;
-                case eFwDeviceFamily.FX10:
+                case eFwDeviceFamily.eFX_Family_10:
                     ret = rsM.GetString("GENERIC.FX10");
                     break;
-                case eFwDeviceFamily.FX14:
+                case eFwDeviceFamily.eFX_Family_14:
                     ret = rsM.GetString("GENERIC.FX14");
                     break;
-                case eFwDeviceFamily.FX15:
+                case eFwDeviceFamily.eFX_Family_15:
                     ret = rsM.GetString("GENERIC.FX15");
                     break;
-                case eFwDeviceFamily.FX16:
+                case eFwDeviceFamily.eFX_Family_16:
                     ret = rsM.GetString("GENERIC.FX16");
                     break;
-                case eFwDeviceFamily.FX16P:
+                case eFwDeviceFamily.eFX_Family_16Plus:
                     ret = rsM.GetString("GENERIC.FX16P");
                     break;
-                case eFwDeviceFamily.MD20:
+                case eFwDeviceFamily.eFX_Family_MD20:
                     ret = rsM.GetString("GENERIC.MD20");
                     break;
-                case eFwDeviceFamily.MUI2:
+                case eFwDeviceFamily.eFX_Family_MUI2:
                     ret = rsM.GetString("GENERIC.MUI2");
                     break;
-                case eFwDeviceFamily.MUI3:
+                case eFwDeviceFamily.eFX_Family_MUI3:
                     ret = rsM.GetString("GENERIC.MUI3");
                     break;
-                case eFwDeviceFamily.FXVMA:
+                case eFwDeviceFamily.eFX_Family_VMA:
                     ret = rsM.GetString("GENERIC.FXVMA");
                     break;
                 default:

@@ -99,21 +99,21 @@ namespace JALBERIO.FXCommProN2.UI
                     {
                         switch (op)
                         {
-                            case eKeyPointOperation.Read:
+                            case eKeyPointOperation.KEY_POINT_READ:
                                 AddReadItemToContextMenu();
                                 break;
-                            case eKeyPointOperation.Write:
+                            case eKeyPointOperation.KEY_POINT_WRITE:
                                 // Unlike the profile menu, this check does not test IsValueValid.
                                 // Only attachment of the first point gates write, override and
                                 // release.
                                 if (!_selPoints[0].IsAttached)
                                     AddWriteItemToContextMenu();
                                 break;
-                            case eKeyPointOperation.Override:
+                            case eKeyPointOperation.KEY_POINT_OVERRIDE:
                                 if (!_selPoints[0].IsAttached)
                                     AddOverrideItemToContextMenu();
                                 break;
-                            case eKeyPointOperation.Release:
+                            case eKeyPointOperation.KEY_POINT_RELEASE:
                                 if (!_selPoints[0].IsAttached)
                                     AddReleaseItemToContextMenu();
                                 break;

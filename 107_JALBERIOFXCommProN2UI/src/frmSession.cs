@@ -196,33 +196,33 @@ namespace JALBERIO.FXCommProN2.UI
                     txtColor = System.Drawing.Color.Red;
                     switch (code)
                     {
-                        case JALBERIO.FXCommProN2.Client.SerializationResult.Success:
+                        case JALBERIO.FXCommProN2.Client.SerializationResult.eDeviceSuccessLoaded:
                             {
                                 operation = this._rsm.GetString("KEY_SESSION_OPERATION_DONE");
                                 txtColor = Color.Green;
                             }
                             break;
-                        case JALBERIO.FXCommProN2.Client.SerializationResult.DeviceNotFound:
+                        case JALBERIO.FXCommProN2.Client.SerializationResult.eDeviceNotFound:
                             {
                                 operation = this._rsm.GetString("KEY_SESSION_DEVICE_NOT_FOUND");
                             }
                             break;
-                        case JALBERIO.FXCommProN2.Client.SerializationResult.DeviceIdMismatch:
+                        case JALBERIO.FXCommProN2.Client.SerializationResult.eDeviceIdMismatch:
                             {
                                 operation = this._rsm.GetString("KEY_SESSION_DEVICE_ID_MISMATCH");
                             }
                             break;
-                        case JALBERIO.FXCommProN2.Client.SerializationResult.ApplicationIdMismatch:
+                        case JALBERIO.FXCommProN2.Client.SerializationResult.eApplicationIdMismatch:
                             {
                                 operation = this._rsm.GetString("KEY_SESSION_APPLICATION_ID_MISMATCH");
                             }
                             break;
-                        case JALBERIO.FXCommProN2.Client.SerializationResult.FamilyIdMismatch:
+                        case JALBERIO.FXCommProN2.Client.SerializationResult.eFamilyIdMismatch:
                             {
                                 operation = this._rsm.GetString("KEY_SESSION_FAMILY_ID_MISMATCH");
                             }
                             break;
-                        case JALBERIO.FXCommProN2.Client.SerializationResult.DeviceInconsistent:
+                        case JALBERIO.FXCommProN2.Client.SerializationResult.eDeviceInconsistent:
                             {
                                 operation = this._rsm.GetString("KEY_SESSION_DEVICE_INCONSISTENT");
                             }
@@ -506,7 +506,7 @@ namespace JALBERIO.FXCommProN2.UI
             this.osProgress.PointImage = Resources.Blue_Ball;
             this.osProgress.Position = 21;
             this.osProgress.ProgressStyle = NeverEndProgressBar.OSProgressStyleConstants.LeftAndRight;
-            this.osProgress.ProgressType = NeverEndProgressBar.OSProgressTypeConstants.GraphicType;
+            this.osProgress.ProgressType = NeverEndProgressBar.OSProgressTypeConstants.Graphic;
             this.osProgress.Size = new System.Drawing.Size(504, 18);
             this.osProgress.TabIndex = 0;
             // 

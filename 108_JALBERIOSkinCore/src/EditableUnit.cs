@@ -30,7 +30,7 @@ namespace JALBERIO.Skin.Core
         /// <summary>
         /// Refer como vai formatar os campos individuais.
         /// </summary>
-        private eMeasureSystem mUnitMode = eMeasureSystem.Secondary;
+        private eMeasureSystem mUnitMode = eMeasureSystem.US;
 
         /// <summary>
         /// Timer for refreshing items of the unit.
@@ -305,7 +305,7 @@ namespace JALBERIO.Skin.Core
             bool noCache = NoCache(prop);
             // The proxy mode is set on every read, because the channel is shared and the previous
             // caller may have left it in either mode.
-            proxy.Mode = noCache ? ProxyMode.NoCache : ProxyMode.Cache;
+            proxy.Mode = noCache ? ProxyMode.TransparentSingleRead : ProxyMode.Cache;
             object value = proxy.Read(reference, prop);
             // A failed read comes back as an Exception object, not as a thrown error. It still
             // flows through the conversion and is returned to the grid as the value.
@@ -691,7 +691,7 @@ namespace JALBERIO.Skin.Core
         private object ToValidStep(DataProxy proxy, object value, PropertyInfo property, string reference)
         {
             UnitsAttribute units = null;
-            if (Unit == JALBERIO.Common.UoM.eMeasureSystem.Primary)
+            if (Unit == JALBERIO.Common.UoM.eMeasureSystem.SI)
             {
                 // Sets measure details for primary.
                 if (property.IsDefined(typeof(JALBERIO.Skin.Core.PrimaryAttribute), true))
@@ -946,7 +946,7 @@ namespace JALBERIO.Skin.Core
         {
             // Sets conditions for generating valid format.
             UnitsAttribute unit;
-            if (instance.Unit == eMeasureSystem.Primary)
+            if (instance.Unit == eMeasureSystem.SI)
             {
                 // This indexing throws if the property lacks the attribute for the current measure
                 // system.
@@ -991,7 +991,7 @@ namespace JALBERIO.Skin.Core
         // Gets infos from unit, considering mode.
         internal UnitsAttribute GetInfos(ITypeDescriptorContext context)
         {
-            if (Unit == eMeasureSystem.Primary)
+            if (Unit == eMeasureSystem.SI)
             {
                 return (UnitsAttribute)context.PropertyDescriptor.Attributes[typeof(PrimaryAttribute)];
             }
@@ -1054,7 +1054,7 @@ namespace JALBERIO.Skin.Core
 
             Type sourceType = source.PropertyType;
             UnitsAttribute unit = null;
-            if (Unit == eMeasureSystem.Primary)
+            if (Unit == eMeasureSystem.SI)
             {
                 if (source.IsDefined(typeof(PrimaryAttribute), true))
                     unit = (UnitsAttribute)source.GetCustomAttributes(typeof(PrimaryAttribute), true)[0];

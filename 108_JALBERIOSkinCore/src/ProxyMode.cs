@@ -8,8 +8,5 @@ namespace JALBERIO.Skin.Core
 		Transparent,
 		Cache,
 		TransparentSingleRead,
-
-		// Name EditableUnit uses for NoCache properties: read through the expiring cache.
-		NoCache = TransparentSingleRead,
 	}
 }

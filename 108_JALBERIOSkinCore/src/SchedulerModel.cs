@@ -9,10 +9,5 @@ namespace JALBERIO.Skin.Core
         OnOffScheduler,
         OccupancyScheduler,
         Calendar,
-
-        // Names SchedulerHost uses.
-        AsOnOffScheduler = OnOffScheduler,
-        AsOccupancyScheduler = OccupancyScheduler,
-        AsCalendarScheduler = Calendar,
     }
 }

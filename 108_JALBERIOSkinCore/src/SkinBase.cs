@@ -12,7 +12,7 @@ namespace JALBERIO.Skin.Core
     {
         private Version mCompilerVersion = new Version(1,0,0,0);
         private Version mSkinVersion = new Version(0,0,0,0);
-        private eMeasureSystem mUnitMode = eMeasureSystem.IP;
+        private eMeasureSystem mUnitMode = eMeasureSystem.US;
         private int mPollInterval = DEF_POLL_INTERVAL;
         private const int DEF_POLL_INTERVAL = 3000;
         private bool mInitialized = false;

@@ -10,9 +10,5 @@ namespace JALBERIO.Skin.Core
         Scheduler,
         Summary,
         Custom,
-
-        // Names SkinEngine uses.
-        Embedded = Standard,
-        EmbeddedSummary = Summary,
     }
 }

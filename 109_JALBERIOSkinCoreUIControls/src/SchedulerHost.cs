@@ -36,13 +36,13 @@ namespace JALBERIO.Skin.Core.UI.Controls
 
             switch (model)
             {
-                case SchedulerModel.AsOnOffScheduler:
+                case SchedulerModel.OnOffScheduler:
                     AddOnOffScheduler(tab);
                     break;
-                case SchedulerModel.AsOccupancyScheduler:
+                case SchedulerModel.OccupancyScheduler:
                     AddOccupancyScheduler(tab);
                     break;
-                case SchedulerModel.AsCalendarScheduler:
+                case SchedulerModel.Calendar:
                     AddCalendarScheduler(tab);
                     break;
                 // An unknown model leaves mAssociatedScheduler and mItem null. Apply and Reload

@@ -574,12 +574,12 @@ namespace JALBERIO.Skin.Core.UI.Controls
 						SchedulerUITab schedTab = this.CreateSchedulerTab(tab as SchedulerTab, cont);
 						mSkinTabs.Add(schedTab);
 					}
-					else if (tab.TabModel == TabModel.EmbeddedSummary)
+					else if (tab.TabModel == TabModel.Summary)
 					{
 						SummaryTab summaryTab = this.CreateSummaryTab(tab, cont);
 						mSkinTabs.Add(summaryTab);
 					}
-					else if (tab.TabModel == TabModel.Embedded)
+					else if (tab.TabModel == TabModel.Standard)
 					{
 						SkinTab skinTab = this.CreateTab(tab, cont);
 						mSkinTabs.Add(skinTab);

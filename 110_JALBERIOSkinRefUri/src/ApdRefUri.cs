@@ -21,9 +21,6 @@ namespace JALBERIO.Skin.RefUri
             Network,
             Device,
             Object,
-            NETWORK_LEVEL = Network,
-            DEVICE_LEVEL = Device,
-            OBJECT_LEVEL = Object
         };
 
         public enum APDRequestType
@@ -35,10 +32,6 @@ namespace JALBERIO.Skin.RefUri
             AttributePoint,
             AttributeFieldPoint,
             Unknown,
-            APD_DATA = CpPoint,
-            APD_INTERNALDATA = CpFieldPoint,
-            OBJ_DYN_CP_DATA = CpPoint,
-            OBJ_DYN_CP_INTERNAL_DATA = CpFieldPoint
         };
 
         #endregion

@@ -19,7 +19,7 @@ namespace JALBERIO.UI.Editors
 
             switch (item.Type.TypeInfo.EditingType)
             {
-                case eEditingType._NUMERIC:
+                case eEditingType.Numeric:
                 case eEditingType.NumberValue:
                     {
                         var wk = new FrmNumeric(item.Name, item.Type as INumericType, item.Value as INumericValue);
@@ -41,19 +41,19 @@ namespace JALBERIO.UI.Editors
                         }
                     }
                     break;
-                case eEditingType._IP_NUMERIC:
+                case eEditingType.IPAddress:
                     editor = new JALBERIO.Common.Types.UI.FrmIPAddress(item);
                     break;
-                case eEditingType._ENUM:
+                case eEditingType.Enum:
                     editor = new JALBERIO.Common.Types.UI.FrmEnum(item);
                     break;
-                case eEditingType._TEXT:
+                case eEditingType.Textual:
                     editor = new FrmText(item.Name, item.Type as ITextType, item.Value as ITextValue);
                     break;
-                case eEditingType._BITFIELD:
+                case eEditingType.Bitfield:
                     editor = new FrmBitfield(item.Name, item.Type as INumericType, item.Value as INumericValue);
                     break;
-                case eEditingType._STRUCT:
+                case eEditingType.GenericStruct:
                 case eEditingType.TimeStateAndTimerValue:
                 // PID settings are edited as grouped values with the same dialog as structs, so
                 // they also need the unit system.
@@ -64,15 +64,15 @@ namespace JALBERIO.UI.Editors
                         editor = wk;
                     }
                     break;
-                case eEditingType._SCHEDULER:
+                case eEditingType.Scheduler:
                 case eEditingType.NumberTextStates:
                     editor = new FrmSchedulerEditor(item as IStructItem);
                     break;
-                case eEditingType._SIGNAL_ASSIGNMENT:
+                case eEditingType.Signal:
                     // Digital channels are edited as a choice list and analog channels as numbers
                     // with units. This cast assumes the type of a signal-assignment item is an
                     // ISignalType.
-                    if ((type as ISignalType).ChannelType == JALBERIO.Common.Devices.eChannelType.DIGITAL)
+                    if ((type as ISignalType).ChannelType == JALBERIO.Common.Devices.eChannelType.Digital)
                     {
                         editor = new JALBERIO.Common.Types.UI.FrmDigital(item);
                     }
@@ -83,7 +83,7 @@ namespace JALBERIO.UI.Editors
                         editor = wk;
                     }
                     break;
-                case eEditingType._UNKNOWN:
+                case eEditingType.Unknown:
                     // Only the explicit unknown kind is rejected here.
                     throw new System.ArgumentException("Unknown item type");
             }

@@ -70,10 +70,10 @@ namespace JALBERIO.PlugIns.LON.GenericPlugIn
             }
             // The status is BUSY while profile and value provider are swapped, then set back to
             // idle.
-            uiUpdateCommandStatus(EngineStatus.BUSY);
+            uiUpdateCommandStatus(EngineStatus.RUNNING_SHORT_COMMAND);
             netProfileBrowserCtrl.netProfile = (ILonProfile)profile;
             netProfileBrowserCtrl.asynchValueProvider = (IAsynchValueProvider)asynchValueProvider;
-            uiUpdateCommandStatus(EngineStatus.ENGINE_IDLE);
+            uiUpdateCommandStatus(EngineStatus.IDLE);
         }
 
 

@@ -21,11 +21,6 @@ Public Class Converter : Implements IDisposable
   Public Enum FieldType
     Nv
     CpT
-    ' Names the LON wrapper uses for the same two kinds.
-    CP = CpT
-    eVariable = Nv
-    eConfig = CpT
-    ftBool = Nv
   End Enum
 
   Public Class StructuredValues

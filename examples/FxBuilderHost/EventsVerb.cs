@@ -74,7 +74,7 @@ namespace FxBuilderHost
                 XmlElement point = doc.CreateElement("Point");
                 point.SetAttribute("Key", apPoint.GetAttribute("Key"));
                 point.SetAttribute("Reference", ExportManager.ByteToHex(ExportManager.BuildNetworkitemReference(
-                    profile.RetrieveItem(apPoint.GetAttribute("Key")), eCDBApplicationFormat.eCDBApplicationFormat_Compact)));
+                    profile.RetrieveItem(apPoint.GetAttribute("Key")), eCDBApplicationFormat.Standalone)));
                 point.SetAttribute("Type", apPoint.GetAttribute("Type"));
                 points.AppendChild(point);
             }

@@ -130,7 +130,7 @@ namespace ApplicationsData.Tests
 
         private static string Regions(IApplication app)
         {
-            IN2Profile n2 = (IN2Profile)app.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2);
+            IN2Profile n2 = (IN2Profile)app.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2Open);
             return string.Join("|", n2.Regions.SelectMany(r => r.Points.Select(p => "Region_" + (int)r.Index + " " + p.LongName + " " + p.ObjectNumber)));
         }
 

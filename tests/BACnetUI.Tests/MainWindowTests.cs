@@ -144,6 +144,12 @@ namespace BACnetUI.Tests
             return _objectNodes().Select(n => n.Object.Name()).ToArray();
         }
 
+        /// <summary>The texts of the profile tree's object type nodes.</summary>
+        public string[] TypeNodes()
+        {
+            return _all<TreeView>(_form).SelectMany(t => t.Nodes.Cast<TreeNode>()).SelectMany(n => n.Nodes.OfType<BACnetTypeTreeNodeItem>()).Select(n => n.Text).ToArray();
+        }
+
         /// <summary>Right click on the object in the profile tree, "Add single watch" of the menu the tree builds for it.</summary>
         public void WatchObject(string objectName, string itemText = "Add single watch")
         {
@@ -501,6 +507,8 @@ namespace BACnetUI.Tests
 
                 Assert.Contains("SupplyTemp", objects);
                 Assert.Contains("HvacMode", objects);
+                // The type nodes show the names the object types have in the program (one name a value).
+                Assert.Equal("AI,AO,AV,BV,MSV,Schedule,Calendar,File", string.Join(",", probe.TypeNodes()));
                 BacDocObject setpoint = BacDocNetwork.Current.FindDevice(1001).FindObjectByName("TempSetpoint");
                 Assert.Equal("23.5", setpoint.Properties[85]);
                 // The watch polls the value back from the controller.

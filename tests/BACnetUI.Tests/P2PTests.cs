@@ -319,7 +319,7 @@ namespace BACnetUI.Tests
                 probe.OpenConnectionAndScan();
                 driver = _open(probe);
                 Assert.Equal("FX15 (1)", driver.Window()[1]);
-                Assert.Contains("OBJ_ANALOG_VALUE:1", driver.Window());
+                Assert.Contains("AV:1", driver.Window());
 
                 driver.AddDevice("FX07 (2)");
                 Assert.True(probe.PumpUntil(() => driver.Window().Contains("server:FX07 (2)") && driver.Dialogs().Length == 0));

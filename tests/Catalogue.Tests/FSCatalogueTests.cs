@@ -64,7 +64,7 @@ namespace Catalogue.Tests
             Assert.Equal("Calc", calc.ApplicationID);
             ISkin blue = Assert.Single(calc.Skins.Cast<ISkin>());
             Assert.Equal(new[] { "Blue", "Calc", "Boiler" }, new[] { blue.Name, blue.Model, blue.Category.Name });
-            Assert.EndsWith("Blue.skc", blue.Medias[EMediaSubType.Skin][0].FullPath);
+            Assert.EndsWith("Blue.skc", blue.Medias[EMediaSubType.SKIN_COMPILED][0].FullPath);
             Assert.Equal(Path.GetFullPath(Path.Combine(app, "Calc.pdf")), Path.GetFullPath(blue.DocumentationFile));
             Assert.Same(blue, catalogue["P1", "A1"][0]);
             Assert.Equal(0, catalogue["P1", "other"].Count);

@@ -43,7 +43,7 @@ namespace Common.Tests
                 Assert.True(done.WaitOne(5000));
                 Assert.Equal("test engine", serviceThread);
                 Assert.Equal(id, raisedID);
-                Assert.Equal(LongOperationResult.COMPLETED, raisedResult);
+                Assert.Equal(LongOperationResult.SUCCESS, raisedResult);
                 Assert.Equal(5, raisedData);
 
                 // A waiting caller gets the return value, or the exception the service threw.

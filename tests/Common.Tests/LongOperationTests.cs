@@ -36,11 +36,11 @@ namespace Common.Tests
             LongOperationResult started = asynch.execute(new LongOperationWithArgs(delegate(LongOperationProgressUpdate listener, object[] opArgs)
             {
                 LongOperationWithArgsResult res;
-                res.opStatus = LongOperationResult.success;
+                res.opStatus = LongOperationResult.SUCCESS;
                 res.opResult = "device " + opArgs[0];
                 return res;
             }), "0012");
-            Assert.Equal(LongOperationResult.working, started);
+            Assert.Equal(LongOperationResult.IN_PROGRESS, started);
             Assert.True(done.WaitOne(5000));
             Assert.Equal(LongOperationResult.SUCCESS, outcome);
             Assert.Equal("device 0012", outcomeData);

@@ -31,7 +31,7 @@ namespace Compilers.Tests
             apd.DocumentElement.InsertAfter(profiles, apd.SelectSingleNode("Configuration/ApplicationProfile"));
             IApplication app = new ApdManager().LoadApplication(new MemoryStream(Encoding.UTF8.GetBytes(apd.OuterXml)), new ParseContext(true), null);
 
-            IApplicationCompiler compiler = FactoryRepository.GetFactory<ICompilerFactory>().CreateCompiler(eCDBApplicationFormat.MINI3_SX_FullVersatility, app);
+            IApplicationCompiler compiler = FactoryRepository.GetFactory<ICompilerFactory>().CreateCompiler(eCDBApplicationFormat.Standalone, app);
             compiler.Compile();
             return ((FwDatabase)compiler.GetResult(eResultFormat.FwDatabase)).GetArea(eDBArea.MainDB);
         }
@@ -63,7 +63,7 @@ namespace Compilers.Tests
                 "<FuncBlocks /><Items><Item Name=\"nvoSupplyTemp\" Index=\"0\" IsSystem=\"0\" StorageClass=\"NV\" SNVT=\"105\" SelfDoc=\"\" Direction=\"Output\" RawValue=\"\" FuncBlockKey=\"\" PointKey=\"PGeneric_Profile\\NVS\\NV2\" />" +
                 "</Items></LONProfile>");
 
-            Assert.NotEqual(0, ((DBTable)main.GetTable(eDBTable.Lon)).Size);
+            Assert.NotEqual(0, ((DBTable)main.GetTable(eDBTable.LON)).Size);
             Assert.EndsWith("9000110600040415", ((DBTable)main.GetTable(eDBTable.Header)).GetHexValue());
         }
     }

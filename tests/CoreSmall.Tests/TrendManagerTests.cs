@@ -13,7 +13,7 @@ namespace CoreSmall.Tests
             TrendsCollection trends = new TrendsCollection();
             Trend supply = new Trend("Supply temp", eTrendMode.Periodic_Sample, 60);
             supply.Key = "D1/AI1";
-            supply.StartCondition = new TriggerCondition("D1/BI2", eTriggerConditionType.Greater, 3);
+            supply.StartCondition = new TriggerCondition("D1/BI2", eTriggerConditionType.High, 3);
             supply.StopCondition = new TriggerCondition("D1/BI2", eTriggerConditionType.Equal, 0);
             Trend fan = new Trend("Fan", eTrendMode.On_Change, 0);
             fan.Key = "D1/BO1";
@@ -34,7 +34,7 @@ namespace CoreSmall.Tests
             Assert.Equal(eTrendMode.Periodic_Sample, read[0].Mode);
             Assert.Equal(60, read[0].SamplePeriod);
             Assert.Equal("D1/BI2", read[0].StartCondition.LinkedItemKey);
-            Assert.Equal(eTriggerConditionType.Greater, read[0].StartCondition.TriggerConditionType);
+            Assert.Equal(eTriggerConditionType.High, read[0].StartCondition.TriggerConditionType);
             Assert.Equal(3, read[0].StartCondition.ValueAsByte);
             Assert.Equal(eTriggerConditionType.Equal, read[0].StopCondition.TriggerConditionType);
             Assert.Equal(eTrendMode.On_Change, read[1].Mode);
@@ -62,7 +62,7 @@ namespace CoreSmall.Tests
             Assert.Equal(eTrendMode.On_Change, read[0].Mode);
             Assert.Equal(30, read[0].SamplePeriod);
             Assert.Equal("D1/BO1", read[0].StartCondition.LinkedItemKey);
-            Assert.Equal(eTriggerConditionType.Less, read[0].StartCondition.TriggerConditionType);
+            Assert.Equal(eTriggerConditionType.Low, read[0].StartCondition.TriggerConditionType);
             Assert.Equal("D1/AI2", read[1].Key);
             Assert.Null(read[1].StartCondition);
 

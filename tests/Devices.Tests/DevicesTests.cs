@@ -52,7 +52,7 @@ namespace Devices.Tests
 
             Assert.True(((Device)dev).IsTypeSupported("105"));
             Assert.False(((Device)dev).IsTypeSupported("40050"));
-            Assert.Equal(eFXDisplayMode.Local, dev.GetDisplay(eFXDisplayMode.LocaleDisplayMode, "MainDisplay", "V2_0").Mode);
+            Assert.Equal(eFXDisplayMode.Local, dev.GetDisplay(eFXDisplayMode.Local, "MainDisplay", "V2_0").Mode);
         }
 
         [Fact]
@@ -124,11 +124,11 @@ namespace Devices.Tests
             IGatewayDevAttribute av = point.Attributes[1];
             Assert.Equal("105", av.SNVTType);
             // Write-as-override is offered to the FXB class only, so the FX15 input binding keeps the default override.
-            IGatewayDevAttribBinding input = av.GetBinding(eBindingType.Input);
+            IGatewayDevAttribBinding input = av.GetBinding(eBindingType.IN);
             Assert.Equal(new object[] { "Override", "1,0,3", false }, new object[] { input.N2Cmd.Description, input.Reference, input.Selected });
             Assert.Equal(new[] { "Override", "None" }, input.SupportedN2Commands.Select(c => c.Description));
-            Assert.Equal("On demand read", av.GetBinding(eBindingType.Output).SupportedN2Commands.Single().Description);
-            Assert.Equal("Ignore", av.GetBinding(eBindingType.Variable).N2Cmd.Description);
+            Assert.Equal("On demand read", av.GetBinding(eBindingType.OUT).SupportedN2Commands.Single().Description);
+            Assert.Equal("Ignore", av.GetBinding(eBindingType.ATT).N2Cmd.Description);
         }
 
         [Fact]
@@ -141,8 +141,8 @@ namespace Devices.Tests
             Assert.Equal(new[] { "AI1_AI", "AI1_HIL", "AI1_LOL" }, ai1.Attributes.Select(a => a.ShortName));
             // Only "DW" items are display writable; the reference is kind, module address and offset.
             Assert.Equal(new[] { false, true, false }, ai1.Attributes.Select(a => a.IsDisplayWritable));
-            Assert.Equal("2,32,6", ai1.Attributes[1].GetBinding(eBindingType.Variable).Reference);
-            Assert.True(ai1.Attributes[0].GetBinding(eBindingType.Output).Selected);
+            Assert.Equal("2,32,6", ai1.Attributes[1].GetBinding(eBindingType.ATT).Reference);
+            Assert.True(ai1.Attributes[0].GetBinding(eBindingType.OUT).Selected);
         }
     }
 }

@@ -46,7 +46,7 @@ namespace Displays.Tests
             string stream = compiler.Compile(true);
 
             Assert.Matches(new Regex("^([0-9A-F]{2})+$"), stream);
-            string log = compiler.GetLog(eLogFormat.TEXT).ToString();
+            string log = compiler.GetLog(eLogFormat.Txt).ToString();
             // The N2 area holds the supply temperature and the logic area the mode.
             Assert.Matches(new Regex(@"N2Area \([1-9]\d*\) = [0-9A-F]+"), log);
             Assert.Matches(new Regex(@"LogicArea \([1-9]\d*\) = [0-9A-F]+"), log);

@@ -12,7 +12,7 @@ Public Class EventManagerTests
         priority.ServiceType = eServiceType.Sms
         priority.Priority = 2
         Dim alarm As New LogicEventState("ALARM", "High alarm", 1, New Notifications())
-        alarm.Treatments.Add(New Notification(eServiceType.Mail, "Boiler fault", "C1", False))
+        alarm.Treatments.Add(New Notification(eServiceType.Email, "Boiler fault", "C1", False))
         Dim normal As New LogicEventState("NORMAL", "Normal", 0, Nothing)
         Dim userEvent As New UserLogicEvent("Boiler", "D1/BI1", New NotificationPriority() {priority}, New ILogicEventState() {normal, alarm})
         userEvent.Broadcast = True
@@ -49,7 +49,7 @@ Public Class EventManagerTests
         Assert.Null(boiler.States(0).Treatments)
 
         Dim system As SystemEvent = Assert.IsType(Of SystemEvent)(read(1))
-        Assert.Equal(eEventType.SystemEvent, system.Type)
+        Assert.Equal(eEventType.System_event, system.Type)
         Assert.Equal("Power up", system.States(0).DisplayName)
         Assert.Equal(1, read(1).ExportIndex)
     End Sub

@@ -32,7 +32,7 @@ Public Class CDBAreaTests
 
         Dim slave As SlaveArea = CType(areas(0), SlaveArea)
         Assert.Equal(New Byte() {0, 1, 1, 2, 3, 4, 5, 6}, slave.ControlLogic.Tables(eCDBApplicationTable.NVsTable).Area)
-        Assert.Equal(New Byte() {&HC1, &HC2, &HC3, &HC4}, slave.ControlLogic.Tables(eCDBApplicationTable.CPValuesTable).Area)
+        Assert.Equal(New Byte() {&HC1, &HC2, &HC3, &HC4}, slave.ControlLogic.Tables(eCDBApplicationTable.CPsValuesTable).Area)
         Assert.Equal(1, slave.ExtendedBlock.CDBAreas.Count)
         Assert.Equal(image, slave.Area)
     End Sub

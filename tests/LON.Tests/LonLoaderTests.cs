@@ -332,7 +332,7 @@ namespace LON.Tests
 
                 // D12: the plug-in window's download, once its file dialog has given the APD
                 CommGalvoZoPlugIn plugIn = (CommGalvoZoPlugIn)Field(managed.plugIn, "_theRemotePlugIn");
-                Assert.Equal(DownloadResult.PERFORMED, plugIn.downloadApplication(apd, 1, false));
+                Assert.Equal(DownloadResult.STARTED, plugIn.downloadApplication(apd, 1, false));
                 Assert.True(Wait(() => !plugIn.operationRunning, 180000), "the download ends");
                 Assert.Equal("Information;", boxes());
                 Assert.True(File.Exists(apd + ".jlf"));

@@ -34,7 +34,7 @@ namespace N2UI.Tests
                 string notes = null;
                 _app.AnswerFileDialog(apd);
                 _app.Answer<FrmDownloadAppProgress>(f => notes = Download(f));
-                _app.DeviceMenu("1", eKeyDeviceOperation.CM_DEV_DOWNLOAD_NCM_APP.ToString());
+                _app.DeviceMenu("1", eKeyDeviceOperation.KEY_FTP_DOWNLOAD_APPLICATION.ToString());
                 Assert.True(_app.Bus.Model.Devices[1].Files.ContainsKey(0), string.Join(" | ", _app.Messages.Concat(_app.Errors.Select(e => e.Message))));
                 Assert.Equal("Compatible", notes);
 
@@ -47,7 +47,7 @@ namespace N2UI.Tests
                     ((Button)N2Program.Find(f, "btOk")).PerformClick();
                 });
                 _app.Answer<frmUploadProgress>(f => DeviceTests.CloseWhenDone(f));
-                _app.DeviceMenu("1", eKeyDeviceOperation.CM_DEV_UPLOAD_APP.ToString());
+                _app.DeviceMenu("1", eKeyDeviceOperation.KEY_UPLOAD_APPLICATION.ToString());
 
                 string uploaded = Assert.Single(Directory.GetFiles(folder, "*.apd"));
                 // The .apd read back, merged with the controller's database: the same export and values.

@@ -39,7 +39,7 @@ namespace N2UI.Tests
                 Assert.True(_app.WaitFor(() => _app.DeviceItems().Count == 1, 60));
                 _app.AnswerFileDialog(a37);
                 _app.Answer<FrmDownloadAppProgress>(f => ApplicationTests.Download(f));
-                _app.DeviceMenu("1", eKeyDeviceOperation.CM_DEV_DOWNLOAD_FW.ToString());
+                _app.DeviceMenu("1", eKeyDeviceOperation.KEY_DOWNLOAD_FW.ToString());
 
                 // The code of the file reaches file area 16 behind an 8-byte header (length, checksum),
                 // in 128-byte records whose last one is filled up with 0xFF.

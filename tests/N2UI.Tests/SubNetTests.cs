@@ -39,20 +39,20 @@ namespace N2UI.Tests
                 };
                 timer.Start();
             });
-            _app.DeviceMenu("1", eKeyDeviceOperation.CM_DEV_OPEN_SUBNET.ToString());
+            _app.DeviceMenu("1", eKeyDeviceOperation.KEY_SUBNET_OPEN.ToString());
             Assert.True(_app.WaitFor(() => _app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 60));
             Assert.True(master.PassThrough);
 
             IN2Device slave = _app.Items("_lvSubnetView").First(i => i.N2Device.N2Address == "10").N2Device;
-            _app.DeviceMenu("10", eKeyDeviceOperation.CM_DEV_DETACH.ToString());
+            _app.DeviceMenu("10", eKeyDeviceOperation.KEY_SUBNET_DETACH_DEVICE.ToString());
             Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) != 0 && !slave.IsAttached, 60));
-            _app.DeviceMenu("10", eKeyDeviceOperation.CM_DEV_ATTACH.ToString());
+            _app.DeviceMenu("10", eKeyDeviceOperation.KEY_SUBNET_ATTACH_DEVICE.ToString());
             Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) == 0 && slave.IsAttached, 60));
 
             // The controller reports its pass-through in its status: the master's menu offers to close the sub-net.
             IFxMasterDevice fx = (IFxMasterDevice)_app.DeviceItems().First(i => i.N2Device.N2Address == "1").N2Device;
             Assert.True(_app.WaitFor(() => fx.IsPassThroughEnabled, 60));
-            _app.DeviceMenu("1", eKeyDeviceOperation.CM_DEV_CLOSE_SUBNET.ToString());
+            _app.DeviceMenu("1", eKeyDeviceOperation.KEY_SUBNET_CLOSE.ToString());
             Assert.True(_app.WaitFor(() => !master.PassThrough, 60));
             Assert.True(_app.WaitFor(() => !_app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 60));
         }

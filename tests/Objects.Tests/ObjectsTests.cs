@@ -93,7 +93,7 @@ namespace Objects.Tests
             Assert.Equal(eAppObjectType.DeviceDependent | eAppObjectType.HwObject,
                 ai.AppObjectType & (eAppObjectType.DeviceDependent | eAppObjectType.HwObject));
             Assert.Equal(new[] { "AIChannel", "AISetup", "Units", "SNVT_temp_p", "SNVT_time_sec", "SNVT_temp_p", "SNVT_temp_p" }, ai.Attributes.Select(a => a.Type.Name));
-            Assert.Equal(eDirection.In, ((IHwObject)ai).Direction);
+            Assert.Equal(eDirection.Input, ((IHwObject)ai).Direction);
 
             // Without a device the template keeps the attribute untyped.
             Assert.Null(Factory().CreateAppObject("O_AI_ID").Attributes[0].Type);

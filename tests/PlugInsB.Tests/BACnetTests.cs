@@ -36,7 +36,7 @@ namespace PlugInsB.Tests
                 // Fast map, Events; a click on the event enrollment and on its notification class shows each.
                 ClickMenu(form, "mnuMapEvents");
                 JALBERIOGrid objects = Host.Find<JALBERIOGrid>(form, "grdBACnetProfile");
-                foreach (JALBERIOGridRow row in objects.Rows.Cast<JALBERIOGridRow>().Where(r => r.BoundItem is IFXBACnetObject && new[] { eBACnetObjectTypes.EVENT_ENROLLMENT, eBACnetObjectTypes.NOTIFICATION_CLASS }.Contains(((IFXBACnetObject)r.BoundItem).Type)).ToList())
+                foreach (JALBERIOGridRow row in objects.Rows.Cast<JALBERIOGridRow>().Where(r => r.BoundItem is IFXBACnetObject && new[] { eBACnetObjectTypes.EventEnrollment, eBACnetObjectTypes.NotificationClass }.Contains(((IFXBACnetObject)r.BoundItem).Type)).ToList())
                     objects.InnerGrid.CurrentCell = row.Cells[0];
 
                 // Right click on the Analog Value template, Add.

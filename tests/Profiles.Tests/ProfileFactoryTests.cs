@@ -32,9 +32,8 @@ namespace Profiles.Tests
             INetworkProfile profile = factory.CreateNetworkProfile();
             INetworkItem setpoint = factory.CreateNetworkItem(eStorageType.Permanent, "nciSetpoint", Type("105"), eDirection.Input);
             INetworkItem temp = factory.CreateNetworkItem(eStorageType.Volatile, "nvoTemp", Type("105"), eDirection.Output);
-            // The names the APD loader passes for the same two kinds.
-            INetworkItem flow = factory.CreateNetworkItem(eStorageType.Profile, "nciFlow", Type("15"), eDirection.Input);
-            INetworkItem occ = factory.CreateNetworkItem(eStorageType.Dynamic, "nviOcc", Type("109"), eDirection.Input);
+            INetworkItem flow = factory.CreateNetworkItem(eStorageType.Permanent, "nciFlow", Type("15"), eDirection.Input);
+            INetworkItem occ = factory.CreateNetworkItem(eStorageType.Volatile, "nviOcc", Type("109"), eDirection.Input);
             foreach (INetworkItem item in new[] { setpoint, temp, flow, occ })
                 profile.AddItem(item);
 
@@ -67,19 +66,19 @@ namespace Profiles.Tests
             profile.AddItem(setpoint);
 
             // Assigning ProtocolProfile keeps only that profile, filed as BACnet unless it is LON or N2FX.
-            ProtocolProfile n2 = new ProtocolProfile { Type = eProtocolProfiles.N2FX };
+            ProtocolProfile n2 = new ProtocolProfile { Type = eProtocolProfiles.N2Open };
             profile.ProtocolProfile = n2;
             Assert.Equal(eProtocolProfiles.BACnet, profile.UsedProtocolsFlag);
             profile.SetProtocolProfile(n2);
-            Assert.Equal(eProtocolProfiles.BACnet | eProtocolProfiles.N2FX, profile.UsedProtocolsFlag);
+            Assert.Equal(eProtocolProfiles.BACnet | eProtocolProfiles.N2Open, profile.UsedProtocolsFlag);
             profile.RemoveProtocolProfile(eProtocolProfiles.BACnet);
-            Assert.Same(n2, profile.GetProtocolProfile(eProtocolProfiles.N2FX));
+            Assert.Same(n2, profile.GetProtocolProfile(eProtocolProfiles.N2Open));
             Assert.Null(profile.GetProtocolProfile(eProtocolProfiles.BACnet));
 
             NetworkProfile copy = (NetworkProfile)profile.Clone();
             Assert.NotSame(setpoint, copy.CPs[0]);
             Assert.Equal("21.5", copy.CPs[0].Value.ToString());
-            Assert.Equal(eProtocolProfiles.N2FX, copy.UsedProtocolsFlag);
+            Assert.Equal(eProtocolProfiles.N2Open, copy.UsedProtocolsFlag);
         }
     }
 }

@@ -39,8 +39,8 @@ namespace ProfilesLonN2.Tests
 
             // The N2 tool lets a point move to another region of the device.
             IN2Point valve = n2.GetPointFromKey("PGeneric_Profile\\NVS\\NV3");
-            n2.GetN2Region(eN2Type.AnalogFloat).RemovePoint(valve);
-            valve.Region = n2.GetN2Region(eN2Type.AnalogOutput);
+            n2.GetN2Region(eN2Type.Region_5).RemovePoint(valve);
+            valve.Region = n2.GetN2Region(eN2Type.Region_3);
             valve.Region.AddPoint(valve);
 
             string file = Sample.TempFile(".PRN");
@@ -80,8 +80,8 @@ namespace ProfilesLonN2.Tests
             IN2FXProfile n2 = new N2FXProfileBuilder("FX15", "V2_0").Build(net, doc.DocumentElement);
             Assert.Equal("AI-1 nvoSupplyTemp OSPPLYT;ADI-1 nciHvacMode PHVCMD", Points(n2));
             Assert.True(n2.UsingCOS);
-            Assert.Equal(32, n2.GetN2Region(eN2Type.AnalogInput).RegionCapabilities.MaxPointsSupported);
-            Assert.Equal(255, n2.GetN2Region(eN2Type.AnalogFloat).RegionCapabilities.MaxPointsSupported);
+            Assert.Equal(32, n2.GetN2Region(eN2Type.Region_1).RegionCapabilities.MaxPointsSupported);
+            Assert.Equal(255, n2.GetN2Region(eN2Type.Region_5).RegionCapabilities.MaxPointsSupported);
 
             // Saved and loaded again as the application does, without the device.
             XmlElement saved = (XmlElement)new N2FXProfileBuilder("FX15", "V2_0").Save(n2);

@@ -40,14 +40,14 @@ namespace Simulator.Tests
                 dispatcher.CoreDeviceClockTick += delegate(DateTime dt, int idx) { lock (ticks) ticks.Add(dt); };
                 Assert.Equal(0, dispatcher.InitApplication(Fx15(), false));
                 dispatcher.TimeSlice = 50;
-                Assert.Equal(eErrorCode.ERR_ALL_RIGHT, dispatcher.LoadApplication("0A1F2B3C", 0));
+                Assert.Equal(eErrorCode.ERR_NO, dispatcher.LoadApplication("0A1F2B3C", 0));
                 DateTime start = new DateTime(2026, 1, 5, 8, 0, 0);
                 dispatcher.SetStartTime(start);
 
-                dispatcher.Execute(eCommand.Run);
+                dispatcher.Execute(eCommand.SimRun);
                 Assert.True(WaitFor(delegate { lock (ticks) return ticks.Count >= 4; }));
                 Assert.Equal(eDispState.SimRun, dispatcher.SimStatus);
-                dispatcher.Execute(eCommand.Stop);
+                dispatcher.Execute(eCommand.SimStop);
                 Assert.True(WaitFor(delegate { return dispatcher.SimStatus == eDispState.SimStop; }));
 
                 DateTime[] seen;
@@ -73,7 +73,7 @@ namespace Simulator.Tests
 
                 eErrorCode result = dispatcher.LoadApplication("", 0);
 
-                Assert.Equal(eErrorCode.ERR_APPL_WRONG_FORMAT, result);
+                Assert.Equal(eErrorCode.ERR_APP_FORMAT, result);
                 Assert.Equal("Wrong Application Format", dispatcher.LoadingErrorMsg(result));
                 Assert.Equal(eDispState.SimStop, dispatcher.SimStatus);
             }

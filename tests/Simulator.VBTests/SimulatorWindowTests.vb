@@ -305,7 +305,7 @@ Public Class SimulatorWindowTests
         Item(frm, "tlbProcessor", "bRun").RaiseClick()
         Pump(Function() Item(frm, "stbMain", "lblSimTime").Text = "Simulation Time: 1.0")
         Halt(frm)
-        Dim inController As String = Dispatcher(frm).AddWatch(setpoint, JALBERIO.FX.eWatchMode.Query).ToString()
+        Dim inController As String = Dispatcher(frm).AddWatch(setpoint, JALBERIO.FX.eWatchMode.InstantWatching).ToString()
         Answer(Of JALBERIO.Common.Types.UI.FrmUnits)(Sub(dialog)
                                                         CType(dialog.Controls.Find("rdbUS", True)(0), RadioButton).Checked = True
                                                         CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()

@@ -121,7 +121,7 @@ namespace Skin.Tests
 
             // NoCache properties are read once, then served by the expiring cache until it expires.
             temp.Value = type.CreateValue(19.0);
-            proxy.Mode = ProxyMode.NoCache;
+            proxy.Mode = ProxyMode.TransparentSingleRead;
             try
             {
                 Assert.Equal(19.0, proxy.Read("nvoTemp", null));

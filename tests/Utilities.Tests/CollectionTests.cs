@@ -62,8 +62,8 @@ namespace Utilities.Tests
             Item a = new Item { Name = "a" };
             ObservableSet<Item> set = new ObservableSet<Item>();
             set.Add(a);
-            Assert.Same(a, set.Clone(eCloningMode.ReferenceCloning)[0]);
-            Assert.NotSame(a, set.Clone(eCloningMode.Deeper)[0]);
+            Assert.Same(a, set.Clone(eCloningMode.Shallow)[0]);
+            Assert.NotSame(a, set.Clone(eCloningMode.Deep)[0]);
 
             Items list = new Items();
             list.Add(a);

@@ -23,7 +23,7 @@ namespace WordComponent.Tests
                 doc = app.CreateDocument(file);
                 WordTable table = app.CreateTable(1, 1);
                 WordCell cell = table.Cell(1, 1);
-                cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
+                cell.Range.Alignment = WdAlignment.Center;
                 cell.Range.Text = "LON View";
                 cell.BackgroundColor = Color.LightGray;
                 doc.InsertNewLine();

@@ -33,8 +33,6 @@ namespace JALBERIO.UI
 			CalledFromOutside = 0,
 			Invoke = 1,
 			InternalTimer = 2,
-			// Name the callers use: requests queued, executeAllQueuedAction called by the owner.
-			ADD_REQUEST_MODE = CalledFromOutside
 		}
 
 		private Queue _queue;

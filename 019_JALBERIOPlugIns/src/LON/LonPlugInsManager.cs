@@ -123,7 +123,7 @@ namespace JALBERIO.PlugIns.LON
         /// </summary>
         public IPlugInInfo getPlugInManagerByNID(string neuronID)
         {
-            pOperationStatus = LongOperationResult.BUSY;
+            pOperationStatus = LongOperationResult.IN_PROGRESS;
             fireProgress(0, STR_SEARCH_PLUG_IN_BY_NID_STARTED);
             ILonPlugInInfo lonInfo = null;
             IPlugInInfo[] managers = queryForLonPlugIns();
@@ -155,7 +155,7 @@ namespace JALBERIO.PlugIns.LON
                 }
 
             }
-            pOperationStatus = LongOperationResult.COMPLETED;
+            pOperationStatus = LongOperationResult.SUCCESS;
             // The result is fired before the final progress message, so listeners see COMPLETED
             // first.
             fireResult(pOperationStatus, null);

@@ -7,8 +7,6 @@ namespace JALBERIO.Network.LON
     {
         CP,
         NV,
-        CONFIGURATION_PROPERTY = CP,
-        NETWORK_VARIABLE = NV
     }
 
     public interface INetworkItem : IBaseItem

@@ -212,7 +212,7 @@ Namespace TimeFrameLogger
             mSerializer.Info = mInfos
             mSerializer.ApplicationID = mApplicationId
             mSerializer.Begin()
-            mSerializer.Open(ISessionSerializer.OpenModes.Write)
+            mSerializer.Open(ISessionSerializer.OpenModes.Save)
             Try
                 ' Tracks are written before timeframes because each frame row refers to a track by
                 ' its index.
@@ -239,7 +239,7 @@ Namespace TimeFrameLogger
             ' A fresh collection is not marked full, so an earlier low-memory stop does not block
             ' loading.
             mTimeFrames = New TimeFrames(Me)
-            mSerializer.Open(ISessionSerializer.OpenModes.Read)
+            mSerializer.Open(ISessionSerializer.OpenModes.Load)
             Try
                 ' Tracks must be loaded before frames. Adding each loaded timeframe runs Refresh,
                 ' which raises NewData and NewTimeFrame just as during live logging.

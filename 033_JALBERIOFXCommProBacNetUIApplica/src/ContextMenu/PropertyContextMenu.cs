@@ -59,7 +59,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ContextMenu
 
             if (objects.Count > 0)
             {
-                _bacnetProperty = objects[0][(eBACnetPropertyIdentifier)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE];
+                _bacnetProperty = objects[0][(eBACnetPropertyIdentifier)eBACnetPropertyIdentifier.PresentValue];
             }
 
             CreateContextMenu();
@@ -86,15 +86,15 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ContextMenu
                 bool bEnable = false;
                 eBACnetObjectTypes eType = _objects[0].Type();
 
-                if (_bacnetProperty.BACnetPropertyIdentifier == (uint)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE)
+                if (_bacnetProperty.BACnetPropertyIdentifier == (uint)eBACnetPropertyIdentifier.PresentValue)
                 {
                     switch (eType)
                     {
-                        case eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT:
-                        case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT:
-                        case eBACnetObjectTypes.OBJECT_ANALOG_VALUE:
-                        case eBACnetObjectTypes.OBJECT_BINARY_VALUE:
-                        case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE:
+                        case eBACnetObjectTypes.AO:
+                        case eBACnetObjectTypes.BO:
+                        case eBACnetObjectTypes.AV:
+                        case eBACnetObjectTypes.BV:
+                        case eBACnetObjectTypes.MSV:
                             bEnable = true;
                             break;
                         default:
@@ -104,7 +104,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ContextMenu
 
                 // The relinquish-default lookup runs only after bEnable is true, so input objects
                 // are never queried for it.
-                if (bEnable && _objects[0][eBACnetPropertyIdentifier.PROP_RELINQUISH_DEFAULT].CommissioningQualifiers.IsSupported)
+                if (bEnable && _objects[0][eBACnetPropertyIdentifier.RelinquishDefault].CommissioningQualifiers.IsSupported)
                 {
                     string Key = Utilities.GetTextFromKey(_rsM, eReleasePropertyCtxMenuOperation.KEY_RELINQUISH.ToString());
                     ToolStripMenuItem cmdRelease = new ToolStripMenuItem(Key);
@@ -128,18 +128,18 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ContextMenu
                 eBACnetObjectTypes eType = _objects[0].Type();
                 bool bEnable = false;
 
-                if (_bacnetProperty.BACnetPropertyIdentifier == (uint)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE)
+                if (_bacnetProperty.BACnetPropertyIdentifier == (uint)eBACnetPropertyIdentifier.PresentValue)
                 {
-                    bEnable = (eType == eBACnetObjectTypes.OBJECT_ANALOG_VALUE &&
-                        _objects[0][eBACnetPropertyIdentifier.PROP_RELINQUISH_DEFAULT].CommissioningQualifiers.IsSupported &&
-                        _objects[0][eBACnetPropertyIdentifier.PROP_PRIORITY_ARRAY].CommissioningQualifiers.IsSupported);
+                    bEnable = (eType == eBACnetObjectTypes.AV &&
+                        _objects[0][eBACnetPropertyIdentifier.RelinquishDefault].CommissioningQualifiers.IsSupported &&
+                        _objects[0][eBACnetPropertyIdentifier.PriorityArray].CommissioningQualifiers.IsSupported);
                 }
-                else if (_bacnetProperty.BACnetPropertyIdentifier == (uint)eBACnetPropertyIdentifier.PROP_COV_INCREMENT)
+                else if (_bacnetProperty.BACnetPropertyIdentifier == (uint)eBACnetPropertyIdentifier.COV_Increment)
                 {
-                    bEnable = ((eType == eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT || 
-                        eType == eBACnetObjectTypes.OBJECT_ANALOG_INPUT || 
-                        eType == eBACnetObjectTypes.OBJECT_ANALOG_VALUE) &&
-                        _objects[0][eBACnetPropertyIdentifier.PROP_COV_INCREMENT].CommissioningQualifiers.IsSupported &&
+                    bEnable = ((eType == eBACnetObjectTypes.AO || 
+                        eType == eBACnetObjectTypes.AI || 
+                        eType == eBACnetObjectTypes.AV) &&
+                        _objects[0][eBACnetPropertyIdentifier.COV_Increment].CommissioningQualifiers.IsSupported &&
                         _objects[0].Owner.IsFx());
                 }
 

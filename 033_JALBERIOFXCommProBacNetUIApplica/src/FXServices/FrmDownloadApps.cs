@@ -909,13 +909,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
                 case AppCompatibleState.Compatible:
                     downloadNotes = _rsM.GetTextFromKey(eLocalization.KEY_APP_COMPATIBILITY_COMPATIBLE);
                     break;
-                case AppCompatibleState.IncompatibleFirmware:
+                case AppCompatibleState.FirmwareNotCompatible:
                     downloadNotes = _rsM.GetTextFromKey(eLocalization.KEY_APP_COMPATIBILITY_INCOMPATIBLEFIRMWARE);
                     break;
-                case AppCompatibleState.DeviceMissMatch:
+                case AppCompatibleState.DeviceMismatch:
                     downloadNotes = _rsM.GetTextFromKey(eLocalization.KEY_APP_COMPATIBILITY_DEVICEMISSMATCH);
                     break;
-                case AppCompatibleState.CustomerMissMatch:
+                case AppCompatibleState.CustomerMismatch:
                     downloadNotes = _rsM.GetTextFromKey(eLocalization.KEY_APP_COMPATIBILITY_CUSTOMERMISSMATCH);
                     break;
                 case AppCompatibleState.ApplicationError:

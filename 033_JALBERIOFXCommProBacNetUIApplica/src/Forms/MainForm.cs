@@ -115,7 +115,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Forms
             this.Load += new EventHandler(_mainForm_Load);
             this.FormClosing += new FormClosingEventHandler(this._mainForm_FormClosing);
             this.Shown += new EventHandler(this._mainForm_Shown);
-            this._layoutManager = new LayoutManager(this, this._resourcesManager, eWindowsStyle.OFFICE_2007_BLUE);
+            this._layoutManager = new LayoutManager(this, this._resourcesManager, eWindowsStyle.PanelStyle);
         }
         /// <summary>
         /// Returns the culture name in use, for example "en-US".

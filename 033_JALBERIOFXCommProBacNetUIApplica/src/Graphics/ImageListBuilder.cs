@@ -115,27 +115,27 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Graphics
             this._objectImageList.ImageSize = new Size(16, 16);
 
             // Analog Objects
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_ANALOG_INPUT).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.AI);
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_ANALOG_OUTPUT).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.AO);
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_ANALOG_VALUE).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.AV);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.AI).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.AI);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.AO).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.AO);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.AV).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.AV);
 
             // Binary Objects
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_BINARY_INPUT).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.BI);
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_BINARY_OUTPUT).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.BO);
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_BINARY_VALUE).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.BV);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.BI).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.BI);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.BO).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.BO);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.BV).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.BV);
 
             // Multistate Binary Object
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.MSV);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.MSV).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.MSV);
 
             // Other Objects
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_CALENDAR).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.calendar);
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_SCHEDULE).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Schedule);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.Calendar).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.calendar);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.Schedule).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Schedule);
             // Looked up like the other numeric keys, so GetObjectImage finds this entry only for
             // an object type whose value is 10.
             _objectImageList.Images.Add("10", global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.File);
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_EVENT_ENROLLMENT).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Event_Enrollment);
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OT_NOTIFICATION_CLASS).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Event_Notification);
-            _objectImageList.Images.Add(((int)eBACnetObjectTypes.OBJECT_DEVICE).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Device);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.EventEnrollment).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Event_Enrollment);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.NotificationClass).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Event_Notification);
+            _objectImageList.Images.Add(((int)eBACnetObjectTypes.Device).ToString(), global::JALBERIO.FXCommProBacNet.UI.Application.Properties.Resources.Device);
 
             // Not reachable through GetObjectImage, which only builds numeric keys; callers use
             // this key on the list from GetTotalObjectImageList.

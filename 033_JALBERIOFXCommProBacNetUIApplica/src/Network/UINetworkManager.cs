@@ -599,7 +599,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
          _networkListView.MouseUp += new MouseEventHandler(_networkListView_MouseUp);
          _networkListView.KeyUp += new KeyEventHandler(_networkListView_KeyUp);
          _networkListView.AfterLabelEdit += new LabelEditEventHandler(_networkListView_AfterLabelEdit);
-         _layoutManager.AddWindowBase(eWindowIDs.KEY_WIN_NETWORK_VIEW.ToString(), 0, _networkListView, eDimension.eSmall, eDimension.eSmall);
+         _layoutManager.AddWindowBase(eWindowIDs.KEY_WIN_NETWORK_VIEW.ToString(), 0, _networkListView, eDimension.Percentage_20, eDimension.Percentage_20);
       }
 
       /// <summary>

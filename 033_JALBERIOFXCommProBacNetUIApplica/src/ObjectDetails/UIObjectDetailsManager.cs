@@ -25,8 +25,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
     /// </summary>
     public class UIObjectDetailsManager
     {
-        private const eDimension _WidthPerc = eDimension.Percent20;
-        private const eDimension _HeightPerc = eDimension.Percent25;
+        private const eDimension _WidthPerc = eDimension.Percentage_20;
+        private const eDimension _HeightPerc = eDimension.Percentage_25;
 
         private ResourceManager _resourcesManager;
 
@@ -150,9 +150,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
                     (int)eWindowPanels.Right,
                     _objectDataGridView.GridControl(),
                     0,
-                    eWindowOrientation.eWinOrientationFloating,
-                    eDimension.Percent40,
-                    eDimension.Percent60);
+                    eWindowOrientation.Vertical,
+                    eDimension.Percentage_40,
+                    eDimension.Percentage_60);
         }
 
 

@@ -582,7 +582,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
                     break;
                 case (int)eBACnetPropertyIdentifier.PresentValue:
                     {
-                        if (obj.Type() == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE)
+                        if (obj.Type() == eBACnetObjectTypes.MSV)
                         {
                             string tmp = obj[eBACnetPropertyIdentifier.StateText].Value;
                             // State texts are comma-separated. An empty entry is shown as its
@@ -597,9 +597,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails
                                 }
                             }
                         }
-                        else if (obj.Type() == eBACnetObjectTypes.OBJECT_BINARY_INPUT 
-                            || obj.Type() == eBACnetObjectTypes.OBJECT_BINARY_OUTPUT 
-                            || obj.Type() == eBACnetObjectTypes.OBJECT_BINARY_VALUE)
+                        else if (obj.Type() == eBACnetObjectTypes.BI 
+                            || obj.Type() == eBACnetObjectTypes.BO 
+                            || obj.Type() == eBACnetObjectTypes.BV)
                         {
                             // Index 0 is the inactive text and index 1 the active text. Each falls
                             // back to "0" or "1" when empty.

@@ -65,7 +65,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
             Nodes.Clear();
             _rootNode = new TreeNode(controller.Name);
             _rootNode.Tag = controller;
-            _rootNode.ImageKey = _rootNode.SelectedImageKey = ((int)eBACnetObjectTypes.OBJECT_DEVICE).ToString();
+            _rootNode.ImageKey = _rootNode.SelectedImageKey = ((int)eBACnetObjectTypes.Device).ToString();
             Nodes.Add(_rootNode);
 
             IObjectRepository objRepo = controller.Objects();

@@ -66,13 +66,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 
                 // Calendar
                 IObjectRepository objRepo = controller.Objects();
-                List<ICommProObject> objs = objRepo.GetObjectsByType(eBACnetObjectTypes.OBJECT_CALENDAR);
+                List<ICommProObject> objs = objRepo.GetObjectsByType(eBACnetObjectTypes.Calendar);
                 // Calendars are grouped first; a key already added here is skipped when schedules
                 // are grouped, so a schedule sharing that key never gets its own group.
                 _makeCalendarCustomPoints(_rootNode, objs);
 
                 // Shedule
-                objs = objRepo.GetObjectsByType(eBACnetObjectTypes.OBJECT_SCHEDULE);
+                objs = objRepo.GetObjectsByType(eBACnetObjectTypes.Schedule);
                 _makeScheduleCustomPoints(_rootNode, objs);
 
                 _rootNode.Expand();

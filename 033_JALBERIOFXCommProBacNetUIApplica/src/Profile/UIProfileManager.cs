@@ -258,7 +258,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 				_makeAllProfileItems(_objectManager.CurrentController());
 		
 			// The device object is not highlighted because it is not shown as a profile item.
-			if ((_objectManager.CurrentObject() != null) && (_objectManager.CurrentObject().Type() != eBACnetObjectTypes.OBJECT_DEVICE))
+			if ((_objectManager.CurrentObject() != null) && (_objectManager.CurrentObject().Type() != eBACnetObjectTypes.Device))
 				_profileControl.HighlightObject(_objectManager.CurrentObject());
 		}
 
@@ -408,7 +408,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
 
 			// The tab control must exist before it can be docked by the layout manager.
 			Check.Ensure(_tabProfileView != null);
-            _layoutManager.AddWindow(eWindowIDs.KEY_WIN_PROFILE_VIEW.ToString(), (int)dockType.Manager, _tabProfileView, 0, eWindowOrientation.LEFT, eDimension.NONE, eDimension.FILL);			
+            _layoutManager.AddWindow(eWindowIDs.KEY_WIN_PROFILE_VIEW.ToString(), (int)dockType.Manager, _tabProfileView, 0, eWindowOrientation.Horizontal, eDimension.NONE, eDimension.Percentage_Max);			
 			
 			_profileListView = new BACnetProfileListView(this, _owner, _resourcesManager);
 			_profileTreeView = new BACnetProfileTreeView(this, _owner, _resourcesManager);

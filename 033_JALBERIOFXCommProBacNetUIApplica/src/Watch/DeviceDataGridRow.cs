@@ -75,16 +75,16 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             eBACnetObjectTypes type = obj.Type();
             switch (type)
             {
-                case eBACnetObjectTypes.OBJECT_ANALOG_INPUT:
-                case eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT:
-                case eBACnetObjectTypes.OBJECT_ANALOG_VALUE:
+                case eBACnetObjectTypes.AI:
+                case eBACnetObjectTypes.AO:
+                case eBACnetObjectTypes.AV:
                     _buildNumericCell(obj, colIndex);
                     result = true;
                     break;
-                case eBACnetObjectTypes.OBJECT_BINARY_INPUT:
-                case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT:
-                case eBACnetObjectTypes.OBJECT_BINARY_VALUE:
-                case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE:
+                case eBACnetObjectTypes.BI:
+                case eBACnetObjectTypes.BO:
+                case eBACnetObjectTypes.BV:
+                case eBACnetObjectTypes.MSV:
                     _buildComboCell(obj, colIndex);
                     result = true;
                     break;

@@ -128,14 +128,14 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
 			// Convert.ToInt32 on the property text throws FormatException if the present value is
 			// not an integer string.
-			int valueIndex = Convert.ToInt32(this._obj[eBACnetPropertyIdentifier.PROP_PRESENT_VALUE].Value);
+			int valueIndex = Convert.ToInt32(this._obj[eBACnetPropertyIdentifier.PresentValue].Value);
 
 			eBACnetObjectTypes type = this._obj.Type();
 			switch (type)
 			{
-				case eBACnetObjectTypes.OBJECT_BINARY_INPUT :
-				case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT :
-				case eBACnetObjectTypes.OBJECT_BINARY_VALUE :
+				case eBACnetObjectTypes.BI :
+				case eBACnetObjectTypes.BO :
+				case eBACnetObjectTypes.BV :
 				{
 					DataGridViewComboBoxCell cB	= this;
 
@@ -161,11 +161,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 					break;
 				}
 
-				case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE :
+				case eBACnetObjectTypes.MSV :
 				{
 					DataGridViewComboBoxCell cB	= this;
 
-                    int itemCount       = Convert.ToInt32(this._obj[eBACnetPropertyIdentifier.PROP_NUMBER_OF_STATES].Value);
+                    int itemCount       = Convert.ToInt32(this._obj[eBACnetPropertyIdentifier.NumberOfStates].Value);
                     
                     // Rebuild when the item count differs from the number of states or the
                     // unexplored placeholder is still in the list. For example, 4 states and 3
@@ -213,7 +213,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             else
             {
                 // Event enrollment objects get no icon, and the image is set to null.
-                if (_obj.Type() != eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT)
+                if (_obj.Type() != eBACnetObjectTypes.EventEnrollment)
                 {
                     string val = _obj[eBACnetPropertyIdentifier.StatusFlags].Value;
                     result = _imageList.StatusImage(val);
@@ -237,9 +237,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 			eBACnetObjectTypes type = this._obj.Type();
 			switch (type)
 			{
-				case eBACnetObjectTypes.OBJECT_BINARY_INPUT :
-				case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT :
-				case eBACnetObjectTypes.OBJECT_BINARY_VALUE :
+				case eBACnetObjectTypes.BI :
+				case eBACnetObjectTypes.BO :
+				case eBACnetObjectTypes.BV :
 				{
 					bool isSupported = true;
 					isSupported &= this._obj[eBACnetPropertyIdentifier.InactiveText].CommissioningQualifiers.IsSupported;
@@ -272,7 +272,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 					break;
 				}
 				
-				case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE :
+				case eBACnetObjectTypes.MSV :
 				{
                     bool hasStateArray = this._obj[eBACnetPropertyIdentifier.StateText].CommissioningQualifiers.IsSupported;
                     if (hasStateArray == true)
@@ -293,11 +293,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                         // Without state text, the number of states gives numeric labels: 3 gives
                         // {"1", "2", "3"}. If neither property is supported, the result stays
                         // null.
-                        bool hasNumberOfStates = this._obj[eBACnetPropertyIdentifier.PROP_NUMBER_OF_STATES].CommissioningQualifiers.IsSupported;
+                        bool hasNumberOfStates = this._obj[eBACnetPropertyIdentifier.NumberOfStates].CommissioningQualifiers.IsSupported;
                         if (hasNumberOfStates == true)
                         {
                             // If we support number of states
-                            int numStates	= Convert.ToInt32(this._obj[eBACnetPropertyIdentifier.PROP_NUMBER_OF_STATES].Value);
+                            int numStates	= Convert.ToInt32(this._obj[eBACnetPropertyIdentifier.NumberOfStates].Value);
                             result		= new string[numStates];
                             for (int i = 0; i < numStates; ++i)
                             {

@@ -102,11 +102,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 		/// </summary>
 		protected string _UpdateValue()
 		{
-			string value = _obj[eBACnetPropertyIdentifier.PROP_PRESENT_VALUE].Value;
+			string value = _obj[eBACnetPropertyIdentifier.PresentValue].Value;
 
             // This may be hack but floats that are unreliable show "1.#QNAN".  During this write, the old values may come in and change 
             // that but we can then look at the value and data type and display KEY_VALUE_UNRELIABLE to indicate it is not valid.
-            if (_obj[eBACnetPropertyIdentifier.PROP_PRESENT_VALUE].Value.CompareTo("1.#QNAN") == 0 )
+            if (_obj[eBACnetPropertyIdentifier.PresentValue].Value.CompareTo("1.#QNAN") == 0 )
             {
                 value = KEY_VALUE_UNRELIABLE;
             }
@@ -126,7 +126,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             }
             else
             {
-                if (_obj.Type() != eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT)
+                if (_obj.Type() != eBACnetObjectTypes.EventEnrollment)
                 {
                     string val = _obj[eBACnetPropertyIdentifier.StatusFlags].Value;
                     result = _imageList.StatusImage(val);

@@ -103,13 +103,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             _serializationManager = new WatchSerializationManager();
             // object types supported in watch mode
             _supportedWatchType = new List<eBACnetObjectTypes>();
-            _supportedWatchType.Add(eBACnetObjectTypes.OBJECT_ANALOG_INPUT);
-            _supportedWatchType.Add(eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT);
-            _supportedWatchType.Add(eBACnetObjectTypes.OBJECT_ANALOG_VALUE);
-            _supportedWatchType.Add(eBACnetObjectTypes.OBJECT_BINARY_INPUT);
-            _supportedWatchType.Add(eBACnetObjectTypes.OBJECT_BINARY_OUTPUT);
-            _supportedWatchType.Add(eBACnetObjectTypes.OBJECT_BINARY_VALUE);
-            _supportedWatchType.Add(eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE);
+            _supportedWatchType.Add(eBACnetObjectTypes.AI);
+            _supportedWatchType.Add(eBACnetObjectTypes.AO);
+            _supportedWatchType.Add(eBACnetObjectTypes.AV);
+            _supportedWatchType.Add(eBACnetObjectTypes.BI);
+            _supportedWatchType.Add(eBACnetObjectTypes.BO);
+            _supportedWatchType.Add(eBACnetObjectTypes.BV);
+            _supportedWatchType.Add(eBACnetObjectTypes.MSV);
             // Connection event
             eM.ConnectionManager.ConnectionStatusChangeEvent += _connectionStatusChangeHandler;
             eM.SerializeSessionEvent += _serializeSessionEvent;
@@ -569,7 +569,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             // into their panels. Panel 0 is the object tab and panel 1 the device tab, following
             // the order of creation.
             _layoutManager.AddWindow(eWindowIDs.KEY_WIN_WATCH_VIEW.ToString(), 3, _tabView, 1,
-                              eWindowOrientation.eFloat, eDimension.eDefaultWidth, eDimension.eDefaultHeight);
+                              eWindowOrientation.Vertical, eDimension.Percentage_50, eDimension.Percentage_50);
 
             _tabViewPanelList[0].Controls.Add(_dgvWatchView);
             _tabViewPanelList[1].Controls.Add(_dgvDeviceView);
@@ -941,16 +941,16 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                 type = DeviceDataGridView.eColumnType.eText;
                 // Binary and multi-state types become combo columns and analog types numeric
                 // columns. Anything else stays text. Type names are compared ignoring case.
-                if (string.Compare(obj.Type, eBACnetObjectTypes.OBJECT_BINARY_INPUT.ToString(), true) == 0 ||
-                    string.Compare(obj.Type, eBACnetObjectTypes.OBJECT_BINARY_OUTPUT.ToString(), true) == 0 ||
-                    string.Compare(obj.Type, eBACnetObjectTypes.OBJECT_BINARY_VALUE.ToString(), true) == 0 ||
-                    string.Compare(obj.Type, eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE.ToString(), true) == 0)
+                if (string.Compare(obj.Type, eBACnetObjectTypes.BI.ToString(), true) == 0 ||
+                    string.Compare(obj.Type, eBACnetObjectTypes.BO.ToString(), true) == 0 ||
+                    string.Compare(obj.Type, eBACnetObjectTypes.BV.ToString(), true) == 0 ||
+                    string.Compare(obj.Type, eBACnetObjectTypes.MSV.ToString(), true) == 0)
                 {
                     type = DeviceDataGridView.eColumnType.eCombo;
                 }
-                else if (string.Compare(obj.Type, eBACnetObjectTypes.OBJECT_ANALOG_INPUT.ToString(), true) == 0 ||
-                         string.Compare(obj.Type, eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT.ToString(), true) == 0 ||
-                         string.Compare(obj.Type, eBACnetObjectTypes.OBJECT_ANALOG_VALUE.ToString(), true) == 0)
+                else if (string.Compare(obj.Type, eBACnetObjectTypes.AI.ToString(), true) == 0 ||
+                         string.Compare(obj.Type, eBACnetObjectTypes.AO.ToString(), true) == 0 ||
+                         string.Compare(obj.Type, eBACnetObjectTypes.AV.ToString(), true) == 0)
                 {
                     type = DeviceDataGridView.eColumnType.eNumeric;
                 }
@@ -1111,19 +1111,19 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                         DeviceDataGridView.eColumnType colType = DeviceDataGridView.eColumnType.eText;
                         switch (obj.Type())
                         {
-                            case eBACnetObjectTypes.OBJECT_ANALOG_INPUT:
-                            case eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT:
-                            case eBACnetObjectTypes.OBJECT_ANALOG_VALUE:
+                            case eBACnetObjectTypes.AI:
+                            case eBACnetObjectTypes.AO:
+                            case eBACnetObjectTypes.AV:
                                 // Analog headers carry the units. For example, an object named
                                 // Temp with units of degrees gives the header "Temp In degrees".
-                                string units = UIPropertyTableConverter.Instance().GetUIFormatValue(obj[eBACnetPropertyIdentifier.PROP_UNITS]);
+                                string units = UIPropertyTableConverter.Instance().GetUIFormatValue(obj[eBACnetPropertyIdentifier.Units]);
                                 headerName = objectName + " In " + units;
                                 colType = DeviceDataGridView.eColumnType.eNumeric;
                                 break;
-                            case eBACnetObjectTypes.OBJECT_BINARY_INPUT:
-                            case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT:
-                            case eBACnetObjectTypes.OBJECT_BINARY_VALUE:
-                            case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE:
+                            case eBACnetObjectTypes.BI:
+                            case eBACnetObjectTypes.BO:
+                            case eBACnetObjectTypes.BV:
+                            case eBACnetObjectTypes.MSV:
                                 colType = DeviceDataGridView.eColumnType.eCombo;
                                 break;
                             default:

@@ -24,18 +24,18 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
             switch (obj.Type())
             {
-                case eBACnetObjectTypes.OBJECT_ANALOG_INPUT:
-                case eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT:
-                case eBACnetObjectTypes.OBJECT_ANALOG_VALUE:
+                case eBACnetObjectTypes.AI:
+                case eBACnetObjectTypes.AO:
+                case eBACnetObjectTypes.AV:
                     {
                         row = new WatchedObjectDataRow(_rsm, obj);
                     }
                     break;
 
-                case eBACnetObjectTypes.OBJECT_BINARY_INPUT:
-                case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT:
-                case eBACnetObjectTypes.OBJECT_BINARY_VALUE:
-                case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE:
+                case eBACnetObjectTypes.BI:
+                case eBACnetObjectTypes.BO:
+                case eBACnetObjectTypes.BV:
+                case eBACnetObjectTypes.MSV:
                     {
                         row = new WatchedObjectDataComboRow(_rsm, obj);
                     }

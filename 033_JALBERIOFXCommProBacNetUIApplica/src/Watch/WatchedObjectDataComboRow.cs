@@ -62,12 +62,12 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             string val = string.Empty;
             // The present value is taken as an integer index into the state list; a non-numeric
             // value throws here.
-            int indx = Convert.ToInt32(_obj[eBACnetPropertyIdentifier.PROP_PRESENT_VALUE].Value);
+            int indx = Convert.ToInt32(_obj[eBACnetPropertyIdentifier.PresentValue].Value);
             switch (_obj.Type())
             {
-                case eBACnetObjectTypes.OBJECT_BINARY_INPUT:
-                case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT:
-                case eBACnetObjectTypes.OBJECT_BINARY_VALUE:
+                case eBACnetObjectTypes.BI:
+                case eBACnetObjectTypes.BO:
+                case eBACnetObjectTypes.BV:
                     {
                         DataGridViewComboBoxCell cell = (DataGridViewComboBoxCell)_valueCell;
                         
@@ -93,12 +93,12 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                     }
                     break;
 
-                case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE:
+                case eBACnetObjectTypes.MSV:
                     {
                         DataGridViewComboBoxCell cell = (DataGridViewComboBoxCell)_valueCell;
 
                         //Always synchronize the States with the States property
-                        int noOfStates = Convert.ToInt32(_obj[eBACnetPropertyIdentifier.PROP_NUMBER_OF_STATES].Value);
+                        int noOfStates = Convert.ToInt32(_obj[eBACnetPropertyIdentifier.NumberOfStates].Value);
                         // The items are rebuilt when their count differs from the number of states
                         // or when only the placeholder is present.
                         if ((cell.Items.Count != noOfStates) || cell.Items[0].ToString() == KEY_VALUE_INVALID)
@@ -135,9 +135,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
             switch (_obj.Type())
             {
-                case eBACnetObjectTypes.OBJECT_BINARY_INPUT:
-                case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT:
-                case eBACnetObjectTypes.OBJECT_BINARY_VALUE:
+                case eBACnetObjectTypes.BI:
+                case eBACnetObjectTypes.BO:
+                case eBACnetObjectTypes.BV:
                     {
                         bool isSupported = _obj[eBACnetPropertyIdentifier.InactiveText].CommissioningQualifiers.IsSupported;
                         isSupported &= _obj[eBACnetPropertyIdentifier.ActiveText].CommissioningQualifiers.IsSupported;
@@ -167,7 +167,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                     }
                     
 
-                case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE:
+                case eBACnetObjectTypes.MSV:
                     {
                         bool isSupported = _obj[eBACnetPropertyIdentifier.StateText].CommissioningQualifiers.IsSupported;
 
@@ -187,11 +187,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                                     states[i] = (i + 1).ToString();
                             }
                         }
-                        else if (_obj[eBACnetPropertyIdentifier.PROP_NUMBER_OF_STATES].CommissioningQualifiers.IsSupported)
+                        else if (_obj[eBACnetPropertyIdentifier.NumberOfStates].CommissioningQualifiers.IsSupported)
                         {
                             // With no state texts, states are named "1" to N from the number of
                             // states; when neither property is supported the result is null.
-                            int noOfStates = Convert.ToInt32(_obj[eBACnetPropertyIdentifier.PROP_NUMBER_OF_STATES].Value);
+                            int noOfStates = Convert.ToInt32(_obj[eBACnetPropertyIdentifier.NumberOfStates].Value);
                             states = new string[noOfStates];
                             for(int i = 0; i<noOfStates; i++)
                             {

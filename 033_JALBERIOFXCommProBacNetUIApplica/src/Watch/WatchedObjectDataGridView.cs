@@ -420,7 +420,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             {
                 row         = (WatchedObjectDataRow)this.Rows[e.RowIndex];
                 cell        = row.Cells[e.ColumnIndex];
-                var val                 = row.Object[eBACnetPropertyIdentifier.PRESENT_VALUE].Value;
+                var val                 = row.Object[eBACnetPropertyIdentifier.PresentValue].Value;
                 double pollRate         = ((IPollableItem)row.Object).PollingRate;
 
                 // A null cell value throws here, before any write is tried.
@@ -434,7 +434,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                     // Multi-state values here count from 1, so list position 0 is written as 1;
                     // e.g. the third item, index 2, is sent as "3". Other types send the raw
                     // zero-based index.
-                    if (row.Object.Type() == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE)
+                    if (row.Object.Type() == eBACnetObjectTypes.MSV)
                     {
                         index += 1;
                     }
@@ -447,7 +447,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                 {
                     case (int)eColumnHeader.KEY_COLUMN_VALUE:
                         {
-                            _objectManager.WriteObjectProperty(row.Object, row.Object[eBACnetPropertyIdentifier.PRESENT_VALUE], strVal);
+                            _objectManager.WriteObjectProperty(row.Object, row.Object[eBACnetPropertyIdentifier.PresentValue], strVal);
                         }
                         break;
                     case (int)eColumnHeader.KEY_COLUMN_POLL_RATE:

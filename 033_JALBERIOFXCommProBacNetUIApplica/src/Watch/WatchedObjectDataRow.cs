@@ -316,11 +316,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
         protected virtual string _UpdateValue()
         {
             //Update the Present Value
-            string val = _obj[eBACnetPropertyIdentifier.PROP_PRESENT_VALUE].Value;
+            string val = _obj[eBACnetPropertyIdentifier.PresentValue].Value;
 
             // A present value of "1.#QNAN" is the NaN text form and is shown as unreliable rather
             // than as a number.
-            if (_obj[eBACnetPropertyIdentifier.PROP_PRESENT_VALUE].Value.CompareTo("1.#QNAN") == 0)
+            if (_obj[eBACnetPropertyIdentifier.PresentValue].Value.CompareTo("1.#QNAN") == 0)
                 val = KEY_VALUE_UNRELIABLE;
 
             return val;
@@ -328,7 +328,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 
         protected virtual string _UpdateUoM()
         {
-            return UIPropertyTableConverter.Instance().GetUIFormatValue(_obj[eBACnetPropertyIdentifier.PROP_UNITS]);
+            return UIPropertyTableConverter.Instance().GetUIFormatValue(_obj[eBACnetPropertyIdentifier.Units]);
         }
 
         protected virtual void _UpdateIconAndColor()
@@ -341,7 +341,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             {
                 statusIcon = _imageBuilder.GetStateImage(ImageListBuilder.eStatusIconKey.NotOperational); 
             }
-            else if (_obj.Type() != eBACnetObjectTypes.OBJECT_EVENT_ENROLLMENT)
+            else if (_obj.Type() != eBACnetObjectTypes.EventEnrollment)
             {
                 // Get the status flags
 

@@ -22,16 +22,7 @@ namespace JALBERIO.Common.DeviceNetwork
         PrimitiveController = 7,
         LocalIO = 8,
         RemoteTerminal = 9,
-        Device = FXDevice,
-        NRMSensor = RoomSensor,
-        XT9100 = XtXp,
-        Display = RemoteDisplay,
-        REMOTE_DISPLAY = RemoteDisplay,
-        FX_DEVICE = FXDevice,
         VlcLogic = 14,
-        GATEWAY = Gateway,
-        XT_XP = XtXp,
-        ROOM_SENSOR = RoomSensor,
     }
 
     /// <summary>

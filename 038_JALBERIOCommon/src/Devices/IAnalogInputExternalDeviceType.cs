@@ -19,10 +19,7 @@ namespace JALBERIO.Common.Devices
 
         // Members the callers use under these names.
         eUndefined = 5,
-        eLinear = Linear,
         eSquareRoot = 6,
-        eSuppression = Suppression,
-        eResistive = Resistive,
     }
 
     /// <summary>

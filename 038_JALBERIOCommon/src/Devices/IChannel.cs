@@ -23,8 +23,6 @@ namespace JALBERIO.Common.Devices
         HPR = 11,
         IR = 12,
         FSR = 13,
-        eSwitch = Switch,
-        eCounter = Counter,
         eT = 14,
         eR = 15,
         eHPR = 16,
@@ -41,28 +39,14 @@ namespace JALBERIO.Common.Devices
         Universal,
 
         // Members the callers use under these names.
-        UnKnown = Unknown,
         AnalogType = 4,
         DigitalType = 5,
-        DI = DigitalType,
-        AI = AnalogType,
-        Binary = Digital,
-        UNKNOWN = Unknown,
-        Universal_Input = Universal,
-        Digital_Input = Digital,
-        Analog_Output = Analog,
-        eAnalog = Analog,
         eNone = 12,
-        eDigital = Digital,
-        ANALOG = Analog,
-        DIGITAL = Digital,
         Thirdstate = 13,
         EXTERNAL_ANALOG_1 = 14,
         None = 15,
         AnalogInvalid = 16,
         Software = 17,
-        Hardware_Data = Analog,
-        Hardware_Switch = Digital,
     }
 
     /// <summary>
@@ -77,14 +61,8 @@ namespace JALBERIO.Common.Devices
         // Members the callers use under these names.
         Unspecified = 3,
         UNKNOWN = 4,
-        eInput = Input,
         eNone = 5,
-        eOutput = Output,
-        INPUT = Input,
-        OUTPUT = Output,
         Unknown = 6,
-        In = Input,
-        Out = Output,
     }
     
     /// <summary>

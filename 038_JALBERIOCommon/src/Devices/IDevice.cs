@@ -18,12 +18,8 @@ namespace JALBERIO.Common.Devices
         Remote,
 
         // Members the callers use under these names.
-        eLocale = Local,
         PC = 3,
         eFX203 = 4,
-        LocaleDisplayMode = Local,
-        LOCAL = Local,
-        REMOTE = Remote,
         OPERATOR = 6,
     }
 
@@ -45,9 +41,6 @@ namespace JALBERIO.Common.Devices
         MasterDevice = 11,
         Standalone = 12,
         Zonemaster = 13,
-        CCP = L,
-        X200 = H,
-        X100 = I,
         FX16 = 17,
         FX14 = 18,
         FX06 = 19,
@@ -55,10 +48,6 @@ namespace JALBERIO.Common.Devices
         DEVICE_FACE_PLATE_MMI = 21,
         DEVICE_AS_INVARIANT = 22,
         DEVICE_TCCOMMISSIONER = 23,
-        DISTRIBUTED = FX14,
-        FREE_PROGRAMMING = FX15,
-        PRESET = FX06,
-        Device = MASTER,
     }
 
 

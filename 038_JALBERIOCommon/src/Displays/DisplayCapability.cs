@@ -17,16 +17,8 @@ namespace JALBERIO.Common.Displays
         MenuItems,
 
         // Members the callers use under these names.
-        eSchedulers = Schedulers,
         eEnablingConditions = 9,
         eFolders = 10,
-        eButtons = Buttons,
         eMenu = 11,
-        eAccounts = Accounts,
-        eEvents = Events,
-        eTrends = Trends,
-        Navigation = Pages,
-        Button = Buttons,
-        Led = Leds,
     }
 }

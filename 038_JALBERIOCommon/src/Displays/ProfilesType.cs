@@ -17,8 +17,6 @@ namespace JALBERIO.Common.Displays
         None = 4,
         Logic = 8,
         Numeric = 16,
-        ApplicationPoint = ApplicationProfile,
-        DevicePoint = DeviceProfile,
     }
 
     /// <summary>
@@ -28,11 +26,5 @@ namespace JALBERIO.Common.Displays
     {
         Application,
         Memory,
-
-        // Members the callers use under these names.
-        eApplication = Application,
-        eMemory = Memory,
-        Tree = Application,
-        Display = Memory,
     }
 }

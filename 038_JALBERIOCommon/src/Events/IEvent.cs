@@ -31,25 +31,12 @@ namespace JALBERIO.Common.Events
         Trend_system_event,
 
         // Members the callers use under these names.
-        System = System_event,
-        User = Logic_event,
         File = 5,
-        Logic = Logic_event,
         Macro = 6,
-        Time = Time_event,
-        Trend = Trend_system_event,
-        UserEvent = Logic_event,
-        TrendEvent = Trend_system_event,
-        SystemEvent = System_event,
-        State = System_event,
         OutOfLimit = 8,
         LogicInputEvent = 9,
-        Boolean = Logic_event,
-        Multistate = Logic_event,
-        LogicEvent = Logic_event,
         ValueChangeEvent = 12,
         Manual = 13,
-        Binary = Logic_event,
     }
 
 	/// <summary>

@@ -36,13 +36,9 @@ namespace JALBERIO.Common.Items
         CUSTOM_READ = 4,
         AllWrite = 5,
         WriteDefault = 6,
-        READ_VALUE = Read,
-        WRITE_VALUE = Write,
         Undefined = 9,
-        OVERRIDE_VALUE = Override,
         AlarmMask = 11,
         WhiteCMD = 12,
         ActualValue = 13,
-        READ_MULTIPLE = Read,
     }
 }

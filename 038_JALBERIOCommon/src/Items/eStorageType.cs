@@ -9,12 +9,7 @@ namespace JALBERIO.Common.Items
         Permanent,
 
         // Members the callers use under these names.
-        Profile = Permanent,
-        Dynamic = Volatile,
-        PERMANENT = Permanent,
-        VOLATILE = Volatile,
         ST_CP = 4,
         ST_VOLATILE = 5,
-        NonPersistant = Permanent,
     }
 }

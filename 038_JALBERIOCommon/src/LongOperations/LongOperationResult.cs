@@ -27,17 +27,6 @@ namespace JALBERIO.Common
         workable,
         unknown,
 
-        Success = SUCCESS,
-        success = SUCCESS,
-        Successed = SUCCESS,
-        COMPLETED = SUCCESS,
-        Completed = SUCCESS,
-        Failure = FAILED,
-        aborted = ABORTED,
-        inProgress = IN_PROGRESS,
-        EXECUTING = IN_PROGRESS,
-        working = IN_PROGRESS,
-        BUSY = IN_PROGRESS
     }
 
     /// <summary>

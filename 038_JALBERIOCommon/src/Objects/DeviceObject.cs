@@ -19,10 +19,7 @@ namespace JALBERIO.Common.Objects
         Attribute = 6,
         Configured = 7,
         Configuration = 8,
-        Hardware = DeviceDependent,
         NotAttribute = 10,
-        Advanced = UnitDependent,
-        Value = UnitDependent,
 	}
 
 	/// <summary>
@@ -37,21 +34,6 @@ namespace JALBERIO.Common.Objects
 		DOChannel,
 		AISetup,
 		AOSetup,
-
-		// Members the callers use under these names.
-		AnalogInput = AIChannel,
-		AnalogInputSetup = AISetup,
-		AnalogOutput = AOChannel,
-		AnalogOutputSetup = AOSetup,
-		DigitalInput = DIChannel,
-		DigitalOutput = DOChannel,
-		NotHwAttribute = None,
-		DigitalIn = DIChannel,
-		DigitalOut = DOChannel,
-		AnalogIn = AIChannel,
-		AnalogOut = AOChannel,
-		SensorSetupIn = AISetup,
-		SensorSetupOut = AOSetup,
 	}
 
     //Action
@@ -69,13 +51,6 @@ namespace JALBERIO.Common.Objects
         Int32 = 9,
         Bit = 10,
         InternalTimer = 11,
-        Const = Int_Constant,
-        Constant = Int_Constant,
-        BitVar = Int_Bit,
-        Boolean = Int_Bit,
-        ByteVar = Int_Byte,
-        IntVar = Int_Byte,
-        Bitfield = Int_Bitfield,
     }
 
     //CA-addon
@@ -105,25 +80,12 @@ namespace JALBERIO.Common.Objects
         PLC_Ladder = 0x1,
         PLC_IL = 0x2,
         PLC_FSM = 0x3,
-
-        // Members the callers use under these names.
-        PLC = PLC_IL,
-        PLC_SFC = PLC_IL,
-        PLC_NotDefined = PLC_NONE,
-        FSM = PLC_FSM,
-        ptAssembly = PLC_Ladder,
-        ptFunction = PLC_IL,
-        ptBlock = PLC_FSM,
-        ptUnknown = PLC_NONE,
     }
 
     public enum eOptimizedCode
     {
         Not_Optimized = 0,
         Optimized,
-
-        // Members the callers use under these names.
-        Non_Optimized = Not_Optimized,
     }
 
     public enum eOutputValueType
@@ -133,7 +95,6 @@ namespace JALBERIO.Common.Objects
 
         // Members the callers use under these names.
         NONE = 0,
-        HEXA_CONFIG_OUTPUT = Numeric_Value,
     }
 
     public enum eLinkElementType
@@ -149,11 +110,6 @@ namespace JALBERIO.Common.Objects
 
         // Members the callers use under these names.
         NONE = 0,
-        TRANSITION = Binary_Operator,
-        NEGATION = Unary_Operator,
-        EVENT = Variable,
-        OPEN_PARANTHESES = Open_Parenthesis,
-        CLOSED_PARANTHESES = Close_Parenthesis,
     }
 
     public enum eUserCodePosition
@@ -161,12 +117,6 @@ namespace JALBERIO.Common.Objects
         During_Output_Update = 0,
         Before_Test,
         After_Test,
-
-        // Members the callers use under these names.
-        BEFORE = During_Output_Update,
-        BEFORE_LOAD_OUTPUTS = During_Output_Update,
-        BEFORE_EVALUATING_LINKS = Before_Test,
-        AFTER_EVALUATING_LINKS = After_Test,
     }
 
     public enum eCompileType
@@ -212,10 +162,6 @@ namespace JALBERIO.Common.Objects
         DI = 6,
         DO = 7,
         AI = 8,
-        e_CDB_FIELD = CDB,
-        e_VDB_FIELD = DDB,
-        e_SDB_FIELD = SDB,
-        e_ADB_FIELD = ADB,
         Output = 13,
         Attribute = 14,
     }

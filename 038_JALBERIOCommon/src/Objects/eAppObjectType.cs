@@ -20,7 +20,5 @@ namespace JALBERIO.Common.Objects
         // Members the callers use under these names.
         NotSet = 8,
         AOT_Template = 16,
-        AOT_Dev_Dependent = DeviceDependent,
-        AOT_Hardware = HwObject,
 	}
 }

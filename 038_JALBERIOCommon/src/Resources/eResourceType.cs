@@ -16,11 +16,8 @@ namespace JALBERIO.Common.Resources
 
         // Members the callers use under these names.
         RESERVED = 9,
-        ModemResource = Modem,
-        RS232Resource = RS232,
         eRT_RS485_1 = 12,
         eRT_RS485_0 = 13,
-        RS_232 = RS232,
         Modem_Cell = 14,
     }
 }

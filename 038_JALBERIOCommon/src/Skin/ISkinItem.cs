@@ -13,9 +13,6 @@ namespace JALBERIO.Common.Skin
         NETWORK = 1,
         INTERNAL = 2,
         DEVICE = 3,
-
-        // Members the callers use under these names.
-        Internal = INTERNAL,
     }
 
     /// <summary>

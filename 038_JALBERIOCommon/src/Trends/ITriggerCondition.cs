@@ -21,14 +21,7 @@ namespace JALBERIO.Common.Trends
         Low,
 
         // Members the callers use under these names.
-        DontCare = Different,
-        Greater = High,
-        Less = Low,
-        DifferentFromValue = Different,
-        EqualToValue = Equal,
         DifferentTrue = 4,
-        OnSet = Different,
-        OnReset = Equal,
     }
 
     public interface ITriggerCondition

@@ -15,13 +15,5 @@ namespace JALBERIO.Common.Trends
         // Members the callers use under these names.
         BuildInAtCycle = 2,
         StoreInMemory = 3,
-        EQUALTIMED = Periodic_Sample,
-        Sample = Periodic_Sample,
-        Change = On_Change,
-        Polling = Periodic_Sample,
-        PeriodicSample = Periodic_Sample,
-        LogValueChange = On_Change,
-        LogicVectorChange = On_Change,
-        Manual = Periodic_Sample,
     }
 }

@@ -35,10 +35,6 @@ namespace JALBERIO.Common.Types
 
         // Members the callers use under these names.
         ArrayType = 101,
-        BI = Region_2,
-        CS = Region_6,
-        AI = Region_1,
-        BO = Region_4,
     }
 
 }

@@ -15,10 +15,7 @@ namespace JALBERIO.Common.Types
       Unknown,
 
       // Members the callers use under these names.
-      Text = Textual,
-      Enum = Enumeration,
       TEXT = 6,
-      NUMERIC = Numeric,
       ENUM = 7,
       BITFIELD = 8,
       USER = 9,

@@ -40,18 +40,6 @@ namespace JALBERIO.Common.Types
          CONTACT_TYPE = 24,
          IGNORE_ENUM = 25,
          APPLICATION_MODE = 26,
-         AI = eAIChannel,
-         AO = eAOChannel,
-         DI = eDIChannel,
-         DO = eDOChannel,
-         AISetup = eAISetup,
-         AIFan = eAIFanSetup,
-         AOSetup = eAOSetup,
-         Refrigerant = eRefrigerant,
-         AI_SETUP = eAISetup,
-         AI_FAN_SETUP = eAIFanSetup,
-         AO_SETUP = eAOSetup,
-         SUPPORTED_REFRIGERANT = eRefrigerant,
          DI_LED_COLORS = 27,
 	}
 }

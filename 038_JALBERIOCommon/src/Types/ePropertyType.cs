@@ -24,8 +24,5 @@ namespace JALBERIO.Common.Types
         Float = 8,
         Integer = 9,
         Enumeration = 10,
-        Propriatary = Float,
-        ConcertStatus = Integer,
-        Enumerations = Enumeration,
     }
 }

@@ -24,18 +24,9 @@ namespace JALBERIO.Common.Types
         NoScheduler = 0x00,
 
         // Members the callers use under these names.
-        GENERAL = NoScheduler,
-        ND = NoScheduler,
-        None = NoScheduler,
-        EventSchedulerFull = Calendar,
-        WeekSchedulerNotOverride = WeekOccupancy,
-        WeekSchedulerOverride = WeekOccupancyAlternate,
-        OnOffSchedulerNotOverride = OnOff,
-        OnOffSchedulerOverride = OnOffAlternate,
         xDate_yTime_byDay = 40079,
         xDate_yTime_bySet = 40080,
         xDate_yTime_byWeek = 40081,
         BoolSelect = 40082,
-        SNVT = NoScheduler,
     }
 }

@@ -8,12 +8,5 @@ namespace JALBERIO.Common.Units
     {
         Primary = 0,
         Secondary,
-
-        // Members the callers use under these names.
-        Inch = Secondary,
-        ISystem = Primary,
-        USSystem = Secondary,
-        METRIC = Primary,
-        IMPERIAL = Secondary,
     }
 }

@@ -12,13 +12,8 @@ namespace JALBERIO.Common.UoM
         NETWORK_US,
 
         // Members the callers use under these names.
-        IP = US,
-        International = SI,
-        Metric = SI,
         Undefined = 4,
         English = 5,
         Unit = 6,
-        IMPERIAL = US,
-        USCustomary = US,
     };
 }

@@ -10,19 +10,7 @@ namespace JALBERIO.Common.UoM
 		UK =2,
 
 		// Members the callers use under these names.
-		eMsMetric = SI,
-		English = US,
-		IP = US,
-		Secondary = US,
-		Primary = SI,
-		Metric = SI,
-		JALBERIO_SI = SI,
-		US_Eng = US,
-		UK_Eng = UK,
-		eIP = US,
-		eSI = SI,
 		Default = 4,
 		eMeasureSystem_P = 5,
-		Internal = SI,
 	}
 }

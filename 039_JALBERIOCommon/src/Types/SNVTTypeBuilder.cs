@@ -275,7 +275,7 @@ namespace JALBERIO.Common.Types
 
 				switch (genType)
 				{
-					case eGenericType.Text:
+					case eGenericType.Textual:
 						t = new TextType(ID,
 							myType.nativeType,
 							myType.name,
@@ -305,7 +305,7 @@ namespace JALBERIO.Common.Types
 							nType);
 						t.fixTypes();
 						break;
-					case eGenericType.Enum:
+					case eGenericType.Enumeration:
 						// Enums are always built with length 1, matching the size forced in
 						// pGetTypeFromSNVT.
 						t = new EnumType(ID,
@@ -525,10 +525,10 @@ namespace JALBERIO.Common.Types
 			if( 
 				hwEnumType == eHwEnumType.AnalogIn
 				|| hwEnumType == eHwEnumType.PackageType
-				|| hwEnumType == eHwEnumType.AI || hwEnumType == eHwEnumType.AISetup
-				|| hwEnumType == eHwEnumType.AIFan || hwEnumType == eHwEnumType.AO
-				|| hwEnumType == eHwEnumType.AOSetup || hwEnumType == eHwEnumType.DI
-				|| hwEnumType == eHwEnumType.DO || hwEnumType == eHwEnumType.Refrigerant
+				|| hwEnumType == eHwEnumType.eAIChannel || hwEnumType == eHwEnumType.eAISetup
+				|| hwEnumType == eHwEnumType.eAIFanSetup || hwEnumType == eHwEnumType.eAOChannel
+				|| hwEnumType == eHwEnumType.eAOSetup || hwEnumType == eHwEnumType.eDIChannel
+				|| hwEnumType == eHwEnumType.eDOChannel || hwEnumType == eHwEnumType.eRefrigerant
 				)
 			{
 				string stateName;
@@ -674,7 +674,7 @@ namespace JALBERIO.Common.Types
 					if (myType.oMaxVal==null) myType.oMaxVal = new NumericValue(Constants.MAX_BF4);
 					if (myType.oMinVal==null) myType.oMinVal = new NumericValue(Constants.MIN_BF4);
 					return eGenericType.Numeric;
-				case eNativeType.Enum:
+				case eNativeType.Enumeration:
 					// For enums, a state named "Invalid" with a positive value wins. Otherwise the
 					// state at value 255 is used if one exists, and if not, no invalid value is
 					// set.
@@ -687,11 +687,11 @@ namespace JALBERIO.Common.Types
 						else if (sFirst!=null)
 							myType.oInvalidVal = new EnumValue(new State(sFirst,255));
 					}
-					return eGenericType.Enum;
+					return eGenericType.Enumeration;
 				case eNativeType.Struct:
 					return eGenericType.Struct;
-				case eNativeType.Text:
-					return eGenericType.Text;
+				case eNativeType.Textual:
+					return eGenericType.Textual;
 				default:
 					return eGenericType.Unknown;
 			}
@@ -700,7 +700,7 @@ namespace JALBERIO.Common.Types
 
 		public static eNativeType GetNativeType(string nativeType, short size)
 		{
-			eNativeType en = eNativeType.Unknown;
+			eNativeType en = eNativeType.Invalid;
 
 			// A native type or size that is not recognised returns Unknown. Build then rejects it.
 			switch(nativeType)
@@ -783,16 +783,16 @@ namespace JALBERIO.Common.Types
 					}
 					break;
 				case TYPE_ENUM:
-					en = eNativeType.Enum;
+					en = eNativeType.Enumeration;
 					break;
 				case TYPE_STRUCT:
 					en = eNativeType.Struct;
 					break;
 				case TYPE_TEXTUAL:
-					en = eNativeType.Text;
+					en = eNativeType.Textual;
 					break;
 				case TYPE_USER:
-					en = eNativeType.UserType;
+					en = eNativeType.User;
 					break;
 				default:
 					break;
@@ -978,7 +978,7 @@ namespace JALBERIO.Common.Types
 
 							myType.nativeType = snvt.SelectSingleNode(XML_ELEM_SNVT_NATIVE_TYPE).FirstChild.Value;
 							nType = GetNativeType(myType.nativeType,myType.size);
-							if (nType==eNativeType.Enum) myType.size = 1;
+							if (nType==eNativeType.Enumeration) myType.size = 1;
 							try
 							{
 								//	An "&" and the field name are added to the key
@@ -1122,7 +1122,7 @@ namespace JALBERIO.Common.Types
 		}
 		public static eSchedulerType GetSchedulerType(int numericID)
 		{
-			eSchedulerType e =	eSchedulerType.ND;
+			eSchedulerType e =	eSchedulerType.NoScheduler;
 			
 			// A numeric ID that is not a defined eSchedulerType member gives ND.
 			if(Enum.IsDefined(typeof(eSchedulerType),numericID))

@@ -46,7 +46,7 @@ namespace JALBERIO.Common.Types
 					case (eNativeType.Float):
 						N2Region = (int)eN2Region.TYPE_Float;
 						break;
-					case (eNativeType.Unsigned8):
+					case (eNativeType.UN1):
 						N2Region = (int)eN2Region.TYPE_Unsigned8;
 						break;
 					default:

@@ -160,29 +160,29 @@ namespace JALBERIO.Common.Types
                 {
                     #region normal cases
 
-                    case eN2Type.FLOAT:     //N2 region 1
-                    case eN2Type.SIGNED_INT:     //N2 region 3
-                    case eN2Type.INCR:    //N2 region 5
+                    case eN2Type.Region_1:     //N2 region 1
+                    case eN2Type.Region_3:     //N2 region 3
+                    case eN2Type.Region_5:    //N2 region 5
                         type = new NumericType(sID, TYPE_N2, sName, 0x0, (byte)region, 4, "", new NumericValue((float)Constants.MIN_FLOAT), new NumericValue((float)Constants.MAX_FLOAT),
                             1.0, 0.0, 0.0, null, new NumericValue((float)0), eNativeType.Float);
                     break;
                     #endregion
 
                     #region special cases
-                    case eN2Type.TIME:     //N2 region 6
+                    case eN2Type.Region_6:     //N2 region 6
                         type = new NumericType(sID, TYPE_N2, sName, 0x0, (byte)region, 2, "", new NumericValue((int)Constants.MIN_UN2), new NumericValue((int)Constants.MAX_UN2),
-                            1.0, 0.0, 0.0, null, new NumericValue((float)0), eNativeType.UNSIGNED_NUMERIC_WORD);
+                            1.0, 0.0, 0.0, null, new NumericValue((float)0), eNativeType.UN2);
                     break;
 
                     #endregion
 
                     #region Don't Cares
 
-                    case eN2Type.UNSIGNED_INT:
-                    case eN2Type.DATE:    //N2 region 4
-                    case eN2Type.ENUM:
+                    case eN2Type.Region_2:
+                    case eN2Type.Region_4:    //N2 region 4
+                    case eN2Type.Region_7:
                         type = new NumericType(sID, TYPE_N2, sName, 0x0, (byte)region, 1, "", new NumericValue((int)Constants.MIN_UN1), new NumericValue((int)Constants.MAX_UN1),
-                            1.0, 0.0, 0.0, null, new NumericValue((float)0), eNativeType.UNSIGNED_NUMERIC_BYTE);
+                            1.0, 0.0, 0.0, null, new NumericValue((float)0), eNativeType.UN1);
                         break;
                     #endregion
                     // The array element type is the pooled N2 ENUM type, built first through
@@ -191,7 +191,7 @@ namespace JALBERIO.Common.Types
                         type = new ArrayType(sID, TYPE_N2, sName, 0x0, 0,
                             null,
                             null,
-                            BuildN2Type(eN2Type.ENUM)
+                            BuildN2Type(eN2Type.Region_7)
                             );
                         break;
                 }
@@ -255,7 +255,7 @@ namespace JALBERIO.Common.Types
                         #endregion
                         #region Numeric
                     #region Signed/Unsigned/Special Float
-                    case eGenericType.NUMERIC:
+                    case eGenericType.Numeric:
                         {
                                 retVal = new NumericType(ID, myType.nativeType, myType.name,
                                 myType.factor, myType.N2Region, (int)myType.size, myType.units,
@@ -452,7 +452,7 @@ namespace JALBERIO.Common.Types
             short size)
         {
 
-            eNativeType retVal = eNativeType.NATIVE;
+            eNativeType retVal = eNativeType.Invalid;
             switch (nativeType)
             {
                 #region Unsigned, Signed, Float, Enum, Struct and Bits
@@ -489,19 +489,19 @@ namespace JALBERIO.Common.Types
                     {
                         #region 1 byte (8 bits) = Unsigned Numeric Byte
                         case 1:
-                            retVal = eNativeType.UNSIGNED_NUMERIC_BYTE;
+                            retVal = eNativeType.UN1;
                             break;
                         #endregion
 
                         #region 2 bytes (16 bits) = Unsigned Numeric Word
                         case 2:
-                            retVal = eNativeType.UNSIGNED_NUMERIC_WORD;
+                            retVal = eNativeType.UN2;
                             break;
                         #endregion
 
                         #region 4 bytes (32 bits) = Unsigned Numeric Long
                         case 4:
-                            retVal = eNativeType.UNSIGNED_NUMERIC_LONG;
+                            retVal = eNativeType.UN4;
                             break;
                         #endregion
                     }
@@ -514,20 +514,20 @@ namespace JALBERIO.Common.Types
                     {
                         #region 1 byte (8 bits) = Signed Numeric Byte
                         case 1:
-                            retVal = eNativeType.SIGNED_NUMERIC_BYTE;
+                            retVal = eNativeType.SN1;
                             break;
                       
                         #endregion
 
                         #region 2 bytes (16 bits) = Signed Numeric Word
                         case 2:
-                            retVal = eNativeType.SIGNED_NUMERIC_WORD;
+                            retVal = eNativeType.SN2;
                             break;
                         #endregion
 
                         #region 4 bytes (32 bits) = Signed Numeric Long
                         case 4:
-                            retVal = eNativeType.SIGNED_NUMERIC_LONG;
+                            retVal = eNativeType.SN4;
                             break;
                         #endregion
                     }
@@ -542,7 +542,7 @@ namespace JALBERIO.Common.Types
                     {
                         #region 2 bytes (16 bits) = Float
                         case 2:
-                            retVal = eNativeType.SPECIAL_FLOAT;
+                            retVal = eNativeType.ShortFloat;
                             break;
                         #endregion
 
@@ -573,19 +573,19 @@ namespace JALBERIO.Common.Types
                     {
                         #region 1 byte (8 bits) = Bits Byte
                         case 1:
-                            retVal = eNativeType.BITS_BYTE;
+                            retVal = eNativeType.BF1;
                             break;
                         #endregion
 
                         #region 2 bytes (16 bits) = Bits Word
                         case 2:
-                            retVal = eNativeType.BITS_WORD;
+                            retVal = eNativeType.BF2;
                             break;
                         #endregion
 
                         #region 4 bytes (32 bits) = Bits Long
                         case 4:
-                            retVal = eNativeType.BITS_LONG;
+                            retVal = eNativeType.BF4;
                             break;
                         #endregion
                     }
@@ -604,13 +604,13 @@ namespace JALBERIO.Common.Types
 
                 #region User
                 case TYPE_USER:
-                    retVal = eNativeType.USER_TYPE;
+                    retVal = eNativeType.User;
                     break;
                 #endregion
 
                 #endregion Unsigned, Signed, Float, Enum, Struct and Bits
                 default:
-                    retVal = eNativeType.NATIVE;
+                    retVal = eNativeType.Invalid;
                     break;
             }
             return retVal;
@@ -710,10 +710,10 @@ namespace JALBERIO.Common.Types
             // "number[:signals]", with the element name as the state name.
             if ((hwEnumType == eHwEnumType.TEXT) ||
                 (hwEnumType == eHwEnumType.MINUTES) ||
-                (hwEnumType == eHwEnumType.AI) || (hwEnumType == eHwEnumType.AISetup) ||
-                (hwEnumType == eHwEnumType.AIFan) || (hwEnumType == eHwEnumType.AO) ||
-                (hwEnumType == eHwEnumType.AOSetup) || (hwEnumType == eHwEnumType.DI) ||
-                (hwEnumType == eHwEnumType.DO) || (hwEnumType == eHwEnumType.Refrigerant))
+                (hwEnumType == eHwEnumType.eAIChannel) || (hwEnumType == eHwEnumType.eAISetup) ||
+                (hwEnumType == eHwEnumType.eAIFanSetup) || (hwEnumType == eHwEnumType.eAOChannel) ||
+                (hwEnumType == eHwEnumType.eAOSetup) || (hwEnumType == eHwEnumType.eDIChannel) ||
+                (hwEnumType == eHwEnumType.eDOChannel) || (hwEnumType == eHwEnumType.eRefrigerant))
             {
                 State state;
 
@@ -798,7 +798,7 @@ namespace JALBERIO.Common.Types
 
 
                 #region Numeric Types = Signed, Unsigned & Floats
-                case eNativeType.SIGNED_NUMERIC_BYTE:
+                case eNativeType.SN1:
                     // Range limits are only filled in when the XML gave none, so explicit Min/Max
                     // in the file always win over the native-size defaults.
                     if (myType.oMaxVal == null)
@@ -806,54 +806,54 @@ namespace JALBERIO.Common.Types
                     if (myType.oMinVal == null)
                         myType.oMinVal = new NumericValue(Constants.MIN_SN1);
 
-                    return eGenericType.NUMERIC;
+                    return eGenericType.Numeric;
 
-                case eNativeType.SIGNED_NUMERIC_WORD:
+                case eNativeType.SN2:
                     if (myType.oMaxVal == null)
                         myType.oMaxVal = new NumericValue(Constants.MAX_SN2);
                     if (myType.oMinVal == null)
                         myType.oMinVal = new NumericValue(Constants.MIN_SN2);
 
 
-                    return eGenericType.NUMERIC;
+                    return eGenericType.Numeric;
 
-                case eNativeType.SIGNED_NUMERIC_LONG:
+                case eNativeType.SN4:
                     if (myType.oMaxVal == null)
                         myType.oMaxVal = new NumericValue(Constants.MAX_SN4);
                     if (myType.oMinVal == null)
                         myType.oMinVal = new NumericValue(Constants.MIN_SN4);
 
 
-                    return eGenericType.NUMERIC;
+                    return eGenericType.Numeric;
 
-                case eNativeType.UNSIGNED_NUMERIC_BYTE:
+                case eNativeType.UN1:
                     if (myType.oMaxVal == null)
                         myType.oMaxVal = new NumericValue(Constants.MAX_UN1);
                     if (myType.oMinVal == null)
                         myType.oMinVal = new NumericValue(Constants.MIN_UN1);
 
 
-                    return eGenericType.NUMERIC;
+                    return eGenericType.Numeric;
 
-                case eNativeType.UNSIGNED_NUMERIC_WORD:
+                case eNativeType.UN2:
                     if (myType.oMaxVal == null)
                         myType.oMaxVal = new NumericValue(Constants.MAX_UN2);
                     if (myType.oMinVal == null)
                         myType.oMinVal = new NumericValue(Constants.MIN_UN2);
 
 
-                    return eGenericType.NUMERIC;
+                    return eGenericType.Numeric;
 
-                case eNativeType.UNSIGNED_NUMERIC_LONG:
+                case eNativeType.UN4:
                     if (myType.oMaxVal == null)
                         myType.oMaxVal = new NumericValue(Constants.MAX_UN4);
                     if (myType.oMinVal == null)
                         myType.oMinVal = new NumericValue(Constants.MIN_UN4);
 
 
-                    return eGenericType.NUMERIC;
+                    return eGenericType.Numeric;
 
-                case eNativeType.SPECIAL_FLOAT:
+                case eNativeType.ShortFloat:
                     if (myType.oMaxVal == null)
                         myType.oMaxVal = new NumericValue(Constants.MAX_SHORT_FLOAT);
                     if (myType.oMinVal == null)
@@ -862,7 +862,7 @@ namespace JALBERIO.Common.Types
                     if (myType.oInvalidVal == null)
                         myType.oInvalidVal = new NumericValue((double)32751 + 0x1);
 
-                    return eGenericType.NUMERIC;
+                    return eGenericType.Numeric;
 
                 case eNativeType.Float:
                     if (myType.oMaxVal == null)
@@ -872,36 +872,36 @@ namespace JALBERIO.Common.Types
                     if (myType.oInvalidVal == null)
                         myType.oInvalidVal = new NumericValue(2.1391605760E9);
 
-                    return eGenericType.NUMERIC;
+                    return eGenericType.Numeric;
                 #endregion
 
                 #region Bit fields types
                 // Bitfield native types end up as NUMERIC types with bitfield ranges; only Struct
                 // maps to the BITFIELD generic kind, which builds a StructType.
-                case eNativeType.BITS_BYTE:
+                case eNativeType.BF1:
                     if (myType.oMaxVal == null)
                         myType.oMaxVal = new NumericValue(Constants.MAX_BF1);
                     if (myType.oMinVal == null)
                         myType.oMinVal = new NumericValue(Constants.MIN_BF1);
 
                     
-                    return eGenericType.NUMERIC;
+                    return eGenericType.Numeric;
 
-                case eNativeType.BITS_WORD:
+                case eNativeType.BF2:
                     if (myType.oMaxVal == null)
                         myType.oMaxVal = new NumericValue(Constants.MAX_BF2);
                     if (myType.oMinVal == null)
                         myType.oMinVal = new NumericValue(Constants.MIN_BF2);
 
-                    return eGenericType.NUMERIC;
+                    return eGenericType.Numeric;
 
-                case eNativeType.BITS_LONG:
+                case eNativeType.BF4:
                     if (myType.oMaxVal == null)
                         myType.oMaxVal = new NumericValue(Constants.MAX_BF4);
                     if (myType.oMinVal == null)
                         myType.oMinVal = new NumericValue(Constants.MIN_BF4);
 
-                    return eGenericType.NUMERIC;
+                    return eGenericType.Numeric;
                 #endregion
 
                 #region Enum types

@@ -22,7 +22,7 @@ namespace JALBERIO.Common.Types
     private int m_N2Region;
     private byte m_factor;
     public TypeInfo(int id, int priority, string states) :
-      this(id, priority, states, eSchedulerType.GENERAL, eEditingType.Unknown)
+      this(id, priority, states, eSchedulerType.NoScheduler, eEditingType.Unknown)
     { }
 
     /// <summary>

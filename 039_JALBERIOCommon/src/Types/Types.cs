@@ -39,7 +39,7 @@ namespace JALBERIO.Common.Types
     /// </summary>
     public static eSchedulerType GetSchedulerType(int numericID)
     {
-      eSchedulerType schedulerType = eSchedulerType.GENERAL;
+      eSchedulerType schedulerType = eSchedulerType.NoScheduler;
       if (Enum.IsDefined(typeof(eSchedulerType), numericID))
       {
         schedulerType = (eSchedulerType)numericID;
@@ -95,11 +95,11 @@ namespace JALBERIO.Common.Types
 
       if (t is IEnumType)
       {
-        return eEditingType.States;
+        return eEditingType.Enum;
       }
       if (t is IStructType)
       {
-        return eEditingType.MultiValue;
+        return eEditingType.GenericStruct;
       }
       // Text types are mapped to Time editing.
       if (t is ITextType)

@@ -48,13 +48,6 @@ namespace JALBERIO.CommPro.Compatibility
         /// The device compatibility info is invalid.
         /// </summary>
         DeviceError,
-
-        // Members the callers use under these names.
-        FileReadingError = ApplicationError,
-        DeviceNotCommunicating = DeviceError,
-        IncompatibleFirmware = FirmwareNotCompatible,
-        DeviceMissMatch = DeviceMismatch,
-        CustomerMissMatch = CustomerMismatch
     }
 
     /// <summary>

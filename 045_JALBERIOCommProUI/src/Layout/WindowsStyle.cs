@@ -9,10 +9,6 @@ namespace JALBERIO.CommPro.UI.Layout
         RibbonStyle,
         DocumentWithTab,
         PanelStyle,
-
-        // Members the callers use under these names.
-        OFFICE_2007_BLUE = PanelStyle,
-        CaptionOnly = PanelStyle,
     }
 
     /// <summary>
@@ -45,32 +41,6 @@ namespace JALBERIO.CommPro.UI.Layout
 
         // Members the callers use under these names.
         NONE = 0,
-        Five = Percentage__5,
-        Fifteen = Percentage_15,
-        Percent20 = Percentage_20,
-        eSmall = Percentage_20,
-        Percent25 = Percentage_25,
-        Level_25 = Percentage_25,
-        Level_35 = Percentage_35,
-        Forty = Percentage_40,
-        Percent40 = Percentage_40,
-        Fifty = Percentage_50,
-        eDefaultWidth = Percentage_50,
-        eDefaultHeight = Percentage_50,
-        Sixty = Percentage_60,
-        Percent60 = Percentage_60,
-        SixtyFive = Percentage_65,
-        NinetyFive = Percentage_95,
-        FILL = Percentage_Max,
-        Percent75 = Percentage_75,
-        PERCENTAGE25 = Percentage_25,
-        PERCENTAGE75 = Percentage_75,
-        KEY_WIDTH_50 = Percentage__5,
-        KEY_WIDTH_250 = Percentage_25,
-        KEY_WIDTH_400 = Percentage_40,
-        KEY_WIDTH_450 = Percentage_45,
-        KEY_WIDTH_600 = Percentage_60,
-        KEY_WIDTH_950 = Percentage_95,
     }
 
 
@@ -82,10 +52,5 @@ namespace JALBERIO.CommPro.UI.Layout
         /// 255 keeps the unassigned marker apart from the two real orientations, 0 and 1.
         /// </summary>
         NotAssigned = 0xFF,
-
-        // Members the callers use under these names.
-        LEFT = Horizontal,
-        eFloat = Vertical,
-        eWinOrientationFloating = Vertical,
     }
 }

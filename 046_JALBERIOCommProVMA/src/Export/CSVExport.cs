@@ -30,7 +30,7 @@ namespace JALBERIO.CommPro.VMA.Export
             string csvRigaIntestazione = string.Empty;
             foreach (IFxVMADeviceData ffxDevice in _deviceData)
             {
-                if (ffxDevice.NetStatusDuringTest == eFxVMANetworkStatus.eOk && ffxDevice.ToBeTested)
+                if (ffxDevice.NetStatusDuringTest == eFxVMANetworkStatus.Online && ffxDevice.ToBeTested)
                 {
                     // The file is named from the local timestamp plus the device name. An existing
                     // file with the same name is overwritten, because append is false.

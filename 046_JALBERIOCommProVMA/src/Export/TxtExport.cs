@@ -41,7 +41,7 @@ namespace JALBERIO.CommPro.VMA.Export
 
                 foreach (IFxVMADeviceData ffxDevice in _deviceData)
                 {
-                    if (ffxDevice.ToBeTested && ffxDevice.NetStatusDuringTest == eFxVMANetworkStatus.eOk)
+                    if (ffxDevice.ToBeTested && ffxDevice.NetStatusDuringTest == eFxVMANetworkStatus.Online)
                     {
                         // The builder is shared across devices, so it is cleared before each row.
                         lineTable.Remove(0, lineTable.Length);
@@ -216,7 +216,7 @@ namespace JALBERIO.CommPro.VMA.Export
             int testSteps = 0;
             foreach(IFxVMADeviceData ffxDevice in _deviceData)
             {
-                if (ffxDevice.ToBeTested && ffxDevice.NetStatusDuringTest == eFxVMANetworkStatus.eOk)
+                if (ffxDevice.ToBeTested && ffxDevice.NetStatusDuringTest == eFxVMANetworkStatus.Online)
                 {
                     ReadOnlyCollection<TestSample> sampleResult = ffxDevice.IBoxFlowTestObjects[0].BoxFlowTestResult.TestSamples;
                     testSteps = ffxDevice.IBoxFlowTestObjects[0].BoxFlowTestResult.TestParams.TestSteps;

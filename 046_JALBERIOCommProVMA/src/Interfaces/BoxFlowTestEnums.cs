@@ -16,16 +16,6 @@ namespace JALBERIO.CommPro.VMA.Interfaces
     {
         eOneWay = 0,
         eBidirectionalTest = 1,
-
-        // Members the callers use under these names.
-        eSingleDirectionTest = eOneWay,
-        ONE_WAY = eOneWay,
-        NO = eOneWay,
-        OFF = eOneWay,
-        Disable = eOneWay,
-        TWO_WAYS = eBidirectionalTest,
-        ON = eBidirectionalTest,
-        Enable = eBidirectionalTest
     }
 
     /// <summary>
@@ -35,10 +25,6 @@ namespace JALBERIO.CommPro.VMA.Interfaces
     {
         Open = 0,
         Close = 1,
-
-        // Members the callers use under these names.
-        OPEN = Open,
-        CLOSE = Close
     }
 
     /// <summary>
@@ -94,15 +80,6 @@ namespace JALBERIO.CommPro.VMA.Interfaces
         eErrorSummary,
         eSettlingTime,
         eRatedBoxFlow,
-
-        // Members the callers use under these names.
-        ENABLE_OBJ = eTestEnable,
-        TESTING = eTestEnable,
-        ReactUnderTest = eTestEnable,
-        START_MODE = eStartingMode,
-        CYCLES_NUMB = eStepsRequired,
-        HYSTERESIS = eTestHysteresis,
-        SETTLING_TIME = eSettlingTime
     }
 
     /// <summary>
@@ -113,12 +90,5 @@ namespace JALBERIO.CommPro.VMA.Interfaces
         Online,
         BACnetOffline,
         NetError,
-
-        // Members the callers use under these names.
-        Ok = Online,
-        ON_LINE = Online,
-        BACnetOnline = Online,
-        eOnline = Online,
-        eOk = Online
     }
 }

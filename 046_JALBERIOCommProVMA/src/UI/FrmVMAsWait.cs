@@ -249,8 +249,8 @@ namespace JALBERIO.CommPro.VMA.UI
       this.osProgress.NormalImage = global::JALBERIO.CommPro.VMA.Properties.Resources.Blue_Gray;
       this.osProgress.PointImage = global::JALBERIO.CommPro.VMA.Properties.Resources.Blue_Ball;
       this.osProgress.Position = 1;
-      this.osProgress.ProgressStyle = JALBERIO.UI.UserControls.NeverEndProgressBar.OSProgressStyleConstants.oprsNormalAutomatic;
-      this.osProgress.ProgressType = JALBERIO.UI.UserControls.NeverEndProgressBar.OSProgressTypeConstants.oprtHorizzontalProgress;
+      this.osProgress.ProgressStyle = JALBERIO.UI.UserControls.NeverEndProgressBar.OSProgressStyleConstants.Continuous;
+      this.osProgress.ProgressType = JALBERIO.UI.UserControls.NeverEndProgressBar.OSProgressTypeConstants.Graphic;
       this.osProgress.Size = new System.Drawing.Size(353, 18);
       this.osProgress.TabIndex = 0;
       // 

@@ -172,7 +172,7 @@ namespace JALBERIO.CommPro.VMA.UI
 						_newGridRow.Cells[0].Value = deviceData.Name;
 						_newGridRow.Cells[1].Value = deviceData.Address;
 
-						if (deviceData.NetStatusDuringTest == eFxVMANetworkStatus.eOnline)
+						if (deviceData.NetStatusDuringTest == eFxVMANetworkStatus.Online)
 						{
 
 							// _hysteresis is only reassigned below, so this checks the previous
@@ -235,7 +235,7 @@ namespace JALBERIO.CommPro.VMA.UI
 							_newGridRow.Cells["errSum"].Value = "Off Line";
 						}			
 				
-						if ( !_hysteresis && deviceData.NetStatusDuringTest == eFxVMANetworkStatus.eOnline)
+						if ( !_hysteresis && deviceData.NetStatusDuringTest == eFxVMANetworkStatus.Online)
 						{
 							_testSamples = deviceData.IBoxFlowTestObjects[0].BoxFlowTestResult.TestSamples;
 							// The decreasing row holds only the command label and the flows; name
@@ -347,7 +347,7 @@ namespace JALBERIO.CommPro.VMA.UI
 			// a single flow column "_0" headed "100%", plus the command column.
 			foreach (IFxVMADeviceData deviceData in this._wizardManager.IFxVMADeviceDatas())
 			{
-				if (deviceData.ToBeTested && deviceData.NetStatusDuringTest == eFxVMANetworkStatus.eOnline)
+				if (deviceData.ToBeTested && deviceData.NetStatusDuringTest == eFxVMANetworkStatus.Online)
 				{
 					ReadOnlyCollection<TestSample> _testSamples = deviceData.IBoxFlowTestObjects[0].BoxFlowTestResult.TestSamples;
 					_testSteps = deviceData.IBoxFlowTestObjects[0].BoxFlowTestResult.TestParams.TestSteps;

@@ -56,7 +56,7 @@ namespace JALBERIO.CommPro.VMA.UI
                     // Test type is taken from whichever tested device comes last, while steps and
                     // stroke time take the maximum over all tested devices. Every tested device
                     // must have at least one entry in IBoxFlowTestObjects.
-                    _cmbTestType.SelectedIndex = devData.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis ==  TestHysteresis.eSingleDirectionTest ? 0 : 1;
+                    _cmbTestType.SelectedIndex = devData.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis ==  TestHysteresis.eOneWay ? 0 : 1;
                     numOfSteps = (numOfSteps < devData.IBoxFlowTestObjects[0].BoxFlowTestParams.TestSteps)? devData.IBoxFlowTestObjects[0].BoxFlowTestParams.TestSteps : numOfSteps;
                     // Convert.ToInt32 rounds to the nearest integer (halves to even) rather than
                     // truncating.
@@ -116,7 +116,7 @@ namespace JALBERIO.CommPro.VMA.UI
                     // written to the inputs.
                     devData.IBoxFlowTestObjects[0].BoxFlowTestParams.TestSteps = Convert.ToInt32(_cmbTestSteps.SelectedItem);  
                     devData.IBoxFlowTestObjects[0].BoxFlowTestParams.TestStrokeTime = (float)Convert.ToSingle(_txtTestStrokeTime.Text);	
-                    devData.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis = (_cmbTestType.SelectedIndex == 0) ? TestHysteresis.eSingleDirectionTest : TestHysteresis.eBidirectionalTest;
+                    devData.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis = (_cmbTestType.SelectedIndex == 0) ? TestHysteresis.eOneWay : TestHysteresis.eBidirectionalTest;
                 }
             }
 

@@ -170,7 +170,7 @@ namespace JALBERIO.CommPro.VMA.UI
             // the test, leaving Cancel as the only way out.
             foreach (IFxVMADeviceData _f in _wizardManager.IFxVMADeviceDatas())
             {
-                if (_f.ToBeTested && _f.NetStatusDuringTest == eFxVMANetworkStatus.eOnline)
+                if (_f.ToBeTested && _f.NetStatusDuringTest == eFxVMANetworkStatus.Online)
                 {
                     found = true;
                     break;

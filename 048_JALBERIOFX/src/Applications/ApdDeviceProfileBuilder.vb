@@ -69,10 +69,10 @@ Namespace JALBERIO.FX.Applications
                 item = New DeviceCP(itemNode.Name, itemType, False, itemValue)
                 item.Key = msDevAppKey & DEVICE_ITEM_INPUT & "\" & itemNode.Name
             ElseIf isInput Then
-                item = New DeviceNV(itemNode.Name, eDirection.In, itemType)
+                item = New DeviceNV(itemNode.Name, eDirection.Input, itemType)
                 item.Key = msDevAppKey & DEVICE_ITEM_INPUT & "\" & itemNode.Name
             Else
-                item = New DeviceNV(itemNode.Name, eDirection.Out, itemType)
+                item = New DeviceNV(itemNode.Name, eDirection.Output, itemType)
                 item.Key = msDevAppKey & DEVICE_ITEM_OUTPUT & "\" & itemNode.Name
             End If
 

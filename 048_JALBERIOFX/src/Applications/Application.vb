@@ -76,7 +76,7 @@ Namespace JALBERIO.FX.Applications
                 If moDeviceApplications.Count = 0 Then
                     Return eCDBApplicationFormat.Unknown
                 ElseIf moDeviceApplications.Count = 1 Then
-                    Return eCDBApplicationFormat.STAND_ALONE
+                    Return eCDBApplicationFormat.Standalone
                 Else
                     Return eCDBApplicationFormat.DISTRIBUTED
                 End If

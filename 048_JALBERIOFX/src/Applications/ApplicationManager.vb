@@ -439,7 +439,7 @@ Namespace JALBERIO.FX.Applications
 
             ' Only the CDBARD_3_1 format writes device CP values back. Network profile items above
             ' are written for every format. The plain And evaluates both operands.
-            If appFX.CDBFormat = eCDBApplicationFormat.CDBARD_3_1 And _
+            If appFX.CDBFormat = eCDBApplicationFormat.Distributed And _
                 appFX.DeviceApplications IsNot Nothing Then
 
                 Dim slavecont As Integer = 0
@@ -528,7 +528,7 @@ Namespace JALBERIO.FX.Applications
                 Next
             End If
 
-            If appFX.CDBFormat = eCDBApplicationFormat.CDBARD_3_1 And _
+            If appFX.CDBFormat = eCDBApplicationFormat.Distributed And _
                 appFX.DeviceApplications IsNot Nothing Then
 
                 Dim slaveCnt As Integer = 0
@@ -858,9 +858,9 @@ Namespace JALBERIO.FX.Applications
                     If TypeOf area Is HeaderArea Then
                         ExportLogger.CreateDistributedHeaderLogger(ExportManager.ByteToHex(area.Area), logWriter)
                     ElseIf TypeOf area Is ControlApplicationArea Then
-                        ExportLogger.CreateStandAloneHeaderLogger(ExportManager.ByteToHex(area.Tables(eCDBApplicationTable.Header).Area), logWriter)
-                        If area.Tables(eCDBApplicationTable.CPVals) IsNot Nothing Then
-                            ExportLogger.CreateCPValsTable(ExportManager.ByteToHex(area.Tables(eCDBApplicationTable.CPVals).Area), logWriter)
+                        ExportLogger.CreateStandAloneHeaderLogger(ExportManager.ByteToHex(area.Tables(eCDBApplicationTable.StandaloneHeader).Area), logWriter)
+                        If area.Tables(eCDBApplicationTable.CPsValuesTable) IsNot Nothing Then
+                            ExportLogger.CreateCPValsTable(ExportManager.ByteToHex(area.Tables(eCDBApplicationTable.CPsValuesTable).Area), logWriter)
                         End If
                     End If
                 Next
@@ -912,15 +912,15 @@ Namespace JALBERIO.FX.Applications
             Dim app As Application = Nothing
 
             Select Case appPart
-                Case eApplicationSection.NetworkProfile
+                Case eApplicationSection.NetProfile
                     app = Me._loadApplicationNetworkProfile(rootEl)
-                Case eApplicationSection.NetworkDevices
+                Case eApplicationSection.NetProfile_DeviceApps_Basic
                     app = Me._loadNetworkDeviceProfiles(rootEl, eDeviceApplicationSection.Device)
-                Case eApplicationSection.NetworkProfiles
+                Case eApplicationSection.NetProfile_DeviceApps_DevProfile
                     app = Me._loadNetworkDeviceProfiles(rootEl, eDeviceApplicationSection.DeviceProfile)
-                Case eApplicationSection.NetworkProfileObjects
+                Case eApplicationSection.NetProfile_DeviceApps_DevProfObject
                     app = Me._loadNetworkDeviceProfiles(rootEl, eDeviceApplicationSection.DeviceProfileObject)
-                Case eApplicationSection.ExportAreas
+                Case eApplicationSection.Export
                     app = Me._loadExportAreas(rootEl)
                 Case Else
                     MsgBox("ApplicationManager_LoadApplication: section to manage")
@@ -1183,7 +1183,7 @@ Namespace JALBERIO.FX.Applications
             Dim netCP As NetworkCP
             Dim devApp As DeviceApplication
             Dim deviceProfile As DeviceProfile
-            If dbFormat = eCDBApplicationFormat.CDBARD_3_1 Then
+            If dbFormat = eCDBApplicationFormat.Distributed Then
                 'Export id the same of index
                 For Each dApd As DeviceApplication In devApps
                     deviceProfile = dApd.Profile
@@ -1195,7 +1195,7 @@ Namespace JALBERIO.FX.Applications
 
                 Next
 
-            ElseIf dbFormat = eCDBApplicationFormat.CDBARD_3_0 Or dbFormat = eCDBApplicationFormat.CDBNotARD Then
+            ElseIf dbFormat = eCDBApplicationFormat.CDBARD_3_0 Or dbFormat = eCDBApplicationFormat.Standalone Then
                 'The export index is the same in profile.
                 'Only one device enabled (Old XXX)
                 devApp = devApps(0)
@@ -1222,7 +1222,7 @@ Namespace JALBERIO.FX.Applications
             Dim NetNV As NetworkNV
             Dim devApp As DeviceApplication
             Dim deviceProfile As DeviceProfile
-            If dbFormat = eCDBApplicationFormat.CDBARD_3_1 Then
+            If dbFormat = eCDBApplicationFormat.Distributed Then
                 'Export id the same of index
                 For Each dApd As DeviceApplication In devApps
                     deviceProfile = dApd.Profile

@@ -10,10 +10,6 @@ Namespace JALBERIO.FX.Applications
         Device
         DeviceProfile
         DeviceProfileObject
-
-        ' Members the callers use under these names.
-        BasicInfo = Device
-        Objects = DeviceProfileObject
     End Enum
 
     ''' <summary>
@@ -45,12 +41,5 @@ Namespace JALBERIO.FX.Applications
         LoadingPorts
         StopLoadingPorts
         StopLoading
-
-        ' Members the callers use under these names.
-        Connection = StartLoadingConnections
-        DeviceInfo = StartLoadingDeviceInfo
-        DeviceProfile = StartLoadingDeviceProfile
-        ObjectAndProfileApplied = StopLoadingDeviceProfile
-        PortsAndAllConnectionApplied = StopLoadingPorts
     End Enum
 End Namespace

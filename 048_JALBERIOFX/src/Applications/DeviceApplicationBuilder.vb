@@ -109,12 +109,12 @@ Public MustInherit Class DeviceApplicationBuilder
 
         Select Case section
 
-            Case eDeviceApplicationSection.BasicInfo
+            Case eDeviceApplicationSection.Device
                 oDevApp = _buildBasic(el)
 
             Case eDeviceApplicationSection.DeviceProfile
                 oDevApp = _buildDeviceProfile(el)
-            Case eDeviceApplicationSection.Objects
+            Case eDeviceApplicationSection.DeviceProfileObject
                 oDevApp = _buildDeviceProfileObject(el)
 
         End Select
@@ -141,7 +141,7 @@ Public MustInherit Class DeviceApplicationBuilder
             Dim iSrc As JALBERIO.Common.Items.ISource
             Dim iTgt As JALBERIO.Common.Items.ITarget
             For Each nv In profile.NVs
-                If nv.Direction = eDirection.In Then
+                If nv.Direction = eDirection.Input Then
                     iTgt = nv
                     iSrc = iTgt.Source
                     If TypeOf iSrc Is NetworkCP Then
@@ -277,9 +277,9 @@ Public MustInherit Class DeviceApplicationBuilder
             ' NV
             '*******************
             For Each oNv In profile.NVs
-                If oNv.Direction = eDirection.In Then
+                If oNv.Direction = eDirection.Input Then
                     oNv.CalculateCompList()
-                ElseIf oNv.Direction = eDirection.Out Then
+                ElseIf oNv.Direction = eDirection.Output Then
                     If Not oNv.Type Is Nothing Then
                         oNv.SetNvoCompList(New JALBERIO.FX.Common.TypeInfoList(moTypeBuilder.BuildNVOCompatibleList(oNv.Type.ID).ToString()))
                     End If
@@ -590,7 +590,7 @@ Public MustInherit Class DeviceApplicationBuilder
                         ' are left unchanged.
                         Dim oPortFromDev As SWPort = devApplication.Ports.Exist(oPort.NumChannel, oPort.Direction, oPort.Type)
                         If oPortFromDev Is Nothing Then
-                            If oPort.Type = JALBERIO.Common.Devices.eChannelType.Analog AndAlso oPort.Direction = eDirection.In Then
+                            If oPort.Type = JALBERIO.Common.Devices.eChannelType.Analog AndAlso oPort.Direction = eDirection.Input Then
                                 ' Analog inputs whose signal type has FwID 0 are not added.
                                 If Not oPort.SignalType.FwID = 0 Then devApplication.Ports.Add(oPort)
                             Else

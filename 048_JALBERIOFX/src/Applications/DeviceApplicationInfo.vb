@@ -140,7 +140,7 @@ Public Class DeviceApplicationInfo
                             distinctChannels.Add(CType(oHwObj.SupportedSignal, Integer) & "_" & miCh)
                             If oHwObj.SupportedSignal = ePortType.Analog Then
                                 sSetup = pRetrieveSetup(oHwObj)
-                                If oHwObj.Direction = eDirection.In Then
+                                If oHwObj.Direction = eDirection.Input Then
                                     distinctAISetup.Add(sSetup)
                                     iAI += 1
                                 Else
@@ -148,7 +148,7 @@ Public Class DeviceApplicationInfo
                                     iAO += 1
                                 End If
                             Else
-                                If oHwObj.Direction = eDirection.In Then
+                                If oHwObj.Direction = eDirection.Input Then
                                     iDI += 1
                                 Else
                                     iDO += 1

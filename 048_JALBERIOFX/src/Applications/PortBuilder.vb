@@ -46,9 +46,9 @@ Namespace JALBERIO.FX.Applications
             If TypeOf oAppObj Is HWObject Then
                 oHwObject = DirectCast(oAppObj, HWObject)
                 ' The hardware object gives its signal as a channel type.
-                signTypeType = If(oHwObject.SupportedSignal = JALBERIO.Common.Devices.eChannelType.AnalogType, ePortType.AnalogPort, ePortType.DigitalPort)
+                signTypeType = If(oHwObject.SupportedSignal = JALBERIO.Common.Devices.eChannelType.AnalogType, ePortType.Analog, ePortType.Digital)
                 direction = oHwObject.Direction
-                If signTypeType = ePortType.AnalogPort Then ' Only for Analog Input
+                If signTypeType = ePortType.Analog Then ' Only for Analog Input
                     SignTypeFromInputCombo = pGetSignalType(oHwObject)
                 Else
                     SignTypeFromInputCombo = pGetBinarySignalType()
@@ -197,13 +197,13 @@ Namespace JALBERIO.FX.Applications
         Private Function pBuildPort(ByVal name As String, ByVal numCh As Short, ByVal direction As eDirection, ByVal type As ePortType, ByVal signType As SignalType) As SWPort
             Dim oPort As SWPort = Nothing
 
-            If type = ePortType.AnalogPort Then
+            If type = ePortType.Analog Then
                 If direction = eDirection.Input Then
                     oPort = New AIPort(name, numCh, signType)
                 ElseIf direction = eDirection.Output Then
                     oPort = New AOPort(name, numCh, signType)
                 End If
-            ElseIf type = ePortType.DigitalPort Then
+            ElseIf type = ePortType.Digital Then
                 If direction = eDirection.Input Then
                     oPort = New DIPort(name, numCh, signType)
                 ElseIf direction = eDirection.Output Then
@@ -220,13 +220,13 @@ Namespace JALBERIO.FX.Applications
         Private Function pBuildPort(ByVal name As String, ByVal numCh As Short, ByVal direction As eDirection, ByVal type As ePortType, ByVal signType As SignalType, ByVal XTXP_Addr As Integer, ByVal channelAddr As Integer) As SWPort
             Dim sPort As SWPort = Nothing
 
-            If type = ePortType.AnalogPort Then
+            If type = ePortType.Analog Then
                 If direction = eDirection.Input Then
                     sPort = New AIPort(name, numCh, signType, XTXP_Addr, channelAddr)
                 ElseIf direction = eDirection.Output Then
                     sPort = New AOPort(name, numCh, signType, XTXP_Addr, channelAddr)
                 End If
-            ElseIf type = ePortType.DigitalPort Then
+            ElseIf type = ePortType.Digital Then
                 If direction = eDirection.Input Then
                     sPort = New DIPort(name, numCh, signType, XTXP_Addr, channelAddr)
                 ElseIf direction = eDirection.Output Then

@@ -48,12 +48,12 @@ namespace JALBERIO.FX.Applications
                 sb = new StringBuilder();
                 // Only N2 is handled here, so _protocolType is never "BACNET" or "LON", and those
                 // tokens always return null.
-                if ((netprofile.UsedProtocolsFlag & eProtocolProfiles.N2FX) == eProtocolProfiles.N2FX)
+                if ((netprofile.UsedProtocolsFlag & eProtocolProfiles.N2Open) == eProtocolProfiles.N2Open)
                 {
                     _protocolType = "N2";
                     // The as cast yields null if the profile is not an IN2FXProfile, and the loop
                     // below then throws NullReferenceException.
-                    IN2FXProfile n2prof = netprofile.GetProtocolProfile(eProtocolProfiles.N2FX) as IN2FXProfile;
+                    IN2FXProfile n2prof = netprofile.GetProtocolProfile(eProtocolProfiles.N2Open) as IN2FXProfile;
                     foreach (IN2Region region in n2prof.Regions)
                     {
                         String rName = ((IRegion)region).Name;

@@ -18,12 +18,5 @@ Namespace JALBERIO.FX.Applications
         NetProfile_DeviceApps_DevProfObject
         Export
         ComPro
-
-        ' Members the callers use under these names.
-        NetworkProfile = NetProfile
-        NetworkDevices = NetProfile_DeviceApps_Basic
-        NetworkProfiles = NetProfile_DeviceApps_DevProfile
-        NetworkProfileObjects = NetProfile_DeviceApps_DevProfObject
-        ExportAreas = Export
     End Enum
 End Namespace

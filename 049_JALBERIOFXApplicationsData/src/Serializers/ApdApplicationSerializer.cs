@@ -115,7 +115,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers
 
             INetworkProfile oNetworkProfile = oApplication.NetworkProfile;
 
-            IN2FXProfile n2Profile = oNetworkProfile.GetProtocolProfile(eProtocolProfiles.N2) as IN2FXProfile;
+            IN2FXProfile n2Profile = oNetworkProfile.GetProtocolProfile(eProtocolProfiles.N2Open) as IN2FXProfile;
             if (n2Profile != null)
             {
                 // Uses the device of the first device application only. This requires at least one

@@ -60,7 +60,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers
             foreach (IFXBACnetObject obj in profile.FXBACnetObjs)
             {
                 // Do not serialize the device object
-                if (obj.Type == eBACnetObjectTypes.OBJECT_DEVICE)
+                if (obj.Type == eBACnetObjectTypes.Device)
                     continue;
 
                 objNode = objsNode.AppendChild(oDoc.CreateNode(XmlNodeType.Element, "Obj", ""));

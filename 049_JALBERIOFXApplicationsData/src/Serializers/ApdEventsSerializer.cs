@@ -36,7 +36,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers
 
         private XmlElement pSerializeEvent(XmlDocument destDoc, IEvent oEvent)
         {
-            bool bSystem = (oEvent.Type == eEventType.System);
+            bool bSystem = (oEvent.Type == eEventType.System_event);
             XmlElement oEventEl = destDoc.CreateElement(XML_ELEM_EVENT);
 
             oEventEl.SetAttribute("Name", oEvent.Name);

@@ -101,7 +101,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers
                 {
                     oGwBindEl.SetAttribute("ProtocolCommand", oBinding.N2Cmd.ID.ToString());
                 }
-                if (oBinding.BindingType == eBindingType.WriteBinding && oBinding.Value != null)
+                if (oBinding.BindingType == eBindingType.ATT && oBinding.Value != null)
                 {
                     oGwBindEl.SetAttribute("DefaultValue", oBinding.Value.Serialize());
                 }

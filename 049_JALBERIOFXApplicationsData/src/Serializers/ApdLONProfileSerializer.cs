@@ -51,7 +51,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers
 
             switch (profile.PluginMode)
             {
-                case eLONPluginMode.FunctionalBlock:
+                case eLONPluginMode.FastMap:
                     oItemsNode = oRootNode.AppendChild(oXmlDoc.CreateNode(XmlNodeType.Element, "Items", ""));
                     // Only FunctionalBlock mode can end up empty; FixedMap and Backwards count as
                     // having items even with empty lists.
@@ -62,7 +62,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers
                     oItemsNode = oRootNode.AppendChild(oXmlDoc.CreateNode(XmlNodeType.Element, "Items", ""));
                     pSerializeFixedMap(profile, oItemsNode, oXmlDoc);
                     break;
-                case eLONPluginMode.Backwards:
+                case eLONPluginMode.BackwardCompatibility:
                     bhasItems = true;
                     oItemsNode = oRootNode.AppendChild(oXmlDoc.CreateNode(XmlNodeType.Element, "Items", ""));
                     pSerializeBackwardCompatibility(profile, oItemsNode, oXmlDoc);
@@ -245,12 +245,12 @@ namespace JALBERIO.FX.Applications.Data.Serializers
 
             switch (profile.PluginMode)
             {
-                case eLONPluginMode.Backwards:
+                case eLONPluginMode.BackwardCompatibility:
                     oAttribute = oNode.Attributes.Append(xmlDocument.CreateAttribute("SelfDoc"));
                     oAttribute.Value = item.SelfDocumentation;
                     oAttribute = oNode.Attributes.Append(xmlDocument.CreateAttribute("Direction"));
                     // Any direction other than input, including attribute, is written as "Output".
-                    oAttribute.Value = item.Direction == eDirection.eDirInput ? "Input" : "Output";
+                    oAttribute.Value = item.Direction == eDirection.Input ? "Input" : "Output";
                     oAttribute = oNode.Attributes.Append(xmlDocument.CreateAttribute("SNVT"));
                     oAttribute.Value = Convert.ToString(item.Type.NumericID);
                     break;
@@ -258,18 +258,18 @@ namespace JALBERIO.FX.Applications.Data.Serializers
                     oAttribute = oNode.Attributes.Append(xmlDocument.CreateAttribute("SelfDoc"));
                     oAttribute.Value = item.SelfDocumentation;
                     oAttribute = oNode.Attributes.Append(xmlDocument.CreateAttribute("Direction"));
-                    oAttribute.Value = item.Direction == eDirection.eDirInput ? "Input" : "Output";
+                    oAttribute.Value = item.Direction == eDirection.Input ? "Input" : "Output";
                     oAttribute = oNode.Attributes.Append(xmlDocument.CreateAttribute("SNVT"));
                     oAttribute.Value = Convert.ToString(item.Type.NumericID);
                     break;
-                case eLONPluginMode.FunctionalBlock:
+                case eLONPluginMode.FastMap:
                     oAttribute = oNode.Attributes.Append(oNode.OwnerDocument.CreateAttribute("SelfDoc"));
                     // IsPermanent selects the CP overload, so a permanent item must implement
                     // ILONNetworkCP and any other item must implement ILONNetworkNV, or the cast
                     // throws.
                     oAttribute.Value = item.IsPermanent ? pBuildSelfDocumentation((ILONNetworkCP)item, profile) : pBuildSelfDocumentation((ILONNetworkNV)item, profile);
                     oAttribute = oNode.Attributes.Append(xmlDocument.CreateAttribute("Direction"));
-                    oAttribute.Value = item.Direction == eDirection.eDirInput ? "Input" : "Output";
+                    oAttribute.Value = item.Direction == eDirection.Input ? "Input" : "Output";
                     oAttribute = oNode.Attributes.Append(xmlDocument.CreateAttribute("SNVT"));
                     oAttribute.Value = Convert.ToString(item.Type.NumericID);
                     break;
@@ -339,7 +339,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers
             {
                 ILONDeviceCaps caps = profile.DeviceCapabilities;
                 ILONNetworkNV oNV;
-                foreach (ILONNetworkNV nv in caps.GetSystemNVs(JALBERIO.Common.UoM.eMeasureSystem.eMsMetric))
+                foreach (ILONNetworkNV nv in caps.GetSystemNVs(JALBERIO.Common.UoM.eMeasureSystem.SI))
                 {
                     if (nv.Type.NumericID == item.Type.NumericID)
                     {
@@ -464,9 +464,9 @@ namespace JALBERIO.FX.Applications.Data.Serializers
         {
             XmlElement oNewNode;
 
-            XmlElement oInputsEl = InnerSerializeItems(destDoc, oAppElement.Inputs, eDirection.eDirInput);
-            XmlElement oOutputsEl = InnerSerializeItems(destDoc, oAppElement.Outputs, eDirection.eDirOutput);
-            XmlElement oAttributesEl = InnerSerializeItems(destDoc, oAppElement.Attributes, eDirection.eDirAttribute);
+            XmlElement oInputsEl = InnerSerializeItems(destDoc, oAppElement.Inputs, eDirection.Input);
+            XmlElement oOutputsEl = InnerSerializeItems(destDoc, oAppElement.Outputs, eDirection.Output);
+            XmlElement oAttributesEl = InnerSerializeItems(destDoc, oAppElement.Attributes, eDirection.Undefined);
 
             oNewNode = CreateNode(destDoc, oInputsEl, oOutputsEl, oAttributesEl);
 
@@ -502,9 +502,9 @@ namespace JALBERIO.FX.Applications.Data.Serializers
         protected virtual XmlElement InnerSerializeItem(XmlDocument destDoc, JALBERIO.Common.Items.IApplicationItem item)
         {
             string strItemNodeName = XML_ELEM_PROFILE_ATTRIBUTE;
-            if (item.Direction == eDirection.eDirInput)
+            if (item.Direction == eDirection.Input)
                 strItemNodeName = XML_ELEM_PROFILE_INPUT;
-            else if (item.Direction == eDirection.eDirOutput)
+            else if (item.Direction == eDirection.Output)
                 strItemNodeName = XML_ELEM_PROFILE_OUTPUT;
             ApdApplicationItemSerializer oItemSerializer;
             if (item is JALBERIO.Common.Items.INetworkItem)
@@ -525,9 +525,9 @@ namespace JALBERIO.FX.Applications.Data.Serializers
 
             if ((items != null) && (items.Count > 0))
             {
-                if (direction == eDirection.eDirInput)
+                if (direction == eDirection.Input)
                     strContainerNodeName = XML_ELEM_PROFILE_INPUTS;
-                else if (direction == eDirection.eDirOutput)
+                else if (direction == eDirection.Output)
                     strContainerNodeName = XML_ELEM_PROFILE_OUTPUTS;
 
                 oNewNode = destDoc.CreateElement(strContainerNodeName);
@@ -561,9 +561,9 @@ namespace JALBERIO.FX.Applications.Data.Serializers
         protected override XmlElement InnerSerializeItem(XmlDocument destDoc, JALBERIO.Common.Items.IApplicationItem item)
         {
             string strItemNodeName = XML_ELEM_PROFILE_ATTRIBUTE;
-            if (item.Direction == eDirection.eDirInput)
+            if (item.Direction == eDirection.Input)
                 strItemNodeName = XML_ELEM_PROFILE_INPUT;
-            else if (item.Direction == eDirection.eDirOutput)
+            else if (item.Direction == eDirection.Output)
                 strItemNodeName = XML_ELEM_PROFILE_OUTPUT;
             ApdApplicationItemSerializer oItemSerializer = new ApdInternalItemSerializer(strItemNodeName); //Colapsed items does not ned network name.
             return oItemSerializer.Serialize(destDoc, item);

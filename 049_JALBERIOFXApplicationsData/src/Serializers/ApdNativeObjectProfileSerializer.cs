@@ -29,12 +29,12 @@ namespace JALBERIO.FX.Applications.Data.Serializers
                 System.Xml.XmlElement oItemNode;
                 switch (direction)
                 {
-                    case eDirection.eDirInput:
+                    case eDirection.Input:
                         // No input items are serialized, so an Inputs container has no children
                         // and CreateNode leaves it out.
                         oNewNode = destDoc.CreateElement(XML_ELEM_PROFILE_INPUTS);
                         break;
-                    case eDirection.eDirOutput:
+                    case eDirection.Output:
                         oNewNode = destDoc.CreateElement(XML_ELEM_PROFILE_OUTPUTS);
                         // Every item must implement IInternalItem, or the foreach cast throws.
                         foreach (IInternalItem item in items)
@@ -46,7 +46,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers
                             }
                         }
                         break;
-                    case eDirection.eDirAttribute:
+                    case eDirection.Undefined:
                         oNewNode = destDoc.CreateElement(XML_ELEM_PROFILE_ATTRIBUTES);
                         foreach (IInternalItem item in items)
                         {
@@ -67,13 +67,13 @@ namespace JALBERIO.FX.Applications.Data.Serializers
             string strItemNodeName = null;
             switch (item.Direction)
             {
-                case eDirection.eDirInput:
+                case eDirection.Input:
                     strItemNodeName = XML_ELEM_PROFILE_INPUT;
                     break;
-                case eDirection.eDirOutput:
+                case eDirection.Output:
                     strItemNodeName = XML_ELEM_PROFILE_OUTPUT;
                     break;
-                case eDirection.eDirAttribute:
+                case eDirection.Undefined:
                     strItemNodeName = XML_ELEM_PROFILE_ATTRIBUTE;
                     break;
             }

@@ -42,13 +42,13 @@ namespace JALBERIO.FX.Applications.Data.Serializers
             {
                 switch (iitem.Direction)
                 {
-                    case eDirection.dirOutput:
+                    case eDirection.Output:
                         // Output items store UI visibility instead of a value, as a numeric boolean
                         // string.
                         xeItem.SetAttribute(ApdInternalItemSerializer.XML_ATTR_INTERNALITEM_ISUIVISIBLE, BaseConverter.BoolToNumericString(iitem.IsUIVisible));
                         break;
 
-                    case eDirection.eDirAttribute:
+                    case eDirection.Undefined:
                         xeItem.SetAttribute(XML_ATTR_APPLICATIONITEM_VALUE, iitem.Value.Serialize());
                         break;
                 }

@@ -68,7 +68,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
             XmlUtility.AddAttribute(destDoc, oRootEl, XML_ATTR_APPLICATIONITEM_KEY, oAppItem.Key);
             XmlUtility.AddAttribute(destDoc, oRootEl, XML_ATTR_APPLICATIONITEM_NAME, oAppItem.UserName);
             // Any direction other than In is written as "Out".
-            XmlUtility.AddAttribute(destDoc, oRootEl, XML_ATTR_APPLICATIONITEM_DIRECTION, oAppItem.Direction == eDirection.In ? "In" : "Out");
+            XmlUtility.AddAttribute(destDoc, oRootEl, XML_ATTR_APPLICATIONITEM_DIRECTION, oAppItem.Direction == eDirection.Input ? "In" : "Out");
 
             if (oAppItem.Type != null)
             {

@@ -253,8 +253,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
             XmlUtility.AddNode(destDoc, oRootEl, "Tool", oHeader.ToolVersion.ToString());
             XmlUtility.AddNode(destDoc, oRootEl, "Device", oHeader.Device);
             XmlUtility.AddNode(destDoc, oRootEl, "FWVersion", oHeader.FwVersion);
-            // Named explicitly: the enum's aliases (Primary, Metric, ...) make ToString's name vary.
-            XmlUtility.AddNode(destDoc, oRootEl, "UnitSystem", oHeader.UnitSystem == JALBERIO.Common.UoM.eMeasureSystem.US ? "US" : oHeader.UnitSystem == JALBERIO.Common.UoM.eMeasureSystem.UK ? "UK" : "SI");
+            XmlUtility.AddNode(destDoc, oRootEl, "UnitSystem", oHeader.UnitSystem.ToString());
 
             // Supervisor is always written, with SysLib as its only child.
             XmlElement supervisorNode = XmlUtility.AddNode(destDoc, oRootEl, "Supervisor");

@@ -223,37 +223,37 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
                             string sHWType = "";
                             switch (oAttr.HwAttributeType)
                             {
-                                case JALBERIO.Common.Objects.eHwAttributeType.AnalogInput:
+                                case JALBERIO.Common.Objects.eHwAttributeType.AIChannel:
                                     {
                                         sHWType = "AIChannel";
                                         break;
                                     }
 
-                                case JALBERIO.Common.Objects.eHwAttributeType.AnalogInputSetup:
+                                case JALBERIO.Common.Objects.eHwAttributeType.AISetup:
                                     {
                                         sHWType = "AISetup";
                                         break;
                                     }
 
-                                case JALBERIO.Common.Objects.eHwAttributeType.AnalogOutput:
+                                case JALBERIO.Common.Objects.eHwAttributeType.AOChannel:
                                     {
                                         sHWType = "AOChannel";
                                         break;
                                     }
 
-                                case JALBERIO.Common.Objects.eHwAttributeType.AnalogOutputSetup:
+                                case JALBERIO.Common.Objects.eHwAttributeType.AOSetup:
                                     {
                                         sHWType = "AOSetup";
                                         break;
                                     }
 
-                                case JALBERIO.Common.Objects.eHwAttributeType.DigitalInput:
+                                case JALBERIO.Common.Objects.eHwAttributeType.DIChannel:
                                     {
                                         sHWType = "DIChannel";
                                         break;
                                     }
 
-                                case JALBERIO.Common.Objects.eHwAttributeType.DigitalOutput:
+                                case JALBERIO.Common.Objects.eHwAttributeType.DOChannel:
                                     {
                                         sHWType = "DOChannel";
                                         break;

@@ -39,7 +39,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
             }
 
             // Serialize the N2 part
-            IN2FXProfile oN2Prof = oApplication.NetworkProfile.GetProtocolProfile(JALBERIO.Common.Network.eProtocolProfiles.N2ASCII) as IN2FXProfile;
+            IN2FXProfile oN2Prof = oApplication.NetworkProfile.GetProtocolProfile(JALBERIO.Common.Network.eProtocolProfiles.N2Open) as IN2FXProfile;
             if (oN2Prof != null)
             {
                 // The N2 serializer is bound to the first device application's device, so this
@@ -50,7 +50,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
             }
 
             // Serialize the LON part
-            ILONProfile oLonProf = oApplication.NetworkProfile.GetProtocolProfile(JALBERIO.Common.Network.eProtocolProfiles.LON_FT_xA) as ILONProfile;
+            ILONProfile oLonProf = oApplication.NetworkProfile.GetProtocolProfile(JALBERIO.Common.Network.eProtocolProfiles.LON) as ILONProfile;
             if (oLonProf != null)
             {
                 ApdLONProfileSerializer oLonSerializer = new ApdLONProfileSerializer();

@@ -221,14 +221,14 @@ namespace JALBERIO.FX.Common
             get
             {
                 bool bConn = false;
-                if (this.Direction == eDirection.Left)
+                if (this.Direction == eDirection.Input)
                 {
                     if (m_Targets != null)
                     {
                         bConn = m_Targets.Count > 0;
                     }
                 }
-                else if (this.Direction == eDirection.Right)
+                else if (this.Direction == eDirection.Output)
                 {
                     bConn = (m_Source != null);
                 }
@@ -244,11 +244,11 @@ namespace JALBERIO.FX.Common
             get
             {
                 bool bConn = false;
-                if (this.Direction == eDirection.Left)
+                if (this.Direction == eDirection.Input)
                 {
                     bConn = (m_Source != null);
                 }
-                else if (this.Direction == eDirection.Right)
+                else if (this.Direction == eDirection.Output)
                 {
                     if (m_Targets != null)
                     {
@@ -272,14 +272,14 @@ namespace JALBERIO.FX.Common
             get
             {
                 IApplicationItem aParentItem = null;
-                if (this.Direction == eDirection.Right)
+                if (this.Direction == eDirection.Output)
                 {
                     if (this is ISource)
                     {
                         aParentItem = pNavigateTargets((ISource)this);
                     }
                 }
-                else if (this.Direction == eDirection.Left)
+                else if (this.Direction == eDirection.Input)
                 {
                     if (this is ITarget)
                     {

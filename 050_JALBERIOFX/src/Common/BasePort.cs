@@ -18,7 +18,7 @@ namespace JALBERIO.FX.Common
         /// <summary>
         /// Stays Unknow when the name-and-channel constructor is used.
         /// </summary>
-        protected eDirection m_Direction = eDirection.Unknow;
+        protected eDirection m_Direction = eDirection.Undefined;
         /// <summary>
         /// Leaves the direction as Unknow; m_ChannelType is never set by any constructor.
         /// </summary>

@@ -33,9 +33,9 @@ namespace JALBERIO.FX.Common
         /// </summary>
         private void pLoadObjectItems(IEnumerable<IAppObject> oAppObjects, eKeyRetrieverParts KeyRetrieverParts)
         {
-            bool bInputItems = ((KeyRetrieverParts & eKeyRetrieverParts.Inputs) > 0);
-            bool bOutputItems = ((KeyRetrieverParts & eKeyRetrieverParts.Outputs) > 0);
-            bool bAttributesItems = ((KeyRetrieverParts & eKeyRetrieverParts.Attributes) > 0);
+            bool bInputItems = ((KeyRetrieverParts & eKeyRetrieverParts.AppObjectInputs) > 0);
+            bool bOutputItems = ((KeyRetrieverParts & eKeyRetrieverParts.AppObjectOutputs) > 0);
+            bool bAttributesItems = ((KeyRetrieverParts & eKeyRetrieverParts.AppObjectAttributes) > 0);
 
             if (oAppObjects != null)
             {

@@ -120,7 +120,7 @@ namespace JALBERIO.FX.Common
                 {
                     switch (this.Type.TypeInfo.EditingType)
                     {
-                        case eEditingType.Enumeration:
+                        case eEditingType.Enum:
                             eType = ePropertyType.Enumeration;
                             break;
                         case eEditingType.Numeric:
@@ -157,7 +157,7 @@ namespace JALBERIO.FX.Common
 
         public override eDirection Direction
         {
-            get { return eDirection.Variable; }
+            get { return eDirection.Undefined; }
         }
 
         public override bool IsPermanent

@@ -37,33 +37,33 @@ namespace JALBERIO.FX.Common
             byte type = (byte)refType;
             switch (refType)
             {
-                case eRefType.rtConstSNVT:
-                case eRefType.rtConstSCPT:
+                case eRefType.NVISupply:
+                case eRefType.CPSupply:
                     if (subIndex != -1)
                         result[0] = (byte)(((byte)subIndex) | (type << 5));
                     else
                         result[0] = (byte)(type << 5);
                     result[1] = System.Convert.ToByte(index);
                     break;
-                case eRefType.rtVariable:
+                case eRefType.OutputSupply:
                     // Unlike the constant case, -1 is not checked here, so a subIndex of -1
                     // becomes 0xFF and fills the low bits.
                     result[0] = (byte)(((byte)subIndex) | (type << 5));
                     result[1] = System.Convert.ToByte(index);
                     break;
-                case eRefType.rtCallCustomObject:
+                case eRefType.DistribStructSupply:
                     result[0] = (byte)(((byte)refType << 4) | System.Convert.ToByte(subIndex));
                     result[1] = System.Convert.ToByte(index);
                     break;
-                case eRefType.rtStoredReference:
+                case eRefType.DistribArraySupply:
                     // The index is split across both bytes: its upper 7 bits go to the low bits of
                     // byte 0, and its lowest bit goes to bit 7 of byte 1.
                     result[0] = (byte)(((byte)((byte)refType << 4)) | (System.Convert.ToByte(index) >> 1));
                     result[1] = (byte)(System.Convert.ToByte(subIndex) | (System.Convert.ToByte(index) << 7));
                     break;
-                case eRefType.rtBitField:
-                case eRefType.rtRelBitField:
-                case eRefType.rtVariantBitField:
+                case eRefType.DistribNVSupply:
+                case eRefType.DistribCPSupply:
+                case eRefType.DistribLocalLink:
                     // REF_CUSTOM_CODES
                     indexBytes = BitConverter.GetBytes(index);
                     result[0] = (byte)(((byte)refType << 3) | indexBytes[1]);

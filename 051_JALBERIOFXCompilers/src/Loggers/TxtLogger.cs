@@ -40,7 +40,7 @@ namespace JALBERIO.FX.Compilers.Loggers
                 if (tbl is ILogSource)
                 {
                     ILogSource ls = (ILogSource)tbl;
-                    System.IO.Stream logStream = ls.GetLoggingInfo(eLogFormat.Text);
+                    System.IO.Stream logStream = ls.GetLoggingInfo(eLogFormat.Txt);
                     if (logStream != null)
                     {
                         string logTxt = "";

@@ -22,7 +22,7 @@ namespace JALBERIO.FX.Compilers.Objetcs
 
             switch (gwObj.GatewayDevice.GatewayType)
             {
-                case eGwDeviceType.N2:
+                case eGwDeviceType.N2Open:
                     objCompiler = new N2GatewayCompiler();
                     break;
                 // BACnet gateway objects throw NotSupportedException. Any other gateway type

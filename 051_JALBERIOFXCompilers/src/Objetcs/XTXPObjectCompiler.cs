@@ -134,7 +134,7 @@ namespace JALBERIO.FX.Compilers.Objetcs
                 byte[] AO_pidb = new byte[3];
                 // Only the first expansion module's outputs are scanned for analog outputs.
                 foreach (IXPOutputPoint p in XTXP.ExpModules[0].XPOutputPoints)
-                    if (p.PointType == eChannelType.eAnalog)
+                    if (p.PointType == eChannelType.Analog)
                     {
                         if (p.Input.IsConnected)
                         {
@@ -164,7 +164,7 @@ namespace JALBERIO.FX.Compilers.Objetcs
                 // Digital outputs are gathered from every module in module order, two bytes each.
                 foreach (IXPModule module in XTXP.ExpModules)
                     foreach (IXPOutputPoint p in module.XPOutputPoints)
-                        if (p.PointType == eChannelType.eDigital)
+                        if (p.PointType == eChannelType.Digital)
                         {
                             // Only the first two bytes of the raw firmware info are read; a
                             // shorter array would make CopyTo throw.
@@ -525,7 +525,7 @@ namespace JALBERIO.FX.Compilers.Objetcs
             // Prescalers are read only from the first module's digital inputs.
             foreach (IXPInputPoint p in oXTXP.ExpModules[0].XPInputPoints)
             {
-                if (p.PointType == eChannelType.eDigital)
+                if (p.PointType == eChannelType.Digital)
                 {
                     attr = p.GetPointAttribute(eXPPointAttribute.Prescaler);
                     DIprescalerAsByteArray.Add(attr.GetValue<byte>());

@@ -50,7 +50,7 @@ namespace JALBERIO.FX.Compilers.Translators
             // FW2 databases get an extended area with two sub-areas, one for the objects and one
             // for the service list. Other formats get one plain area holding only the objects
             // table.
-            if (m_Database.DBFormat == eCDBApplicationFormat.FW2)
+            if (m_Database.DBFormat == eCDBApplicationFormat.Intermediate)
             {
                 oBACnetCompiler.Compile(oCompilingInfo, false, ref oBACnetBuilder, ref oSvcBACnetBuilder);
                 oBACnetArea = new DBExtendedArea(AREA_VERSION, eDBArea.BACnet);
@@ -122,15 +122,15 @@ namespace JALBERIO.FX.Compilers.Translators
                 {
                     oCompileQualifiers = oBACnetProperty.CompileQualifiers;
                     if (oCompileQualifiers.ToBeCompiled &&
-                        oBACnetProperty.BACnetPropertyIdentifier != Convert.ToInt32(eBACnetPropertyIdentifier.PROP_OBJECT_NAME) &&
-                        oBACnetProperty.BACnetPropertyIdentifier != Convert.ToInt32(eBACnetPropertyIdentifier.PROP_OBJECT_TYPE) &&
-                        oBACnetProperty.BACnetPropertyIdentifier != Convert.ToInt32(eBACnetPropertyIdentifier.PROP_OBJECT_IDENTIFIER))
+                        oBACnetProperty.BACnetPropertyIdentifier != Convert.ToInt32(eBACnetPropertyIdentifier.ObjectName) &&
+                        oBACnetProperty.BACnetPropertyIdentifier != Convert.ToInt32(eBACnetPropertyIdentifier.ObjectType) &&
+                        oBACnetProperty.BACnetPropertyIdentifier != Convert.ToInt32(eBACnetPropertyIdentifier.ObjectIdentifier))
                     {
                         // Reference types with no case leave the property from the previous
                         // iteration in place, and that property is added again.
                         switch (oBACnetProperty.CompileQualifiers.ReferenceType)
                         {
-                            case BACnetPropertyReferenceType.Const:
+                            case BACnetPropertyReferenceType.Constant:
                                 sValue = oBACnetProperty.Value.Value;
                                 if (oBACnetProperty is IFXBACnetDeviceProperty)
                                 {
@@ -143,7 +143,7 @@ namespace JALBERIO.FX.Compilers.Translators
                                 oBACnetCompilingProp = new BACnetCompilerPropConst(Convert.ToUInt16(oCompileQualifiers.CDBOrder),
                                     Convert.ToUInt16(oCompileQualifiers.Length), sValue, _getPropertyValueType(oCompileQualifiers.ValueType));
                                 break;
-                            case BACnetPropertyReferenceType.PropObjectID:
+                            case BACnetPropertyReferenceType.ObjectIdConstant:
                                 // With no linked object, the maximum values act as the type and
                                 // identifier.
                                 uiIdentifier = UInt32.MaxValue;
@@ -162,7 +162,7 @@ namespace JALBERIO.FX.Compilers.Translators
                                 break;
                             // Without a linked object, this case reuses the type and identifier
                             // left from earlier properties, and those start at zero.
-                            case BACnetPropertyReferenceType.PropObjectIDListObjRef:
+                            case BACnetPropertyReferenceType.ObjectPropertyIdConstant:
                                 oFXBACnetObjectProperty = (IFXBACnetObjectProperty)oBACnetProperty;
                                 if (oFXBACnetObjectProperty.BACnetObject != null)
                                 {
@@ -172,34 +172,34 @@ namespace JALBERIO.FX.Compilers.Translators
                                 // The reference always points at the present value property of the
                                 // linked object.
                                 oBACnetCompilingProp = new BACnetCompilerPropObjectIDListObjRef(Convert.ToUInt16(oCompileQualifiers.CDBOrder), 
-                                    Convert.ToUInt16(sType), Convert.ToUInt32(uiIdentifier),Convert.ToUInt16(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE));
+                                    Convert.ToUInt16(sType), Convert.ToUInt32(uiIdentifier),Convert.ToUInt16(eBACnetPropertyIdentifier.PresentValue));
                                 break;
-                            case BACnetPropertyReferenceType.PropEventStampsHwObjRef:
+                            case BACnetPropertyReferenceType.EventFlagsConstant:
                                 // The flags come from the event behind the present value of the
                                 // object named in the object property reference. Any missing link
                                 // here throws.
                                 oFXBACnetObjectProperty = (IFXBACnetObjectProperty)oBACnetProperty.Parent.
-                                    GetPropertyById(eBACnetPropertyIdentifier.PROP_OBJECT_PROPERTY_REFERENCE);
+                                    GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference);
 
                                 IFXBACnetObject oReferenceObject = oFXBACnetObjectProperty.BACnetObject;
 
                                 IFXBACnetItemProperty oFXBACnetStateItemProp = (IFXBACnetItemProperty)oReferenceObject
-                                    .GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+                                    .GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
                                 IFXBACnetEvent oReferenceEvent = (IFXBACnetEvent)oFXBACnetStateItemProp.Item;
 
                                 // The value passed as the notification class is read from the
                                 // event enable property.
-                                byte bNotificationClass = Convert.ToByte(oBACnetObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_EVENT_ENABLE).Value.Value);
+                                byte bNotificationClass = Convert.ToByte(oBACnetObj.GetPropertyById(eBACnetPropertyIdentifier.EventEnable).Value.Value);
                                 byte bNotifyType = Convert.ToByte(oBACnetObj.GetPropertyById(
-                                    eBACnetPropertyIdentifier.PROP_NOTIFY_TYPE).Value.Value);
+                                    eBACnetPropertyIdentifier.NotifyType).Value.Value);
                                 byte bExplicitAck = Convert.ToByte(oReferenceEvent.AckRequired);
 
                                 oBACnetCompilingProp = new BACnetCompilerPropEventFlags(Convert.ToUInt16(oCompileQualifiers.CDBOrder), 
                                     bNotificationClass, bExplicitAck, bNotifyType);
                                 break;
-                            case BACnetPropertyReferenceType.PropHwObjFlags:
+                            case BACnetPropertyReferenceType.HwFlagsConstant:
                                 bExplictAck = false;
-                                FXBACnetProperty oVolatileProp = oBACnetObj.GetPropertyById(eBACnetPropertyIdentifier.PROP_OUT_OF_SERVICE);
+                                FXBACnetProperty oVolatileProp = oBACnetObj.GetPropertyById(eBACnetPropertyIdentifier.OutOfService);
 
                                 // Negating the number before the boolean conversion makes both 1
                                 // and -1 count as true. Only a linked item whose value is nonzero
@@ -209,7 +209,7 @@ namespace JALBERIO.FX.Compilers.Translators
 
                                 oBACnetCompilingProp = new BACnetCompilerPropHwObjFlags(Convert.ToUInt16(oBACnetProperty.CompileQualifiers.CDBOrder), bExplictAck);
                                 break;
-                            case BACnetPropertyReferenceType.PropSA:
+                            case BACnetPropertyReferenceType.SA:
                                 sValue = oBACnetProperty.Value.Value;
                                 if (oBACnetProperty is IFXBACnetDeviceProperty)
                                 {
@@ -219,11 +219,11 @@ namespace JALBERIO.FX.Compilers.Translators
                                 }
                                 oBACnetCompilingProp = new BACnetCompilerPropSA(Convert.ToUInt16(oBACnetProperty.CompileQualifiers.CDBOrder),sValue);
                                 break;
-                            case BACnetPropertyReferenceType.PropSVA:
+                            case BACnetPropertyReferenceType.SVA:
                                 oBACnetCompilingProp = new BACnetCompilerPropSVA(Convert.ToUInt16(oBACnetProperty.CompileQualifiers.CDBOrder),
                                     oBACnetProperty.Value.Value, Convert.ToUInt16(oCompileQualifiers.Length));
                                 break;
-                            case BACnetPropertyReferenceType.PropMSA:
+                            case BACnetPropertyReferenceType.MSA:
                                 oFXBACnetStatesProperty = (IFXBACnetStatesProperty)oBACnetProperty;
                                 oStateList = new List<KeyValuePair<byte, string>>();
                                 // Each state value must fit in a byte, otherwise Convert.ToByte
@@ -232,7 +232,7 @@ namespace JALBERIO.FX.Compilers.Translators
                                     oStateList.Add(new KeyValuePair<byte, string>(Convert.ToByte(oInfo.Value), oInfo.Name));
                                 oBACnetCompilingProp = new BACnetCompilerPropMSA(Convert.ToUInt16(oBACnetProperty.CompileQualifiers.CDBOrder), oStateList);
                                 break;
-                            case BACnetPropertyReferenceType.PropNotificationPrio:
+                            case BACnetPropertyReferenceType.VA:
                                 if (oBACnetProperty is IFXBACnetStatesProperty)
                                 {
                                     oFXBACnetStatesProperty = (IFXBACnetStatesProperty)oBACnetProperty;
@@ -254,7 +254,7 @@ namespace JALBERIO.FX.Compilers.Translators
                                     oBACnetCompilingProp = new BACnetCompilerPropVA(Convert.ToUInt16(oCompileQualifiers.CDBOrder), sValue, _getPropertyValueType(oCompileQualifiers.ValueType));
                                 }
                                 break;
-                            case BACnetPropertyReferenceType.PropRef:
+                            case BACnetPropertyReferenceType.FXReference:
                                 // Get the value
                                 bValue = 0;
                                 // Without an explicit link or a nonzero value, the reference stays
@@ -293,7 +293,7 @@ namespace JALBERIO.FX.Compilers.Translators
                                         bVolatile = ((IFXSwBACnetItemProperty)oFXBACnetIttemProp).Commandable;
                                         oBACnetCompilingProp = new BACnetCompilerPropRefPVswIO(Convert.ToUInt16(oBACnetProperty.CompileQualifiers.CDBOrder), sReference, bValue, bVolatile);
                                     }
-                                    else if (oBACnetProperty.BACnetPropertyIdentifier == Convert.ToInt32(eBACnetPropertyIdentifier.PROP_POLARITY))
+                                    else if (oBACnetProperty.BACnetPropertyIdentifier == Convert.ToInt32(eBACnetPropertyIdentifier.Polarity))
                                     {
                                         // When polarity is false, the constant "0" replaces the
                                         // link.
@@ -305,7 +305,7 @@ namespace JALBERIO.FX.Compilers.Translators
                                     else
                                         oBACnetCompilingProp = new BACnetCompilerPropRef(Convert.ToUInt16(oCompileQualifiers.CDBOrder), sReference, bValue);
                                 }
-                                else if (oBACnetProperty.BACnetPropertyIdentifier == Convert.ToInt32(eBACnetPropertyIdentifier.PROP_POLARITY))
+                                else if (oBACnetProperty.BACnetPropertyIdentifier == Convert.ToInt32(eBACnetPropertyIdentifier.Polarity))
                                 {
                                     oBACnetCompilingProp = new BACnetCompilerPropPolarity(Convert.ToUInt16(oCompileQualifiers.CDBOrder), "0");
                                 }
@@ -336,22 +336,22 @@ namespace JALBERIO.FX.Compilers.Translators
 
             switch (valueType)
             {
-                case BACnetTypes.BACNET_BOOL:
+                case BACnetTypes.UInt8:
                     oType = eDataType.UInt8;
                     break;
-                case BACnetTypes.BACNET_ENUM:
+                case BACnetTypes.Enum:
                     oType = eDataType.UInt8;
                     break;
-                case BACnetTypes.BACNET_INT:
+                case BACnetTypes.UInt16:
                     oType = eDataType.UInt16;
                     break;
-                case BACnetTypes.BACNET_FLOAT:
+                case BACnetTypes.Float:
                     oType = eDataType.Float;
                     break;
-                case BACnetTypes.BACNET_UINT:
+                case BACnetTypes.UInt32:
                     oType = eDataType.UInt32;
                     break;
-                case BACnetTypes.BACNET_STRING:
+                case BACnetTypes.String:
                     oType = eDataType.String;
                     break;
 

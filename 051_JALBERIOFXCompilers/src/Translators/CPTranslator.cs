@@ -43,7 +43,7 @@ namespace JALBERIO.FX.Compilers.Translators
             {
                iNumberCPs = oProfile.PermanentItems.Count;  
             }
-            DBTable oTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.CPDescriptors, DB_CPs_TABLE_HEADER_SIZE);           
+            DBTable oTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.CP, DB_CPs_TABLE_HEADER_SIZE);           
 
             if(iNumberCPs != 0)
             {

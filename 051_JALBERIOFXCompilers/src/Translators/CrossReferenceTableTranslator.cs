@@ -61,7 +61,7 @@ namespace JALBERIO.FX.Compilers.Translators
             {
                 // The type is taken from the source side's direction: a connection whose source
                 // item points out is written as Input, any other as Output.
-                row = CreateRow((c.Direction == eDirection.Out ? eCrossReferenceType.Input : eCrossReferenceType.Output), c);
+                row = CreateRow((c.Direction == eDirection.Output ? eCrossReferenceType.Input : eCrossReferenceType.Output), c);
                 table.AddBytes(index + ": " + c.Name, row);
                 index++;
             }
@@ -153,7 +153,7 @@ namespace JALBERIO.FX.Compilers.Translators
                 // adds secondary rows for extra targets.
                 m_CountConnections++;
 
-                if (iRun.Direction == eDirection.Out) //source
+                if (iRun.Direction == eDirection.Output) //source
                 {
                     ISource source = iRun as ISource;
                     ITarget firstTarget = null;

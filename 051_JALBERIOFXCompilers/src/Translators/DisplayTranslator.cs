@@ -39,7 +39,7 @@ namespace JALBERIO.FX.Compilers.Translators
 
             DisplaysCompiler compiler = new DisplaysCompiler(app, m_References, appGuid);
             DBArea area = null;
-            if (m_Database.DBFormat == eCDBApplicationFormat.MULTIAPP_DB)
+            if (m_Database.DBFormat == eCDBApplicationFormat.Intermediate)
             {
 
                 // Operator displays go to the UPA extended area and its operator info and lines

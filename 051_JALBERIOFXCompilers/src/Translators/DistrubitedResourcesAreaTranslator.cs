@@ -157,7 +157,7 @@ namespace JALBERIO.FX.Compilers.Translators
             {
                 switch (service.Type)
                 {
-                    case eServiceType.Service_Mail:
+                    case eServiceType.Email:
                         pTranslateMailArea(
                             (IMailService)service,
                             MAIL_FIXEDAREA_SIZE,
@@ -167,7 +167,7 @@ namespace JALBERIO.FX.Compilers.Translators
                             oVarTable,
                             referenceTable);
                         break;
-                    case eServiceType.Service_Fax:
+                    case eServiceType.Fax:
                         pTranslateFaxArea(
                             (IFaxService)service,
                             FAX_FIXEDAREA_SIZE,
@@ -178,7 +178,7 @@ namespace JALBERIO.FX.Compilers.Translators
                             referenceTable);
                         break;                                      
 
-                    case eServiceType.Service_Printer:
+                    case eServiceType.Printer:
                         pTranslatePrinterArea(
                             (IPrinterService)service,
                             PRINTER_FIXEDAREA_SIZE,
@@ -189,7 +189,7 @@ namespace JALBERIO.FX.Compilers.Translators
                             referenceTable);
                         break;
 
-                    case eServiceType.Service_SMS:
+                    case eServiceType.Sms:
                         pTranslateSmsArea(
                             (ISMSService)service,    
                             SMS_FIXEDAREA_SIZE,     
@@ -200,10 +200,10 @@ namespace JALBERIO.FX.Compilers.Translators
                             referenceTable);
                         break;
 
-                    case  eServiceType.Service_Web:
+                    case  eServiceType.Web:
                         pTranslateWebArea(
                             (IWebService) service,
-                            (IMailService) servicesInfo.Services[eServiceType.Service_Mail],
+                            (IMailService) servicesInfo.Services[eServiceType.Email],
                             WEB_FIXEDAREA_SIZE,
                             VarDataOffset,
                             servicesInfo,
@@ -261,19 +261,19 @@ namespace JALBERIO.FX.Compilers.Translators
 
                 switch (service.Type)
                 {
-                    case eServiceType.Service_Mail:
+                    case eServiceType.Email:
                         size += MAIL_FIXEDAREA_SIZE;
                         break;
-                    case eServiceType.Service_Fax:
+                    case eServiceType.Fax:
                         size += FAX_FIXEDAREA_SIZE;
                         break;
-                    case eServiceType.Service_Printer:
+                    case eServiceType.Printer:
                         size += PRINTER_FIXEDAREA_SIZE;
                         break;
-                    case eServiceType.Service_SMS:
+                    case eServiceType.Sms:
                         size += SMS_FIXEDAREA_SIZE;
                         break;
-                    case eServiceType.Service_Web:
+                    case eServiceType.Web:
                         size += WEB_FIXEDAREA_SIZE;
                         break;
                 }

@@ -49,7 +49,7 @@ namespace JALBERIO.FX.Compilers.Translators
                 pCompileHeader(headerTable,ti,ref countCondition);
                 result.AddTable(headerTable);
 
-                DBTable eventsTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.TrendsEventNotification);
+                DBTable eventsTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.Trends_EventNotification);
                 CompileTrendEventNotification(eventsTable, ti);
                 result.AddTable(eventsTable);
 
@@ -59,7 +59,7 @@ namespace JALBERIO.FX.Compilers.Translators
                 DBTable oSharedStrings = (DBTable)sharedArea.GetTable(eDBTable.SharedStringsTable);
                 DBStringTable backStrings = (DBStringTable)oSharedStrings;
 
-                DBTable stringsOffsetTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.TrendsStrings);
+                DBTable stringsOffsetTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.Trends_Strings);
                 stringsOffsetTable.AddBytes("Free", new Byte[] { 0x0, 0x0 });
                 // Read before the names are appended, so it marks where this area's strings start
                 // in the shared table.

@@ -231,7 +231,7 @@ namespace JALBERIO.FX.Compilers.Translators {
 
                 // Non-bitwise OR on bools; both sides are evaluated. Other event types contribute
                 // no bytes at all to this table.
-                if (Event.Type == eEventType.Binary 
+                if (Event.Type == eEventType.Logic_event 
                     | Event.Type == eEventType.Manual) {
 
                     foreach (ILogicEventState State in Event.States) {
@@ -313,7 +313,7 @@ namespace JALBERIO.FX.Compilers.Translators {
             if (services != null) {
 
                 foreach (IService item in services) {
-                    if (item.Type != eServiceType.NoService) {
+                    if (item.Type != eServiceType.Unknown) {
 
                         if(LogicEvent.NotificationPriorities != null) {
 
@@ -332,7 +332,7 @@ namespace JALBERIO.FX.Compilers.Translators {
 
                         // Default priority fills the slot only for the FX06 format; other formats
                         // leave unmatched services at zero.
-                        if (!defined && this.m_Database.DBFormat == eCDBApplicationFormat.FX06) {
+                        if (!defined && this.m_Database.DBFormat == eCDBApplicationFormat.Intermediate) {
                             bService = (byte)((byte)item.Type | item.DefaultPriority << 4);
                             Treatment[iPos] = bService;
                         }

@@ -139,7 +139,7 @@ namespace JALBERIO.FX.Compilers.Translators{
 				arrField = BaseConverter.HexToByte(string.Format("{0:X2}", arrItemCP[i]));
 				arrField.CopyTo(arrItemTable, LON_HEADER_STANDARD + nvCount + i);
 			}
-			oLONTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.LONTable);
+			oLONTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.LON);
 			oLONTable.AddBytes("LONTable", arrItemTable);
 
 			return oLONTable;
@@ -229,7 +229,7 @@ namespace JALBERIO.FX.Compilers.Translators{
 				arrField = BaseConverter.HexToByte(string.Format("{0:X2}", arrItemCP[i]));
 				arrField.CopyTo(arrItemTable, LON_HEADER_EXTENDED + nvCount * 2 + i);
 			}
-			oLONTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.LONTable);
+			oLONTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.LON);
 			oLONTable.AddBytes("LONTable", arrItemTable);
 
 			return oLONTable;

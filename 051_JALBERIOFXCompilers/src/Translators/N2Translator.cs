@@ -45,7 +45,7 @@ namespace JALBERIO.FX.Compilers.Translators
         public N2Translator( FwDatabase db, eDBTable tableType )
             : base( db )
         {
-            Check.Assert(tableType == eDBTable._N2_Table || tableType == eDBTable._N2_Extended_Table , "Invalid table type");
+            Check.Assert(tableType == eDBTable.N2 || tableType == eDBTable._N2_Extended_Table , "Invalid table type");
 
             m_TableType = tableType;
         }
@@ -61,13 +61,13 @@ namespace JALBERIO.FX.Compilers.Translators
             eCompileTableMode compileMode = this.pGetCompileMode( application );
 
             // Get the N2Profile
-		    IN2FXProfile oProfile = application.NetworkProfile.GetProtocolProfile( eProtocolProfiles.N2 ) as IN2FXProfile;
+		    IN2FXProfile oProfile = application.NetworkProfile.GetProtocolProfile( eProtocolProfiles.N2Open ) as IN2FXProfile;
 
             if ( oProfile != null )
             {
                 switch ( m_TableType )
                 {
-                    case eDBTable._N2_Table:
+                    case eDBTable.N2:
                         // The standard table is built in any mode except Disabled. The extended
                         // table is built only in ExtendedOptimized mode; otherwise null is
                         // returned.
@@ -86,7 +86,7 @@ namespace JALBERIO.FX.Compilers.Translators
                 // the matching length.
                 switch ( m_TableType )
                 {
-                    case eDBTable._N2_Table:
+                    case eDBTable.N2:
 			            tableResult = (DBTable)DatabaseFactory.CreateTable( m_TableType, "000000" );
                         break;
                     case eDBTable._N2_Extended_Table:
@@ -117,7 +117,7 @@ namespace JALBERIO.FX.Compilers.Translators
 			if ( oProfile != null )
 			{
 				// Extract types sub-section and points section
-				for ( int nIndexType = (int)eN2Type.AnalogOutput; nIndexType >= (int)eN2Type.DigitalInput; nIndexType-- )
+				for ( int nIndexType = (int)eN2Type.Region_3; nIndexType >= (int)eN2Type.Region_1; nIndexType-- )
 				{
 					eN2Type eCurrentType = (eN2Type)nIndexType;
 					oRegion = oProfile.GetN2Region( eCurrentType ) ;
@@ -147,7 +147,7 @@ namespace JALBERIO.FX.Compilers.Translators
 				byResultSection.CopyTo( byResultTable, 0 );
 
 				// Copy points section
-				for ( int nIndexType = (int)eN2Type.AnalogOutput; nIndexType >= (int)eN2Type.DigitalInput; nIndexType-- )
+				for ( int nIndexType = (int)eN2Type.Region_3; nIndexType >= (int)eN2Type.Region_1; nIndexType-- )
 				{
 					oRegion = oProfile.GetN2Region( (eN2Type)nIndexType ) ;
 					if ( oRegion != null )
@@ -179,7 +179,7 @@ namespace JALBERIO.FX.Compilers.Translators
 			else
 			{
 				// If Points registers are not present, Fill table with 0.
-				for ( int nIndexType = (int)eN2Type.AnalogOutput; nIndexType >= (int)eN2Type.DigitalInput; nIndexType-- )
+				for ( int nIndexType = (int)eN2Type.Region_3; nIndexType >= (int)eN2Type.Region_1; nIndexType-- )
 				{
 					nbPointRegion = 0;
 					byTypes[0] = (byte)nbPointRegion;
@@ -192,7 +192,7 @@ namespace JALBERIO.FX.Compilers.Translators
 				byResultSection.CopyTo( byResultTable, 0 );
 			}
 
-            oTable = DatabaseFactory.CreateTable( eDBTable._N2_Table ) as DBTable;
+            oTable = DatabaseFactory.CreateTable( eDBTable.N2 ) as DBTable;
             oTable.AddBytes( "N2Table", byResultTable );
  
 			return oTable;
@@ -215,7 +215,7 @@ namespace JALBERIO.FX.Compilers.Translators
 
             if ( oProfile != null )
 		    {
-                for ( eN2Type eType = eN2Type.AnalogInput; eType <= eN2Type.AnalogOutput; eType++ )
+                for ( eN2Type eType = eN2Type.Region_1; eType <= eN2Type.Region_3; eType++ )
                 {
                     nbPointRegion = 0;
 
@@ -223,7 +223,7 @@ namespace JALBERIO.FX.Compilers.Translators
                     // every other type gets a zero count and no records.
                     if ( bOptimized )
                     {
-                        if ( eType == eN2Type.AnalogInput || eType == eN2Type.BinaryInput )
+                        if ( eType == eN2Type.Region_1 || eType == eN2Type.Region_2 )
                         {
                             IN2Region oRegion = oProfile.GetN2Region( eType );
                             if ( oRegion != null )
@@ -254,13 +254,13 @@ namespace JALBERIO.FX.Compilers.Translators
 				// Copy subsection of region types
 				byResultSection.CopyTo( byResultTable, 0 );
 
-                for ( eN2Type eType = eN2Type.AnalogInput; eType <= eN2Type.AnalogOutput; eType++ )
+                for ( eN2Type eType = eN2Type.Region_1; eType <= eN2Type.Region_3; eType++ )
                 {
                     IN2Point[] points = new IN2Point[1];
 
                     if ( bOptimized )
                     {
-                        if ( eType == eN2Type.AnalogInput || eType == eN2Type.BinaryInput )
+                        if ( eType == eN2Type.Region_1 || eType == eN2Type.Region_2 )
                         {
                             IN2Region oRegion = oProfile.GetN2Region( eType );
                             if ( oRegion != null )
@@ -318,7 +318,7 @@ namespace JALBERIO.FX.Compilers.Translators
             else
             {
                 // If Points registers are not present, Fill table with 0.
-                for ( eN2Type eType = eN2Type.AnalogInput; eType <= eN2Type.AnalogOutput; eType++ )
+                for ( eN2Type eType = eN2Type.Region_1; eType <= eN2Type.Region_3; eType++ )
                 {   
                     nbPointRegion = 0;
                     byNumberPoint[0] = (byte)nbPointRegion;

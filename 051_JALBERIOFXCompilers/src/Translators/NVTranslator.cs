@@ -59,7 +59,7 @@ namespace JALBERIO.FX.Compilers.Translators
                 count = profile.VolatilesItems.Count;
             }
 
-            var table = (DBTable)DatabaseFactory.CreateTable(eDBTable._NVs_Table, DB_NVs_TABLE_HEADER_SIZE);
+            var table = (DBTable)DatabaseFactory.CreateTable(eDBTable.NV, DB_NVs_TABLE_HEADER_SIZE);
 
             if ( count > 0 )
             {
@@ -142,7 +142,7 @@ namespace JALBERIO.FX.Compilers.Translators
                 if (output != null)
 				{
 					IAppObject appObject = output.ContainerObject;
-					Field_Ref = ReferenceGenerator.BuildItemReference(eRefType.Output, appObject.ExecOrder, (short)output.Index);
+					Field_Ref = ReferenceGenerator.BuildItemReference(eRefType.OutputSupply, appObject.ExecOrder, (short)output.Index);
 					Factor = NVOFactorGetter.GetInstance().GetFactor( m_Database is FwDistributedDatabase, devNV.Type.ID, output.Type.ID );
 				}
                 else

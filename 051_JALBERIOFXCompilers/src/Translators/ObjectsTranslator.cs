@@ -35,7 +35,7 @@ namespace JALBERIO.FX.Compilers.Translators
 
 		public override DBTable Translate(object source)
 		{
-			DBTable oTable = (DBTable)DatabaseFactory.CreateTable( eDBTable._Objects_Table, DB_OBJECTS_TABLE_HEADER_SIZE ) ;
+			DBTable oTable = (DBTable)DatabaseFactory.CreateTable( eDBTable.Objects, DB_OBJECTS_TABLE_HEADER_SIZE ) ;
 
 			IDeviceApplication application = source as IDeviceApplication;
 			if ( application != null )
@@ -121,14 +121,14 @@ namespace JALBERIO.FX.Compilers.Translators
 						{
 							if ( devItem.Type != null )
 							{
-								SupplyInputs( devItem as ISource, eRefType.InputDI, devItem.ExportIndex, -1, devItem.Type.TypeInfo.Factor );
+								SupplyInputs( devItem as ISource, eRefType.NVISupply, devItem.ExportIndex, -1, devItem.Type.TypeInfo.Factor );
 							}
 						}
 
                         // Struct fields are supplied even when the item itself is not connected,
                         // with the item's export index as the index and the field offset as the
                         // sub-index.
-                        ObjectsTranslator.SupplyWithFields( devItem, eRefType.InputDI );
+                        ObjectsTranslator.SupplyWithFields( devItem, eRefType.NVISupply );
 					}
 				}
 			}
@@ -139,10 +139,10 @@ namespace JALBERIO.FX.Compilers.Translators
                 {
                     if ( devItem.IsConnected )
                     {
-                        SupplyInputs( devItem as ISource, eRefType.InputPI, devItem.ExportIndex, -1, devItem.Type.TypeInfo.Factor );
+                        SupplyInputs( devItem as ISource, eRefType.CPSupply, devItem.ExportIndex, -1, devItem.Type.TypeInfo.Factor );
                     }
 
-                    ObjectsTranslator.SupplyWithFields( devItem, eRefType.InputPI );
+                    ObjectsTranslator.SupplyWithFields( devItem, eRefType.CPSupply );
                 }
 			}
 
@@ -167,7 +167,7 @@ namespace JALBERIO.FX.Compilers.Translators
 							    output = Connector.GetOutputSource( outp as ITarget );
 							    if ( output != null )
 							    {
-								    SupplyInputs( outp as ISource, eRefType.Output, output.ContainerObject.ExecOrder, (short)output.Index, output.Type.TypeInfo.Factor );
+								    SupplyInputs( outp as ISource, eRefType.OutputSupply, output.ContainerObject.ExecOrder, (short)output.Index, output.Type.TypeInfo.Factor );
 							    }
 						    }
 					    } // output

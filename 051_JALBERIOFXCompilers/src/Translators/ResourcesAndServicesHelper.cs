@@ -133,7 +133,7 @@ namespace JALBERIO.FX.Compilers.Translators
                                 oContact.ExportIndex = index++;
                                 oContactProperty.ExportIndex = index++;
 
-                                if (serviceType == eServiceType.IpTel)
+                                if (serviceType == eServiceType.Phone)
                                 {
                                     // in case of IP TEL we do not have a contact name in the description
                                     // so we use the space to export the address

@@ -499,8 +499,8 @@ namespace JALBERIO.FX.Compilers.Translators
                         {
                             pAddTreatment(oSmsSection, state, eServiceType.Sms, servicesInfo, oEvent, state, ref SmsSectionCount);
                             pAddTreatment(oMailSection, state, eServiceType.Email, servicesInfo, oEvent, state, ref MailSectionCount);
-                            pAddTreatment(oWebSection, state, eServiceType.RemoteAccess, servicesInfo, oEvent, state, ref WebSectionCount);
-                            pAddTreatment(oPrintSection, state, eServiceType.PRINT, servicesInfo, oEvent, state, ref PrintSectionCount);
+                            pAddTreatment(oWebSection, state, eServiceType.Web, servicesInfo, oEvent, state, ref WebSectionCount);
+                            pAddTreatment(oPrintSection, state, eServiceType.Printer, servicesInfo, oEvent, state, ref PrintSectionCount);
                         }//if
                     }//if
                 }

@@ -84,7 +84,7 @@ namespace JALBERIO.FX.Compilers.Translators
                 // ... get TestMode ...
                 eBoxFlowTestMode eTestMode = pGetBoxFlowTestMode(oFlowSource, oBalanceOverrideObjectList);
                 // ... and verify it is valid ...
-                if (eTestMode != eBoxFlowTestMode.None)
+                if (eTestMode != eBoxFlowTestMode.Invalid)
                 {
                     // ... check if Flow input is linked to a valid netwotk item...
                     if ((oFlowSource is INetworkItem || pIsValidAppObjectOutput(oFlowSource)) == false)
@@ -191,31 +191,31 @@ namespace JALBERIO.FX.Compilers.Translators
                 return false;
 
             // Second criteria: it musn't be an IContainerElement Object.
-            return (oItem.Direction == eDirection.Out && (oItem.ContainerObject is IContainerElement) == false);
+            return (oItem.Direction == eDirection.Output && (oItem.ContainerObject is IContainerElement) == false);
         }
 
         private eBoxFlowTestMode pGetBoxFlowTestMode(ISource oFlowInputLinkedSource, IReadOnlyList<IAppObject> oBalanceOverrideObjectList)
         {
-            eBoxFlowTestMode eBoxFlowTestMode = eBoxFlowTestMode.None;
+            eBoxFlowTestMode eBoxFlowTestMode = eBoxFlowTestMode.Invalid;
             foreach (IAppObject oBalanceOverrideObject in oBalanceOverrideObjectList)
             {
                 // Sources are compared by reference, and the first matching override wins. Within
                 // one override, Flow1 takes precedence over Flow2 and ExhaustFlow.
                 if (oFlowInputLinkedSource == pGetBalanceOverrideInputLinkedSource(oBalanceOverrideObject, K_FLOW_1_INPUT))
                 {
-                    eBoxFlowTestMode = eBoxFlowTestMode.Flow_1;
+                    eBoxFlowTestMode = eBoxFlowTestMode.Flow1SharedSource;
                     break;
                 }
 
                 if (oFlowInputLinkedSource == pGetBalanceOverrideInputLinkedSource(oBalanceOverrideObject, K_FLOW_2_INPUT))
                 {
-                    eBoxFlowTestMode = eBoxFlowTestMode.Flow_2;
+                    eBoxFlowTestMode = eBoxFlowTestMode.Flow2SharedSource;
                     break;
                 }
 
                 if (oFlowInputLinkedSource == pGetBalanceOverrideInputLinkedSource(oBalanceOverrideObject, K_EXHAUST_FLOW_INPUT))
                 {
-                    eBoxFlowTestMode = eBoxFlowTestMode.ExhaustFlow;
+                    eBoxFlowTestMode = eBoxFlowTestMode.ExhaustFlowSharedSource;
                     break;
                 }
             }
@@ -384,7 +384,7 @@ namespace JALBERIO.FX.Compilers.Translators
             private string m_strHexReference = null;
             private string m_strDex = null;
             private IType m_oType = null;
-            private eDirection m_eDirection = eDirection.Unknown;
+            private eDirection m_eDirection = eDirection.Undefined;
             private bool m_bIsPermanent = false;
 
             internal BoxFlowItemCompilingInfo(string strHexReference, string strDex, IType oType, eDirection Direction, bool bIsPermanent)

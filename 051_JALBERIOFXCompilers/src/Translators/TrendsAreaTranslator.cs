@@ -182,8 +182,8 @@ namespace JALBERIO.FX.Compilers.Translators
             DBTable fixHeaderTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.Defaulttable);
             DBTable descriptorsTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.TrendsDescriptorTable);
 			DBTable variableInfoTable  = (DBTable)DatabaseFactory.CreateTable(eDBTable.TrendVariableInfo);
-			DBTable stringsTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.TrendsStrings);
-			DBTable eventNotificationTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.TrendsEventNotification);
+			DBTable stringsTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.Trends_Strings);
+			DBTable eventNotificationTable = (DBTable)DatabaseFactory.CreateTable(eDBTable.Trends_EventNotification);
 
 
             variableInfoTable.SpecialTableId = TREND_VARIABLES_INFO;
@@ -346,7 +346,7 @@ namespace JALBERIO.FX.Compilers.Translators
                 for (int i = 0; i < trendsInfo.Services.Count; i++)
                 {
                     // NoService is skipped because it has no slot in the priority array.
-                    if (trendsInfo.Services[i].Type != eServiceType.NoService) //GUIDS-31 - avoid noService!!!
+                    if (trendsInfo.Services[i].Type != eServiceType.Unknown) //GUIDS-31 - avoid noService!!!
                     {
                         int index = (int)trendsInfo.Services[i].Type - 1;
                         eventType = (Byte)((byte)trendsInfo.Services[i].Type | trendsInfo.Services[i].DefaultPriority << 4);
@@ -397,7 +397,7 @@ namespace JALBERIO.FX.Compilers.Translators
             foreach (ITrend trend in trends)
             {
                 // Mode byte is 1 for EQUALTIMED and 2 for any other mode.
-                Byte st = trend.Mode == eTrendMode.EQUALTIMED ? (Byte)(0x1) : (Byte)(0x2);
+                Byte st = trend.Mode == eTrendMode.Periodic_Sample ? (Byte)(0x1) : (Byte)(0x2);
 				descriptors.Add(st);
 
                 descriptors.Add(trend.UnitConversionID);

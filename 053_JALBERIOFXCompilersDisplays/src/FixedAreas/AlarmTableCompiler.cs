@@ -67,7 +67,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TEXT)
+            if (type == eLogFormat.Txt)
                 return _getTextualLog();
             else
                 return _getXMLLog();

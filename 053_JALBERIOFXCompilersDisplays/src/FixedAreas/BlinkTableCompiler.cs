@@ -60,7 +60,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
                                 {
                                     // Static modes are left out, so a condition whose modes are
                                     // all static still adds an empty entry and gets an offset.
-                                    if (ledCondMode.BlinkingMode.Id != BlinkingModeEnum.STATIC)
+                                    if (ledCondMode.BlinkingMode.Id != BlinkingModeEnum.On)
                                     {
                                         retval.Append(info.ToHex(ledCondMode.State.Value, 2));
                                         retval.Append(info.ToHex((ledCondMode.BlinkingMode as IFirmwareItem).FirmwareCode, 2));
@@ -87,7 +87,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
         /// <returns>Contenu du logger dans le format voulu.</returns>
         public StringBuilder GetLog(JALBERIO.Common.Application.Compiler.eLogFormat type)
         {
-            if (type == JALBERIO.Common.Application.Compiler.eLogFormat.TEXT)
+            if (type == JALBERIO.Common.Application.Compiler.eLogFormat.Txt)
             {
                 return _getTextualLog();
             }

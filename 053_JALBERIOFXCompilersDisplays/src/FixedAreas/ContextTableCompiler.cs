@@ -77,7 +77,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
         /// <returns>Contenu du logger dans le format voulu.</returns>
         public StringBuilder GetLog(JALBERIO.Common.Application.Compiler.eLogFormat type)
         {
-            if (type == JALBERIO.Common.Application.Compiler.eLogFormat.TEXT)
+            if (type == JALBERIO.Common.Application.Compiler.eLogFormat.Txt)
             {
                 return _getTextualLog();
             }

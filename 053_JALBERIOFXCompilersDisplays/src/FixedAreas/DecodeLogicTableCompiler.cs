@@ -65,7 +65,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
                                     // applied.
                                     switch (pt.Type.Id)
                                     {
-                                        case PointTypeEnum.ENUM:
+                                        case PointTypeEnum.Enum:
                                             {
                                                 // The cast uses "as", so a data point of the wrong
                                                 // kind leaves dp null and the next line throws.
@@ -74,7 +74,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
                                                 canBeExported = true;
                                             }
                                             break;
-                                        case PointTypeEnum.PREFERENCE:
+                                        case PointTypeEnum.Preference:
                                             {
                                                 IPreferenceDataPoint dp = pt.DataPoint as IPreferenceDataPoint;
                                                 allStatuses = dp.RenamedStatuses;
@@ -130,7 +130,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
         /// <returns>Contenu du logger dans le format voulu.</returns>
         public StringBuilder GetLog(JALBERIO.Common.Application.Compiler.eLogFormat type)
         {
-            if (type == JALBERIO.Common.Application.Compiler.eLogFormat.TEXT)
+            if (type == JALBERIO.Common.Application.Compiler.eLogFormat.Txt)
             {
                 return _getTextualLog();
             }

@@ -70,16 +70,16 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
                                 eDBTableType area;
                                 switch (pt.Type.Id)
                                 {
-                                    case PointTypeEnum.ANALOG:
+                                    case PointTypeEnum.N1:
                                         area = eDBTableType.ANALOG_INVALIDS_1;
                                         break;
-                                    case PointTypeEnum.ANALOG_MULTI_STATE:
+                                    case PointTypeEnum.N2:
                                         area = eDBTableType.ANALOG_INVALIDS_2;
                                         break;
-                                    case PointTypeEnum.FLOAT_MULTI_STATE:
+                                    case PointTypeEnum.N4:
                                         area = eDBTableType.ANALOG_INVALIDS_4;
                                         break;
-                                    case PointTypeEnum.FLOAT:
+                                    case PointTypeEnum.Float:
                                         area = eDBTableType.INVALID_FP_TABLE;
                                         break;
                                     default:
@@ -115,7 +115,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
         /// <returns>Contenu du logger dans le format voulu.</returns>
         public StringBuilder GetLog(JALBERIO.Common.Application.Compiler.eLogFormat type)
         {
-            if (type == JALBERIO.Common.Application.Compiler.eLogFormat.TEXT)
+            if (type == JALBERIO.Common.Application.Compiler.eLogFormat.Txt)
             {
                 return _getTextualLog();
             }
@@ -142,7 +142,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
             string offset = "FFFF";
             if (numDp.SendInvalid)
             {
-                if (type.Id == PointTypeEnum.FLOAT)
+                if (type.Id == PointTypeEnum.Float)
                 {
                     // Float points always use the fixed pattern 0x7F810000, which is formatted as
                     // the 8 hex characters "7F810000".

@@ -161,7 +161,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 				}
 			}
 
-			_container.SetTable(EDBT.TextLibrary, texts);
+			_container.SetTable(EDBT.TextTable, texts);
 
 			// The length is in hex characters, so halving it gives bytes. An odd byte count gets
 			// one zero byte appended to make it even, for example 7 bytes becomes 8.
@@ -178,7 +178,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 		{
 			//set app language offset.
 			string loffset = charsInfo.ToHex(offset, 4);
-			((langTexts as ICompile)).SetOffset(EDBT.TextLibrary, loffset);
+			((langTexts as ICompile)).SetOffset(EDBT.TextTable, loffset);
 
 			int langTablesize = 0;
 			//compile user texts first
@@ -212,8 +212,8 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 				// The same offset is used in every language, because it comes from the shared
 				// master layout.
 				string toff = charsInfo.ToHex(info.Offset, 4);
-				(((iLText as ICompile))).SetOffset(EDBT.TextLibrary, toff);
-				string settxt = charsInfo.StringToHex(compText, TextCodeEnum.AzBCDText, true);
+				(((iLText as ICompile))).SetOffset(EDBT.TextTable, toff);
+				string settxt = charsInfo.StringToHex(compText, TextCodeEnum.Ascii, true);
 
 				sb.Append(settxt);
 				langTablesize += settxt.Length;
@@ -231,7 +231,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 
 		public StringBuilder GetLog(JALBERIO.Common.Application.Compiler.eLogFormat type)
 		{
-			if (type == JALBERIO.Common.Application.Compiler.eLogFormat.Textual)
+			if (type == JALBERIO.Common.Application.Compiler.eLogFormat.Txt)
 				return _getTextualLog();
 			else
 				return _getXMLLog();
@@ -342,12 +342,12 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 			StringBuilder retVal;
 			if (_logEnabled)
 			{
-				StringBuilder arr = _container.GetTable(EDBT.TextLibrary);
+				StringBuilder arr = _container.GetTable(EDBT.TextTable);
 				retVal = new StringBuilder();
 				if (arr != null)
 				{
 					// The Length attribute is in bytes, which is half the hex character count.
-					retVal.AppendLine("<Table Type='" + EDBT.TextLibrary + "' Length='" + (arr.Length >> 1) + "'>" + arr.ToString() + "</Table>");
+					retVal.AppendLine("<Table Type='" + EDBT.TextTable + "' Length='" + (arr.Length >> 1) + "'>" + arr.ToString() + "</Table>");
 				}
 			}
 			else
@@ -363,7 +363,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 			if (_logEnabled)
 			{
 				retVal = new StringBuilder();
-				StringBuilder arr = _container.GetTable(EDBT.TextLibrary);
+				StringBuilder arr = _container.GetTable(EDBT.TextTable);
 				if (arr != null)
 				{
 					retVal.AppendLine();
@@ -499,7 +499,7 @@ namespace JALBERIO.FX.Compilers.Displays.VariableAreas
 			{
 				_compileAccounts(ref setupTable);
 			}
-			_container.SetTable(EDBT.Setup, setupTable.TableStream);
+			_container.SetTable(EDBT.VariableTablesStream, setupTable.TableStream);
 			return setupTable.TableStream;
 		}
 		#endregion
@@ -508,7 +508,7 @@ namespace JALBERIO.FX.Compilers.Displays.VariableAreas
 
 		public StringBuilder GetLog(JALBERIO.Common.Application.Compiler.eLogFormat type)
 		{
-			if (type == JALBERIO.Common.Application.Compiler.eLogFormat.Textual)
+			if (type == JALBERIO.Common.Application.Compiler.eLogFormat.Txt)
 				return _getTextualLog();
 			else
 				return _getXMLLog();
@@ -554,7 +554,7 @@ namespace JALBERIO.FX.Compilers.Displays.VariableAreas
 									// preference's value be changed independently.
 									offset = setupTable.Add(val, 0, true);
 								}
-								((pref as ICompile)).SetOffset(EDBT.Setup, offset);
+								((pref as ICompile)).SetOffset(EDBT.VariableTablesStream, offset);
 							}
 						}
 					}
@@ -604,7 +604,7 @@ namespace JALBERIO.FX.Compilers.Displays.VariableAreas
 				// Smart mode is on here, so an account record identical to existing table content
 				// shares its offset.
 				string offset = setupTable.Add(secRecord.ToString());
-				(account as ICompile).SetOffset(EDBT.Setup, offset);
+				(account as ICompile).SetOffset(EDBT.VariableTablesStream, offset);
 			}
 		}
 		#region Logging
@@ -615,7 +615,7 @@ namespace JALBERIO.FX.Compilers.Displays.VariableAreas
 			if (_logEnabled)
 			{
 				retVal = new StringBuilder();
-				StringBuilder arr = _container.GetTable(EDBT.Setup);
+				StringBuilder arr = _container.GetTable(EDBT.VariableTablesStream);
 				if (arr != null)
 				{
 					retVal.AppendLine();
@@ -635,10 +635,10 @@ namespace JALBERIO.FX.Compilers.Displays.VariableAreas
 			if (_logEnabled)
 			{
 				retVal = new StringBuilder();
-				StringBuilder arr = _container.GetTable(EDBT.Setup);
+				StringBuilder arr = _container.GetTable(EDBT.VariableTablesStream);
 				if (arr != null)
 				{
-					retVal.AppendLine("<Table Type='" + EDBT.Setup + "' Length='" + (arr.Length >> 1) + "'>" + arr.ToString() + "</Table>");
+					retVal.AppendLine("<Table Type='" + EDBT.VariableTablesStream + "' Length='" + (arr.Length >> 1) + "'>" + arr.ToString() + "</Table>");
 				}
 			}
 			else

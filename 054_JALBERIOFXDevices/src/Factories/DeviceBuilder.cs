@@ -247,7 +247,7 @@ namespace JALBERIO.FX.Devices.Factories
             Signals.Add(oSignal);
 
             string strH;
-            if (dir == JALBERIO.Common.Items.eDirection.In)
+            if (dir == JALBERIO.Common.Items.eDirection.Input)
                 strH = DeviceBuilder.XML_ELEM_DEV_AI_SETUP;
             else
                 strH = DeviceBuilder.XML_ELEM_DEV_AO_SETUP;
@@ -430,23 +430,23 @@ namespace JALBERIO.FX.Devices.Factories
             switch (hwEnumType)
             {
                 case DeviceBuilder.XML_ELEM_DEV_AI_CHANNEL:
-                    return JALBERIO.Common.Types.eHwEnumType.AI;
+                    return JALBERIO.Common.Types.eHwEnumType.eAIChannel;
                 case DeviceBuilder.XML_ELEM_DEV_AI_SETUP:
-                    return JALBERIO.Common.Types.eHwEnumType.AISetup;
+                    return JALBERIO.Common.Types.eHwEnumType.eAISetup;
                 case DeviceBuilder.XML_ELEM_DEV_AI_FAN_SETUP:
-                    return JALBERIO.Common.Types.eHwEnumType.AIFan;
+                    return JALBERIO.Common.Types.eHwEnumType.eAIFanSetup;
                 case DeviceBuilder.XML_ELEM_DEV_AO_CHANNEL:
-                    return JALBERIO.Common.Types.eHwEnumType.AO;
+                    return JALBERIO.Common.Types.eHwEnumType.eAOChannel;
                 case DeviceBuilder.XML_ELEM_DEV_AO_SETUP:
-                    return JALBERIO.Common.Types.eHwEnumType.AOSetup;
+                    return JALBERIO.Common.Types.eHwEnumType.eAOSetup;
                 case DeviceBuilder.XML_ELEM_DEV_DI_CHANNEL:
-                    return JALBERIO.Common.Types.eHwEnumType.DI;
+                    return JALBERIO.Common.Types.eHwEnumType.eDIChannel;
                 case DeviceBuilder.XML_ELEM_DEV_DO_CHANNEL:
-                    return JALBERIO.Common.Types.eHwEnumType.DO;
+                    return JALBERIO.Common.Types.eHwEnumType.eDOChannel;
                 case DeviceBuilder.XML_ELEM_DEV_SUPP_REFRIGERANT:
-                    return JALBERIO.Common.Types.eHwEnumType.Refrigerant;
+                    return JALBERIO.Common.Types.eHwEnumType.eRefrigerant;
                 default:
-                    return JALBERIO.Common.Types.eHwEnumType.AI;
+                    return JALBERIO.Common.Types.eHwEnumType.eAIChannel;
             }
         }
 

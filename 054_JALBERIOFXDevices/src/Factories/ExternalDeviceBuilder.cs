@@ -154,28 +154,28 @@ namespace JALBERIO.FX.Devices.Factories
         switch (sFunction)
         {
           case "Linear":
-            eInputType = eExternalInputType.eLinear;
+            eInputType = eExternalInputType.Linear;
             break;
            case "Square Root":
             eInputType = eExternalInputType.eSquareRoot;
             break;
           case "Suppression":
-            eInputType = eExternalInputType.eSuppression;
+            eInputType = eExternalInputType.Suppression;
             break;
           case "Resistive":
-            eInputType = eExternalInputType.eResistive;
+            eInputType = eExternalInputType.Resistive;
             break;
         }
         
         // The lookup runs against the categories loaded in the first pass.
         IExternalDeviceCategory cat = m_repository.GetExternalDeviceCategory(categoryId);
         
-        if( mappedChInfos.Type == eChannelType.eAnalog )
+        if( mappedChInfos.Type == eChannelType.Analog )
         {
           // FWID is needed only for analog types, and there it must be an integer.
           int iFwId = int.Parse( fwId );
                     
-          if( mappedChInfos.Direction == eChannelDirection.eInput )
+          if( mappedChInfos.Direction == eChannelDirection.Input )
           {
             List<IQuantity> quantities = new List<IQuantity>();
             if(!String.IsNullOrEmpty(sQuantities))
@@ -235,10 +235,10 @@ namespace JALBERIO.FX.Devices.Factories
             switch( sCirc )
             {
               case "Switch":
-                circuits.Add( eCircuitType.eSwitch );
+                circuits.Add( eCircuitType.Switch );
                 break;
               case "Counter":
-                circuits.Add( eCircuitType.eCounter );
+                circuits.Add( eCircuitType.Counter );
                 break;
               case "T":
                 circuits.Add( eCircuitType.eT );
@@ -264,10 +264,10 @@ namespace JALBERIO.FX.Devices.Factories
         switch( sDirection )
         {
           case "I":
-            eDirection = eChannelDirection.eInput;
+            eDirection = eChannelDirection.Input;
             break;
           case "O":
-            eDirection = eChannelDirection.eOutput;
+            eDirection = eChannelDirection.Output;
             break;
         }
         
@@ -277,10 +277,10 @@ namespace JALBERIO.FX.Devices.Factories
         switch( sType )
         {
           case "A":
-            eType = eChannelType.eAnalog;
+            eType = eChannelType.Analog;
             break;
           case "D":
-            eType = eChannelType.eDigital;
+            eType = eChannelType.Digital;
             break;
         }
         mappedChInfos = new MappedChannelInfos( circuits, eDirection, eType, iMinNumCh, iMaxNumCh );

@@ -352,7 +352,7 @@ namespace JALBERIO.FX.Devices.Gateway
         {
             Check.Assert(oBinding.GwAttribute.GwPoint.GwDevice.GatewayType == eGwDeviceType.N2Open,
                 "DBase.GetSupportedN2CmdForInputBinding() - This method is valid only for N2Open Gateway Devices");
-            Check.Assert(oBinding.BindingType != eBindingType.Output,
+            Check.Assert(oBinding.BindingType != eBindingType.OUT,
                 "DBase.GetSupportedWriteCommands() - Binding passed as parameter is an \"Output\"");
 
             string strRegionID = oBinding.GwAttribute.GwPoint.Region;

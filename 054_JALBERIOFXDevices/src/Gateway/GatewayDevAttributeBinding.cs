@@ -46,16 +46,16 @@ namespace JALBERIO.FX.Devices.Gateway
         {
             switch (m_eBindType)
             {
-                case eBindingType.Input:
+                case eBindingType.IN:
                     m_oIOMode = WriteModes.Instance["1"];
                     break;
 
-                case eBindingType.Output:
+                case eBindingType.OUT:
                     m_oN2Cmd = N2Commands.Instance[eN2ProtocolCommand.NULL];
                     m_oIOMode = ReadModes.Instance["3"];
                     break;
 
-                case eBindingType.Variable:
+                case eBindingType.ATT:
                     m_oN2Cmd = N2Commands.Instance[eN2ProtocolCommand.IGNORE];
                     IType oIType = TypeBuilder.GetInstance().Build(m_oGwAttribute.SNVTType);
                     m_oDefaultValue = oIType.GetDefault();
@@ -102,11 +102,11 @@ namespace JALBERIO.FX.Devices.Gateway
         {
             get
             {
-                return (m_eBindType == eBindingType.Variable) ? m_oDefaultValue : null;
+                return (m_eBindType == eBindingType.ATT) ? m_oDefaultValue : null;
             }
             set
             {
-                if (m_eBindType == eBindingType.Variable)
+                if (m_eBindType == eBindingType.ATT)
                 {
                     m_oDefaultValue = value;
                 }

@@ -29,7 +29,7 @@ namespace JALBERIO.FX.Devices.Gateway
             m_strRegionID = strRegionID;
             m_strItemNum = strItemNum;
             // Direction starts as NA. Only points built from a PRN profile get a real direction.
-            m_eDirection = eDirection.NA;
+            m_eDirection = eDirection.Undefined;
         }
 
         public string ShortName

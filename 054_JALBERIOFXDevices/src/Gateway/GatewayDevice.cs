@@ -227,15 +227,15 @@ namespace JALBERIO.FX.Devices.Gateway
 
                 switch (oSourceBinding.BindingType)
                 {
-                    case eBindingType.Input:
+                    case eBindingType.IN:
                         oTargetBinding.IOMode = WriteModes.Instance[oSourceBinding.IOMode.ID];
                         break;
 
-                    case eBindingType.Output:
+                    case eBindingType.OUT:
                         oTargetBinding.IOMode = ReadModes.Instance[oSourceBinding.IOMode.ID];
                         break;
 
-                    case eBindingType.Variable:
+                    case eBindingType.ATT:
                         oTargetBinding.IOMode = WriteModes.Instance[oSourceBinding.IOMode.ID];
                         // The value is assigned by reference, so the clone and the source share
                         // the same IValue.

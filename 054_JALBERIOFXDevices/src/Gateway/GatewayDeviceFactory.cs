@@ -152,7 +152,7 @@ namespace JALBERIO.FX.Devices.Gateway
                                         // Polling read bindings resolve their mode from the
                                         // read-mode table. Every other binding type uses the
                                         // write-mode table.
-                                        if (oGwAttributeBinding.BindingType == eBindingType.PollingReadBinding)
+                                        if (oGwAttributeBinding.BindingType == eBindingType.OUT)
                                         {
                                             oGwAttributeBinding.IOMode = ReadModes.Instance[strIOMode];
                                         }
@@ -167,7 +167,7 @@ namespace JALBERIO.FX.Devices.Gateway
                                         // Only write bindings store a DefaultValue. It is parsed
                                         // with the attribute's SNVT type, so the saved text has to
                                         // match that type.
-                                        if (oGwAttributeBinding.BindingType == eBindingType.WriteBinding)
+                                        if (oGwAttributeBinding.BindingType == eBindingType.ATT)
                                         {
                                             IType oType = TypeBuilder.GetInstance().Build(oGwAttibute.SNVTType);
                                             oGwAttributeBinding.Value = oType.CreateValue(oBindingNode.Attributes["DefaultValue"].Value);
@@ -216,7 +216,7 @@ namespace JALBERIO.FX.Devices.Gateway
                                     {
                                         String strIOMode = oXmlGwBinding.Attributes["Mode"].Value;
 
-                                        if (oGwAttributeBinding.BindingType == eBindingType.PollingReadBinding)
+                                        if (oGwAttributeBinding.BindingType == eBindingType.OUT)
                                         {
                                             oGwAttributeBinding.IOMode = ReadModes.Instance[strIOMode];
                                         }
@@ -231,7 +231,7 @@ namespace JALBERIO.FX.Devices.Gateway
 
                                         // Selected is always true at this point, so the condition
                                         // only depends on the binding type.
-                                        if (oGwAttributeBinding.BindingType == eBindingType.WriteBinding && oGwAttributeBinding.Selected)
+                                        if (oGwAttributeBinding.BindingType == eBindingType.ATT && oGwAttributeBinding.Selected)
                                         {
                                             IType oType = TypeBuilder.GetInstance().Build(oGwAttibute.SNVTType);
                                             oGwAttributeBinding.Value = oType.CreateValue(oXmlGwBinding.Attributes["DefaultValue"].Value);
@@ -302,7 +302,7 @@ namespace JALBERIO.FX.Devices.Gateway
 
                 pBuildSys91AttributeBindings(oGwAttribute, strBindingID, strRef);
                 // Read bindings on Sys91 are forced to have no protocol command.
-                IGatewayDevAttribBinding readBiding = oGwAttribute.GetBinding(eBindingType.ReadBinding);
+                IGatewayDevAttribBinding readBiding = oGwAttribute.GetBinding(eBindingType.IN);
 
                 if (readBiding != null)
                 {
@@ -370,19 +370,19 @@ namespace JALBERIO.FX.Devices.Gateway
                             {
                                 switch (oGwPoint.Direction)
                                 {
-                                    case eDirection.In:
-                                        if (oGwAttribute.GetBinding(eBindingType.ReadBinding) != null)
+                                    case eDirection.Input:
+                                        if (oGwAttribute.GetBinding(eBindingType.IN) != null)
                                         {
-                                            oGwAttribute.GetBinding(eBindingType.ReadBinding).Selected = true;
+                                            oGwAttribute.GetBinding(eBindingType.IN).Selected = true;
                                         }
                                         break;
-                                    case eDirection.Out:
-                                        if (oGwAttribute.GetBinding(eBindingType.PollingReadBinding) != null)
+                                    case eDirection.Output:
+                                        if (oGwAttribute.GetBinding(eBindingType.OUT) != null)
                                         {
-                                            oGwAttribute.GetBinding(eBindingType.PollingReadBinding).Selected = true;
+                                            oGwAttribute.GetBinding(eBindingType.OUT).Selected = true;
                                         }
                                         break;
-                                    case eDirection.NA:
+                                    case eDirection.Undefined:
                                         break;
                                 }
                             }
@@ -458,13 +458,13 @@ namespace JALBERIO.FX.Devices.Gateway
                 oGwAttribBinding.Reference = strReference;
                 switch (oGwAttribBinding.BindingType)
                 {
-                    case eBindingType.ReadBinding:
+                    case eBindingType.IN:
                         oN2CommandList.Add(N2Commands.Instance[eN2ProtocolCommand.None]);
                         break;
-                    case eBindingType.PollingReadBinding:
+                    case eBindingType.OUT:
                         oN2CommandList.Add(N2Commands.Instance[eN2ProtocolCommand.OnDemandRead]);
                         break;
-                    case eBindingType.WriteBinding:
+                    case eBindingType.ATT:
                         oN2CommandList.Add(N2Commands.Instance[eN2ProtocolCommand.None]);
                         break;
                 }
@@ -496,7 +496,7 @@ namespace JALBERIO.FX.Devices.Gateway
                 oGwAttribBinding.Reference = strReference;
                 switch (oGwAttribBinding.BindingType)
                 {
-                    case eBindingType.ReadBinding:
+                    case eBindingType.IN:
                         fAddBinding = true;
                         // Read bindings take their command list from the write-command lookup. The
                         // first supported command is used as a fallback, and a command flagged as
@@ -521,11 +521,11 @@ namespace JALBERIO.FX.Devices.Gateway
                         // because the read binding then has no command.
                         Check.Assert(oGwAttribBinding.N2Cmd != null, "GatewayDeviceBuilder.pBuildN2AttributeBindings() - Cannot find default Write Command");
                         break;
-                    case eBindingType.PollingReadBinding:
+                    case eBindingType.OUT:
                         fAddBinding = true;
                         oN2CommandList.Add(N2Commands.Instance[eN2ProtocolCommand.OnDemandRead]);
                         break;
-                    case eBindingType.WriteBinding:
+                    case eBindingType.ATT:
                         oGwN2CmdList = DBase.GetInstance().GetSupportedWriteCommands(oGwAttribBinding);
                         foreach (N2CmdExtendedInfo oN2Command in oGwN2CmdList)
                         {

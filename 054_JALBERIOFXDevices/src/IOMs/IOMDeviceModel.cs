@@ -37,13 +37,13 @@ namespace JALBERIO.FX.Devices.IOMs
         {            
             //get numbers of phisycal IO
             m_UIs = m_Channels.FindAll(ch => ch.ChannelDirection == eChannelDirection.Input
-                && ch.ChannelType == eChannelType.Universal_Input).Count;
+                && ch.ChannelType == eChannelType.Universal).Count;
             m_DIs = m_Channels.FindAll(ch => ch.ChannelDirection == eChannelDirection.Input
-                && ch.ChannelType == eChannelType.Digital_Input).Count;
+                && ch.ChannelType == eChannelType.Digital).Count;
             m_AOs = m_Channels.FindAll(ch => ch.ChannelDirection == eChannelDirection.Output
-                && ch.ChannelType == eChannelType.Analog_Output).Count;
+                && ch.ChannelType == eChannelType.Analog).Count;
             m_DOs = m_Channels.FindAll(ch => ch.ChannelDirection == eChannelDirection.Output
-                && ch.ChannelType == eChannelType.Digital_Input).Count;
+                && ch.ChannelType == eChannelType.Digital).Count;
         }
 
 

@@ -187,19 +187,19 @@ namespace JALBERIO.FX.Devices.Parsers
                             break;
                         case XML_ELEM_DEV_AI_CHANNEL:
                             oPortEl = (XmlElement) oChildNd;
-                            pBuildPorts(oHWPorts, oPortEl, eChannelType.ANALOG, eDirection.Input);
+                            pBuildPorts(oHWPorts, oPortEl, eChannelType.Analog, eDirection.Input);
                             break;
                         case XML_ELEM_DEV_AO_CHANNEL:
                             oPortEl = (XmlElement) oChildNd;
-                            pBuildPorts(oHWPorts, oPortEl, eChannelType.ANALOG, eDirection.Output);
+                            pBuildPorts(oHWPorts, oPortEl, eChannelType.Analog, eDirection.Output);
                             break;
                         case XML_ELEM_DEV_DI_CHANNEL:
                             oPortEl = (XmlElement) oChildNd;
-                            pBuildPorts(oHWPorts, oPortEl, eChannelType.DIGITAL, eDirection.Input);
+                            pBuildPorts(oHWPorts, oPortEl, eChannelType.Digital, eDirection.Input);
                             break;
                         case XML_ELEM_DEV_DO_CHANNEL:
                             oPortEl = (XmlElement) oChildNd;
-                            pBuildPorts(oHWPorts, oPortEl, eChannelType.DIGITAL, eDirection.Output);
+                            pBuildPorts(oHWPorts, oPortEl, eChannelType.Digital, eDirection.Output);
                             break;
                     }
                 }
@@ -443,13 +443,13 @@ namespace JALBERIO.FX.Devices.Parsers
                             case eServiceType.Sms:
                                 oServiceObj = new SmsService(sName, iDefPriority, hasDestinations, sDefMessage, parameters);
                                 break;
-                            case eServiceType.Mail:
+                            case eServiceType.Email:
                                 oServiceObj = new MailService(sName, iDefPriority, hasDestinations, sDefMessage, parameters);
                                 break;
                             case eServiceType.Fax:
                                 oServiceObj = new FaxService(sName, iDefPriority, hasDestinations, sDefMessage, parameters);
                                 break;
-                            case eServiceType.PRINT:
+                            case eServiceType.Printer:
                                 oServiceObj = new PrintService(sName, iDefPriority, hasDestinations, sDefMessage, parameters);
                                 break;
                             case eServiceType.Web:
@@ -511,7 +511,7 @@ namespace JALBERIO.FX.Devices.Parsers
                             case eResourceType.Modem:
                                 oResourceObj = new ModemResource(sName, parameters);
                                 break;
-                            case eResourceType.RS_232:
+                            case eResourceType.RS232:
                                 oResourceObj = new RS232Resource(sName, parameters);
                                 break;
                         }
@@ -658,10 +658,10 @@ namespace JALBERIO.FX.Devices.Parsers
             XmlNode oNode = null;
             switch (eDisplayMode)
             {
-                case eFXDisplayMode.LOCAL:
+                case eFXDisplayMode.Local:
                     oNode = oFwVersionNode.SelectSingleNode(XML_ELEM_DISPLAYS_LOCAL);
                     break;
-                case eFXDisplayMode.REMOTE:
+                case eFXDisplayMode.Remote:
                     oNode = oFwVersionNode.SelectSingleNode(XML_ELEM_DISPLAYS_REMOTE);
                     break;
             }
@@ -745,10 +745,10 @@ namespace JALBERIO.FX.Devices.Parsers
         {
             var oChannels = new List<IChannel>();
 
-            pAddChannels(oRootEl, oChannels, eChannelDirection.INPUT, eChannelType.ANALOG, XML_ELEM_DEV_AI_CHANNEL, XML_ELEM_DEV_AI_SETUP);
-            pAddChannels(oRootEl, oChannels, eChannelDirection.OUTPUT, eChannelType.ANALOG, XML_ELEM_DEV_AO_CHANNEL, XML_ELEM_DEV_AO_SETUP);
-            pAddChannels(oRootEl, oChannels, eChannelDirection.INPUT, eChannelType.DIGITAL, XML_ELEM_DEV_DI_CHANNEL, string.Empty);
-            pAddChannels(oRootEl, oChannels, eChannelDirection.OUTPUT, eChannelType.DIGITAL, XML_ELEM_DEV_DO_CHANNEL, string.Empty);
+            pAddChannels(oRootEl, oChannels, eChannelDirection.Input, eChannelType.Analog, XML_ELEM_DEV_AI_CHANNEL, XML_ELEM_DEV_AI_SETUP);
+            pAddChannels(oRootEl, oChannels, eChannelDirection.Output, eChannelType.Analog, XML_ELEM_DEV_AO_CHANNEL, XML_ELEM_DEV_AO_SETUP);
+            pAddChannels(oRootEl, oChannels, eChannelDirection.Input, eChannelType.Digital, XML_ELEM_DEV_DI_CHANNEL, string.Empty);
+            pAddChannels(oRootEl, oChannels, eChannelDirection.Output, eChannelType.Digital, XML_ELEM_DEV_DO_CHANNEL, string.Empty);
 
             return new ReadOnlyList<IChannel>(oChannels);
         }

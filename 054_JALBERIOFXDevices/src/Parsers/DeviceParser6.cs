@@ -496,10 +496,10 @@ namespace JALBERIO.FX.Devices.Parsers
             XmlNode oListNode = null;
             switch (eDisplayMode)
             {
-                case eFXDisplayMode.LOCAL:
+                case eFXDisplayMode.Local:
                     oListNode = (XmlNode)oFwVersionNode.SelectSingleNode("Displays/Display[@Type='Local']");
                     break;
-                case eFXDisplayMode.REMOTE:
+                case eFXDisplayMode.Remote:
                     oListNode = (XmlNode)oFwVersionNode.SelectSingleNode("Displays/Display[@Type='Remote']");
                     break;
             }

@@ -128,19 +128,19 @@ namespace JALBERIO.FX.Devices.Services
                 string service_id = "";
                 switch (meType)
                 {
-                    case eServiceType.MailService:
+                    case eServiceType.Email:
                         service_id = "F3";
                         break;
-                    case eServiceType.FaxOutService:
+                    case eServiceType.Fax:
                         service_id = "F2";
                         break;
-                    case eServiceType.PrinterService:
+                    case eServiceType.Printer:
                         service_id = "F6";
                         break;
-                    case eServiceType.SMSService:
+                    case eServiceType.Sms:
                         service_id = "F4";
                         break;
-                    case eServiceType.WebService:
+                    case eServiceType.Web:
                         service_id = "F5";
                         break;
 
@@ -237,7 +237,7 @@ namespace JALBERIO.FX.Devices.Services
         /// <param name="defaultMessage">The default message</param>
         /// <param name="parameters">The parameters</param>
         public FaxService(string name, short defaultPriority, bool isAddBookDependent, string defaultMessage, IParameters parameters)
-            : base(name, defaultPriority, isAddBookDependent, defaultMessage, parameters, eServiceType.FaxOutService, FAX_LOCATION, FAX_NUMBER_OF_RETRIES, FAX_RETRY_INTERVAL)
+            : base(name, defaultPriority, isAddBookDependent, defaultMessage, parameters, eServiceType.Fax, FAX_LOCATION, FAX_NUMBER_OF_RETRIES, FAX_RETRY_INTERVAL)
         {
         }
     }
@@ -259,7 +259,7 @@ namespace JALBERIO.FX.Devices.Services
         /// <param name="defaultMessage">The default message</param>
         /// <param name="parameters">The parameters</param>
         public MailService(string name, short defaultPriority, bool isAddBookDependent, string defaultMessage, IParameters parameters)
-            : base(name, defaultPriority, isAddBookDependent, defaultMessage, parameters, eServiceType.MailService, "03", "01", "02")
+            : base(name, defaultPriority, isAddBookDependent, defaultMessage, parameters, eServiceType.Email, "03", "01", "02")
         {
         }
 
@@ -305,7 +305,7 @@ namespace JALBERIO.FX.Devices.Services
         /// <param name="defaultMessage">The default message</param>
         /// <param name="parameters">The parameters</param>
         public PrintService(string name, short defaultPriority, bool isAddBookDependent, string defaultMessage, IParameters parameters)
-            : base(name, defaultPriority, isAddBookDependent, defaultMessage, parameters, eServiceType.PrinterService)
+            : base(name, defaultPriority, isAddBookDependent, defaultMessage, parameters, eServiceType.Printer)
         {
         }
 
@@ -443,7 +443,7 @@ namespace JALBERIO.FX.Devices.Services
         /// <param name="defaultMessage">The default message</param>
         /// <param name="parameters">The parameters</param>
         public SmsService(string name, short defaultPriority, bool isAddBookDependent, string defaultMessage, IParameters parameters)
-            : base(name, defaultPriority, isAddBookDependent, defaultMessage, parameters, eServiceType.SMSService, "02", "00", "01")
+            : base(name, defaultPriority, isAddBookDependent, defaultMessage, parameters, eServiceType.Sms, "02", "00", "01")
         {
         }
 
@@ -467,7 +467,7 @@ namespace JALBERIO.FX.Devices.Services
         const string WEB_MC_IP_ADDRESS = "01";
 
         public WebService(string name, short defaultPriority, bool isAddBookDependent, string defaultMessage, IParameters parameters)
-            : base(name, defaultPriority, isAddBookDependent, defaultMessage, parameters, eServiceType.WebService)
+            : base(name, defaultPriority, isAddBookDependent, defaultMessage, parameters, eServiceType.Web)
         {
         }
 

@@ -36,9 +36,9 @@ namespace JALBERIO.FX.Displays.Buttons
 			_isMultiple = original._isMultiple ;
 			// Reads the public Buttons property, while the task sets below are read from their
 			// fields.
-			_buttons = original.Buttons.Clone(eCloningMode.ContentCloning) ;
-			_tasksOnPress = original._tasksOnPress.Clone(eCloningMode.ReferenceCloning) ;
-			_tasksOnRelease = original._tasksOnRelease.Clone(eCloningMode.ReferenceCloning);
+			_buttons = original.Buttons.Clone(eCloningMode.Deep) ;
+			_tasksOnPress = original._tasksOnPress.Clone(eCloningMode.Shallow) ;
+			_tasksOnRelease = original._tasksOnRelease.Clone(eCloningMode.Shallow);
 			_maxTasksOnPress = original._maxTasksOnPress;
 			_maxTasksOnRelease = original._maxTasksOnRelease;
 			_pwdLevel = original._pwdLevel ;

@@ -184,7 +184,7 @@ namespace JALBERIO.FX.Displays.Folders
 				        // The home folder holds the home page only and is named after its folder type.
 				        name = folderType.DefaultName;
 				        folder = new Folder(name, name, folderType, addToMenu, level, _dispApp);
-				        page = _createSystemPage(folder, PageTypeEnum.HOME, name);
+				        page = _createSystemPage(folder, PageTypeEnum.Home, name);
 				        folder.Pages.Add(page);
 				        break;
 			        case FolderTypeEnum.Alarm:
@@ -716,7 +716,7 @@ namespace JALBERIO.FX.Displays.Folders
                     IContactProperty ip = null;
                     foreach (IContactProperty icp in ic.Properties)
                     {
-                        if (icp.ServiceType == eServiceType.Mail)
+                        if (icp.ServiceType == eServiceType.Email)
                         {
                             ip = icp;
                             break;
@@ -987,7 +987,7 @@ namespace JALBERIO.FX.Displays.Folders
 
             // Only the first event of type Trend is used. Without one, the page holds only the
             // per-trend parameters.
-            ILogicEvent eventTrendMode = (_dispApp.ControlApplication.Events.Find(ev => ev.Type == eEventType.Trend));
+            ILogicEvent eventTrendMode = (_dispApp.ControlApplication.Events.Find(ev => ev.Type == eEventType.Trend_system_event));
 
             if (eventTrendMode != null)
             {

@@ -31,7 +31,7 @@ namespace JALBERIO.FX.Displays.Leds
         private ApplicationLed(ApplicationLed original)
         {
             this._led = original._led;
-            this._associations = original._associations.Clone(eCloningMode.Deeper);
+            this._associations = original._associations.Clone(eCloningMode.Deep);
             this._offsets = new Dictionary<eDBTableType, string>();
         }
 

@@ -32,13 +32,13 @@ namespace JALBERIO.FX.Displays.Leds
             {//DatasourceLed
                 // Data sources get a steady light; the cast assumes the display's LedsInfo is this
                 // LedsInfo class, otherwise it throws InvalidCastException.
-                blink = ((LedsInfo)_display.LedsInfo).GetBlinkingMode(BlinkingModeEnum.ON);
+                blink = ((LedsInfo)_display.LedsInfo).GetBlinkingMode(BlinkingModeEnum.On);
             }
             else
             {//PageLed
                 // Pages get fast blinking instead, so a page light can be told apart from a data
                 // source light.
-                blink = ((LedsInfo)_display.LedsInfo).GetBlinkingMode(BlinkingModeEnum.BLINKFAST);
+                blink = ((LedsInfo)_display.LedsInfo).GetBlinkingMode(BlinkingModeEnum.Fast);
             }
 
             ObservableSet<ILedConditionMode> modesConditions = new ObservableSet<ILedConditionMode>();

@@ -25,7 +25,7 @@ namespace JALBERIO.FX.Displays.Leds
         private LedCondition(LedCondition original)
         {
             this._source = original._source;
-            this._blinkingModes = original._blinkingModes.Clone(eCloningMode.ShallowContained);
+            this._blinkingModes = original._blinkingModes.Clone(eCloningMode.Deep);
         }
 
         #region C'tors

@@ -58,7 +58,7 @@ namespace JALBERIO.FX.Displays.Pages
             _appl = page._appl;
             // Shallow clone: the copy gets its own set, but the state objects are shared with the
             // source page.
-            _statuses = page._statuses.Clone(eCloningMode.SHALLOW);
+            _statuses = page._statuses.Clone(eCloningMode.Shallow);
             _isActive = page._isActive;
             _lastUsedRow = page._lastUsedRow;
             _ipStream = page._ipStream;
@@ -381,31 +381,31 @@ namespace JALBERIO.FX.Displays.Pages
             // then we need to test (based on the point type) that there is no overriding
             switch (ip.Type.Id)
             {
-                case PointTypeEnum.ENUM_POINT:
+                case PointTypeEnum.Enum:
                     if (_appl.CountEnumPoints >= _pointsInfo.MaxLogicPoints)
                     {
                         err |= PointAddingErrors.MAX_ENUM_POINTS_REACHED;
                     }
                     break;
-                case PointTypeEnum.PHYSICAL_POINT:
+                case PointTypeEnum.Float:
                     if (_appl.CountFloatPoints >= _pointsInfo.MaxFloatPoints)
                     {
                         err |= PointAddingErrors.MAX_FLOAT_POINT_REACHED;
                     }
                     break;
-                case PointTypeEnum.N1_DISCRETE_POINT:
+                case PointTypeEnum.N1:
                     if (_appl.CountN1Points >= _pointsInfo.MaxN1Points)
                     {
                         err |= PointAddingErrors.MAX_N1_POINTS_REACHED;
                     }
                     break;
-                case PointTypeEnum.N2_DISCRETE_POINT:
+                case PointTypeEnum.N2:
                     if (_appl.CountN2Points >= _pointsInfo.MaxN2Points)
                     {
                         err |= PointAddingErrors.MAX_N2_POINTS_REACHED;
                     }
                     break;
-                case PointTypeEnum.N4_DISCRETE_POINT:
+                case PointTypeEnum.N4:
                     if (_appl.CountN4Points >= _pointsInfo.MaxN4Points)
                     {
                         err |= PointAddingErrors.MAX_N4_POINTS_REACHED;
@@ -418,7 +418,7 @@ namespace JALBERIO.FX.Displays.Pages
             IPoint _overlapped = IsPointOverlapped(ip);
             if (_overlapped != null)
             {
-                err |= PointAddingErrors.POINT_OVERLAPPED;
+                err |= PointAddingErrors.PointOverlapped;
             }
 
             // Returns the overlapped existing point, not ip; it is null when there is no overlap,
@@ -558,7 +558,7 @@ namespace JALBERIO.FX.Displays.Pages
         protected internal virtual void PerformErrorAction(PointAddingErrors errCode, NotifyCollectionEventArgs args)
         {
             // we pass here if one or more check conditions has failed
-            if (errCode != PointAddingErrors.POINT_OVERLAPPED)
+            if (errCode != PointAddingErrors.PointOverlapped)
             {
                 args.Cancel = true;
             }
@@ -600,8 +600,8 @@ namespace JALBERIO.FX.Displays.Pages
             // can be added.
             SetValidPointLocation(ip);
 
-            if (ip.Type.Id == PointTypeEnum.ENUM_POINT ||
-                    ip.Type.Id == PointTypeEnum.PREFERENCE_POINT)
+            if (ip.Type.Id == PointTypeEnum.Enum ||
+                    ip.Type.Id == PointTypeEnum.Preference)
             {
                 SetValidStateName(ip);
             }
@@ -655,7 +655,7 @@ namespace JALBERIO.FX.Displays.Pages
             InfoPoint ip = sender as InfoPoint;
             DataPoint pt = ip.DataPoint as DataPoint;
             string ptLabel = "";
-            if (ip.Type.Id == PointTypeEnum.ENUM_POINT)
+            if (ip.Type.Id == PointTypeEnum.Enum)
             {
                 var _builder = _appl.BuildersPool.GetBuilder<IPointsBuilder>();
                 EnumDataPoint _dp = (EnumDataPoint)_builder.CreateDataPoint(args.Item);
@@ -846,7 +846,7 @@ namespace JALBERIO.FX.Displays.Pages
             // id reset to 0. System points only clear the in-use mark.
             switch (ip.Type.Id)
             {
-                case PointTypeEnum.PREFERENCE_POINT:
+                case PointTypeEnum.Preference:
                     {
                         PreferenceDataPoint pref = _dPt as PreferenceDataPoint;
                         (pref.ReferencedItem as Preference).InUse = false;
@@ -858,13 +858,13 @@ namespace JALBERIO.FX.Displays.Pages
                         }
                     }
                     break ;
-                case PointTypeEnum.SYSTEM_POINT:
+                case PointTypeEnum.System:
                     {
                         SystemDataPoint pref = _dPt as SystemDataPoint;
                         (pref.ReferencedItem as JALBERIO.FX.Displays.Points.SystemItem).InUse = false;
                         return;
                     }
-                case PointTypeEnum.ENUM_POINT:
+                case PointTypeEnum.Enum:
                     {
                         ObservableSet<IEnumStatus> _states = (_dPt as EnumDataPoint).EnumStatuses;
                         foreach (EnumStatus status in _states)
@@ -878,10 +878,10 @@ namespace JALBERIO.FX.Displays.Pages
                         }
                         break;
                     }
-                case PointTypeEnum.N1_DISCRETE_POINT:
-                case PointTypeEnum.N2_DISCRETE_POINT:
-                case PointTypeEnum.N4_DISCRETE_POINT:
-                case PointTypeEnum.PHYSICAL_POINT:
+                case PointTypeEnum.N1:
+                case PointTypeEnum.N2:
+                case PointTypeEnum.N4:
+                case PointTypeEnum.Float:
                     {
                         NumericDataPoint _dp = ip.DataPoint as NumericDataPoint;
                         (_appl.Languages as ApplicationLanguageSet).RemoveTextByIndex(_dp.InvalidLabelUTId, "");
@@ -911,7 +911,7 @@ namespace JALBERIO.FX.Displays.Pages
             _dPt.SetLabelUTId(id);
             switch (ip.Type.Id)
             {
-                case PointTypeEnum.PREFERENCE_POINT:
+                case PointTypeEnum.Preference:
                     {
                         ((ip.DataPoint as PreferenceDataPoint).ReferencedItem as Preference).InUse = true;
                         ObservableSet<IEnumStatus> _states = (ip.DataPoint as PreferenceDataPoint).RenamedStatuses;
@@ -922,12 +922,12 @@ namespace JALBERIO.FX.Displays.Pages
                         }
                         break;
                     }
-                case PointTypeEnum.SYSTEM_POINT:
+                case PointTypeEnum.System:
                     {
                         ((ip.DataPoint as SystemDataPoint).ReferencedItem as JALBERIO.FX.Displays.Points.SystemItem).InUse = true;
                         return;
                     }
-                case PointTypeEnum.ENUM_POINT:
+                case PointTypeEnum.Enum:
                     {
                         ObservableSet<IEnumStatus> _states = (ip.DataPoint as EnumDataPoint).EnumStatuses;
                         foreach (EnumStatus status in _states)
@@ -937,10 +937,10 @@ namespace JALBERIO.FX.Displays.Pages
                         }
                         break;
                     }
-                case PointTypeEnum.N1_DISCRETE_POINT:
-                case PointTypeEnum.N2_DISCRETE_POINT:
-                case PointTypeEnum.N4_DISCRETE_POINT:
-                case PointTypeEnum.PHYSICAL_POINT:
+                case PointTypeEnum.N1:
+                case PointTypeEnum.N2:
+                case PointTypeEnum.N4:
+                case PointTypeEnum.Float:
                     {
                         NumericDataPoint _dp = ip.DataPoint as NumericDataPoint;
                         id = (_appl.Languages as ApplicationLanguageSet).AddTextAndGetIndex(_dp.InvalidLabel, _appl);
@@ -974,7 +974,7 @@ namespace JALBERIO.FX.Displays.Pages
         public object Clone()
         {
             // ICloneable always makes a deep copy; use Copy to choose the mode.
-            return new Page(this, eCloningMode.DEEP);
+            return new Page(this, eCloningMode.Deep);
         }
 
         #endregion

@@ -25,7 +25,7 @@ namespace JALBERIO.FX.Displays.Points
             _passwordLevel = point._passwordLevel;
             // Statuses are cloned by value so the copy and the original can be renamed or packed
             // independently.
-            _renamedStatuses = point._renamedStatuses.Clone(eCloningMode.BY_VALUE_CLONING);
+            _renamedStatuses = point._renamedStatuses.Clone(eCloningMode.Deep);
         }
 
         internal LanguagePreferenceDataPoint(string name, IPreference refItem, ILevel pwdLevel,

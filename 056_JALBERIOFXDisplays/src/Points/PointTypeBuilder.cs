@@ -43,7 +43,7 @@ namespace JALBERIO.FX.Displays.Points
             // and yields a plain PointType.
             switch ((PointTypeEnum)id)
             {
-                case (PointTypeEnum.SchedulerType):
+                case (PointTypeEnum.OnOffScheduler):
                     // Only the presence of the entry is checked. A par[0] of the wrong type
                     // passes, because "as" turns it into null.
                     if (par == null || par.Length < 1)
@@ -52,7 +52,7 @@ namespace JALBERIO.FX.Displays.Points
                     }
                     createdPoint = new SchedulerPointType(id, name, FirmwareCode, par[0] as ObservableSet<IEnumStatus>);
                     break;
-                case (PointTypeEnum.CalendarSchedulerType):
+                case (PointTypeEnum.ExceptionDay):
                     // Calendar schedulers need three state sets, in the order in which they are
                     // passed on to the constructor.
                     if (par == null || par.Length < 3)
@@ -61,7 +61,7 @@ namespace JALBERIO.FX.Displays.Points
                     }
                     createdPoint = new CalendarSchedulerPointType(id, name, FirmwareCode, par[0] as ObservableSet<IEnumStatus>, par[1] as ObservableSet<IEnumStatus>, par[2] as ObservableSet<IEnumStatus>);
                     break;
-                case (PointTypeEnum.OccSchedulerType):
+                case (PointTypeEnum.WeekScheduler):
                     // Occupancy schedulers need the states first and the groups second.
                     if (par == null || par.Length < 2)
                     {
@@ -69,22 +69,22 @@ namespace JALBERIO.FX.Displays.Points
                     }
                     createdPoint = new OccupancySchedulerPointType(id, name, FirmwareCode, par[0] as ObservableSet<IEnumStatus>, par[1] as ObservableSet<IEnumStatus>);
                     break;
-                case (PointTypeEnum.preferencePoint):
+                case (PointTypeEnum.Preference):
                     if (par == null || par.Length < 1)
                     {
                         throw new DisplayException("No Preferences associated to the PreferenceType!");
                     }
                     createdPoint = new PreferencePointType(id, name, FirmwareCode, par[0] as ObservableSet<IPreference>);
                     break;
-                case (PointTypeEnum.systemPoint):
+                case (PointTypeEnum.System):
                     if (par == null || par.Length < 1)
                     {
                         throw new DisplayException("No System items associated to the SystemType!");
                     }
                     createdPoint = new SystemPointType(id, name, FirmwareCode, par[0] as ObservableSet<ISystem>);
                     break;
-                case (PointTypeEnum.EventTime):
-                case (PointTypeEnum.EventDate):
+                case (PointTypeEnum.Time):
+                case (PointTypeEnum.Date):
                     if (par == null || par.Length < 2)
                     {
                         throw new DisplayException("No formats associated to the DateTime Type!");
@@ -93,10 +93,10 @@ namespace JALBERIO.FX.Displays.Points
                     // 0 here, whatever the source data says.
                     createdPoint = new DateTimePointType(id, name, FirmwareCode, par[0] as Dictionary<int, String>, par[1] as  Dictionary<int, String>, DisplayItemCategory.SystemGroup, 0);
                     break;
-                case (PointTypeEnum.Tn1Point):
-                case (PointTypeEnum.Tn2Point):
-                case (PointTypeEnum.Tn4Point):
-                case (PointTypeEnum.TfloatPoint):
+                case (PointTypeEnum.N1):
+                case (PointTypeEnum.N2):
+                case (PointTypeEnum.N4):
+                case (PointTypeEnum.Float):
                     // Unlike the other branches, par is not checked here: a null or empty par
                     // throws a .NET exception instead of a DisplayException. A non-dictionary
                     // par[0] passes as null.

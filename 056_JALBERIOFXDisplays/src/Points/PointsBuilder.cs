@@ -232,7 +232,7 @@ namespace JALBERIO.FX.Displays.Points
                 // even though a data point was already built.
                 eSchedulerType schedType = tmpAppItem.Type.TypeInfo.SchedulerType;
 
-                if (eSchedulerType.SNVT == schedType)
+                if (eSchedulerType.NoScheduler == schedType)
                 {
                     IEnumType enumType = tmpAppItem.Type as IEnumType;
 
@@ -291,14 +291,14 @@ namespace JALBERIO.FX.Displays.Points
 
             // This initial value is always overwritten by the branch below, so ValueLong is never
             // checked here.
-            PointTypeEnum pointType = PointTypeEnum.ValueLong;
+            PointTypeEnum pointType = PointTypeEnum.N4;
             if (numType.Length == 1)
             {
-                pointType = PointTypeEnum.ValueShort;
+                pointType = PointTypeEnum.N1;
             }
             else
             {
-                pointType = PointTypeEnum.ValueNormal;
+                pointType = PointTypeEnum.N2;
             }
             INumericPointType _unusedPointType = (INumericPointType)this._displayAppl.Display.PointsInfo.GetPointType(pointType);
 
@@ -550,20 +550,20 @@ namespace JALBERIO.FX.Displays.Points
 
             if (numType.Length == 1)
             {
-                neutralType = pointInfo.GetPointType(PointTypeEnum.ValueShort) as INumericPointType;
-                pointType = PointTypeEnum.ValueShort;
+                neutralType = pointInfo.GetPointType(PointTypeEnum.N1) as INumericPointType;
+                pointType = PointTypeEnum.N1;
             }
 
             else if (numType.Length == 2)
             {
-                neutralType = pointInfo.GetPointType(PointTypeEnum.ValueNormal) as INumericPointType;
-                pointType = PointTypeEnum.ValueNormal;
+                neutralType = pointInfo.GetPointType(PointTypeEnum.N2) as INumericPointType;
+                pointType = PointTypeEnum.N2;
             }
 
             else
             {
-                neutralType = pointInfo.GetPointType(PointTypeEnum.ValueLong) as INumericPointType;
-                pointType = PointTypeEnum.ValueLong;
+                neutralType = pointInfo.GetPointType(PointTypeEnum.N4) as INumericPointType;
+                pointType = PointTypeEnum.N4;
             }
 
             if (neutralType.IsSupported(unit.UnitID) == false)
@@ -584,7 +584,7 @@ namespace JALBERIO.FX.Displays.Points
 
             // ValueLong limits are kept in the reference unit without conversion; the other value
             // types convert min and max into the chosen unit.
-            if (neutralType.Id != PointTypeEnum.ValueLong)
+            if (neutralType.Id != PointTypeEnum.N4)
             {
                 convertedMax = UoMManager.GetInstance().Convert(max, startingUoM, unit.Unit);
                 convertedMin = UoMManager.GetInstance().Convert(min, startingUoM, unit.Unit);
@@ -619,15 +619,15 @@ namespace JALBERIO.FX.Displays.Points
             switch (type.Length)
             {
                 case 1:
-                    pointType = pointsInfo.GetPointType(PointTypeEnum.ValueShort);
+                    pointType = pointsInfo.GetPointType(PointTypeEnum.N1);
                     break;
 
                 case 2:
-                    pointType = pointsInfo.GetPointType(PointTypeEnum.ValueNormal);
+                    pointType = pointsInfo.GetPointType(PointTypeEnum.N2);
                     break;
 
                 case 4:
-                    pointType = pointsInfo.GetPointType(PointTypeEnum.ValueLong);
+                    pointType = pointsInfo.GetPointType(PointTypeEnum.N4);
                     break;
             }
 

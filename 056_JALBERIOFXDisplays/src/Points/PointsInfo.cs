@@ -746,7 +746,7 @@ namespace JALBERIO.FX.Displays.Points
                 // Only the unit entry for the primary system is used, so the decimals of other
                 // measure systems never count here. The indexer may fail when the type has no such
                 // entry.
-                decimals = numType.UnitsOfMeasures[eMeasureSystem.Primary].Decimals;
+                decimals = numType.UnitsOfMeasures[eMeasureSystem.SI].Decimals;
             }
 
             // Never more than the display allows: a type with 3 decimals on a display with
@@ -820,10 +820,10 @@ namespace JALBERIO.FX.Displays.Points
 
             switch (type)
             {
-                case (PointTypeEnum.Tn1Point):
-                case (PointTypeEnum.Tn2Point):
-                case (PointTypeEnum.Tn4Point):
-                case (PointTypeEnum.TfloatPoint):
+                case (PointTypeEnum.N1):
+                case (PointTypeEnum.N2):
+                case (PointTypeEnum.N4):
+                case (PointTypeEnum.Float):
                     isNumeric = true;
                     break;
                 default:
@@ -843,14 +843,14 @@ namespace JALBERIO.FX.Displays.Points
 
             switch (type)
             {
-                case (PointTypeEnum.Tn1Point):
-                case (PointTypeEnum.Tn2Point):
-                case (PointTypeEnum.Tn4Point):
-                case (PointTypeEnum.TfloatPoint):
-                case (PointTypeEnum.TLogicPoint):
-                case (PointTypeEnum.OccSchedulerType):
-                case (PointTypeEnum.CalendarSchedulerType):
-                case (PointTypeEnum.SchedulerType):
+                case (PointTypeEnum.N1):
+                case (PointTypeEnum.N2):
+                case (PointTypeEnum.N4):
+                case (PointTypeEnum.Float):
+                case (PointTypeEnum.Enum):
+                case (PointTypeEnum.WeekScheduler):
+                case (PointTypeEnum.ExceptionDay):
+                case (PointTypeEnum.OnOffScheduler):
                     isControlPoint = true;
                     break;
                 default:

@@ -26,9 +26,9 @@ namespace JALBERIO.FX.Displays.Schedulers
             {
                 return;
             }
-            pAddSchedulers(_application.ControlApplication.OnOffSchedulers, PointTypeEnum.ON_OFF_SCHEDULER);
-            pAddSchedulers(_application.ControlApplication.WeekSchedulers, PointTypeEnum.WEEK_SCHEDULER);
-            pAddSchedulers(_application.ControlApplication.CalendarSchedulers, PointTypeEnum.CALENDAR_SCHEDULER);
+            pAddSchedulers(_application.ControlApplication.OnOffSchedulers, PointTypeEnum.OnOffScheduler);
+            pAddSchedulers(_application.ControlApplication.WeekSchedulers, PointTypeEnum.WeekScheduler);
+            pAddSchedulers(_application.ControlApplication.CalendarSchedulers, PointTypeEnum.ExceptionDay);
         }
 
         private void pAddSchedulers(System.Collections.Generic.IEnumerable<IApplicationItem> items, PointTypeEnum typeId)

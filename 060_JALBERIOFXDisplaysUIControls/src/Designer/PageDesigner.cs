@@ -356,7 +356,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
         private void PrepareDynamicMenus()
         {
             bool canAdd = false;
-            DisplayItemCategory lastCategory = DisplayItemCategory.None;
+            DisplayItemCategory lastCategory = DisplayItemCategory.NoCategory;
             mnuAddSystemPoint.DropDownItems.Clear();
 
             foreach (IDisplayItem item in mPointManager.GetCategorizedPoints())
@@ -484,7 +484,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
                     // CheckAdding may fill adderrors and return an existing point that has to be
                     // removed; the host is sent Remove for that point before Add for the new one.
                     IPoint associatedPointRemoved = mPage.CheckAdding(point, out adderrors);
-                    if (adderrors == PointAddingErrors.RowError || associatedPointRemoved != null)
+                    if (adderrors == PointAddingErrors.TheRowIsInUse || associatedPointRemoved != null)
                     {
                         pageRemoved = true;
                         OnRaiseCommand(associatedPointRemoved, Page, CommandType.Remove);
@@ -506,16 +506,16 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
         {
             StringBuilder additional = new StringBuilder();
 
-            if ((errors & PointAddingErrors.LocationError) > 0) additional.Append("Point location is out of page bounds.\n");
-            if ((errors & PointAddingErrors.AlreadyExistingError) > 0) additional.Append("Point overlaps an existing one.\n");
-            if ((errors & PointAddingErrors.RowError) > 0) additional.Append("Point row is in use.\n");
+            if ((errors & PointAddingErrors.PointOutOfPage) > 0) additional.Append("Point location is out of page bounds.\n");
+            if ((errors & PointAddingErrors.PointOverlapped) > 0) additional.Append("Point overlaps an existing one.\n");
+            if ((errors & PointAddingErrors.TheRowIsInUse) > 0) additional.Append("Point row is in use.\n");
 
-            if ((errors & PointAddingErrors.FPError) > 0) additional.Append("Too many floating points on page.\n");
-            if ((errors & PointAddingErrors.LogicError) > 0) additional.Append("Too many logic points on page.\n");
-            if ((errors & PointAddingErrors.N1Error) > 0) additional.Append("Too many N1 points on page.\n");
-            if ((errors & PointAddingErrors.N2Error) > 0) additional.Append("Too many N2 points on page.\n");
-            if ((errors & PointAddingErrors.N4Error) > 0) additional.Append("Too many logic points on page.\n");
-            if ((errors & PointAddingErrors.SNVTTypeError) > 0) additional.Append("SNVT type (" + errorItem.Type.ToString() + ") not supported.\n");
+            if ((errors & PointAddingErrors.TooManyFloatPoint) > 0) additional.Append("Too many floating points on page.\n");
+            if ((errors & PointAddingErrors.TooManyLogicPoint) > 0) additional.Append("Too many logic points on page.\n");
+            if ((errors & PointAddingErrors.TooManyN1Point) > 0) additional.Append("Too many N1 points on page.\n");
+            if ((errors & PointAddingErrors.TooManyN2Point) > 0) additional.Append("Too many N2 points on page.\n");
+            if ((errors & PointAddingErrors.TooManyN4Point) > 0) additional.Append("Too many logic points on page.\n");
+            if ((errors & PointAddingErrors.UnsupportedSNVT) > 0) additional.Append("SNVT type (" + errorItem.Type.ToString() + ") not supported.\n");
 
             string msg = string.Format("{0} \nDo you wish to continue with next point?",
                 additional.ToString());
@@ -536,15 +536,15 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
             MessageBoxButtons type = MessageBoxButtons.OK;
             StringBuilder additional = new StringBuilder();
 
-            if ((errors & PointCreationErrors.FPError) > 0) additional.Append("Number of floating points exceeded.\n");
-            if ((errors & PointCreationErrors.LogicError) > 0) additional.Append("Number of logic points exceeded.\n");
-            if ((errors & PointCreationErrors.N1Error) > 0) additional.Append("Number of N1 points exceeded.\n");
-            if ((errors & PointCreationErrors.N2Error) > 0) additional.Append("Number of N2 points exceeded.\n");
-            if ((errors & PointCreationErrors.N4Error) > 0) additional.Append("Number of N4 points exceeded.\n");
-            if ((errors & PointCreationErrors.RowError) > 0) additional.Append("Number of points on a row exceeded.\n");
-            if ((errors & PointCreationErrors.PageRowError) > 0) additional.Append("Page row limits exceeded.\n");
+            if ((errors & PointCreationErrors.ExceedingFloatLimits) > 0) additional.Append("Number of floating points exceeded.\n");
+            if ((errors & PointCreationErrors.ExceedingLogicLimits) > 0) additional.Append("Number of logic points exceeded.\n");
+            if ((errors & PointCreationErrors.ExceedingN1Limits) > 0) additional.Append("Number of N1 points exceeded.\n");
+            if ((errors & PointCreationErrors.ExceedingN2Limits) > 0) additional.Append("Number of N2 points exceeded.\n");
+            if ((errors & PointCreationErrors.ExceedingN4Limits) > 0) additional.Append("Number of N4 points exceeded.\n");
+            if ((errors & PointCreationErrors.ExceedingNumberOfPointsOnPage) > 0) additional.Append("Number of points on a row exceeded.\n");
+            if ((errors & PointCreationErrors.ExceedingPageRowLimits) > 0) additional.Append("Page row limits exceeded.\n");
 
-            if ((errors & PointCreationErrors.SNVTTypeError) > 0)
+            if ((errors & PointCreationErrors.UnsupportedSNVT) > 0)
             {
                 // The plural "s" is chosen from the number of error items; the types are joined
                 // with commas and no spaces.
@@ -559,7 +559,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
                 additional.Append(") not supported: the corresponding point" + s + " will not be created.\n");
             }
 
-            if ((errors & PointCreationErrors.OverlappingError) > 0)
+            if ((errors & PointCreationErrors.OvelappingPoints) > 0)
             {
                 if (additional.ToString().Length > 0)
                     additional.Append("\n");

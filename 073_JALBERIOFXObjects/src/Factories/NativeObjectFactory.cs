@@ -254,7 +254,7 @@
                   else
                       length = 2;
 
-                  fwInfo = new FWInfo(eFwDBType.e_CDB_FIELD, length, cdbPos);
+                  fwInfo = new FWInfo(eFwDBType.CDB, length, cdbPos);
                   currInp = new Input(inpName, bVisible, SNVTs, bMandatory, fwInfo, oisdep);
                   currInp.Index = (short)indx++;
                   oInps.Add(currInp);
@@ -282,7 +282,7 @@
           short OffsetFromSharingOut = -1;
           FWInfo fwInfo;
           Output currOut;
-          eFwDBType dbType = eFwDBType.e_CDB_FIELD;
+          eFwDBType dbType = eFwDBType.CDB;
           int indx = 0;
           short length = 0;
           bool bStatic = false;
@@ -333,18 +333,18 @@
                               // which database (VDB, SDB or ADB) the field belongs to.
                               case XML_ELEM_OUT_DDB_POS:
                                   dbPos = short.Parse(currentNode.FirstChild.Value);
-                                  dbType = eFwDBType.e_VDB_FIELD;
+                                  dbType = eFwDBType.DDB;
                                   break;
                               case XML_ELEM_OUT_SHARING_OFFSET:
                                   OffsetFromSharingOut = short.Parse(currentNode.FirstChild.Value);
                                   break;
                               case XML_ELEM_OUT_SDB_POS:
                                   dbPos = short.Parse(currentNode.FirstChild.Value);
-                                  dbType = eFwDBType.e_SDB_FIELD;
+                                  dbType = eFwDBType.SDB;
                                   break;
                               case XML_ELEM_OUT_ADB_POS:
                                   dbPos = short.Parse(currentNode.FirstChild.Value);
-                                  dbType = eFwDBType.e_ADB_FIELD;
+                                  dbType = eFwDBType.ADB;
                                   break;
                               case XML_ELEM_ITEM_VISIBLE:
                                   bVisible = currentNode.FirstChild.Value.StringToBool();
@@ -478,7 +478,7 @@
                       if (bIsTool)
                           fwInfo = null;
                       else
-                          fwInfo = new FWInfo(eFwDBType.e_CDB_FIELD, (byte)snvt.Length, cdbPos);
+                          fwInfo = new FWInfo(eFwDBType.CDB, (byte)snvt.Length, cdbPos);
 
                       currAtt = new BehaviorAttribute(attName, bVisible, snvt, fwInfo);
                       currAtt.SetDefault();
@@ -633,7 +633,7 @@
                       if (breal)
                           length = 4;
 
-                      fwInfo = new FWInfo(eFwDBType.e_CDB_FIELD, length, cdbPos);
+                      fwInfo = new FWInfo(eFwDBType.CDB, length, cdbPos);
                   }
 
                   if (btypedep)

@@ -141,7 +141,7 @@ public class ObjectFactoryHelper
   {
     foreach (Output objItem in outs)
     {
-    if (objItem.FWInfo.Type == eFwDBType.e_VDB_FIELD)
+    if (objItem.FWInfo.Type == eFwDBType.DDB)
     {
       cntDI++;
       // This records min(position, 1) of the last item seen of that type, so it is 1 for any
@@ -149,21 +149,21 @@ public class ObjectFactoryHelper
       // and 0-based indexing.
       startDI = Math.Min(objItem.FWInfo.Position, (short)1);
     }
-    else if (objItem.FWInfo.Type == eFwDBType.e_SDB_FIELD)
+    else if (objItem.FWInfo.Type == eFwDBType.SDB)
     {
       cntDO++;
       startDO = Math.Min(objItem.FWInfo.Position, (short)1);
     }
-    else if (objItem.FWInfo.Type == eFwDBType.e_ADB_FIELD)
+    else if (objItem.FWInfo.Type == eFwDBType.ADB)
     {
       cntAI++;
       startAI = Math.Min(objItem.FWInfo.Position, (short)1);
     }
     }
    
-    SetOffsetOuts(outs, eFwDBType.e_VDB_FIELD, cntDI, startDI);
-    SetOffsetOuts(outs, eFwDBType.e_SDB_FIELD, cntDO, startDO);
-    SetOffsetOuts(outs, eFwDBType.e_ADB_FIELD, cntAI, startAI);
+    SetOffsetOuts(outs, eFwDBType.DDB, cntDI, startDI);
+    SetOffsetOuts(outs, eFwDBType.SDB, cntDO, startDO);
+    SetOffsetOuts(outs, eFwDBType.ADB, cntAI, startAI);
   }
   }
 

@@ -125,10 +125,10 @@ namespace JALBERIO.FX.Objects.Factories
                 templateObject.AppObjectType = eAppObjectType.AOT_Template ;
 
                 if (objectInfo.IsDevDependentObject)
-                    templateObject.AppObjectType |= eAppObjectType.AOT_Dev_Dependent;
+                    templateObject.AppObjectType |= eAppObjectType.DeviceDependent;
 
                 if (objectInfo.IsHwObject)
-                    templateObject.AppObjectType |= eAppObjectType.AOT_Hardware;
+                    templateObject.AppObjectType |= eAppObjectType.HwObject;
 
                 //Now is time to set ContainerObject property of every items in the object,it would be needed on every type object
                 if (templateObject.Inputs != null)

@@ -515,7 +515,7 @@ namespace JALBERIO.FX.Objects.Factories
             string stateName = null;
             string stateDescription = null;
             string stateKey;
-            eUserCodePosition stateUserCodePos = eUserCodePosition.BEFORE;
+            eUserCodePosition stateUserCodePos = eUserCodePosition.During_Output_Update;
             FSMState newFSMState;
             List<IFSMStateOutConfig> stateOutConfig= null;
             FSMUserCode stateCode=null;
@@ -727,7 +727,7 @@ namespace JALBERIO.FX.Objects.Factories
                     switch (varType)
                     {
                         //<PLCIntConstVar>
-                        case eIntVarType.Const:
+                        case eIntVarType.Int_Constant:
 
                             //Obtener los datos para inicializar la variable interna constante...
                             //*** Solo se utiliza para la construcción del objeto.**
@@ -740,14 +740,14 @@ namespace JALBERIO.FX.Objects.Factories
                             break;
 
                         //<PLCIntBitVar>
-                        case eIntVarType.BitVar:
+                        case eIntVarType.Int_Bit:
                             plcIntVar = new PLCIntBitVar(oIntVarNode.Name);
 
                             //Este tipo de variable no tiene datos en el modelo.
                             break;
 
                         //<PLCIntBitfieldVar>
-                        case eIntVarType.Bitfield:
+                        case eIntVarType.Int_Bitfield:
                             // A Bitfield variable must contain a Bits element, because pLoadBits
                             // dereferences the node it is given.
                             PLCBit[] bits = pLoadBits(oIntVarNode.SelectSingleNode(XML_ELEM_PLC_ITEM_BITS));
@@ -755,7 +755,7 @@ namespace JALBERIO.FX.Objects.Factories
                             break;
 
                         //<PLCIntByteVar>
-                        case eIntVarType.ByteVar:
+                        case eIntVarType.Int_Byte:
                             plcIntVar = new PLCIntByteVar(oIntVarNode.Name);
                             break;
                     }
@@ -907,7 +907,7 @@ namespace JALBERIO.FX.Objects.Factories
             
             //Depending on the PLCType
             switch (localPlcObject.PLCType){
-                case ePLCType.PLC:
+                case ePLCType.PLC_IL:
                     // A plain PLC must have a non-empty TextData element holding its source code.
                     localPlcObject.SourceCode=
                         oPlcExtNode.SelectSingleNode(XML_ELEM_OBJ_PLC_TEXTDATA).FirstChild.Value;

@@ -193,9 +193,9 @@ namespace JALBERIO.FX.Objects.Factories
                     throw new Exception(
                         "ReflectionObjectFactory.CreatePLCObject() - Unmanaged case \"PLC_Ladder\"");
                     
-                case ePLCType.PLC_SFC:
+                case ePLCType.PLC_IL:
                     poPLan = new PLC.PLCObject(
-                        ePLCType.PLC_SFC,
+                        ePLCType.PLC_IL,
                         oAppObject.Name,
                         oAppObject.Description,
                         null,
@@ -219,7 +219,7 @@ namespace JALBERIO.FX.Objects.Factories
 
                 default:
                     poPLan = new PLC.PLCObject(
-                        ePLCType.PLC_NotDefined,
+                        ePLCType.PLC_NONE,
                         oAppObject.Name,
                         oAppObject.Description,
                         null,

@@ -30,7 +30,7 @@ namespace JALBERIO.FX.Objects.Gateway
         /// </summary>
         public GatewayObject(IGatewayDevice oGwDevice, int nObjNumber)
             : base("Gateway " +
-                    (oGwDevice.GatewayType == eGwDeviceType.GW_N2
+                    (oGwDevice.GatewayType == eGwDeviceType.N2Open
                         ? "N2"
                         : oGwDevice.GatewaySubType),
                 string.Empty, null, SWID, "Extension Modules",

@@ -65,7 +65,7 @@ namespace JALBERIO.FX.Objects.Gateway
 			m_strReference = strReference;
 			m_oIOMode = JALBERIO.FX.Devices.Gateway.ReadModes.GetInstance().GetItem(strIOMode);
 			m_arrN2Reference = m_strReference.Split(new char[] {','}, 3);
-			m_oN2Cmd = JALBERIO.FX.Devices.Gateway.N2Commands.GetInstance().GetItem(eProtocolCommand.READ_MULTIPLE);
+			m_oN2Cmd = JALBERIO.FX.Devices.Gateway.N2Commands.GetInstance().GetItem(eProtocolCommand.Read);
 		}
 		#endregion
 

@@ -187,19 +187,19 @@ namespace JALBERIO.FX.Objects.Gateway
                                     // stay together.
                                     switch (oBind.BindingType)
                                     {
-                                        case eBindingType.INP_BINDING:
+                                        case eBindingType.IN:
                                             if (oSim.CanAddInput())
                                                 break;
                                             else
                                                 bNewGwObject = true;
                                             break;
-                                        case eBindingType.OUT_BINDING:
+                                        case eBindingType.OUT:
                                             if (oSim.CanAddOutput())
                                                 break;
                                             else
                                                 bNewGwObject = true;
                                             break;
-                                        case eBindingType.ATT_BINDING:
+                                        case eBindingType.ATT:
                                             if (!oSim.CanAddAttribute())
                                                 bNewGwObject = true;
                                             break;
@@ -222,7 +222,7 @@ namespace JALBERIO.FX.Objects.Gateway
 							{
                                 switch (oBind.BindingType)
                                 {
-                                    case eBindingType.INP_BINDING:
+                                    case eBindingType.IN:
                                         // The Increment results are ignored, so an item is added
                                         // even when its count has reached the limit.
                                         oSim.IncrementInputs();
@@ -232,7 +232,7 @@ namespace JALBERIO.FX.Objects.Gateway
                                         oGwObj.AddItem(oItem);
                                         break;
 
-                                    case eBindingType.OUT_BINDING:
+                                    case eBindingType.OUT:
                                         oSim.IncrementOutputs();
                                         oItem = new GatewayOutput(oAttr.ShortName,
                                                                     TypeBuilder.GetInstance().Build(oAttr.SNVTType),
@@ -241,7 +241,7 @@ namespace JALBERIO.FX.Objects.Gateway
                                         oGwObj.AddItem(oItem);
                                         break;
 
-                                    case eBindingType.ATT_BINDING:
+                                    case eBindingType.ATT:
                                         oSim.IncrementAttributes();
                                         oItem = new GatewayAttribute(oAttr.ShortName,
                                                                         TypeBuilder.GetInstance().Build(oAttr.SNVTType),

@@ -93,7 +93,7 @@ namespace JALBERIO.FX.Objects.Items
 		/// <summary>
 		/// Attribute direction
 		/// </summary>
-		public override eDirection Direction	{	get	{	return eDirection.None;	}	}
+		public override eDirection Direction	{	get	{	return eDirection.Undefined;	}	}
 		/// <summary>
 		/// Attribute items are permanent
 		/// </summary>

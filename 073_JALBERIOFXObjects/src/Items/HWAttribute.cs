@@ -22,13 +22,13 @@ namespace JALBERIO.FX.Objects.Items
         #region Constructors
         public HWAttribute(string name, bool visible, FWInfo fwInfo, string deviceDependent)
             :
-            base(name, visible, eAttributeType.Hardware, fwInfo)
+            base(name, visible, eAttributeType.DeviceDependent, fwInfo)
         {
             msDeviceDependent = deviceDependent;
         }
         public HWAttribute(string name, JALBERIO.Common.Types.IType type, bool visible, FWInfo fwInfo)
             :
-            base(name, visible, eAttributeType.Hardware, type, fwInfo)
+            base(name, visible, eAttributeType.DeviceDependent, type, fwInfo)
         {
             // The type's name serves as the device-dependent text for this constructor.
             msDeviceDependent = type.Name;

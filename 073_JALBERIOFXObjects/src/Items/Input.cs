@@ -117,7 +117,7 @@ namespace JALBERIO.FX.Objects.Items
 
         public override JALBERIO.Common.Items.eDirection Direction
         {
-            get { return JALBERIO.Common.Items.eDirection.ED_INPUT; }
+            get { return JALBERIO.Common.Items.eDirection.Input; }
         }
 
         public override eItemCategory ItemCategory

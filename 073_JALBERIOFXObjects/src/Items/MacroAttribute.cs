@@ -113,9 +113,9 @@ namespace JALBERIO.FX.Objects.Items
         {
             get
             {
-                eHwAttributeType eHwAttrType = eHwAttributeType.NotHwAttribute;
+                eHwAttributeType eHwAttrType = eHwAttributeType.None;
 
-                if (AttributeType == eAttributeType.Hardware &&
+                if (AttributeType == eAttributeType.DeviceDependent &&
                     this.Targets != null && this.Targets.Count > 0)
                 {
                     IAttribute attribute = this.Targets[0] as IAttribute;
@@ -133,15 +133,15 @@ namespace JALBERIO.FX.Objects.Items
                             // Signal types other than DI and AI leave NotHwAttribute.
                             switch (hwObject.SupportedSignal)
                             {
-                                case (eChannelType.DI):
+                                case (eChannelType.DigitalType):
                                     eHwAttrType = hwObject.Direction == JALBERIO.Common.Items.eDirection.Input ?
-                                       eHwAttributeType.DigitalIn :
-                                       eHwAttributeType.DigitalOut;
+                                       eHwAttributeType.DIChannel :
+                                       eHwAttributeType.DOChannel;
                                     break;
-                                case (eChannelType.AI):
+                                case (eChannelType.AnalogType):
                                     eHwAttrType = hwObject.Direction == JALBERIO.Common.Items.eDirection.Input ?
-                                       eHwAttributeType.AnalogIn :
-                                       eHwAttributeType.AnalogOut;
+                                       eHwAttributeType.AIChannel :
+                                       eHwAttributeType.AOChannel;
                                     break;
                             }
 
@@ -149,8 +149,8 @@ namespace JALBERIO.FX.Objects.Items
                         else if (hwAttribute.IsSensorSetup)
                         {
                             eHwAttrType = hwObject.Direction == JALBERIO.Common.Items.eDirection.Input ?
-                               eHwAttributeType.SensorSetupIn :
-                               eHwAttributeType.SensorSetupOut;
+                               eHwAttributeType.AISetup :
+                               eHwAttributeType.AOSetup;
                         }
                     }
                     else

@@ -213,7 +213,7 @@ namespace JALBERIO.FX.Objects.Items
 			// the source for outputs, the targets for inputs.
 			if (m_ContainerObject is MacroObject)
 			{
-				if (Direction == eDirection.Out)
+				if (Direction == eDirection.Output)
 				{
 					value = mbVisible | pSourceVisibility;
 				}
@@ -234,7 +234,7 @@ namespace JALBERIO.FX.Objects.Items
 			bool value;
 			if (m_ContainerObject is MacroObject)
 			{
-				if (Direction == eDirection.Out)
+				if (Direction == eDirection.Output)
 				{
 					value = mbUIVisible | pSourceUIVisibility;
 				}
@@ -257,7 +257,7 @@ namespace JALBERIO.FX.Objects.Items
 			// pushed to the source or all item targets.
 			if (m_ContainerObject is MacroObject)
 			{
-				if (Direction == eDirection.Out)
+				if (Direction == eDirection.Output)
 				{
 					pSourceVisibility = visible;
 				}
@@ -272,7 +272,7 @@ namespace JALBERIO.FX.Objects.Items
 		{
 			if (m_ContainerObject is MacroObject)
 			{
-				if (Direction == eDirection.Out)	pSourceUIVisibility = visible;
+				if (Direction == eDirection.Output)	pSourceUIVisibility = visible;
 				else								pTargetsUIVisibility = visible;
 			}
 		}

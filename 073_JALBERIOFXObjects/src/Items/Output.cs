@@ -83,7 +83,7 @@ namespace JALBERIO.FX.Objects.Items
         }
         public override eDirection Direction
         {
-            get { return eDirection.ED_OUTPUT; }
+            get { return eDirection.Output; }
         }
         public string Reference
         {
@@ -174,7 +174,7 @@ namespace JALBERIO.FX.Objects.Items
             if (oType == eFwDBType.FromObject)
                 oType = eFwDBType.EepromOrBackup;	// This covers NV and RAM items
 
-            return new FWObjectItemDesc(nExecOrder, 0, eDirection.ED_OUTPUT, nOffset, nLength, oType);
+            return new FWObjectItemDesc(nExecOrder, 0, eDirection.Output, nOffset, nLength, oType);
         }
         #region IFwOutput members
         public IType GetTypeInfo()

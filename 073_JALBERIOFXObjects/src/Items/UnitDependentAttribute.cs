@@ -66,7 +66,7 @@ namespace JALBERIO.FX.Objects.Items
 
         public UnitDependentAttribute(string strName, IType oType, IType oOriginalType, bool bVisible, FWInfo oFwInfo, 
             JALBERIO.Utilities.Collections.Generics.IReadOnlyList<INameValueCouple<int, string>> oUnitIDList, Dictionary<string, float> oDictDefaultValues, Dictionary<string, float> oDictMinValues, Dictionary<string, float> oDictMaxValues,
-            bool bKeepFloat, bool bIsDifferential) : base (strName, bVisible, eAttributeType.Advanced, oType, oFwInfo)
+            bool bKeepFloat, bool bIsDifferential) : base (strName, bVisible, eAttributeType.UnitDependent, oType, oFwInfo)
         {
             // Per-unit values are filled only when all three dictionaries are given; if any is
             // null the attribute has no unit values and GetUnitDependentValues returns null for

@@ -118,7 +118,7 @@ namespace JALBERIO.FX.Objects.PLC
 	{
 		#region contructors
 
-		public PLCIntBitfieldVar(String Name, PLCBit[] aBits) : base(Name, eIntVarType.Bitfield, aBits) 
+		public PLCIntBitfieldVar(String Name, PLCBit[] aBits) : base(Name, eIntVarType.Int_Bitfield, aBits) 
 		{
 		}
 		#endregion
@@ -131,7 +131,7 @@ namespace JALBERIO.FX.Objects.PLC
 	{
 		#region contructors
 
-		public PLCIntBitVar(String Name) : base(Name, eIntVarType.BitVar) 
+		public PLCIntBitVar(String Name) : base(Name, eIntVarType.Int_Bit) 
 		{
 		}
 		#endregion
@@ -144,7 +144,7 @@ namespace JALBERIO.FX.Objects.PLC
 	{
 		#region contructors
 
-		public PLCIntByteVar(String Name) : base(Name, eIntVarType.ByteVar) 
+		public PLCIntByteVar(String Name) : base(Name, eIntVarType.Int_Byte) 
 		{
 		}
 		#endregion
@@ -160,7 +160,7 @@ namespace JALBERIO.FX.Objects.PLC
 	{
 		#region contructors
 
-		public PLCIntConstVar(String Name, Int32 Value) : base(Name, eIntVarType.Const, Value) 
+		public PLCIntConstVar(String Name, Int32 Value) : base(Name, eIntVarType.Int_Constant, Value) 
 		{
 		}
 		#endregion

@@ -241,7 +241,7 @@ namespace JALBERIO.FX.Objects.PLC
                     switch (oIntVar.IntVarType)
                     {
                         // Constants get their value in hexadecimal and take no address.
-                        case eIntVarType.Constant:
+                        case eIntVarType.Int_Constant:
                             bIntConst = true;
                             sbyteString = NormalizeLineLength(DEFC + Constants.TAB + oIntVar.Name,START_VAR_CHAR);
                             sbyteString = sbyteString + BaseConverter.DecimalToBase((Int64)(((PLCIntConstVar)oIntVar).Value), 16)
@@ -249,7 +249,7 @@ namespace JALBERIO.FX.Objects.PLC
                             oFile.WriteLine(sbyteString);
                             break;
                         
-                        case eIntVarType.IntVar:
+                        case eIntVarType.Int_Byte:
                             byteArray[0] = (byte)nCounterAddress;
                             result_string = BaseConverter.ByteToHex(byteArray, 1);
                             
@@ -258,7 +258,7 @@ namespace JALBERIO.FX.Objects.PLC
                             oFile.WriteLine(sbyteString);                            
                             break;
 
-                        case eIntVarType.Bitfield:
+                        case eIntVarType.Int_Bitfield:
                             byteArray[0] = (byte)nCounterAddress;
                             result_string = BaseConverter.ByteToHex(byteArray, 1);
 
@@ -283,7 +283,7 @@ namespace JALBERIO.FX.Objects.PLC
 
                             break;
 
-                        case eIntVarType.Boolean:
+                        case eIntVarType.Int_Bit:
                             byteArray[0] = (byte)nCounterAddress;
                             result_string = BaseConverter.ByteToHex(byteArray, 1);
 
@@ -334,7 +334,7 @@ namespace JALBERIO.FX.Objects.PLC
         {
             get
             {
-                return eOptimizedCode.Non_Optimized; //optimizar aun no tiene implementacion, entonces pongo siempre non optimized
+                return eOptimizedCode.Not_Optimized; //optimizar aun no tiene implementacion, entonces pongo siempre non optimized
             }
         }
 

@@ -29,7 +29,7 @@ namespace JALBERIO.FX.Profiles.BACnet.Documentation
                 WordTable table = app.CreateTable(1, 1);
                 doc.FontBold = Convert.ToInt32(true);
                 WordCell cell = table.Cell(1, 1);
-                cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
+                cell.Range.Alignment = WdAlignment.Center;
                 cell.Range.Text = "BACnet View";
                 cell.BackgroundColor = Color.LightGray;
                 doc.InsertNewLine();
@@ -42,7 +42,7 @@ namespace JALBERIO.FX.Profiles.BACnet.Documentation
                 for (int i = 0; i < _title.Length; i++)
                 {
                     cell = table.Cell(1, i + 1);
-                    cell.Range.Alignment = WdAlignment.wdAlignParagraphCenter;
+                    cell.Range.Alignment = WdAlignment.Center;
                     cell.Range.Text = _title[i];
                     cell.BackgroundColor = Color.LightGray;
                 }

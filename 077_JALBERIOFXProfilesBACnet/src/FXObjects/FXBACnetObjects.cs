@@ -47,27 +47,27 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 							switch (p.BACnetPropertyIdentifier)
 							{
 
-								case (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
+								case (int)eBACnetPropertyIdentifier.PresentValue:
 									_presentValue = new PresentValue(p);
 									tmp = base.GetType().GetProperty("PresentValue", typeof(FXBACnetProperty));
 									break;
 
-								case (int)eBACnetPropertyIdentifier.PROP_RELIABILITY:
+								case (int)eBACnetPropertyIdentifier.Reliability:
 									_reliability = new Reliability(p);
 									tmp = base.GetType().GetProperty("Reliability", typeof(FXBACnetProperty));
 									break;
 
-								case (int)eBACnetPropertyIdentifier.PROP_OUT_OF_SERVICE:
+								case (int)eBACnetPropertyIdentifier.OutOfService:
 									_outOfService = new OutOfService(p);
 									tmp = base.GetType().GetProperty("OutOfService", typeof(FXBACnetProperty));
 									break;
 
-								case (int)eBACnetPropertyIdentifier.PROP_UNITS:
+								case (int)eBACnetPropertyIdentifier.Units:
 									_units = new Units(p);
 									tmp = base.GetType().GetProperty("Units", typeof(FXBACnetProperty));
 									break;
 
-								case (int)eBACnetPropertyIdentifier.PROP_COV_INCREMENT:
+								case (int)eBACnetPropertyIdentifier.COV_Increment:
 									_covIncrement = new COVIncrement(p);
 									tmp = base.GetType().GetProperty("COVIncrement", typeof(FXBACnetProperty));
 									break;
@@ -220,7 +220,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 		void IFXBACnetObject.UpdateProperties(IBACnetItemsSupplier bacItmSup)
 		{
 			/// Update dependent on COV increment property settings
-			FXBACnetProperty presVal = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+			FXBACnetProperty presVal = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
 			IFXBACnetItemProperty itempProp = (IFXBACnetItemProperty)presVal;
 			IFXBACnetItemExt fxItemExt = itempProp.Item as IFXBACnetItemExt;
 
@@ -228,7 +228,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 			{
 				IFXAIObjectInfo fxAIObjInfo = (IFXAIObjectInfo)fxItemExt.ObjectInfo;
 
-				FXBACnetProperty outOfServ = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PROP_OUT_OF_SERVICE);
+				FXBACnetProperty outOfServ = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.OutOfService);
 				((IFXBACnetItemProperty)outOfServ).Item = null;
 
 				// The link is cleared first, so a key that is empty or missing from the supplier
@@ -261,7 +261,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 				}
 
 
-				FXBACnetProperty reliab = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PROP_RELIABILITY);
+				FXBACnetProperty reliab = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.Reliability);
 				((IFXBACnetItemProperty)reliab).Item = null;
 
 				if (bacItmSup.FXBACnetItems.ContainsKey(fxAIObjInfo.RefUnreliableKey))
@@ -276,10 +276,10 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 				// The item's reliability limits are written into the maximum and minimum
 				// present-value properties; GetPropertyById has to find them, so both must have
 				// been visible or compiled in Init.
-				FXBACnetProperty relHighLimit = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PROP_MAX_PRES_VALUE);
+				FXBACnetProperty relHighLimit = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.MaxPresValue);
 				relHighLimit.Value.Value = fxAIObjInfo.ReliabilityHighLimit;
 
-				FXBACnetProperty relLowLimit = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PROP_MIN_PRES_VALUE);
+				FXBACnetProperty relLowLimit = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.MinPresValue);
 				relLowLimit.Value.Value = fxAIObjInfo.ReliabilityLowLimit;
 
 				// Limits the COV increment to the linked item's numeric range. For example, an
@@ -338,22 +338,22 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 						switch (p.BACnetPropertyIdentifier)
 						{
 
-							case (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
+							case (int)eBACnetPropertyIdentifier.PresentValue:
 								_presentValue = new PresentValue(p);
 								tmp = base.GetType().GetProperty("PresentValue", typeof(FXBACnetProperty));
 								break;
 
-							case (int)eBACnetPropertyIdentifier.PROP_OUT_OF_SERVICE:
+							case (int)eBACnetPropertyIdentifier.OutOfService:
 								_outOfService = new OutOfService(p);
 								tmp = base.GetType().GetProperty("OutOfService", typeof(FXBACnetProperty));
 								break;
 
-							case (int)eBACnetPropertyIdentifier.PROP_UNITS:
+							case (int)eBACnetPropertyIdentifier.Units:
 								_units = new Units(p);
 								tmp = base.GetType().GetProperty("Units", typeof(FXBACnetProperty));
 								break;
 
-							case (int)eBACnetPropertyIdentifier.PROP_COV_INCREMENT:
+							case (int)eBACnetPropertyIdentifier.COV_Increment:
 								_covIncrement = new COVIncrement(p);
 								tmp = base.GetType().GetProperty("COVIncrement", typeof(FXBACnetProperty));
 								break;
@@ -490,7 +490,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 		void IFXBACnetObject.UpdateProperties(IBACnetItemsSupplier bacItmSup)
 		{
 			/// Update dependent on COV increment property settings
-			FXBACnetProperty presVal = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+			FXBACnetProperty presVal = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
 			IFXBACnetItemProperty itempProp = (IFXBACnetItemProperty)presVal;
 			IFXBACnetItemExt fxItemExt = itempProp.Item as IFXBACnetItemExt;
 			
@@ -498,7 +498,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 			{
 				IFXAOObjectInfo fxAIObjInfo = (IFXAOObjectInfo)fxItemExt.ObjectInfo;
 
-				FXBACnetProperty outOfServ = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PROP_OUT_OF_SERVICE);
+				FXBACnetProperty outOfServ = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.OutOfService);
 				((IFXBACnetItemProperty)outOfServ).Item = null;
 
 				// Clearing the link first makes an empty or unknown disable key leave
@@ -526,7 +526,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 					}
 				}
 
-				FXBACnetProperty relDefault = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PROP_RELINQUISH_DEFAULT);
+				FXBACnetProperty relDefault = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.RelinquishDefault);
 				// Takes the item's default as the relinquish default; the cast expects the
 				// present-value item to be an IFXBACnetNetworkItem as well.
 				relDefault.Value.Value = ((IFXBACnetNetworkItem)itempProp.Item).DefaultValue;
@@ -583,17 +583,17 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 						PropertyInfo tmp = null;
 						switch (p.BACnetPropertyIdentifier)
 						{
-							case (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
+							case (int)eBACnetPropertyIdentifier.PresentValue:
 								_presentValue = new SwPresentValue(p);
 								tmp = base.GetType().GetProperty("PresentValue", typeof(FXBACnetProperty));
 								break;
 
-							case (int)eBACnetPropertyIdentifier.PROP_UNITS:
+							case (int)eBACnetPropertyIdentifier.Units:
 								_units = new Units(p);
 								tmp = base.GetType().GetProperty("Units", typeof(FXBACnetProperty));
 								break;
 
-							case (int)eBACnetPropertyIdentifier.PROP_COV_INCREMENT:
+							case (int)eBACnetPropertyIdentifier.COV_Increment:
 								_covIncrement = new COVIncrement(p);
 								tmp = base.GetType().GetProperty("COVIncrement", typeof(FXBACnetProperty));
 								break;
@@ -721,7 +721,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 		/// </summary>
 		void IFXBACnetObject.UpdateProperties(IBACnetItemsSupplier bacItmSup)
 		{
-			FXBACnetProperty presVal = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+			FXBACnetProperty presVal = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
 			IFXBACnetItemProperty itempProp = (IFXBACnetItemProperty)presVal;
 			IFXBACnetNetworkItem networkItem = itempProp.Item as IFXBACnetNetworkItem;
 
@@ -729,7 +729,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 			{
 				IFXBACnetNetworkItem fxBacNetItem = networkItem;
 
-				FXBACnetProperty relDefault = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PROP_RELINQUISH_DEFAULT);
+				FXBACnetProperty relDefault = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.RelinquishDefault);
 				relDefault.Value.Value = ((IFXBACnetNetworkItem)itempProp.Item).DefaultValue;
 
 				// Update dependent on COV increment property settings

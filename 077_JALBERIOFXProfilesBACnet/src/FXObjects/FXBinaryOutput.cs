@@ -65,19 +65,19 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 
 						switch ((eBACnetPropertyIdentifier)bacProp.BACnetPropertyIdentifier)
 						{
-						case eBACnetPropertyIdentifier.PropertyPresentValue:
+						case eBACnetPropertyIdentifier.PresentValue:
 							{
 								_presentValue = new PresentValue(bacProp);
 								fxBacPropInfo = this.GetType().GetProperty("PresentValue", typeof(FXBACnetProperty));
 							}
 							break;
-						case eBACnetPropertyIdentifier.PropertyPolarity:
+						case eBACnetPropertyIdentifier.Polarity:
 							{
 								_polarity = new Polarity(bacProp);
 								fxBacPropInfo = this.GetType().GetProperty("Polarity", typeof(FXBACnetProperty));
 							}
 							break;
-						case eBACnetPropertyIdentifier.PropertyOutOfService:
+						case eBACnetPropertyIdentifier.OutOfService:
 							{
 								_outOfService = new OutOfService(bacProp);
 								fxBacPropInfo = this.GetType().GetProperty("OutOfService", typeof(FXBACnetProperty));
@@ -202,14 +202,14 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
         void IFXBACnetObject.UpdateProperties(IBACnetItemsSupplier bacItmSup)
         {
             //Update the Polarity propery's value acording to the reference output
-            FXBACnetProperty property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PropertyPresentValue);
+            FXBACnetProperty property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
             IFXBACnetItemProperty itemProperty = (IFXBACnetItemProperty)property;
             IFXBACnetItemExt networkItem = itemProperty.Item as IFXBACnetItemExt;
             if (networkItem != null)
             {
                 IFXBOObjectInfo objectInfo = (IFXBOObjectInfo)networkItem.ObjectInfo;
 
-                FXBACnetProperty property2 = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PropertyOutOfService);
+                FXBACnetProperty property2 = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.OutOfService);
                 ((IFXBACnetItemProperty)property2).Item = null;
                 if (bacItmSup.FXBACnetItems.ContainsKey(objectInfo.RefInputKey))
                 {
@@ -235,7 +235,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                 }
 
                 // Two part function that properly updates the polarity and updates the UI
-                FXBACnetProperty property3 = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PropertyPolarity);
+                FXBACnetProperty property3 = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.Polarity);
                 ((IFXBACnetItemProperty)property3).Item = null;
                 if (bacItmSup.FXBACnetItems.ContainsKey(objectInfo.RefPolarityKey))
                 {
@@ -254,7 +254,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                 property3.Value.Value = Convert.ToBoolean(-Convert.ToInt32(property3.Value.Value)) && objectInfo.RefPolarityKey != String.Empty ? "1" : "0";
 
                 // Update the Binary Output default value state as proposed by item state with the same name 
-                FXBACnetProperty property4 = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PropertyDefaultValue);
+                FXBACnetProperty property4 = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.RelinquishDefault);
                 // The present value's item must also be an IFXBACnetNetworkItem, otherwise this
                 // cast throws; its default value string overwrites any design-time default.
                 property4.Value.Value = ((IFXBACnetNetworkItem)itemProperty.Item).DefaultValue;

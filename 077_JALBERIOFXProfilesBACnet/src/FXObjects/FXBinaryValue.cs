@@ -63,7 +63,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 
 						switch ((eBACnetPropertyIdentifier)bacProp.BACnetPropertyIdentifier)
 						{
-						case eBACnetPropertyIdentifier.PropertyPresentValue:
+						case eBACnetPropertyIdentifier.PresentValue:
 							{
 								// The present value gets an SwPresentValue wrapper, unlike the
 								// binary input and output.
@@ -170,7 +170,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 
         void IFXBACnetObject.UpdateProperties(IBACnetItemsSupplier bacItmSup)
         {
-            FXBACnetProperty property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PropertyPresentValue);
+            FXBACnetProperty property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
             IFXBACnetItemProperty itemProperty = (IFXBACnetItemProperty)property;
             {
                 if (itemProperty.Item != null)
@@ -180,7 +180,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                     Boolean isValueChanged = false;
 
                     //Update the Off/On values of the Binary Value
-                    property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PropertyCorOffValue);
+                    property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.InactiveValue);
                     for (Int32 index = 0; index < MAX_NUM_OF_STATES; index++)
                     {
                         // Matching either of the two states keeps the design-time off value; the
@@ -202,7 +202,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 
                     String propertyValue = property.Value.Value;
 
-                    property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PropertyCorOnValue);
+                    property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.ActiveValue);
 
                     // The on value ends as the last of the two states that differs from the off
                     // value; for example states 0 and 1 with off "1" give on "0", and if both
@@ -216,7 +216,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                         }
                     }
 
-                    property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PropertyDefaultValue);
+                    property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.RelinquishDefault);
                     // Default is "1" only when the off value equals the item's default string,
                     // else "0".
                     if (propertyValue == ((IFXBACnetNetworkItem)itemProperty.Item).DefaultValue)

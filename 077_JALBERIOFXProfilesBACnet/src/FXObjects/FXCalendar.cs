@@ -66,13 +66,13 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 
 						switch ((eBACnetPropertyIdentifier)bacProp.BACnetPropertyIdentifier)
 						{
-						case eBACnetPropertyIdentifier.PropertyDateList:
+						case eBACnetPropertyIdentifier.DateList:
 							{
 								_dateList = new DateList(bacProp);
 								fxBacPropInfo = this.GetType().GetProperty("DateList", typeof(FXBACnetProperty));
 							}
 							break;
-						case eBACnetPropertyIdentifier.PropertyPresentValue:
+						case eBACnetPropertyIdentifier.PresentValue:
 							{
 								_presentValue = new PresentValue(bacProp);
 								fxBacPropInfo = this.GetType().GetProperty("PresentValue", typeof(FXBACnetProperty));
@@ -187,14 +187,14 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
         /// </summary>
         void IFXBACnetObject.UpdateProperties(IBACnetItemsSupplier bacItmSup)
         {
-            FXBACnetProperty property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PropertyPresentValue);
+            FXBACnetProperty property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
             IFXBACnetItemProperty itemProperty = (IFXBACnetItemProperty)property;
             IFXBACnetItemExt networkItem = itemProperty.Item as IFXBACnetItemExt;
             if (networkItem != null)
             {
                 IFXSchedulerObjectInfo objectInfo = (IFXSchedulerObjectInfo)networkItem.ObjectInfo;
 
-                property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PropertyDateList);
+                property = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.DateList);
                 ((IFXBACnetItemProperty)property).Item = null;
                 if (bacItmSup.FXBACnetItems.ContainsKey(objectInfo.RefInputKey))
                 {

@@ -79,16 +79,16 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                         // read back immediately.
                         switch (bacProp.BACnetPropertyIdentifier)
                         {
-                            case (int)eBACnetPropertyIdentifier.OBJECT_PROPERTY_REFERENCE:
+                            case (int)eBACnetPropertyIdentifier.ObjectPropertyReference:
                                 _objectPropertyReference = new ObjectPropertyReference(bacProp);
                                 fxBacProp = this.GetType().GetProperty("ObjectPropertyReference", typeof(FXBACnetProperty));
                                 break;
 
-                            case (int)eBACnetPropertyIdentifier.NOTIFICATION_CLASS:
+                            case (int)eBACnetPropertyIdentifier.NotificationClass:
                                 _notificationClass = new NotificationClassProp(bacProp);
                                 fxBacProp = this.GetType().GetProperty("NotificationClassProperty", typeof(FXBACnetProperty));
                                 break;
-                            case (int)eBACnetPropertyIdentifier.EVENT_PARAMETERS:
+                            case (int)eBACnetPropertyIdentifier.EventParameters:
                                 _eventParameters = new EventParameters(bacProp);
                                 fxBacProp = this.GetType().GetProperty("EventParameters", typeof(FXBACnetProperty));
                                 break;
@@ -239,12 +239,12 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
         {
             // Event id and event parameters are derived from the present value item of the
             // referenced object; with no referenced object or no item, nothing changes.
-            FXBACnetProperty refInstanceProp = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.OBJECT_PROPERTY_REFERENCE);
+            FXBACnetProperty refInstanceProp = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference);
             IFXBACnetObject refedObject = ((IFXBACnetObjectProperty)refInstanceProp).BACnetObject;
 
             if (refedObject != null)
             {
-                IFXBACnetItemProperty refedInstanceProp = (IFXBACnetItemProperty)refedObject.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE);
+                IFXBACnetItemProperty refedInstanceProp = (IFXBACnetItemProperty)refedObject.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
 
                 if (refedInstanceProp.Item != null)
                 {
@@ -259,7 +259,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                         refInstanceProp.Value.Value = evt.Id.ToString();
                     }
 
-                    refInstanceProp = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.EVENT_PARAMETERS);
+                    refInstanceProp = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.EventParameters);
 
                     // States are replaced only when the event is found; otherwise the existing
                     // states stay as they are.

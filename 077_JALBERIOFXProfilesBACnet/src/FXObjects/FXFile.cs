@@ -187,21 +187,21 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
             FXBACnetProperty curProp = ((IFXBACnetObject)this).GetPropertyById((eBACnetPropertyIdentifier)Items.eFXBACnetPropertyIdentifier.FILE_ID);
             string id = curProp.Value.Value;
 
-            FXBACnetProperty propFileType = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.FILE_TYPE);
+            FXBACnetProperty propFileType = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.FileType);
 
             // Convert.ToInt32 throws on text that is not a number; Enum.GetName returns null for a
             // number with no matching enum member.
             propFileType.Value.Value = Enum.GetName(typeof(eBACnetFileId), Convert.ToInt32(id));
 
-            FXBACnetProperty propObjectIdentifier = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.OBJECT_IDENTIFIER);
+            FXBACnetProperty propObjectIdentifier = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.ObjectIdentifier);
 
             // The identifier is set only for these two file types; any other type leaves it
             // unchanged.
-            if (propFileType.Value.Value == eBACnetFileId.Bacoem10.ToString())
+            if (propFileType.Value.Value == eBACnetFileId.Application.ToString())
             {
                 propObjectIdentifier.Value.Value = FILE_APP_OBJ_ID.ToString();
             }
-            else if (propFileType.Value.Value == eBACnetFileId.Bacoem11.ToString())
+            else if (propFileType.Value.Value == eBACnetFileId.ZippedApplication.ToString())
             {
                 propObjectIdentifier.Value.Value = FILE_ZIPPED_APP_OBJ_ID.ToString();
             }

@@ -84,13 +84,13 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 
                         switch (bacProp.BACnetPropertyIdentifier)
                         {
-                            case (int)eBACnetPropertyIdentifier.PRESENT_VALUE:
+                            case (int)eBACnetPropertyIdentifier.PresentValue:
                                 // Present value and state text get their own wrappers because
                                 // UpdateProperties casts them to the item and states interfaces.
                                 _presentValue = new SwPresentValue(bacProp);
                                 fxBacProp = this.GetType().GetProperty("PresentValue", typeof(FXBACnetProperty));
                                 break;
-                            case (int)eBACnetPropertyIdentifier.STATE_TEXT:
+                            case (int)eBACnetPropertyIdentifier.StateText:
                                 _stateText = new StateText(bacProp);
                                 fxBacProp = this.GetType().GetProperty("StateText", typeof(FXBACnetProperty));
                                 break;
@@ -269,10 +269,10 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
         /// </summary>
         void IFXBACnetObject.UpdateProperties(IBACnetItemsSupplier bacItmSup) 
         {
-            FXBACnetProperty propPV = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE);
+            FXBACnetProperty propPV = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
             IFXBACnetItemProperty itmPropPV = (IFXBACnetItemProperty)propPV;
 
-            IFXBACnetStatesProperty propStatesPv = (IFXBACnetStatesProperty)((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.STATE_TEXT);
+            IFXBACnetStatesProperty propStatesPv = (IFXBACnetStatesProperty)((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.StateText);
 
             IFXBACnetNetworkItem item = null;
 
@@ -317,7 +317,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                 }
             }
 
-            FXBACnetProperty propNumberOfStates = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.NUMBER_OF_STATES);
+            FXBACnetProperty propNumberOfStates = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.NumberOfStates);
             propNumberOfStates.Value.Value = "-1";
 
             // A count of up to 255 is written as is; a null list or a count above 255 writes 0.
@@ -331,7 +331,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                 propNumberOfStates.Value.Value = ((byte)0).ToString();
             }
             
-            FXBACnetProperty propRelDefaultValue = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.RELINQUISH_DEFAULT);
+            FXBACnetProperty propRelDefaultValue = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.RelinquishDefault);
 
             // The relinquish default is taken from the item only when one is mapped; otherwise it
             // keeps its current value.

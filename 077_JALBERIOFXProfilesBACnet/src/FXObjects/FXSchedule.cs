@@ -56,7 +56,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                         System.Reflection.PropertyInfo f = null;
                         switch (p.BACnetPropertyIdentifier)
                         {
-                            case (int)eBACnetPropertyIdentifier.PRESENT_VALUE:
+                            case (int)eBACnetPropertyIdentifier.PresentValue:
                                 _presentValue = new PresentValue(p);
                                 f = this.GetType().GetProperty("PresentValue", typeof(FXBACnetProperty));
                                 break;
@@ -70,11 +70,11 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                                 _offForcing = new OffForcing(p);
                                 f = this.GetType().GetProperty("OffForcing", typeof(FXBACnetProperty));
                                 break;
-                            case (int)eBACnetPropertyIdentifier.WEEKLY_SCHEDULE:
+                            case (int)eBACnetPropertyIdentifier.WeeklySchedule:
                                 _weeklySchedule = new WeeklySchedule(p);
                                 f = this.GetType().GetProperty("WeeklySchedule", typeof(FXBACnetProperty));
                                 break;
-                            case (int)eBACnetPropertyIdentifier.EXCEPTION_SCHEDULE:
+                            case (int)eBACnetPropertyIdentifier.ExceptionSchedule:
                                 _exceptionSchedule = new ExceptionSchedule(p);
                                 f = this.GetType().GetProperty("ExceptionSchedule", typeof(FXBACnetProperty));
                                 break;
@@ -86,7 +86,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                                 _alternateCalendar = new AlternateCalendar(p);
                                 f = this.GetType().GetProperty("AlternateCalendar", typeof(FXBACnetProperty));
                                 break;
-                            case (int)eBACnetPropertyIdentifier.LIST_OF_OBJECT_PROPERTY_REFERENCES:
+                            case (int)eBACnetPropertyIdentifier.ListOfObjectPropertyReferences:
                                 _listOfObjectPropertyReferences = new ListOfObjectPropertyReferences(p);
                                 f = this.GetType().GetProperty("ListOfObjectPropertyReferences", typeof(FXBACnetProperty));
                                 break;
@@ -262,7 +262,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 
             // Needs PRESENT_VALUE among the design properties; if it was filtered out, the cast
             // and the Item read fail with a null reference.
-            FXBACnetProperty pv = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE);
+            FXBACnetProperty pv = ((IFXBACnetObject)this).GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
             IFXBACnetItemProperty itmProp = (IFXBACnetItemProperty)pv;
             // A present value with no mapped item, or with an item that is not an extended item,
             // leaves the schedule type unchanged.

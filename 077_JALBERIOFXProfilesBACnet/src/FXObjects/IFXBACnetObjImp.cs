@@ -71,7 +71,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
             {
                 // Needs OBJECT_NAME among the design properties; otherwise this throws a null
                 // reference.
-                return (_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.OBJECT_NAME)).Value.Value;
+                return (_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.ObjectName)).Value.Value;
             }
         }
         eBACnetObjectTypes IFXBACnetObject.Type
@@ -79,14 +79,14 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
             get
             {
                 // The object type is stored as integer text and converted back here.
-                return (eBACnetObjectTypes)Convert.ToInt32((_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.OBJECT_TYPE)).Value.Value);
+                return (eBACnetObjectTypes)Convert.ToInt32((_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.ObjectType)).Value.Value);
             }
         }
         int IFXBACnetObject.Identifier
         {
             get
             {
-                return Convert.ToInt32((_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.OBJECT_IDENTIFIER)).Value.Value);
+                return Convert.ToInt32((_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.ObjectIdentifier)).Value.Value);
             }
         }
         bool IFXBACnetObject.CanBeRenamed
@@ -97,11 +97,11 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                 // Multi-state values can be renamed exactly when they can be removed.
                 switch (_fxBacObj.Type)
                 {
-                    case eBACnetObjectTypes.OBJ_DEVICE:
-                    case eBACnetObjectTypes.OBJ_FILE:
+                    case eBACnetObjectTypes.Device:
+                    case eBACnetObjectTypes.File:
                         ret = false;
                         break;
-                    case eBACnetObjectTypes.OBJ_MULTI_STATE_VALUE:
+                    case eBACnetObjectTypes.MSV:
                         ret = _fxBacObj.CanBeRemoved;
                         break;
                     default: 
@@ -124,15 +124,15 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                 IFXBACnetItemProperty item1 = null;
                 switch (_fxBacObj.Type)
                 {
-                    case eBACnetObjectTypes.OBJ_CALENDAR:
-                    case eBACnetObjectTypes.OBJ_DEVICE:
-                    case eBACnetObjectTypes.OBJ_FILE:
-                    case eBACnetObjectTypes.OBJ_NOTIFICATION_CLASS:
+                    case eBACnetObjectTypes.Calendar:
+                    case eBACnetObjectTypes.Device:
+                    case eBACnetObjectTypes.File:
+                    case eBACnetObjectTypes.NotificationClass:
                         ret = false;
                         break;
-                    case eBACnetObjectTypes.OBJ_MULTI_STATE_VALUE:
+                    case eBACnetObjectTypes.MSV:
                         // Check for null, because at creation event will be null
-                        item = (IFXBACnetItemProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE);
+                        item = (IFXBACnetItemProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
                         // The null test matters: a newly created object has no item on its present
                         // value yet.
                         if (item.Item != null && item.Item is IFXBACnetEvent)
@@ -140,10 +140,10 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                             ret = false;
                         }
                         break;
-                    case eBACnetObjectTypes.OBJ_SCHEDULE:
+                    case eBACnetObjectTypes.Schedule:
                         // Check for null, because at creation event will be null
-                        item = (IFXBACnetItemProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE);
-                        item1 = (IFXBACnetItemProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.WEEKLY_SCHEDULE);
+                        item = (IFXBACnetItemProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
+                        item1 = (IFXBACnetItemProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.WeeklySchedule);
                         if (item.Item != null)
                         {
                             IFXBACnetItemExt item2 = (IFXBACnetItemExt)item.Item;
@@ -171,9 +171,9 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                 // Every type except notification class, file and device can be mapped.
                 switch (_fxBacObj.Type)
                 {
-                    case eBACnetObjectTypes.OBJ_NOTIFICATION_CLASS:
-                    case eBACnetObjectTypes.OBJ_FILE:
-                    case eBACnetObjectTypes.OBJ_DEVICE:
+                    case eBACnetObjectTypes.NotificationClass:
+                    case eBACnetObjectTypes.File:
+                    case eBACnetObjectTypes.Device:
                         ret = false;
                         break;
                 }
@@ -194,21 +194,21 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 
                 switch (_fxBacObj.Type)
                 {
-                    case eBACnetObjectTypes.OBJ_ANALOG_INPUT:
-                    case eBACnetObjectTypes.OBJ_ANALOG_OUTPUT:
-                    case eBACnetObjectTypes.OBJ_ANALOG_VALUE:
-                    case eBACnetObjectTypes.OBJ_BINARY_INPUT:
-                    case eBACnetObjectTypes.OBJ_BINARY_OUTPUT:
-                    case eBACnetObjectTypes.OBJ_BINARY_VALUE:
-                    case eBACnetObjectTypes.OBJ_CALENDAR:
-                    case eBACnetObjectTypes.OBJ_SCHEDULE:
-                    case eBACnetObjectTypes.OBJ_MULTI_STATE_VALUE:
-                        item = (IFXBACnetItemProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE);                            
+                    case eBACnetObjectTypes.AI:
+                    case eBACnetObjectTypes.AO:
+                    case eBACnetObjectTypes.AV:
+                    case eBACnetObjectTypes.BI:
+                    case eBACnetObjectTypes.BO:
+                    case eBACnetObjectTypes.BV:
+                    case eBACnetObjectTypes.Calendar:
+                    case eBACnetObjectTypes.Schedule:
+                    case eBACnetObjectTypes.MSV:
+                        item = (IFXBACnetItemProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);                            
                         if (item.Item != null) { ret = true; }
                         break;
 
-                    case eBACnetObjectTypes.OBJ_EVENT_ENROLLMENT:
-                        objectProperty = (IFXBACnetObjectProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.OBJECT_PROPERTY_REFERENCE);
+                    case eBACnetObjectTypes.EventEnrollment:
+                        objectProperty = (IFXBACnetObjectProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference);
                         if (objectProperty.BACnetObject != null) { ret = true; }
                         break;
                 }
@@ -227,15 +227,15 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
 
             switch (_fxBacObj.Type)
             {
-                case eBACnetObjectTypes.OBJ_ANALOG_INPUT:
-                case eBACnetObjectTypes.OBJ_ANALOG_OUTPUT:
-                case eBACnetObjectTypes.OBJ_ANALOG_VALUE:
-                case eBACnetObjectTypes.OBJ_BINARY_INPUT:
-                case eBACnetObjectTypes.OBJ_BINARY_OUTPUT:
-                case eBACnetObjectTypes.OBJ_BINARY_VALUE:
-                case eBACnetObjectTypes.OBJ_SCHEDULE:
-                case eBACnetObjectTypes.OBJ_MULTI_STATE_VALUE:
-                    props = (IFXBACnetAssociableProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE);
+                case eBACnetObjectTypes.AI:
+                case eBACnetObjectTypes.AO:
+                case eBACnetObjectTypes.AV:
+                case eBACnetObjectTypes.BI:
+                case eBACnetObjectTypes.BO:
+                case eBACnetObjectTypes.BV:
+                case eBACnetObjectTypes.Schedule:
+                case eBACnetObjectTypes.MSV:
+                    props = (IFXBACnetAssociableProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
                     if (props.IsAssociated)
                     {
                         item = ((IFXBACnetItemProperty)props).Item;
@@ -246,22 +246,22 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                     }
                     break;
 
-                case eBACnetObjectTypes.OBJ_EVENT_ENROLLMENT:
-                    props = (IFXBACnetAssociableProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.OBJECT_PROPERTY_REFERENCE);
+                case eBACnetObjectTypes.EventEnrollment:
+                    props = (IFXBACnetAssociableProperty)_fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.ObjectPropertyReference);
                     if (props.IsAssociated)
                     {
                         IFXBACnetObject bo = ((IFXBACnetObjectProperty)props).BACnetObject;
                         // Event enrollment sets the flag on the event attached to the referenced
                         // object's present value.
-                        evt = (FXBACnetEvent)((IFXBACnetItemProperty)bo.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE)).Item;
+                        evt = (FXBACnetEvent)((IFXBACnetItemProperty)bo.GetPropertyById(eBACnetPropertyIdentifier.PresentValue)).Item;
                         evt.IsLinked = flag;
                     }
                     break;
 
-                case eBACnetObjectTypes.OBJ_CALENDAR:
-                case eBACnetObjectTypes.OBJ_COMMAND:
-                case eBACnetObjectTypes.OBJ_DEVICE:
-                case eBACnetObjectTypes.OBJ_AVERAGING:
+                case eBACnetObjectTypes.Calendar:
+                case eBACnetObjectTypes.Command:
+                case eBACnetObjectTypes.Device:
+                case eBACnetObjectTypes.Averaging:
                 default:
                     break;
             }
@@ -302,7 +302,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
             IBACnetUnit newUnit = null;
             string unitQty = string.Empty;
 
-            fxItmPrpPresVal = (IFXBACnetItemProperty) _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PRESENT_VALUE);
+            fxItmPrpPresVal = (IFXBACnetItemProperty) _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.PresentValue);
             uomProp = (IFXBACnetUoMProperty) _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.Units);
             // Nothing changes when the present value has no item.
             if (fxItmPrpPresVal.Item != null)
@@ -310,43 +310,43 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
                 fxNwItem = (IFXBACnetNetworkItem) fxItmPrpPresVal.Item;
                 switch (_fxBacObj.Type)
                 {
-                    case eBACnetObjectTypes.OBJ_ANALOG_INPUT:
+                    case eBACnetObjectTypes.AI:
                         unitType = ((IFXAIObjectInfo)((IFXBACnetItemExt)fxItmPrpPresVal.Item).ObjectInfo).UnitType;
-                        currentUnit = _retriveBACnetUnit(eMeasureSystem.JALBERIO_SI, unitType);
+                        currentUnit = _retriveBACnetUnit(eMeasureSystem.SI, unitType);
                         newUnit = _retriveBACnetUnit(measureSystem, unitType);
 
                         //IfAbnormalReliability
-                        fxBacPrp = _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.MIN_PRES_VALUE);
+                        fxBacPrp = _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.MinPresValue);
                         unitQty = ((IFXAIObjectInfo)((IFXBACnetItemExt)fxNwItem).ObjectInfo).ReliabilityLowLimit;
                         fxBacPrp.Value.Value = Math.Round(UoMManager.GetInstance().Convert(Convert.ToDouble(unitQty), currentUnit, newUnit), 2).ToString();
                         
                         //IfAbveNormalReliability
                         unitQty = ((IFXAIObjectInfo)((IFXBACnetItemExt)fxNwItem).ObjectInfo).ReliabilityHighLimit;
-                        fxBacPrp = _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.MAX_PRES_VALUE);
+                        fxBacPrp = _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.MaxPresValue);
                         fxBacPrp.Value.Value = Math.Round(UoMManager.GetInstance().Convert(Convert.ToDouble(unitQty), currentUnit, newUnit), 2).ToString();
 
                         break;
 
-                    case eBACnetObjectTypes.OBJ_ANALOG_OUTPUT:
+                    case eBACnetObjectTypes.AO:
                         unitType = ((IFXAOObjectInfo)((IFXBACnetItemExt)fxItmPrpPresVal.Item).ObjectInfo).UnitType;
-                        currentUnit = _retriveBACnetUnit(eMeasureSystem.JALBERIO_SI, unitType);
+                        currentUnit = _retriveBACnetUnit(eMeasureSystem.SI, unitType);
                         newUnit = _retriveBACnetUnit(measureSystem, unitType);                    
                         break;
 
-                    case eBACnetObjectTypes.OBJ_ANALOG_VALUE:
+                    case eBACnetObjectTypes.AV:
                         unitType = (INumericType)fxNwItem.Type;
-                        currentUnit = _retriveBACnetUnit(eMeasureSystem.JALBERIO_SI, unitType);
+                        currentUnit = _retriveBACnetUnit(eMeasureSystem.SI, unitType);
                         newUnit = _retriveBACnetUnit(measureSystem, unitType);
 
                         // RelinquishDefault
-                        fxBacPrp = _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.RELINQUISH_DEFAULT);
+                        fxBacPrp = _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.RelinquishDefault);
                         unitQty = (fxNwItem).DefaultValue;
                         fxBacPrp.Value.Value = Math.Round(UoMManager.GetInstance().Convert(Convert.ToDouble(unitQty), currentUnit, newUnit), 2).ToString();
                         break;
                 }
                 // The deadband range is converted for every type, so unitType and the units must
                 // have been set by one of the analog cases above.
-                fxBacPrp = _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.DEADBAND);
+                fxBacPrp = _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.COV_Increment);
                 fxBacPrp.Value._setMax(Math.Round(UoMManager.GetInstance().Convert(unitType.Max.ToNumeric(), currentUnit, newUnit), 2).ToString());
                 fxBacPrp.Value._setMin(Math.Round(UoMManager.GetInstance().Convert(unitType.Min.ToNumeric(), currentUnit, newUnit), 2).ToString());
 
@@ -370,7 +370,7 @@ namespace JALBERIO.FX.Profiles.BACnet.FXObjects
         void IUoMDependentObject.ResetUnitOfMeausure()
         {
             FXBACnetProperty fxBacPrp = null;
-            fxBacPrp = _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.DEADBAND);
+            fxBacPrp = _fxBacObj.GetPropertyById(eBACnetPropertyIdentifier.COV_Increment);
             fxBacPrp.Value.Value = "0";
             ((IFXBACnetDeviceProperty)fxBacPrp).ApplicationOverride = false; 
         }

@@ -80,7 +80,7 @@ namespace JALBERIO.FX.Profiles.BACnet.Utility
           // x goes after y unless x is the device. It also goes after when y is the device or x's
           // type number is larger. For example, a type 3 sorts after a type 0, and both sort after
           // the device.
-          if (x.Type != eBACnetObjectTypes.kDevice && (y.Type == eBACnetObjectTypes.kDevice || (int)x.Type > (int)y.Type))
+          if (x.Type != eBACnetObjectTypes.Device && (y.Type == eBACnetObjectTypes.Device || (int)x.Type > (int)y.Type))
           {
             returnValue = 1;
           }

@@ -26,7 +26,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Distillers
 
             // An OUT point feeds other items, so its targets are cut. Any other direction is
             // treated as a target, and no owning element is passed.
-            if (oNetworkItem.Direction == eDirection.Out)
+            if (oNetworkItem.Direction == eDirection.Output)
                 pDisconnectAndRemoveTargets(synchronizer, oApplication, oNetworkItem as ISource);
             else
                 pDisconnectAndRemoveSource(synchronizer, oApplication, null, oNetworkItem as ITarget, 0);

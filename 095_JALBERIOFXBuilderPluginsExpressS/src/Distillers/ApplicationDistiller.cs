@@ -294,7 +294,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Distillers
             switch (oApplicationItem.ItemCategory)
             {
                 case eItemCategory.VolatileInput:
-                    if (oApplicationItem.Direction == eDirection.In)
+                    if (oApplicationItem.Direction == eDirection.Input)
                         sDesc = "Volatile Input";
                     else
                         sDesc = "Volatile Ouput";
@@ -304,7 +304,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Distillers
                     break;
                 case eItemCategory.DeviceInput:
                 case eItemCategory.DeviceOutput:
-                    if (oApplicationItem.Direction == eDirection.In)
+                    if (oApplicationItem.Direction == eDirection.Input)
                         sDesc = "Device Input";
                     else
                         sDesc = "Device Ouput";

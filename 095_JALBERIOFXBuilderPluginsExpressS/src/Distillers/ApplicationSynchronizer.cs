@@ -95,25 +95,25 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Distillers
 
             #region BACnet
             // The flag test needs every bit of BACnet_Profile to be present, not just any of them.
-            if ((usedProtocol & eProtocolProfiles.BACnet_Profile) == eProtocolProfiles.BACnet_Profile)
+            if ((usedProtocol & eProtocolProfiles.BACnet) == eProtocolProfiles.BACnet)
             {
-                IBACnetProfile bacnetProfile = m_AppTemplate.NetworkProfile.GetProtocolProfile(eProtocolProfiles.BACnet_Profile) as IBACnetProfile;
+                IBACnetProfile bacnetProfile = m_AppTemplate.NetworkProfile.GetProtocolProfile(eProtocolProfiles.BACnet) as IBACnetProfile;
                 bacnetProfile.Synchronize(m_AppTemplate);
             }
             #endregion
 
             #region N2
-            if ((usedProtocol & eProtocolProfiles.N2_Profile) == eProtocolProfiles.N2_Profile)
+            if ((usedProtocol & eProtocolProfiles.N2Open) == eProtocolProfiles.N2Open)
             {
-                JALBERIO.Common.Network.N2.IN2Profile n2Profile = m_AppTemplate.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2_Profile) as JALBERIO.Common.Network.N2.IN2Profile;
+                JALBERIO.Common.Network.N2.IN2Profile n2Profile = m_AppTemplate.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2Open) as JALBERIO.Common.Network.N2.IN2Profile;
                 n2Profile.Synchronize(m_AppTemplate);
             }
             #endregion
 
             #region LON
-            if ((usedProtocol & eProtocolProfiles.LON_Profile) == eProtocolProfiles.LON_Profile)
+            if ((usedProtocol & eProtocolProfiles.LON) == eProtocolProfiles.LON)
             {
-                JALBERIO.Common.Network.LON.ILONProfile lonProfile = m_AppTemplate.NetworkProfile.GetProtocolProfile(eProtocolProfiles.LON_Profile) as JALBERIO.Common.Network.LON.ILONProfile;
+                JALBERIO.Common.Network.LON.ILONProfile lonProfile = m_AppTemplate.NetworkProfile.GetProtocolProfile(eProtocolProfiles.LON) as JALBERIO.Common.Network.LON.ILONProfile;
                 lonProfile.Synchronize(m_AppTemplate);
             }
             #endregion

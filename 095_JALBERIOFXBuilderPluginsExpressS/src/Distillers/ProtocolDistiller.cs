@@ -28,14 +28,14 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Distillers
         public DistillingMessages Distill( IApplicationTemplate oAppTemplate )
         {
             // A profile is removed unless all of its bits are present in the maintained set.
-            if ((eProtocolProfiles.LON_Profile & m_MantainedProfiles ) != eProtocolProfiles.LON_Profile )
-                oAppTemplate.NetworkProfile.RemoveProtocolProfile(eProtocolProfiles.LON_Profile);
+            if ((eProtocolProfiles.LON & m_MantainedProfiles ) != eProtocolProfiles.LON )
+                oAppTemplate.NetworkProfile.RemoveProtocolProfile(eProtocolProfiles.LON);
 
-            if ( ( eProtocolProfiles.BACnet_Profile & m_MantainedProfiles)!= eProtocolProfiles.BACnet_Profile )
-                oAppTemplate.NetworkProfile.RemoveProtocolProfile(eProtocolProfiles.BACnet_Profile);
+            if ( ( eProtocolProfiles.BACnet & m_MantainedProfiles)!= eProtocolProfiles.BACnet )
+                oAppTemplate.NetworkProfile.RemoveProtocolProfile(eProtocolProfiles.BACnet);
 
-            if ( ( eProtocolProfiles.N2_Profile & m_MantainedProfiles) != eProtocolProfiles.N2_Profile )
-                oAppTemplate.NetworkProfile.RemoveProtocolProfile(eProtocolProfiles.N2_Profile);
+            if ( ( eProtocolProfiles.N2Open & m_MantainedProfiles) != eProtocolProfiles.N2Open )
+                oAppTemplate.NetworkProfile.RemoveProtocolProfile(eProtocolProfiles.N2Open);
 
             // No messages are produced, and callers receive null.
             return null;

@@ -29,7 +29,6 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.IOM
         public enum eValidationIOError
         {
             None = 0x0,
-            Ok = None,
             AI = 0x1,
             AO = 0x2,
             DI = 0x4,

@@ -93,7 +93,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Manupulators
                     var values = new System.Collections.Generic.List<INameValueCouple<int, string>>();
                     values.Add( new NameValueCouple<int, string>( innerState.Name, innerState.Value ) );
 
-                    oCP = m_factory.CreateNetworkItem(eStorageType.NonPersistant, sName, defaultValue.Type, eDirection.Input);
+                    oCP = m_factory.CreateNetworkItem(eStorageType.Permanent, sName, defaultValue.Type, eDirection.Input);
                     // Overrides the type with an enum built only from this one state.
                     oCP.TypeOverride = m_TypeBuilder.BuildEnumType( values );
 
@@ -101,7 +101,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Manupulators
                 else
                 {
                     sName += defaultValue.ToString();
-                    oCP = m_factory.CreateNetworkItem( eStorageType.NonPersistant, sName, defaultValue.Type, eDirection.Input );
+                    oCP = m_factory.CreateNetworkItem( eStorageType.Permanent, sName, defaultValue.Type, eDirection.Input );
                 }
                 oCP.Key = pSearchFreeKey( m_Application.NetworkProfile.NetworkItems );
                 oCP.Value = defaultValue;
@@ -188,7 +188,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Manupulators
                 }
                 else if( oContainer is IDeviceApplication )
                 {
-                    IDeviceItem oDevItem = m_factory.CreateDeviceItem( eStorageType.NonPersistant, oCP.Name, oCP.Type, eDirection.Input );
+                    IDeviceItem oDevItem = m_factory.CreateDeviceItem( eStorageType.Permanent, oCP.Name, oCP.Type, eDirection.Input );
                     pSetItemLocation( oContainer, oDevItem as ICanvasElement );
                     pSetItemPositionIndex( oContainer, oDevItem );
                     oDevItem.Key = oContainer.Key + "\\RIN\\" + oDevItem.Name;

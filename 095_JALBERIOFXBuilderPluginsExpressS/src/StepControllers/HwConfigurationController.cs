@@ -159,7 +159,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
         {
             // Standard localization can always be restored. Any other localization needs a device
             // with at least one expansion module.
-            if (objInfo.Localization == eObjectLocalization.Standard ||
+            if (objInfo.Localization == eObjectLocalization.Device ||
                 m_Context.SelectedDeviceIOM.NumberOfIOM > 0)
             {
                 oHwObj.SetLocalization(objInfo.Localization, null);

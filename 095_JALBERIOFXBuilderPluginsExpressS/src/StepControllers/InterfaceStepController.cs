@@ -62,17 +62,17 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.StepControllers
             {
                 _profiles = new List<IProtocolProfile>();
                 // A profile is stored only when its bit is set in UsedProtocolsFlag.
-                if (((int)oProfile.UsedProtocolsFlag & (int)eProtocolProfiles.BacNET) == (int)eProtocolProfiles.BacNET)
+                if (((int)oProfile.UsedProtocolsFlag & (int)eProtocolProfiles.BACnet) == (int)eProtocolProfiles.BACnet)
                 {
-                    _profiles.Add(oProfile.GetProtocolProfile(eProtocolProfiles.BacNET));
+                    _profiles.Add(oProfile.GetProtocolProfile(eProtocolProfiles.BACnet));
                 }
                 if (((int)oProfile.UsedProtocolsFlag & (int)eProtocolProfiles.Modbus_RTU) == (int)eProtocolProfiles.Modbus_RTU)
                 {
                     _profiles.Add(oProfile.GetProtocolProfile(eProtocolProfiles.Modbus_RTU));
                 }
-                if (((int)oProfile.UsedProtocolsFlag & (int)eProtocolProfiles.N2_SA) == (int)eProtocolProfiles.N2_SA)
+                if (((int)oProfile.UsedProtocolsFlag & (int)eProtocolProfiles.N2Open) == (int)eProtocolProfiles.N2Open)
                 {
-                    _profiles.Add(oProfile.GetProtocolProfile(eProtocolProfiles.N2_SA));
+                    _profiles.Add(oProfile.GetProtocolProfile(eProtocolProfiles.N2Open));
                 }
             }
             #endregion

@@ -137,7 +137,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
 
                     // "UI" is shown only for three-state inputs on a module; controller points
                     // leave this column blank.
-                    if (oAi.Localization == eObjectLocalization.UI && oAi.IOMDestinationChannel == eObjectType.ThirdState)
+                    if (oAi.Localization == eObjectLocalization.IOM && oAi.IOMDestinationChannel == eObjectType.ThirdState)
                     {
                         val = "UI";
                     }

@@ -15,7 +15,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
         #region Internal Types
 
         //warning state, set when load service date and change value
-        protected enum eWarningState { None, Warning, Error, NoWarning = None };
+        protected enum eWarningState { None, Warning, Error, };
 
         #endregion
 

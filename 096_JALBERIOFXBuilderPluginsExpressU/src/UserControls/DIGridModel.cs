@@ -133,7 +133,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
 						// Channel type is blank unless the DI is placed on the expansion over LAN;
 						// there it shows UI or DI, with any type other than UI shown as DI.
 						value = "";
-						if (di.Localization == eObjectLocalization.IOMLAN)
+						if (di.Localization == eObjectLocalization.IOM)
 						{
 							if (di.IOMDestinationChannel == eObjectType.UI)
 							{

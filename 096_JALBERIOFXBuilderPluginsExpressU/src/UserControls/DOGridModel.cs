@@ -37,7 +37,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
         /// </summary>
         public DOGridModel(ExpressContext oContext, JALBERIOGrid oGrid) : base(oContext, oGrid,
             4, new string[] { "Object Name", "Device", "Channel Number", "Status" },
-            new int[] { 170, 160, 110, 40 }, eChannelType.DIGITAL, eChannelDirection.OUTPUT, 3)
+            new int[] { 170, 160, 110, 40 }, eChannelType.Digital, eChannelDirection.Output, 3)
         {
         }
 

@@ -153,12 +153,12 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
                     break;
                 }
             }
-            eWarningState internalWarningState = checkFlag ? eWarningState.Warning : eWarningState.NoWarning;
+            eWarningState internalWarningState = checkFlag ? eWarningState.Warning : eWarningState.None;
             if (internalWarningState == eWarningState.Warning)
             {
                 // A clash on a module (Localization UI) is an Error, while the same clash on the
                 // controller stays a Warning.
-                if (currentHwObj.Localization == eObjectLocalization.UI) internalWarningState = eWarningState.Error;
+                if (currentHwObj.Localization == eObjectLocalization.IOM) internalWarningState = eWarningState.Error;
             }
             return internalWarningState;
         }
@@ -167,7 +167,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
         {
             // The old module's channel is released first, so moving between two slots of the same
             // module does not count the object twice.
-            if (originalLocation == eObjectLocalization.UI)
+            if (originalLocation == eObjectLocalization.IOM)
             {
                 IOMApplicationModel iomPrevious = this.m_context.SelectedDeviceIOM.IOMs[originalIndex];
                 iomPrevious.ReleaseChannel(oHwObj.IOMDestinationChannel);
@@ -184,9 +184,9 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
                     // A DI without a fixed channel falls back to the counter input once the module
                     // has no one-state channels left; this must be checked before UseChannel below
                     // takes a slot.
-                    if ((connextionType.GetFreeChannels(eObjectType.OneState) == 0) && (!diObj.HasFixedChannel)) //No more free UI channels, should switch to IN-CNTR
+                    if ((connextionType.GetFreeChannels(eObjectType.DI) == 0) && (!diObj.HasFixedChannel)) //No more free UI channels, should switch to IN-CNTR
                     {
-                        diObj.IOMDestinationChannel = eObjectType.InputCounter;
+                        diObj.IOMDestinationChannel = eObjectType.DI_IC;
                     }
                     else if (diObj.WrappedObject.SwID.Equals("O_INPCNTR_ID", StringComparison.InvariantCultureIgnoreCase)) //While IN-CNTR then connection is always CNTR
                     {
@@ -194,7 +194,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
                     }
                     else
                     {
-                        diObj.IOMDestinationChannel = eObjectType.OneState;//We recover the connection value
+                        diObj.IOMDestinationChannel = eObjectType.DI;//We recover the connection value
                     }
                 }
                 // Uses the destination chosen above, so the usage counted here matches the kind
@@ -296,7 +296,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
             eChannelType chType = oHwObj.ChannelType;
             // A three-state channel on a module is matched against analog setups, since that is
             // how the module channel is typed.
-            if (oHwObj.Localization == eObjectLocalization.UI && (chType == eChannelType.Thirdstate))
+            if (oHwObj.Localization == eObjectLocalization.IOM && (chType == eChannelType.Thirdstate))
             {
                 chType = eChannelType.Analog;
             }
@@ -420,7 +420,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
                 // Int32.Parse throws.
                 int iomIndex = Int32.Parse(sLocation.Substring(selectedIom + 1)) - 1;
                 oHwObj.ExternalIndex = iomIndex;
-                oHwObj.SetLocalization(eObjectLocalization.UI, m_context.SelectedDeviceIOM.IOMs[iomIndex].SupportedIOMChannels);
+                oHwObj.SetLocalization(eObjectLocalization.IOM, m_context.SelectedDeviceIOM.IOMs[iomIndex].SupportedIOMChannels);
                 RecalculateChannel(originalLocation, originalIndex, oHwObj);
             }
             else

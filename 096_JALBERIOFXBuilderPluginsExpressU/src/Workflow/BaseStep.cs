@@ -58,7 +58,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.Workflow
 
 		#region Properties
 
-		public virtual Server.eStepType          StepType        { get { return Server.eStepType.InterfaceBlocks; } }
+		public virtual Server.eStepType          StepType        { get { return Server.eStepType.Interface; } }
 
 		#endregion
 

@@ -70,7 +70,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.Workflow
 		{
 			get
 			{
-				return eStepType.Step4_IO;
+				return eStepType.HwConfiguration;
 			}
 		}
 
@@ -292,7 +292,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.Workflow
 
 				// Objects with no localization are counted against the controller in column 0,
 				// using the controller's own channel capacities.
-				if (oHwObj.Localization == eObjectLocalization.None)
+				if (oHwObj.Localization == eObjectLocalization.Device)
 				{
 					colIndex = 0;
 
@@ -344,7 +344,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.Workflow
 				// overload in column 0 still shows in red but does not make the step invalid on
 				// its own. An earlier module overload in the same pass is also cleared by this
 				// reset.
-				if (oHwObj.Localization == eObjectLocalization.None)
+				if (oHwObj.Localization == eObjectLocalization.Device)
 				{
 					//local devices are counted just once
 					isValidApplication = true;

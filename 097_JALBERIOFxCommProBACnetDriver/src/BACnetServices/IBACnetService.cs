@@ -10,17 +10,6 @@ namespace JALBERIO.FxCommProBACnet.Driver.BACnetServices
         objectAccess,
         FileAccess,
         RemoteDeviceManagement,
-        // Members the callers use under these names.
-        ObjectAccess = objectAccess,
-        ObjectAccessService = objectAccess,
-        ObjectService = objectAccess,
-        IObjectAccessService = objectAccess,
-        eObjectAccess = objectAccess,
-        FileService = FileAccess,
-        RemoteDeviceService = RemoteDeviceManagement,
-        eRemoteDevice = RemoteDeviceManagement,
-        eRemote_Device_Management = RemoteDeviceManagement,
-        eDeviceManagement = RemoteDeviceManagement
     }
 
     /// <summary>

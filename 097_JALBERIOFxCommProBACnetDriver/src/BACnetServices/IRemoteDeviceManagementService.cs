@@ -14,10 +14,6 @@ namespace JALBERIO.FxCommProBACnet.Driver.BACnetServices
         /// The BACnet reinitialized-state value that makes the device take new settings or firmware.
         /// </summary>
         Activate_Changes = 7,
-        // Members the callers use under these names.
-        COLDSTART = Cold,
-        coldstart = Cold,
-        warmstart = Warm
     }
 
     public interface IBACnetDeviceInfo

@@ -25,7 +25,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
         {            
             IBACnetService service;
             service = new ObjectAccessService(driver, _settings.GeneralSettings);
-            _serviceTable.Add(ServiceTypeEnum.ObjectAccess, service);
+            _serviceTable.Add(ServiceTypeEnum.objectAccess, service);
             service = new RemoteDeviceManagementService(driver);
             _serviceTable.Add(ServiceTypeEnum.RemoteDeviceManagement, service);
             service = new FileAccessService(driver);

@@ -153,7 +153,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                 case (int)BACnetPropIdentifier.PRESENT_VALUE:
                     // Only calendar present values are mapped to "0"/"1". Present values of other
                     // object types pass through unchanged.
-                    if (objType == BACnetObjectTypes.CALENDAR)
+                    if (objType == BACnetObjectTypes.Calendar)
                     {
                         try
                         {
@@ -233,9 +233,9 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                     break;
                 case (int)BACnetPropIdentifier.PRESENT_VALUE:
 
-                    if (objType == BACnetObjectTypes.ANALOG_INPUT ||
-                        objType == BACnetObjectTypes.ANALOG_OUTPUT ||
-                        objType == BACnetObjectTypes.ANALOG_VALUE)
+                    if (objType == BACnetObjectTypes.AI ||
+                        objType == BACnetObjectTypes.AO ||
+                        objType == BACnetObjectTypes.AV)
                     {
                         // Compares against NaN formatted with the current culture. A match writes
                         // the INVALID_FLOAT bit pattern as an int instead of a float.
@@ -257,9 +257,9 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                         data.DataType = (int)BACnetDataType.BACNET_FLOAT;
                     }
                     else
-                        if (objType == BACnetObjectTypes.BINARY_INPUT ||
-                            objType == BACnetObjectTypes.BINARY_OUTPUT ||
-                            objType == BACnetObjectTypes.BINARY_VALUE)
+                        if (objType == BACnetObjectTypes.BI ||
+                            objType == BACnetObjectTypes.BO ||
+                            objType == BACnetObjectTypes.BV)
                         {
                             try
                             {
@@ -272,9 +272,9 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                             data.DataType = (int)BACnetDataType.BACNET_ENUMERATED;
                         }
                         else
-                            if (objType == BACnetObjectTypes.MULTI_STATE_INPUT ||
-                                objType == BACnetObjectTypes.MULTI_STATE_OUTPUT ||
-                                objType == BACnetObjectTypes.MULTI_STATE_VALUE)
+                            if (objType == BACnetObjectTypes.MSI ||
+                                objType == BACnetObjectTypes.MSO ||
+                                objType == BACnetObjectTypes.MSV)
                             {
                                 try
                                 {

@@ -34,7 +34,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
         Object _csLockService;
 
         public ObjectAccessService(IBacDocDriver driver, IGeneralSettings generalSettings)
-            : base(ServiceTypeEnum.ObjectAccessService.ToString())
+            : base(ServiceTypeEnum.objectAccess.ToString())
         {
             _driver = driver;
             _generalSettings = generalSettings;
@@ -412,7 +412,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                         if (data.Contains("%"))
                         {
                             string[] strs = Regex.Split(data, ",");
-                            int errorcode = (int)BacNetStandardError.BACNET_ERR_UNKNOWN_ERROR;
+                            int errorcode = (int)BacNetStandardError.Jalberio_Unknow_Error;
                             if (strs.Length > 1)
                             {
                                 try

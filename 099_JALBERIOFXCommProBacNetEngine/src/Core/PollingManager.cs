@@ -69,7 +69,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
         {
             // get the necessary services to do to polling
             _worker = worker;
-            _objectAccessService = driver.GetService(BACnet.ServiceTypeEnum.eObjectAccess) as BACnet.IObjectAccessService;
+            _objectAccessService = driver.GetService(BACnet.ServiceTypeEnum.objectAccess) as BACnet.IObjectAccessService;
 
             // not activated
             _devicePollingRunning = false;
@@ -86,7 +86,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
             _polledDevicesCircularBuffer = new CircularBuffer();
 
             // Creates the poll procedures
-            _proc = new PollingDeviceWhoHasProcedure(_objectAccessService, driver.GetService(BACnet.ServiceTypeEnum.eDeviceManagement) as BACnet.IRemoteDeviceManagementService);
+            _proc = new PollingDeviceWhoHasProcedure(_objectAccessService, driver.GetService(BACnet.ServiceTypeEnum.RemoteDeviceManagement) as BACnet.IRemoteDeviceManagementService);
             _pollingDevProc = new PollingDeviceProcedure(_objectAccessService);
         }
         #region public
@@ -427,7 +427,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
                             // Objects whose controller is not in the polled list or is not online
                             // are skipped, and their counters stay as they are.
                             IController controller = _findControllerOwner(obj);
-                            if (controller != null && controller.NetworkStatus == (int)NetworkStatus.eOnLine)
+                            if (controller != null && controller.NetworkStatus == (int)NetworkStatus.Online)
                             {
                                 // check the remaining time do enqueue the procedure
                                 if (obj.Counter >= obj.PollingRate)

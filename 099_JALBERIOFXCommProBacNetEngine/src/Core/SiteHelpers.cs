@@ -77,12 +77,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
 
             // Status and segmentation are taken from the device object's stored values, not read
             // from the network.
-            string controllerStatusValue = controller.DeviceObject()[eBACnetPropertyIdentifier.eSYSTEM_STATUS].Value;
+            string controllerStatusValue = controller.DeviceObject()[eBACnetPropertyIdentifier.SystemStatus].Value;
 
 
             _writer.WriteAttributeString(XmlSiteDefinition.XML_AT_CONTROLLERSTATUS, controllerStatusValue);
 
-            string segmentation = controller.DeviceObject()[eBACnetPropertyIdentifier.eSEGMENTATION_SUPPORTED].Value;
+            string segmentation = controller.DeviceObject()[eBACnetPropertyIdentifier.SegmentationSupported].Value;
             _writer.WriteAttributeString(XmlSiteDefinition.XML_AT_SEGMENTATION_MODE, segmentation);
             
             // Objects are written only for explored profiles, so an unexplored controller has no
@@ -134,7 +134,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
             StringBuilder stringBuilder = new StringBuilder();
             for (int index = 0; index < rep.Count(); index++)
             {
-                stringBuilder.Append(rep.Object(index)[eBACnetPropertyIdentifier.eOBJECT_IDENTIFIER].Value);
+                stringBuilder.Append(rep.Object(index)[eBACnetPropertyIdentifier.ObjectIdentifier].Value);
             }
             chksum = stringBuilder.ToString().GetHashCode();
             return chksum;

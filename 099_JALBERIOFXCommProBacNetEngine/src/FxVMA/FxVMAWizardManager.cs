@@ -226,7 +226,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.FxVMA
             // This procedure fills the new KO list and the shared error list. It uses the settling
             // time read from the configuration file as the default.
             _readTestParamsProcParams = new BoxFlowReadTestTableProcedureParams(_vmaTestData, _KOfxVmaDevList, _settlingTimeDefault, _errorMessages);
-            _readTestParamsProc = new BoxFlowReadTestTableProcedure((IObjectAccessService)_driver.GetService(ServiceTypeEnum.IObjectAccessService), _getControllerByAddress);
+            _readTestParamsProc = new BoxFlowReadTestTableProcedure((IObjectAccessService)_driver.GetService(ServiceTypeEnum.objectAccess), _getControllerByAddress);
             _currentRequest = new WorkerRequest(_readTestParamsProc, ProcedureType.GenericCustomPlugInType, _readTestParamsProcParams, 2);
 
             // create Queue
@@ -338,7 +338,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.FxVMA
             {
                 // Only devices that were tested and still answered during the test are reset. A
                 // device whose reset throws is marked NetError, so it is skipped on a later reset.
-                if (item.ToBeTested && item.NetStatusDuringTest == eFxVMANetworkStatus.Ok)
+                if (item.ToBeTested && item.NetStatusDuringTest == eFxVMANetworkStatus.Online)
                 {
                     try
                     {
@@ -347,7 +347,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.FxVMA
                         Convert.ToByte(item.Address);
                         IController device = _getControllerByAddress(item.Address);
 
-                        IFxCustomNetworkItem boxFlowObject = item.IBoxFlowTestObjects[0][eBoxFlowTestItem.TESTING];
+                        IFxCustomNetworkItem boxFlowObject = item.IBoxFlowTestObjects[0][eBoxFlowTestItem.eTestEnable];
                         objBoxFlowDev = Converter.ValueToRaw(boxFlowObject.Item.Type, boxFlowObject.Item.Type.CreateValue(0), true);
 
 

@@ -48,7 +48,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Object {
             // Results from every request on the shared worker arrive here, so the handler filters
             // by procedure type and by the selected object.
             _worker.ResultEvent += new Worker.ResultEventHandler(_worker_ResultEvent);
-            _objectAccessService = (IObjectAccessService)d.GetService(ServiceTypeEnum.ObjectAccessService);
+            _objectAccessService = (IObjectAccessService)d.GetService(ServiceTypeEnum.objectAccess);
             _bacnetDriver = d;
             _driverSettings = _bacnetDriver.DriverSettings();
             _iWatchManager = watchM;

@@ -54,7 +54,5 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel
         eAll,
         eOnPoll,
         eOnSelect,
-        // Members the callers use under these names.
-        eExplore = eAll
     }
 }

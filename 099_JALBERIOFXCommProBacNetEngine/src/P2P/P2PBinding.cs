@@ -39,7 +39,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P
       {
          _client = client;
          _server = server;
-         int id = Convert.ToInt32(eBACnetServicesSupported.READ_PROPERTY_MULTIPLE);
+         int id = Convert.ToInt32(eBACnetServicesSupported.readPropertyMultiple);
          // Throws if the server's service list is shorter than the READ_PROPERTY_MULTIPLE index or
          // its controller is null.
          _rpmSupported = server.ParentController.SupportedServices[id];
@@ -51,7 +51,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P
          _server = server;
          _priority = priority;
          _direction = mode;
-         _rpmSupported = server.ParentController.SupportedServices[Convert.ToInt32(eBACnetServicesSupported.READ_PROPERTY_MULTIPLE)];
+         _rpmSupported = server.ParentController.SupportedServices[Convert.ToInt32(eBACnetServicesSupported.readPropertyMultiple)];
       }
 
       internal P2PBinding(IP2PControllerInfo clientController, List<IP2PControllerInfo> serverControllers, BindingEntry entry)

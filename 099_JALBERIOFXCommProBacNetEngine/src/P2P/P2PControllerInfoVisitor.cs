@@ -64,7 +64,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P
          _p2pcontrollerInfo.NetworkStatus = controller.NetworkStatus;
          // The supported-services bit string becomes a list of bools indexed by service number,
          // later read to check for ReadPropertyMultiple.
-         List<bool> list = CommProConverter.BitStringArrayToList(controller.DeviceObject()[eBACnetPropertyIdentifier.PROTOCOL_SERVICES_SUPPORTED].Value);
+         List<bool> list = CommProConverter.BitStringArrayToList(controller.DeviceObject()[eBACnetPropertyIdentifier.ProtocolServicesSupported].Value);
          _p2pcontrollerInfo.SupportedServices = list;
          IFxController ctl = controller as FxController;
          // Only FxController instances count as Fx and carry a family id.

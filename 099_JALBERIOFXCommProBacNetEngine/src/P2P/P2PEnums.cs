@@ -135,10 +135,6 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P
     {
         Pull,
         Push,
-        // Members the callers use under these names.
-        eRead = Pull,
-        ServerToClient = Pull,
-        ClientToServer = Push
     }
 
     public enum eREJECT_Code

@@ -252,7 +252,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P
                {
                   // Only multi-state client objects get the state-count check; every other type is
                   // accepted for any direction.
-                  if (binding.ClientObject.Type == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE)
+                  if (binding.ClientObject.Type == eBACnetObjectTypes.MSV)
                   {
                      isOk = _CheckNumberOfStates(binding.ClientObject, binding.ServerObject, direction);
                   }
@@ -493,14 +493,14 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P
             {
                foreach (IP2PPropertyInfo propertyInfo in clientObject.Properties)
                {
-                  if (propertyInfo.Id == (int)eBACnetPropertyIdentifier.NUMBER_OF_STATES)
+                  if (propertyInfo.Id == (int)eBACnetPropertyIdentifier.NumberOfStates)
                   {
                      clientCount = int.Parse(propertyInfo.Value);
                   }
                }
                foreach (IP2PPropertyInfo propertyInfo in serverObject.Properties)
                {
-                  if (propertyInfo.Id == (int)eBACnetPropertyIdentifier.NUMBER_OF_STATES)
+                  if (propertyInfo.Id == (int)eBACnetPropertyIdentifier.NumberOfStates)
                   {
                      serverCount = int.Parse(propertyInfo.Value);
                   }
@@ -675,36 +675,36 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P
             _bindingRules = new Dictionary<eBACnetObjectTypes, List<eBACnetPropertyIdentifier>>();
             // Analog Input
             List<eBACnetPropertyIdentifier> properties = new List<eBACnetPropertyIdentifier>();
-            properties.Add(eBACnetPropertyIdentifier.PRESENT_VALUE);
+            properties.Add(eBACnetPropertyIdentifier.PresentValue);
             properties.Add(eBACnetPropertyIdentifier.Units);
-            _bindingRules.Add(eBACnetObjectTypes.OBJECT_ANALOG_INPUT, properties);
+            _bindingRules.Add(eBACnetObjectTypes.AI, properties);
             // Analog Output
             properties = new List<eBACnetPropertyIdentifier>();
-            properties.Add(eBACnetPropertyIdentifier.PRESENT_VALUE);
+            properties.Add(eBACnetPropertyIdentifier.PresentValue);
             properties.Add(eBACnetPropertyIdentifier.Units);
-            _bindingRules.Add(eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT, properties);
+            _bindingRules.Add(eBACnetObjectTypes.AO, properties);
             // Analog Value
             properties = new List<eBACnetPropertyIdentifier>();
-            properties.Add(eBACnetPropertyIdentifier.PRESENT_VALUE);
+            properties.Add(eBACnetPropertyIdentifier.PresentValue);
             properties.Add(eBACnetPropertyIdentifier.Units);
-            _bindingRules.Add(eBACnetObjectTypes.OBJECT_ANALOG_VALUE, properties);
+            _bindingRules.Add(eBACnetObjectTypes.AV, properties);
             // Binary Input
             properties = new List<eBACnetPropertyIdentifier>();
-            properties.Add(eBACnetPropertyIdentifier.PRESENT_VALUE);
-            _bindingRules.Add(eBACnetObjectTypes.OBJECT_BINARY_INPUT, properties);
+            properties.Add(eBACnetPropertyIdentifier.PresentValue);
+            _bindingRules.Add(eBACnetObjectTypes.BI, properties);
             // Binary Output
             properties = new List<eBACnetPropertyIdentifier>();
-            properties.Add(eBACnetPropertyIdentifier.PRESENT_VALUE);
-            _bindingRules.Add(eBACnetObjectTypes.OBJECT_BINARY_OUTPUT, properties);
+            properties.Add(eBACnetPropertyIdentifier.PresentValue);
+            _bindingRules.Add(eBACnetObjectTypes.BO, properties);
             // Binary Value
             properties = new List<eBACnetPropertyIdentifier>();
-            properties.Add(eBACnetPropertyIdentifier.PRESENT_VALUE);
-            _bindingRules.Add(eBACnetObjectTypes.OBJECT_BINARY_VALUE, properties);
+            properties.Add(eBACnetPropertyIdentifier.PresentValue);
+            _bindingRules.Add(eBACnetObjectTypes.BV, properties);
             // Multistate Value
             properties = new List<eBACnetPropertyIdentifier>();
-            properties.Add(eBACnetPropertyIdentifier.PRESENT_VALUE);
-            properties.Add(eBACnetPropertyIdentifier.NUMBER_OF_STATES);
-            _bindingRules.Add(eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE, properties);
+            properties.Add(eBACnetPropertyIdentifier.PresentValue);
+            properties.Add(eBACnetPropertyIdentifier.NumberOfStates);
+            _bindingRules.Add(eBACnetObjectTypes.MSV, properties);
          }
 
 

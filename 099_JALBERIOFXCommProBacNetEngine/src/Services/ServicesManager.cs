@@ -47,13 +47,13 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
             _worker.ResultEvent += new FXCommProBacNet.Engine.AsyncEngine.Worker.ResultEventHandler(_workerCallBack);
             _worker.ProgressBarEvent += new FXCommProBacNet.Engine.AsyncEngine.Worker.ProgressBarEventHandler(_workerProgressBarEvent);
 
-            _readP2PInfosProcedure = new ReadP2PInfosProcedure(d.GetService(JALBERIO.FxCommProBACnet.Driver.BACnetServices.ServiceTypeEnum.ObjectAccess) as IObjectAccessService);
+            _readP2PInfosProcedure = new ReadP2PInfosProcedure(d.GetService(JALBERIO.FxCommProBACnet.Driver.BACnetServices.ServiceTypeEnum.objectAccess) as IObjectAccessService);
             _readP2PInfosProcedure.BindingRules(p2pMn.BindingRules);
 
             _remoteDeviceService = d.GetService(JALBERIO.FxCommProBACnet.Driver.BACnetServices.ServiceTypeEnum.RemoteDeviceManagement)
                 as IRemoteDeviceManagementService;
 
-            _objectAccessService = d.GetService(JALBERIO.FxCommProBACnet.Driver.BACnetServices.ServiceTypeEnum.ObjectAccess)
+            _objectAccessService = d.GetService(JALBERIO.FxCommProBACnet.Driver.BACnetServices.ServiceTypeEnum.objectAccess)
                 as IObjectAccessService;
 
 
@@ -382,7 +382,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
                 // FileReadingError and no device is queried.
                 if (appParam == null)
                 {
-                    c.State = AppCompatibleState.FileReadingError;
+                    c.State = AppCompatibleState.ApplicationError;
                     continue;
                 } //End if
 
@@ -391,7 +391,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
                 deviceParam = _createDeviceCompatibilityParams(c.Controller);
                 if (deviceParam == null)
                 {
-                    c.State = AppCompatibleState.DeviceNotCommunicating;
+                    c.State = AppCompatibleState.DeviceError;
                     continue;
                 } //End if
 
@@ -412,7 +412,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
             IDeviceCompatibilityParams deviceParam = _createDeviceCompatibilityParams(controller);
             if (deviceParam == null)
             {
-                res = AppCompatibleState.DeviceNotCommunicating;
+                res = AppCompatibleState.DeviceError;
             } //End if
             else
             {

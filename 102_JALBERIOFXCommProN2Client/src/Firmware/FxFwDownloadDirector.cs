@@ -37,7 +37,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware
                         }
                         else
                         {
-                            throw new FxFwException(eFxFwExceptionType.KernelMissing);
+                            throw new FxFwException(eFxFwExceptionType.MissingKernelFile);
                         }
                     }
                     break;

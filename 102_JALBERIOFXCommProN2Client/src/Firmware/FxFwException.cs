@@ -16,11 +16,6 @@ namespace JALBERIO.FXCommProN2.Client.Firmware
         MissingBootProtected,
         ProcedureNotAvailable,
         GenericError,
-
-        // Members the callers use under these names.
-        KernelMissing = MissingKernelFile,
-        DisplayCalMissing = MissingDispalyCalibrationFile,
-        ProcedureMissing = ProcedureNotAvailable,
     }
 
     #endregion

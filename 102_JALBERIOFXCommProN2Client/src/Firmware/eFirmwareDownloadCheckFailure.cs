@@ -15,13 +15,5 @@ namespace JALBERIO.FXCommProN2.Client.Firmware
         IOFailure,
         Fw_Version_Too_Old,
         NoDeviceSelected,
-
-        // Members the callers use under these names.
-        DeviceFamilyId = FamilyID_Devices_Mismatch,
-        DeviceCustomerId = CustomerID_Devices_Mismatch,
-        FamilyId = FamilyID_ByteStream_Mismatch,
-        CustomerId = CustomerID_ByteStream_Mismatch,
-        AppError = ApplicationError,
-        IO = IOFailure
     }
 }

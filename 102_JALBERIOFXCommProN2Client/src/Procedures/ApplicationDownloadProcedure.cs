@@ -170,14 +170,14 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
 
                     switch (_CurrentDevice.N2NetworkDevice.PhysicalMedium)
                     {
-                        case N2PhysicalMedium.RS485:
+                        case N2PhysicalMedium.N2oRS485:
                             // Nothing special are needed for this physical medium.
                             break;
                         
                         // This wait loop runs only for SinglePort. It ends when the device runs
                         // again, when it restarted with an error, or when the protection timer
                         // fires.
-                        case N2PhysicalMedium.SinglePort:
+                        case N2PhysicalMedium.N2oNullModem:
                             // Give the device some time to start restarting
                             System.Threading.Thread.Sleep(500);
 
@@ -229,8 +229,8 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
 
                                 // The device is alive again when it is running, or when it has restarted
                                 // reporting an error...
-                                if ((Status.RunMode == N2DeviceStatus.eRunMode.RUN) ||
-                                    ((Status.RunMode == N2DeviceStatus.eRunMode.RESTARTED) && Status.ErrorFlag))
+                                if ((Status.RunMode == N2DeviceStatus.eRunMode.WORKING) ||
+                                    ((Status.RunMode == N2DeviceStatus.eRunMode.INIT) && Status.ErrorFlag))
                                 {
                                     // Stopping the timer also resets the expired flag to false
                                     // before the status event starts its own timer.
@@ -385,14 +385,14 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
 
                     // When the first read already shows RUN, no waiting is needed and the timer
                     // started above is left running.
-                    if (Status.RunMode != N2DeviceStatus.eRunMode.RUN)
+                    if (Status.RunMode != N2DeviceStatus.eRunMode.WORKING)
                     {
                         // Polls with no delay between reads, for up to 60 s.
                         do
                         {
                             Status = _CurrentDevice.N2NetworkDevice.ReadStatus();
                         }
-                        while ((Status.RunMode != N2DeviceStatus.eRunMode.RUN) && !_bProtectionTimerExpired);
+                        while ((Status.RunMode != N2DeviceStatus.eRunMode.WORKING) && !_bProtectionTimerExpired);
 
                         KillProtectionTimer();
                     }

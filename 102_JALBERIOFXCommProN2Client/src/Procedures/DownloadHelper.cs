@@ -373,8 +373,8 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                 try
                 {
                     Status = Device.ReadStatus();
-                    if ((Status.RunMode != N2DeviceStatus.eRunMode.APPLICATION)
-                        && (Status.RunMode != N2DeviceStatus.eRunMode.DOWNLOAD))
+                    if ((Status.RunMode != N2DeviceStatus.eRunMode.BUSY)
+                        && (Status.RunMode != N2DeviceStatus.eRunMode.BUSY))
                         bReadStatusDone = true;
                 }
                 catch

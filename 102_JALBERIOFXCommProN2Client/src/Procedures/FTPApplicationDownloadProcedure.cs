@@ -153,7 +153,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
 
                         switch(_CurrentDevice.N2NetworkDevice.PhysicalMedium)
                         {
-                            case N2PhysicalMedium.Transceiver:
+                            case N2PhysicalMedium.N2oRS485:
                                 // Only on a transceiver is the restart confirmed by polling. The
                                 // device status event is sent here in both the success and failure
                                 // cases.
@@ -167,7 +167,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                                 }
                                 SendDeviceUpdateStatusEvent();
                                 break;
-                            case N2PhysicalMedium.ComLinkLocal:
+                            case N2PhysicalMedium.N2oNullModem:
                                 NetworkUtils.SendChangeOperationMode(_CurrentDevice.N2NetworkDevice, eOperationMode.Initialize);
                                 Thread.Sleep(DIRECT_CONN_WAIT_TIME);
                                 SendOperationStatusEvent(eDownloadingResult.DownloadOperationOK);
@@ -370,9 +370,9 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                     return false;
                 }
             }
-            while ((PingResult.RunMode == N2DeviceStatus.eRunMode.Offline) && (_TimerProtectionElapsed == false));
+            while ((PingResult.RunMode == N2DeviceStatus.eRunMode.IDLE) && (_TimerProtectionElapsed == false));
             _KillProtectionTimer();
-            if((_TimerProtectionElapsed == false) && (PingResult.RunMode != N2DeviceStatus.eRunMode.Offline))
+            if((_TimerProtectionElapsed == false) && (PingResult.RunMode != N2DeviceStatus.eRunMode.IDLE))
             {
                 return true;
             }
@@ -401,7 +401,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                     return false;
                 }
                 // An Unknown run mode with the error flag set is also treated as a restart.
-                if ((PingResult.RunMode == N2DeviceStatus.eRunMode.Configured) || ((PingResult.RunMode == N2DeviceStatus.eRunMode.Unknown) && (PingResult.ErrorFlag == true)))
+                if ((PingResult.RunMode == N2DeviceStatus.eRunMode.WORKING) || ((PingResult.RunMode == N2DeviceStatus.eRunMode.IDLE) && (PingResult.ErrorFlag == true)))
                 {
                     _KillProtectionTimer();
                     return true;

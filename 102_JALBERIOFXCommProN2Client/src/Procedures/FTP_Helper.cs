@@ -134,7 +134,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                 {
                     if (DownloadRequest(FileType, Device))
                     {
-                        if (FileType == eFTPFileType.ZippedApplication)
+                        if (FileType == eFTPFileType.ZippedArea)
                         {
                             // Bytes 6 and 7 of a zipped application hold the customer ID
                             // big-endian, e.g. 0x12, 0x34 gives 0x1234; the stream must be at
@@ -356,7 +356,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
             try
             {
                 // A device already Offline skips the idle switch and goes straight to erase.
-                if (Server.N2DeviceStatus.eRunMode.Offline != Device.Status.RunMode)
+                if (Server.N2DeviceStatus.eRunMode.IDLE != Device.Status.RunMode)
                 {
 					// Set Operation Mode from device to idle
                     if (NetworkUtils.SendChangeOperationMode(Device, eOperationMode.Idle))
@@ -372,7 +372,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                                 KillProtectionTimer();
                                 return false;
                             }
-                        } while (DevState.RunMode != Server.N2DeviceStatus.eRunMode.Offline && !_bProtectionTimeElapsed);
+                        } while (DevState.RunMode != Server.N2DeviceStatus.eRunMode.IDLE && !_bProtectionTimeElapsed);
                         KillProtectionTimer();
                     }
                     else
@@ -746,7 +746,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
         /// </summary>
         private bool IsUploadAllowed(eFTPFileType FileType, eJalberioFileTypeID FileID, Server.Interfaces.IN2NetworkDevice Device)
         {
-            if (Device.Status.RunMode == Server.N2DeviceStatus.eRunMode.Execute)
+            if (Device.Status.RunMode == Server.N2DeviceStatus.eRunMode.WORKING)
             {
                 return true;
             }

@@ -566,13 +566,13 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                     return false;
                 }
             }
-            while (Status.RunMode != N2DeviceStatus.eRunMode.RUN &&
+            while (Status.RunMode != N2DeviceStatus.eRunMode.WORKING &&
                     !_TimerProtectionElapsed);
 
             _KillProtectionTimer();
 
             if (!_TimerProtectionElapsed &&
-                Status.RunMode == N2DeviceStatus.eRunMode.RUN)
+                Status.RunMode == N2DeviceStatus.eRunMode.WORKING)
             {
                 return true;
             }

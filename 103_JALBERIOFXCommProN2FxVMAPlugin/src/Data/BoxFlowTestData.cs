@@ -67,11 +67,6 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.ObjectModel
         eOneWay = 0,
         eTwoWays = 1,
 
-        ONE_WAY = eOneWay,
-        ONE = eOneWay,
-        Disable = eOneWay,
-        TWO_WAYS = eTwoWays,
-        Enable = eTwoWays
     }
 
     /// <summary>
@@ -82,8 +77,6 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.ObjectModel
         Open = 0,
         Close = 1,
 
-        FromOpeningPosition = Open,
-        FreeStroke = Close
     }
 
     public enum BoxFlowTestStatus

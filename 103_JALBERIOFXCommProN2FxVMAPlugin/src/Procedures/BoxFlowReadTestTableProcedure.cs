@@ -199,7 +199,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.Procedures
                             // Any enum state value above 0 means Enable; 0 or below means Disable.
                             dev.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis =
                                 ((INameValueCouple<int, string>)((IEnumValue)input.Item.Value).ToState()).Value > 0 ?
-                                ObjectModel.TestHysteresis.Enable : ObjectModel.TestHysteresis.Disable;
+                                ObjectModel.TestHysteresis.eTwoWays : ObjectModel.TestHysteresis.eOneWay;
                             break;
                         case "StartingMode":
                             StartingMode = true;
@@ -207,7 +207,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.Procedures
                             // FromOpeningPosition.
                             dev.IBoxFlowTestObjects[0].BoxFlowTestParams.StartingMode =
                                 ((INameValueCouple<int, string>)((IEnumValue)input.Item.Value).ToState()).Value > 0 ?
-                                ActuatorStartingMode.FreeStroke : ActuatorStartingMode.FromOpeningPosition;
+                                ActuatorStartingMode.Close : ActuatorStartingMode.Open;
                             break;
                         case "SettlingTime":
                             SettlingTime = true;

@@ -344,8 +344,8 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.UI
             this.osProgress.NormalImage = global::JALBERIO.FxCommProN2.FxVMAPlugin.Properties.Resources.Blue_Gray;
             this.osProgress.PointImage = global::JALBERIO.FxCommProN2.FxVMAPlugin.Properties.Resources.Blue_Ball;
             this.osProgress.Position = 5;
-            this.osProgress.ProgressStyle = JALBERIO.UI.UserControls.NeverEndProgressBar.OSProgressStyleConstants.esNormal;
-            this.osProgress.ProgressType = JALBERIO.UI.UserControls.NeverEndProgressBar.OSProgressTypeConstants.tcHorizontal;
+            this.osProgress.ProgressStyle = JALBERIO.UI.UserControls.NeverEndProgressBar.OSProgressStyleConstants.Continuous;
+            this.osProgress.ProgressType = JALBERIO.UI.UserControls.NeverEndProgressBar.OSProgressTypeConstants.Graphic;
             this.osProgress.Size = new System.Drawing.Size(353, 18);
             this.osProgress.TabIndex = 3;
             // 

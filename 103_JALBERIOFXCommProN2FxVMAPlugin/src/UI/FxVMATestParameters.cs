@@ -98,7 +98,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.UI
             {
                 if (device.ToBeTested)
                 {
-                    this._cmbTestType.SelectedIndex = device.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis == TestHysteresis.ONE_WAY ? 0 : 1;
+                    this._cmbTestType.SelectedIndex = device.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis == TestHysteresis.eOneWay ? 0 : 1;
                     maxSteps = device.IBoxFlowTestObjects[0].BoxFlowTestParams.TestSteps > maxSteps ? device.IBoxFlowTestObjects[0].BoxFlowTestParams.TestSteps : maxSteps;
                     refLongestStrokeTime = (int) Convert.ToInt32(device.IBoxFlowTestObjects[0].BoxFlowTestParams.EffStrokeTime);
                     longestStroke = longestStroke < refLongestStrokeTime ? refLongestStrokeTime : longestStroke;
@@ -147,7 +147,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.UI
                     // parameters, so both hold the chosen settings.
                     device.IBoxFlowTestObjects[0].BoxFlowTestParams.TestSteps = Convert.ToInt32(this._cmbTestSteps.SelectedItem);
                     device.IBoxFlowTestObjects[0].BoxFlowTestParams.TestStrokeTime = Convert.ToSingle(this._txtTestStrokeTime.Text);
-                    device.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis = this._cmbTestType.SelectedIndex == 0 ? TestHysteresis.ONE_WAY : TestHysteresis.TWO_WAYS;
+                    device.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis = this._cmbTestType.SelectedIndex == 0 ? TestHysteresis.eOneWay : TestHysteresis.eTwoWays;
                 }
             }
 

@@ -13,11 +13,6 @@ namespace JALBERIO.FXCommProN2.Server.Interfaces
         BufferLength_256 = 2,
         BufferLength_512 = 3,
         Unknown = 255,
-        BuffLen_32 = BufferLength_32,
-        BuffLen_128 = BufferLength_128,
-        BuffLen_256 = BufferLength_256,
-        BuffLen_512 = BufferLength_512,
-        standardLenght = BufferLength_32
     };
     
     /// <summary>
@@ -32,7 +27,6 @@ namespace JALBERIO.FXCommProN2.Server.Interfaces
         BaudRate_76800 = 3,
         BaudRate_115600 = 4,
         Unknown = 255,
-        MaxCount = Unknown
     };
 
     /// <summary>

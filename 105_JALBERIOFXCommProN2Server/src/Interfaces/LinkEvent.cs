@@ -7,7 +7,5 @@ namespace JALBERIO.FXCommProN2.Server.Interfaces
     {
         LINK_DROPPED     = 0,
         DATA_AVAILABLE   = 1,
-        INT_DCD          = LINK_DROPPED,
-        INT_CHAR_RECEIVED = DATA_AVAILABLE
     }
 }

@@ -12,16 +12,6 @@ namespace JALBERIO.FXCommProN2.Server.Interfaces
 
         // Members the callers use under these names: the PC as master on the bus, the direct
         // (">HELO" gateway) link to one controller, the dial-up line.
-        NONE = N2oRS485,
-        RS485 = N2oRS485,
-        Directed = N2oRS485,
-        Transceiver = N2oRS485,
-        DIRECT = N2oNullModem,
-        IP = N2oNullModem,
-        SinglePort = N2oNullModem,
-        ComLinkLocal = N2oNullModem,
-        MODEM = N2oDialUpModem,
-        Switched = N2oDialUpModem,
         DirectConnectPort = 3
     }
 }

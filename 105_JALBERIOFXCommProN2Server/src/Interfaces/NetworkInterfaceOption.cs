@@ -10,6 +10,5 @@ namespace JALBERIO.FXCommProN2.Server.Interfaces
 	{	
 		DIAL_UP          = 1,
 		IS_CONNECTED     = 2,
-		N2InterfaceConnected = IS_CONNECTED
 	}
 }

@@ -31,10 +31,9 @@ namespace JALBERIO.FXCommProN2.UI.FirmwareRecovery
             Utils.SetFormControlTextFromResx(_rsM, this, this.lblFileFw);
             Utils.SetFormControlTextFromResx(_rsM, this, this.btStart);
             Utils.SetFormControlTextFromResx(_rsM, this, this.btCancel);
-            // The enum names most families twice (aliases): each is listed once.
             foreach (eFwDeviceFamily family in Enum.GetValues(typeof(eFwDeviceFamily)))
             {
-                if (family != eFwDeviceFamily.eFX_Family_Unknown && !Utils.IsMui(family) && !this.cbDeviceType.Items.Contains(family))
+                if (family != eFwDeviceFamily.eFX_Family_Unknown && !Utils.IsMui(family))
                     this.cbDeviceType.Items.Add(family);
             }
             this.cbDeviceType.Format += new ListControlConvertEventHandler(cbDeviceType_Format);

@@ -250,7 +250,7 @@ namespace JALBERIO.FXCommProN2.UI.RemoteDisplayConnection
                         _client.StopWatchPolling();
                     }
                     FwDwn.Update(_networkDevice);
-                    _DelegateStatus(eFirmwareDownloadingResult.Completed);
+                    _DelegateStatus(eFirmwareDownloadingResult.DownloadOperationOK);
                     _downloadTerminated = true;
                     // Turns Start into an enabled OK button and re-enables the close button.
                     _SetFinalStatus();
@@ -259,11 +259,11 @@ namespace JALBERIO.FXCommProN2.UI.RemoteDisplayConnection
                 {
                     switch (ex.ExceptionType)
                     {
-                        case eFxFwExceptionType.KernelMissing:
+                        case eFxFwExceptionType.MissingKernelFile:
                             _AddHistory(eFirmwareDownloadingResult.Aborted, _ML_KernelMissing);
                             MessageBox.Show(_ML_KernelMissing, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
                             break;
-                        case eFxFwExceptionType.ProcedureMissing:
+                        case eFxFwExceptionType.ProcedureNotAvailable:
                             _AddHistory(eFirmwareDownloadingResult.Aborted, _ML_ProcedureMissing);
                             MessageBox.Show(_ML_ProcedureMissing, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
                             break;
@@ -413,7 +413,7 @@ namespace JALBERIO.FXCommProN2.UI.RemoteDisplayConnection
                 case eFirmwareDownloadingResult.Init:
                     msg = Utils.GetGenericConstFromResx(_rsm, eFxFwDwnProgressStateResx.Init.ToString());
                     break;
-                case eFirmwareDownloadingResult.Restarting:
+                case eFirmwareDownloadingResult.DeviceRestarting:
                     msg = Utils.GetGenericConstFromResx(_rsm, eFxFwDwnProgressStateResx.Restarting.ToString());
                     break;
                 case eFirmwareDownloadingResult.StartingDevice:
@@ -455,7 +455,7 @@ namespace JALBERIO.FXCommProN2.UI.RemoteDisplayConnection
                 case eFirmwareDownloadingResult.Ready:                    
                     msg = Utils.GetGenericConstFromResx(_rsm, eFxFwDwnProgressStateResx.Ready.ToString());
                     break;
-                case eFirmwareDownloadingResult.Completed:
+                case eFirmwareDownloadingResult.DownloadOperationOK:
                     msg = Utils.GetGenericConstFromResx(_rsm, eFxFwDwnProgressStateResx.Completed.ToString());
                     break;
                 case eFirmwareDownloadingResult.Aborted:

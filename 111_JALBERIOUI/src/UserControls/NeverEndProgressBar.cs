@@ -18,9 +18,6 @@ namespace JALBERIO.UI.UserControls
         {
             Continuous = 0,
             LeftAndRight = 1,
-            oprsNormalAutomatic = Continuous,
-            esNormal = Continuous,
-            Marquee = Continuous
         }
 
         /// <summary>
@@ -30,9 +27,6 @@ namespace JALBERIO.UI.UserControls
         {
             Graphic = 0,
             Smooth = 1,
-            GraphicType = Graphic,
-            oprtHorizzontalProgress = Graphic,
-            tcHorizontal = Graphic
         }
 
         private const int K_TIMER_INTERVAL = 40;

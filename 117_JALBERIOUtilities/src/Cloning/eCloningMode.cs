@@ -8,12 +8,5 @@ namespace JALBERIO.Utilities.Cloning
     {
         Deep,
         Shallow,
-        DEEP = Deep,
-        SHALLOW = Shallow,
-        ContentCloning = Deep,
-        BY_VALUE_CLONING = Deep,
-        ShallowContained = Deep,
-        Deeper = Deep,
-        ReferenceCloning = Shallow
     }
 }

@@ -21,7 +21,7 @@ namespace JALBERIO.FX.LONFileInfo
             // A failed read or a length other than 14 throws, so the return value is always 0 when
             // the method completes.
             JALBERIO.Common.LongOperationResult result = device.blockingRandomFTPRead(0xFFEA, 0x00, 14, out fileBytes);
-            if ((result != JALBERIO.Common.LongOperationResult.Success) ||
+            if ((result != JALBERIO.Common.LongOperationResult.SUCCESS) ||
                 (fileBytes == null) ||
                 (fileBytes.Length != 14))
                 throw new DownloadException(-1, "HWMODEL file length corrupted!");

@@ -78,17 +78,17 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
             } else if (prop.BACnetPropertyIdentifier == 81) {// out of service
                 bacnetRow = _buildOutOfServiceRowData(prop);
 
-            } else if (prop.BACnetPropertyIdentifier == (byte)eBACnetPropertyIdentifier.PRESENT_VALUE) {
+            } else if (prop.BACnetPropertyIdentifier == (byte)eBACnetPropertyIdentifier.PresentValue) {
                 // The present-value editor depends on object type: multi-state uses state texts,
                 // binary uses inactive/active texts, calendar uses false/true, and the rest stay
                 // plain.
-                if (_commProObj.Type() == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE) {
+                if (_commProObj.Type() == eBACnetObjectTypes.MSV) {
                     bacnetRow = _buildEnumMSRowData(prop);
-                } else if (_commProObj.Type() == eBACnetObjectTypes.OBJECT_BINARY_VALUE ||
-                           _commProObj.Type() == eBACnetObjectTypes.OBJECT_BINARY_INPUT ||
-                           _commProObj.Type() == eBACnetObjectTypes.OBJECT_BINARY_OUTPUT) {
+                } else if (_commProObj.Type() == eBACnetObjectTypes.BV ||
+                           _commProObj.Type() == eBACnetObjectTypes.BI ||
+                           _commProObj.Type() == eBACnetObjectTypes.BO) {
                     bacnetRow = _buildEnumBinaryRowData(prop);
-                } else if (_commProObj.Type() == eBACnetObjectTypes.OBJECT_CALENDAR) {
+                } else if (_commProObj.Type() == eBACnetObjectTypes.Calendar) {
                     bacnetRow = _buildEnumBooleanRowData(prop);
                 } else {
                     bacnetRow = _buildRowData(prop);
@@ -103,25 +103,25 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
 
             } else if (prop.BACnetPropertyIdentifier == 87) {// priority array
                 // A priority array on a type not listed gets a single plain row with no children.
-                if (_commProObj.Type() == eBACnetObjectTypes.OBJECT_ANALOG_INPUT ||
-                    _commProObj.Type() == eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT ||
-                    _commProObj.Type() == eBACnetObjectTypes.OBJECT_ANALOG_VALUE) {
+                if (_commProObj.Type() == eBACnetObjectTypes.AI ||
+                    _commProObj.Type() == eBACnetObjectTypes.AO ||
+                    _commProObj.Type() == eBACnetObjectTypes.AV) {
                     bacnetRow = _buildPriorityArrayAVRowData(prop);
-                } else if (_commProObj.Type() == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE) { 
+                } else if (_commProObj.Type() == eBACnetObjectTypes.MSV) { 
                     bacnetRow = _buildPriorityArrayMultiStateRowData(prop);
-                } else if (_commProObj.Type() == eBACnetObjectTypes.OBJECT_BINARY_VALUE ||
-                           _commProObj.Type() == eBACnetObjectTypes.OBJECT_BINARY_OUTPUT ||
-                           _commProObj.Type() == eBACnetObjectTypes.OBJECT_BINARY_INPUT) { 
+                } else if (_commProObj.Type() == eBACnetObjectTypes.BV ||
+                           _commProObj.Type() == eBACnetObjectTypes.BO ||
+                           _commProObj.Type() == eBACnetObjectTypes.BI) { 
                     bacnetRow = _buildPriorityArrayBinaryRowData(prop);
                 } else {
                     bacnetRow = _buildRowData(prop);
                 }
 
             } else if (prop.BACnetPropertyIdentifier == 104) {//polarity
-                if (_commProObj.Type() == eBACnetObjectTypes.OBJECT_BINARY_VALUE ||
-                    _commProObj.Type() == eBACnetObjectTypes.OBJECT_BINARY_OUTPUT) { 
+                if (_commProObj.Type() == eBACnetObjectTypes.BV ||
+                    _commProObj.Type() == eBACnetObjectTypes.BO) { 
                     bacnetRow = _buildEnumBinaryRowData(prop);
-                } else if (_commProObj.Type() == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE) { 
+                } else if (_commProObj.Type() == eBACnetObjectTypes.MSV) { 
                     bacnetRow = _buildEnumMSRowData(prop);
                 } else {
                     bacnetRow = _buildRowData(prop);
@@ -411,10 +411,10 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
             // gives "Off", "2", "Auto". NUMBER_OF_STATES 3 gives "1", "2", "3", and 0 gives an
             // empty list. A non-numeric value throws FormatException, and a negative one throws
             // OverflowException when the array is sized.
-            if (icommProObj[eBACnetPropertyIdentifier.STATE_TEXT].CommissioningQualifiers.IsSupported) {
-                propNames = icommProObj[eBACnetPropertyIdentifier.STATE_TEXT].Value.Split(',');
-            } else if (icommProObj[eBACnetPropertyIdentifier.NUMBER_OF_STATES].CommissioningQualifiers.IsSupported) {
-                NbrOfStates = Convert.ToInt32(icommProObj[eBACnetPropertyIdentifier.NUMBER_OF_STATES].Value);
+            if (icommProObj[eBACnetPropertyIdentifier.StateText].CommissioningQualifiers.IsSupported) {
+                propNames = icommProObj[eBACnetPropertyIdentifier.StateText].Value.Split(',');
+            } else if (icommProObj[eBACnetPropertyIdentifier.NumberOfStates].CommissioningQualifiers.IsSupported) {
+                NbrOfStates = Convert.ToInt32(icommProObj[eBACnetPropertyIdentifier.NumberOfStates].Value);
                 propNames = new string[NbrOfStates];
                 for (int i = 0; i < NbrOfStates; i++) {
                     int j = i + 1;

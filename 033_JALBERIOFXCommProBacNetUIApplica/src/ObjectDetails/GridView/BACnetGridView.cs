@@ -212,12 +212,12 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
                 // false.
                 switch (_selectedBacNetObejct.Type())
                 {
-                    case eBACnetObjectTypes.OBJECT_ANALOG_INPUT:
-                    case eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT:
-                    case eBACnetObjectTypes.OBJECT_ANALOG_VALUE:
-                    case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT:
-                    case eBACnetObjectTypes.OBJECT_BINARY_VALUE:
-                    case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE:
+                    case eBACnetObjectTypes.AI:
+                    case eBACnetObjectTypes.AO:
+                    case eBACnetObjectTypes.AV:
+                    case eBACnetObjectTypes.BO:
+                    case eBACnetObjectTypes.BV:
+                    case eBACnetObjectTypes.MSV:
                         showMenu = true;
                         break;
 

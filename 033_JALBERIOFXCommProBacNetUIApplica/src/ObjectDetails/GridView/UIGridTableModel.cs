@@ -328,15 +328,15 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
         private DataGridViewNumericCell _makePresentValueCell(ICommProObject obj)
         {
             DataGridViewNumericCell cell = null;
-            if (obj.Type() == eBACnetObjectTypes.OBJECT_ANALOG_INPUT ||
-                obj.Type() == eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT ||
-                obj.Type() == eBACnetObjectTypes.OBJECT_ANALOG_VALUE)
+            if (obj.Type() == eBACnetObjectTypes.AI ||
+                obj.Type() == eBACnetObjectTypes.AO ||
+                obj.Type() == eBACnetObjectTypes.AV)
             {
                 cell = new DataGridViewNumericCell(typeof(float));
                 cell.MinimumValue = float.MinValue;
                 cell.MaximumValue = float.MaxValue;
             }
-            else if (obj.Type() == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE)
+            else if (obj.Type() == eBACnetObjectTypes.MSV)
             {
                 cell = new DataGridViewNumericCell(typeof(uint));
                 cell.MinimumValue = 0;
@@ -344,7 +344,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
                 // number throws here.
                 cell.MaximumValue = Convert.ToUInt32(obj[eBACnetPropertyIdentifier.NumberOfStates].Value)  ;
             }
-            else if (obj.Type() == eBACnetObjectTypes.OBJECT_BINARY_VALUE)
+            else if (obj.Type() == eBACnetObjectTypes.BV)
             {
                 cell = new DataGridViewNumericCell(typeof(uint));
                 cell.MinimumValue = 0;

@@ -108,8 +108,6 @@ namespace JALBERIO.Common.Application
         JCIXL = 7,
         WCIIaSsc5XP = 8,
         Apd = 9,
-        Partial = WCIIaSsc5XP,
-        Xml = WCIIaSsc5XP,
     }
 
     #endregion Parsing services
@@ -160,27 +158,9 @@ namespace JALBERIO.Common.Application
         DistribLocalLink = 0x001A,
 
         // Members the callers use under these names.
-        rtConstSNVT = NVISupply,
-        rtVariable = OutputSupply,
-        rtConstSCPT = CPSupply,
-        rtCallCustomObject = DistribStructSupply,
-        rtStoredReference = DistribArraySupply,
-        rtBitField = DistribNVSupply,
-        rtRelBitField = DistribCPSupply,
-        rtVariantBitField = DistribLocalLink,
         rtNot_Available = 0x0000,
         rtPersistantConstSNVT = 0x0004,
         rtPersistantConstSCPT = 0x0005,
-        DISPLAY_FORMAT = NVISupply,
-        PERMANENT_DISPLAY_FORMAT = CPSupply,
-        APPOBJECT_FORMAT = OutputSupply,
-        Output = OutputSupply,
-        InputDI = NVISupply,
-        InputPI = CPSupply,
-        DISTRIBUTED_FORMAT = DistribNVSupply,
-        PERMANENT_DISTRIBUTED_FORMAT = DistribCPSupply,
-        ARRAY_FORMAT = DistribArraySupply,
-        STRUCT_FORMAT = DistribStructSupply,
     }
 
     public interface IApplicationElementsFactory
@@ -317,10 +297,6 @@ namespace JALBERIO.Common.Application
     {
         ServiceParameter,
         TrendParameter,
-
-        // Members the callers use under these names.
-        APPLICATION = ServiceParameter,
-        READONLYTRENDS = TrendParameter,
     }
 
     /// <summary>
@@ -355,14 +331,6 @@ namespace JALBERIO.Common.Application
         AppObjectOutputs = 1 << 1,
         AppObjectAttributes = 1 << 2,
         All = AppObjectInputs | AppObjectOutputs | AppObjectAttributes,
-
-        // Members the callers use under these names.
-        fxlocalbusObjects = All,
-        IndirectReference = All,
-        Trends = All,
-        Inputs = AppObjectInputs,
-        Outputs = AppObjectOutputs,
-        Attributes = AppObjectAttributes,
     }
     /// <summary>
     /// Profile 
@@ -612,16 +580,6 @@ namespace JALBERIO.Common.Application.Compiler
         /// Xml format
         /// </summary>
         Xml,
-
-        // Members the callers use under these names.
-        TEXT = Txt,
-        XML = Xml,
-        Textual = Txt,
-        TEXTUAL_FORMAT = Txt,
-        Text = Txt,
-        TEXTUAL = Txt,
-        TXT = Txt,
-        eXML = Xml,
     }
 
     /// <summary>
@@ -688,7 +646,6 @@ namespace JALBERIO.Common.Application.Compiler
         // Members the callers use under these names.
         DEVICE_APPLICATION = 62,
         TOTALIZE_LOG_DISCOVERY = 63,
-        COMMISSIONING = Commissioning,
         N2_ROUTING_TABLE = 64,
         ROUTING_TABLE = 65,
         NETWORK_CONFIGURATION_TABLE = 66,
@@ -816,11 +773,6 @@ namespace JALBERIO.Common.Application.Compiler
         Common_Configuration_Parameters = 43,
         FlashGlobalArea = 44,
         GlobalVariableEeprom = 45,
-        FlashServicesArea = SmsFixedDataArea,
-        FlashHwResourcesArea = HwResourcesFixed,
-        VariableHwResourcesEeprom = HwResourcesVariable,
-        FlashBACnetArea = BACnetObjects,
-        VariableBACnetEeprom = BACnetSvcList,
         FlashDisplayLocalArea = 51,
         VariableDisplayLocalEeprom = 52,
         FlashDisplayRemoteArea = 53,
@@ -889,15 +841,11 @@ namespace JALBERIO.Common.Application.Compiler
         DISTRIBUTED_CONTROLLER_AREA = 116,
         FORMATTED_DISPLAY_AREA = 117,
         HEADER_AREA = 118,
-        DISTRIBUTED_HEADER_AREA = DistributedHeader,
         COMMON_VARIABLE_AREA = 119,
         COMMON_FIXED_AREA = 120,
         COMMON_DESCRIPTORS_AREA = 121,
         EXPOSED_DISPLAY_AREA = 122,
         DISPLAY_AREA = 123,
-        FlashTrendsArea = TrendsFixedArea,
-        VariableTrendsEeprom = TrendsVariableArea,
-        VariableServicesEeprom = SmsVariableDataArea,
         FlashN2ObjectsArea = 124,
         BarcodeArea = 125,
     }
@@ -1006,23 +954,11 @@ namespace JALBERIO.Common.Application.Compiler
         _EXOBJ = 1004,
         _PGOBJ = 1005,
         END_OF_LIST = 1006,
-        HEADER_OF_APPLICATION = Header,
-        BAS_CONFIG_SECTION = Pointers,
         SLAVE_APPLICATION_TABLE = 1009,
-        OBJECT_TABLE = Objects,
-        NV_DEFINITION_TABLE = NV,
-        CP_DEFINITION_TABLE = CP,
-        N2_POINTS_TABLE = N2,
-        LON_TABLE = LON,
-        CP_VALUES_TABLE = CPValues,
         MC_SLAVES_DISPLAYS_TABLE = 1015,
         N2_TABLE_EXTENDED = 1016,
         MODULATING_CONTROL_APPLICATION = 1017,
         RESOURCE_TABLE = 1018,
-        EVENTS_TABLE = Events,
-        BACNET_TABLE = BACnet,
-        TRENDS_TABLE = Trends,
-        WEB_TABLE = Web,
         Current = 1019,
         FlashN2ObjectsTable = 1020,
         FlashFixedEeprom = 1021,
@@ -1034,13 +970,11 @@ namespace JALBERIO.Common.Application.Compiler
         NvsEvents = 1027,
         NvsStrings = 1028,
         N2MapTableExtra = 1029,
-        BacnetTable = BACnet,
         HwRessReferences = 1030,
         SmsNotifications = 1031,
         FaxNotifications = 1032,
         MailNotifications = 1033,
         PrinterNotifications = 1034,
-        E_DB_N2IDTABLE = N2,
         E_DB_LONIDTABLE = 1036,
         E_DB_ITEMS = 1037,
         E_DB_REFERENCESTABLE = 1038,
@@ -1071,32 +1005,24 @@ namespace JALBERIO.Common.Application.Compiler
         Defaulttable = 1063,
         TrendsDescriptorTable = 1064,
         TrendVariableInfo = 1065,
-        TrendsStrings = Trends_Strings,
-        TrendsEventNotification = Trends_EventNotification,
-        _Objects_Table = Objects,
         DistributedResourceHeader = 1066,
         DistributedResourceFixedSizeAreas = 1067,
         DistributedResourceVariableAreas = 1068,
         ResourcesReferences = 1069,
-        _NVs_Table = NV,
         ArrayStructMap = 1071,
-        LONTable = LON,
         CPValues = 1072,
         TABLE_DEVICEADDR = 1073,
         SharedStringsTable = 1074,
         TrendsDescriptorsOffset = 1075,
         TrendStartStopConditions = 1076,
-        _N2_Table = N2,
         _N2_Extended_Table = 1077,
         TABLE_SEGMENT_PROCESS = 1078,
         BACnetObjs = 1079,
-        CPDescriptors = CP,
         TABLE_CROSSREFERENCE = 1081,
         GlobalObject = 1082,
         Struct = 1083,
         NV = 1084,
         CP = 1085,
-        Lon = LON,
         ExtendedN2 = 1086,
         HeaderDatabase = 1087,
         CHK = 1088,
@@ -1158,8 +1084,6 @@ namespace JALBERIO.Common.Application.Compiler
         DF_EXTENDED = 1144,
         DCP_N2_TABLE = 1145,
         HEADER_IDENTIFIER_TABLE = 1146,
-        POINTERS_TABLE = Pointers,
-        OBJECTS_TABLE = Objects,
         NONE = 1147,
         Descriptor = 1148,
         MCApplication = 1149,
@@ -1170,7 +1094,6 @@ namespace JALBERIO.Common.Application.Compiler
         Alarms = 1154,
         EventMessages = 1155,
         EventsExtended = 1156,
-        TrendsHeader = Trends_Header,
         TrendsChannels = 1157,
         TrendsIndex = 1158,
         TrendsBuffer = 1159,
@@ -1217,12 +1140,6 @@ namespace JALBERIO.Common.Application.Compiler
         Flow1SharedSource,
         Flow2SharedSource,
         ExhaustFlowSharedSource,
-
-        // Members the callers use under these names.
-        None = Invalid,
-        Flow_1 = Flow1SharedSource,
-        Flow_2 = Flow2SharedSource,
-        ExhaustFlow = ExhaustFlowSharedSource,
     }
 
     public enum eResultFormat : int
@@ -1232,7 +1149,6 @@ namespace JALBERIO.Common.Application.Compiler
 
         // Members the callers use under these names.
         DB = 2,
-        FW = FwDatabase,
     }
     #endregion Enum & Struct
 

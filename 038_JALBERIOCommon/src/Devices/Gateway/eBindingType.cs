@@ -15,19 +15,5 @@ namespace JALBERIO.Common.Devices.Gateway
         IN,
         OUT,
         ATT,
-
-        // Members the callers use under these names.
-        bbInput = IN,
-        bbOutput = OUT,
-        bbAttribute = ATT,
-        INP_BINDING = IN,
-        OUT_BINDING = OUT,
-        ATT_BINDING = ATT,
-        Input = IN,
-        Output = OUT,
-        Variable = ATT,
-        PollingReadBinding = OUT,
-        WriteBinding = ATT,
-        ReadBinding = IN,
     }
 }

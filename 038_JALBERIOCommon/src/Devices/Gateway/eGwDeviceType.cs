@@ -15,11 +15,6 @@ namespace JALBERIO.Common.Devices.Gateway
         Sys91,
 
         // Members the callers use under these names.
-        eN2Gw = N2Open,
-        eStargate = Sys91,
-        N2 = N2Open,
-        SYS91 = Sys91,
-        GW_N2 = N2Open,
         NoDevice = 6,
         BACnet = 7,
     }

@@ -8,9 +8,5 @@ namespace JALBERIO.Common.Displays.Compilers
         None = 0x00,
         Ascii = 0x02,
         Unicode = 0x04,
-
-        // Members the callers use under these names.
-        ASCII = Ascii,
-        AzBCDText = Ascii,
     }
 }

@@ -18,6 +18,5 @@ namespace JALBERIO.Common.Displays.Events
 
         // Members the callers use under these names.
         None = 5,
-        StatesBased = StateName,
     }
 }

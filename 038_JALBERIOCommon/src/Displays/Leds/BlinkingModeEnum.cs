@@ -9,11 +9,5 @@ namespace JALBERIO.Common.Displays.Leds
         Slow  = 0x02,
         Fast  = 0x03,
         On    = 0x04,
-
-        // Members the callers use under these names.
-        STATIC = On,
-        NO_BLINKING = Off,
-        ON = On,
-        BLINKFAST = Fast,
     }
 }

@@ -26,7 +26,6 @@ namespace JALBERIO.Common.Displays.Pages
          // Members the callers use under these names.
          TREND_LOGS_MENU = 18,
          TREND_ACTIVATIONS_MENU = 19,
-         HOME = Home,
          CALENDAR_SCHEDULER_PAGE = 20,
          ON_OFF_SCHEDULER_PAGE = 21,
          WEEK_SCHEDULER_PAGE = 22,
@@ -66,7 +65,5 @@ namespace JALBERIO.Common.Displays.Pages
          BACNET_STAT_PAGE = 56,
          SCHEDULE_PAGE = 57,
          EXCEPTION_PAGE = 58,
-         Menu = MENU_PAGE,
-         Standard = Normal,
     }
 } // End of namespace JALBERIO.Common.Displays.Pages

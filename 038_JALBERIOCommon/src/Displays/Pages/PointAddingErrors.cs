@@ -33,7 +33,6 @@ namespace JALBERIO.Common.Displays.Pages
         MAX_N1_POINTS_REACHED = 262144,
         MAX_N2_POINTS_REACHED = 524288,
         MAX_N4_POINTS_REACHED = 1048576,
-        POINT_OVERLAPPED = PointOverlapped,
         NoRoom = 2097152,
         TooMuchPoints = 4194304,
         AlreadyExists = 8388608,
@@ -44,14 +43,5 @@ namespace JALBERIO.Common.Displays.Pages
         ReadOnly = 268435456,
         ElementMaxNbrReached = 536870912,
         NotAllowed = 1073741824,
-        RowError = TheRowIsInUse,
-        LocationError = PointOutOfPage,
-        AlreadyExistingError = PointOverlapped,
-        FPError = TooManyFloatPoint,
-        LogicError = TooManyLogicPoint,
-        N1Error = TooManyN1Point,
-        N2Error = TooManyN2Point,
-        N4Error = TooManyN4Point,
-        SNVTTypeError = UnsupportedSNVT,
     }
 } //End of PointAddingErrors enum...

@@ -15,7 +15,6 @@ namespace JALBERIO.Common.Displays.Points
         // Members the callers use under these names.
         eMeasureSystem = 6,
         SystemGroup = 7,
-        None = NoCategory,
     }
 
 }

@@ -7,9 +7,5 @@ namespace JALBERIO.Common.Displays.Points
     {
         Primary,
         Secondary,
-
-        // Members the callers use under these names.
-        primary = Primary,
-        secondary = Secondary,
     }
 }

@@ -42,14 +42,5 @@ namespace JALBERIO.Common.Displays.Points
         ReadOnly = 65536,
         ElementMaxNbrReached = 131072,
         NotAllowed = 262144,
-        FPError = ExceedingFloatLimits,
-        LogicError = ExceedingLogicLimits,
-        N1Error = ExceedingN1Limits,
-        N2Error = ExceedingN2Limits,
-        N4Error = ExceedingN4Limits,
-        RowError = ExceedingNumberOfPointsOnPage,
-        PageRowError = ExceedingPageRowLimits,
-        SNVTTypeError = UnsupportedSNVT,
-        OverlappingError = OvelappingPoints,
     }
 }

@@ -7,9 +7,5 @@ namespace JALBERIO.Common.Network.LON
     {
         Standard,
         Extended,
-
-        // Members the callers use under these names.
-        CROSS_TABLE_LIMITED = Standard,
-        CROSS_TABLE_EXTENDED = Extended,
     }
 }

@@ -15,7 +15,5 @@ namespace JALBERIO.Common.Network.LON
 
         // Members the callers use under these names.
         INVALID,
-        MDL15 = MasterDisplay,
-        FX_GENERIC = FXGeneric,
     }
 }

@@ -10,8 +10,6 @@ namespace JALBERIO.Common.Network.LON
         BackwardCompatibility,
 
         // Members the callers use under these names.
-        FunctionalBlock = FastMap,
-        Backwards = BackwardCompatibility,
         LogicConfig = 5,
         unknown = 6,
         ecOnline = 7,

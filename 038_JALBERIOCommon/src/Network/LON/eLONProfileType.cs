@@ -11,19 +11,7 @@ namespace JALBERIO.Common.Network.LON
         BackwardCompatibility,
 
         // Members the callers use under these names.
-        COMMISSIONED = BackwardCompatibility,
-        BakwardWithRoomConle = BackwardCompatibility,
-        LC = FixedMap,
-        FASTMAP = FastMap,
-        FIXEDMAP = FixedMap,
         Dynamic = 6,
-        Fixed = FastMap,
-        FixedMaps = FixedMap,
-        BackwardCompatility = BackwardCompatibility,
         ACTIVE = 10,
-        LONMarkDevice = FastMap,
-        LON = FastMap,
-        MNL = FixedMap,
-        MNLOnly = BackwardCompatibility,
     }
 }

@@ -21,10 +21,8 @@ namespace JALBERIO.Common.Network.LON
         ecSubNetworkNode = 15,
         SNVT = 16,
         Configuration = 17,
-        LocalDevice = UserSPID,
         CP_SCOP_GENERAL = 19,
         CP_SCOP_INODE = 20,
         Public = 21,
-        Global = Standard,
     }
 }

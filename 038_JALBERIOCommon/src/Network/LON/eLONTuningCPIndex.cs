@@ -13,8 +13,5 @@ namespace JALBERIO.Common.Network.LON
         // Members the callers use under these names.
         ecOutsideAirTemp = 53,
         ecAverageOutdoorAirTemp = 54,
-        CPINX_SEND_HEARTBEAT = SendHeartBeat,
-        CPINX_RECEIVE_HEARTBEAT = ReceiveHeartBeat,
-        CPINX_MINSENDTIME = MinSendTime,
     }
 }

@@ -7,11 +7,5 @@ namespace JALBERIO.Common.Network.LON
     {
         Standard=8,
         Development=9,
-
-        // Members the callers use under these names.
-        LonMarkCertified = Standard,
-        StandardDevelopmentWith7mSelfID = Development,
-        Format9 = Development,
-        Format8 = Standard,
     }
 }

@@ -7,10 +7,5 @@ namespace JALBERIO.Common.Network.LON
     {
         Manufacturer   = 0x23, // #, Used in self documentation of NV/CP for a LON device, to build the name of the item ex: AV-2#Value
         ProfileDefined = 0x7C,  // |, Used in self documentation of NV/CP for a LON device, to build the name of the item ex: AV-2|DAT|sAV-2/Value|sAV-2/Value
-
-        // Members the callers use under these names.
-        Shared = Manufacturer,
-        Private = ProfileDefined,
-        U7VerticalBar = ProfileDefined,
     }
 }

@@ -14,10 +14,5 @@ namespace JALBERIO.Common.Network.N2
 
         // Members the callers use under these names.
         Disabled = 256,
-        Mode_1 = Standard,
-        Mode_2 = Extended,
-        Mode_3 = ExtendedOptimized,
-        Mode_4 = Full,
-        Invalid = Unknown,
     }
 }

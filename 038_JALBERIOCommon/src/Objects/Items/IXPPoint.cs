@@ -62,8 +62,6 @@ namespace JALBERIO.Common.Objects.Items
         // Members the callers use under these names.
         Sqrt = 16,
         UOM = 17,
-        HighRange = High_Range,
-        LowRange = Low_Range,
         HighLimit = 18,
         LowLimit = 19,
         Deadband = 20,

@@ -158,7 +158,7 @@ namespace JALBERIO.Common.Types.Signals
 
         public eNativeType NativeType
         {
-            get { return eNativeType.Real4bytes; }
+            get { return eNativeType.Float; }
         }
 
         public int Decimals

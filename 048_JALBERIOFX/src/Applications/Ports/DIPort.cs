@@ -44,7 +44,7 @@ namespace JALBERIO.FX.Applications.Ports
             m_bIsXTXP = true;
             m_channelAddr = channelAddr;
             m_Direction = eDirection.Input;
-            m_ChannelType = eChannelType.Binary;
+            m_ChannelType = eChannelType.Digital;
         }
 
         #region IPortSim Members

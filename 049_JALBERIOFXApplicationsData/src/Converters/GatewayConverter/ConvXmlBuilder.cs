@@ -151,7 +151,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 						if (oGwAttrib.BindAsInput)
 						{
 							oXmlGwBind = oXmlUtility.AppendNode(oXmlGwBinds, "GwBind");
-							oXmlUtility.AppendAttribute(oXmlGwBind, "BindType", eBindingType.bbInput.ToString());
+							oXmlUtility.AppendAttribute(oXmlGwBind, "BindType", eBindingType.IN.ToString());
 							if (oGwDevice.Type == "N2Open")
 							{
 								string strWriteCmd =
@@ -172,7 +172,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 						if (oGwAttrib.BindAsOutput)
 						{
 							oXmlGwBind = oXmlUtility.AppendNode(oXmlGwBinds, "GwBind");
-							oXmlUtility.AppendAttribute(oXmlGwBind, "BindType", eBindingType.bbOutput.ToString());
+							oXmlUtility.AppendAttribute(oXmlGwBind, "BindType", eBindingType.OUT.ToString());
 							int nOutputRead = 2;
 							oXmlUtility.AppendAttribute(oXmlGwBind, "ProtocolCommand", nOutputRead.ToString());
 							oXmlUtility.AppendAttribute(oXmlGwBind, "Mode", oGwAttrib.Mode.ToString());
@@ -181,7 +181,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 						if (oGwAttrib.BindAsAttribute)
 						{
 							oXmlGwBind = oXmlUtility.AppendNode(oXmlGwBinds, "GwBind");
-							oXmlUtility.AppendAttribute(oXmlGwBind, "BindType", eBindingType.bbAttribute.ToString());
+							oXmlUtility.AppendAttribute(oXmlGwBind, "BindType", eBindingType.ATT.ToString());
 							oXmlUtility.AppendAttribute(oXmlGwBind, "Mode", "0");
 							string strDefaultValue = oGwAttrib.HasValue ? oGwAttrib.Value : "0";
 							oXmlUtility.AppendAttribute(oXmlGwBind, "DefaultValue", strDefaultValue);

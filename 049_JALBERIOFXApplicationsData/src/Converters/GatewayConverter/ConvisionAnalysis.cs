@@ -258,7 +258,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
             {
                 foreach (XmlNode oXmlNodeItem in oXmlNodeItems.ChildNodes)
                 {
-                    oConvMacroItem = new ConvMacroItem(oXmlNodeItem, eDirection.In, m_oAppObjects);
+                    oConvMacroItem = new ConvMacroItem(oXmlNodeItem, eDirection.Input, m_oAppObjects);
                     m_oListMacroInputs.Add(oConvMacroItem);
 
                     XmlNode oXmlNodeFieldsList = oXmlNodeItem.SelectSingleNode("Fields");
@@ -266,7 +266,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                     {
                         foreach (XmlNode oXmlNodeField in oXmlNodeFieldsList)
                         {
-                            oConvMacroItem = new ConvMacroItem(oXmlNodeField, eDirection.In, m_oAppObjects);
+                            oConvMacroItem = new ConvMacroItem(oXmlNodeField, eDirection.Input, m_oAppObjects);
                             m_oListMacroInputs.Add(oConvMacroItem);
                         }
                     }
@@ -278,7 +278,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
             {
                 foreach (XmlNode oXmlNodeItem in oXmlNodeItems.ChildNodes)
                 {
-                    oConvMacroItem = new ConvMacroItem(oXmlNodeItem, eDirection.Out, m_oAppObjects);
+                    oConvMacroItem = new ConvMacroItem(oXmlNodeItem, eDirection.Output, m_oAppObjects);
                     m_oListMacroOutputs.Add(oConvMacroItem);
                 }
             }
@@ -410,7 +410,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                             // several times. A device with no new objects queues nothing, and its
                             // old link stays.
                             oListToBeRemoved.Add(oLink);
-                            if (oConvMacroItem.Direction == eDirection.In)
+                            if (oConvMacroItem.Direction == eDirection.Input)
                             {
                                 ConvObjectItem oObjItem = oAppObject.Profile.FindInput(strName);
                                 if (oObjItem == null)

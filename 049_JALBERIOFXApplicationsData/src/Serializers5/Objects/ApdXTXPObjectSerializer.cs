@@ -71,8 +71,8 @@ namespace JALBERIO.FX.Applications.Data.Serializers5.Objects
                 XmlUtility.AddNode(destDoc, oPointEl, "Alarm", oPoint.GetPointAttribute(eXPPointAttribute.Alarm).Value.ToSingle().ToString());              // Attribute 4
                 XmlUtility.AddNode(destDoc, oPointEl, "Square_root", oPoint.GetPointAttribute(eXPPointAttribute.Sqrt).Value.ToSingle().ToString());      // Attribute 5
                 XmlUtility.AddNode(destDoc, oPointEl, "Unit_of_measure", oPoint.GetPointAttribute(eXPPointAttribute.UOM).Value.ToSingle().ToString());      // Attribute 6
-                XmlUtility.AddNode(destDoc, oPointEl, "High_Range", oPoint.GetPointAttribute(eXPPointAttribute.HighRange).Value.ToSingle().ToString());       // Attribute 7
-                XmlUtility.AddNode(destDoc, oPointEl, "Low_Range", oPoint.GetPointAttribute(eXPPointAttribute.LowRange).Value.ToSingle().ToString());          // Attribute 8
+                XmlUtility.AddNode(destDoc, oPointEl, "High_Range", oPoint.GetPointAttribute(eXPPointAttribute.High_Range).Value.ToSingle().ToString());       // Attribute 7
+                XmlUtility.AddNode(destDoc, oPointEl, "Low_Range", oPoint.GetPointAttribute(eXPPointAttribute.Low_Range).Value.ToSingle().ToString());          // Attribute 8
                 XmlUtility.AddNode(destDoc, oPointEl, "High_Alarm_Limit", oPoint.GetPointAttribute(eXPPointAttribute.HighLimit).Value.ToSingle().ToString());    // Attribute 9
                 XmlUtility.AddNode(destDoc, oPointEl, "Low_Alarm_Limit", oPoint.GetPointAttribute(eXPPointAttribute.LowLimit).Value.ToSingle().ToString());       // Attribute 10
                 XmlUtility.AddNode(destDoc, oPointEl, "Diff_Alarm_Limit", oPoint.GetPointAttribute(eXPPointAttribute.Deadband).Value.ToSingle().ToString());      // Attribute 11

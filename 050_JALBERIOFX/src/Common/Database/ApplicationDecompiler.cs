@@ -185,7 +185,7 @@ namespace JALBERIO.FX.Common.Database
                             tableType = eDBTable.DISTRIB_TOTALIZE_LOG;
                             break;
 
-                        case eDistributedAreaId.COMMISSIONING:
+                        case eDistributedAreaId.Commissioning:
                             throw new Exception("Distributed database: Commissioning area never used ?");
                         case eDistributedAreaId.N2_ROUTING_TABLE:
                             tableType = eDBTable.DISTRIB_N2_ROUTING_TABLE;
@@ -341,7 +341,7 @@ namespace JALBERIO.FX.Common.Database
                 {
                     //Lon+N1
                     length = _extract2ByteValue(stream, offset, 2);
-                    _addTableToFwDb(fwDb, eDBTable.Lon, "LON table", stream, offset, length);
+                    _addTableToFwDb(fwDb, eDBTable.LON, "LON table", stream, offset, length);
                 }
 
 

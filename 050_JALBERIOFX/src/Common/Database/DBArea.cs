@@ -317,7 +317,7 @@ namespace JALBERIO.FX.Common.Database
                 case eDBArea.MainDB:
                     m_Tables.Add(new TableKey(eDBTable.Header), new DBHeaderTable(new TableKey(eDBTable.Header)));
                     m_Tables.Add(new TableKey(eDBTable.Pointers), new DBPointersTable(false));
-                    foreach (eDBTable table in new eDBTable[] { eDBTable.Objects, eDBTable.NV, eDBTable.CP, eDBTable.N2, eDBTable.Lon, eDBTable.CPValues })
+                    foreach (eDBTable table in new eDBTable[] { eDBTable.Objects, eDBTable.NV, eDBTable.CP, eDBTable.N2, eDBTable.LON, eDBTable.CPValues })
                         m_Tables.Add(new TableKey(table), new DBTable(new TableKey(table)));
                     break;
 

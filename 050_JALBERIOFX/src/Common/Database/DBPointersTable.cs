@@ -79,7 +79,7 @@ namespace JALBERIO.FX.Common.Database
                     case eDBTable.N2:
                         key = ePointer.N2;
                         break;
-                    case eDBTable.Lon:
+                    case eDBTable.LON:
                         key = ePointer.LON;
                         break;
                     case eDBTable.CPValues:

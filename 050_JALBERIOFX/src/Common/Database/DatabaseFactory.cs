@@ -83,13 +83,13 @@ namespace JALBERIO.FX.Common.Database
             // exception.
             switch (oDevice.DeviceType)
             {
-                case eDeviceType.DISTRIBUTED:
+                case eDeviceType.FX14:
                     oFwDb = new FwDistributedDatabase(null);
                     break;
-                case eDeviceType.FREE_PROGRAMMING:
+                case eDeviceType.FX15:
                     oFwDb = new FwDatabase();
                     break;
-                case eDeviceType.PRESET:
+                case eDeviceType.FX06:
                     oFwDb = new FwIntermediateDatabase();
                     break;
             }
@@ -125,13 +125,13 @@ namespace JALBERIO.FX.Common.Database
             IFwDatabase oFwDb = null; ;
             switch (oDeviceType)
             {
-                case eDeviceType.DISTRIBUTED:
+                case eDeviceType.FX14:
                     oFwDb = new FwDistributedDatabase(null);
                     break;
-                case eDeviceType.FREE_PROGRAMMING:
+                case eDeviceType.FX15:
                     oFwDb = new FwDatabase();
                     break;
-                case eDeviceType.PRESET:
+                case eDeviceType.FX06:
                     oFwDb = new FwIntermediateDatabase();
                     break;
             }
@@ -153,11 +153,11 @@ namespace JALBERIO.FX.Common.Database
                     // control application, gets its own standalone or intermediate database built
                     // with true; only the rest get a distributed database bound to the
                     // application.
-                    if (devApp.Device.DeviceType == eDeviceType.FREE_PROGRAMMING)
+                    if (devApp.Device.DeviceType == eDeviceType.FX15)
                     {
                         oDatabase = new FwDatabase(true);
                     }
-                    else if (devApp.Device.DeviceType == eDeviceType.PRESET)
+                    else if (devApp.Device.DeviceType == eDeviceType.FX06)
                     {
                         oDatabase = new FwIntermediateDatabase(true);
                     }

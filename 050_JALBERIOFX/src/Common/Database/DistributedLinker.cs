@@ -74,7 +74,7 @@ namespace JALBERIO.FX.Common.Database
             if (m_Db.GetArea(eDBArea.Trends).GetSize() > 0)
             {
                 AddInnerNode(doc, exportNode, "Section", "Trends Table", ++position, eDBArea.Trends,
-                    new eDBTable[] { eDBTable.TrendsHeader, eDBTable.TrendsChannels, eDBTable.TrendsIndex, eDBTable.Trends, eDBTable.TrendsBuffer, eDBTable.TrendsData });
+                    new eDBTable[] { eDBTable.Trends_Header, eDBTable.TrendsChannels, eDBTable.TrendsIndex, eDBTable.Trends, eDBTable.TrendsBuffer, eDBTable.TrendsData });
             }
 
             if (m_Db.GetArea(eDBArea.Displays).GetSize() > 0)

@@ -44,7 +44,7 @@ namespace JALBERIO.FX.Common.Database
             m_IsSlave = isSlave;
             CreateMainArea();
             CreateSpecialArea();
-            m_DBFormat = JALBERIO.Common.Types.eCDBApplicationFormat.FLASH_APP;
+            m_DBFormat = JALBERIO.Common.Types.eCDBApplicationFormat.Standalone;
         }
 
         public virtual string GetExport() 
@@ -112,7 +112,7 @@ namespace JALBERIO.FX.Common.Database
                 case eDBTable.NV:
                 case eDBTable.CP:
                 case eDBTable.N2:
-                case eDBTable.Lon:
+                case eDBTable.LON:
                 case eDBTable.CPValues:
                     area.SetTable(table as DBTable);
                     break;
@@ -242,7 +242,7 @@ namespace JALBERIO.FX.Common.Database
                 area.GetTable(eDBTable.NV).Size +
                 area.GetTable(eDBTable.CP).Size +
                 area.GetTable(eDBTable.N2).Size +
-                area.GetTable(eDBTable.Lon).Size);
+                area.GetTable(eDBTable.LON).Size);
             return (short)(STND_HEADER_DIM + POINTERS_DIM + sumOfDBPieces - CDB_SIZE_DIM);
 
         }
@@ -271,7 +271,7 @@ namespace JALBERIO.FX.Common.Database
             pointersTable.AddPointer(area.GetTable(eDBTable.NV));
             pointersTable.AddPointer(area.GetTable(eDBTable.CP));
             pointersTable.AddPointer(area.GetTable(eDBTable.N2));
-            pointersTable.AddPointer(area.GetTable(eDBTable.Lon));
+            pointersTable.AddPointer(area.GetTable(eDBTable.LON));
             pointersTable.AddPointer(area.GetTable(eDBTable.CPValues));
         }
 
@@ -329,7 +329,7 @@ namespace JALBERIO.FX.Common.Database
             xorVal = oTable.CalculateXor(xorVal);
             oTable = (DBTable)area.GetTable(eDBTable.N2);
             xorVal = oTable.CalculateXor(xorVal);
-            oTable = (DBTable)area.GetTable(eDBTable.Lon);
+            oTable = (DBTable)area.GetTable(eDBTable.LON);
             xorVal = oTable.CalculateXor(xorVal);
             return xorVal ;
         }

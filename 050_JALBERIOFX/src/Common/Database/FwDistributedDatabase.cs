@@ -64,7 +64,7 @@ namespace JALBERIO.FX.Common.Database
          }
          // This is set after the devices are registered. GetArea tests this format value on the
          // child databases, not on this one.
-         m_DBFormat = eCDBApplicationFormat.DISTRIB_2017_FORMAT;
+         m_DBFormat = eCDBApplicationFormat.Distributed;
       }
 
       #endregion
@@ -146,7 +146,7 @@ namespace JALBERIO.FX.Common.Database
          DBTable.ByteArray byteArray = new DBTable.ByteArray();
 
          byteArray.AddRange(GetArea(eDBArea.HEADER_AREA).GetBytes());
-         byteArray.AddRange(GetArea(eDBArea.DISTRIBUTED_HEADER_AREA).GetBytes());
+         byteArray.AddRange(GetArea(eDBArea.DistributedHeader).GetBytes());
          byteArray.AddRange(GetArea(eDBArea.DISTRIBUTED_CONTROLLER_AREA).GetBytes());
          byteArray.AddRange(GetArea(eDBArea.COMMON_VARIABLE_AREA).GetBytes());
          byteArray.AddRange(GetArea(eDBArea.COMMON_FIXED_AREA).GetBytes());
@@ -170,7 +170,7 @@ namespace JALBERIO.FX.Common.Database
 
       public override void AddPointers()
       {
-         IDBTable pointerTable = GetArea(eDBArea.HEADER_AREA).GetTable(eDBTable.POINTERS_TABLE);
+         IDBTable pointerTable = GetArea(eDBArea.HEADER_AREA).GetTable(eDBTable.Pointers);
 
          CalculatePointers(pointerTable as DBPointersTable);
       }
@@ -182,12 +182,12 @@ namespace JALBERIO.FX.Common.Database
       protected override void CalculatePointers(DBPointersTable pointersTable)
       {
          DBArea area = GetArea(eDBArea.HEADER_AREA) as DBArea;
-         int offset = DISTRIB_HEADER_DIM + area.GetTable(eDBTable.POINTERS_TABLE).Size + area.GetTable(eDBTable.CUSTOMER_TABLE).Size + area.GetTable(eDBTable.DISTRIBUTED_NV_DEFINITION_TABLE).Size;
+         int offset = DISTRIB_HEADER_DIM + area.GetTable(eDBTable.Pointers).Size + area.GetTable(eDBTable.CUSTOMER_TABLE).Size + area.GetTable(eDBTable.DISTRIBUTED_NV_DEFINITION_TABLE).Size;
          pointersTable.InitOffset = (uint)offset;
 
          pointersTable.AddPointer(area.GetTable(eDBTable.DISTRIBUTED_OBJECTS_TABLE));
-         pointersTable.AddPointer(area.GetTable(eDBTable.N2_POINTS_TABLE));
-         pointersTable.AddPointer(area.GetTable(eDBTable.LON_TABLE));
+         pointersTable.AddPointer(area.GetTable(eDBTable.N2));
+         pointersTable.AddPointer(area.GetTable(eDBTable.LON));
          pointersTable.AddPointer(area.GetTable(eDBTable.DISTRIBUTED_CONTROLLER_TABLE));
       }
 
@@ -217,14 +217,14 @@ namespace JALBERIO.FX.Common.Database
          area = (DBArea)GetArea(eDBArea.HEADER_AREA);
          table = (DBTable)area.GetTable(eDBTable.DISTRIBUTED_OBJECTS_TABLE);
          sum = table.CalculateXor(sum);
-         table = (DBTable)area.GetTable(eDBTable.N2_POINTS_TABLE);
+         table = (DBTable)area.GetTable(eDBTable.N2);
          sum = table.CalculateXor(sum);
-         table = (DBTable)area.GetTable(eDBTable.LON_TABLE);
+         table = (DBTable)area.GetTable(eDBTable.LON);
          sum = table.CalculateXor(sum);
          table = (DBTable)area.GetTable(eDBTable.DISTRIBUTED_CONTROLLER_TABLE);
          sum = table.CalculateXor(sum);
 
-         area = (DBArea)GetArea(eDBArea.DISTRIBUTED_HEADER_AREA);
+         area = (DBArea)GetArea(eDBArea.DistributedHeader);
          table = (DBTable)area.GetTable(eDBTable.COMMON_VARIABLE_TABLE);
          sum = table.CalculateXor(sum);
          table = (DBTable)area.GetTable(eDBTable.COMMON_DESCRIPTORS_TABLE);
@@ -284,7 +284,7 @@ namespace JALBERIO.FX.Common.Database
          string strContent;
 
          strContent = GetArea(eDBArea.HEADER_AREA).GetTable(eDBTable.HEADER_IDENTIFIER_TABLE).GetHexValue();
-         strContent += GetArea(eDBArea.DISTRIBUTED_HEADER_AREA).GetHexValue();
+         strContent += GetArea(eDBArea.DistributedHeader).GetHexValue();
          strContent += GetArea(eDBArea.DISTRIBUTED_CONTROLLER_AREA).GetHexValue();
          strContent += GetArea(eDBArea.COMMON_VARIABLE_AREA).GetHexValue();
          strContent += GetArea(eDBArea.COMMON_FIXED_AREA).GetHexValue();
@@ -330,7 +330,7 @@ namespace JALBERIO.FX.Common.Database
                      table.AddBytes("Slave", slaveDb.GetArea(eDBArea.HEADER_NO_DISTRIBUTION_AREA).GetBytes());
                      // Only children in the 2013 format add their extended area to the slave
                      // block.
-                     if (slaveDb.DBFormat == eCDBApplicationFormat.DISTRIB_2013_FORMAT)
+                     if (slaveDb.DBFormat == eCDBApplicationFormat.Intermediate)
                      {
                         table.AddBytes("Slave", slaveDb.GetArea(eDBArea.EXTENDED_AREA).GetBytes());
                      }
@@ -348,7 +348,7 @@ namespace JALBERIO.FX.Common.Database
                // the 2013 format.
                foreach (var slaveDb in m_ControlDatabases.Values)
                {
-                  if (slaveDb.DBFormat != eCDBApplicationFormat.DISTRIB_2013_FORMAT)
+                  if (slaveDb.DBFormat != eCDBApplicationFormat.Intermediate)
                   {
                      table.AddBytes("Display", slaveDb.GetArea(eDBArea.DISPLAY_AREA).GetBytes());
                      table.ParifyLength();
@@ -374,19 +374,19 @@ namespace JALBERIO.FX.Common.Database
          switch (table.TableType.Type)
          {
             case eDBTable.HEADER_IDENTIFIER_TABLE:
-            case eDBTable.POINTERS_TABLE:
+            case eDBTable.Pointers:
             case eDBTable.DISTRIBUTED_NV_DEFINITION_TABLE:
-            case eDBTable.LON_TABLE:
+            case eDBTable.LON:
             case eDBTable.CUSTOMER_TABLE:
             case eDBTable.DISTRIBUTED_OBJECTS_TABLE:
-            case eDBTable.N2_POINTS_TABLE:
+            case eDBTable.N2:
             case eDBTable.DISTRIBUTED_CONTROLLER_TABLE:
                (GetArea(eDBArea.HEADER_AREA) as DBArea).SetTable(table as DBTable);
                break;
 
             case eDBTable.COMMON_VARIABLE_TABLE:
             case eDBTable.COMMON_DESCRIPTORS_TABLE:
-               (GetArea(eDBArea.DISTRIBUTED_HEADER_AREA) as DBArea).SetTable(table as DBTable);
+               (GetArea(eDBArea.DistributedHeader) as DBArea).SetTable(table as DBTable);
                break;
 
             case eDBTable.DISTRIBUTED_MC_ARRANGER_TABLE:
@@ -439,7 +439,7 @@ namespace JALBERIO.FX.Common.Database
       protected override void CreateMainArea()
       {
          m_Areas.Add(eDBArea.HEADER_AREA, new DBArea(eDBArea.HEADER_AREA, true));
-         m_Areas.Add(eDBArea.DISTRIBUTED_HEADER_AREA, new DBArea(eDBArea.DISTRIBUTED_HEADER_AREA, true));
+         m_Areas.Add(eDBArea.DistributedHeader, new DBArea(eDBArea.DistributedHeader, true));
          m_Areas.Add(eDBArea.DISTRIBUTED_CONTROLLER_AREA, new DBArea(eDBArea.DISTRIBUTED_CONTROLLER_AREA, true));
       }
 

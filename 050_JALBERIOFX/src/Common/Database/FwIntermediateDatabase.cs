@@ -24,7 +24,7 @@ namespace JALBERIO.FX.Common.Database
       public FwIntermediateDatabase(bool isSlave)
          : base(isSlave)
       {
-         m_DBFormat = eCDBApplicationFormat.DISTRIB_2013_FORMAT;
+         m_DBFormat = eCDBApplicationFormat.Intermediate;
       }
 
       #endregion

@@ -31,13 +31,13 @@ namespace JALBERIO.FX.Common.Database
          XmlNode export = doc.CreateNode(XmlNodeType.Element, "Export", "");
 
 
-         AddInnerNode(doc, export, "Header", "Header of Application", 1, eDBArea.HEADER_NO_DISTRIBUTION_AREA, new eDBTable[] { eDBTable.HEADER_IDENTIFIER_TABLE, eDBTable.POINTERS_TABLE });
-         AddInnerNode(doc, export, "Section", "Objects Table", 2, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.OBJECTS_TABLE);
-         AddInnerNode(doc, export, "Section", "NV Definition Table", 3, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.NV_DEFINITION_TABLE);
-         AddInnerNode(doc, export, "Section", "CP Definition Table", 4, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.CP_DEFINITION_TABLE);
-         AddInnerNode(doc, export, "Section", "N2 Points Table", 5, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.N2_POINTS_TABLE);
-         AddInnerNode(doc, export, "Section", "LON Table", 6, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.LON_TABLE);
-         AddInnerNode(doc, export, "Section", "CP Values Table", 7, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.CP_VALUES_TABLE);
+         AddInnerNode(doc, export, "Header", "Header of Application", 1, eDBArea.HEADER_NO_DISTRIBUTION_AREA, new eDBTable[] { eDBTable.HEADER_IDENTIFIER_TABLE, eDBTable.Pointers });
+         AddInnerNode(doc, export, "Section", "Objects Table", 2, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.Objects);
+         AddInnerNode(doc, export, "Section", "NV Definition Table", 3, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.NV);
+         AddInnerNode(doc, export, "Section", "CP Definition Table", 4, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.CP);
+         AddInnerNode(doc, export, "Section", "N2 Points Table", 5, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.N2);
+         AddInnerNode(doc, export, "Section", "LON Table", 6, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.LON);
+         AddInnerNode(doc, export, "Section", "CP Values Table", 7, eDBArea.HEADER_NO_DISTRIBUTION_AREA, eDBTable.CPValues);
 
          // Passing eDBTable.NONE means that the whole area is exported, not one particular table.
          AddInnerNode(doc, export, "Section", "ExtendedArea", 8, eDBArea.EXTENDED_AREA, eDBTable.HEADER_IDENTIFIER_TABLE);

@@ -31,13 +31,13 @@ namespace JALBERIO.FX.Common.Database
          XmlNode export = doc.CreateNode(XmlNodeType.Element, "Export", "");
 
 
-         AddInnerNode(doc, export, "Header", "Header of Application", 1, eDBArea.MainDB, new eDBTable[] { eDBTable.Header, eDBTable.POINTERS_TABLE });
-         AddInnerNode(doc, export, "Section", "Objects Table", 2, eDBArea.MainDB, eDBTable.OBJECTS_TABLE);
-         AddInnerNode(doc, export, "Section", "NV Definition Table", 3, eDBArea.MainDB, eDBTable.NV_DEFINITION_TABLE);
-         AddInnerNode(doc, export, "Section", "CP Definition Table", 4, eDBArea.MainDB, eDBTable.CP_DEFINITION_TABLE);
-         AddInnerNode(doc, export, "Section", "N2 Points Table", 5, eDBArea.MainDB, eDBTable.N2_POINTS_TABLE);
-         AddInnerNode(doc, export, "Section", "LON Table", 6, eDBArea.MainDB, eDBTable.LON_TABLE);
-         AddInnerNode(doc, export, "Section", "CP Values Table", 7, eDBArea.MainDB, eDBTable.CP_VALUES_TABLE);
+         AddInnerNode(doc, export, "Header", "Header of Application", 1, eDBArea.MainDB, new eDBTable[] { eDBTable.Header, eDBTable.Pointers });
+         AddInnerNode(doc, export, "Section", "Objects Table", 2, eDBArea.MainDB, eDBTable.Objects);
+         AddInnerNode(doc, export, "Section", "NV Definition Table", 3, eDBArea.MainDB, eDBTable.NV);
+         AddInnerNode(doc, export, "Section", "CP Definition Table", 4, eDBArea.MainDB, eDBTable.CP);
+         AddInnerNode(doc, export, "Section", "N2 Points Table", 5, eDBArea.MainDB, eDBTable.N2);
+         AddInnerNode(doc, export, "Section", "LON Table", 6, eDBArea.MainDB, eDBTable.LON);
+         AddInnerNode(doc, export, "Section", "CP Values Table", 7, eDBArea.MainDB, eDBTable.CPValues);
 
          IDBArea area = m_Db.GetArea(eDBArea.DisplayDB);
          // The display section is written only when the display area exists and is not empty.

@@ -95,7 +95,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TEXT)
+            if (type == eLogFormat.Txt)
                 return _getTextualLog();
             else
                 return _getXMLLog();

@@ -240,7 +240,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                 res = new StringBuilder();
                 if (_table != null)
                 {
-                    if( type == eLogFormat.XML )
+                    if( type == eLogFormat.Xml )
                         res.AppendLine( "<Table Type='" + eDBTableType.ApplicationTable + "'>" ); 
                     // Sections go out in this order: pages, folders, data points, alarms,
                     // accounts, LEDs, buttons, languages, enable conditions, system strings,
@@ -260,13 +260,13 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                     res.Append( _deviceCompiler.GetLog( type ).ToString() );
                     res.Append(_resourceCompiler.GetLog(type).ToString());
                     res.Append(_eventsMenuAreaCompiler.GetLog(type).ToString());
-                    if (type == eLogFormat.XML)
+                    if (type == eLogFormat.Xml)
                         res.AppendLine( "</Table>" ); 
                 }
             }
             else
             {
-                if (type == eLogFormat.Text)
+                if (type == eLogFormat.Txt)
                     res = new StringBuilder("Application Table Logger not enabled");
                 else
                     res = new StringBuilder("<!-- Application Table Logger not enabled -->");

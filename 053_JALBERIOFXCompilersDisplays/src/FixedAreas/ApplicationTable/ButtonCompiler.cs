@@ -103,7 +103,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         /// <returns>Лог компиляции объекта</returns>
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.Text)
+            if (type == eLogFormat.Txt)
                 return _getTextualLog();
             return _getXMLLog();
         }

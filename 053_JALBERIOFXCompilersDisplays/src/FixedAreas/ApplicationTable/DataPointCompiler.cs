@@ -93,7 +93,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                         // and is left out of every area.
                         switch (point.Type.Id)
                         {
-                            case PointTypeEnum.NumericPointTypeId :
+                            case PointTypeEnum.N1 :
                                 {
                                     numericWritableArea1.Append(CompileNumericPoint(point));
                                     // The index is the record position within this area only,
@@ -104,7 +104,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                                 }
                                 break;
 
-                            case PointTypeEnum.IntPointTypeId :
+                            case PointTypeEnum.N2 :
                                 {
                                     numericWritableArea2.Append(CompileNumericPoint(point));
                                     compPoint.Index = numericCount2;
@@ -112,7 +112,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                                 }
                                 break;
 
-                            case PointTypeEnum.LongPointTypeId :
+                            case PointTypeEnum.N4 :
                                 {
                                     numericWritableArea4.Append(CompileNumericPoint(point));
                                     compPoint.Index = numericCount4;
@@ -120,7 +120,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                                 }
                                 break;
 
-                            case PointTypeEnum.FloatPointTypeId :
+                            case PointTypeEnum.Float :
                                 {
 
                                     fpWritableArea.Append(CompileNumericPoint(point));
@@ -129,7 +129,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                                 }
                                 break;
 
-                            case PointTypeEnum.LogicPointTypeId :
+                            case PointTypeEnum.Enum :
                                 {
                                     logicWritableArea.Append(CompileLogicPoint(point));
                                     compPoint.Index = logicCount;
@@ -137,7 +137,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                                 }
                                 break;
 
-                            case PointTypeEnum.PreferencePointTypeId :
+                            case PointTypeEnum.Preference :
                                 {
                                     prefWritableArea.Append(CompilePreferencePoint(point));
                                     compPoint.Index = prefCount;
@@ -145,7 +145,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                                 }
                                 break;
 
-                            case PointTypeEnum.SystemPointTypeId :
+                            case PointTypeEnum.System :
                                 {
                                     systemWritableArea.Append(CompileSystemPoint(point));
                                     compPoint.Index = systemCount;
@@ -153,7 +153,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                                 }
                                 break;
 
-                            case PointTypeEnum.StringPointTypeId :
+                            case PointTypeEnum.String :
                                 {
                                     ipDataWritableArea.Append(CompileStringPoint(point));
                                     compPoint.Index = ipDataCount;
@@ -288,7 +288,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         /// <returns>string builder containing the log</returns>
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TEXTUAL_FORMAT)
+            if (type == eLogFormat.Txt)
             {
                 return _getTextualLog();
             }
@@ -381,16 +381,16 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             int valueSize = 2;
             switch (point.Type.Id)
             {
-                case PointTypeEnum.FloatPointTypeId :
-                case PointTypeEnum.LongPointTypeId :
+                case PointTypeEnum.Float :
+                case PointTypeEnum.N4 :
                     valueSize = 8;
                     break;
 
-                case PointTypeEnum.NumericPointTypeId :
+                case PointTypeEnum.N1 :
                     valueSize = 2;
                     break;
 
-                case PointTypeEnum.IntPointTypeId :
+                case PointTypeEnum.N2 :
                     valueSize = 4;
                     break;
             }
@@ -408,18 +408,18 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 	            //where the value is to be stored on the device side.
                 switch (point.Type.Id)
                 {
-                    case PointTypeEnum.FloatPointTypeId :
-                    case PointTypeEnum.LongPointTypeId :
+                    case PointTypeEnum.Float :
+                    case PointTypeEnum.N4 :
                         sendInvOffset = tempNum.GetOffset(eDBTableType.CtrlStorePointsArea);
                         valueSize = 8;
                         break;
 
-                    case PointTypeEnum.NumericPointTypeId :
+                    case PointTypeEnum.N1 :
                         sendInvOffset = tempNum.GetOffset(eDBTableType.CtrlStorePointsArea2);
                         valueSize = 2;
                         break;
 
-                    case PointTypeEnum.IntPointTypeId :
+                    case PointTypeEnum.N2 :
                         sendInvOffset = tempNum.GetOffset(eDBTableType.CtrlStorePointsArea4);
                         valueSize = 4;
                         break;

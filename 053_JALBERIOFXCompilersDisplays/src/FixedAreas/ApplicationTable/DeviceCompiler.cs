@@ -108,7 +108,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         /// <returns>string builder containing the log</returns>
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TEXTUAL_FORMAT)
+            if (type == eLogFormat.Txt)
             {
                 return _getTextualLog();
             }

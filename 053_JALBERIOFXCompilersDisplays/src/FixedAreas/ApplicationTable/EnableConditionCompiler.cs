@@ -123,7 +123,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         //======================================================================================
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TEXTUAL)
+            if (type == eLogFormat.Txt)
                 return _getTextualLog();
             else
                 return _getXMLLog();

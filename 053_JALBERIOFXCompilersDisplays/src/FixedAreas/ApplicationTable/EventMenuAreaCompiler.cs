@@ -68,7 +68,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             int eventMenuLength = (tempArea.Length>>1) + 4;
             //Insert the area step and the number of event pages.
             tempArea.Insert(0,charInfo.ToHex(EVENT_MENU_AREA_ID, 2) + charInfo.ToHex(eventPageCounter, 2) + charInfo.ToHex(eventMenuLength, 4));
-            _container.SetArea(eDBTableType.EVENT_MENU_AREA, tempArea);
+            _container.SetArea(eDBTableType.EventMenuArea, tempArea);
             return tempArea;
         }
 
@@ -81,7 +81,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         //======================================================================================
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TEXTUAL)
+            if (type == eLogFormat.Txt)
                 return _getTextualLog();
             else
                 return _getXMLLog();
@@ -101,7 +101,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             {
                 sb = new StringBuilder();
                 sb.AppendLine();
-                string areaHEXData = _container.GetArea(eDBTableType.EVENT_MENU_AREA).ToString();
+                string areaHEXData = _container.GetArea(eDBTableType.EventMenuArea).ToString();
 
                 sb.AppendLine("Event Menu Area (" + (areaHEXData.Length >> 1) + ") = " + areaHEXData);
                 sb.AppendLine();
@@ -127,9 +127,9 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             {
                 sb = new StringBuilder();
 
-                string areaHexData = _container.GetArea(eDBTableType.EVENT_MENU_AREA).ToString();
+                string areaHexData = _container.GetArea(eDBTableType.EventMenuArea).ToString();
 
-                sb.AppendLine("<Area Type='" + eDBTableType.EVENT_MENU_AREA + "' Length='" + (areaHexData.Length >> 1) + "'>" + areaHexData + "</Area>");
+                sb.AppendLine("<Area Type='" + eDBTableType.EventMenuArea + "' Length='" + (areaHexData.Length >> 1) + "'>" + areaHexData + "</Area>");
             }
             else
             {

@@ -93,7 +93,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             // count second.
             tempArea.Insert(0, charInfo.ToHex(validFolderCounter, 2));
             tempArea.Insert(0, charInfo.ToHex(FOLDER_AREA_ID, 2));
-            _container.SetArea(eDBTableType.FOLDER_AREA, tempArea);
+            _container.SetArea(eDBTableType.FolderArea, tempArea);
             return tempArea;
         }
 
@@ -106,7 +106,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         //======================================================================================
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TEXTUAL)
+            if (type == eLogFormat.Txt)
                 return _getTextualLog();
             else
                 return _getXMLLog();
@@ -125,7 +125,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             if (_logEnabled)
             {
                 sb = new StringBuilder();
-                string areaData = _container.GetArea(eDBTableType.FOLDER_AREA).ToString();
+                string areaData = _container.GetArea(eDBTableType.FolderArea).ToString();
 
                 sb.AppendLine("FolderArea (" + (areaData.Length >> 1) + ") = " + areaData);
             }
@@ -149,9 +149,9 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             {
                 sb = new StringBuilder();
 
-                string areaData = _container.GetArea(eDBTableType.FOLDER_AREA).ToString();
+                string areaData = _container.GetArea(eDBTableType.FolderArea).ToString();
 
-                sb.AppendLine("<Area Type='" + eDBTableType.FOLDER_AREA + "' Length='" + (areaData.Length >> 1) + "'>" + areaData + "</Area>");
+                sb.AppendLine("<Area Type='" + eDBTableType.FolderArea + "' Length='" + (areaData.Length >> 1) + "'>" + areaData + "</Area>");
             }
             else
             {

@@ -71,7 +71,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
                             switch (infoPoint.Type.Id) 
                             {
-                                case PointTypeEnum.DATE_POINT: //Date Info Point
+                                case PointTypeEnum.Date: //Date Info Point
                                     // A null result means no in-use preference 3 or no preference
                                     // point for it; CompileDateIP then keeps the point's own
                                     // format.
@@ -79,13 +79,13 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
                                     sb.Append(CompileDateIP(infoPoint, infoPointFormat));
                                     break;
-                                case PointTypeEnum.DATE_TIME_POINT: //DateAndTime Info Point
+                                case PointTypeEnum.Time: //DateAndTime Info Point
                                     sb.Append(CompileDateAndTimeIP(infoPoint));
                                     break;
-                                case PointTypeEnum.TEXT_POINT: //Text Info Point
+                                case PointTypeEnum.Text: //Text Info Point
                                     sb.Append(CompileTextIP(infoPoint));
                                     break;
-                                case PointTypeEnum.STRING_POINT: //String Info Point
+                                case PointTypeEnum.String: //String Info Point
                                     sb.Append(CompileStringIP(infoPoint));
                                     break;
                                 default: //Generic Info Point (Numeric, Enum, ...)
@@ -95,7 +95,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                         }
 
                         // we insert custom info point only inside Home Page
-                        if (page.Type.Id == PageTypeEnum.HOME)
+                        if (page.Type.Id == PageTypeEnum.Home)
                              sb.Append(CompileHomePageMenus());
 
                         (page as ICompilablePage).InfoPointStream = sb.ToString();
@@ -113,7 +113,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         private IPoint FindPreference(int prefId)
         {
             //find the prefId preference into the application preferences    
-            IPreferencePointType preferences = ((IPreferencePointType)_application.Display.PointsInfo.GetPointType(PointTypeEnum.PREFERENCES));
+            IPreferencePointType preferences = ((IPreferencePointType)_application.Display.PointsInfo.GetPointType(PointTypeEnum.Preference));
             if (preferences != null)
             {
                 // A preference that exists but is not in use ends the search with null. If the
@@ -133,7 +133,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                     {
                         foreach(IPoint infoPoint in page.Points)
                         {
-                            if(infoPoint.Type.Id == PointTypeEnum.PREFERENCES)
+                            if(infoPoint.Type.Id == PointTypeEnum.Preference)
                             {
                                 int refPrefId = (infoPoint.DataPoint as IPreferenceDataPoint).ReferencedItem.Id;
                                 if(refPrefId == prefId)
@@ -159,14 +159,14 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             StringBuilder sb;
             if (_logEnabled)
             {
-                if (type == eLogFormat.TEXTUAL)
+                if (type == eLogFormat.Txt)
                     sb = new StringBuilder("InfoPoint Area is included in PageArea");
                 else
                     sb = new StringBuilder("<!-- InfoPoint Area is included in PageArea -->");
             }
             else
             {
-                if (type == eLogFormat.TEXTUAL)
+                if (type == eLogFormat.Txt)
                     sb = new StringBuilder("InfoPoint Area Logger not enabled");
                 else
                     sb = new StringBuilder("<!-- InfoPoint Area Logger not enabled -->");
@@ -238,7 +238,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             // = 0x1148.
             tempInt = (pLoc.X << 11) + (point.PointValueLabel.CurrentLocation.X << 6) + (dataPoint.SeparatorID << 3);
 
-            if (point.Type.Id == PointTypeEnum.DATE_POINT) //DATE popint : Editable field no more present into these points but a format field is    
+            if (point.Type.Id == PointTypeEnum.Date) //DATE popint : Editable field no more present into these points but a format field is    
                 tempInt += (dataPoint.FormatID << 1) + (dataPoint.ReadOnly ? 0 : 1); //shift done now of 1 because the editable field is always OFF
             else //TIME or DATE+TIME points : Editable field no more present into these points but obsolete field is    
                 tempInt += (dataPoint.ReadOnly ? 0 : 1) << 2; //shift done now of 2 due to the obsolete fixed field

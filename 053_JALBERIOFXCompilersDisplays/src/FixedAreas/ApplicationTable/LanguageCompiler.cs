@@ -74,7 +74,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             // The count is written as one byte.
             area.Append(charInfo.ToHex(lCnt, 2));
             area.Append(langAreaOffsets.ToString());
-            _container.SetArea(eDBTableType.LANGUAGE_AREA, area);
+            _container.SetArea(eDBTableType.LanguageArea, area);
             return area;
         }
 
@@ -96,7 +96,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         //======================================================================================
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TEXTUAL)
+            if (type == eLogFormat.Txt)
                 return _getTextualLog();
             else
                 return _getXMLLog();
@@ -116,7 +116,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             {
                 sb = new StringBuilder();
                 sb.AppendLine();
-                string areaData = _container.GetArea(eDBTableType.LANGUAGE_AREA).ToString();
+                string areaData = _container.GetArea(eDBTableType.LanguageArea).ToString();
 
                 sb.AppendLine("LanguageArea (" + (areaData.Length >> 1) + ") = " + areaData);
             }
@@ -141,9 +141,9 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             {
                 sb = new StringBuilder();
 
-                string areaData = _container.GetArea(eDBTableType.LANGUAGE_AREA).ToString();
+                string areaData = _container.GetArea(eDBTableType.LanguageArea).ToString();
 
-                sb.AppendLine("<Area Type='" + eDBTableType.LANGUAGE_AREA + "' Length='" + (areaData.Length >> 1) + "'>" + areaData + "</Area>");
+                sb.AppendLine("<Area Type='" + eDBTableType.LanguageArea + "' Length='" + (areaData.Length >> 1) + "'>" + areaData + "</Area>");
             }
             else
             {

@@ -68,7 +68,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                 // An empty area gets no header, the same as the enable condition area.
                 ledArea.Insert(0, charInfo.ToHex(LED_AREA_ID, 2) + charInfo.ToHex(ledCounter, 2));
             }
-            _container.SetArea(eDBTableType.LED_AREA, ledArea);
+            _container.SetArea(eDBTableType.LedArea, ledArea);
             return ledArea;
         }
         //======================================================================================
@@ -80,7 +80,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         //======================================================================================
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TEXTUAL)
+            if (type == eLogFormat.Txt)
                 return _getTextualLog();
             else
                 return _getXMLLog();
@@ -101,7 +101,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                 {
                     // Modes with no blinking mode set are not counted, and neither are modes set
                     // to no blinking.
-                    if (mode.BlinkingMode != null && mode.BlinkingMode.Id != BlinkingModeEnum.NO_BLINKING)
+                    if (mode.BlinkingMode != null && mode.BlinkingMode.Id != BlinkingModeEnum.Off)
                     {
                         counter++;
                     }
@@ -111,7 +111,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             // Padding byte before the two-byte device area offset.
             sb.Append("00");
 
-            sb.Append((led as ICompile).GetOffset(eDBTableType.DEVICE_AREA));
+            sb.Append((led as ICompile).GetOffset(eDBTableType.DeviceArea));
             return sb;
         }
         //======================================================================================
@@ -129,7 +129,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             {
                 sb = new StringBuilder();
                 sb.AppendLine();
-                string areaData = _container.GetArea(eDBTableType.LED_AREA).ToString();
+                string areaData = _container.GetArea(eDBTableType.LedArea).ToString();
 
                 sb.AppendLine("Led Area (" + (areaData.Length >> 1) + ") = " + areaData);
             }
@@ -154,9 +154,9 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             if (_logEnabled)
             {
                 sb = new StringBuilder();
-                string areaData = _container.GetArea(eDBTableType.LED_AREA).ToString();
+                string areaData = _container.GetArea(eDBTableType.LedArea).ToString();
 
-                sb.AppendLine("<Area Type='" + eDBTableType.LED_AREA + "' Length='" + (areaData.Length >> 1) + "'>" + areaData + "</Area>");
+                sb.AppendLine("<Area Type='" + eDBTableType.LedArea + "' Length='" + (areaData.Length >> 1) + "'>" + areaData + "</Area>");
             }
             else
             {

@@ -128,7 +128,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
                 switch (f.Type.Id)
                 {
-                    case FolderTypeEnum.SCHEDULERS:
+                    case FolderTypeEnum.Schedulers:
 
                         Int32 calendarSchedulersNum = 0;
                         Int32 onOffSchedulersNum = 0;
@@ -138,17 +138,17 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                         {
                             if (scheduler.IsActive)
                             {
-                                if (scheduler.Type.Id == PointTypeEnum.CALENDAR_SCHEDULER)
+                                if (scheduler.Type.Id == PointTypeEnum.ExceptionDay)
                                 {
                                     calendarSchedulersNum++;
                                 }
 
-                                if (scheduler.Type.Id == PointTypeEnum.ON_OFF_SCHEDULER)
+                                if (scheduler.Type.Id == PointTypeEnum.OnOffScheduler)
                                 {
                                     onOffSchedulersNum++;
                                 }
 
-                                if (scheduler.Type.Id == PointTypeEnum.WEEK_SCHEDULER)
+                                if (scheduler.Type.Id == PointTypeEnum.WeekScheduler)
                                 {
                                     weekSchedulersNum++;
                                 }
@@ -281,7 +281,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         /// <returns>A StringBuilder containing a textual rapresentation of the compiled area.</returns>
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TXT)
+            if (type == eLogFormat.Txt)
                 return this._getTextualLog();
 
             return this._getXMLLog();

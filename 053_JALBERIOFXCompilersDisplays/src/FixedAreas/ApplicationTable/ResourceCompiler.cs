@@ -203,7 +203,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         /// <returns>A StringBuilder containing a rapresentation of the compiled area.</returns>
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TXT)
+            if (type == eLogFormat.Txt)
                 return this._getTextualLog();
 
             return this._getXMLLog();

@@ -45,7 +45,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
             foreach (IApplicationScheduler sch in this._application.ApplicationSchedulers)
             {
-                if ((sch.Type.Id == PointTypeEnum.ON_OFF_SCHEDULER) && sch.IsActive)
+                if ((sch.Type.Id == PointTypeEnum.OnOffScheduler) && sch.IsActive)
                 {
                     ICompilableScheduler compilableSch = sch as ICompilableScheduler;
                     _onOffStreamSB.Append(_charsInfo.ToHex((sch.Type as IFirmwareItem).FirmwareCode, 2));
@@ -81,7 +81,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
             foreach (IApplicationScheduler sch in this._application.ApplicationSchedulers)
             {
-                if ((sch.Type.Id == PointTypeEnum.WEEK_SCHEDULER) && sch.IsActive)
+                if ((sch.Type.Id == PointTypeEnum.WeekScheduler) && sch.IsActive)
                 {
                     ICompilableWeekScheduler compilableSch = sch as ICompilableWeekScheduler;
                     statusNumber = compilableSch.Groups.Count; 
@@ -122,7 +122,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
             foreach (IApplicationScheduler sch in this._application.ApplicationSchedulers)
             {
-                if ((sch.Type.Id == PointTypeEnum.CALENDAR_SCHEDULER) && sch.IsActive)
+                if ((sch.Type.Id == PointTypeEnum.ExceptionDay) && sch.IsActive)
                 {
                     ICompilableCalendarScheduler compilableSch = sch as ICompilableCalendarScheduler;
                     _calendarStreamSB.Append(_charsInfo.ToHex((sch.Type as IFirmwareItem).FirmwareCode, 2));

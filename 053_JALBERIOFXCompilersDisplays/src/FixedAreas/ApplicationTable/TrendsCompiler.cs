@@ -115,7 +115,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
         /// <returns>Contenu du logger dans le format voulu.</returns>
         public StringBuilder GetLog(eLogFormat type)
         {
-            if (type == eLogFormat.TEXT)
+            if (type == eLogFormat.Txt)
             {
                 return _getTextualLog();
             }

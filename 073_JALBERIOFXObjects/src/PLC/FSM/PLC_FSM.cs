@@ -40,7 +40,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 		
 		public PLC_FSM(String name, String description, Icon icon, String SwID, String Category,
 									 IFwDimension FwDimension, Int16 FwID , Boolean optimized)
-			: base(ePLCType.FSM, name, description, icon, SwID, Category, FwDimension, FwID)
+			: base(ePLCType.PLC_FSM, name, description, icon, SwID, Category, FwDimension, FwID)
 		{
 			m_optimized = optimized;
 
@@ -157,7 +157,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 				}
 			}
 
-			if(loStateOne.UserCodePosition == eUserCodePosition.BEFORE_LOAD_OUTPUTS)
+			if(loStateOne.UserCodePosition == eUserCodePosition.During_Output_Update)
 			{
 				lstrBDR.Append(((FSMState)loStateOne).BuildStateUserCode());
 			}
@@ -165,7 +165,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 			lstrBDR.Append(String.Format("{0}{1}{2}{3}{4}{5}", '\t', "END", '\t', loStateOne.Name, "_TEST", "\n\r"));
 			lstrBDR.Append(String.Format("{0}{1}{2}{3}{4}", loStateOne.Name, "_TEST", '\t', "NOP", "\n\r"));
 			
-			if(loStateOne.UserCodePosition == eUserCodePosition.BEFORE_EVALUATING_LINKS)
+			if(loStateOne.UserCodePosition == eUserCodePosition.Before_Test)
 			{
 				lstrBDR.Append(((FSMState)loStateOne).BuildStateUserCode());
 			}
@@ -193,7 +193,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 
 			}
 
-			if(loStateOne.UserCodePosition == eUserCodePosition.AFTER_EVALUATING_LINKS)
+			if(loStateOne.UserCodePosition == eUserCodePosition.After_Test)
 			{
 				lstrBDR.Append(((FSMState)loStateOne).BuildStateUserCode());
 			}
@@ -211,7 +211,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 				{
 					lstrBDR.Append(loState.BuildStateOutsConfigCode(Profile.Outputs));
 					
-					if(loState.UserCodePosition == eUserCodePosition.BEFORE_LOAD_OUTPUTS)
+					if(loState.UserCodePosition == eUserCodePosition.During_Output_Update)
 					{
 						lstrBDR.Append(loState.BuildStateUserCode());
 					}
@@ -219,7 +219,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 					lstrBDR.Append(String.Format("{0}{1}{2}{3}{4}{5}", '\t', "END", '\t', loState.Name, "_TEST", "\n\r"));
 					lstrBDR.Append(String.Format("{0}{1}{2}{3}{4}", loState.Name, "_TEST", '\t', "NOP", "\n\r"));
 
-					if(loState.UserCodePosition == eUserCodePosition.BEFORE_EVALUATING_LINKS)
+					if(loState.UserCodePosition == eUserCodePosition.Before_Test)
 					{
 						lstrBDR.Append(loState.BuildStateUserCode());
 					}
@@ -243,7 +243,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 						}
 					}
 
-					if(loState.UserCodePosition == eUserCodePosition.AFTER_EVALUATING_LINKS)
+					if(loState.UserCodePosition == eUserCodePosition.After_Test)
 					{
 						lstrBDR.Append(loState.BuildStateUserCode());
 					}
@@ -393,7 +393,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 						{
 								#region secuential transition
 
-							case eLinkElementType.TRANSITION:
+							case eLinkElementType.Binary_Operator:
 
 								iExit = Int32.Parse(element.Key.Substring(1));
 
@@ -409,7 +409,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 									loElement = loZeroStepElements[Int32.Parse(element.Key.Substring(1)) + 1];
 									loNextElement = loZeroStepElements[Int32.Parse(element.Key.Substring(1)) + 2];
 
-									if(loElement.Type == eLinkElementType.NEGATION && loNextElement.Type == eLinkElementType.OPEN_PARANTHESES)
+									if(loElement.Type == eLinkElementType.Unary_Operator && loNextElement.Type == eLinkElementType.Open_Parenthesis)
 									{
 										lbExit = false;
 
@@ -449,7 +449,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 
 			foreach(IFSMLinkCondition element in loOneStepElements)
 			{
-				if(element.Type == eLinkElementType.TRANSITION)
+				if(element.Type == eLinkElementType.Binary_Operator)
 				{
 					iExit = Int32.Parse(element.Key.Substring(1));
 					
@@ -458,16 +458,16 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 					{	
 						loElement = loOneStepElements[Int32.Parse(element.Key.Substring(1)) + 1];
 
-						if(loElement.Type == eLinkElementType.NEGATION)
+						if(loElement.Type == eLinkElementType.Unary_Operator)
 						{
 							if(element.Name == "AND")
 							{
-								loAuxElement = new FSMLinkElement("AND_NOT", eLinkElementType.TRANSITION); 	
+								loAuxElement = new FSMLinkElement("AND_NOT", eLinkElementType.Binary_Operator); 	
 
 							}
 							else
 							{
-								loAuxElement = new FSMLinkElement("OR_NOT", eLinkElementType.TRANSITION); 									
+								loAuxElement = new FSMLinkElement("OR_NOT", eLinkElementType.Binary_Operator); 									
 							}
 
 							loTwoStepElements.Insert(loAuxElement);
@@ -482,7 +482,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 				else if(element.Key != "L0")
 				{
 					//to ignore the negations, which were already procesed (in the previous FOR)
-					if(!(element.Type == eLinkElementType.NEGATION) | !(loOneStepElements[Int32.Parse(element.Key.Substring(1)) - 1].Type == eLinkElementType.TRANSITION))
+					if(!(element.Type == eLinkElementType.Unary_Operator) | !(loOneStepElements[Int32.Parse(element.Key.Substring(1)) - 1].Type == eLinkElementType.Binary_Operator))
 					{
 						loTwoStepElements.Insert(element);
 					}
@@ -529,7 +529,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 						loAuxElement = twoStepElements[iKey + 1];
 					}
 				
-					if(loElement.Type == eLinkElementType.EVENT)
+					if(loElement.Type == eLinkElementType.Variable)
 					{
 						// An event right after an AND/OR operator is skipped here, because the
 						// operator line already names it as its operand.
@@ -537,11 +537,11 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 						{
 							loAuxElement = twoStepElements[iKey - 1];
 					
-							if(loAuxElement.Type == eLinkElementType.NEGATION)
+							if(loAuxElement.Type == eLinkElementType.Unary_Operator)
 							{
 								oStrBuilder.Append(String.Format("{0}{1}{2}{3}{4}", '\t', "LOAD_NOT", '\t', loElement.Name, "\n\r"));
 							}
-							else if(loAuxElement.Type != eLinkElementType.TRANSITION)//to ignore the operators "AND" and "Or"
+							else if(loAuxElement.Type != eLinkElementType.Binary_Operator)//to ignore the operators "AND" and "Or"
 							{
 								oStrBuilder.Append(String.Format("{0}{1}{2}{3}{4}", '\t', "LOAD", '\t', loElement.Name, "\n\r"));
 							}
@@ -552,11 +552,11 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 						}
 				
 					}
-					else if(loElement.Type == eLinkElementType.TRANSITION)
+					else if(loElement.Type == eLinkElementType.Binary_Operator)
 					{
 						// An operator followed by "(" evaluates the group first on its own, then
 						// joins it with ANDB or ORB.
-						if(loAuxElement.Type == eLinkElementType.OPEN_PARANTHESES)
+						if(loAuxElement.Type == eLinkElementType.Open_Parenthesis)
 						{ 
 							iKey = pCreateLinkCode(oStrBuilder, twoStepElements, iKey + 2, true);
 
@@ -576,7 +576,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 							oStrBuilder.Append(String.Format("{0}{1}{2}{3}{4}", '\t', loElement.Name, '\t', loAuxElement.Name, "\n\r"));
 						}
 					}
-					else if(loElement.Type == eLinkElementType.CLOSED_PARANTHESES)
+					else if(loElement.Type == eLinkElementType.Close_Parenthesis)
 					{
 						if(bExit)
 						{
@@ -604,7 +604,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 			IFSMLinkCondition loElement;
 			IFSMLinkCondition loPreviousElement;
 			IFSMLinkCondition loNewElement;
-			IFSMLinkCondition loAuxElement = new FSMLinkElement("(", eLinkElementType.OPEN_PARANTHESES);
+			IFSMLinkCondition loAuxElement = new FSMLinkElement("(", eLinkElementType.Open_Parenthesis);
 
 			oneStepElements.Insert(loAuxElement);
 		
@@ -619,43 +619,43 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 
 				switch(loElement.Type)
 				{
-					case eLinkElementType.EVENT: 
+					case eLinkElementType.Variable: 
 						loPreviousElement = zeroStepElements[Int32.Parse(loElement.Key.Substring(1)) - 1];
 
-						if(loPreviousElement.Type != eLinkElementType.NEGATION)
+						if(loPreviousElement.Type != eLinkElementType.Unary_Operator)
 						{
-							loAuxElement = new FSMLinkElement("NOT", eLinkElementType.NEGATION);	
+							loAuxElement = new FSMLinkElement("NOT", eLinkElementType.Unary_Operator);	
 						
 							oneStepElements.Insert(loAuxElement);
 						}
 
-						loAuxElement = new FSMLinkElement(loElement.Name, eLinkElementType.EVENT);
+						loAuxElement = new FSMLinkElement(loElement.Name, eLinkElementType.Variable);
 						oneStepElements.Insert(loAuxElement);
 						break;
 
-					case eLinkElementType.TRANSITION:
+					case eLinkElementType.Binary_Operator:
 						if(loElement.Name == "AND")
 						{
-							loAuxElement = new FSMLinkElement("OR", eLinkElementType.TRANSITION);
+							loAuxElement = new FSMLinkElement("OR", eLinkElementType.Binary_Operator);
 						}
 						else
 						{
-							loAuxElement = new FSMLinkElement("AND", eLinkElementType.TRANSITION);
+							loAuxElement = new FSMLinkElement("AND", eLinkElementType.Binary_Operator);
 						}
 
 						oneStepElements.Insert(loAuxElement);
 						break;
 					
-					case eLinkElementType.NEGATION:
+					case eLinkElementType.Unary_Operator:
 						int index = Int32.Parse(loElement.Key.Substring(1));
 						
 						if(zeroStepElements.Count > index + 1)
 						{
 							loNewElement = zeroStepElements[Int32.Parse(loElement.Key.Substring(1)) + 1];
 
-							if(loNewElement.Type == eLinkElementType.OPEN_PARANTHESES)
+							if(loNewElement.Type == eLinkElementType.Open_Parenthesis)
 							{	
-								loAuxElement = new FSMLinkElement(loNewElement.Name, eLinkElementType.OPEN_PARANTHESES);
+								loAuxElement = new FSMLinkElement(loNewElement.Name, eLinkElementType.Open_Parenthesis);
 								oneStepElements.Insert(loAuxElement);
 
 								// The returned index is absolute, while i here is an offset from
@@ -666,25 +666,25 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 				
 						break;
 
-					case eLinkElementType.OPEN_PARANTHESES:
-						loAuxElement = new FSMLinkElement("NOT", eLinkElementType.NEGATION);
+					case eLinkElementType.Open_Parenthesis:
+						loAuxElement = new FSMLinkElement("NOT", eLinkElementType.Unary_Operator);
 						oneStepElements.Insert(loAuxElement);
 						
-						loAuxElement = new FSMLinkElement(loElement.Name, eLinkElementType.OPEN_PARANTHESES);
+						loAuxElement = new FSMLinkElement(loElement.Name, eLinkElementType.Open_Parenthesis);
 						oneStepElements.Insert(loAuxElement);
 
 						i = pCopyLinkElements(zeroStepElements, oneStepElements, loElement.Key);
 						break;
 
-					case eLinkElementType.CLOSED_PARANTHESES:
+					case eLinkElementType.Close_Parenthesis:
 					
-						loAuxElement = new FSMLinkElement(loElement.Name, eLinkElementType.CLOSED_PARANTHESES);
+						loAuxElement = new FSMLinkElement(loElement.Name, eLinkElementType.Close_Parenthesis);
 						oneStepElements.Insert(loAuxElement);
 						
 						break;
 				}
 		
-			}while(loElement.Type != eLinkElementType.CLOSED_PARANTHESES);
+			}while(loElement.Type != eLinkElementType.Close_Parenthesis);
 			
 			return Int32.Parse(loElement.Key.Substring(1)) + 1;
 		}
@@ -707,12 +707,12 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 				
 					oneStepElements.Insert(element);
 					
-					if(element.Type == eLinkElementType.OPEN_PARANTHESES) 
+					if(element.Type == eLinkElementType.Open_Parenthesis) 
 					{
 						//count the number of parenthesis opened inside the parenthesis initial
 						count = count + 1;
 					}
-					else if(element.Type == eLinkElementType.CLOSED_PARANTHESES)
+					else if(element.Type == eLinkElementType.Close_Parenthesis)
 					{
 						if(count > 0)
 						{
@@ -1070,7 +1070,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 			String lstrReturn;
 			String lstrValue;
 
-			if(meType == eOutputValueType.HEXA_CONFIG_OUTPUT)
+			if(meType == eOutputValueType.Numeric_Value)
 			{
 				lstrValue = pGetHexValue(msValue);
 				lstrBDR.Append(String.Format("{0}{1}{2}{3}{4}", '\t', "GETC", '\t', lstrValue, "\n\r"));

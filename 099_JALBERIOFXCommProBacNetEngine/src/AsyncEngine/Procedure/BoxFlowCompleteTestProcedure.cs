@@ -99,14 +99,14 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         }
 
                         if ((element.ToBeTested) &&
-                            element.NetStatusDuringTest == eFxVMANetworkStatus.BACnetOnline)
+                            element.NetStatusDuringTest == eFxVMANetworkStatus.Online)
                         {
                             byte                    binaryFxDeviceAddress;
                             IFxCustomNetworkItem    reactUnderTestItem;
                             IController             device;
 
                             binaryFxDeviceAddress   = Convert.ToByte(element.Address);
-                            reactUnderTestItem      = element.IBoxFlowTestObjects[0][eBoxFlowTestItem.ReactUnderTest];
+                            reactUnderTestItem      = element.IBoxFlowTestObjects[0][eBoxFlowTestItem.eTestEnable];
                             device                  = _deviceProvider(element.Address);
 
                             // Writes a zero to each device's react-under-test point after the
@@ -171,7 +171,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 }
 
                 if ((element.ToBeTested) &&
-                    element.NetStatusDuringTest == eFxVMANetworkStatus.BACnetOnline)
+                    element.NetStatusDuringTest == eFxVMANetworkStatus.Online)
                 {
                     // A new device starts at -1, so its first counted status change brings it to
                     // 0.
@@ -238,7 +238,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                             int cDevCount = 0;
                             foreach (IFxVMADeviceData fxbObject in _params.FxVmaDevs)
                             {
-                                if (fxbObject.NetStatusDuringTest == eFxVMANetworkStatus.BACnetOnline &&
+                                if (fxbObject.NetStatusDuringTest == eFxVMANetworkStatus.Online &&
                                    fxbObject.ToBeTested == true)
                                 {
                                     cDevCount++;
@@ -289,7 +289,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                     maxSteps = element.IBoxFlowTestObjects[0].BoxFlowTestParams.TestSteps;
                                     // With hysteresis each step is counted twice. For example, 5
                                     // steps give a maxSteps of 10.
-                                    maxSteps = (element.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis == TestHysteresis.NO) ? maxSteps : (maxSteps * 2);
+                                    maxSteps = (element.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis == TestHysteresis.eOneWay) ? maxSteps : (maxSteps * 2);
                                     // Integer division: with maxSteps 10 each step adds 9, so at
                                     // step 4 progress is 36. A maxSteps of zero throws, and the
                                     // outer catch then marks the device offline.
@@ -373,7 +373,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 }
 
                 if ((element.ToBeTested) &&
-                    element.NetStatusDuringTest == eFxVMANetworkStatus.BACnetOnline)
+                    element.NetStatusDuringTest == eFxVMANetworkStatus.Online)
                 {
                     boxFlowTestObject = element.IBoxFlowTestObjects[0];
 

@@ -72,12 +72,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                 if (numberOfSteps == 0)
                                 {
                                     numberOfSteps = fxVMADev.IBoxFlowTestObjects[0].BoxFlowTestResult.TestParams.TestSteps * 
-                                                    ((fxVMADev.IBoxFlowTestObjects[0].BoxFlowTestResult.TestParams.TestHysteresis == TestHysteresis.NO) ? 1 : 2);
+                                                    ((fxVMADev.IBoxFlowTestObjects[0].BoxFlowTestResult.TestParams.TestHysteresis == TestHysteresis.eOneWay) ? 1 : 2);
                                 }
                                 else
                                 {
                                     if ( numberOfSteps != fxVMADev.IBoxFlowTestObjects[0].BoxFlowTestResult.TestParams.TestSteps *
-                                                          ((fxVMADev.IBoxFlowTestObjects[0].BoxFlowTestResult.TestParams.TestHysteresis == TestHysteresis.NO) ? 1 : 2))
+                                                          ((fxVMADev.IBoxFlowTestObjects[0].BoxFlowTestResult.TestParams.TestHysteresis == TestHysteresis.eOneWay) ? 1 : 2))
                                     {
                                         invalidSteps = true;
                                         break;

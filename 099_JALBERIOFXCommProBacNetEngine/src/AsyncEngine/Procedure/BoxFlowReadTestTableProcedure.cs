@@ -121,7 +121,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                 IController tmpController = _deviceProvider(fxVmaDev.Address);
                                 // If this read itself throws, the outer catch ends the whole loop
                                 // and the remaining devices are not read.
-                                IPropertyData data = new PropertyData(tmpController.DeviceObject().BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.PROP_SYSTEM_STATUS);
+                                IPropertyData data = new PropertyData(tmpController.DeviceObject().BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.SystemStatus);
                                 if (_objAccessService.ReadProperty(tmpController.DeviceId, ref data) == 0)
                                 {
                                     tmpErrorMessage.mess = eFxVMALocalization.DEVICE_OFFLINE.ToString();
@@ -213,12 +213,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         case "TestHysteresis":
                             bIsHystRead = true;
                             // Any state above zero maps to ON, zero or less to OFF.
-                            dev.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis = ((Common.Types.IEnumValue)cipItem.Item.Value).ToState().Value > 0 ? TestHysteresis.ON : TestHysteresis.OFF;
+                            dev.IBoxFlowTestObjects[0].BoxFlowTestParams.TestHysteresis = ((Common.Types.IEnumValue)cipItem.Item.Value).ToState().Value > 0 ? TestHysteresis.eBidirectionalTest : TestHysteresis.eOneWay;
                             break;
                         case "StartingMode":
                             bIsModeRead = true;
                             // Any state above zero maps to CLOSE, otherwise OPEN.
-                            dev.IBoxFlowTestObjects[0].BoxFlowTestParams.StartingMode = (((Common.Types.IEnumValue)cipItem.Item.Value).ToState().Value > 0) ? ActuatorStartingMode.CLOSE : ActuatorStartingMode.OPEN;
+                            dev.IBoxFlowTestObjects[0].BoxFlowTestParams.StartingMode = (((Common.Types.IEnumValue)cipItem.Item.Value).ToState().Value > 0) ? ActuatorStartingMode.Close : ActuatorStartingMode.Open;
                             break;
                         case "SettlingTime":
                             bIsSettlingTimeRead = true;

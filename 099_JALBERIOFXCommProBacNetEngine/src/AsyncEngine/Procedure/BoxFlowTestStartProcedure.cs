@@ -174,16 +174,16 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
                         // The order of these writes is cycles, start mode, settling time, then
                         // hysteresis.
-                        cipItem = iCipObj[eBoxFlowTestItem.CYCLES_NUMB];
+                        cipItem = iCipObj[eBoxFlowTestItem.eStepsRequired];
                         _writeVmaItem(iCntrl, cipItem);
 
-                        cipItem = iCipObj[eBoxFlowTestItem.START_MODE];
+                        cipItem = iCipObj[eBoxFlowTestItem.eStartingMode];
                         _writeVmaItem(iCntrl, cipItem);
 
-                        cipItem = iCipObj[eBoxFlowTestItem.SETTLING_TIME];
+                        cipItem = iCipObj[eBoxFlowTestItem.eSettlingTime];
                         _writeVmaItem(iCntrl, cipItem);           
                          
-                        cipItem = iCipObj[eBoxFlowTestItem.HYSTERESIS];
+                        cipItem = iCipObj[eBoxFlowTestItem.eTestHysteresis];
                         _writeVmaItem(iCntrl, cipItem);
                     }
                 }
@@ -218,11 +218,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         {
                             byte bAddress = Convert.ToByte(fxVmaDev.Address);
                             iCntrl = _deviceProvider(fxVmaDev.Address);
-                            cipItem = fxVmaDev.IBoxFlowTestObjects[0][eBoxFlowTestItem.ENABLE_OBJ];
+                            cipItem = fxVmaDev.IBoxFlowTestObjects[0][eBoxFlowTestItem.eTestEnable];
                             // Writing 0 then 1 to the enable object with a 2 second gap is what
                             // starts the test.
                             _writeVmaItem(iCntrl, cipItem, cipItem.Item.Type.CreateValue(0));
-                            fxVmaDev.NetStatusDuringTest = eFxVMANetworkStatus.ON_LINE;
+                            fxVmaDev.NetStatusDuringTest = eFxVMANetworkStatus.Online;
                             //small delay between disabling ENABLE_OBJ and enabling ENABLE_OBJ
                             t.Start();
                             // Waits up to 2 seconds in 50 ms steps and exits early on

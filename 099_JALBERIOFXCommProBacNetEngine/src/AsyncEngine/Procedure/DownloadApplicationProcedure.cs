@@ -135,13 +135,13 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 						_updateProgressBar(ProcedureProgressState.eRestarting);
 
 						String barcode = String.Empty;
-						ReinitializeType type = ReinitializeType.warmstart;
+						ReinitializeType type = ReinitializeType.Warm;
 
 						// A cancelled download restarts the device with a coldstart instead of a
 						// warmstart.
 						if (worker.CancellationPending)
 						{
-							type = ReinitializeType.coldstart;
+							type = ReinitializeType.Cold;
 						}
 
 						// The device is reinitialized whether or not the transfer succeeded.

@@ -56,7 +56,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
                _removeControllerProfile(controller);
 
-               int maxMessageSize = Convert.ToInt32(_params.Controller.DeviceObject()[eBACnetPropertyIdentifier.MAX_APDU_LENGTH_ACCEPTED].Value);
+               int maxMessageSize = Convert.ToInt32(_params.Controller.DeviceObject()[eBACnetPropertyIdentifier.MaxAPDULength].Value);
                // Each write must fit the device's APDU limit, so 80 bytes are reserved for the FX
                // data header; a limit of 480 gives 400-byte records.
                _recordLen = maxMessageSize - 80; //FX Data Header length
@@ -189,7 +189,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
          bool shouldExitLoop = true;
 
          int devId = controller.DeviceId;
-         int devObjPropertyID = controller.DeviceObject()[eBACnetPropertyIdentifier.SYSTEM_STATUS].BACnetPropertyIdentifier;
+         int devObjPropertyID = controller.DeviceObject()[eBACnetPropertyIdentifier.SystemStatus].BACnetPropertyIdentifier;
 
          IPropertyData ppData = new PropertyData(controller.DeviceObject().BACnetObjectIdentifier(), devObjPropertyID);
          while (shouldExitLoop)

@@ -128,7 +128,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                             return false;
                         }
                         // The cold start is sent with an empty password.
-                        _remoteDeviceService.ReinitializeDevice(controller.DeviceId, ReinitializeType.COLDSTART, strPassword);
+                        _remoteDeviceService.ReinitializeDevice(controller.DeviceId, ReinitializeType.Cold, strPassword);
 
                         // This assignment replaces any false set by the failed write or end
                         // request above, so the return value is true whenever the final idle wait

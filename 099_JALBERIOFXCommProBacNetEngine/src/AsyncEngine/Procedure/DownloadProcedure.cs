@@ -269,7 +269,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
                     // Leaves the loop only when the read succeeds and the device reports ready. A
                     // successful read with another status keeps polling.
-                    if ((ret == (int)ErrorType.Resp_OK) && (CommProConverter.ToBACnetFxStatus(pd.Value) == eBACnetFxStatus.EBFX_STATUS_READY))
+                    if ((ret == (int)ErrorType.Resp_OK) && (CommProConverter.ToBACnetFxStatus(pd.Value) == eBACnetFxStatus.Idle))
                     {
                         looping = false;
                     }
@@ -335,7 +335,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
             ushort deviceCustomerID = controller.CustomerID();
             // The device side of the comparison is the DeviceFwRevision value, not
             // deviceCustomerID; deviceCustomerID only turns the check on or off.
-            int customeridProperty = Convert.ToInt32(controller.DeviceObject()[eBACnetPropertyIdentifier.DeviceFwRevision].Value);
+            int customeridProperty = Convert.ToInt32(controller.DeviceObject()[eBACnetPropertyIdentifier.FirmwareRevision].Value);
             string deviceCustomerHex = customeridProperty.ToString("X");
             // read from the file
             ushort appFileCustomerId = CommProUtility.GetApplicationCustomerID(ref AppFileStream);

@@ -71,7 +71,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
             bool result = true;
 
             try {
-                List<ICommProObject> retrievedCalendars = controller.Objects().GetObjectsByType(eBACnetObjectTypes.OBJECT_CALENDAR);
+                List<ICommProObject> retrievedCalendars = controller.Objects().GetObjectsByType(eBACnetObjectTypes.Calendar);
 
                 IFxCustomPoint pt;
                 List<byte[]> resultData;
@@ -113,7 +113,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
             bool result = true;
 
             try {
-                List<ICommProObject> schedules = controller.Objects().GetObjectsByType(eBACnetObjectTypes.OBJECT_SCHEDULE);
+                List<ICommProObject> schedules = controller.Objects().GetObjectsByType(eBACnetObjectTypes.Schedule);
 
                 IFxCustomPoint pt;
                 List<byte[]> resultData;
@@ -180,7 +180,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
         }
 
         private bool _getFxScheduleType(ICommProObject obj, ref FxScheduleType type) {
-            Check.Require(obj.Type() == eBACnetObjectTypes.OBJECT_SCHEDULE);
+            Check.Require(obj.Type() == eBACnetObjectTypes.Schedule);
 
             bool result = false;
 

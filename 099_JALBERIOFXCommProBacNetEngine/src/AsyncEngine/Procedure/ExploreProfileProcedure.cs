@@ -150,7 +150,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
             if (_params.EnableP2Pinfos == true) {
                 result = true;
                 IPropertyData reqCharacterstring = new PropertyData(controller.DeviceObject().BACnetObjectIdentifier(),
-                                                                    (int)BACnetPropertyIdentifier.PROP_PROTOCOL_SERVICES_SUPPORTED);
+                                                                    (int)BACnetPropertyIdentifier.ProtocolServicesSupported);
 
                 // Services supported is read first. If it fails, result becomes false, which skips
                 // the multiple reads and goes to the one by one path below.
@@ -163,7 +163,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
             }
 
             if (result == true) {
-                if (segType == eBACnetSegmentation.SEGMENTATION_BOTH || segType == eBACnetSegmentation.SEGMENTATION_TRANSMIT) {
+                if (segType == eBACnetSegmentation.SegmentedBoth || segType == eBACnetSegmentation.SegmentedTransmit) {
                     if (controller is IFxController) {
                         result = _readFxMultiObjectProperty(controller, deviceId);
                     } else {
@@ -527,30 +527,30 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
             List<IPropertyData> reqs = new List<IPropertyData>();
 
             // adding object name request
-            PropertyData nameReq = new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.PROP_OBJECT_NAME);
+            PropertyData nameReq = new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.ObjectName);
             reqs.Add(nameReq);
 
             // If we have to retrieve effective enable/override info
             if (_params.EnableP2Pinfos == true) {
                 switch (commProObj.Type()) {
-                    case eBACnetObjectTypes.OBJECT_ANALOG_INPUT: 
-                    case eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT: 
-                    case eBACnetObjectTypes.OBJECT_ANALOG_VALUE: {
-                        reqs.Add(new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.PROP_PRESENT_VALUE));
-                        reqs.Add(new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.PROP_UNITS));
+                    case eBACnetObjectTypes.AI: 
+                    case eBACnetObjectTypes.AO: 
+                    case eBACnetObjectTypes.AV: {
+                        reqs.Add(new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.PresentValue));
+                        reqs.Add(new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.Units));
                         break;
                     }
 
-                    case eBACnetObjectTypes.OBJECT_BINARY_INPUT: 
-                    case eBACnetObjectTypes.OBJECT_BINARY_OUTPUT: 
-                    case eBACnetObjectTypes.OBJECT_BINARY_VALUE: {
-                        reqs.Add(new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.PROP_PRESENT_VALUE));
+                    case eBACnetObjectTypes.BI: 
+                    case eBACnetObjectTypes.BO: 
+                    case eBACnetObjectTypes.BV: {
+                        reqs.Add(new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.PresentValue));
                         break;
                     }
 
-                    case eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE: {
-                        reqs.Add(new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.PROP_PRESENT_VALUE));
-                        reqs.Add(new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.PROP_NUMBER_OF_STATES));
+                    case eBACnetObjectTypes.MSV: {
+                        reqs.Add(new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.PresentValue));
+                        reqs.Add(new PropertyData(commProObj.BACnetObjectIdentifier(), (int)BACnetPropertyIdentifier.NumberOfStates));
                         break;
                     }
 

@@ -61,7 +61,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
             : base()
         {
             this._remoteDeviceService = (IRemoteDeviceManagementService)IDriver.GetService(ServiceTypeEnum.RemoteDeviceManagement);
-            this._objectAccessService = (IObjectAccessService)IDriver.GetService(ServiceTypeEnum.ObjectAccess);
+            this._objectAccessService = (IObjectAccessService)IDriver.GetService(ServiceTypeEnum.objectAccess);
             this._site = site;
             this._removeWatches = rWs;
         }
@@ -157,7 +157,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 if(ctrl is ISlaveController)
                 {
                     int deviceName = BACnetUtility.MakeObjIdentifier(8, 4194303);
-                    IPropertyData pName = new PropertyData(deviceName, (int)BACnetPropertyIdentifier.PROP_OBJECT_NAME);
+                    IPropertyData pName = new PropertyData(deviceName, (int)BACnetPropertyIdentifier.ObjectName);
                     DirectAddressParameter adr = new DirectAddressParameter((ctrl as ISlaveController).DirectAddressPars);
                     bFound = (this._objectAccessService.ReadProperty(adr, ref pName, this._parms.NetParams.PingWaitTimeOut) == 0);
 
@@ -238,15 +238,15 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
             if (deviceInstance == loadedCntrl.DeviceId)
             {
                 //Segmentation supported
-                prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.PROP_SEGMENTATION_SUPPORTED);
+                prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.SegmentationSupported);
                 _props.Add(prop);
 
                 //Max APDU
-                prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.PROP_MAX_APDU_LENGTH_ACCEPTED);
+                prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.MaxAPDULength);
                 _props.Add(prop);
 
                 //System status
-                prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.PROP_SYSTEM_STATUS);
+                prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.SystemStatus);
                 _props.Add(prop);
 
                 // FX controllers are read in one multiple-property request; others are read one
@@ -254,19 +254,19 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 if (loadedCntrl is FxController)
                 {
                     //FamilyID
-                    prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.PROP_FAMILY_ID);
+                    prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.FamilyID);
                     _props.Add(prop);
 
                     //Application ID
-                    prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.PROP_APPLICATION_ID);
+                    prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.ApplicationID);
                     _props.Add(prop);
 
                     //Application version
-                    prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.PROP_APPLICATION_VERSION);
+                    prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.ApplicationSoftwareVersion);
                     _props.Add(prop);
 
                     //Firmware revision
-                    prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.PROP_FIRMWARE_REVISION);
+                    prop = new PropertyData(objectIdentifier, (int)BACnetPropertyIdentifier.FirmwareRevision);
                     _props.Add(prop);
 
                     // The read list includes firmware revision, but it goes to the default case,
@@ -296,7 +296,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         // Firstly check if the controller is still the same... 
                         switch (item.PropertyId)
                         {
-                            case (int)BACnetPropertyIdentifier.PROP_SEGMENTATION_SUPPORTED:
+                            case (int)BACnetPropertyIdentifier.SegmentationSupported:
                                 {
                                     bRes = loadedCntrl.DeviceObject().SegmentationSupported.Value == item.Value;
                                     loadedCntrl.DeviceObject().SetData(item.PropertyId, item.Value);
@@ -306,7 +306,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                     }
                                     break;
                                 }
-                            case (int)BACnetPropertyIdentifier.PROP_MAX_APDU_LENGTH_ACCEPTED:
+                            case (int)BACnetPropertyIdentifier.MaxAPDULength:
                                 {
                                     bRes = loadedCntrl.DeviceObject().MaxAPDULength.Value == item.Value;
                                     loadedCntrl.DeviceObject().SetData(item.PropertyId, item.Value);
@@ -316,7 +316,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                     }
                                     break;
                                 }
-                            case (int)BACnetPropertyIdentifier.PROP_FAMILY_ID:
+                            case (int)BACnetPropertyIdentifier.FamilyID:
                                 {
                                     bRes = loadedCntrl.DeviceObject().FamilyID.Value == item.Value;
                                     loadedCntrl.DeviceObject().SetData(item.PropertyId, item.Value);
@@ -329,7 +329,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                             // An application ID mismatch is not fatal: the profile and watches are
                             // dropped, the mismatch is reported, and the check carries on as
                             // consistent.
-                            case (int)BACnetPropertyIdentifier.PROP_APPLICATION_ID:
+                            case (int)BACnetPropertyIdentifier.ApplicationID:
                                 {
                                     //The App ID for FX or IPC2 controllers is mutable.
                                     //If the mismatch occurs, this is only a warning
@@ -345,7 +345,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                     }
                                     break;
                                 }
-                            case (int)BACnetPropertyIdentifier.PROP_APPLICATION_VERSION:
+                            case (int)BACnetPropertyIdentifier.ApplicationSoftwareVersion:
                                 {
                                     //The App Version for FX or IPC2 controllers is mutable.
                                     bRes = true;

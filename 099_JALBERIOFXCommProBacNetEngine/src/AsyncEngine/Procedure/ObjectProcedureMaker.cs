@@ -55,19 +55,19 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
             {
                 // The cast yields null when the service is not an IObjectAccessService, and that
                 // null goes to the constructor.
-                procedure = new ReadObjectProcedure(_IDriver.GetService(ServiceTypeEnum.ObjectAccessService) as JALBERIO.FxCommProBACnet.Driver.BACnetServices.IObjectAccessService );
+                procedure = new ReadObjectProcedure(_IDriver.GetService(ServiceTypeEnum.objectAccess) as JALBERIO.FxCommProBACnet.Driver.BACnetServices.IObjectAccessService );
             }
             else if (type == ProcedureType.ReadExploreLight)
             {
-                procedure = new ReadLightObjectProcedure(_IDriver.GetService(ServiceTypeEnum.ObjectAccessService) as JALBERIO.FxCommProBACnet.Driver.BACnetServices.IObjectAccessService);
+                procedure = new ReadLightObjectProcedure(_IDriver.GetService(ServiceTypeEnum.objectAccess) as JALBERIO.FxCommProBACnet.Driver.BACnetServices.IObjectAccessService);
             }
             else if (type == ProcedureType.ReadOnPoll)
             {
-                procedure = new ReadOnPollObjectProcedure(_IDriver.GetService(ServiceTypeEnum.ObjectAccessService) as JALBERIO.FxCommProBACnet.Driver.BACnetServices.IObjectAccessService);
+                procedure = new ReadOnPollObjectProcedure(_IDriver.GetService(ServiceTypeEnum.objectAccess) as JALBERIO.FxCommProBACnet.Driver.BACnetServices.IObjectAccessService);
             }
             else if (type == ProcedureType.WriteProperty)
             {
-                procedure = new WritePropertyProcedure(_IDriver.GetService(ServiceTypeEnum.ObjectAccessService) as JALBERIO.FxCommProBACnet.Driver.BACnetServices.IObjectAccessService);
+                procedure = new WritePropertyProcedure(_IDriver.GetService(ServiceTypeEnum.objectAccess) as JALBERIO.FxCommProBACnet.Driver.BACnetServices.IObjectAccessService);
             }
 			
 			// Any type other than the four handled above leaves procedure null, so this check

@@ -109,19 +109,19 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
                     _listProp = new List<IPropertyData>();
                     //Object Name
-                    IPropertyData prop = new PropertyData(ctrlObjID, (int)BACnetPropertyIdentifier.PROP_OBJECT_NAME);
+                    IPropertyData prop = new PropertyData(ctrlObjID, (int)BACnetPropertyIdentifier.ObjectName);
                     _listProp.Add(prop);
                     //Model ID
-                    prop = new PropertyData(ctrlObjID, (int)BACnetPropertyIdentifier.PROP_FAMILY_ID);
+                    prop = new PropertyData(ctrlObjID, (int)BACnetPropertyIdentifier.FamilyID);
                     _listProp.Add(prop);
                     //System status
-                    prop = new PropertyData(ctrlObjID, (int)BACnetPropertyIdentifier.PROP_SYSTEM_STATUS);
+                    prop = new PropertyData(ctrlObjID, (int)BACnetPropertyIdentifier.SystemStatus);
                     _listProp.Add(prop);
                     //Application Version
-                    prop = new PropertyData(ctrlObjID, (int)BACnetPropertyIdentifier.PROP_APPLICATION_VERSION);
+                    prop = new PropertyData(ctrlObjID, (int)BACnetPropertyIdentifier.ApplicationSoftwareVersion);
                     _listProp.Add(prop);
                     //Firmware revision
-                    prop = new PropertyData(ctrlObjID, (int)BACnetPropertyIdentifier.PROP_FIRMWARE_REVISION);
+                    prop = new PropertyData(ctrlObjID, (int)BACnetPropertyIdentifier.FirmwareRevision);
                     _listProp.Add(prop);
                     int iErrCode = this._objectAccessService.ReadPropertyMultiple(p.Controller.DeviceId, ref _listProp);
 
@@ -481,10 +481,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                     // This value is not used below; the read is built from the slave's object
                     // identifier and the object name property.
                     int deviceName = BACnetUtility.MakeObjIdentifier(slave.DeviceObject().BACnetObjectIdentifier(),
-                        (int)BACnetPropertyIdentifier.PROP_OBJECT_NAME);
+                        (int)BACnetPropertyIdentifier.ObjectName);
                     IPropertyData pName = new PropertyData(
                         slave.DeviceObject().BACnetObjectIdentifier());
-                    pName.PropertyId = (int)BACnetPropertyIdentifier.PROP_OBJECT_NAME;
+                    pName.PropertyId = (int)BACnetPropertyIdentifier.ObjectName;
                     int iErrCode = this._objectAccessService.ReadProperty(
                         slave.DirectAddressPars, ref pName, pdp.WaitTimeForSlaveResponse);
                     // Any read error makes the slave Offline; a success only changes the status

@@ -70,8 +70,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         eBACnetSegmentation useSegmentation =
                             CommProConverter.ToBACnetSegmenation(((BACnetProperty)(icontroller.DeviceObject().SegmentationSupported)).Value);
 
-                        if (useSegmentation == eBACnetSegmentation.SEGMENTED_BOTH ||
-                            useSegmentation == eBACnetSegmentation.SEGMENTED_TRANSMIT) //performe a single read using ReadPropertyMultiple 
+                        if (useSegmentation == eBACnetSegmentation.SegmentedBoth ||
+                            useSegmentation == eBACnetSegmentation.SegmentedTransmit) //performe a single read using ReadPropertyMultiple 
                         {
                             error = _performeMultiRead(commProObj);
                         }
@@ -201,8 +201,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
 			// Timeout and device-busy are treated alike: the controller is considered offline.
 			if (error == (int)BacNetStandardError.ADPU_Timeout || 
-				error == (int)BacNetStandardError.ERROR_CODE_TIMEOUT ||
-                error == (int)BacNetStandardError.ERROR_CODE_DEVICE_BUSY) 
+				error == (int)BacNetStandardError.Timeout ||
+                error == (int)BacNetStandardError.Device_Busy) 
 			{
                 LogTracer.WriteMessage("ReadProcedure on obj " + commProObj.Name() + 
                                        "completed with ADPU_Timeout -> Controller " +
@@ -211,7 +211,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 				_changeControllerNetworkStatus(icontroller);
 			}
 			else if (error == 0 ||
-                     error == (int)BacNetStandardError.ERROR_CODE_PROPERTY_IS_NOT_AN_ARRAY)
+                     error == (int)BacNetStandardError.Property_is_not_an_array)
 			{
 				UpdateObjectModelVisitor visitor = new UpdateObjectModelVisitor(commProObj);
                 readDataList.Accept(visitor);
@@ -241,8 +241,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 // On slave controllers ADR and NXT are marked unsupported permanently, so this
                 // read and later ones skip them.
                 if ((commProObj.Owner is ISlaveController) &&
-                    (propertyId == (int)eBACnetPropertyIdentifier.ADR ||
-                     propertyId == (int)eBACnetPropertyIdentifier.NXT))
+                    (propertyId == (int)eBACnetPropertyIdentifier.MaxMasters ||
+                     propertyId == (int)eBACnetPropertyIdentifier.MaxInfoFrames))
                 {
                     prop.CommissioningQualifiers.IsSupported = false;
                 }
@@ -354,7 +354,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                                            List<BACnetProperty> propertyToBeRead,
                                                            VisitableList<IPropertyData> pListReadValues)
         {
-	        int nRpmErrorCode = (int)(BacNetStandardError.ERROR_CODE_ACK);
+	        int nRpmErrorCode = (int)(BacNetStandardError.Service_Successful);
 
             foreach (BACnetProperty prop in propertyToBeRead)
             {
@@ -370,8 +370,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         ref propertyData);
 
                     if (nRpmErrorCode == (int)BacNetStandardError.ADPU_Timeout ||
-						nRpmErrorCode == (int)BacNetStandardError.ERROR_CODE_TIMEOUT ||
-                        nRpmErrorCode == (int)BacNetStandardError.ERROR_CODE_DEVICE_BUSY) 
+						nRpmErrorCode == (int)BacNetStandardError.Timeout ||
+                        nRpmErrorCode == (int)BacNetStandardError.Device_Busy) 
 					{
 
                         LogTracer.WriteMessage("ReadProcedure on obj " + commProObj.Name() + 
@@ -398,7 +398,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                                                 List<BACnetProperty> propertyToBeRead,
                                                                 VisitableList<IPropertyData> pListReadValues)
         {
-            int nRpmErrorCode = (int)(BacNetStandardError.ERROR_CODE_ACK);
+            int nRpmErrorCode = (int)(BacNetStandardError.Service_Successful);
             ISlaveController controller = commProObj.Owner as ISlaveController;
 
             foreach (BACnetProperty prop in propertyToBeRead)
@@ -413,8 +413,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         ref propertyData);
 
                     if (nRpmErrorCode == (int)BacNetStandardError.ADPU_Timeout ||
-						nRpmErrorCode == (int)BacNetStandardError.ERROR_CODE_TIMEOUT ||
-                        nRpmErrorCode == (int)BacNetStandardError.ERROR_CODE_DEVICE_BUSY) 
+						nRpmErrorCode == (int)BacNetStandardError.Timeout ||
+                        nRpmErrorCode == (int)BacNetStandardError.Device_Busy) 
 					{
 
                         LogTracer.WriteMessage("ReadProcedure on obj " + commProObj.Name() + 
@@ -623,12 +623,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
             // An unknown property is also hidden, while optional-not-supported only stops future
             // reads.
-            if (error == BacNetStandardError.ERROR_CODE_UNKNOWN_PROPERTY)
+            if (error == BacNetStandardError.Unknown_Property)
             {
                 property.CommissioningQualifiers.IsVisible = false;
                 property.CommissioningQualifiers.IsSupported = false;
             }
-            else if ((int)error == (int)BacNetStandardError.ERROR_CODE_OPTIONAL_FUNCTIONALITY_NOT_SUPPORTED)
+            else if ((int)error == (int)BacNetStandardError.Optional_Functionality_Not_Supported)
             {
                 property.CommissioningQualifiers.IsSupported = false;
             }

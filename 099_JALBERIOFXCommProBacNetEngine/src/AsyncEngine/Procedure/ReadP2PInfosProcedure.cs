@@ -168,13 +168,13 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
             // walks every object in the repository.
             IObjectRepository objects = controller.Objects();
             int count = 0;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.AnalogInput).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.AnalogOutput).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.AnalogValue).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.BinaryInput).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.BinaryOutput).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.BinaryValue).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.MultiStateValue).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.AI).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.AO).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.AV).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.BI).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.BO).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.BV).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.MSV).Count;
 
             float p = 0;
             int count2 = 1;
@@ -206,7 +206,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                     {
                         int resReadPS = 0;
 
-                        IPropertyData oPdata = new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE);
+                        IPropertyData oPdata = new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PresentValue);
                         resReadPS = ReadPropertySingle.ReadProperty(_objectAccessService, controller, ref oPdata);
                         if (resReadPS == 0)
                         {
@@ -214,10 +214,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         }
                         // For analog types resReadPS now holds the units read result, so a present
                         // value failure is masked if units succeed.
-                        if (item.Type() == eBACnetObjectTypes.AnalogInput || item.Type() == eBACnetObjectTypes.AnalogValue || item.Type() == eBACnetObjectTypes.AnalogOutput)
+                        if (item.Type() == eBACnetObjectTypes.AI || item.Type() == eBACnetObjectTypes.AV || item.Type() == eBACnetObjectTypes.AO)
                         {
                             oPdata = null;
-                            oPdata = new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PROP_UNITS);
+                            oPdata = new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.Units);
                             resReadPS = ReadPropertySingle.ReadProperty(_objectAccessService, controller, ref oPdata);
                             if (resReadPS == 0)
                             {
@@ -225,10 +225,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                             }
                         }
 
-                        if (item.Type() == eBACnetObjectTypes.MultiStateValue)
+                        if (item.Type() == eBACnetObjectTypes.MSV)
                         {
                             oPdata = null;
-                            oPdata = new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PROP_NUMBER_OF_STATES);
+                            oPdata = new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.NumberOfStates);
                             resReadPS = ReadPropertySingle.ReadProperty(_objectAccessService, controller, ref oPdata);
 
                             if (resReadPS == 0)
@@ -284,13 +284,13 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
             IObjectRepository objects = controller.Objects();
             int count = 0;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.AnalogInput).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.AnalogOutput).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.AnalogValue).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.BinaryInput).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.BinaryOutput).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.BinaryValue).Count;
-            count += objects.GetObjectsByType(eBACnetObjectTypes.MultiStateValue).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.AI).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.AO).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.AV).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.BI).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.BO).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.BV).Count;
+            count += objects.GetObjectsByType(eBACnetObjectTypes.MSV).Count;
 
             float p = 0;
             int count2 = 1;
@@ -319,14 +319,14 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                             int resReadPS = 0;
                             switch (item.Type())
                             {
-                                case eBACnetObjectTypes.AnalogInput:
-                                case eBACnetObjectTypes.AnalogOutput:
-                                case eBACnetObjectTypes.AnalogValue:
+                                case eBACnetObjectTypes.AI:
+                                case eBACnetObjectTypes.AO:
+                                case eBACnetObjectTypes.AV:
                                     {
 
                                         List<IPropertyData> ciTable = new List<IPropertyData>();
-                                        ciTable.Add(new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE));
-                                        ciTable.Add(new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PROP_UNITS));
+                                        ciTable.Add(new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PresentValue));
+                                        ciTable.Add(new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.Units));
                                         // On a nonzero result nothing is stored for the point,
                                         // even if part of the table came back.
                                         resReadPS = _objectAccessService.ReadPropertyMultiple(controller.DeviceId, ref ciTable);
@@ -339,12 +339,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                         }
                                         break;
                                     }
-                                case eBACnetObjectTypes.BinaryInput:
-                                case eBACnetObjectTypes.BinaryOutput:
-                                case eBACnetObjectTypes.BinaryValue:
+                                case eBACnetObjectTypes.BI:
+                                case eBACnetObjectTypes.BO:
+                                case eBACnetObjectTypes.BV:
                                     {
                                         List<IPropertyData> ciTable = new List<IPropertyData>();
-                                        ciTable.Add(new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE));
+                                        ciTable.Add(new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PresentValue));
 
                                         resReadPS = _objectAccessService.ReadPropertyMultiple(controller.DeviceId, ref ciTable);
                                         if (resReadPS == 0)
@@ -356,11 +356,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                         }
                                         break;
                                     }
-                                case eBACnetObjectTypes.MultiStateValue:
+                                case eBACnetObjectTypes.MSV:
                                     {
                                         List<IPropertyData> ciTable = new List<IPropertyData>();
-                                        ciTable.Add(new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE));
-                                        ciTable.Add(new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PROP_NUMBER_OF_STATES));
+                                        ciTable.Add(new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.PresentValue));
+                                        ciTable.Add(new PropertyData(item.BACnetObjectIdentifier(), (int)eBACnetPropertyIdentifier.NumberOfStates));
 
                                         resReadPS = _objectAccessService.ReadPropertyMultiple(controller.DeviceId, ref ciTable);
                                         if (resReadPS == 0)

@@ -44,9 +44,9 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
         public ScanDeviceProcedure(IBACnetDriver IDriver, ISite site)
         {
-            _remoteDeviceService = (IRemoteDeviceManagementService)IDriver.GetService(ServiceTypeEnum.eRemoteDevice);
+            _remoteDeviceService = (IRemoteDeviceManagementService)IDriver.GetService(ServiceTypeEnum.RemoteDeviceManagement);
             
-            _objectAccessService = (IObjectAccessService)IDriver.GetService(ServiceTypeEnum.eObjectAccess);
+            _objectAccessService = (IObjectAccessService)IDriver.GetService(ServiceTypeEnum.objectAccess);
 
             _controllerFactory = new ControllerMaker(IDriver);
             
@@ -494,20 +494,20 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
             int deviceId = controller.DeviceId;
 
             IPropertyData data = new PropertyData(controller.DeviceObject().BACnetObjectIdentifier(), 
-                                                  controller.DeviceObject()[eBACnetPropertyIdentifier.kOBJSegmentation].BACnetPropertyIdentifier);
+                                                  controller.DeviceObject()[eBACnetPropertyIdentifier.SegmentationSupported].BACnetPropertyIdentifier);
 
             int re = ReadPropertySingle.ReadProperty(_objectAccessService, controller, ref data);
                     
             if (re == BACnetUtility.kNoError)
             {
-                controller.DeviceObject()[eBACnetPropertyIdentifier.kOBJSegmentation].Value = data.Value;
+                controller.DeviceObject()[eBACnetPropertyIdentifier.SegmentationSupported].Value = data.Value;
             }
             else
             {
-                controller.DeviceObject()[eBACnetPropertyIdentifier.kOBJSegmentation].Value = ((int)eBACnetSegmentation.NoSegmentation).ToString();
+                controller.DeviceObject()[eBACnetPropertyIdentifier.SegmentationSupported].Value = ((int)eBACnetSegmentation.NoSegmentation).ToString();
             }
 
-            data.PropertyId = controller.DeviceObject()[eBACnetPropertyIdentifier.kOBJuiModel].BACnetPropertyIdentifier;
+            data.PropertyId = controller.DeviceObject()[eBACnetPropertyIdentifier.CustomerID].BACnetPropertyIdentifier;
 
             re = ReadPropertySingle.ReadProperty(_objectAccessService, controller, ref data);
 
@@ -517,7 +517,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 controller.DeviceObject().CustomerID.Value = data.Value;
             }
 
-            data.PropertyId = controller.DeviceObject()[eBACnetPropertyIdentifier.kOBJMaxAPDULength].BACnetPropertyIdentifier;
+            data.PropertyId = controller.DeviceObject()[eBACnetPropertyIdentifier.MaxAPDULength].BACnetPropertyIdentifier;
             
             re = ReadPropertySingle.ReadProperty(_objectAccessService, controller, ref data);
 

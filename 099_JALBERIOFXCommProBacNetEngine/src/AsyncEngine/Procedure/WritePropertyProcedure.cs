@@ -165,18 +165,18 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 				pars.ValueAfterWrite = readParams.Value;
 
 				//spécific for Limits Force Override Timers
-				if (commProObj.Type() == eBACnetObjectTypes.OBJECT_ANALOG_OUTPUT
-					|| commProObj.Type() == eBACnetObjectTypes.OBJECT_ANALOG_VALUE
-					|| commProObj.Type() == eBACnetObjectTypes.OBJECT_MULTI_STATE_VALUE
-					|| commProObj.Type() == eBACnetObjectTypes.OBJECT_BINARY_VALUE)
+				if (commProObj.Type() == eBACnetObjectTypes.AO
+					|| commProObj.Type() == eBACnetObjectTypes.AV
+					|| commProObj.Type() == eBACnetObjectTypes.MSV
+					|| commProObj.Type() == eBACnetObjectTypes.BV)
 				{
-					if (commProObj[eBACnetPropertyIdentifier.PROP_PRIORITY_ARRAY].CommissioningQualifiers.IsSupported &&
+					if (commProObj[eBACnetPropertyIdentifier.PriorityArray].CommissioningQualifiers.IsSupported &&
 						commProObj.Owner.IsFx())
 					{
 						// readParams is reused: its value is cleared and its property id switched
 						// to the priority array.
 						readParams.Value = String.Empty;
-						readParams.PropertyId = commProObj[eBACnetPropertyIdentifier.PROP_PRIORITY_ARRAY].BACnetPropertyIdentifier;
+						readParams.PropertyId = commProObj[eBACnetPropertyIdentifier.PriorityArray].BACnetPropertyIdentifier;
 						List<IPropertyData> read_params = new List<IPropertyData>();
 						read_params.Add(readParams);
 						returnValue = this._objectAccessService.ReadPropertyMultiple(commProObj.Owner.DeviceId, ref read_params);

@@ -159,12 +159,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers
         public bool IsOperational()
         {        
                 bool isOperational = false;
-                eBACnetSystemStatus systemstatus = eBACnetSystemStatus.NON_OPERATIONAL;
+                eBACnetSystemStatus systemstatus = eBACnetSystemStatus.NonOperational;
                 try
                 {
                     // Reads SYSTEM_STATUS from the device object. Only ApplicationException is
                     // caught here, and in that case the controller reports not operational.
-                    systemstatus = CommProConverter.ToBACnetSystemStatus(_deviceObject[eBACnetPropertyIdentifier.SYSTEM_STATUS].Value);
+                    systemstatus = CommProConverter.ToBACnetSystemStatus(_deviceObject[eBACnetPropertyIdentifier.SystemStatus].Value);
                     isOperational = (systemstatus == eBACnetSystemStatus.Operational);
                 }
                 catch (ApplicationException)

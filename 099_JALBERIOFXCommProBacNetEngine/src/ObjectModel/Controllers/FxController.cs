@@ -114,7 +114,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers
             {
                 // MANUFACTURE_ID is parsed as hex. A value that cannot be parsed, or is above
                 // FFFF, gives 0, so 0 also stands for unknown.
-                customerID = Convert.ToUInt16(this.DeviceObject()[eBACnetPropertyIdentifier.MANUFACTURE_ID].Value, 16);
+                customerID = Convert.ToUInt16(this.DeviceObject()[eBACnetPropertyIdentifier.CustomerID].Value, 16);
             }
             catch (FormatException)
             {
@@ -138,7 +138,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Controllers
             {
                 // Unlike the other IDs, APPLICATION_ID is parsed as decimal. Bad or oversized
                 // values give 0.
-                applicationId = Convert.ToUInt32(this.DeviceObject()[eBACnetPropertyIdentifier.APPLICATION_ID].Value);
+                applicationId = Convert.ToUInt32(this.DeviceObject()[eBACnetPropertyIdentifier.ApplicationID].Value);
             }
             catch (FormatException)
             {

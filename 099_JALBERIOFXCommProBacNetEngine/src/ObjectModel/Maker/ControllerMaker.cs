@@ -32,40 +32,40 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker
 
             // Each service is fetched with an "as" cast, so a driver lacking the service hands the
             // procedure null instead of throwing here.
-            IProcedure lProcedure = new PingDeviceProcedure(this._IDriver.GetService(ServiceTypeEnum.ObjectService) as IObjectAccessService);
+            IProcedure lProcedure = new PingDeviceProcedure(this._IDriver.GetService(ServiceTypeEnum.objectAccess) as IObjectAccessService);
             // Dictionary.Add throws on a duplicate key, so each ProcedureType may be registered
             // only once per controller.
             lProcedures.Add(ProcedureType.PingDevice, lProcedure);
 
-            lProcedure = new ExploreFxProfileProcedure(this._IDriver.GetService(ServiceTypeEnum.ObjectService) as IObjectAccessService,
-                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceService) as IRemoteDeviceManagementService);
+            lProcedure = new ExploreFxProfileProcedure(this._IDriver.GetService(ServiceTypeEnum.objectAccess) as IObjectAccessService,
+                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceManagement) as IRemoteDeviceManagementService);
             lProcedures.Add(ProcedureType.ProfileExplore, lProcedure);
 
-            lProcedure = new DownloadApplicationProcedure(this._IDriver.GetService(ServiceTypeEnum.ObjectService) as IObjectAccessService,
-                                                        this._IDriver.GetService(ServiceTypeEnum.FileService) as IFileAccessService,
-                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceService) as IRemoteDeviceManagementService);
+            lProcedure = new DownloadApplicationProcedure(this._IDriver.GetService(ServiceTypeEnum.objectAccess) as IObjectAccessService,
+                                                        this._IDriver.GetService(ServiceTypeEnum.FileAccess) as IFileAccessService,
+                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceManagement) as IRemoteDeviceManagementService);
             lProcedures.Add(ProcedureType.ApplicationDownload, lProcedure);
 
-            lProcedure = new UploadApplicationProcedure(this._IDriver.GetService(ServiceTypeEnum.ObjectService) as IObjectAccessService,
-                                                        this._IDriver.GetService(ServiceTypeEnum.FileService) as IFileAccessService,
-                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceService) as IRemoteDeviceManagementService);
+            lProcedure = new UploadApplicationProcedure(this._IDriver.GetService(ServiceTypeEnum.objectAccess) as IObjectAccessService,
+                                                        this._IDriver.GetService(ServiceTypeEnum.FileAccess) as IFileAccessService,
+                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceManagement) as IRemoteDeviceManagementService);
             lProcedures.Add(ProcedureType.ApplicationUpload, lProcedure);
 
-            lProcedure = new DownloadFirmwareProcedure(this._IDriver.GetService(ServiceTypeEnum.ObjectService) as IObjectAccessService,
-                                                        this._IDriver.GetService(ServiceTypeEnum.FileService) as IFileAccessService,
-                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceService) as IRemoteDeviceManagementService);
+            lProcedure = new DownloadFirmwareProcedure(this._IDriver.GetService(ServiceTypeEnum.objectAccess) as IObjectAccessService,
+                                                        this._IDriver.GetService(ServiceTypeEnum.FileAccess) as IFileAccessService,
+                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceManagement) as IRemoteDeviceManagementService);
             lProcedures.Add(ProcedureType.FirmwareDownload, lProcedure);
 
 
-            lProcedure = new DownloadP2PTableProcedure(this._IDriver.GetService(ServiceTypeEnum.ObjectService) as IObjectAccessService,
-                                                        this._IDriver.GetService(ServiceTypeEnum.FileService) as IFileAccessService,
-                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceService) as IRemoteDeviceManagementService);
+            lProcedure = new DownloadP2PTableProcedure(this._IDriver.GetService(ServiceTypeEnum.objectAccess) as IObjectAccessService,
+                                                        this._IDriver.GetService(ServiceTypeEnum.FileAccess) as IFileAccessService,
+                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceManagement) as IRemoteDeviceManagementService);
             lProcedures.Add(ProcedureType.P2PTableDownload, lProcedure);
 
 
-            lProcedure = new UploadP2PTableProcedure(this._IDriver.GetService(ServiceTypeEnum.ObjectService) as IObjectAccessService,
-                                                        this._IDriver.GetService(ServiceTypeEnum.FileService) as IFileAccessService,
-                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceService) as IRemoteDeviceManagementService);
+            lProcedure = new UploadP2PTableProcedure(this._IDriver.GetService(ServiceTypeEnum.objectAccess) as IObjectAccessService,
+                                                        this._IDriver.GetService(ServiceTypeEnum.FileAccess) as IFileAccessService,
+                                                        this._IDriver.GetService(ServiceTypeEnum.RemoteDeviceManagement) as IRemoteDeviceManagementService);
             lProcedures.Add(ProcedureType.P2PTableUpload, lProcedure);
 
 
@@ -87,10 +87,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker
 
             System.Collections.Generic.Dictionary<ProcedureType, IProcedure> lProcedures = new System.Collections.Generic.Dictionary<ProcedureType, IProcedure>();
 
-            IProcedure lProcedure = new ExploreProfileProcedure(this._IDriver.GetService(ServiceTypeEnum.ObjectService) as IObjectAccessService);
+            IProcedure lProcedure = new ExploreProfileProcedure(this._IDriver.GetService(ServiceTypeEnum.objectAccess) as IObjectAccessService);
             lProcedures.Add(ProcedureType.ProfileExplore, lProcedure);
 
-            lProcedure = new PingDeviceProcedure(this._IDriver.GetService(ServiceTypeEnum.ObjectService) as IObjectAccessService);
+            lProcedure = new PingDeviceProcedure(this._IDriver.GetService(ServiceTypeEnum.objectAccess) as IObjectAccessService);
             lProcedures.Add(ProcedureType.PingDevice, lProcedure);
 
             ThirdPartyController lThirdPartyController = new ThirdPartyController(deviceId, mac, nAdd, lProcedures);
@@ -113,10 +113,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Maker
 
             System.Collections.Generic.Dictionary<ProcedureType, IProcedure> lProcedures = new System.Collections.Generic.Dictionary<ProcedureType, IProcedure>();
 
-            IProcedure lProcedure = new ExploreProfileProcedure(this._IDriver.GetService(ServiceTypeEnum.ObjectService) as IObjectAccessService);
+            IProcedure lProcedure = new ExploreProfileProcedure(this._IDriver.GetService(ServiceTypeEnum.objectAccess) as IObjectAccessService);
             lProcedures.Add(ProcedureType.ProfileExplore, lProcedure);
 
-            lProcedure = new PingDeviceProcedure(this._IDriver.GetService(ServiceTypeEnum.ObjectService) as IObjectAccessService);
+            lProcedure = new PingDeviceProcedure(this._IDriver.GetService(ServiceTypeEnum.objectAccess) as IObjectAccessService);
             lProcedures.Add(ProcedureType.PingDevice, lProcedure);
             // Unlike the plain third-party controller, no runtime capabilities are added to the
             // slave.

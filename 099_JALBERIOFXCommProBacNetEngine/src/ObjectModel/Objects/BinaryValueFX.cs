@@ -148,7 +148,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
 		{
 			switch (id)
 			{
-				case (int)eBACnetPropertyIdentifier.PRESENT_VALUE:
+				case (int)eBACnetPropertyIdentifier.PresentValue:
 					int l_PresentValue;
 					try
 					{

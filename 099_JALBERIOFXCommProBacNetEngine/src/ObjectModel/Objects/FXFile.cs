@@ -154,7 +154,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
         {
             switch (id)
             {
-                case (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
+                case (int)eBACnetPropertyIdentifier.PresentValue:
                     // Only 0 or 1 is stored as the present value. Other numbers, null (which
                     // converts to 0 and is therefore accepted), or text that fails to parse only
                     // mark the failure state.

@@ -162,7 +162,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
                 // Only 0 or 1 is accepted as the present value. Anything else, including
                 // unparsable text or a value out of Int32 range, leaves the property unchanged and
                 // marks the failure state.
-                case (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
+                case (int)eBACnetPropertyIdentifier.PresentValue:
                     try
                     {
                         Int32 number = Convert.ToInt32(pValue);

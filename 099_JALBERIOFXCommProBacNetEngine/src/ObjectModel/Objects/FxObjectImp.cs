@@ -51,7 +51,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
         {
             lock (this)
             {
-                return Convert.ToInt32(_propertyMap[eBACnetPropertyIdentifier.PROP_OBJECT_IDENTIFIER].Value);
+                return Convert.ToInt32(_propertyMap[eBACnetPropertyIdentifier.ObjectIdentifier].Value);
             }
         }
 
@@ -65,12 +65,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
 
         public String Name()
         {
-            return _propertyMap[eBACnetPropertyIdentifier.PROP_OBJECT_NAME].Value;
+            return _propertyMap[eBACnetPropertyIdentifier.ObjectName].Value;
         }
 
         public eBACnetObjectTypes Type()
         {
-            return CommProConverter.ToBACnetObjectType(_propertyMap[eBACnetPropertyIdentifier.PROP_OBJECT_TYPE].Value);
+            return CommProConverter.ToBACnetObjectType(_propertyMap[eBACnetPropertyIdentifier.ObjectType].Value);
         }
 
         public IController Owner
@@ -125,7 +125,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
             WorkerRequest wkReq = null;
             // Explore, OnSelect and OnPoll map to the full, light and poll read procedures. Any
             // other type returns null.
-            if (readType == ReadProcedureType.eExplore)
+            if (readType == ReadProcedureType.eAll)
             {
                 wkReq = _createObjectReadRequest(priority);
             }

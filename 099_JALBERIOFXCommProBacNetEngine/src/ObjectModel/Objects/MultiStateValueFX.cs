@@ -169,7 +169,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
         {
             switch (id)
             {
-                case (int)eBACnetPropertyIdentifier.PROP_PRESENT_VALUE:
+                case (int)eBACnetPropertyIdentifier.PresentValue:
                     // A present value is accepted only as an integer from 1 to 256; for example
                     // "3" is stored. "0", "257" or text are rejected and only mark the failure
                     // state. Null converts to 0 and is rejected too.

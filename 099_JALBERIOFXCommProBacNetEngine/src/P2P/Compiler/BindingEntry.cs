@@ -152,7 +152,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P.Compiler {
             _UpdateEntry();
 
             // Construct byte values
-            UInt32 devObjID = Convert.ToUInt32(JALBERIO.FxCommProBACnet.Driver.BACnetUtility.MakeObjIdentifier((int)BACnet.Core.eBACnetObjectTypes.OBJECT_DEVICE, this.DeviceObjectIdentifier));
+            UInt32 devObjID = Convert.ToUInt32(JALBERIO.FxCommProBACnet.Driver.BACnetUtility.MakeObjIdentifier((int)BACnet.Core.eBACnetObjectTypes.Device, this.DeviceObjectIdentifier));
             UInt32 objID = Convert.ToUInt32(this.ObjectIdentifier);
             // Convert throws OverflowException when the value does not fit its width, for example
             // a property id above 65535 or a priority above 255.
@@ -284,13 +284,13 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P.Compiler {
             // The property id stays at its previous value, zero for a new entry, when the object
             // has no present-value property.
             foreach (IP2PPropertyInfo propInfo in clientObjInfo.Properties) {
-                if (propInfo.Id == (int)JALBERIO.BACnet.Core.eBACnetPropertyIdentifier.PROP_PRESENT_VALUE) {
+                if (propInfo.Id == (int)JALBERIO.BACnet.Core.eBACnetPropertyIdentifier.PresentValue) {
                     _propID = (int)propInfo.Id;
                 }
             }
             _internalObjID = serverObjInfo.Id;
             foreach (IP2PPropertyInfo propInfo in serverObjInfo.Properties) {
-                if (propInfo.Id == (int)JALBERIO.BACnet.Core.eBACnetPropertyIdentifier.PROP_PRESENT_VALUE) {
+                if (propInfo.Id == (int)JALBERIO.BACnet.Core.eBACnetPropertyIdentifier.PresentValue) {
                     _internalPropID = (int)propInfo.Id;
                 }
             }
@@ -301,7 +301,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P.Compiler {
 
         private void _ParseFlags(IP2PBinding bindingData) {
             _pushOnChange = bindingData.PushOnChange;
-            _isPull = (bindingData.P2PDirection == eP2PDirection.eRead) ? true : false;
+            _isPull = (bindingData.P2PDirection == eP2PDirection.Pull) ? true : false;
             _rmpSupported = bindingData.RPMSupported;
             _covSupported = bindingData.COVSupported;
             _arrayIndexSupported = bindingData.ArrayIndexSupported;

@@ -246,7 +246,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol
             byte[] payload = new byte[payloadSize];
             // Uses the same service code as a single-parameter read; only the all-zero reference
             // bytes tell the two requests apart.
-            payload[(int)eProtocolPosition.eFxServicetype] = (byte)eJALBERIOFxServiceType.eREAD_CP_DATA;
+            payload[(int)eProtocolPosition.eFxServicetype] = (byte)eJALBERIOFxServiceType.eREAD_RAW_DATA;
             payload[(int)eProtocolPosition.eInvokeID] = invokeId;
             // BitConverter gives little-endian on Windows, so the bytes are reversed into network
             // order.
@@ -264,7 +264,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol
         {
             const int payloadSize = 9;
             byte[] payload = new byte[payloadSize];
-            payload[(int)eProtocolPosition.eFxServicetype] = (byte)eJALBERIOFxServiceType.eREAD_CP_DATA;
+            payload[(int)eProtocolPosition.eFxServicetype] = (byte)eJALBERIOFxServiceType.eREAD_RAW_DATA;
             payload[(int)eProtocolPosition.eInvokeID] = invokeId;
             byte[] objBytes = BitConverter.GetBytes(objId);
             Array.Reverse(objBytes);
@@ -286,7 +286,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol
             }
             int payloadSize = 10 + rawData.Length;
             byte[] payload = new byte[payloadSize];
-            payload[(int)eProtocolPosition.eFxServicetype] = (byte)eJALBERIOFxServiceType.eWRITE_CP_DATA;
+            payload[(int)eProtocolPosition.eFxServicetype] = (byte)eJALBERIOFxServiceType.eWRITE_RAW_DATA;
             payload[(int)eProtocolPosition.eInvokeID] = invokeId;
             byte[] objBytes = BitConverter.GetBytes(objId);
             Array.Reverse(objBytes);
@@ -340,7 +340,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol
             const int payloadSizeWithoutVariabelStream = 12;
             int payloadSize = payloadSizeWithoutVariabelStream + stream.Length;
             byte[] payload = new byte[payloadSize];
-            payload[(int)eProtocolPosition.eFxServicetype] = (byte)eJALBERIOFxServiceType.eSEQUENTIAL_DOWNLOAD;
+            payload[(int)eProtocolPosition.eFxServicetype] = (byte)eJALBERIOFxServiceType.eSEQ_DOWNLOAD;
             payload[(int)eProtocolPosition.eInvokeID] = invokeId;
             byte[] objBytes = BitConverter.GetBytes(objId);
             Array.Reverse(objBytes);
@@ -364,7 +364,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol
         {
             const int payloadSize = 10;
             byte[] payload = new byte[payloadSize];
-            payload[(int)eProtocolPosition.eFxServicetype] = (byte)eJALBERIOFxServiceType.eSEQUENTIAL_UPLOAD;
+            payload[(int)eProtocolPosition.eFxServicetype] = (byte)eJALBERIOFxServiceType.eSEQ_UPLOAD;
             payload[(int)eProtocolPosition.eInvokeID] = invokeId;
             byte[] objBytes = BitConverter.GetBytes(objId);
             Array.Reverse(objBytes);

@@ -45,7 +45,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol
         {
             if (_instance == null)
             {
-                _instance = new PrivateTransfertWrapper(d.GetService(ServiceTypeEnum.eRemote_Device_Management) as IRemoteDeviceManagementService, d.DriverSettings().GeneralSettings.Nretry, d.DriverSettings().GeneralSettings.ConfirmRequestTimeout);
+                _instance = new PrivateTransfertWrapper(d.GetService(ServiceTypeEnum.RemoteDeviceManagement) as IRemoteDeviceManagementService, d.DriverSettings().GeneralSettings.Nretry, d.DriverSettings().GeneralSettings.ConfirmRequestTimeout);
             }
             return _instance;
         }

@@ -27,11 +27,5 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services.FxJoBProtocol
         eREAD_RAW_DATA_ACK,
         eSEQ_DOWNLOAD_ACK,
         eSEQ_UPLOAD_ACK,
-
-        // Members the callers use under these names.
-        eREAD_CP_DATA = eREAD_RAW_DATA,
-        eWRITE_CP_DATA = eWRITE_RAW_DATA,
-        eSEQUENTIAL_DOWNLOAD = eSEQ_DOWNLOAD,
-        eSEQUENTIAL_UPLOAD = eSEQ_UPLOAD,
     };
 }

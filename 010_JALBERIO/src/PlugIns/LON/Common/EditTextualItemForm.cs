@@ -45,7 +45,7 @@ namespace JALBERIO.PlugIns.LON.Common
 				_valueOrig = value;
 				_varType = _valueOrig.VarType;
 				
-				if( _varType.category != TypeCategory.Textual)
+				if( _varType.category != TypeCategory.TEXTUAL)
 					throw ( new Exception("EditTextualItem can handle only Textual fields") );
 				// Type indexes not listed here keep whatever MaxLength the box already has: 30
 				// from the designer, or the limit left by an earlier assignment.

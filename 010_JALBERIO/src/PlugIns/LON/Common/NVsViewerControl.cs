@@ -874,7 +874,7 @@ namespace JALBERIO.PlugIns.LON.Common
                             {
                                 switch (nv.VarType.category)
                                 {
-                                    case TypeCategory.Structure:
+                                    case TypeCategory.STRUCT:
                                         nvRoot.ImageIndex = _getIconIndexForNV(nv, NVCategory.NV_STRUCT);
                                         IFieldItems fields = nv.Fields;
                                         for (int k = 0; k < fields.Count; k++)
@@ -964,7 +964,7 @@ namespace JALBERIO.PlugIns.LON.Common
                     {
                         switch (cp.VarType.category)
                         {
-                            case TypeCategory.Structure:
+                            case TypeCategory.STRUCT:
                                 IFieldItems fields = cp.Fields;
                                 cpRoot.ImageIndex = _getIconIndex(IconName.CP_STRUCT_ICON);
                                 _addFieldsRecursive(cpRoot, fields, IconName.CP_STRUCT_FIELD_ICON);
@@ -1010,7 +1010,7 @@ namespace JALBERIO.PlugIns.LON.Common
                     {
                         switch (nv.VarType.category)
                         {
-                            case TypeCategory.Structure:
+                            case TypeCategory.STRUCT:
                                 IFieldItems fields = nv.Fields;
                                 nvRoot.ImageIndex = _getIconIndex(nv.Direction ? IconName.NVI_STRUCT_ICON : IconName.NVO_STRUCT_ICON);
                                 _addFieldsRecursive(nvRoot, fields, nv.Direction ? IconName.NVI_STRUCT_FIELD_ICON : IconName.NVO_STRUCT_FIELD_ICON);
@@ -1380,7 +1380,7 @@ namespace JALBERIO.PlugIns.LON.Common
 
             if (bProcessResult)
             {
-                if (opStatus == LongOperationResult.Completed)
+                if (opStatus == LongOperationResult.SUCCESS)
                 {
                     // On Completed the parameter carries the value. On any other status it carries
                     // the exception, as cast below.
@@ -1705,19 +1705,19 @@ namespace JALBERIO.PlugIns.LON.Common
             IJCIValue newValue = null;
             switch (type.category)
             {
-            case TypeCategory.Numeric:
+            case TypeCategory.NUMERIC:
                 newValue= _editNumericItem(type,currentValue);
                 break;
-            case TypeCategory.Enum:
+            case TypeCategory.ENUM:
                 newValue= _editEnumItem(type, currentValue);
                 break;
-            case TypeCategory.Text:
+            case TypeCategory.TEXTUAL:
                 newValue = _editTextualItem(type, currentValue);
                 break;
-            case TypeCategory.Structure:
+            case TypeCategory.STRUCT:
                 MessageBox.Show(STR_EDIT_STRUCT_ITEM, STR_EDIT_STRUCT_NOT_SUPPORTED,MessageBoxButtons.OK,MessageBoxIcon.Warning);
                 break;
-            case TypeCategory.Unknown:
+            case TypeCategory.UNKNOWN:
                 MessageBox.Show(STR_EDIT_UNKNOWN_ITEM,STR_EDIT_UNKNOWN_ITEM_NOT_SUPPORTED,
                     MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 break;

@@ -248,7 +248,7 @@ namespace JALBERIO.PlugIns.LON.Common
                         // goal we just need to measure by appliying a nop action without
                         // data transferes.
 
-                        _pendingRequestID=_engine.asynchNOP(new AsynchRequestEvent(_actionCompleted),NOPDeepth.Embedded);
+                        _pendingRequestID=_engine.asynchNOP(new AsynchRequestEvent(_actionCompleted),NOPDeepth.TOUCH_DEVICE);
                         statusLb.Text="";
                     }
                     else

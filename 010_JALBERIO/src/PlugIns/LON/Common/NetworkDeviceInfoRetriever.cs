@@ -167,7 +167,7 @@ namespace JALBERIO.PlugIns.LON.Common
         {
             Debug.Assert(requestID == nodeInfoAsynchPendingRequestID, "_asynchGetDeviceInfo wrong requestID");
 
-            if (opResult == LongOperationResult.Success && eventParameters != null)
+            if (opResult == LongOperationResult.SUCCESS && eventParameters != null)
             {
                 LonDeviceInfo nodeInfo = (LonDeviceInfo)eventParameters;
 
@@ -193,7 +193,7 @@ namespace JALBERIO.PlugIns.LON.Common
         {
             Debug.Assert(requestID == nodeInfoAsynchPendingRequestID);
 
-            if (opResult == LongOperationResult.Success && eventParameters != null)
+            if (opResult == LongOperationResult.SUCCESS && eventParameters != null)
             {
                 LonNodeStatus nodeStatus = (LonNodeStatus)eventParameters;
 
@@ -216,7 +216,7 @@ namespace JALBERIO.PlugIns.LON.Common
         {
             Debug.Assert(requestID == nodeInfoAsynchPendingRequestID);
 
-            if (opResult == LongOperationResult.Success && eventParameters != null)
+            if (opResult == LongOperationResult.SUCCESS && eventParameters != null)
             {
                 string logicalAddress = (string)eventParameters;
 
@@ -239,7 +239,7 @@ namespace JALBERIO.PlugIns.LON.Common
         {
             Debug.Assert(requestID == nodeInfoAsynchPendingRequestID);
 
-            if (opResult == LongOperationResult.Success && eventParameters != null)
+            if (opResult == LongOperationResult.SUCCESS && eventParameters != null)
             {
                 string applicationName = (string)eventParameters;
                 

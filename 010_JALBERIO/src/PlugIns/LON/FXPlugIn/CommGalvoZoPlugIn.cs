@@ -183,7 +183,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                         toBeUploadedFileIDs[i] = tmpLonDev.getFileID(i);
                 }
 
-                opRes = LongOperationResult.success;
+                opRes = LongOperationResult.SUCCESS;
 
                 for (int fileIdx=0; fileIdx<toBeUploadedFileIDs.Length; fileIdx++)
                 {
@@ -195,7 +195,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
 
                     // The first file that fails after its retries stops the loop. Files written
                     // before it stay in the folder.
-                    if (opRes != LongOperationResult.success)
+                    if (opRes != LongOperationResult.SUCCESS)
                     {
                         break;
                     }
@@ -241,7 +241,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
 
         public DownloadResult downloadApplication(string applicationFileName, int clientID, bool bSynchronous)
         {
-            DownloadResult lastDlRes = DownloadResult.ASYNCH_OPERATION_TRIGGERED;
+            DownloadResult lastDlRes = DownloadResult.STARTED;
 
             lock (this)
             {
@@ -257,10 +257,10 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
             if (clientID == REMOTE_CLIENT && plugInForm.Visible)
                 lastDlRes = DownloadResult.FAILED_OPERATION_ALREADY_RUNNING;
 
-            if (lastDlRes == DownloadResult.ASYNCH_OPERATION_TRIGGERED)
+            if (lastDlRes == DownloadResult.STARTED)
             {
-                fireEvents(LonPlugInOperationStatus.WORKING, 0, STR_DEVICE_PROFILE_CHANGING);
-                fireEvents(LonPlugInOperationStatus.DOWNLOAD_IN_PROGRESS, 0, STR_APP_DOWNLOAD_START);
+                fireEvents(LonPlugInOperationStatus.PROFILE_CHANGING, 0, STR_DEVICE_PROFILE_CHANGING);
+                fireEvents(LonPlugInOperationStatus.DOWNLOAD_PROGRESS, 0, STR_APP_DOWNLOAD_START);
 
                 // Exclusive mode stays held until sendEndOfDownloadMessages, which runs either
                 // inline for a blocking download or from the result callback for an asynchronous
@@ -313,8 +313,8 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                 _bLongOperationRunning = true;
             }
 
-            fireEvents(LonPlugInOperationStatus.WORKING, 0, STR_DEVICE_PROFILE_CHANGING);
-            fireEvents(LonPlugInOperationStatus.DOWNLOAD_IN_PROGRESS, 0, STR_FW_DOWNLOAD_STARTED);
+            fireEvents(LonPlugInOperationStatus.PROFILE_CHANGING, 0, STR_DEVICE_PROFILE_CHANGING);
+            fireEvents(LonPlugInOperationStatus.DOWNLOAD_PROGRESS, 0, STR_FW_DOWNLOAD_STARTED);
 
             _exclusiveModeKey = this._loomNetworkEngine.EnterExclusiveMode();
             
@@ -332,7 +332,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                 LongOperationObserver observer = new LongOperationObserver(progressUpdate, new AsynchRequestEvent(_asynchReloadProfile_result));
                 
                 this._loomNetworkEngine.asynchExplore(observer,_exclusiveModeKey);
-                profileReloadRes = LongOperationResult.EXECUTING;
+                profileReloadRes = LongOperationResult.IN_PROGRESS;
             }
 
             return profileReloadRes;
@@ -340,7 +340,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
 
         public DownloadResult downloadGWFirmware(string gwFirmwareFilename, int clientID, bool bSynchronous)
         {
-            DownloadResult lastDlRes = DownloadResult.ASYNCH_OPERATION_TRIGGERED;
+            DownloadResult lastDlRes = DownloadResult.STARTED;
             lock (this)
             {
                 if (_bLongOperationRunning)
@@ -356,10 +356,10 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
             if (!this.networkEngine.blockingIsReachable())
                 lastDlRes =DownloadResult.FAILED_NO_DEVICE_FOUND;
 
-            if (lastDlRes == DownloadResult.ASYNCH_OPERATION_TRIGGERED)
+            if (lastDlRes == DownloadResult.STARTED)
             {
-                fireEvents(LonPlugInOperationStatus.WORKING, 0, STR_DEVICE_PROFILE_CHANGING);
-                fireEvents(LonPlugInOperationStatus.DOWNLOAD_IN_PROGRESS, 0, STR_FW_DOWNLOAD_STARTED);
+                fireEvents(LonPlugInOperationStatus.PROFILE_CHANGING, 0, STR_DEVICE_PROFILE_CHANGING);
+                fireEvents(LonPlugInOperationStatus.DOWNLOAD_PROGRESS, 0, STR_FW_DOWNLOAD_STARTED);
 
                 _exclusiveModeKey = this._loomNetworkEngine.EnterExclusiveMode();
 
@@ -376,7 +376,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                     // Exclusive mode is released in sendEndOfFWDownloadMessages, which is called
                     // from _asynchDownloadNXE_result.
                     this._loomNetworkEngine.asynchDownloadNXE(observer, gwFirmwareFilename, _exclusiveModeKey);
-                    lastDlRes = DownloadResult.ASYNCH_OPERATION_TRIGGERED;
+                    lastDlRes = DownloadResult.STARTED;
                 }
             }
             else
@@ -390,7 +390,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
         {
             // On success, eventParameters carries the engine's LongOperationResult and decides the
             // final result. On failure, opStatus is used directly.
-            if (opStatus != LongOperationResult.success)
+            if (opStatus != LongOperationResult.SUCCESS)
                 sendEndOfFWDownloadMessages(opStatus);
             else
                 sendEndOfFWDownloadMessages((LongOperationResult)eventParameters);
@@ -398,7 +398,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
 
         void _asynchReloadProfile_result(object sender, long requestID, LongOperationResult opStatus, object eventParameters)
         {
-            if (opStatus != LongOperationResult.success)
+            if (opStatus != LongOperationResult.SUCCESS)
                 sendEndOfProfileReloadMessages(opStatus);
             else
                 sendEndOfProfileReloadMessages((LongOperationResult)eventParameters);
@@ -707,12 +707,12 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
             if (result == LonPlugInOperationStatus.DOWNLOAD_COMPLETED)
             {
                 operationSucceded = true;
-                retVal = DownloadResult.SUCCESS;
+                retVal = DownloadResult.COMPLETED;
             }
             else
             {
                 operationSucceded = false;
-                retVal = DownloadResult.FAILED_DOWNLOAD_ERROR;
+                retVal = DownloadResult.FAILED;
             }
 
             // sendEndOfDownloadMessages must run before the downloader is cleared, because it
@@ -729,7 +729,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
         {
             this._loomNetworkEngine.ExitExclusiveMode(_exclusiveModeKey);
 
-            var operationSucceded = operationResult == LongOperationResult.success;
+            var operationSucceded = operationResult == LongOperationResult.SUCCESS;
             var result = operationSucceded ? LonPlugInOperationStatus.PROFILE_CHANGED : LonPlugInOperationStatus.PROFILE_CORRUPTED;
 
             sendEndOfLongOperationMessages(operationSucceded, result);
@@ -748,7 +748,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
             {
                 opRes = dev.blockingRandomFTPRead(dev.getFileID(index), 0, dev.getFileSize(index), out buffer);
 
-                if ((opRes != LongOperationResult.success) && (retries-- > 0))
+                if ((opRes != LongOperationResult.SUCCESS) && (retries-- > 0))
                     bRetry = true;
                 else
                     bRetry = false;
@@ -773,12 +773,12 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
 
             switch (operationResult)
             {
-                case LongOperationResult.success:
-                    retVal = DownloadResult.SUCCESS;
+                case LongOperationResult.SUCCESS:
+                    retVal = DownloadResult.COMPLETED;
                     operationSucceded = true;
                     break;
                 default:
-                    retVal = DownloadResult.FAILED_DOWNLOAD_ERROR;
+                    retVal = DownloadResult.FAILED;
                     operationSucceded = false;
                     break;
             }
@@ -837,7 +837,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
 
             switch (eventType)
             {
-                case LonPlugInOperationStatus.DOWNLOAD_IN_PROGRESS:
+                case LonPlugInOperationStatus.DOWNLOAD_PROGRESS:
                     Trace.WriteLine("Firing LON_Event" + eventType.ToString());
                     if (lonPlugInEventListeners != null)
                         lonPlugInEventListeners(null, newEvent);
@@ -875,7 +875,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                         progressListeners(null, progressEvent);
                     }
                     break;
-                case LonPlugInOperationStatus.WORKING:
+                case LonPlugInOperationStatus.PROFILE_CHANGING:
                 case LonPlugInOperationStatus.PROFILE_CORRUPTED:
                 case LonPlugInOperationStatus.PROFILE_CHANGED:
                 case LonPlugInOperationStatus.APP_INFO_UPDATED:

@@ -129,16 +129,16 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                 string root = getPlugInImageRootPath( );
                 switch( imageType )
                 {
-                    case JALBERIO.PlugIns.ImageType.small:
+                    case JALBERIO.PlugIns.ImageType.ICON:
                         localName = @"res\plugInIcon.ico";
                         break;
-                    case JALBERIO.PlugIns.ImageType.small_active:
+                    case JALBERIO.PlugIns.ImageType.ICON_ACTIVE:
                         localName = @"res\plugInIconActive.ico";
                         break;
-                    case JALBERIO.PlugIns.ImageType.big:
+                    case JALBERIO.PlugIns.ImageType.BIG_IMAGE:
                         localName = @"res\plugInBigImage.jpg";
                         break;
-                    case JALBERIO.PlugIns.ImageType.preview:
+                    case JALBERIO.PlugIns.ImageType.PREVIEW:
                         localName = @"res\plugInPreviewImage.jpg";
                         break;
                 }

@@ -1048,7 +1048,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                 {
                     setStatusMessage(STR_RELOADING_PROFILE_STARTING, EVENT_LOG_LEVEL.LEVEL_ERRORS);
                     LongOperationResult opResult = _plugIn.reloadProfile(1, false);
-                    if (opResult != LongOperationResult.EXECUTING)
+                    if (opResult != LongOperationResult.IN_PROGRESS)
                         setStatusMessage(STR_RELOADING_PROFILE_FAILED, EVENT_LOG_LEVEL.LEVEL_ERRORS);
                     else
                     {
@@ -1231,7 +1231,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                         // Only a PERFORMED result keeps the action menu disabled. It is re-enabled
                         // by the DOWNLOAD_COMPLETED or DOWNLOAD_FAILED event.
                         DownloadResult result = plugIn.downloadApplication(openFileDialog1.FileName, 1,false);
-                        if (result != DownloadResult.PERFORMED)
+                        if (result != DownloadResult.STARTED)
                             setStatusMessage(STR_DOWNLOAD_APP_SKIPPED);
                         else
                         {
@@ -1276,7 +1276,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                     setStatusMessage(STR_DOWNLOAD_FW_REQUEST + " " + openFileDialog1.FileName);
 
                     DownloadResult result = plugIn.downloadGWFirmware(openFileDialog1.FileName, 1,false);
-                    if (result != DownloadResult.PERFORMED)
+                    if (result != DownloadResult.STARTED)
                         setStatusMessage(STR_DOWNLOAD_FW_SKIPPED);
                     else
                     {
@@ -1429,7 +1429,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
 
             switch (plugInInfo.action)
             {
-                case LonPlugInOperationStatus.DOWNLOAD_IN_PROGRESS:
+                case LonPlugInOperationStatus.DOWNLOAD_PROGRESS:
 
                     setStatusMessage(STR_UI_DOWNLOADING);
                     break;
@@ -1457,7 +1457,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                     setStatusMessage("Profile changing...");
                     break;
 
-                case LonPlugInOperationStatus.PROFILE_INVALID:
+                case LonPlugInOperationStatus.PROFILE_CORRUPTED:
                     setStatusMessage("Profile corrupted!", EVENT_LOG_LEVEL.LEVEL_ERRORS);
                     break;
                 default:

@@ -13,9 +13,6 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
         RUNNING_SHORT_COMMAND,
         RUNNING_LONG_COMMAND,
         IDLE,
-        // Members the callers use under these names.
-        BUSY = RUNNING_SHORT_COMMAND,
-        ENGINE_IDLE = IDLE
     }
 
     #endregion enums

@@ -145,9 +145,9 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                 case LongOperationResult.Skipped: return LonPlugInOperationStatus.Skipped;
                 case LongOperationResult.DevnotManageable: return LonPlugInOperationStatus.Mismatch;
                 case LongOperationResult.UserDateTimeNotEqualDeviceDateTime: return LonPlugInOperationStatus.DateTimeNotSet;
-                case LongOperationResult.Successed: return LonPlugInOperationStatus.Succeded;
+                case LongOperationResult.SUCCESS: return LonPlugInOperationStatus.DOWNLOAD_COMPLETED;
                 // Any value not listed here, including ones added later, maps to Failed.
-                default: return LonPlugInOperationStatus.Failed;
+                default: return LonPlugInOperationStatus.DOWNLOAD_FAILED;
             }
         }
         #endregion

@@ -56,7 +56,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.SeqFwDwnldCommands
             N2DeviceStatus status = _networkDevice.ReadStatus();
             // This loop has no timeout; if the device never reports Bootloader, the method blocks
             // forever.
-            while (status.RunMode != N2DeviceStatus.eRunMode.Bootloader)
+            while (status.RunMode != N2DeviceStatus.eRunMode.IDLE)
             {
                 status = _networkDevice.ReadStatus();
                 Thread.Sleep(500);

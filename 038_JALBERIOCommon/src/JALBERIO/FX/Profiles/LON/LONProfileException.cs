@@ -99,20 +99,6 @@ namespace JALBERIO.FX.Profiles.LON
             ArgumentNull,
 
             #endregion
-
-            // Members the callers use under these names.
-            ecToBeDiscovered = ArgumentNull,
-            InvalidArgument = ArgumentNull,
-            FACTORY_PROFILE_NULL_EXCEPTION = ArgumentNull,
-            ecNameNotSpecifiedInXmlDefinition = NameAttributeEmpty,
-            ecInvalidStorageClass = StorageClassNotSupported,
-            ecInvalidDirection = DirectionNotSupported,
-            ecTypeNotSpecifiedInXmlDefinition = SNVTTypeAttributeEmpty,
-            eXmlConfigFileError = DeviceUnknown,
-            eInvalidLonCardType = LONCardTypeNotSupported,
-            InvalidProgramID = ProgramIDNotValid,
-            InvalidProgramIDFormat = SPIDFormatNotSupported,
-            ProfileNameEmpty = FilenameEmpty,
         }
 
         /// <summary>

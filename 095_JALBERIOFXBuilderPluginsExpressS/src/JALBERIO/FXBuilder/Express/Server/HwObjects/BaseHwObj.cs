@@ -118,7 +118,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             return (m_wrappedObject.UserName + " => " + // Name:
                         "Localization:" + this.m_Localization + // Localization:
                         ((m_ExternalIndex >= 0)?"_" + this.m_ExternalIndex :"") + "|" + // _ExternalIndex:
-                        "Type:" + ((m_Localization == eObjectLocalization.Local) ? this.m_ObjType : this.m_IOMDestinationChannel) + "|" + // Type:
+                        "Type:" + ((m_Localization == eObjectLocalization.Device) ? this.m_ObjType : this.m_IOMDestinationChannel) + "|" + // Type:
                         "Channel:" + this.GetChannel(MappedChannelIndex)  + "|" + // Channel:
                         "OrderWeight:" + this.m_deployPrecedenceWeight); // OrderWeight:
         }
@@ -152,10 +152,10 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         {
             get {
 
-                eChannelDirection oRet = eChannelDirection.In;
+                eChannelDirection oRet = eChannelDirection.Input;
                 // Only AO and DO are outputs; every other type counts as an input.
                 if ( (m_ObjType == eObjectType.AO) || (m_ObjType == eObjectType.DO))
-                    oRet = eChannelDirection.Out;
+                    oRet = eChannelDirection.Output;
 
                 return oRet;
             }
@@ -171,17 +171,17 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
                     case eObjectType.AI:
                         // Only a local AI counts as a hardware data channel; an AI on an IOM stays
                         // a software channel.
-                        if (m_Localization ==eObjectLocalization.Local)
-                            oRet = eChannelType.Hardware_Data;
+                        if (m_Localization ==eObjectLocalization.Device)
+                            oRet = eChannelType.Analog;
                         break;
                     case eObjectType.DI:
-                        oRet = eChannelType.Hardware_Switch;
+                        oRet = eChannelType.Digital;
                         break;
                     case eObjectType.AO:
-                        oRet = eChannelType.Hardware_Data;
+                        oRet = eChannelType.Analog;
                         break;
                     case eObjectType.DO:
-                        oRet = eChannelType.Hardware_Switch;
+                        oRet = eChannelType.Digital;
                         break;
                 }
                 return oRet;
@@ -481,7 +481,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
                 
                 // Only hardware data channels get a setup enumeration, built from the analog
                 // external device types they support.
-                if (oCh.ChannelType == eChannelType.Hardware_Data)
+                if (oCh.ChannelType == eChannelType.Analog)
                 {
                     TypeBuilder oTypeBuilder = TypeBuilder.GetInstance();
 
@@ -590,7 +590,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
                 {
                     // The first attribute of kind Value supplies the unit; if there is none, oUnit
                     // stays null and the access below throws.
-                    if(loop.AttributeType == eAttributeType.Value)
+                    if(loop.AttributeType == eAttributeType.UnitDependent)
                     {
                         oUnit = (IUnitDependentAttribute)loop;
                         break;
@@ -613,7 +613,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             JALBERIO.Utilities.Collections.Generics.IReadOnlyList<IChannel> oRet = null;
             if (channels != null)
             {
-                eChannelType chType = eChannelType.Hardware_Data;
+                eChannelType chType = eChannelType.Analog;
 
                 // An AI placed on an IOM is matched to software input channels, otherwise to
                 // hardware data inputs.
@@ -621,7 +621,7 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
                     chType = eChannelType.Software;
 
                 // A null channel list gives null, not an empty list.
-                oRet = channels.FindAll(ch => ((ch.ChannelDirection == eChannelDirection.In) 
+                oRet = channels.FindAll(ch => ((ch.ChannelDirection == eChannelDirection.Input) 
                     && (ch.ChannelType == chType)));
             }
             return oRet;
@@ -645,8 +645,8 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
             if (channels != null)
             {
                 // AO only accepts hardware data output channels, whatever its localization.
-                oRet = channels.FindAll(ch => ((ch.ChannelDirection == eChannelDirection.Out)
-                    && (ch.ChannelType == eChannelType.Hardware_Data)));
+                oRet = channels.FindAll(ch => ((ch.ChannelDirection == eChannelDirection.Output)
+                    && (ch.ChannelType == eChannelType.Analog)));
             }
             return oRet;
         }

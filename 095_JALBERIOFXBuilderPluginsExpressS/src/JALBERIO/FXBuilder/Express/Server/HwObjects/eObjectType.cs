@@ -21,18 +21,11 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
         DI_NEG=12,
         Counter=13,
         ThirdState=14,
-        OneState=DI,
-        InputCounter=DI_IC
     }
 
     public enum eObjectLocalization
     {        
       Device,
       IOM,
-      Local = Device,
-      Standard = Device,
-      None = Device,
-      UI = IOM,
-      IOMLAN = IOM
     }
 }
