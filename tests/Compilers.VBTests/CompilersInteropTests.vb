@@ -16,12 +16,13 @@ Public Class CompilersInteropTests
 
     ''' <summary>
     ''' The host's compilers verb on the sample: SetDBPath, then CompileExtendedArea with the application as FX Builder
-    ''' hands it over (services area with its address book, trends area) and its points' references.
+    ''' hands it over (services area with its address book, trends area) and its points' references; then (G13)
+    ''' CompileN2Object on its DX-9100 gateway object and CompileIomObject on its XM07 module's object.
     ''' </summary>
     <Fact()> _
     Public Sub TheCompilersVerbWritesTheSamplesExtendedArea()
         Dim output As String = Path.GetTempFileName()
-        Assert.Equal(0, FxBuilderHost.Program.Main(New String() {"compilers", Path.Combine(DataPath, "Samples", "AHUSample.apd"), output}))
+        Assert.Equal(0, FxBuilderHost.Program.Main(New String() {"compilers", Path.Combine(DataPath, "Samples", "AHUSampleGateway.apd"), output}))
 
         Dim result As New XmlDocument()
         result.Load(output)
@@ -38,6 +39,19 @@ Public Class CompilersInteropTests
         Assert.Contains("4A6041545A00", variableArea)
         Assert.EndsWith("030C", variableArea)
         Assert.NotNull(result.SelectSingleNode("ExtendedApplication/AddressBook/Parameters"))
+
+        result.Load(Path.ChangeExtension(output, ".objects.xml"))
+        File.Delete(Path.ChangeExtension(output, ".objects.xml"))
+        ' DX1: 26 fixed bytes, the AI read and its high alarm limit (30 degrees, 0BB8): 37 (25) bytes, at address 5.
+        Dim n2 As String = result.SelectSingleNode("Objects/N2Object[@Name='DX1']").InnerText
+        Assert.Equal("0025", n2.Substring(6, 4))
+        Assert.Equal("05", n2.Substring(46, 2))
+        Assert.EndsWith("00380BB8", n2)
+        ' The module at address 3: no input linked, its two outputs and its setup attribute (value 3).
+        Dim iom As XmlElement = CType(result.SelectSingleNode("Objects/IomObject[@Name='AHU inputs']"), XmlElement)
+        Assert.Equal(New String() {"56", "34"}, New String() {iom.GetAttribute("CDB"), iom.GetAttribute("DDB")})
+        Assert.Contains("FF000201", iom.InnerText)
+        Assert.EndsWith("03", iom.InnerText)
     End Sub
 
     ''' <summary>
