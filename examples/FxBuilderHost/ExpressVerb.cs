@@ -8,21 +8,31 @@ namespace FxBuilderHost
         /// <summary>
         /// 066 ExpressPlusLoader: Initialize with FX Builder's database, the template catalogue and the unit system,
         /// then LaunchAppFromTemplate (the express wizard) on a catalogue template and its skin into the output folder;
-        /// writes the status and the application file that come back.
+        /// or, with "select" and a templates folder, LaunchExpress with the application models: the application
+        /// selector (067), whose template goes on to the wizard. Writes the status and the application file that
+        /// come back.
         /// </summary>
         private static int Express(string[] args)
         {
             if (args.Length < 3)
                 return Usage();
-            string template = Path.GetFullPath(args[0]);
-            string skin = args[1] == "-" ? "" : Path.GetFullPath(args[1]);
-            string catalogue = Path.GetDirectoryName(Path.GetDirectoryName(Path.GetDirectoryName(template)));
-
             ExpressPlusLoader loader = new ExpressPlusLoader();
-            loader.Initialize(DatabasePath(), catalogue, "SI");
-            AppFromTemplateResult result = loader.LaunchAppFromTemplate(template, skin, Path.GetFullPath(args[2]), null);
+            IExpressResult result;
+            if (args[0] == "select")
+            {
+                loader.Initialize(DatabasePath(), Path.GetFullPath(args[1]), "SI");
+                result = loader.LaunchExpress(Path.Combine(DatabasePath(), "Configurations", "ApplicationModels.xml"), Path.GetFullPath(args[2]));
+            }
+            else
+            {
+                string template = Path.GetFullPath(args[0]);
+                string skin = args[1] == "-" ? "" : Path.GetFullPath(args[1]);
+                loader.Initialize(DatabasePath(), Path.GetDirectoryName(Path.GetDirectoryName(Path.GetDirectoryName(template))), "SI");
+                result = loader.LaunchAppFromTemplate(template, skin, Path.GetFullPath(args[2]), null);
+            }
 
-            File.WriteAllText(Path.Combine(args[2], "express-result.txt"), result.Status + " " + result.ApplicationFile);
+            AppFromTemplateResult app = result as AppFromTemplateResult;
+            File.WriteAllText(Path.Combine(args[2], "express-result.txt"), result.Status + " " + (app == null ? "" : app.ApplicationFile));
             return result.Status;
         }
     }

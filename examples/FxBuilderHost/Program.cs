@@ -61,7 +61,7 @@ namespace FxBuilderHost
             Console.Error.WriteLine("FxBuilderHost conditions <application.apd> <conditions in.xml|-> <conditions out.xml>");
             Console.Error.WriteLine("FxBuilderHost splash [version]");
             Console.Error.WriteLine("FxBuilderHost trends <application.apd> <trends out.xml> <trends area out.hex>");
-            Console.Error.WriteLine("FxBuilderHost compilers <application.apd> <extended area out.xml>");
+            Console.Error.WriteLine("FxBuilderHost compilers <application.apd> <extended area out.xml> (+ .objects.xml beside it: the N2 and IOM objects)");
             Console.Error.WriteLine("FxBuilderHost networkviewer <application.apd|network.xml> <events out.txt> [key of a device to disable ...]");
             Console.Error.WriteLine("FxBuilderHost gateway <application.apd> <converted out.apd> <gateway out.xml>");
             Console.Error.WriteLine("FxBuilderHost iom <application.apd> <iom out.xml>");
@@ -69,7 +69,7 @@ namespace FxBuilderHost
             Console.Error.WriteLine("FxBuilderHost n2 <application.apd> <n2 profile in.xml|-> <n2 profile out.xml> (+ .prn, .doc, .hex beside it)");
             Console.Error.WriteLine("FxBuilderHost lon <application.apd> <lon profile in.xml|-> <lon profile out.xml> (+ .doc, .hex, .xif beside it)");
             Console.Error.WriteLine("FxBuilderHost displays <application.apd> <display out.xml> <display area out.hex> (+ .statistics.txt, .log beside them)");
-            Console.Error.WriteLine("FxBuilderHost express <template.apt|apx> <skin.skc|-> <output folder> (+ express-result.txt in it)");
+            Console.Error.WriteLine("FxBuilderHost express <template.apt|apx> <skin.skc|-> <output folder> | select <templates folder> <output folder> (+ express-result.txt in it)");
             Console.Error.WriteLine("FxBuilderHost apppoints <application.apd> <profile items out.txt> <events out.xml> <trends out.xml> [SI|US] [new CP name=type list]");
             Console.Error.WriteLine("FxBuilderHost plc <program.src> <result out.txt> <variables.var | NAME=II.B (logic) NAME=II (memory) ...>");
             Console.Error.WriteLine("FxBuilderHost convert <application before 4.0.apd> <converted out.apd>");

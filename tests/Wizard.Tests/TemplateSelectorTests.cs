@@ -50,10 +50,10 @@ namespace Wizard.Tests
         }
 
         /// <summary>
-        /// G17 as far as it runs: FX Builder's express entry opens "Create Application From Template" on the template
-        /// folder, the user picks the catalogue's AHU template and Ok; the express wizard opens on it, Next configures
-        /// it, Next chooses displays and protocol (the device filters run), Cancel on the device step: the cancelled
-        /// status comes back and no application is written.
+        /// G17 through the host's express verb with "select": FX Builder's express entry opens the application selector
+        /// on the templates folder, the user picks the AHU template and Ok; the express wizard opens on it, Next to the
+        /// hardware page, a click on its grid (the tab page is entered, its rows refreshed), Next, Finish: the
+        /// application is written and its status and file come back.
         /// </summary>
         [Fact]
         public void SelectorHandsTheChosenTemplateToTheWizard()
@@ -61,35 +61,40 @@ namespace Wizard.Tests
             string templates = Path.Combine(Path.GetTempPath(), "SelectorTests_" + Guid.NewGuid().ToString("N"));
             string folder = Path.Combine(templates, "cat_AirHandling", "AHU");
             Directory.CreateDirectory(folder);
-            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "StdApplicationDB", "cat_AirHandling", "AHU", "AHU.apt"), Path.Combine(folder, "AHU.apx"));
-            JALBERIO.FX.Interop.ExpressPlusLoader.ExpressPlusLoader loader = new JALBERIO.FX.Interop.ExpressPlusLoader.ExpressPlusLoader();
-            loader.Initialize(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"), templates, "SI");
-            string listed = null;
-            string[] titles = new string[3];
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "AHUTemplate.apx"), Path.Combine(folder, "AHU.apx"));
+            string listed = null, titles = "";
             Host.WhenShown<Form>(form =>
             {
                 ListView list = form.Controls.Find("_lvTemplates", true).OfType<ListView>().Single();
                 listed = list.Items[0].Text;
                 list.Items[0].Selected = true;
-                form.GetType().GetMethod("_btnOk_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(form, new object[] { null, EventArgs.Empty });
                 Host.WhenShown<JALBERIO.FXBuilder.Plugins.Express.UI.Workflow.WorkflowForm>(wizard =>
                 {
                     Label title = (Label)wizard.Controls.Find("lblTitle", true)[0];
-                    titles[0] = title.Text;
-                    Host.Click(wizard, "btnNext");
-                    titles[1] = title.Text;
-                    Host.Click(wizard, "btnNext");
-                    titles[2] = title.Text;
-                    Host.Click(wizard, "btnCancel");
+                    for (int step = 0; step < 5 && title.Text != "Generate application"; step++)
+                    {
+                        titles += title.Text + ";";
+                        if (title.Text == "Configure Hardware I/O")
+                        {
+                            DataGridView grid = ((JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid)wizard.Controls.Find("gridAI", true)[0]).InnerGrid;
+                            System.Drawing.Rectangle cell = grid.GetCellDisplayRectangle(0, 0, false);
+                            foreach (int message in new[] { 0x201, 0x202 })
+                                typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] {
+                                    Message.Create(grid.Handle, message, (IntPtr)(message == 0x201 ? 1 : 0), (IntPtr)(((cell.Y + 5) << 16) | (cell.X + 5))) });
+                        }
+                        ((Button)wizard.Controls.Find("btnNext", true)[0]).PerformClick();
+                    }
+                    ((Button)wizard.Controls.Find(title.Text == "Generate application" ? "btnFinish" : "btnCancel", true)[0]).PerformClick();
                 });
+                ((Button)form.Controls.Find("_btnOk", true)[0]).PerformClick();
             }, "BaseForm");
 
-            JALBERIO.FX.Interop.ExpressPlusLoader.IExpressResult result = loader.LaunchExpress(ModelsFile, templates);
+            Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "express", "select", templates, templates }));
 
             Assert.Equal("AHU Sample", listed);
-            Assert.Equal(new[] { "Configure", "Interface", "Target device" }, titles);
-            Assert.Equal(1, result.Status);
-            Assert.Empty(Directory.GetFiles(templates, "*.apd"));
+            Assert.Equal("Configure;Interface;Target device;Configure Hardware I/O;", titles);
+            Assert.Equal("0 " + Path.Combine(templates, "AHU.apd"), File.ReadAllText(Path.Combine(templates, "express-result.txt")));
+            Assert.True(File.Exists(Path.Combine(templates, "AHU.apd")));
         }
 
         /// <summary>

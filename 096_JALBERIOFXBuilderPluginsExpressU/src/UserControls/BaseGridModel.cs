@@ -224,6 +224,10 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
             // are set on the new cell; setting them before the swap would lose them.
             DataGridViewCell cell = GetGridCell(oJALBERIOGridRow, column);
             oJALBERIOGridRow.Cells[column] = cell;
+            // Mono's cell collection inserts the cell at the index instead of replacing the one there:
+            // the old cell then follows it, and the row holds one cell more than the grid has columns.
+            if (oJALBERIOGridRow.Cells.Count > m_ColumnCount)
+                oJALBERIOGridRow.Cells.RemoveAt(column + 1);
             JALBERIOGridCellStyle style = GetCellStyle(oJALBERIOGridRow, column);
             oJALBERIOGridRow.Cells[column].Style = style;
             // The cell's ReadOnly follows the style, because a style flag alone does not lock the
