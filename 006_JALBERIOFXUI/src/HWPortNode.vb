@@ -20,10 +20,10 @@ Public Class HWPortNode
 
     ' Port types other than analog and digital keep the default image index.
     Select Case moHWPort.Type
-      Case ePortType.ANALOG
+      Case JALBERIO.Common.Devices.eChannelType.Analog
         Me.ImageIndex = 28
         Me.SelectedImageIndex = 28
-      Case ePortType.DIGITAL
+      Case JALBERIO.Common.Devices.eChannelType.Digital
         Me.ImageIndex = 29
         Me.SelectedImageIndex = 29
     End Select
@@ -37,10 +37,10 @@ Public Class HWPortNode
     Me.Text = moHWPort.Name
 
     Select Case moHWPort.Type
-      Case ePortType.ANALOG
+      Case JALBERIO.Common.Devices.eChannelType.Analog
         Me.ImageIndex = anaImgIndex
         Me.SelectedImageIndex = anaImgIndex
-      Case ePortType.DIGITAL
+      Case JALBERIO.Common.Devices.eChannelType.Digital
         Me.ImageIndex = diglImgIndex
         Me.SelectedImageIndex = diglImgIndex
     End Select
@@ -58,7 +58,7 @@ Public Class HWPortNode
 
     ' No icon change until a software port has been matched.
     If moSWPort Is Nothing Then Exit Sub
-    If moSWPort.Type = ePortType.ANALOG Then
+    If moSWPort.Type = JALBERIO.Common.Devices.eChannelType.Analog Then
       If moSWPort.Direction = eDirection.INPUT Then
         ' Analog input software ports must be AIPort, or this cast throws.
         oAIPort = CType(moSWPort, AIPort)

@@ -164,13 +164,13 @@ Public Class HWProfileNode
       For Each oPort In device.HWPorts
         oPortNode = New HWPortNode(oPort)
 
-        If oPort.Direction = eDirection.INPUT AndAlso oPort.Type = ePortType.ANALOG Then
+        If oPort.Direction = eDirection.INPUT AndAlso oPort.Type = JALBERIO.Common.Devices.eChannelType.Analog Then
           oAnaTypeNode.Nodes.Add(oPortNode)
-        ElseIf CType(oPort, HWPort).Direction = eDirection.INPUT AndAlso oPort.Type = ePortType.DIGITAL Then
+        ElseIf CType(oPort, HWPort).Direction = eDirection.INPUT AndAlso oPort.Type = JALBERIO.Common.Devices.eChannelType.Digital Then
           oDigTypeNode.Nodes.Add(oPortNode)
-        ElseIf oPort.Direction = eDirection.OUTPUT AndAlso oPort.Type = ePortType.ANALOG Then
+        ElseIf oPort.Direction = eDirection.OUTPUT AndAlso oPort.Type = JALBERIO.Common.Devices.eChannelType.Analog Then
           oAnaOPTypeNode.Nodes.Add(oPortNode)
-        ElseIf oPort.Direction = eDirection.OUTPUT AndAlso oPort.Type = ePortType.DIGITAL Then
+        ElseIf oPort.Direction = eDirection.OUTPUT AndAlso oPort.Type = JALBERIO.Common.Devices.eChannelType.Digital Then
           oDigOPTypeNode.Nodes.Add(oPortNode)
         End If
       Next

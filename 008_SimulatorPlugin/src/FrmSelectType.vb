@@ -61,7 +61,7 @@ Public Class FrmSelectType
 		Dim bSetSelected As Boolean = False
 		Dim sCompatibleTypes As String
 		Dim sName As String
-		Dim sCompatibleType As String
+		Dim oCompatibleType As JALBERIO.Common.Types.ITypeInfo
 		Dim nCount As Integer
 		Dim sSignalType As String
 
@@ -71,8 +71,8 @@ Public Class FrmSelectType
 				sCompatibleTypes = moDeviceItem.CompatibleList.ToString
 			End If
 			sName = moDeviceItem.Name
-			For Each sCompatibleType In moDeviceItem.CompatibleList
-				cmbTypes.Items.Add(VAR_TYPE_PREFIX & sCompatibleType)
+			For Each oCompatibleType In moDeviceItem.CompatibleList
+				cmbTypes.Items.Add(VAR_TYPE_PREFIX & oCompatibleType.Id)
 			Next
 		Else
 			sName = moAIPort.Name

@@ -12,6 +12,7 @@ Namespace JALBERIO.FX.Objects
     <Serializable()> _
     Public Class HWAttribute
         Inherits Attribute
+        Implements Items.IHWAttribute
 
         Public Overrides ReadOnly Property AttributeType() As JALBERIO.Common.Objects.eAttributeType
             Get
@@ -83,7 +84,7 @@ Namespace JALBERIO.FX.Objects
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public ReadOnly Property DeviceDependent() As String
+        Public ReadOnly Property DeviceDependent() As String Implements Items.IHWAttribute.DeviceDependent
             Get
                 Return msDeviceDependent
             End Get
@@ -94,7 +95,7 @@ Namespace JALBERIO.FX.Objects
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public ReadOnly Property IsChannel() As Boolean
+        Public ReadOnly Property IsChannel() As Boolean Implements Items.IHWAttribute.IsChannel
             Get
                 ' True for any name containing "Channel", e.g. "AnalogChannel1". InStr returns 0
                 ' when msDeviceDependent is Nothing, so that gives False.
@@ -111,7 +112,7 @@ Namespace JALBERIO.FX.Objects
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Public ReadOnly Property IsSensorSetup() As Boolean
+        Public ReadOnly Property IsSensorSetup() As Boolean Implements Items.IHWAttribute.IsSensorSetup
             Get
                 ' True for any name containing "Setup"; Nothing gives False.
                 If InStr(msDeviceDependent, ID_SETUP) > 0 Then

@@ -333,9 +333,9 @@ namespace JALBERIO.FX.Objects
 
 				foreach (IAttribute oCurr in this.Attributes)
 				{
-					if (oCurr is HWAttribute)
+					if (oCurr is IHWAttribute)
 					{
-						HWAttribute oItem = (HWAttribute) oCurr;
+						IHWAttribute oItem = (IHWAttribute) oCurr;
 						if (oItem.IsChannel)
 							oList.Add((short) oItem.Value.ToSingle());
 					}
@@ -375,7 +375,7 @@ namespace JALBERIO.FX.Objects
 			// base name.
 			foreach (IAttribute oCurr in this.Profile.Attributes)
 			{
-				HWAttribute oAttr = oCurr as HWAttribute;
+				IHWAttribute oAttr = oCurr as IHWAttribute;
 				if ((oAttr != null) && (oAttr.DeviceDependent == sDeviceDependent))
 				{
 					sItemName = oAttr.Name;

@@ -171,23 +171,31 @@ namespace JALBERIO.FX.Profiles
          }
 
         /// <summary>
-        /// Builds the types every connected target accepts: the intersection of all target
-        /// compatibility lists. With no targets the result is an empty list, never null.
+        /// Builds the types every connected target accepts: the intersection of the compatibility
+        /// lists of all targets, on the network side and among the objects. With no targets the
+        /// result is an empty list, never null.
         /// </summary>
         private ITypeInfoList pCalculateCompList()
         {
             JALBERIO.FX.Common.TypeInfoList rslt = new JALBERIO.FX.Common.TypeInfoList();
-            if ((m_Targets != null) && (m_Targets.Count > 0))
+            System.Collections.Generic.List<ITypeInfoList> targetLists = new System.Collections.Generic.List<ITypeInfoList>();
+            if (m_Targets != null)
+                foreach (ITarget tget in m_Targets)
+                    targetLists.Add(tget.CompatibleList);
+            if (m_ObjectTargets != null)
+                foreach (vbfx::JALBERIO.FX.ITarget tget in m_ObjectTargets)
+                    targetLists.Add(new JALBERIO.FX.Common.TypeInfoList(tget.CompatibleList?.ToString()));
+            if (targetLists.Count > 0)
             {
                 rslt = new  JALBERIO.FX.Common.TypeInfoList();
                 bool bTypeCompArr;
                 // Get the less restrictive target compatible list
-                var minTargetCompList = m_Targets[0].CompatibleList;
-                foreach (ITarget tget in m_Targets)
+                var minTargetCompList = targetLists[0];
+                foreach (ITypeInfoList tgetList in targetLists)
                 {
-                    if (tget.CompatibleList.Count < minTargetCompList.Count)
+                    if (tgetList.Count < minTargetCompList.Count)
                     {
-                        minTargetCompList = tget.CompatibleList;
+                        minTargetCompList = tgetList;
                     }
                 }
                 
@@ -198,9 +206,9 @@ namespace JALBERIO.FX.Profiles
                     String numericID = typeinfo.Id.ToString();
                     // The list being scanned is one of the targets, so it is checked against
                     // itself too; that check always passes.
-                    foreach (ITarget NVTget in m_Targets)
+                    foreach (ITypeInfoList tgetList in targetLists)
                     {
-                        if (!NVTget.CompatibleList.ContainsType(numericID))
+                        if (!tgetList.ContainsType(numericID))
                         {
                             bTypeCompArr = false;
                             break;

@@ -33,10 +33,22 @@ Public Class SimulatorWindowTests
         Next
     End Sub
 
-    Private Shared Function Open(ByVal session As XmlDocument) As FrmMain
+    ' The AHU macro as a .mcr file holds it: its device and firmware before the macro's profile and objects.
+    Private Shared Function SampleMacro() As XmlDocument
+        Dim apd As New XmlDocument()
+        apd.Load(Path.Combine(Path.GetDirectoryName(GetType(SimulatorWindowTests).Assembly.Location), "Data", "Samples", "AHUSample.apd"))
+        Dim mcr As New XmlDocument()
+        mcr.AppendChild(mcr.ImportNode(apd.SelectSingleNode("/*/AppObjects/O_Macro"), True))
+        For Each name As String In {"FWVersion", "Device"}
+            mcr.DocumentElement.PrependChild(mcr.ImportNode(apd.DocumentElement(name), True))
+        Next
+        Return mcr
+    End Function
+
+    Private Shared Function Open(ByVal session As XmlDocument, Optional ByVal macro As XmlDocument = Nothing) As FrmMain
         Dim frm As New FrmMain()
         frm.Init(Nothing)
-        frm.LoadApplication(SampleApplication(), session, False)
+        frm.LoadApplication(If(macro, SampleApplication()), session, macro IsNot Nothing)
         frm.UnitsSystemString = "SI"
         frm.Show()
         Pump(Function() Item(frm, "tlbProcessor", "bRun").Enabled)
@@ -76,10 +88,13 @@ Public Class SimulatorWindowTests
     Private Shared Sub RightClick(ByVal frm As FrmMain, ByVal treeName As String, ByVal match As Func(Of Object, Boolean))
         Dim tree As TreeView = Control(Of TreeView)(frm, treeName)
         tree.ExpandAll()
-        Dim node As TreeNode = FindNode(tree.Nodes, Function(n) TypeOf n Is JALBERIO.FX.UI.BaseItemNode AndAlso match(CType(n, JALBERIO.FX.UI.BaseItemNode).BaseItem))
+        RightClick(frm, tree, FindNode(tree.Nodes, Function(n) TypeOf n Is JALBERIO.FX.UI.BaseItemNode AndAlso match(CType(n, JALBERIO.FX.UI.BaseItemNode).BaseItem)))
+    End Sub
+
+    Private Shared Sub RightClick(ByVal frm As FrmMain, ByVal tree As TreeView, ByVal node As TreeNode)
         node.EnsureVisible()
         Dim at As System.Drawing.Rectangle = node.Bounds
-        GetType(FrmMain).GetMethod(treeName & "_MouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm,
+        GetType(FrmMain).GetMethod(tree.Name & "_MouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm,
             New Object() {tree, New MouseEventArgs(MouseButtons.Right, 1, at.X + 2, at.Y + at.Height \ 2, 0)})
     End Sub
 
@@ -136,6 +151,12 @@ Public Class SimulatorWindowTests
                                          input = TryCast(item, JALBERIO.FX.Profiles.DeviceNV)
                                          Return input IsNot Nothing AndAlso input.Name = name
                                      End Function)
+        SetValue(frm, value)
+        Return input
+    End Function
+
+    ' Gives the item right-clicked a value from its context menu ("Set value").
+    Private Shared Sub SetValue(ByVal frm As FrmMain, ByVal value As String)
         Dim setValue As BaseItem = Bars(frm).ContextMenus("cTreeMenu").SubItems("bSetValue")
         Assert.True(setValue.Visible)
         Answer(Of JALBERIO.Common.Types.UI.FrmNumeric)(Sub(dialog)
@@ -144,8 +165,7 @@ Public Class SimulatorWindowTests
                                                           CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
                                                       End Sub)
         setValue.RaiseClick()
-        Return input
-    End Function
+    End Sub
 
     <Fact>
     Public Sub LaunchSimulatorShowsTheApplicationAndReturnsTheSessionSaved()
@@ -319,6 +339,54 @@ Public Class SimulatorWindowTests
         Assert.Equal("21", shown)
         Assert.Equal("21", inController)
         Assert.Equal(New String() {"69.8", "°F"}, shownInUS)
+    End Sub
+
+    <Fact>
+    Public Sub AMacroInputTakesATypeFromSetTypeAndTheSessionRuns()
+        Dim frm As FrmMain = Open(Nothing, SampleMacro())
+        Dim setpoint As JALBERIO.FX.Profiles.DeviceNV = Nothing
+        RightClick(frm, "tvProfile", Function(item)
+                                         setpoint = TryCast(item, JALBERIO.FX.Profiles.DeviceNV)
+                                         Return setpoint IsNot Nothing AndAlso setpoint.Name = "Setpoint"
+                                     End Function)
+        Dim offered As New List(Of String)
+        Answer(Of FrmSelectType)(Sub(dialog)
+                                     Dim types As ComboBox = CType(dialog.Controls.Find("cmbTypes", True)(0), ComboBox)
+                                     offered.AddRange(types.Items.Cast(Of String))
+                                     types.SelectedItem = "SNVT_105"
+                                     CType(dialog.Controls.Find(If(offered.Count > 0, "btnOk", "btnCancel"), True)(0), Button).PerformClick()
+                                 End Sub)
+        Bars(frm).ContextMenus("cTreeMenu").SubItems("bSetType").RaiseClick()
+        Assert.NotNull(setpoint.Type)
+
+        Item(frm, "tlbProcessor", "bRun").RaiseClick()
+        Pump(Function() Item(frm, "stbMain", "lblSimTime").Text = "Simulation Time: 1.0")
+        Dim running As String = Item(frm, "stbMain", "lblSimTime").Text
+        Halt(frm)
+        Item(frm, "tlbSession", "bSave").RaiseClick()
+        frm.Close()
+
+        offered.Sort()
+        Assert.Equal(New String() {"SNVT_105", "SNVT_113", "SNVT_81"}, offered.ToArray())
+        Assert.Equal("SNVT_105", setpoint.Type.ID.ToString())
+        Assert.Equal("Simulation Time: 1.0", running)
+    End Sub
+
+    <Fact>
+    Public Sub AHardwareChannelShowsItsPortAndAValueSetOnItIsShownByItsWatch()
+        Dim frm As FrmMain = Open(Nothing)
+        Dim tree As TreeView = Control(Of TreeView)(frm, "tvHardware")
+        tree.ExpandAll()
+        Dim channel As TreeNode = FindNode(tree.Nodes, Function(n) n.Text = "AI1")
+        RightClick(frm, tree, channel)
+        SetValue(frm, "22.5")
+        Dim watch As ListViewItem = FindControl(Of ListView)(frm).Items(0)
+        Item(frm, "tlbSession", "bSave").RaiseClick()
+        frm.Close()
+
+        Assert.Equal("Analog", channel.Parent.Text)
+        Assert.Equal("SupplyTempSensor", channel.Nodes(0).Text)
+        Assert.Equal(New String() {"SupplyTempSensor", "22.5"}, {watch.Text, watch.SubItems(1).Text})
     End Sub
 
 End Class

@@ -42,8 +42,8 @@ namespace JALBERIO.Common.Devices
 
         // Members the callers use under these names.
         UnKnown = Unknown,
-        AnalogType = 4,
-        DigitalType = 5,
+        AnalogType = Analog,
+        DigitalType = Digital,
         DI = DigitalType,
         AI = AnalogType,
         Binary = Digital,

@@ -12,7 +12,7 @@ namespace JALBERIO.FX.Objects.Items
     /// sensor setup.
     /// </summary>
     [Serializable]
-    public class HWAttribute : Attribute
+    public class HWAttribute : Attribute, IHWAttribute
     {
 
         private string msDeviceDependent;
