@@ -39,8 +39,8 @@ namespace JALBERIO.Common.Devices
         Universal,
 
         // Members the callers use under these names.
-        AnalogType = 4,
-        DigitalType = 5,
+        AnalogType = Analog,
+        DigitalType = Digital,
         eNone = 12,
         Thirdstate = 13,
         EXTERNAL_ANALOG_1 = 14,
