@@ -34,7 +34,15 @@ namespace BACnetUI.Tests
             Form window = _window();
             if (window == null || !window.IsHandleCreated)
                 return null;
-            // Read without a call to the window's thread, which may be waiting on the host's.
+            // Read without a call to the window's thread, which may be waiting on the host's: a list the
+            // window changes meanwhile is read again.
+            for (int attempt = 1; ; attempt++)
+                try { return _lines(window); }
+                catch (InvalidOperationException) when (attempt < 5) { System.Threading.Thread.Sleep(50); }
+        }
+
+        private static string[] _lines(Form window)
+        {
             List<string> lines = new List<string> { window.Text, ((Label)_field(window, "lblClientName")).Text };
             foreach (TreeNode node in ((TreeView)_field(window, "tvClientProfile")).Nodes)
                 foreach (TreeNode category in node.Nodes)
@@ -324,8 +332,9 @@ namespace BACnetUI.Tests
                 driver.AddDevice("FX07 (2)");
                 Assert.True(probe.PumpUntil(() => driver.Window().Contains("server:FX07 (2)") && driver.Dialogs().Length == 0));
                 driver.Bind("TempSetpoint");
-                Assert.True(probe.PumpUntil(() => probe.ServicesManager().P2PManager.Bindings.Count == 1));
-                Assert.Contains(driver.Window(), l => l.StartsWith("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),"));
+                // The binding's row is shown after the binding is made: wait for both.
+                Assert.True(probe.PumpUntil(() => probe.ServicesManager().P2PManager.Bindings.Count == 1
+                    && driver.Window().Any(l => l.StartsWith("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),"))));
 
                 driver = test(probe, driver);
 
