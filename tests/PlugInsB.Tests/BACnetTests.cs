@@ -1,3 +1,4 @@
+using System;
 using System.IO;
 using File = System.IO.File;
 using System.Linq;
@@ -19,7 +20,8 @@ namespace PlugInsB.Tests
         /// The host's bacnet verb on the sample: in the BACnet window the user, with the device's name being edited,
         /// fast-maps the hardware points (the window stays; the sample's AI gives an Analog Input on nvoSupplyTemp) and
         /// the events (the HeatingMode event gives an Event Enrollment and its Notification Class, each shown by a
-        /// click), adds an Analog Value, links its Present Value to nviSpaceTemp and closes with OK: the profile written
+        /// click), adds an Analog Value from the template's menu, links its Present Value to nviSpaceTemp, names it
+        /// (typed, Return), adds another and removes it from its menu and closes with OK: the profile written
         /// keeps the objects once synchronized, and is documented (the Word stand-in's file) and compiled.
         /// </summary>
         [Fact]
@@ -40,8 +42,8 @@ namespace PlugInsB.Tests
                     objects.InnerGrid.CurrentCell = row.Cells[0];
 
                 // Right click on the Analog Value template, Add.
-                JALBERIOGridRow template = objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IBACnetObjTemplate && ((IBACnetObjTemplate)r.BoundItem).Type == eBACnetObjectTypes.AV);
-                template.Cells[0].ContextMenuStrip.Items.Cast<ToolStripItem>().First(i => i.Name == "Add").PerformClick();
+                Func<JALBERIOGridRow> template = () => objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IBACnetObjTemplate && ((IBACnetObjTemplate)r.BoundItem).Type == eBACnetObjectTypes.AV);
+                RightClick(objects, template().Cells[0], "Add");
                 // Its Present Value: the selection button, then nviSpaceTemp in the points window, OK.
                 JALBERIOGridRow presentValue = properties.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.PresentValue);
                 DataGridViewCell button = presentValue.Cells.Cast<DataGridViewCell>().First(c => c is JALBERIOSelectionCell);
@@ -55,6 +57,16 @@ namespace PlugInsB.Tests
                 typeof(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(properties.InnerGrid, new object[] {
                     new DataGridViewCellMouseEventArgs(button.ColumnIndex, presentValue.Index, button.Size.Width - 2, 5, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)) });
                 Host.ThrowIfFailed();
+                // Its name typed, Return; another Analog Value added and removed through the menu.
+                properties.InnerGrid.CurrentCell = properties.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.ObjectName).Cells[1];
+                properties.InnerGrid.BeginEdit(true);
+                Control editor = properties.InnerGrid.EditingControl;
+                editor.Text = "RoomTempAV";
+                Message key = Message.Create(editor.Handle, 0x100, (IntPtr)Keys.Return, IntPtr.Zero);
+                editor.PreProcessControlMessage(ref key);
+                Assert.False(properties.InnerGrid.IsCurrentCellInEditMode);
+                RightClick(objects, template().Cells[0], "Add");
+                RightClick(objects, objects.Rows.Cast<JALBERIOGridRow>().Last(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.AV).Cells[0], "Remove");
 
                 Host.Find<Button>(form, "btnOk").PerformClick();
             });
@@ -69,12 +81,15 @@ namespace PlugInsB.Tests
             Assert.Equal(@"PGeneric_Profile\NVS\NV2", Select(xml, "BACnetProfile/Objs/Obj[@Id='0']/Props/Prop[@Id='85']/@FXItmKey"));
             Assert.Equal("120", Select(xml, "BACnetProfile/Objs/Obj[@Id='0']/Props/Prop[@Id='65']/@Value"));
             Assert.Equal(@"PGeneric_Profile\NVS\NV1", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='85']/@FXItmKey"));
+            Assert.Equal("RoomTempAV", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='77']/@Value"));
+            Assert.Null(Select(xml, "BACnetProfile/Objs/Obj[@Id='2'][2]/@Id"));
             Assert.Contains("nvoSupplyTemp", File.ReadAllText(doc));
             Assert.Contains("nviSpaceTemp", File.ReadAllText(doc));
-            // The objects' names (SupplyTempSensor, nviSpaceTemp, HeatingMode, NC_AckNotRequired) in the string area (UTF-16).
+            Assert.Contains("RoomTempAV", File.ReadAllText(doc));
+            // The objects' names (SupplyTempSensor, RoomTempAV, HeatingMode, NC_AckNotRequired) in the string area (UTF-16).
             Assert.Matches("^[0-9A-F]+$", File.ReadAllText(code));
             Assert.Contains("0053007500700070006C007900540065006D007000530065006E0073006F0072", File.ReadAllText(code));
-            Assert.Contains("006E007600690053007000610063006500540065006D0070", File.ReadAllText(code));
+            Assert.Contains("0052006F006F006D00540065006D007000410056", File.ReadAllText(code));
             Assert.Contains("00480065006100740069006E0067004D006F00640065", File.ReadAllText(code));
             Assert.Contains("004E0043005F00410063006B004E006F007400520065007100750069007200650064", File.ReadAllText(code));
             Directory.Delete(folder, true);
@@ -91,6 +106,19 @@ namespace PlugInsB.Tests
             ToolStripItem click = (ToolStripItem)view.GetValue(menuItem);
             Assert.True(click.Enabled && click.Available, item);
             click.PerformClick();
+        }
+
+        /// <summary>
+        /// The user's right click on the cell (its mouse messages), then the named item of the menu that opened.
+        /// </summary>
+        static void RightClick(JALBERIOGrid grid, DataGridViewCell cell, string item)
+        {
+            System.Drawing.Rectangle at = grid.InnerGrid.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, false);
+            foreach (int message in new[] { 0x204, 0x205 })
+                typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid.InnerGrid,
+                    new object[] { Message.Create(grid.InnerGrid.Handle, message, (IntPtr)((0x205 - message) * 2), (IntPtr)((at.Y + 5) << 16 | at.X + 5)) });
+            Assert.True(cell.ContextMenuStrip.Visible, item);
+            cell.ContextMenuStrip.Items[item].PerformClick();
         }
 
         static string Select(string xml, string path)

@@ -47,6 +47,18 @@ namespace PlugInsC.Tests
             return grid.Rows.Cast<JALBERIOGridRow>().Single(r => ((NetworkViewItem)r.BoundItem).Key == key);
         }
 
+        /// <summary>
+        /// The user's right click on the row's first cell (its mouse messages): the menu that opened.
+        /// </summary>
+        private static ContextMenuStrip RightClick(JALBERIOGrid grid, JALBERIOGridRow row)
+        {
+            System.Drawing.Rectangle at = grid.InnerGrid.GetCellDisplayRectangle(0, row.Index, false);
+            foreach (int message in new[] { 0x204, 0x205 })
+                Host.Call(grid.InnerGrid, "WndProc", Message.Create(grid.InnerGrid.Handle, message, (IntPtr)((0x205 - message) * 2), (IntPtr)((at.Y + 5) << 16 | at.X + 5)));
+            Assert.True(row.Cells[0].ContextMenuStrip.Visible);
+            return row.Cells[0].ContextMenuStrip;
+        }
+
         private static string Attribute(string xml, string name)
         {
             XmlDocument doc = new XmlDocument();
@@ -56,8 +68,9 @@ namespace PlugInsC.Tests
 
         /// <summary>
         /// The host's tree, read from its file, is shown with its duplicate address made free (DeviceAddressChanged);
-        /// adding an IOM from the menu, readdressing it and removing it each reach the host, and the grid follows; a
-        /// gateway the host disables is renamed as disabled; the host's RemoveAllRows empties the grid.
+        /// adding an IOM from the controller's menu (right click), readdressing it and removing it from its menu each
+        /// reach the host, and the grid follows; a gateway the host disables is renamed as disabled; the host's
+        /// RemoveAllRows empties the grid.
         /// </summary>
         [Fact]
         public void UserChangesReachTheHostAsEvents()
@@ -77,8 +90,8 @@ namespace PlugInsC.Tests
                 JALBERIOGrid grid = Grid(form);
                 Assert.Equal(4, grid.Rows.Count);
 
-                grid.CurrentCell = Row(grid, "D1").Cells[0];
-                Host.Call(form, "mnuAddIom_Click", new ToolStripMenuItem("XM14") { Name = "XM14" }, EventArgs.Empty);
+                // Right click on the controller, Add IOM > XM14.
+                ((ToolStripMenuItem)RightClick(grid, Row(grid, "D1")).Items["mnuAddIom"]).DropDownItems["XM14"].PerformClick();
                 string added = m_events.Single().Substring("Added ".Length);
                 Assert.Equal("XM14", Attribute(added, "SubType"));
                 Assert.Equal("5", Attribute(added, "N2Address"));
@@ -93,12 +106,11 @@ namespace PlugInsC.Tests
                 Host.Call(form, "m_oGrid_OnCellValidating", grid, new JALBERIOGridCellEventArgs((int)NetworkViewColumns.Address, row.Index, row, "10"));
                 Assert.Equal("10", Attribute(m_events.Last().Substring("Address ".Length), "N2Address"));
 
-                grid.CurrentCell = row.Cells[0];
                 m_cancel = true;
-                Host.Call(form, "mnuRemove_Click", null, EventArgs.Empty);
+                RightClick(grid, row).Items["mnuRemove"].PerformClick();
                 Assert.Equal(5, grid.Rows.Count);
                 m_cancel = false;
-                Host.Call(form, "mnuRemove_Click", null, EventArgs.Empty);
+                RightClick(grid, row).Items["mnuRemove"].PerformClick();
                 Assert.Equal("Removed " + key, m_events.Last());
                 Assert.Equal(4, grid.Rows.Count);
                 Assert.Equal(3, form.RootItem.Children.Count);

@@ -6,7 +6,8 @@ namespace JALBERIO.FX.Profiles.BACnet.Values
 {
     /// <summary>
     /// Value of a design property, kept as text, with the default and the range the editor
-    /// offers; the range follows the compile value type until a property sets its own.
+    /// offers; the range follows the compile value type until a property sets its own (a text's
+    /// Min is its least length, which 086 reads as a number).
     /// </summary>
     [Serializable]
     public class BACnetValue
@@ -14,7 +15,7 @@ namespace JALBERIO.FX.Profiles.BACnet.Values
         private string _value;
         private string _default;
         private string _max = string.Empty;
-        private string _min = string.Empty;
+        private string _min = "0";
         private Type _type = typeof(string);
 
         internal BACnetValue(BACnetProperty bacnetProp)

@@ -799,6 +799,12 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
             DataGridViewCell v_oCellClicked = this.DataGrid[e.ColumnIndex, e.RowIndex];
             JALBERIOGridRow v_oJALBERIOGridRow = DataGrid.Rows[e.RowIndex] as JALBERIOGridRow;
 
+            // Mono's DataGridView shows only its own menu on a right click, never the cell's: the cell's menu opens here.
+            if (e.Button == MouseButtons.Right && v_oCellClicked.ContextMenuStrip != null)
+            {
+                Rectangle v_oCellRect = this.DataGrid.GetCellDisplayRectangle(e.ColumnIndex, e.RowIndex, false);
+                v_oCellClicked.ContextMenuStrip.Show(this.DataGrid, v_oCellRect.X + e.X, v_oCellRect.Y + e.Y);
+            }
 
             if (v_oCellClicked is JALBERIOSelectionCell)
             {
