@@ -68,12 +68,12 @@ End Class
 ''' text the combo box draws.
 ''' </summary>
 Public Class ImageComboBoxItem
-    Private _baseItem As BaseItem
+    Private _baseItem As JALBERIO.FX.Common.BaseItem
     Private _state As State
 
     Private _ico As Icon
 
-    Public Sub New(ByVal baseItem As BaseItem, ByVal ico As Icon)
+    Public Sub New(ByVal baseItem As JALBERIO.FX.Common.BaseItem, ByVal ico As Icon)
         MyBase.New()
         _baseItem = baseItem
         _ico = ico
@@ -101,7 +101,7 @@ Public Class ImageComboBoxItem
         End Get
     End Property
 
-    Public ReadOnly Property BaseItem() As BaseItem
+    Public ReadOnly Property BaseItem() As JALBERIO.FX.Common.BaseItem
         Get
             Return _baseItem
         End Get

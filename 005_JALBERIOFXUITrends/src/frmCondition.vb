@@ -77,8 +77,8 @@ Public Class frmCondition
     ''' Only enumerated points are offered. Structs are walked recursively so that enum fields at
     ''' any depth appear, and other types are skipped.
     ''' </summary>
-    Private Sub _LoadItems(ByVal coll As System.Collections.CollectionBase)
-        For Each item As BaseItem In coll
+    Private Sub _LoadItems(ByVal coll As System.Collections.IEnumerable)
+        For Each item As JALBERIO.FX.Common.BaseItem In coll
             If (TypeOf item.Type Is StructType) Then
                 _LoadFieldItems(DirectCast(item, StructItem).Fields)
             ElseIf (TypeOf item.Type Is EnumType) Then
@@ -88,7 +88,7 @@ Public Class frmCondition
     End Sub
 
     Private Sub _LoadFieldItems(ByVal fields As IFieldItems)
-        For Each field As BaseItem In fields
+        For Each field As JALBERIO.FX.Common.BaseItem In fields
             If (TypeOf field.Type Is StructType) Then
                 _LoadFieldItems(DirectCast(field, StructItem).Fields)
             ElseIf (TypeOf field.Type Is EnumType) Then
@@ -97,7 +97,7 @@ Public Class frmCondition
         Next
     End Sub
 
-    Private Sub _LoadItemStates(ByVal item As BaseItem)
+    Private Sub _LoadItemStates(ByVal item As JALBERIO.FX.Common.BaseItem)
         _cmbStates.Items.Clear()
 
         ' The type override wins when present, so it must also be an EnumType. The type needs at
@@ -135,7 +135,7 @@ Public Class frmCondition
     ''' <summary>
     ''' Every item passed here must be an Item, because DirectCast throws otherwise.
     ''' </summary>
-    Private Function _GetType(ByVal item As BaseItem) As Type
+    Private Function _GetType(ByVal item As JALBERIO.FX.Common.BaseItem) As Type
         If Not DirectCast(item, Item).TypeOverride Is Nothing Then
             Return CType(DirectCast(item, Item).TypeOverride, Type)
         End If
@@ -175,7 +175,7 @@ Public Class frmCondition
 #Region " Event Handlers "
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        Dim item As BaseItem
+        Dim item As JALBERIO.FX.Common.BaseItem
         item = CType(_cmbPoint.SelectedItem, ImageComboBoxItem).BaseItem
 
         Dim triggerType As eTriggerConditionType
@@ -197,7 +197,7 @@ Public Class frmCondition
         If (TypeOf _cmbPoint.SelectedItem Is ImageComboBoxItem) Then
             _LoadItemStates(DirectCast(_cmbPoint.SelectedItem, ImageComboBoxItem).BaseItem)
         Else
-            _LoadItemStates(DirectCast(_cmbPoint.SelectedItem, BaseItem))
+            _LoadItemStates(DirectCast(_cmbPoint.SelectedItem, JALBERIO.FX.Common.BaseItem))
         End If
     End Sub
 

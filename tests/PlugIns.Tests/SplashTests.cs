@@ -1,3 +1,4 @@
+using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 using JALBERIO.FX.UI;
@@ -26,6 +27,17 @@ namespace PlugIns.Tests
             Assert.Contains("(c) Sample", texts);
             Assert.Contains("All rights reserved", texts);
             Assert.Equal(1.0, shown.Opacity, 2);
+            // What the screen shows where the rights are written: the splash's background and the text on it.
+            Control rights = shown.Controls.Cast<Control>().Single(c => c.Text == "All rights reserved");
+            Rectangle area = rights.RectangleToScreen(rights.ClientRectangle);
+            using (Bitmap screen = new Bitmap(area.Width, area.Height))
+            {
+                using (Graphics g = Graphics.FromImage(screen))
+                    g.CopyFromScreen(area.Location, Point.Empty, area.Size);
+                int[] seen = Enumerable.Range(0, area.Width * area.Height).Select(i => screen.GetPixel(i % area.Width, i / area.Width).ToArgb()).Distinct().ToArray();
+                Assert.Contains(rights.BackColor.ToArgb(), seen);
+                Assert.Contains(rights.ForeColor.ToArgb(), seen);
+            }
 
             splash.CloseSplash();
 

@@ -1,3 +1,5 @@
+using System.Drawing;
+using System.Reflection;
 using System.Windows.Forms;
 using System.Xml;
 using JALBERIO.FX.Interop.Trends;
@@ -23,6 +25,9 @@ namespace PlugIns.Tests
                 DataGridView grid = Host.Find<DataGridView>(form, "dgvTrends");
                 TypeInto(grid.Rows[0].Cells[3], "SupplyTempLog");
                 TypeInto(grid.Rows[0].Cells[5], "30");
+                // A click on its start condition sets one: the first enumerated point's first state, OK.
+                Host.WhenShown<frmCondition>(dialog => Host.Find<Button>(dialog, "btnOK").PerformClick());
+                Click(grid, grid.Rows[0].Cells[6]);
                 Host.Find<Button>(form, "btnOK").PerformClick();
             });
 
@@ -36,6 +41,7 @@ namespace PlugIns.Tests
             XmlElement renamed = (XmlElement)area.SelectSingleNode("Trends_Area/Trends/Trend[@DisplayName='SupplyTempLog']");
             Assert.Equal("PGeneric_Profile\\NVS\\NV2", renamed.GetAttribute("ItemKey"));
             Assert.Equal("30", renamed.GetAttribute("SamplePeriod"));
+            Assert.NotNull(renamed.SelectSingleNode("StartCondition[@ItemKey='PGeneric_Profile\\CPS\\CP2'][@Value='0']"));
             // The analog point's log-on-change trend keeps its mode, its period and its start condition.
             XmlElement onChange = (XmlElement)area.SelectSingleNode("Trends_Area/Trends/Trend[@ItemKey='PGeneric_Profile\\NVS\\NV1']");
             Assert.Equal("1", onChange.GetAttribute("TrendMode"));
@@ -55,12 +61,22 @@ namespace PlugIns.Tests
             trends = new TrendsInterop();
             trends.Initialize(Host.DataPath, "FX15", "V2_0");
             trends.Compile(app.OuterXml, 0, ref hex);
-            // Header (1, trend option: buffer full broadcast, end mode stop; two trends, one condition, 44 bytes, the
+            // Header (1, trend option: buffer full broadcast, end mode stop; two trends, two conditions, 52 bytes, the
             // services' default priorities), then each trend (mode, point reference, start condition, name offset), the
-            // condition (one byte, equal to 1 on CP2), and after ";" the buffer full percentage, periods and names.
-            Assert.Equal("01180201002C" + "00000000112200340000" + "00000000" +
-                         "02002001FFFF0000" + "0100200000FF000E" + "2100600101FFFFFF" +
+            // conditions (one byte each on CP2: the new one on 0, the kept one equal to 1), and after ";" the buffer
+            // full percentage, periods and names.
+            Assert.Equal("011802020034" + "00000000112200340000" + "00000000" +
+                         "0200200100FF0000" + "0100200001FF000E" + "2200600100FFFFFF" + "2100600101FFFFFF" +
                          ";5A000000" + "001E0001" + "537570706C7954656D704C6F6700" + "53706163652074656D706572617475726500", hex);
+        }
+
+        /// <summary>A left click in the middle of the cell, as the grid takes it.</summary>
+        private static void Click(DataGridView grid, DataGridViewCell cell)
+        {
+            Rectangle bounds = grid.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, false);
+            MouseEventArgs e = new MouseEventArgs(MouseButtons.Left, 1, bounds.X + bounds.Width / 2, bounds.Y + bounds.Height / 2, 0);
+            foreach (string method in new[] { "OnMouseDown", "OnMouseUp", "OnMouseClick" })
+                typeof(DataGridView).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(grid, new object[] { e });
         }
 
         /// <summary>A click into the cell, the text typed into its editor, the edit ended.</summary>

@@ -160,6 +160,7 @@ namespace JALBERIO.UI.Controls
                         done = m_splashForm.Opacity >= 1.0;
                     }
                     // Attende per un po' di tempo
+                    Application.DoEvents(); // the form is drawn (Mono paints only as it handles its messages)
                     System.Threading.Thread.Sleep(_opacityTimeout);
                 } // while (done == false)
 
