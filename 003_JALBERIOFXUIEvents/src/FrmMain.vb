@@ -683,8 +683,9 @@ Public Class FrmMain
 
             End If
 
-            ' Right-click selects the cell under the pointer. The checks below and
-            ' mnuEditTreatment_Click then act on that cell, since MultiSelect is off.
+            ' Right-click selects the cell under the pointer alone (Mono keeps the others selected
+            ' with MultiSelect off). The checks below and mnuEditTreatment_Click then act on that cell.
+            dgvStates.ClearSelection()
             dgvStates.Rows(hit.RowIndex).Cells(hit.ColumnIndex).Selected = True
 
         End If
@@ -708,6 +709,11 @@ Public Class FrmMain
             End If
 
         End If
+    End Sub
+
+    Private Sub dgvStates_CellBeginEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellCancelEventArgs) Handles dgvStates.CellBeginEdit
+        ' Mono goes on to begin an edit after dgvStates_MouseDown opened the Edit treatment menu, which dropped the menu.
+        e.Cancel = cmnuTreatment.Visible
     End Sub
 
     Private Sub dgvStates_ColumnHeaderMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles dgvStates.ColumnHeaderMouseClick

@@ -12,6 +12,14 @@ Public Class EventsTests
     Public Sub EventsEditedInTheWindowComeBackAndCompileToTheEventsArea()
         Dim eventsFile As String = Path.GetTempFileName()
         Dim hexFile As String = Path.GetTempFileName()
+        ' The sample with an address book whose Group1 takes E-Mail.
+        Dim apd As String = Path.GetTempFileName()
+        Dim app As New XmlDocument()
+        app.Load(Path.Combine(DataPath, "Samples", "AHUSample.apd"))
+        app.DocumentElement.AppendChild(app.CreateElement("Services_Area")).InnerXml = "<AddressBook><Group><Key>G1</Key><Contact><Name>Caretaker</Name><Key>C1</Key>" & _
+            "<Properties><Property><ServiceID>F3</ServiceID><Address>caretaker@example.com</Address></Property></Properties></Contact></Group></AddressBook>"
+        app.Save(apd)
+        Dim editing As Boolean = True
         WhenShown(Of FrmMain)(Sub(form)
                                   Dim events As DataGridView = Find(Of DataGridView)(form, "dgvEvents")
                                   ' Columns: point, user name, send UI, UI ack, notify way, then E-Mail, SMS, Printer (its
@@ -22,10 +30,21 @@ Public Class EventsTests
                                   ' The event's Heating state is printed.
                                   Dim states As DataGridView = Find(Of DataGridView)(form, "dgvStates")
                                   Click(states, states.Rows(1).Cells(5))
+                                  ' Heating is mailed to Group1; a right click on that cell, Edit treatment, the message typed, Ok.
+                                  Edit(states, states.Rows(1).Cells(3), Sub(control) CType(control, ComboBox).SelectedItem = "Group1")
+                                  Click(states, states.Rows(1).Cells(1))
+                                  Click(states, states.Rows(1).Cells(3), MouseButtons.Right)
+                                  editing = states.IsCurrentCellInEditMode
+                                  WhenShown(Of FrmNotification)(Sub(dialog)
+                                                                    Find(Of TextBox)(dialog, "txtMessage").Text = "Heating on"
+                                                                    Find(Of Button)(dialog, "btOk").PerformClick()
+                                                                End Sub)
+                                  CType(GetType(FrmMain).GetProperty("mnuEditTreatment", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), ToolStripMenuItem).PerformClick()
                                   Find(Of Button)(form, "btOK").PerformClick()
                               End Sub)
 
-        Assert.Equal(0, FxBuilderHost.Program.Main(New String() {"events", Path.Combine(DataPath, "Samples", "AHUSample.apd"), eventsFile, hexFile}))
+        Assert.Equal(0, FxBuilderHost.Program.Main(New String() {"events", apd, eventsFile, hexFile}))
+        Assert.False(editing)
 
         Dim saved As New XmlDocument()
         saved.Load(eventsFile)
@@ -34,14 +53,16 @@ Public Class EventsTests
         Assert.Equal(New String() {"F3=2", "F4=1", "F6=3"}, _
             renamed.SelectNodes("NotificationPriorities/NotificationPriority").Cast(Of XmlElement)().Select(Function(p) p.GetAttribute("ServiceID") & "=" & p.GetAttribute("Priority")).ToArray())
         Assert.NotNull(renamed.SelectSingleNode("States/State[@Value='1']/Notifications/Notification[@ServiceID='F6']"))
+        Assert.NotNull(renamed.SelectSingleNode("States/State[@Value='1']/Notifications/Notification[@ServiceID='F3'][@DestinationKey='G1'][@Message='Heating on']"))
         ' Header (1, two events), the descriptors of both events with the point's reference and the priorities per
-        ' service (priority, service: 2 E-Mail, 1 SMS, 4 Printer), then the renamed event's states: Heating printed.
+        ' service (priority, service: 2 E-Mail, 1 SMS, 4 Printer), then the renamed event's states: Heating mailed and printed.
         Assert.Equal("0102" & _
                      "02" & "19" & "6001" & "001A" & "221134000000" & _
                      "00" & "19" & "6001" & "001F" & "221134000000" & _
-                     "02" & "0104" & "0300", File.ReadAllText(hexFile))
+                     "02" & "0105" & "0300", File.ReadAllText(hexFile))
         File.Delete(eventsFile)
         File.Delete(hexFile)
+        File.Delete(apd)
     End Sub
 
     ''' <summary>
@@ -55,11 +76,11 @@ Public Class EventsTests
     End Sub
 
     ''' <summary>
-    ''' A left click in the middle of the cell.
+    ''' A click (left unless told) in the middle of the cell.
     ''' </summary>
-    Private Shared Sub Click(ByVal grid As DataGridView, ByVal cell As DataGridViewCell)
+    Private Shared Sub Click(ByVal grid As DataGridView, ByVal cell As DataGridViewCell, Optional ByVal button As MouseButtons = MouseButtons.Left)
         Dim bounds As Drawing.Rectangle = grid.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, False)
-        Dim e As New MouseEventArgs(MouseButtons.Left, 1, bounds.X + bounds.Width \ 2, bounds.Y + bounds.Height \ 2, 0)
+        Dim e As New MouseEventArgs(button, 1, bounds.X + bounds.Width \ 2, bounds.Y + bounds.Height \ 2, 0)
         For Each method As String In New String() {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
             GetType(DataGridView).GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(grid, New Object() {e})
         Next
