@@ -55,7 +55,19 @@ namespace PlugIns.Tests
                     // New... on the conditions' root, then the name and the expression, Add, Ok.
                     ((ToolStripMenuItem)typeof(MainForm).GetField("addToolStripMenuItem", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(form)).PerformClick();
                     Host.Find<TextBox>(form, "txtConditionName").Text = "Cooling";
-                    Host.Find<Control>(form, "_txtSyntax").Text = "nciHvacMode = 3";
+                    Control syntax = Host.Find<Control>(form, "_txtSyntax");
+                    syntax.Focus();
+                    syntax.Text = "nciHvacMode = 3x";
+                    // Add (the click focuses the button: the expression is colored) rejects it; it is corrected in place.
+                    Button add = Host.Find<Button>(form, "btnApply");
+                    add.Focus();
+                    Timer answering = Host.AnswerMessageBox("OK");
+                    add.PerformClick();
+                    answering.Stop();
+                    Assert.True(syntax.Focused);
+                    foreach (int key in new[] { 35, 8, 8, 8, 8, '=', ' ', '3' }) // End, BackSpace, characters
+                        Type(syntax, key == 35 ? 0x100 : 0x102, key);
+                    syntax.Refresh();
                     Click(form, "btnApply", "OK");
                     // Mono asks whether to exit as soon as Ok sets the DialogResult (see Host.AnswerMessageBox).
                     Click(form, "_btnOk", "Yes");
@@ -76,6 +88,13 @@ namespace PlugIns.Tests
             XmlDocument conditions = new XmlDocument();
             conditions.LoadXml(stream);
             Assert.Equal("%PGeneric_Profile\\CPS\\CP2% = 3", conditions.SelectSingleNode("//Condition[@Name='Cooling']/Expression").InnerText);
+        }
+
+        /// <summary>A key (WM_KEYDOWN) or character (WM_CHAR) as the window system hands it to the control.</summary>
+        private static void Type(Control box, int message, int code)
+        {
+            Message m = Message.Create(box.Handle, message, (System.IntPtr)code, System.IntPtr.Zero);
+            typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(box, new object[] { m });
         }
 
         /// <summary>

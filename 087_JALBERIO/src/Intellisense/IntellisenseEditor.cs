@@ -133,6 +133,10 @@ namespace Intellisense
 
         private void pTextChanged(object sender, EventArgs e)
         {
+            // Colored anew on each change: Mono's RichTextBox keeps the empty tags a deletion leaves behind a colored word,
+            // and drew (and threw) past the end of the text.
+            if (!m_Coloring)
+                pColorReservedWords();
             if (!m_Coloring && OnTextChanged != null)
                 OnTextChanged(this, e);
         }

@@ -117,6 +117,8 @@ namespace JALBERIO.FX.UI.ConditionsEditor
                 foreach (string er in errors)
                     lvErrors.Items.Add(er, (int)Icons.Error);
                 MessageBox.Show("Condition syntax is not correct, please check error list.", "Invalid condition", MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                // Back to the expression for its correction (Mono gives the window no focus back when the box closes).
+                _txtSyntax.Focus();
             }
 
 
