@@ -111,13 +111,14 @@ namespace JALBERIO.FXCommProN2.Server
         /// <param name="newValue"></param>
         public void WritePointValue(Byte DeviceAddress, Byte RegionIndex, Byte ObjectNumber, Common.Types.IValue newValue)
         {
-            // Numeric values are rebuilt through the point's own type so that the encoded number
-            // is the presentation value.
+            // Numeric values are rebuilt through the region's type, which ReadPointValue decodes
+            // with, so that the encoded number is the presentation value.
             Common.Types.ITypeEx iType = (Common.Types.ITypeEx)newValue.Type;
             Common.Types.INumericType numericType = null;
             Double CalculatedInvalid;
             if (newValue is Common.Types.INumericValue)
             {
+                iType = BuildTypeEx(RegionIndex);
                 // An invalid numeric value is replaced by the CalculatedInvalid number of the
                 // units entry for the value's current measuring system. The device therefore
                 // receives that number, not an invalid flag.
@@ -210,6 +211,7 @@ namespace JALBERIO.FXCommProN2.Server
             Double CalculatedInvalid;
             if (newValue is Common.Types.INumericValue)
             {
+                iType = BuildTypeEx(RegionIndex);
                 if (newValue.IsInvalid)
                 {
                     numericType = newValue.Type as Common.Types.INumericType;

@@ -70,5 +70,48 @@ namespace N2UI.Tests
             Assert.True(_app.WaitFor(() => supply.Value.ToString() == "23", 20));
             Assert.Empty(_app.Errors);
         }
+
+        /// <summary>Numeric points of an explored .apd profile (temp_p, on the device as region 5 floats).</summary>
+        [Fact]
+        public void ApdProfilePointReadsBackTheValueWrittenAndOverridden()
+        {
+            _app.AnswerFileDialog(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "AHUSampleN2.apd"));
+            _app.DeviceMenu("1", "KEY_CM_DEV_EXPLORE_PROFILE");
+            object profile = _app.Get<object>("_UIProfMngr");
+            IN2Device device = N2Program.Get<IN2Device>(profile, "_currentDevice");
+            try
+            {
+                TreeView tree = N2Program.Get<TreeView>(profile, "_tvN2Points");
+                N2TreeNodeItem[] nodes = null;
+                _app.Run(() => nodes = _all(tree.Nodes).OfType<N2TreeNodeItem>().ToArray());
+                N2TreeNodeItem setpoint = nodes.First(n => n.N2Point.LongName == "nciSetpoint"), space = nodes.First(n => n.N2Point.LongName == "nviSpaceTemp");
+
+                _answerEditor("22.5");
+                _app.ProfileMenu(setpoint, "KEY_CM_PRO_PNT_WRITE");
+                Assert.True(_app.WaitFor(() => _is(setpoint.N2Point.Value, 22.5), 20), setpoint.N2Point.Value.ToString());
+                _app.Run(() => tree.SelectedNode = space);
+                Assert.True(_app.WaitFor(() => space.N2Point.IsValueValid, 20));
+                _answerEditor("35");
+                _app.ProfileMenu(space, "KEY_CM_PRO_PNT_OVERRIDE");
+                Assert.True(_app.WaitFor(() => space.N2Point.IsOverridden && _is(space.N2Point.Value, 35), 20), space.N2Point.Value.ToString());
+                Assert.Empty(_app.Errors);
+            }
+            finally
+            {
+                // The other tests explore the FX15 from its .prn.
+                _app.Run(() => device.DiscardProfile());
+            }
+        }
+
+        /// <summary>The value as the window shows it (°C, to the hundredth).</summary>
+        private static bool _is(JALBERIO.Common.Types.IValue value, double expected)
+        {
+            return Math.Abs(((JALBERIO.Common.Types.INumericValue)value).PresentationValue - expected) < 0.005;
+        }
+
+        private static TreeNode[] _all(TreeNodeCollection nodes)
+        {
+            return nodes.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(_all(n.Nodes))).ToArray();
+        }
     }
 }
