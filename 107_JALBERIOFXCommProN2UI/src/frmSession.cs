@@ -106,8 +106,17 @@ namespace JALBERIO.FXCommProN2.UI
             // screen before loading starts.
             // Load reads the whole file before it queues its work: the file is closed again here, so
             // the UI session manager can open it when the load has executed.
-            using (System.IO.Stream stream = new System.IO.FileStream(this._fileSessionPath, System.IO.FileMode.Open))
-                this._n2Client.SessionManager.Load(stream);
+            try
+            {
+                using (System.IO.Stream stream = new System.IO.FileStream(this._fileSessionPath, System.IO.FileMode.Open))
+                    this._n2Client.SessionManager.Load(stream);
+            }
+            catch (Exception)
+            {
+                // A file that cannot be loaded ends the load as a failed step of it does.
+                this.SessionManager_SessMgrLoadEvent(this, new SessMgrLoadEventArgs("KEY_SESSION_EXECUTE", "KEY_SESSION_OPERATION_FAILED", Color.Red));
+                this.SessionManager_LoadAbortEvent(this, EventArgs.Empty);
+            }
         }
 
         /// <summary>

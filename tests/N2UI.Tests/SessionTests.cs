@@ -43,8 +43,33 @@ namespace N2UI.Tests
             }
         }
 
+        [Fact]
+        public void BrokenSessionFileIsReportedAndTheWindowStaysUsable()
+        {
+            string file = Path.Combine(Path.GetTempPath(), "N2UI." + Guid.NewGuid().ToString("N") + ".n2ses");
+            string failed = N2Program.Get<System.Resources.ResourceManager>(_app.Get<object>("_UINetMngr"), "_rsM").GetString("KEY_SESSION_OPERATION_FAILED");
+            File.WriteAllText(file, "<Session Version=\"1.0\"><Connection ComPort=");
+            try
+            {
+                string[] report = null;
+                _app.AnswerFileDialog(file);
+                _app.Answer<frmSession>(f => _closeWhenDone(f, () => report = ((ListView)N2Program.Find(f, "lstvReport")).Items.Cast<ListViewItem>()
+                    .Select(i => i.Text + " " + i.SubItems[1].Text).ToArray()));
+                _app.Click("KEY_MNUBAR_LOAD_SESSION");
+
+                Assert.True(_app.WaitFor(() => report != null && _app.Main.Enabled, 30));
+                Assert.Contains(report, r => failed != null && r.EndsWith(" " + failed));
+                // Connection > Open works again.
+                _app.ConnectAndScan();
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
         /// <summary>The session dialog loads on its own; its button turns to OK once the load ended.</summary>
-        private static void _closeWhenDone(frmSession form)
+        private static void _closeWhenDone(frmSession form, Action done = null)
         {
             Button button = (Button)N2Program.Find(form, "btnOk_Abort");
             string ok = N2Program.Get<System.Resources.ResourceManager>(form, "_rsm").GetString("KEY_SESSION_FORM_BTN_ABORT_OK");
@@ -55,6 +80,8 @@ namespace N2UI.Tests
                 if (button.Text == ok)
                 {
                     timer.Stop();
+                    if (done != null)
+                        done();
                     button.PerformClick();
                 }
             };
