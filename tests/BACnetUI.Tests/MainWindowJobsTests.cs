@@ -117,9 +117,33 @@ namespace BACnetUI.Tests
             object items = _field(item.ListView, "item_control");
             TextBox box = (TextBox)_field(items, "edit_text_box");
             box.Text = name;
-            typeof(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(box, new object[] { new KeyEventArgs(Keys.Return) });
-            _pump(10);
+            PressKey(box, Keys.Return);
             return item.Text;
+        }
+
+        /// <summary>The key pressed on the control as X11 delivers it: its key-down message posted, translated to its character by the message loop.</summary>
+        public static void PressKey(Control control, Keys key)
+        {
+            _post(control, 0x100, (int)key, 0);
+        }
+
+        /// <summary>A left click on the controller in the network view, as X11 delivers it to the view's items.</summary>
+        public void ClickController(int deviceId)
+        {
+            ControllerListViewItem item = _controllerItem(deviceId);
+            Control items = (Control)_field(item.ListView, "item_control");
+            System.Drawing.Point p = items.PointToClient(item.ListView.PointToScreen(item.Bounds.Location));
+            _post(items, 0x201, 1, ((p.Y + 4) << 16) | (p.X + 4));
+            _post(items, 0x202, 0, ((p.Y + 4) << 16) | (p.X + 4));
+        }
+
+        private static void _post(Control control, int message, int wParam, int lParam)
+        {
+            Type xplat = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI");
+            Type msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
+            xplat.GetMethod("PostMessage", BindingFlags.NonPublic | BindingFlags.Static, null, new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null)
+                .Invoke(null, new object[] { control.Handle, Enum.ToObject(msg, message), (IntPtr)wParam, (IntPtr)lParam });
+            _pump(10);
         }
 
         /// <summary>
@@ -412,10 +436,19 @@ namespace BACnetUI.Tests
             {
                 probe.Start();
                 probe.OpenConnectionAndScan();
-                string log = _temp("txt");
+                string log = _temp("txt"), session = _temp("bcntses");
 
+                // A click on the selected controller opens its name; a click on another ends that unchanged.
+                string name = probe.Engine.NetworkManager.ControllerList().First(c => c.DeviceId == 1001).Name;
+                probe.ClickController(1001);
+                probe.ClickController(1001);
+                probe.ClickController(1002);
+                Assert.Equal(name, probe.Engine.NetworkManager.ControllerList().First(c => c.DeviceId == 1001).Name);
                 Assert.Equal("Air handler", probe.Rename(1001, "Air handler"));
                 Assert.Equal("Air handler", probe.Engine.NetworkManager.ControllerList().First(c => c.DeviceId == 1001).Name);
+                probe.ClickMenu("_mnuBarKEY_SAVE_SESSION", session);
+                Assert.Contains("\"Air handler\"", File.ReadAllText(session));
+                File.Delete(session);
                 string[] logger = probe.SaveAndClearLogger(log);
                 Assert.NotEqual("", logger[0]);
                 Assert.Equal(logger[0], logger[1]);

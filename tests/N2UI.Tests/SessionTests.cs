@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using JALBERIO.FXCommProN2.UI;
 using Xunit;
@@ -24,10 +25,23 @@ namespace N2UI.Tests
             string file = Path.Combine(Path.GetTempPath(), "N2UI." + Guid.NewGuid().ToString("N") + ".n2ses");
             try
             {
-                _app.Run(() => _app.DeviceItems().First(i => i.N2Device.N2Address == "1").N2Device.Name = "AHU 1");
+                // Rename: the name typed into the label editor, then Return (its key-down posted, as X11 delivers it).
+                string before = _app.DeviceItems().First(i => i.N2Device.N2Address == "1").N2Device.Name;
+                _app.DeviceMenu("1", "KEY_CM_DEV_RENAME");
+                _app.Run(() =>
+                {
+                    ListView view = N2Program.Get<ListView>(_app.Get<object>("_UINetMngr"), "_lvDeviceView");
+                    TextBox box = N2Program.Get<TextBox>(N2Program.Get<object>(view, "item_control"), "edit_text_box");
+                    box.Text = "AHU 1";
+                    box.SelectionStart = 5;
+                    Type msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
+                    typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.NonPublic | BindingFlags.Static, null,
+                        new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null).Invoke(null, new object[] { box.Handle, Enum.ToObject(msg, 0x100), (IntPtr)(int)Keys.Return, IntPtr.Zero });
+                });
+                Assert.True(_app.WaitFor(() => _app.DeviceItems().First(i => i.N2Device.N2Address == "1").N2Device.Name != before, 20));
                 _app.AnswerFileDialog(file);
                 _app.Click("KEY_MNUBAR_SAVE_SESSION");
-                Assert.Contains("AHU 1", File.ReadAllText(file));
+                Assert.Contains("Name=\"AHU 1\"", File.ReadAllText(file));
 
                 _app.AnswerFileDialog(file);
                 _app.Answer<frmSession>(f => _closeWhenDone(f));

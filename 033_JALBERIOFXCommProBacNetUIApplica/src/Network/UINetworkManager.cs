@@ -879,13 +879,17 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
 
       void _networkListView_AfterLabelEdit(Object sender, LabelEditEventArgs e)
       {
-         // Renaming assumes the edited item is the current one, which holds because
-         // EditControllerName and clicks set it first.
-         Check.Ensure(_currentControllerListViewItem == _networkListView.Items[e.Item]);
-         _currentControllerListViewItem.ChangeControllerName(e.Label);
+         // The edited item is renamed: a click elsewhere that ends the edit may have made another
+         // controller current. A label of null is an edit that changed nothing.
+         if (e.Label == null)
+         {
+            return;
+         }
+         ControllerListViewItem item = (ControllerListViewItem)_networkListView.Items[e.Item];
+         item.ChangeControllerName(e.Label);
          if (ControllerNameChangedEvent != null)
          {
-            ControllerNameChangedEvent(this, new NetworkEventArgs(_currentControllerListViewItem.Controller, NetworkOperation.eControllerSelection, OperationStatus.eSuccess));
+            ControllerNameChangedEvent(this, new NetworkEventArgs(item.Controller, NetworkOperation.eControllerSelection, OperationStatus.eSuccess));
          }
       }
 

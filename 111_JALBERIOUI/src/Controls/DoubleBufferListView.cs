@@ -20,6 +20,21 @@ namespace JALBERIO.UI.Controls
             this.SetStyle(ControlStyles.EnableNotifyMessage, true);
         }
 
+        /// <summary>
+        /// Mono's label editor ends the edit on Return's key-down, then takes in the line break the
+        /// key types before it hands the label on: that character goes no further. (The editor is
+        /// the view's only child control that takes keys.)
+        /// </summary>
+        protected override bool ProcessKeyPreview(ref Message m)
+        {
+            // WM_CHAR of a carriage return or a line feed.
+            if (m.Msg == 0x102 && (m.WParam.ToInt32() == '\r' || m.WParam.ToInt32() == '\n'))
+            {
+                return true;
+            }
+            return base.ProcessKeyPreview(ref m);
+        }
+
         protected override void OnNotifyMessage(Message m)
         {
              //Filter out the WM_ERASEBKGND message
