@@ -320,6 +320,8 @@ namespace N2UI.Tests
                 Assert.True(click != null && click.Enabled && click.Available, item + " in " + string.Join(", ", items.Select(i => i.Name + "/" + i.Text)));
                 strip.Close();
                 click.PerformClick();
+                // Mono leaves a menu closed before its item's click holding the keys: released as its dismissal does.
+                typeof(ToolStrip).GetProperty("KeyboardActive", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(strip, false);
             });
         }
 
@@ -381,11 +383,11 @@ namespace N2UI.Tests
 
         /// <summary>
         /// Connection > Open on the stand-in's port as an N2 connection, then the scan dialog the
-        /// program opens on its own, answered with the range 1-3.
+        /// program opens on its own, answered with the range 1-3 (again: also when it was done before).
         /// </summary>
-        public void ConnectAndScan()
+        public void ConnectAndScan(bool again = false)
         {
-            if (_scanned)
+            if (_scanned && !again)
                 return;
             Answer<FrmScan>(f =>
             {

@@ -73,8 +73,8 @@ namespace N2UI.Tests
 
                 Assert.True(_app.WaitFor(() => report != null && _app.Main.Enabled, 30));
                 Assert.Contains(report, r => failed != null && r.EndsWith(" " + failed));
-                // Connection > Open works again.
-                _app.ConnectAndScan();
+                // The load closed the connection: Connection > Open works again.
+                _app.ConnectAndScan(true);
             }
             finally
             {
