@@ -83,7 +83,7 @@ namespace N2UI.Tests
             {
                 TreeView tree = N2Program.Get<TreeView>(profile, "_tvN2Points");
                 N2TreeNodeItem[] nodes = null;
-                _app.Run(() => nodes = _all(tree.Nodes).OfType<N2TreeNodeItem>().ToArray());
+                _app.Run(() => nodes = All(tree.Nodes).OfType<N2TreeNodeItem>().ToArray());
                 N2TreeNodeItem setpoint = nodes.First(n => n.N2Point.LongName == "nciSetpoint"), space = nodes.First(n => n.N2Point.LongName == "nviSpaceTemp");
 
                 _answerEditor("22.5");
@@ -109,9 +109,9 @@ namespace N2UI.Tests
             return Math.Abs(((JALBERIO.Common.Types.INumericValue)value).PresentationValue - expected) < 0.005;
         }
 
-        private static TreeNode[] _all(TreeNodeCollection nodes)
+        internal static TreeNode[] All(TreeNodeCollection nodes)
         {
-            return nodes.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(_all(n.Nodes))).ToArray();
+            return nodes.Cast<TreeNode>().SelectMany(n => new[] { n }.Concat(All(n.Nodes))).ToArray();
         }
     }
 }

@@ -82,6 +82,37 @@ namespace N2UI.Tests
             }
         }
 
+        [Fact]
+        public void SessionSavedWithAnExploredApdProfileLoadsBackWithItsPointsDirections()
+        {
+            string file = Path.Combine(Path.GetTempPath(), "N2UI." + Guid.NewGuid().ToString("N") + ".n2ses");
+            _app.AnswerFileDialog(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "AHUSampleN2.apd"));
+            _app.DeviceMenu("1", "KEY_CM_DEV_EXPLORE_PROFILE");
+            try
+            {
+                _app.AnswerFileDialog(file);
+                _app.Click("KEY_MNUBAR_SAVE_SESSION");
+                _app.AnswerFileDialog(file);
+                _app.Answer<frmSession>(f => _closeWhenDone(f));
+                _app.Click("KEY_MNUBAR_LOAD_SESSION");
+                Assert.True(_app.WaitFor(() => _app.DeviceItems().Count == 3, 30), string.Join("; ", _app.Messages));
+
+                // The device selected shows its profile's points.
+                _app.Select("1");
+                TreeView tree = N2Program.Get<TreeView>(_app.Get<object>("_UIProfMngr"), "_tvN2Points");
+                string[] points = null;
+                Assert.True(_app.WaitFor(() => (points = PointTests.All(tree.Nodes).OfType<N2TreeNodeItem>()
+                    .Select(n => n.N2Point.LongName + ":" + n.N2Point.Direction).ToArray()).Length == 5, 20), string.Join(", ", points));
+                Assert.Equal(new[] { "nciHvacMode:Input", "nciSetpoint:Input", "nviSpaceTemp:Input", "nvoSupplyTemp:Output", "nvoValvePos:Output" }, points.OrderBy(p => p));
+            }
+            finally
+            {
+                File.Delete(file);
+                // The other tests explore the FX15 from its .prn.
+                _app.Run(() => _app.DeviceItems().First(i => i.N2Device.N2Address == "1").N2Device.DiscardProfile());
+            }
+        }
+
         /// <summary>The session dialog loads on its own; its button turns to OK once the load ended.</summary>
         private static void _closeWhenDone(frmSession form, Action done = null)
         {
