@@ -103,10 +103,10 @@ namespace N2UI.Tests
             }
         }
 
-        /// <summary>The value as the window shows it (°C, to the hundredth).</summary>
+        /// <summary>The value as the details view shows it (°C, unrounded: 22.4999999999998 is not 22.5).</summary>
         private static bool _is(JALBERIO.Common.Types.IValue value, double expected)
         {
-            return Math.Abs(((JALBERIO.Common.Types.INumericValue)value).PresentationValue - expected) < 0.005;
+            return ((JALBERIO.Common.Types.INumericValue)value).PresentationValue.ToString() == expected.ToString();
         }
 
         internal static TreeNode[] All(TreeNodeCollection nodes)
