@@ -103,6 +103,12 @@ namespace JALBERIO.FX.Trends
 			}
 		}
 
+        /// <summary>The condition as the trends grid shows it: its ValueAsString.</summary>
+        public override string ToString()
+        {
+            return ValueAsString;
+        }
+
         public IApplicationItem LinkedItem
         {
             get { return m_oLinkedItem; }

@@ -28,6 +28,7 @@ namespace PlugIns.Tests
                 // A click on its start condition sets one: the first enumerated point's first state, OK.
                 Host.WhenShown<frmCondition>(dialog => Host.Find<Button>(dialog, "btnOK").PerformClick());
                 Click(grid, grid.Rows[0].Cells[6]);
+                Assert.Equal("nciHvacMode <> HVAC_AUTO", grid.Rows[0].Cells[6].FormattedValue);
                 Host.Find<Button>(form, "btnOK").PerformClick();
             });
 
