@@ -52,8 +52,9 @@ namespace Wizard.Tests
         /// <summary>
         /// G17 through the host's express verb with "select": FX Builder's express entry opens the application selector
         /// on the templates folder, the user picks the AHU template and Ok; the express wizard opens on it, Next to the
-        /// hardware page, a click on its grid (the tab page is entered, its rows refreshed), Next, Finish: the
-        /// application is written and its status and file come back.
+        /// hardware page, a click on its grid (the tab page is entered, its rows refreshed) and on its horizontal scroll
+        /// arrow (the grid scrolls, its status icons come into view), Next, Finish: the application is written and its
+        /// status and file come back.
         /// </summary>
         [Fact]
         public void SelectorHandsTheChosenTemplateToTheWizard()
@@ -63,6 +64,7 @@ namespace Wizard.Tests
             Directory.CreateDirectory(folder);
             File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "AHUTemplate.apx"), Path.Combine(folder, "AHU.apx"));
             string listed = null, titles = "";
+            int scrolled = 0;
             Host.WhenShown<Form>(form =>
             {
                 ListView list = form.Controls.Find("_lvTemplates", true).OfType<ListView>().Single();
@@ -78,9 +80,13 @@ namespace Wizard.Tests
                         {
                             DataGridView grid = ((JALBERIO.UI.UserControls.TableDataGridView.JALBERIOGrid)wizard.Controls.Find("gridAI", true)[0]).InnerGrid;
                             System.Drawing.Rectangle cell = grid.GetCellDisplayRectangle(0, 0, false);
-                            foreach (int message in new[] { 0x201, 0x202 })
-                                typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid, new object[] {
-                                    Message.Create(grid.Handle, message, (IntPtr)(message == 0x201 ? 1 : 0), (IntPtr)(((cell.Y + 5) << 16) | (cell.X + 5))) });
+                            HScrollBar scroll = grid.Controls.OfType<HScrollBar>().Single();
+                            foreach (Control target in new Control[] { grid, scroll })
+                                foreach (int message in new[] { 0x201, 0x202 })
+                                    typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(target, new object[] { Message.Create(target.Handle, message,
+                                        (IntPtr)(message == 0x201 ? 1 : 0), (IntPtr)(target == grid ? ((cell.Y + 5) << 16) | (cell.X + 5) : (scroll.Height / 2 << 16) | (scroll.Width - 5))) });
+                            Application.DoEvents();
+                            scrolled = grid.HorizontalScrollingOffset;
                         }
                         ((Button)wizard.Controls.Find("btnNext", true)[0]).PerformClick();
                     }
@@ -93,6 +99,7 @@ namespace Wizard.Tests
 
             Assert.Equal("AHU Sample", listed);
             Assert.Equal("Configure;Interface;Target device;Configure Hardware I/O;", titles);
+            Assert.True(scrolled > 0);
             Assert.Equal("0 " + Path.Combine(templates, "AHU.apd"), File.ReadAllText(Path.Combine(templates, "express-result.txt")));
             Assert.True(File.Exists(Path.Combine(templates, "AHU.apd")));
         }

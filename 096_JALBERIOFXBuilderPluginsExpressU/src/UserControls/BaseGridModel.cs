@@ -190,7 +190,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
         }
 
         /// <summary>
-        /// supply the state icon for the given state.
+        /// supply the state icon, as the image the image cell paints, for the given state.
         /// </summary>
         /// <param name="state"></param>
         /// <returns></returns>
@@ -201,13 +201,13 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
             switch (state)
             {
                 case eWarningState.None:
-                    oValue = m_okImage;
+                    oValue = m_okImage.ToBitmap();
                     break;
                 case eWarningState.Warning:
-                    oValue = m_warningImage;
+                    oValue = m_warningImage.ToBitmap();
                     break;
                 case eWarningState.Error:
-                    oValue = m_errorImage;
+                    oValue = m_errorImage.ToBitmap();
                     break;
             }
 
