@@ -17,7 +17,7 @@ Public Class CompilersInteropTests
     ''' <summary>
     ''' The host's compilers verb on the sample: SetDBPath, then CompileExtendedArea with the application as FX Builder
     ''' hands it over (services area with its address book, trends area) and its points' references; then (G13)
-    ''' CompileN2Object on its DX-9100 gateway object and CompileIomObject on its XM07 module's object.
+    ''' CompileN2Object on its DX-9100 and N2 Open (VAV) gateway objects and CompileIomObject on its XM07 module's object.
     ''' </summary>
     <Fact()> _
     Public Sub TheCompilersVerbWritesTheSamplesExtendedArea()
@@ -47,6 +47,13 @@ Public Class CompilersInteropTests
         Assert.Equal("0025", n2.Substring(6, 4))
         Assert.Equal("05", n2.Substring(46, 2))
         Assert.EndsWith("00380BB8", n2)
+        ' VAV1, an N2 Open device (no master controller named) at address 7: N2 Open protocol, one device, its zone
+        ' temperature read (a float, region 1, item 0, attribute 3): 31 (1F) bytes.
+        Dim vav As String = result.SelectSingleNode("Objects/N2Object[@Name='VAV1']").InnerText
+        Assert.Equal("001F", vav.Substring(6, 4))
+        Assert.Equal("0101", vav.Substring(14, 4))
+        Assert.Equal("07", vav.Substring(46, 2))
+        Assert.EndsWith("1400000300", vav)
         ' The module at address 3: no input linked, its two outputs and its setup attribute (value 3).
         Dim iom As XmlElement = CType(result.SelectSingleNode("Objects/IomObject[@Name='AHU inputs']"), XmlElement)
         Assert.Equal(New String() {"56", "34"}, New String() {iom.GetAttribute("CDB"), iom.GetAttribute("DDB")})

@@ -341,7 +341,7 @@ namespace JALBERIO.FX.Compilers.Objetcs
             strRegion = oN2ObjectItem.RegNumber; ;
             strOffset = oN2ObjectItem.AttNumber;
 
-            string objectPath = Path.Combine(m_Db.ObjectsPath, "o_gateway_id");
+            string objectPath = Path.Combine(m_Db.ObjectsPath, "O_gateway_id");
             string xmlFile = Path.Combine(objectPath, "N2Open.xml");
             XPathDocument xmlDoc = new XPathDocument(xmlFile);
             // The IDs are concatenated into the XPath without escaping, so a quote in either ID
@@ -365,7 +365,7 @@ namespace JALBERIO.FX.Compilers.Objetcs
         protected int GetSizeArea1(int nSizeID)
         {
             string strSizeDefID = nSizeID.ToString();
-            string objectPath = Path.Combine(m_Db.ObjectsPath, "o_gateway_id");
+            string objectPath = Path.Combine(m_Db.ObjectsPath, "O_gateway_id");
             string xmlFile = Path.Combine(objectPath, "GatewayInfo.xml");
             XPathDocument xmlDoc = new XPathDocument(xmlFile);
             string xPath = "GatewayInfo/SizeDefs/SizeDef[@ID='" + strSizeDefID + "']";
