@@ -243,6 +243,7 @@ Partial Class FrmNotification
         Me.Enable.DefaultCellStyle = DataGridViewCellStyle3
         Me.Enable.HeaderText = ""
         Me.Enable.Name = "Enable"
+        Me.Enable.ReadOnly = True
         Me.Enable.Width = 25
         '
         'Contact

@@ -124,6 +124,7 @@ Public Class FrmNotification
         If e.RowIndex < 0 OrElse e.ColumnIndex <> ENABLE_COL Then Return
         Dim row As ContactRow = dgvContact.Rows(e.RowIndex)
         If Not TypeOf (row.Cells(ENABLE_COL)) Is DataGridViewCheckBoxCell Then Return
+        ' The Enable column is read-only, so this alone ticks the box (Mono clicks a cell before its box toggles).
         ' Clicking an already checked box does nothing, so once a row is picked one stays checked.
         If row.Cells(ENABLE_COL).Value = False Then
             row.Cells(ENABLE_COL).Value = True

@@ -29,17 +29,22 @@ Public Class EventsTests
                                   Edit(events, events.Rows(0).Cells(5), Sub(control) CType(control, ComboBox).SelectedItem = "2")
                                   ' The event's Heating state is printed.
                                   Dim states As DataGridView = Find(Of DataGridView)(form, "dgvStates")
-                                  Click(states, states.Rows(1).Cells(5))
-                                  ' Heating is mailed to Group1; a right click on that cell, Edit treatment, the message typed, Ok.
-                                  Edit(states, states.Rows(1).Cells(3), Sub(control) CType(control, ComboBox).SelectedItem = "Group1")
-                                  Click(states, states.Rows(1).Cells(1))
-                                  Click(states, states.Rows(1).Cells(3), MouseButtons.Right)
+                                  Click(states, states.GetCellDisplayRectangle(5, 1, False))
+                                  ' Heating is mailed to Group1: a right click on its E-Mail cell, Edit Notification in the menu
+                                  ' shown, Group1's box ticked, the message typed, Ok.
+                                  Click(states, states.GetCellDisplayRectangle(1, 1, False))
+                                  Click(states, states.GetCellDisplayRectangle(3, 1, False), True)
                                   editing = states.IsCurrentCellInEditMode
+                                  Dim menu As ToolStrip = ToolStripManager.FindToolStrip("ContextMenuStrip1")
+                                  Assert.True(menu.Visible)
                                   WhenShown(Of FrmNotification)(Sub(dialog)
+                                                                    Dim contacts As DataGridView = Find(Of DataGridView)(dialog, "dgvContact")
+                                                                    Click(contacts, contacts.GetCellDisplayRectangle(0, 0, False))
                                                                     Find(Of TextBox)(dialog, "txtMessage").Text = "Heating on"
-                                                                    Find(Of Button)(dialog, "btOk").PerformClick()
+                                                                    Dim ok As Button = Find(Of Button)(dialog, "btOk")
+                                                                    Click(ok, ok.ClientRectangle)
                                                                 End Sub)
-                                  CType(GetType(FrmMain).GetProperty("mnuEditTreatment", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), ToolStripMenuItem).PerformClick()
+                                  Click(menu, menu.Items.Cast(Of ToolStripItem)().Single(Function(item) item.Text = "Edit Notification").Bounds)
                                   Find(Of Button)(form, "btOK").PerformClick()
                               End Sub)
 
@@ -76,13 +81,13 @@ Public Class EventsTests
     End Sub
 
     ''' <summary>
-    ''' A click (left unless told) in the middle of the cell.
+    ''' A click (left unless told) in the middle of this place of the control, by the mouse messages that bring it.
     ''' </summary>
-    Private Shared Sub Click(ByVal grid As DataGridView, ByVal cell As DataGridViewCell, Optional ByVal button As MouseButtons = MouseButtons.Left)
-        Dim bounds As Drawing.Rectangle = grid.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, False)
-        Dim e As New MouseEventArgs(button, 1, bounds.X + bounds.Width \ 2, bounds.Y + bounds.Height \ 2, 0)
-        For Each method As String In New String() {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
-            GetType(DataGridView).GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(grid, New Object() {e})
+    Private Shared Sub Click(ByVal control As Control, ByVal place As Drawing.Rectangle, Optional ByVal right As Boolean = False)
+        Dim at As New IntPtr((place.Y + place.Height \ 2) << 16 Or (place.X + place.Width \ 2))
+        For Each code As Integer In If(right, {&H200, &H204, &H205}, {&H200, &H201, &H202})
+            GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(control, _
+                New Object() {Message.Create(control.Handle, code, New IntPtr(If(code = &H200, 0, If(right, 2, 1))), at)})
         Next
     End Sub
 
