@@ -1725,7 +1725,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			{
 				// The index is found by key. If the key is missing, RemoveAt(-1) throws.
 				m_oTempFxApp.NetworkProfile.RemoveItem(oOldItem);
-				if (oOldItem.Direction == eDirection.Output)
+				if (oOldItem.Direction == eDirection.Input)
 				{
 					((ISource)oNewItem).Targets.Clear();
 					foreach (ITarget oTarget in ((ISource)oOldItem).Targets)
@@ -1778,7 +1778,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			if (oOldItem is DeviceNV)
 			{
 				oDevApp.Profile.RemoveItem(oOldItem);
-				if (oOldItem.Direction == eDirection.Output)
+				if (oOldItem.Direction == eDirection.Input)
 				{
 					ISource oSource = ((ITarget)oOldItem).Source;
 					((ITarget)oNewItem).Source = null;
@@ -1894,7 +1894,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			SortedList<int, NetworkItem> oCPsOut = new SortedList<int, NetworkItem>();
 			foreach (NetworkItem oNetworkItem in oNetworkProfile.CPs)
 			{
-				if (oNetworkItem.Direction == eDirection.Output)
+				if (oNetworkItem.Direction == eDirection.Input)
 				{
 					strPointKey = oNetworkItem.PointKey.Substring(1, oNetworkItem.PointKey.Length - 1);
 					nNumber = int.Parse(strPointKey);
@@ -1911,8 +1911,8 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					oNVsIN.Add(nNumber, oNetworkItem);
 				}
 			}
-			// The rows come out in a fixed order: output NVs, then output CPs, then input NVs,
-			// each sorted by point number. CPs that are not outputs are left out.
+			// The rows come out in a fixed order: output NVs, then CPs, then input NVs,
+			// each sorted by point number.
 			foreach (NetworkItem oNetworkItem in oNVsOut.Values)
 			{
 				oRetVal.Add(oNetworkItem);

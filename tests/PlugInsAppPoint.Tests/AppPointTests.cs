@@ -15,21 +15,15 @@ namespace PlugInsAppPoint.Tests
     public class AppPointTests
     {
         /// <summary>
-        /// FX Builder launches the plug-in on the sample application; in the supervisor grid the user ticks Permanent on
-        /// and renames the input nviSpaceTemp and ticks the trend of nvoValvePos, then OK: the points come back with the
-        /// input permanent under its new name and the trends with a new one for nvoValvePos beside the sample's, the
-        /// sample's event kept.
+        /// The host's apppoints verb on the sample: the supervisor grid lists the application's CPs; the user ticks
+        /// Permanent on the input nviSpaceTemp, types its value 22.5 and its new name, ticks the trend of nvoValvePos,
+        /// then OK: the points come back with the input permanent under its new name and its value, the macro input it
+        /// feeds still fed by it (not permanent of its own), the trends with a new one for nvoValvePos beside the
+        /// sample's, the sample's event kept.
         /// </summary>
         [Fact]
-        public void LaunchRenamesAPointAndAddsATrendInTheSupervisorGrid()
+        public void LaunchMakesAnInputPermanentRenamesItAndAddsATrendInTheSupervisorGrid()
         {
-            XmlDocument apd = new XmlDocument();
-            apd.Load(Path.Combine(Host.DataPath, "Samples", "AHUSample.apd"));
-            AppPointsHost host = new AppPointsHost(apd);
-            string events = host.EventsXml;
-            string trends = host.TrendsXml;
-            string conditions = "";
-
             Host.WhenShown<AppPointPlugInFrm>(form =>
             {
                 // The grids take edits once the form's first snapshot of the application is done.
@@ -37,27 +31,33 @@ namespace PlugInsAppPoint.Tests
                 while (form.Cursor != Cursors.Default && (DateTime.Now - started).TotalSeconds < 20)
                     Application.DoEvents();
                 TreeGrid grid = form.SupervisorGrid;
-                Raise(grid.InnerGrid, "OnCellClick", new DataGridViewCellEventArgs((int)AppPointGridCells.Permanent, Row(grid, "nviSpaceTemp").Index));
-                TreeGridNode spaceTemp = Row(grid, "nviSpaceTemp");
-                grid.InnerGrid.CurrentCell = spaceTemp.Cells[(int)AppPointGridCells.Name];
-                Raise(grid.InnerGrid, "OnCellValidating", Activator.CreateInstance(typeof(DataGridViewCellValidatingEventArgs),
-                    BindingFlags.Instance | BindingFlags.NonPublic, null, new object[] { (int)AppPointGridCells.Name, spaceTemp.Index, "nviRoomTemp" }, null));
-                Raise(grid.InnerGrid, "OnCellClick", new DataGridViewCellEventArgs((int)AppPointGridCells.Trend, Row(grid, "nvoValvePos").Index));
+                Assert.NotNull(Row(grid, "nciSetpoint"));
+                Assert.NotNull(Row(grid, "nciHvacMode"));
+                Click(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Permanent]);
+                TypeIn(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Value], "22.5");
+                TypeIn(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Name], "nviRoomTemp");
+                Click(grid, Row(grid, "nvoValvePos").Cells[(int)AppPointGridCells.Trend]);
                 Host.Find<Button>(form, "btnOk").PerformClick();
             });
-            ProfileItems items = new AppPointPlugIn().Launch(host, host.Device, host.Profile, host.Devices, "SI", Host.DataPath,
-                ref events, ref trends, ref conditions, false);
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName;
+            string items = Path.Combine(folder, "items.txt"), events = Path.Combine(folder, "events.xml"), trends = Path.Combine(folder, "trends.xml");
+            int result = FxBuilderHost.Program.Main(new[] { "apppoints", Path.Combine(Host.DataPath, "Samples", "AHUSample.apd"), items, events, trends });
             Host.ThrowIfFailed();
+            Assert.Equal(0, result);
 
-            // FX Builder reads the items through Count and the indexer.
-            Assert.Contains(Enumerable.Range(0, items.Count).Select(n => items[n]), i => i.Key == "P1" && i.Name == "nviRoomTemp" && i.ItemType == "NETWORK_ITEM" && i.Permanent);
+            // Key, name, item type, type, permanent, value, type override.
+            string[] lines = File.ReadAllLines(items);
+            Assert.Contains("P1\tnviRoomTemp\tNETWORK_ITEM\t105\t1\t22.5\t", lines);
+            Assert.Contains("D1\\AHU\\SpaceTemp\tSpaceTemp\tDEVICE_ITEM\t105\t0\t\t", lines);
+            Assert.Equal(3, lines.Count(l => l.Split('\t')[4] == "1"));
             XmlDocument trendsDoc = new XmlDocument();
-            trendsDoc.LoadXml(trends);
+            trendsDoc.Load(trends);
             Assert.Equal(new[] { "P1", "P2", "P3" }, trendsDoc.SelectNodes("//Trend/@ItemKey").Cast<XmlNode>().Select(a => a.Value).OrderBy(k => k));
             Assert.NotNull(trendsDoc.SelectSingleNode("//Trend[@ItemKey='P3' and @DisplayName='nvoValvePos']"));
             XmlDocument eventsDoc = new XmlDocument();
-            eventsDoc.LoadXml(events);
+            eventsDoc.Load(events);
             Assert.NotNull(eventsDoc.SelectSingleNode("/Devices/Device[@Key='D1']/Events/Event[@Name='HeatingMode']"));
+            Directory.Delete(folder, true);
         }
 
         /// <summary>
@@ -91,11 +91,28 @@ namespace PlugInsAppPoint.Tests
         }
 
         /// <summary>
-        /// What the grid raises when the user leaves an edited cell or clicks one.
+        /// The user's click on the cell (its mouse messages).
         /// </summary>
-        private static void Raise(DataGridView grid, string method, object e)
+        private static void Click(TreeGrid grid, DataGridViewCell cell)
         {
-            typeof(DataGridView).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic, null, new[] { e.GetType() }, null).Invoke(grid, new[] { e });
+            System.Drawing.Rectangle at = grid.InnerGrid.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, false);
+            foreach (int message in new[] { 0x201, 0x202 })
+                typeof(Control).GetMethod("WndProc", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(grid.InnerGrid,
+                    new object[] { Message.Create(grid.InnerGrid.Handle, message, (IntPtr)(0x202 - message), (IntPtr)((at.Y + at.Height / 2) << 16 | at.X + at.Width / 2)) });
+        }
+
+        /// <summary>
+        /// The text typed into the cell, then Return.
+        /// </summary>
+        private static void TypeIn(TreeGrid grid, DataGridViewCell cell, string text)
+        {
+            grid.InnerGrid.CurrentCell = cell;
+            grid.InnerGrid.BeginEdit(true);
+            Control editor = grid.InnerGrid.EditingControl;
+            editor.Text = text;
+            Message key = Message.Create(editor.Handle, 0x100, (IntPtr)Keys.Return, IntPtr.Zero);
+            editor.PreProcessControlMessage(ref key);
+            Assert.False(grid.InnerGrid.IsCurrentCellInEditMode);
         }
     }
 }
