@@ -1198,16 +1198,16 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 		}
 
 		/// <summary>
-		/// Filter for internal grid rows. Master shows outputs that are not bound to an external
-		/// link, or whose source is another device item. Slave shows unlinked output CPs, outputs
-		/// with any source, and inputs with an external link. Stand-alone shows none.
+		/// Filter for internal grid rows. Master shows inputs that are not bound to an external
+		/// link, or whose source is another device item. Slave shows unlinked CPs, inputs with any
+		/// source, and outputs with an external link. Stand-alone shows none.
 		/// </summary>
 		private bool pCheckAddToInternalGrid(DeviceItem oDeviceItem)
 		{
 			bool bFound = false;
 			switch (this.m_ePlugInType) {
 				case PlugInTypes.Master: {
-					if (oDeviceItem.Direction == eDirection.Output)
+					if (oDeviceItem.Direction == eDirection.Input)
 					{
 						if (oDeviceItem.ExternalConnected)
 						{
@@ -1222,7 +1222,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					break;
 				}
 				case PlugInTypes.Slave: {
-					if (oDeviceItem.Direction == eDirection.Output)
+					if (oDeviceItem.Direction == eDirection.Input)
 					{
 						if (!oDeviceItem.ExternalConnected && oDeviceItem is DeviceCP)
 							bFound = true;
@@ -1360,11 +1360,11 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				clonedFXApp.DeviceApplications.Add(oNewDevApp);
 			}
 			// Cloned profiles still point at the items of the source application. Each link is
-			// resolved again by key inside the clone. Output NVs get their target lists rebuilt,
-			// input NVs get their source.
+			// resolved again by key inside the clone. Input NVs get their target lists rebuilt,
+			// output NVs get their source.
 			foreach (NetworkNV oNetNV in clonedFXApp.NetworkProfile.NVs)
 			{
-				if (oNetNV.Direction == eDirection.Output)
+				if (oNetNV.Direction == eDirection.Input)
 				{
 					if (oNetNV.Targets != null)
 					{
@@ -1406,7 +1406,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			{
 				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
-					if (oDevNV.Direction == eDirection.Output)
+					if (oDevNV.Direction == eDirection.Input)
 					{
 						if (oDevNV.Source != null)
 						{
@@ -1939,7 +1939,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			if (oNetworkItem is NetworkNV)
 			{
 				oNetworkNV = (NetworkNV)oNetworkItem;
-				if (oNetworkNV.Direction == eDirection.Output)
+				if (oNetworkNV.Direction == eDirection.Input)
 				{
 					if (oNetworkNV.Targets != null)
 					{
@@ -2263,7 +2263,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 
 		/// <summary>
 		/// Collects the events that other devices hold on the items linked to this network item:
-		/// each target for an output, the source for an input. For structs the field keys are
+		/// each target for an input, the source for an output. For structs the field keys are
 		/// searched instead of the parent key.
 		/// </summary>
 		private List<BaseEvent> pGetOtherEvents(NetworkItem oNetworkItem)
@@ -2276,7 +2276,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			EventsCollection oOthersEvents = null;
 			BaseEvent oItemEvent = null;
 			int n = -1;
-			if (oNetworkItem.Direction == eDirection.Output)
+			if (oNetworkItem.Direction == eDirection.Input)
 			{
 				oSource = (ISource)oNetworkItem;
 				foreach (ITarget oCurrentTarget in oSource.Targets)
@@ -2314,7 +2314,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			else
 			{
 				oTarget = (ITarget)oNetworkItem;
-				// An input network item is expected to have a source here. A null source throws
+				// An output network item is expected to have a source here. A null source throws
 				// when its key is read.
 				oBaseItem = (BaseItem)oTarget.Source;
 				n = oBaseItem.Key.Replace("/", "\\").IndexOf("\\");
@@ -2359,7 +2359,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			TrendsCollection oOthersTrends = null;
 			Trend oTrend = null;
 			int n = -1;
-			if (oNetworkItem.Direction == eDirection.Output)
+			if (oNetworkItem.Direction == eDirection.Input)
 			{
 				oSource = (ISource)oNetworkItem;
 				foreach (ITarget oCurrentTarget in oSource.Targets)
@@ -2616,7 +2616,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					oTreeGrid.CurrentNode.BoundItem = oNetNewItem;
 					// Linked device items take the new type as well, so both ends of a link keep
 					// the same type.
-					if (oNetOldItem.Direction == eDirection.Output)
+					if (oNetOldItem.Direction == eDirection.Input)
 					{
 						foreach (ITarget oNetTarget in ((NetworkNV)oNetOldItem).Targets)
 						{
@@ -2644,9 +2644,9 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 							if (oOldSource is DeviceItem)
 							{
 								DeviceItem oDevOldItem = (DeviceItem)oOldSource;
-								// The source device item is rebuilt as an input NV with the new
+								// The source device item is rebuilt as an output NV with the new
 								// type.
-								DeviceItem oDevNewItem = new DeviceNV(oDevOldItem.Name, eDirection.Input, oCurrType, false);
+								DeviceItem oDevNewItem = new DeviceNV(oDevOldItem.Name, eDirection.Output, oCurrType, false);
 								pReplaceItem(oDevOldItem, oDevNewItem);
 							}
 						}
@@ -2905,7 +2905,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 		}
 
 		/// <summary>
-		/// A device output NV counts toward the NV limit when it has a source. An input NV counts
+		/// A device input NV counts toward the NV limit when it has a source. An output NV counts
 		/// once if it has at least one target. Every CP counts. The master also limits the total
 		/// number of network NVs and CPs.
 		/// </summary>
@@ -2920,7 +2920,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				nNVsNumber = 0;
 				foreach (DeviceNV oDevNV in oDevApp.Profile.VolatilesItems)
 				{
-					if (oDevNV.Direction == eDirection.Output)
+					if (oDevNV.Direction == eDirection.Input)
 					{
 						if (((DeviceItem)oDevNV).Source is NetworkItem || ((DeviceItem)oDevNV).Source is DeviceItem)
 						{

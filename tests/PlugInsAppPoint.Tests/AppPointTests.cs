@@ -15,11 +15,12 @@ namespace PlugInsAppPoint.Tests
     public class AppPointTests
     {
         /// <summary>
-        /// The host's apppoints verb on the sample: the supervisor grid lists the application's CPs; the user ticks
-        /// Permanent on the input nviSpaceTemp, types its value 22.5 and its new name, ticks the trend of nvoValvePos,
-        /// then OK: the points come back with the input permanent under its new name and its value, the macro input it
-        /// feeds still fed by it (not permanent of its own), the trends with a new one for nvoValvePos beside the
-        /// sample's, the sample's event kept.
+        /// The host's apppoints verb on the sample with a new CP nciNew of type 105 or 81: the supervisor grid lists the
+        /// application's CPs; the user picks 81 in nciNew's type list (its linked items' events and trends are looked up
+        /// through its targets), ticks Permanent on the input nviSpaceTemp, types its value 22.5 and its new name, ticks
+        /// the trend of nvoValvePos, then OK: the points come back with nciNew of type 81, the input permanent under its
+        /// new name and its value, the macro input it feeds still fed by it (not permanent of its own), the trends with
+        /// a new one for nvoValvePos beside the sample's, the sample's event kept.
         /// </summary>
         [Fact]
         public void LaunchMakesAnInputPermanentRenamesItAndAddsATrendInTheSupervisorGrid()
@@ -33,6 +34,10 @@ namespace PlugInsAppPoint.Tests
                 TreeGrid grid = form.SupervisorGrid;
                 Assert.NotNull(Row(grid, "nciSetpoint"));
                 Assert.NotNull(Row(grid, "nciHvacMode"));
+                DataGridViewCell type = Row(grid, "nciNew").Cells[(int)AppPointGridCells.Type];
+                Click(grid, type);
+                Click(grid, type);
+                ((ComboBox)grid.InnerGrid.EditingControl).SelectedIndex = 1;
                 Click(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Permanent]);
                 TypeIn(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Value], "22.5");
                 TypeIn(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Name], "nviRoomTemp");
@@ -41,7 +46,7 @@ namespace PlugInsAppPoint.Tests
             });
             string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName;
             string items = Path.Combine(folder, "items.txt"), events = Path.Combine(folder, "events.xml"), trends = Path.Combine(folder, "trends.xml");
-            int result = FxBuilderHost.Program.Main(new[] { "apppoints", Path.Combine(Host.DataPath, "Samples", "AHUSample.apd"), items, events, trends });
+            int result = FxBuilderHost.Program.Main(new[] { "apppoints", Path.Combine(Host.DataPath, "Samples", "AHUSample.apd"), items, events, trends, "SI", "nciNew=105,81" });
             Host.ThrowIfFailed();
             Assert.Equal(0, result);
 
@@ -49,7 +54,8 @@ namespace PlugInsAppPoint.Tests
             string[] lines = File.ReadAllLines(items);
             Assert.Contains("P1\tnviRoomTemp\tNETWORK_ITEM\t105\t1\t22.5\t", lines);
             Assert.Contains("D1\\AHU\\SpaceTemp\tSpaceTemp\tDEVICE_ITEM\t105\t0\t\t", lines);
-            Assert.Equal(3, lines.Count(l => l.Split('\t')[4] == "1"));
+            Assert.Contains("P6\tnciNew\tNETWORK_ITEM\t81\t1\t0\t", lines);
+            Assert.Equal(4, lines.Count(l => l.Split('\t')[4] == "1"));
             XmlDocument trendsDoc = new XmlDocument();
             trendsDoc.Load(trends);
             Assert.Equal(new[] { "P1", "P2", "P3" }, trendsDoc.SelectNodes("//Trend/@ItemKey").Cast<XmlNode>().Select(a => a.Value).OrderBy(k => k));
