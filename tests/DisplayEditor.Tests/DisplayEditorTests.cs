@@ -202,8 +202,8 @@ namespace DisplayEditor.Tests
 
         /// <summary>
         /// The host's displays verb on an application without a display: the editor of the new display gets a folder
-        /// (with its page), on the page a text and the Contrast system point; OK, then OK in the editor that Load
-        /// opens: the display XML, its hex and the compile log are written.
+        /// (with its page), on the page a text and the Contrast system point, its Min and Max typed; OK, then OK in the
+        /// editor that Load opens: the display XML (the point's Min and Max as typed), its hex and the compile log are written.
         /// </summary>
         [Fact]
         public void ADisplayCreatedWithATextAndASystemPointIsWrittenAndCompiled()
@@ -233,7 +233,20 @@ namespace DisplayEditor.Tests
                 RightClick(main, 1);
                 ToolStripMenuItem system = (ToolStripMenuItem)Field(Designer(main), "mnuAddSystemPoint");
                 system.DropDownItems.OfType<ToolStripMenuItem>().First(i => i.Text == "Contrast").PerformClick();
-            }).Then("SystemPointEditor", point => ((Button)Controls(point).OfType<Button>().First(b => b.Text.Replace("&", "") == "OK")).PerformClick())
+            }).Then("SystemPointEditor", point =>
+            {
+                // Min: a double click on its number, 2 typed, Tab; Max: a double click, 8 typed; a click on OK.
+                TextBox min = Controls((Control)Field(point, "txtMin")).OfType<TextBox>().Single();
+                TextBox max = Controls((Control)Field(point, "txtMax")).OfType<TextBox>().Single();
+                Type(min, '2');
+                Message tab = Message.Create(min.Handle, 0x100, (IntPtr)Keys.Tab, IntPtr.Zero);
+                min.PreProcessControlMessage(ref tab);
+                Assert.True(max.Focused);
+                Type(max, '8');
+                Button ok = Controls(point).OfType<Button>().First(b => b.Text.Replace("&", "") == "OK");
+                Send(ok, 0x201, 1);
+                Send(ok, 0x202, 0);
+            })
                 .Then("MainForm", f => Click(f, "btnOk_Click"))
                 .Then("MainForm", f => Click(f, "btnOk_Click"));
             string xml = Path.Combine(folder, "display.xml"), hex = Path.Combine(folder, "display.hex");
@@ -243,7 +256,8 @@ namespace DisplayEditor.Tests
             display.Load(xml);
             // The text point (type 7) and the Contrast system point (type 0, system item 1) on the new folder's page.
             Assert.Equal(new[] { "7", "0" }, display.SelectNodes("/Display/Folders/Folder[@Name='Folder_1']/Pages/Page/Points/Point/@TypeId").Cast<XmlNode>().Select(n => n.Value));
-            Assert.Equal("1", ((XmlElement)display.SelectSingleNode("//Point[@TypeId='0']/DataPoint")).GetAttribute("SystemId"));
+            XmlElement contrast = (XmlElement)display.SelectSingleNode("//Point[@TypeId='0']/DataPoint");
+            Assert.Equal(new[] { "1", "2", "8" }, new[] { "SystemId", "Min", "Max" }.Select(contrast.GetAttribute));
             Assert.Matches(new Regex("^([0-9A-F]{2})+$"), File.ReadAllText(hex));
             // The system area holds the Contrast point, the string table "Contrast" and "Fan on".
             string log = File.ReadAllText(Path.ChangeExtension(hex, ".log"));
@@ -251,6 +265,25 @@ namespace DisplayEditor.Tests
             Assert.Contains("436F6E747261737400", log);
             Assert.Contains("46616E206F6E00", log);
             Directory.Delete(folder, true);
+        }
+
+        /// <summary>
+        /// A window message as the window system hands it to the control (a mouse message at 4, 5 of it).
+        /// </summary>
+        private static void Send(Control control, int message, int wParam)
+        {
+            Message m = Message.Create(control.Handle, message, (IntPtr)wParam, (IntPtr)(5 << 16 | 4));
+            typeof(Control).GetMethod("WndProc", Any).Invoke(control, new object[] { m });
+        }
+
+        /// <summary>
+        /// A double click on the box's number (it is selected), then the digit typed over it.
+        /// </summary>
+        private static void Type(TextBox box, char digit)
+        {
+            foreach (int message in new[] { 0x201, 0x202, 0x201, 0x202 })
+                Send(box, message, message == 0x201 ? 1 : 0);
+            Send(box, 0x102, digit);
         }
 
         private static Control Designer(Form main)
