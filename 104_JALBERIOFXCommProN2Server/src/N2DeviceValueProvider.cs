@@ -111,8 +111,9 @@ namespace JALBERIO.FXCommProN2.Server
         /// <param name="newValue"></param>
         public void WritePointValue(Byte DeviceAddress, Byte RegionIndex, Byte ObjectNumber, Common.Types.IValue newValue)
         {
-            // Numeric values are rebuilt through the region's type, which ReadPointValue decodes
-            // with, so that the encoded number is the presentation value.
+            // Numeric and enum values are rebuilt through the region's type, which ReadPointValue
+            // decodes with, so that the encoded number is the presentation value (for an enum value,
+            // its state's number).
             Common.Types.ITypeEx iType = (Common.Types.ITypeEx)newValue.Type;
             Common.Types.INumericType numericType = null;
             Double CalculatedInvalid;
@@ -132,6 +133,11 @@ namespace JALBERIO.FXCommProN2.Server
                 {
                     newValue = iType.CreateValue((newValue as Common.Types.INumericValue).PresentationValue);
                 }
+            }
+            else if (newValue is Common.Types.IEnumValue)
+            {
+                iType = BuildTypeEx(RegionIndex);
+                newValue = iType.CreateValue((newValue as Common.Types.IEnumValue).ToNumeric());
             }
             // The BER encoding is produced for every region. Regions 2 and 4 discard it and send a
             // single state byte instead.
@@ -222,6 +228,11 @@ namespace JALBERIO.FXCommProN2.Server
                 {
                     newValue = iType.CreateValue((newValue as Common.Types.INumericValue).PresentationValue);
                 }
+            }
+            else if (newValue is Common.Types.IEnumValue)
+            {
+                iType = BuildTypeEx(RegionIndex);
+                newValue = iType.CreateValue((newValue as Common.Types.IEnumValue).ToNumeric());
             }
             System.IO.MemoryStream ms = new System.IO.MemoryStream();
             iType.Serialize(ms, newValue, Common.Types.eSerializedFormat.BER);

@@ -70,6 +70,12 @@ namespace N2UI.Tests
 
             _app.Operate(eUIOperationType.StartApp);
             Assert.True(_app.WaitFor(() => (Fx15.StatusWord & N2Device.RUN_MODE_MASK) == 3, 20));
+
+            // Selected again, the device's details show the run mode it reports.
+            _app.Select("2");
+            _app.Select("1");
+            ListView details = N2Program.Get<ListView>(_app.Get<object>("_UIDetailsMngr"), "_lvDetailsView");
+            Assert.True(_app.WaitFor(() => details.Items.Count > 3 && details.Items[3].SubItems[1].Text == "Working", 20));
         }
 
         [Fact]

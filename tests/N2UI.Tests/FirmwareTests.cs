@@ -68,9 +68,12 @@ namespace N2UI.Tests
             Assert.True(_app.WaitFor(() => !_app.DeviceItems().Any(i => i.N2Device.N2Address == "1"), 10));
             try
             {
+                string family = null;
                 _app.Answer<FrmFwRecovery>(f =>
                 {
-                    ((ComboBox)N2Program.Find(f, "cbDeviceType")).SelectedItem = eFwDeviceFamily.eFX_Family_15;
+                    ComboBox families = (ComboBox)N2Program.Find(f, "cbDeviceType");
+                    families.SelectedItem = eFwDeviceFamily.eFX_Family_15;
+                    family = families.Text;
                     ((NumericUpDown)N2Program.Find(f, "nudAddress")).Value = 1;
                     N2Program.Find(f, "txtFileFw").Text = a37;
                     ((Button)N2Program.Find(f, "btStart")).PerformClick();
@@ -97,6 +100,7 @@ namespace N2UI.Tests
                 });
                 _app.Click("KEY_MNUBAR_TOOLS_FW_RECOVERY");
                 Assert.True(_app.WaitFor(() => ended, 120));
+                Assert.Equal("Fx15", family);
 
                 // The code records (128 bytes, the last filled up with 0xFF) are in the controller's flash.
                 byte[] code = new MotorolaInterpreter().GetByteArray(a37, true);

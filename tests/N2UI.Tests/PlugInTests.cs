@@ -64,7 +64,7 @@ namespace N2UI.Tests
         [Fact]
         public void BoxFlowTestRunsOnTheVmaAndShowsItsResult()
         {
-            string[] row = null;
+            string[] row = null, history = null;
             int messages = _app.Messages.Count;
             _app.Answer<Mainform>(f => N2Program.Get<Button>(f, "_btnGo").PerformClick());
             _app.Answer<NetworkForm>(f => N2Program.Get<Button>(f, "_btnGo").PerformClick());
@@ -80,6 +80,7 @@ namespace N2UI.Tests
                     if (!N2Program.Get<Button>(f, "_btnGo").Enabled)
                         return;
                     timer.Stop();
+                    history = N2Program.Get<TextBox>(f, "txtHistory").Lines;
                     N2Program.Get<Button>(f, "_btnGo").PerformClick();
                 };
                 timer.Start();
@@ -95,6 +96,9 @@ namespace N2UI.Tests
 
             Assert.True(row != null, string.Join(" | ", _app.Messages.Concat(_app.Errors.Select(e => e.Message))));
             Assert.Equal(messages + 1, _app.Messages.Count);
+            // The test's end is told in the box and in the log's last line.
+            Assert.StartsWith("Box Flow Test: Test completed", _app.Messages.Last());
+            Assert.EndsWith(": Box flow test completed.", history.Last(l => l != ""));
             // Address, the flow at 0 %..100 % from the closed start, rated flow, status.
             Assert.Equal(new[] { "2", "0", "20", "40", "60", "80", "100", "100", "eAtSetpoint" }, row.Skip(1).Take(9));
             N2Bus.N2Device vma = _app.Bus.Model.Devices[2];

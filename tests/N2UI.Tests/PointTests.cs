@@ -94,6 +94,17 @@ namespace N2UI.Tests
                 _answerEditor("35");
                 _app.ProfileMenu(space, "KEY_CM_PRO_PNT_OVERRIDE");
                 Assert.True(_app.WaitFor(() => space.N2Point.IsOverridden && _is(space.N2Point.Value, 35), 20), space.N2Point.Value.ToString());
+
+                // An enum point (nciHvacMode, on the device as a region 6 integer; permanent: written only).
+                N2TreeNodeItem mode = nodes.First(n => n.N2Point.LongName == "nciHvacMode");
+                _app.Answer("FrmEnum", f =>
+                {
+                    ComboBox states = (ComboBox)N2Program.Find(f, "cmbStates");
+                    states.SelectedItem = "(3,HVAC_COOL)";
+                    ((Button)N2Program.Find(f, "setValueBt")).PerformClick();
+                });
+                _app.ProfileMenu(mode, "KEY_CM_PRO_PNT_WRITE");
+                Assert.True(_app.WaitFor(() => mode.N2Point.Value.ToString() == "(3,HVAC_COOL)", 20), mode.N2Point.Value.ToString());
                 Assert.Empty(_app.Errors);
             }
             finally

@@ -30,6 +30,7 @@ namespace JALBERIO.FXCommProN2.UI.FirmwareRecovery
             this.cbDeviceType.Name = "cbDeviceType";
             this.cbDeviceType.Size = new System.Drawing.Size(200, 21);
             this.cbDeviceType.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList;
+            this.cbDeviceType.FormattingEnabled = true;
             this.cbDeviceType.SelectedIndexChanged += new System.EventHandler(this.cbDeviceType_SelectedIndexChanged);
             this.lblAddress.Location = new System.Drawing.Point(12, 42);
             this.lblAddress.Name = "lblAddress";
