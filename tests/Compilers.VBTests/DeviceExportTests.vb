@@ -28,8 +28,8 @@ Public Class DeviceExportTests
 
         Dim export As String = ApplicationCompiler.ExportDeviceApplication(TypeBuilderEx.GetInstance(db.SNVTFile), app.DeviceApplications(0))
 
-        ' Objects table: the AI (id 2000) on channel 1 with setup 11 (PT1000).
-        Assert.Contains("07D0" & "01" & "0B", export)
+        ' Objects table: the AI (id 2000) on channel 1 with setup 9 (PT1000).
+        Assert.Contains("07D0" & "01" & "09", export)
         ' NVs table: nvoSupplyTemp takes the AI's output (object 0, output 0), nvoValvePos the PID's (object 1).
         Assert.Contains("0003" & "000000000008" & "0000" & "4000" & "0209" & "0002" & "4001" & "0309", export)
         ' CPs table, then the CP values: Setpoint 21.00 (0x0834), HvacMode 1.

@@ -128,6 +128,13 @@ Public Class SimulatorWindowTests
         Return Nothing
     End Function
 
+    ' The rows of the watch list that the sheet tabs show.
+    Private Shared Function ShownWatches(ByVal frm As FrmMain) As String()
+        Dim tabs As DevComponents.DotNetBar.TabControl = FindControl(Of DevComponents.DotNetBar.TabControl)(frm)
+        Return (From list In tabs.Controls.OfType(Of ListView)() Where list.Visible
+                From row In list.Items.Cast(Of ListViewItem)() Select row.Text).ToArray()
+    End Function
+
     Private Shared Function Sheets(ByVal session As XmlDocument) As String()
         Dim names As New List(Of String)
         For Each node As XmlNode In session.SelectNodes("/Session/Baskets/Basket/Name")
@@ -204,6 +211,7 @@ Public Class SimulatorWindowTests
         SetInput(frm, "Setpoint", "21")
         RightClick(frm, "tvApplication", Function(item) TypeOf item Is JALBERIO.FX.Objects.Output)
         Bars(frm).ContextMenus("cTreeMenu").SubItems("bAddWatch").RaiseClick()
+        Dim shown As String() = ShownWatches(frm)
         Item(frm, "tlbSession", "bSave").RaiseClick()
         Dim saved As XmlDocument = frm.SessionDoc
         frm.Close()
@@ -217,6 +225,7 @@ Public Class SimulatorWindowTests
         Dim renewed As String() = Sheets(frm.SessionDoc)
         frm.Close()
 
+        Assert.Equal(New String() {"Setpoint", "SupplyTempSensor.Value"}, shown)
         Assert.Equal(2, Sheets(saved).Length)
         Assert.Equal(Sheets(saved), loaded)
         Assert.Contains("Supply", loaded)
@@ -373,20 +382,30 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
-    Public Sub AHardwareChannelShowsItsPortAndAValueSetOnItIsShownByItsWatch()
+    Public Sub AHardwareChannelShowsItsPortAndAValueSetOnItIsShownByItsWatchAndStepsAndRuns()
         Dim frm As FrmMain = Open(Nothing)
         Dim tree As TreeView = Control(Of TreeView)(frm, "tvHardware")
         tree.ExpandAll()
         Dim channel As TreeNode = FindNode(tree.Nodes, Function(n) n.Text = "AI1")
         RightClick(frm, tree, channel)
-        SetValue(frm, "22.5")
+        SetValue(frm, "18.5")
         Dim watch As ListViewItem = FindControl(Of ListView)(frm).Items(0)
+        ' The first step, then a run, write the Pt1000 reading of the value into the controller.
+        Dim simTime As BaseItem = Item(frm, "stbMain", "lblSimTime")
+        Item(frm, "tlbProcessor", "bStep").RaiseClick()
+        Pump(Function() simTime.Text = "Simulation Time: 0.5")
+        Dim stepped As String = simTime.Text
+        Item(frm, "tlbProcessor", "bRun").RaiseClick()
+        Pump(Function() simTime.Text = "Simulation Time: 1.5")
+        Dim ran As String = simTime.Text
+        Halt(frm)
         Item(frm, "tlbSession", "bSave").RaiseClick()
         frm.Close()
 
         Assert.Equal("Analog", channel.Parent.Text)
         Assert.Equal("SupplyTempSensor", channel.Nodes(0).Text)
-        Assert.Equal(New String() {"SupplyTempSensor", "22.5"}, {watch.Text, watch.SubItems(1).Text})
+        Assert.Equal(New String() {"Simulation Time: 0.5", "Simulation Time: 1.5"}, {stepped, ran})
+        Assert.Equal(New String() {"SupplyTempSensor", "18.5"}, {watch.Text, watch.SubItems(1).Text})
     End Sub
 
 End Class
