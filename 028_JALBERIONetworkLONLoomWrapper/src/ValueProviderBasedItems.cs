@@ -101,13 +101,15 @@ namespace JALBERIO.Network.LON.LoomWrapper
 
         public void SetFieldValue(IJCIValue value, IValueProvider dataProvider)
         {
-            dataProvider.setBaseItemValue(_rootItem, ((NLXType)_rootItem.VarType).createInstance(value.rawData));
+            NLXValue root = (NLXValue)dataProvider.getBaseItemValue(_rootItem);
+            root.setFieldValue(_indexes, value);
+            dataProvider.setBaseItemValue(_rootItem, root);
         }
 
         public IJCIValue Value
         {
             get { return _rootItem.Value == null ? null : new NLXFieldValue((NLXType)_rootItem.VarType, _indexes, _rootItem.Value.rawData); }
-            set { _rootItem.Value = ((NLXType)_rootItem.VarType).createInstance(value.rawData); }
+            set { NLXValue root = (NLXValue)_rootItem.Value; root.setFieldValue(_indexes, value); _rootItem.Value = root; }
         }
 
         public IJCIType VarType

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -11,6 +12,7 @@ using JALBERIO.Network;
 using JALBERIO.Network.LON;
 using JALBERIO.Network.LON.LoomWrapper;
 using JALBERIO.PlugIns.LON;
+using JALBERIO.PlugIns.LON.Common;
 using JALBERIO.PlugIns.LON.FXPlugIn;
 using WelviLia;
 using Xunit;
@@ -100,15 +102,33 @@ namespace LON.Tests
             }
         }
 
-        bool Wait(Func<bool> done, int ms = 10000)
+        /// <summary>Waits until done is true, asked on the thread of the window given (the main window unless told).</summary>
+        bool Wait(Func<bool> done, int ms = 10000, Control on = null)
         {
+            on = on ?? m_App.Form;
             DateTime end = DateTime.Now.AddMilliseconds(ms);
             while (DateTime.Now < end)
             {
-                if (m_App.Ui(done)) return true;
+                if ((bool)on.Invoke(done)) return true;
                 Thread.Sleep(50);
             }
-            return m_App.Ui(done);
+            return (bool)on.Invoke(done);
+        }
+
+        /// <summary>A message posted to the control as X11 delivers it (mouse messages at a point of its client area).</summary>
+        static void Post(Control control, int message, int wParam, Point at)
+        {
+            Type msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
+            typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.NonPublic | BindingFlags.Static, null,
+                new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null).Invoke(null, new object[] { control.Handle, Enum.ToObject(msg, message), (IntPtr)wParam, (IntPtr)((at.Y << 16) | at.X) });
+        }
+
+        /// <summary>A click (left unless told) in the middle of this place of the control, by its mouse messages.</summary>
+        static void Click(Control control, Rectangle place, bool right = false)
+        {
+            Point at = new Point(place.X + place.Width / 2, place.Y + place.Height / 2);
+            Post(control, right ? 0x204 : 0x201, right ? 2 : 1, at);
+            Post(control, right ? 0x205 : 0x202, 0, at);
         }
 
         BaseItem Item(string name) { return ((DotNetBarManager)Field(m_App.Form, "dnbManager")).GetItem(name); }
@@ -291,8 +311,48 @@ namespace LON.Tests
             Assert.Equal(22.5, setpoint.Value.ToNumeric(), 2);
             Assert.Equal(new byte[] { 0x08, 0xCA }, BelraVexNetwork.Use(m => m.Find(NODE).Nvs.First(n => n.Name == "nviSetpoint").Value, false));
             Assert.Equal(1, setpoint.CPs.Count);
-            // D13: the plug-in window's Wink command reaches the node
+            // D14: nviSwitch written whole (SW_ON), then its value field in the plug-in window: the Profile tab, nviSwitch
+            // opened by the Right key, a right click on its value, Edit... in the menu shown, 50 typed, OK
+            ILonNV nviSwitch = profile.NVs.Cast<ILonNV>().First(nv => nv.Name == "nviSwitch");
+            nviSwitch.Value = nviSwitch.VarType.createInstance(new byte[] { 0, 1 });
             Form plugInWindow = managed.plugIn.getMainForm();
+            Control viewer = (Control)Field(plugInWindow, "netProfileBrowserCtrl");
+            TreeView nvis = (TreeView)Field(viewer, "nviTreeView");
+            TabStrip tabs = ((Control)Field(plugInWindow, "tabControl")).Controls.OfType<TabStrip>().Single();
+            Rectangle profileTab = Rectangle.Empty;
+            Assert.True(Wait(() => (profileTab = ((List<KeyValuePair<TabItem, Rectangle>>)Field(tabs, "m_TabBounds")).FirstOrDefault(t => t.Key.Text == "Profile").Value) != Rectangle.Empty, on: plugInWindow), "the tabs are drawn");
+            Click(tabs, profileTab);
+            TreeNode node = null;
+            Assert.True(Wait(() => nvis.Visible && (node = nvis.Nodes.Cast<TreeNode>().FirstOrDefault(n => n.Text == "nviSwitch")) != null, on: plugInWindow), "the Profile tab shows nviSwitch");
+            Click(nvis, node.Bounds);
+            Post(nvis, 0x100, (int)Keys.Right, Point.Empty);
+            Assert.True(Wait(() => node.IsExpanded, on: plugInWindow), "nviSwitch opens");
+            Click(nvis, node.Nodes[0].Bounds, true);
+            Control shown = null;
+            Assert.True(Wait(() => (shown = (Control)Field(nvis.ContextMenu, "Wnd")) != null && shown.Visible, on: plugInWindow), "the menu is shown");
+            MenuItem edit = nvis.ContextMenu.MenuItems.Cast<MenuItem>().Single(i => i.Text == "Edit...");
+            // Mono's menu takes the pointer's place for its clicks, which go to the window that grabs the pointer
+            Rectangle item = (Rectangle)Field(edit, "bounds");
+            plugInWindow.Invoke(new Action(() => Cursor.Position = shown.PointToScreen(new Point(item.X + item.Width / 2, item.Y + item.Height / 2))));
+            Click(plugInWindow, Rectangle.Empty);
+            EditNumericItemForm dialog = null;
+            Assert.True(Wait(() => (dialog = Application.OpenForms.OfType<EditNumericItemForm>().FirstOrDefault()) != null && dialog.Visible, on: plugInWindow), "the edit dialog opens");
+            TextBox typed = (TextBox)Field(dialog, "newValueTB");
+            Post(typed, 0x100, (int)Keys.D5, Point.Empty);
+            Post(typed, 0x100, (int)Keys.D0, Point.Empty);
+            Assert.True(Wait(() => typed.Text == "50", on: plugInWindow));
+            Button ok = (Button)Field(dialog, "setValueBt");
+            Click(ok, ok.ClientRectangle);
+            Assert.True(Wait(() => !dialog.Visible, on: plugInWindow));
+            // the node holds 50 % and still SW_ON; the window reads both fields back when they are clicked
+            Assert.Equal(new byte[] { 100, 1 }, BelraVexNetwork.Use(m => m.Find(NODE).Nvs.First(n => n.Name == "nviSwitch").Value, false));
+            ListView values = (ListView)Field(viewer, "nviListView");
+            Func<string> shownValue = () => values.Items.Cast<ListViewItem>().Where(i => i.Text == "Value").Select(i => i.SubItems[1].Text).FirstOrDefault();
+            Click(nvis, node.Nodes[1].Bounds);
+            Assert.True(Wait(() => shownValue() == "SW_ON", on: plugInWindow));
+            Click(nvis, node.Nodes[0].Bounds);
+            Assert.True(Wait(() => shownValue() == "50", on: plugInWindow));
+            // D13: the plug-in window's Wink command reaches the node
             int winks = BelraVexNetwork.Use(m => m.Find(NODE).Winks, false);
             DotNetBarManager bars = (DotNetBarManager)Field(plugInWindow, "dotNetBarManager");
             plugInWindow.BeginInvoke(new Action(() => bars.GetItem("mnuWinkDevice", true).RaiseClick()));
