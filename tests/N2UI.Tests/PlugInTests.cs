@@ -64,10 +64,14 @@ namespace N2UI.Tests
         [Fact]
         public void BoxFlowTestRunsOnTheVmaAndShowsItsResult()
         {
-            string[] row = null, history = null;
+            string[] row = null, history = null, labels = null, headers = null;
             int messages = _app.Messages.Count;
             _app.Answer<Mainform>(f => N2Program.Get<Button>(f, "_btnGo").PerformClick());
-            _app.Answer<NetworkForm>(f => N2Program.Get<Button>(f, "_btnGo").PerformClick());
+            _app.Answer<NetworkForm>(f =>
+            {
+                labels = N2Program.Get<DataGridView>(f, "_dataGridViewNetwork").Columns.Cast<DataGridViewColumn>().Where(c => c.Visible).Select(c => c.HeaderText).Append(N2Program.Get<CheckBox>(f, "_ckBoxSelect").Text).ToArray();
+                N2Program.Get<Button>(f, "_btnGo").PerformClick();
+            });
             // The start mode the VMA reports (Close) is kept.
             _app.Answer<FxVMAsStartModeForm>(f => N2Program.Get<Button>(f, "_btnGo").PerformClick());
             _app.Answer<FxVMAsTestParamsForm>(f => N2Program.Get<Button>(f, "_btnGo").PerformClick());
@@ -90,6 +94,7 @@ namespace N2UI.Tests
             _app.Answer<FxVMAsResultsForm>(f =>
             {
                 row = N2Program.Get<DataGridView>(f, "_dgResult").Rows[0].Cells.Cast<DataGridViewCell>().Select(c => string.Concat(c.Value)).ToArray();
+                headers = N2Program.Get<DataGridView>(f, "_dgResult").Columns.Cast<DataGridViewColumn>().Select(c => c.HeaderText).Append(N2Program.Get<Button>(f, "_btnGo").Text).ToArray();
                 N2Program.Get<Button>(f, "_btnGo").PerformClick();
             });
             _app.Click("JALBERIO.FXCommProN2.FxVMAPlugin.dll");
@@ -100,6 +105,9 @@ namespace N2UI.Tests
             Assert.StartsWith("Box Flow Test: Test completed", _app.Messages.Last());
             Assert.EndsWith(": Box flow test completed.", history.Last(l => l != ""));
             // Address, the flow at 0 %..100 % from the closed start, rated flow, status.
+            // The network page's and the results page's headers, check box and button read 103's string table.
+            Assert.Equal(new[] { "Test", "Device", "Address", "Deselect all" }, labels);
+            Assert.Equal(new[] { "Device", "Address", "0%", "20%", "40%", "60%", "80%", "100%", "Rated box flow", "Status", "Error summary", "Finish" }, headers);
             Assert.Equal(new[] { "2", "0", "20", "40", "60", "80", "100", "100", "eAtSetpoint" }, row.Skip(1).Take(9));
             N2Bus.N2Device vma = _app.Bus.Model.Devices[2];
             // The VMA kept its start mode, wrote its result (file 1) and had its test turned off at the end.
