@@ -144,8 +144,8 @@ namespace JALBERIO.FX.UI.BACnet
         {
 
             _setCurrentObject(e.BoundRow);
-            // Keeps the focus on the name column so F2 and double-click rename act on the object
-            // name.
+            // A right click leaves the current cell on the name column, so F2 and double-click rename act
+            // on the object name; a left click then makes the clicked cell current (JALBERIOGrid).
             _grdBACnetProfile.CurrentCell   = e.BoundRow.Cells[0];
 
         }

@@ -21,8 +21,9 @@ namespace PlugInsB.Tests
         /// fast-maps the hardware points (the window stays; the sample's AI gives an Analog Input on nvoSupplyTemp) and
         /// the events (the HeatingMode event gives an Event Enrollment and its Notification Class, each shown by a
         /// click), adds an Analog Value from the template's menu, links its Present Value to nviSpaceTemp, names it
-        /// (typed, Return), adds another and removes it from its menu and closes with OK: the profile written
-        /// keeps the objects once synchronized, and is documented (the Word stand-in's file) and compiled.
+        /// (typed, Return), finds its relinquish default (nviSpaceTemp's) shut to typing, types its identifier 5 (a
+        /// click on the cell, typed, Return), adds another and removes it from its menu and closes with OK: the profile
+        /// written keeps the objects once synchronized, and is documented (the Word stand-in's file) and compiled.
         /// </summary>
         [Fact]
         public void HardwarePointsAndEventsFastMappedAndAnAnalogValueLinkedInTheWindowAreSynchronizedDocumentedAndCompiled()
@@ -65,6 +66,14 @@ namespace PlugInsB.Tests
                 Message key = Message.Create(editor.Handle, 0x100, (IntPtr)Keys.Return, IntPtr.Zero);
                 editor.PreProcessControlMessage(ref key);
                 Assert.False(properties.InnerGrid.IsCurrentCellInEditMode);
+                // Its relinquish default, nviSpaceTemp's default, is clicked: no edit begins. Its identifier clicked, 5 typed, Return.
+                Click(properties, properties.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.RelinquishDefault).Cells[1], 0x201);
+                Assert.False(properties.InnerGrid.IsCurrentCellInEditMode);
+                Click(objects, objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.AV).Cells[1], 0x201);
+                editor = objects.InnerGrid.EditingControl;
+                WndProc.Invoke(editor, new object[] { Message.Create(editor.Handle, 0x102, (IntPtr)'5', IntPtr.Zero) });
+                key = Message.Create(editor.Handle, 0x100, (IntPtr)Keys.Return, IntPtr.Zero);
+                editor.PreProcessControlMessage(ref key);
                 RightClick(objects, template().Cells[0], "Add");
                 RightClick(objects, objects.Rows.Cast<JALBERIOGridRow>().Last(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.AV).Cells[0], "Remove");
 
@@ -82,6 +91,7 @@ namespace PlugInsB.Tests
             Assert.Equal("120", Select(xml, "BACnetProfile/Objs/Obj[@Id='0']/Props/Prop[@Id='65']/@Value"));
             Assert.Equal(@"PGeneric_Profile\NVS\NV1", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='85']/@FXItmKey"));
             Assert.Equal("RoomTempAV", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='77']/@Value"));
+            Assert.Equal("5", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='75']/@Value"));
             Assert.Null(Select(xml, "BACnetProfile/Objs/Obj[@Id='2'][2]/@Id"));
             Assert.Contains("nvoSupplyTemp", File.ReadAllText(doc));
             Assert.Contains("nviSpaceTemp", File.ReadAllText(doc));
@@ -108,15 +118,25 @@ namespace PlugInsB.Tests
             click.PerformClick();
         }
 
+        static readonly MethodInfo WndProc = typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance);
+
         /// <summary>
-        /// The user's right click on the cell (its mouse messages), then the named item of the menu that opened.
+        /// The user's click on the cell: the button's down and up messages (down: 0x201 left, 0x204 right).
+        /// </summary>
+        static void Click(JALBERIOGrid grid, DataGridViewCell cell, int down)
+        {
+            System.Drawing.Rectangle at = grid.InnerGrid.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, false);
+            foreach (int message in new[] { down, down + 1 })
+                WndProc.Invoke(grid.InnerGrid, new object[] { Message.Create(grid.InnerGrid.Handle, message,
+                    (IntPtr)(message == down ? (down == 0x201 ? 1 : 2) : 0), (IntPtr)((at.Y + 5) << 16 | at.X + 5)) });
+        }
+
+        /// <summary>
+        /// The user's right click on the cell, then the named item of the menu that opened.
         /// </summary>
         static void RightClick(JALBERIOGrid grid, DataGridViewCell cell, string item)
         {
-            System.Drawing.Rectangle at = grid.InnerGrid.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, false);
-            foreach (int message in new[] { 0x204, 0x205 })
-                typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(grid.InnerGrid,
-                    new object[] { Message.Create(grid.InnerGrid.Handle, message, (IntPtr)((0x205 - message) * 2), (IntPtr)((at.Y + 5) << 16 | at.X + 5)) });
+            Click(grid, cell, 0x204);
             Assert.True(cell.ContextMenuStrip.Visible, item);
             cell.ContextMenuStrip.Items[item].PerformClick();
         }

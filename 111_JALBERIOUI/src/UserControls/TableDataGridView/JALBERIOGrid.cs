@@ -593,6 +593,10 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
                     // Passes the inner grid as sender, where most other events pass this control.
                     OnSelectedCellChanged(sender, v_oEventArgs);
                 }
+
+                // .NET makes a left-clicked cell current after CellMouseDown and its handlers, Mono before: the cell clicked ends current.
+                if (e.Button == MouseButtons.Left && this.DataGrid.CurrentCell != m_oSelectedCell)
+                    this.DataGrid.CurrentCell = m_oSelectedCell;
             }
         }
 
