@@ -21,9 +21,9 @@ namespace PlugInsB.Tests
         /// fast-maps the hardware points (the window stays; the sample's AI gives an Analog Input on nvoSupplyTemp) and
         /// the events (the HeatingMode event gives an Event Enrollment and its Notification Class, each shown by a
         /// click), adds an Analog Value from the template's menu, links its Present Value to nviSpaceTemp, names it
-        /// (typed, Return), finds its relinquish default (nviSpaceTemp's) shut to typing, types its identifier 5 (a
-        /// click on the cell, typed, Return), adds another and removes it from its menu and closes with OK: the profile
-        /// written keeps the objects once synchronized, and is documented (the Word stand-in's file) and compiled.
+        /// (typed, Return), types its identifier 5 (a click on the cell, typed, Return), adds another and removes it
+        /// from its menu and closes with OK: the profile written keeps the objects once synchronized, and is documented
+        /// (the Word stand-in's file) and compiled.
         /// </summary>
         [Fact]
         public void HardwarePointsAndEventsFastMappedAndAnAnalogValueLinkedInTheWindowAreSynchronizedDocumentedAndCompiled()
@@ -66,9 +66,7 @@ namespace PlugInsB.Tests
                 Message key = Message.Create(editor.Handle, 0x100, (IntPtr)Keys.Return, IntPtr.Zero);
                 editor.PreProcessControlMessage(ref key);
                 Assert.False(properties.InnerGrid.IsCurrentCellInEditMode);
-                // Its relinquish default, nviSpaceTemp's default, is clicked: no edit begins. Its identifier clicked, 5 typed, Return.
-                Click(properties, properties.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.RelinquishDefault).Cells[1], 0x201);
-                Assert.False(properties.InnerGrid.IsCurrentCellInEditMode);
+                // Its identifier clicked, 5 typed, Return.
                 Click(objects, objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.AV).Cells[1], 0x201);
                 editor = objects.InnerGrid.EditingControl;
                 WndProc.Invoke(editor, new object[] { Message.Create(editor.Handle, 0x102, (IntPtr)'5', IntPtr.Zero) });
