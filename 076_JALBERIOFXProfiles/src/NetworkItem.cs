@@ -86,17 +86,33 @@ namespace JALBERIO.FX.Profiles
 
         /// <summary>
         /// Keys are dotted paths, e.g. base "A" with field "b" holding field "c" gives "A.b" and
-        /// "A.b.c".
+        /// "A.b.c". Fields that are no network items (those of a copy built on the common struct item, 102's
+        /// WatchedItem) keep their keys.
         /// </summary>
         private void pSetInnerKeys(string baseKey, IFieldItems oFields)
         {
-            foreach (NetworkItem oAuxField in oFields)
+            foreach (NetworkItem oAuxField in oFields.OfType<NetworkItem>())
             {
                 oAuxField.Key = baseKey + "." + oAuxField.Name;
                 if (oAuxField.Fields != null)
                 {
                     pSetInnerKeys(oAuxField.Key, oAuxField.Fields);
                 }
+            }
+        }
+
+        /// <summary>
+        /// A struct item's fields take their keys from the item's, so that the fields of two items of
+        /// one struct type are told apart ("PGeneric_Profile\NVS\NV4.state").
+        /// </summary>
+        public override string Key
+        {
+            get { return base.Key; }
+            set
+            {
+                base.Key = value;
+                if (Fields != null)
+                    pSetInnerKeys(value, Fields);
             }
         }
 

@@ -12,17 +12,19 @@ namespace PlugInsC.Tests
     public class N2Tests
     {
         /// <summary>
-        /// 013 WrapperPlugInN2 in FX Builder's order on the sample with a struct output (FxBuilderHost's n2 verb): the
+        /// 013 WrapperPlugInN2 in FX Builder's order on the sample with two switch outputs (FxBuilderHost's n2 verb): the
         /// FX15 is supported, the generic platform device is not; the editor opens on the fast-mapped profile, a long
-        /// name typed in the grid is kept when the editor closes with OK; the profile then synchronizes unchanged, the
-        /// struct's fields kept, and is written to a PRN and documented with the new name, and compiles to the N2 table.
+        /// name typed in the grid is kept when the editor closes with OK; the profile then synchronizes unchanged, both
+        /// structs' fields kept, and is written to a PRN and documented with the new name, and compiles to the N2 table;
+        /// the verb, handed the saved profile, gives it back with both switches and the same table.
         /// </summary>
         [Fact]
         public void EditedProfileSynchronizesWritesThePrnAndIsDocumentedAndCompiled()
         {
-            // The sample with a switch output (struct SNVT 95): its fields are N2 points of their own.
+            // The sample with two switch outputs (struct SNVT 95): their fields are N2 points of their own.
             string apd = File.ReadAllText(Host.SampleApd).Replace("<ApPoint Key=\"PGeneric_Profile\\CPS\\CP1\"",
                 "<ApPoint Key=\"PGeneric_Profile\\NVS\\NV4\" Name=\"nvoFanCmd\" Direction=\"Out\" Type=\"95\"><ExtendedInfo Location=\"0;0\" ExportIndex=\"3\" /></ApPoint>"
+                + "<ApPoint Key=\"PGeneric_Profile\\NVS\\NV5\" Name=\"nvoPumpCmd\" Direction=\"Out\" Type=\"95\"><ExtendedInfo Location=\"0;0\" ExportIndex=\"4\" /></ApPoint>"
                 + "<ApPoint Key=\"PGeneric_Profile\\CPS\\CP1\"");
             WrapperPlugInN2 n2 = new WrapperPlugInN2();
             n2.Initialize("FX15", "V2_0", "SI", Path.Combine(Host.DataPath, "Types", "SNVTs.xml"));
@@ -48,6 +50,7 @@ namespace PlugInsC.Tests
             Assert.False(changed);
             Assert.Equal(profile, synchronized);
             Assert.Contains("LName=\"nvoFanCmd.state\"", synchronized);
+            Assert.Contains("LName=\"nvoPumpCmd.state\"", synchronized);
 
             string prn = Path.Combine(Path.GetTempPath(), "N2Tests.prn");
             File.Delete(prn);
@@ -61,10 +64,21 @@ namespace PlugInsC.Tests
 
             string standard = "", extended = "";
             n2.CompilePlugIn(apd, profile, ref standard, ref extended);
-            // FX15 exports the extended table only: byte 0, a length per region 1-7 (ADF 5, ADI 1, BD 1), then per point
+            // FX15 exports the extended table only: byte 0, a length per region 1-7 (ADF 6, ADI 1, BD 2), then per point
             // its slot (permanent, type length), export index, offset and factor.
             Assert.Equal("", standard);
-            Assert.Equal("0000000000050101" + "20000002" + "20010002" + "20020003" + "100300FF" + "A0000002" + "900100FF" + "100301FF", extended);
+            Assert.Equal("0000000000060102" + "20000002" + "20010002" + "20020003" + "100300FF" + "100400FF" + "A0000002" + "900100FF" + "100301FF" + "100401FF", extended);
+
+            // The verb on the application and its saved profile, the editor closed with OK.
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName;
+            File.WriteAllText(Path.Combine(folder, "app.apd"), apd);
+            File.WriteAllText(Path.Combine(folder, "saved.xml"), profile);
+            Host.WhenShown<N2PlugInForm>(form => form.Controls.OfType<Button>().Single(b => b.Text == "OK").PerformClick());
+            Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "n2", Path.Combine(folder, "app.apd"), Path.Combine(folder, "saved.xml"), Path.Combine(folder, "n2.xml") }));
+            Host.ThrowIfFailed();
+            Assert.Equal(profile, File.ReadAllText(Path.Combine(folder, "n2.xml")));
+            Assert.Equal("\n" + extended + "\n", File.ReadAllText(Path.Combine(folder, "n2.hex")));
+            Directory.Delete(folder, true);
         }
     }
 }

@@ -102,7 +102,7 @@ namespace JALBERIO.Common.Items
             get { return _parent != null; }
         }
 
-        public string Key
+        public virtual string Key
         {
             get { return _key; }
             set { _key = value; }
