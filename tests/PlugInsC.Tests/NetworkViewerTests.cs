@@ -70,7 +70,8 @@ namespace PlugInsC.Tests
         /// The host's tree, read from its file, is shown with its duplicate address made free (DeviceAddressChanged);
         /// adding an IOM from the controller's menu (right click), readdressing it and removing it from its menu each
         /// reach the host, and the grid follows; a gateway the host disables is renamed as disabled; the host's
-        /// RemoveAllRows empties the grid.
+        /// RemoveAllRows empties the grid. On the sample (FxBuilderHost's networkviewer verb) the FX15 takes IOMs: its
+        /// Add IOM is offered and adds an XM07.
         /// </summary>
         [Fact]
         public void UserChangesReachTheHostAsEvents()
@@ -127,6 +128,21 @@ namespace PlugInsC.Tests
             {
                 form.Close();
             }
+
+            string log = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".txt");
+            Host.WhenShown<NetworkViewFrm>(shown =>
+            {
+                ToolStripMenuItem addIom = (ToolStripMenuItem)RightClick(Grid(shown), Row(Grid(shown), "D1")).Items["mnuAddIom"];
+                Assert.True(addIom.Enabled);
+                addIom.DropDownItems["XM07"].PerformClick();
+                shown.Close();
+            });
+            Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "networkviewer", Host.SampleApd, log }));
+            Host.ThrowIfFailed();
+            string[] lines = File.ReadAllLines(log);
+            File.Delete(log);
+            Assert.Equal("True", Attribute(lines[0].Substring("RefreshGrid ".Length), "IsIomSupported"));
+            Assert.Equal("XM07", Attribute(lines.Single(l => l.StartsWith("DeviceAdded ")).Substring("DeviceAdded ".Length), "SubType"));
         }
     }
 }
