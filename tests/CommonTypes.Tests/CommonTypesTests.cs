@@ -97,7 +97,7 @@ namespace CommonTypes.Tests
 
             PassiveSensor ntc = Assert.IsType<PassiveSensor>(sm.GetSignal("AI_NTC10K"));
             Assert.Equal(new[] { 1.129148E-3, 2.34125E-4, 8.76741E-8 }, ntc.SensorCoefs);
-            Assert.Equal(new object[] { eChannelDirection.Input, eChannelType.Analog, (byte)10, 105, "NTC 10K", -40.0, 120.0 },
+            Assert.Equal(new object[] { eChannelDirection.Input, eChannelType.Analog, (byte)39, 105, "NTC 10K", -40.0, 120.0 },
                 new object[] { ntc.Direction, ntc.ChannelType, ntc.FwID, ntc.NumericID, ntc.SignalName, ntc.Min, ntc.Max });
 
             Assert.IsType<SQRTSensor>(sm.GetSignal("AI_4_20MA_SQRT"));

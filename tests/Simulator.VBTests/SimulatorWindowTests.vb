@@ -45,10 +45,10 @@ Public Class SimulatorWindowTests
         Return mcr
     End Function
 
-    Private Shared Function Open(ByVal session As XmlDocument, Optional ByVal macro As XmlDocument = Nothing) As FrmMain
+    Private Shared Function Open(ByVal session As XmlDocument, Optional ByVal macro As XmlDocument = Nothing, Optional ByVal app As XmlDocument = Nothing) As FrmMain
         Dim frm As New FrmMain()
         frm.Init(Nothing)
-        frm.LoadApplication(If(macro, SampleApplication()), session, macro IsNot Nothing)
+        frm.LoadApplication(If(macro, If(app, SampleApplication())), session, macro IsNot Nothing)
         frm.UnitsSystemString = "SI"
         frm.Show()
         Pump(Function() Item(frm, "tlbProcessor", "bRun").Enabled)
@@ -383,14 +383,26 @@ Public Class SimulatorWindowTests
 
     <Fact>
     Public Sub AHardwareChannelShowsItsPortAndAValueSetOnItIsShownByItsWatchAndStepsAndRuns()
-        Dim frm As FrmMain = Open(Nothing)
+        ' A second sensor on AI1, an NTC 10K: the channel takes its type from Set type.
+        Dim app As XmlDocument = SampleApplication()
+        Dim ntc As XmlNode = app.SelectSingleNode("//O_AI_ID").Clone()
+        ntc.SelectSingleNode("Attributes/Setup").InnerText = "39"
+        ntc.SelectSingleNode("UserName").InnerText = "ReturnTempSensor"
+        app.SelectSingleNode("//O_AI_ID").ParentNode.AppendChild(ntc)
+        Dim frm As FrmMain = Open(Nothing, Nothing, app)
         Dim tree As TreeView = Control(Of TreeView)(frm, "tvHardware")
         tree.ExpandAll()
         Dim channel As TreeNode = FindNode(tree.Nodes, Function(n) n.Text = "AI1")
         RightClick(frm, tree, channel)
+        Answer(Of FrmSelectType)(Sub(dialog)
+                                     CType(dialog.Controls.Find("cmbTypes", True)(0), ComboBox).SelectedItem = "AI_NTC10K"
+                                     CType(dialog.Controls.Find("btnOk", True)(0), Button).PerformClick()
+                                 End Sub)
+        Bars(frm).ContextMenus("cTreeMenu").SubItems("bSetType").RaiseClick()
+        RightClick(frm, tree, channel)
         SetValue(frm, "18.5")
         Dim watch As ListViewItem = FindControl(Of ListView)(frm).Items(0)
-        ' The first step, then a run, write the Pt1000 reading of the value into the controller.
+        ' The first step, then a run, write the NTC reading of the value into the controller's AI1 (on-board, not XTXP).
         Dim simTime As BaseItem = Item(frm, "stbMain", "lblSimTime")
         Item(frm, "tlbProcessor", "bStep").RaiseClick()
         Pump(Function() simTime.Text = "Simulation Time: 0.5")

@@ -28,7 +28,10 @@ namespace JALBERIO.FX.Applications.Ports
         /// <param name="signType">Signal type to be associated with the port</param>
         public DIPort(string name, short numCh, ISignalType signType)
             :this(name, numCh, signType, 0, 0)
-        {}
+        {
+            // An on-board channel: the simulator addresses it by its channel number, not as an XTXP point.
+            m_bIsXTXP = false;
+        }
 
         /// <summary>
         /// Constructor for DIPort
