@@ -81,6 +81,9 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
             // editing to the double-click handler.
             _bindingGrid.EditMode = DataGridViewEditMode.EditProgrammatically;
             _bindingGrid.GridColor = Color.DarkGray;
+            // The grid has its binding context before its first edit: Mono makes it there, when the
+            // mode combo's editor is still empty, and that ends the edit with an empty mode.
+            _bindingGrid.BindingContext = new BindingContext();
 
 
             _CreateColumns();

@@ -51,6 +51,9 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
             _form.FormClosed += new FormClosedEventHandler(_form_FormClosed);
             // Blocks until the form closes; _ClosePlugin then runs from FormClosed.
             _form.ShowDialog();
+            // Mono hands the closed window's destruction to the X server only when messages are next
+            // read: read them once, before the host unloads this domain with the window still shown.
+            Application.DoEvents();
         }
 
         public void Close()

@@ -3,9 +3,12 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.InteropServices;
 using System.Threading;
 using System.Windows.Forms;
+using System.Drawing;
 using JALBERIOBacDocLib;
+using JALBERIO.FXCommProBacNet.Engine.P2P;
 using JALBERIO.FXCommProBacNet.Engine.Services;
 using JALBERIO.FXCommProBacNet.UI.Application.Network;
 using Xunit;
@@ -155,6 +158,47 @@ namespace BACnetUI.Tests
                 _press(grid, grid.Rows.Count - 1, 1);
                 _press(grid, grid.Rows.Count - 1, 2);
             });
+        }
+
+        /// <summary>A double click on the last row's mode cell, as the mouse sends it to the grid.</summary>
+        public void DoubleClickMode()
+        {
+            Form window = _window();
+            _onWindowThread(window, new DialogResult[0], delegate
+            {
+                DataGridView grid = (DataGridView)_field(window, "dgvObjectBindings");
+                Rectangle cell = grid.GetCellDisplayRectangle(3, grid.Rows.Count - 1, false);
+                // Button down, up, double click, up.
+                foreach (int message in new[] { 0x201, 0x202, 0x203, 0x202 })
+                    _post(grid, message, message == 0x202 ? 0 : 1, (cell.Left + 10) | ((cell.Top + cell.Height / 2) << 16));
+            });
+        }
+
+        /// <summary>The text of the grid's open cell editor; null while none is open.</summary>
+        public string Editor()
+        {
+            DataGridView grid = (DataGridView)_field(_window(), "dgvObjectBindings");
+            return grid.EditingControl != null && grid.EditingControl.Visible ? grid.EditingControl.Text : null;
+        }
+
+        /// <summary>Keys pressed in the grid's open cell editor.</summary>
+        public void Press(params Keys[] keys)
+        {
+            Form window = _window();
+            _onWindowThread(window, new DialogResult[0], delegate
+            {
+                foreach (Keys key in keys)
+                    _post(((DataGridView)_field(window, "dgvObjectBindings")).EditingControl, 0x100, (int)key, 0);
+            });
+        }
+
+        /// <summary>A window message to the control, through the window system's queue as the mouse and keys send theirs.</summary>
+        private static void _post(Control control, int message, int wParam, int lParam)
+        {
+            Type xplatUI = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI");
+            Type msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
+            xplatUI.GetMethod("PostMessage", BindingFlags.NonPublic | BindingFlags.Static, null, new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null)
+                .Invoke(null, new object[] { control.Handle, Enum.ToObject(msg, message), (IntPtr)wParam, (IntPtr)lParam });
         }
 
         /// <summary>A press on the "..." part of a row's button cell, then the click.</summary>
@@ -338,9 +382,11 @@ namespace BACnetUI.Tests
 
                 driver = test(probe, driver);
 
-                // File > Close, Yes: the plug-in closes and tells the program.
+                // File > Close, Yes: the plug-in closes and tells the program; its window is gone from the screen.
+                string title = driver.Window()[0];
                 driver.Click("menuItemClose", DialogResult.Yes);
                 Assert.True(probe.PumpUntil(() => !probe.PeerToPeerOpen()));
+                Assert.DoesNotContain(title, _screenWindows());
                 Assert.True(probe.Exit());
             }
             finally
@@ -354,6 +400,26 @@ namespace BACnetUI.Tests
                 BacDocNetwork.Current.FindDevice(1002).Online = true;
                 Directory.SetCurrentDirectory(previous);
             }
+        }
+
+        [DllImport("libX11")] private static extern IntPtr XOpenDisplay(IntPtr name);
+        [DllImport("libX11")] private static extern IntPtr XDefaultRootWindow(IntPtr display);
+        [DllImport("libX11")] private static extern int XQueryTree(IntPtr display, IntPtr window, out IntPtr root, out IntPtr parent, out IntPtr children, out int count);
+        [DllImport("libX11")] private static extern int XFetchName(IntPtr display, IntPtr window, out IntPtr name);
+        [DllImport("libX11")] private static extern int XCloseDisplay(IntPtr display);
+
+        /// <summary>The titles of the windows on the screen (the X server's top windows).</summary>
+        private static string[] _screenWindows()
+        {
+            IntPtr display = XOpenDisplay(IntPtr.Zero), root, parent, children, name;
+            int count;
+            XQueryTree(display, XDefaultRootWindow(display), out root, out parent, out children, out count);
+            List<string> titles = new List<string>();
+            for (int i = 0; i < count; i++)
+                if (XFetchName(display, Marshal.ReadIntPtr(children, i * IntPtr.Size), out name) != 0 && name != IntPtr.Zero)
+                    titles.Add(Marshal.PtrToStringAnsi(name));
+            XCloseDisplay(display);
+            return titles.ToArray();
         }
 
         /// <summary>The driver of the plug-in window open last.</summary>
@@ -373,6 +439,16 @@ namespace BACnetUI.Tests
         {
             _run((probe, driver) =>
             {
+                // The new row shows the mode its binding has; a double click on the mode cell opens its
+                // combo on that mode, Down picks Push and Enter saves it to the binding.
+                Assert.Contains("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),Pull,16", driver.Window());
+                driver.DoubleClickMode();
+                Assert.True(probe.PumpUntil(() => driver.Editor() != null));
+                Assert.Equal("Pull", driver.Editor());
+                driver.Press(Keys.Down, Keys.Enter);
+                Assert.True(probe.PumpUntil(() => driver.Editor() == null));
+                Assert.Equal(eP2PDirection.Push, probe.ServicesManager().P2PManager.Bindings[0].P2PDirection);
+
                 // Network > Download: the table compiled from the bindings goes to the controller's P2P table
                 // object; the plug-in reports it and asks whether to close (No).
                 byte[] compiled = probe.ServicesManager().P2PManager.Compile();
@@ -386,7 +462,7 @@ namespace BACnetUI.Tests
                 Assert.True(probe.PumpUntil(() => driver.Answered().Length == 1));
                 Assert.Equal(new[] { "Success" }, driver.Answered());
                 Assert.Equal(compiled, probe.ServicesManager().P2PManager.Compile());
-                Assert.Contains(driver.Window(), l => l.StartsWith("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),"));
+                Assert.Contains("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),Push,16", driver.Window());
                 return driver;
             });
         }
