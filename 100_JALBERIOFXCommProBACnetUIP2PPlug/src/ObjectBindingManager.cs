@@ -685,7 +685,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
                                                 _serviceManager.P2PManager.RemoveBinding(_selectedRow.Binding);
                                             }
 
-                                            IP2PBinding newBinding = _serviceManager.P2PManager.CreateBinding(_selectedRow.ClientObject, frmObj.ServerObject);
+                                            IP2PBinding newBinding = _serviceManager.P2PManager.CreateBinding(_selectedRow.ClientObject, frmObj.ServerObject, int.Parse(_selectedRow.Cells[4].Value.ToString()), _selectedRow.Direction);
 
                                             // Row fields are updated only after the manager
                                             // accepts the binding. If it refuses, the row keeps

@@ -484,6 +484,11 @@ namespace BACnetUI.Tests
                     Assert.True(probe.PumpUntil(() => driver.Window().Any(l => l.StartsWith("binding:FanEnable")) && driver.Dialogs().Length == 0));
                     Assert.Contains("binding:FanEnable (1),,,", string.Join("\n", driver.Window()));
                     Assert.Single(probe.ServicesManager().P2PManager.Bindings);
+                    // Push picked in its mode combo before its server object: the binding made then is Push.
+                    driver.DoubleClickMode();
+                    Assert.True(probe.PumpUntil(() => driver.Editor() == "Pull"));
+                    driver.Press(Keys.Down, Keys.Enter);
+                    Assert.True(probe.PumpUntil(() => driver.Editor() == null));
                     driver.PickServer("FX07 (2)");
                     Assert.True(probe.PumpUntil(() => probe.ServicesManager().P2PManager.Bindings.Count == 2 && driver.Dialogs().Length == 0));
                     Assert.Contains(driver.Window(), l => l.StartsWith("binding:FanEnable (1),FX07 (2),FanEnable (1),"));
@@ -520,7 +525,7 @@ namespace BACnetUI.Tests
                     Assert.StartsWith("FX15 (1) [1];TempSetpoint [1];", lines[6]);
                     Assert.Contains(";FX07 (2) [2];SupplyTemp [1];", lines[6]);
                     Assert.StartsWith("FX15 (1) [1];FanEnable [1];", lines[7]);
-                    Assert.Contains(";FX07 (2) [2];FanEnable [1];", lines[7]);
+                    Assert.Contains(";FX07 (2) [2];FanEnable [1];BV;Push;", lines[7]);
                     Assert.All(lines.Skip(6), l => Assert.EndsWith(";16", l));
                     return driver;
                 });
