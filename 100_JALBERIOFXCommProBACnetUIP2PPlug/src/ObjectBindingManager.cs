@@ -81,6 +81,9 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
             // editing to the double-click handler.
             _bindingGrid.EditMode = DataGridViewEditMode.EditProgrammatically;
             _bindingGrid.GridColor = Color.DarkGray;
+            // The grid has its binding context before its first edit: Mono makes it there, when the
+            // mode combo's editor is still empty, and that ends the edit with an empty mode.
+            _bindingGrid.BindingContext = new BindingContext();
 
 
             _CreateColumns();
@@ -682,7 +685,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
                                                 _serviceManager.P2PManager.RemoveBinding(_selectedRow.Binding);
                                             }
 
-                                            IP2PBinding newBinding = _serviceManager.P2PManager.CreateBinding(_selectedRow.ClientObject, frmObj.ServerObject);
+                                            IP2PBinding newBinding = _serviceManager.P2PManager.CreateBinding(_selectedRow.ClientObject, frmObj.ServerObject, int.Parse(_selectedRow.Cells[4].Value.ToString()), _selectedRow.Direction);
 
                                             // Row fields are updated only after the manager
                                             // accepts the binding. If it refuses, the row keeps
