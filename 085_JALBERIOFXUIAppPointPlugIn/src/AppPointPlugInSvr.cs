@@ -1360,8 +1360,8 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				clonedFXApp.DeviceApplications.Add(oNewDevApp);
 			}
 			// Cloned profiles still point at the items of the source application. Each link is
-			// resolved again by key inside the clone. Input NVs get their target lists rebuilt,
-			// output NVs get their source.
+			// resolved again by key inside the clone. Network input NVs and CPs get their target
+			// lists rebuilt, the other items their source.
 			foreach (NetworkNV oNetNV in clonedFXApp.NetworkProfile.NVs)
 			{
 				if (oNetNV.Direction == eDirection.Input)
@@ -1399,6 +1399,14 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					}
 				}
 			}
+			// Network CPs are inputs: their target lists are rebuilt as the input NVs' are.
+			foreach (NetworkCP oNetCP in clonedFXApp.NetworkProfile.CPs)
+			{
+				oTargetList = new List<ITarget>(oNetCP.Targets);
+				oNetCP.Targets.Clear();
+				foreach (ITarget NetTarget in oTargetList)
+					oNetCP.Targets.Add((ITarget)pRetrieveItem(clonedFXApp, pGetItemKey(NetTarget), pIsItemPermanent(NetTarget)));
+			}
 			// The same rebuild is run for device items, after every device application has been
 			// added to the clone. Without that order, a link to a later device could not be
 			// resolved.
@@ -1434,6 +1442,12 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 							}
 						}
 					}
+				}
+				// Device CPs are inputs too: each gets its source, which may be a network CP.
+				foreach (DeviceCP oDevCP in oDevApp.Profile.PermanentItems)
+				{
+					if (oDevCP.Source != null)
+						oDevCP.Source = (ISource)pRetrieveItem(clonedFXApp, pGetItemKey(oDevCP.Source), pIsItemPermanent(oDevCP.Source));
 				}
 			}
 			return clonedFXApp;

@@ -46,5 +46,13 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
         {
             get { return m_strDex; }
         }
+
+        /// <summary>
+        /// The DEX, shown in the type list where the list reads the item's text rather than its DisplayMember
+        /// </summary>
+        public override string ToString()
+        {
+            return m_strDex;
+        }
     }
 }

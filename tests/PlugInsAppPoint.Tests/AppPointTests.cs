@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using System.Xml;
 using FxBuilderHost;
 using JALBERIO.FX.Interop.AppPointPlugIn;
+using JALBERIO.FX.Profiles;
 using JALBERIO.FX.UI.AppPointPlugIn;
 using PlugIns.Tests;
 using Xunit;
@@ -16,11 +17,12 @@ namespace PlugInsAppPoint.Tests
     {
         /// <summary>
         /// The host's apppoints verb on the sample with a new CP nciNew of type 105 or 81: the supervisor grid lists the
-        /// application's CPs; the user picks 81 in nciNew's type list (its linked items' events and trends are looked up
-        /// through its targets), ticks Permanent on the input nviSpaceTemp, types its value 22.5 and its new name, ticks
-        /// the trend of nvoValvePos, then OK: the points come back with nciNew of type 81, the input permanent under its
-        /// new name and its value, the macro input it feeds still fed by it (not permanent of its own), the trends with
-        /// a new one for nvoValvePos beside the sample's, the sample's event kept.
+        /// application's CPs; nciNew's type list shows the types' names and the user picks 81 in it (its linked items'
+        /// events and trends are looked up through its targets), ticks Permanent on the input nviSpaceTemp, types its value
+        /// 22.5 and its new name, ticks the trend of nvoValvePos, then OK: the points come back with nciNew of type 81, the
+        /// input permanent under its new name and its value, the macro input it feeds still fed by it (not permanent of its
+        /// own; in the application handed back, by the CP itself, as the sample's CP feeds its own macro input), the trends
+        /// with a new one for nvoValvePos beside the sample's, the sample's event kept.
         /// </summary>
         [Fact]
         public void LaunchMakesAnInputPermanentRenamesItAndAddsATrendInTheSupervisorGrid()
@@ -37,7 +39,9 @@ namespace PlugInsAppPoint.Tests
                 DataGridViewCell type = Row(grid, "nciNew").Cells[(int)AppPointGridCells.Type];
                 Click(grid, type);
                 Click(grid, type);
-                ((ComboBox)grid.InnerGrid.EditingControl).SelectedIndex = 1;
+                ComboBox types = (ComboBox)grid.InnerGrid.EditingControl;
+                Assert.Equal(new[] { "temp_p", "lev_percent" }, types.Items.Cast<object>().Select(t => types.GetItemText(t)));
+                types.SelectedIndex = 1;
                 Click(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Permanent]);
                 TypeIn(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Value], "22.5");
                 TypeIn(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Name], "nviRoomTemp");
@@ -56,6 +60,14 @@ namespace PlugInsAppPoint.Tests
             Assert.Contains("D1\\AHU\\SpaceTemp\tSpaceTemp\tDEVICE_ITEM\t105\t0\t\t", lines);
             Assert.Contains("P6\tnciNew\tNETWORK_ITEM\t81\t1\t0\t", lines);
             Assert.Equal(4, lines.Count(l => l.Split('\t')[4] == "1"));
+            // In the application handed back, the permanent input and the sample's CP feed the device's own items.
+            JALBERIO.FX.Applications.Application app = (JALBERIO.FX.Applications.Application)AppPointPlugInSvr.GetInstance().FxApp;
+            var device = app.DeviceApplications[0].Profile;
+            foreach (string name in new[] { "nviRoomTemp", "nciSetpoint" })
+            {
+                NetworkCP cp = app.NetworkProfile.CPs.OfType<NetworkCP>().Single(c => c.Name == name);
+                Assert.Contains(device.VolatilesItems.Concat(device.PermanentItems), d => d == cp.Targets.Cast<object>().Single() && ((DeviceItem)d).Source == cp);
+            }
             XmlDocument trendsDoc = new XmlDocument();
             trendsDoc.Load(trends);
             Assert.Equal(new[] { "P1", "P2", "P3" }, trendsDoc.SelectNodes("//Trend/@ItemKey").Cast<XmlNode>().Select(a => a.Value).OrderBy(k => k));
