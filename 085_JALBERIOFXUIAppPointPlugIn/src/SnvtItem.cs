@@ -48,11 +48,25 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
         }
 
         /// <summary>
-        /// The DEX, shown in the type list where the list reads the item's text rather than its DisplayMember
+        /// The DEX, shown in the type cell and its list where they read the item's text rather than its DisplayMember
         /// </summary>
         public override string ToString()
         {
             return m_strDex;
+        }
+
+        /// <summary>
+        /// An item also equals its DEX, the text of a type cell whose value it is: Mono's type list opens on the item
+        /// that equals the cell's text
+        /// </summary>
+        public override bool Equals(object obj)
+        {
+            return obj is string ? (string)obj == m_strDex : base.Equals(obj);
+        }
+
+        public override int GetHashCode()
+        {
+            return m_strDex.GetHashCode();
         }
     }
 }

@@ -351,7 +351,6 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					{
 						DataGridViewComboBoxCell oCombo = new DataGridViewComboBoxCell();
 						oCombo.DisplayMember = "Dex";
-						oCombo.ValueMember = "ID";
 						oCombo.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing;
 						oCell = oCombo;
 					}

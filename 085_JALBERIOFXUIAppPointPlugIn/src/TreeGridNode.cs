@@ -185,7 +185,8 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 		}
 
 		/// <summary>
-		/// Fills the type list of the Type cell with the types the item may take.
+		/// Fills the type list of the Type cell with the types the item may take; the cell's value is the item of
+		/// the current type (Mono's cell shows its value's text and maps it through no ValueMember).
 		/// </summary>
 		public void LoadAvailableTypeList()
 		{
@@ -194,19 +195,20 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 				return;
 			oCell.Items.Clear();
 			string strCurrent = ItemDataType == null ? null : ItemDataType.NumericID.ToString();
-			bool bFound = false;
+			SnvtItem oCurrent = null;
 			ITypeInfoList oTypes = BoundItem is BaseItem ? ((BaseItem)BoundItem).AvailableTypes : null;
 			if (oTypes != null)
 			{
 				foreach (ITypeInfo oTypeInfo in oTypes)
 				{
 					oCell.Items.Add(new SnvtItem(oTypeInfo.Id.ToString()));
-					bFound |= oTypeInfo.Id.ToString() == strCurrent;
+					if (oTypeInfo.Id.ToString() == strCurrent)
+						oCurrent = (SnvtItem)oCell.Items[oCell.Items.Count - 1];
 				}
 			}
-			if (!bFound && strCurrent != null)
-				oCell.Items.Add(new SnvtItem(strCurrent));
-			oCell.Value = strCurrent;
+			if (oCurrent == null && strCurrent != null)
+				oCell.Items.Add(oCurrent = new SnvtItem(strCurrent));
+			oCell.Value = oCurrent;
 		}
 
 		/// <summary>

@@ -17,12 +17,13 @@ namespace PlugInsAppPoint.Tests
     {
         /// <summary>
         /// The host's apppoints verb on the sample with a new CP nciNew of type 105 or 81: the supervisor grid lists the
-        /// application's CPs; nciNew's type list shows the types' names and the user picks 81 in it (its linked items'
-        /// events and trends are looked up through its targets), ticks Permanent on the input nviSpaceTemp, types its value
-        /// 22.5 and its new name, ticks the trend of nvoValvePos, then OK: the points come back with nciNew of type 81, the
-        /// input permanent under its new name and its value, the macro input it feeds still fed by it (not permanent of its
-        /// own; in the application handed back, by the CP itself, as the sample's CP feeds its own macro input), the trends
-        /// with a new one for nvoValvePos beside the sample's, the sample's event kept.
+        /// application's CPs; nciNew's Type cell shows its type's name, its type list the types' names and opens on its type,
+        /// and the user picks 81 in it (its linked items' events and trends are looked up through its targets; the cell then
+        /// shows lev_percent), ticks Permanent on the input nviSpaceTemp, types its value 22.5 and its new name, ticks the
+        /// trend of nvoValvePos, then OK: the points come back with nciNew of type 81, the input permanent under its new
+        /// name and its value, the macro input it feeds still fed by it (not permanent of its own; in the application handed
+        /// back, by the CP itself, as the sample's CP feeds its own macro input), the trends with a new one for nvoValvePos
+        /// beside the sample's, the sample's event kept.
         /// </summary>
         [Fact]
         public void LaunchMakesAnInputPermanentRenamesItAndAddsATrendInTheSupervisorGrid()
@@ -37,15 +38,18 @@ namespace PlugInsAppPoint.Tests
                 Assert.NotNull(Row(grid, "nciSetpoint"));
                 Assert.NotNull(Row(grid, "nciHvacMode"));
                 DataGridViewCell type = Row(grid, "nciNew").Cells[(int)AppPointGridCells.Type];
+                Assert.Equal("temp_p", type.FormattedValue);
                 Click(grid, type);
                 Click(grid, type);
                 ComboBox types = (ComboBox)grid.InnerGrid.EditingControl;
                 Assert.Equal(new[] { "temp_p", "lev_percent" }, types.Items.Cast<object>().Select(t => types.GetItemText(t)));
+                Assert.Equal("temp_p", types.Text);
                 types.SelectedIndex = 1;
                 Click(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Permanent]);
                 TypeIn(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Value], "22.5");
                 TypeIn(grid, Row(grid, "nviSpaceTemp").Cells[(int)AppPointGridCells.Name], "nviRoomTemp");
                 Click(grid, Row(grid, "nvoValvePos").Cells[(int)AppPointGridCells.Trend]);
+                Assert.Equal("lev_percent", type.FormattedValue);
                 Host.Find<Button>(form, "btnOk").PerformClick();
             });
             string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName;
