@@ -54,19 +54,5 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
         {
             return m_strDex;
         }
-
-        /// <summary>
-        /// An item also equals its DEX, the text of a type cell whose value it is: Mono's type list opens on the item
-        /// that equals the cell's text
-        /// </summary>
-        public override bool Equals(object obj)
-        {
-            return obj is string ? (string)obj == m_strDex : base.Equals(obj);
-        }
-
-        public override int GetHashCode()
-        {
-            return m_strDex.GetHashCode();
-        }
     }
 }

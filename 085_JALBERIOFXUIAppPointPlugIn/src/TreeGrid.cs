@@ -42,6 +42,12 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			this.OnCellPreValidating += new JALBERIOGridCellEventHandler(this.TreeGrid_OnCellPreValidating);
 			this.OnCellValidating += new JALBERIOGridCellEventHandler(this.TreeGrid_OnCellValidating);
 			this.OnCellDblClick += new JALBERIOGridCellEventHandler(this.TreeGrid_OnCellDblClick);
+			// Mono's type list selects no item for the cell's value: it opens on the current type here.
+			this.InnerGrid.EditingControlShowing += (s, e) =>
+			{
+				if (e.Control is ComboBox)
+					((ComboBox)e.Control).SelectedItem = InnerGrid.CurrentCell.Value;
+			};
 		}
 
 		/// <summary>
