@@ -176,7 +176,8 @@ namespace JALBERIO.FX.UI.NetworkViewer
         }
 
         /// <summary>
-        /// A new IOM of the chosen type under the current device, at the first free address.
+        /// A new IOM of the chosen type under the current device, at the first free address; the device is expanded
+        /// so that the new IOM shows (a first child row starts hidden).
         /// </summary>
         private void mnuAddIom_Click(object sender, EventArgs e)
         {
@@ -200,6 +201,7 @@ namespace JALBERIO.FX.UI.NetworkViewer
 
             oParent.Add(oIom);
             pAddRow(oParentRow, oIom);
+            oParentRow.ShowChildrenNodes();
         }
 
         private void mnuRemove_Click(object sender, EventArgs e)

@@ -71,7 +71,7 @@ namespace PlugInsC.Tests
         /// adding an IOM from the controller's menu (right click), readdressing it and removing it from its menu each
         /// reach the host, and the grid follows; a gateway the host disables is renamed as disabled; the host's
         /// RemoveAllRows empties the grid. On the sample (FxBuilderHost's networkviewer verb) the FX15 takes IOMs: its
-        /// Add IOM is offered and adds an XM07.
+        /// Add IOM is offered and adds an XM07, shown at once under the controller, its first IOM.
         /// </summary>
         [Fact]
         public void UserChangesReachTheHostAsEvents()
@@ -135,6 +135,7 @@ namespace PlugInsC.Tests
                 ToolStripMenuItem addIom = (ToolStripMenuItem)RightClick(Grid(shown), Row(Grid(shown), "D1")).Items["mnuAddIom"];
                 Assert.True(addIom.Enabled);
                 addIom.DropDownItems["XM07"].PerformClick();
+                Assert.Equal(2, Grid(shown).Rows.GetRowCount(DataGridViewElementStates.Visible));
                 shown.Close();
             });
             Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "networkviewer", Host.SampleApd, log }));

@@ -28,9 +28,9 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
             else
             {
                 // A child is visible only when its parent is already expanded, so a row added
-                // under a collapsed parent starts hidden. Adding the first child leaves the parent
-                // reporting Expanded only if that child is visible, which a visible root's first
-                // child always is.
+                // under a collapsed parent starts hidden. A first child reads its own Visible,
+                // false here, so a new subtree starts collapsed until its caller shows it
+                // (ShowChildrenNodes, ExpandAllNodes).
                 Visible = oParentNode.Expanded == ExpandedStatus.Expanded;
             }
         }
