@@ -119,8 +119,9 @@ namespace JALBERIO.FX.UI.BACnet
             if (_objectCanBeRenamed(fxBacObj))
             {
                 // The cell is unlocked only for this edit. CellEndEdit and PreviewKeyDown set it
-                // back to read-only.
+                // back to read-only. .NET begins the edit of a current cell so unlocked, Mono does not.
                 e.BoundRow.Cells[0].ReadOnly = false;
+                _grdBACnetProfile.InnerGrid.BeginEdit(true);
             }
 
         }
@@ -136,6 +137,7 @@ namespace JALBERIO.FX.UI.BACnet
             if (e.KeyCode == Keys.F2 && _objectCanBeRenamed(fxBacObj))
             {
                 _grdBACnetProfile.CurrentCell.ReadOnly = false;
+                _grdBACnetProfile.InnerGrid.BeginEdit(true);
             }
             
         }
@@ -543,6 +545,7 @@ namespace JALBERIO.FX.UI.BACnet
                         if (fxBacObj.CanBeRenamed)
                         {
                             e.Row.Cells[0].ReadOnly   = false;
+                            _grdBACnetProfile.InnerGrid.BeginEdit(true);
                             this.ShowProperties();
                         }
                         break;

@@ -21,9 +21,10 @@ namespace PlugInsB.Tests
         /// fast-maps the hardware points (the window stays; the sample's AI gives an Analog Input on nvoSupplyTemp) and
         /// the events (the HeatingMode event gives an Event Enrollment and its Notification Class, each shown by a
         /// click), adds an Analog Value from the template's menu, links its Present Value to nviSpaceTemp, names it
-        /// (typed, Return), types its identifier 5 (a click on the cell, typed, Return), adds another and removes it
-        /// from its menu and closes with OK: the profile written keeps the objects once synchronized, and is documented
-        /// (the Word stand-in's file) and compiled.
+        /// (typed, Return), types its identifier 5 (a click on the cell, typed, Return), renames the Analog Input SupplyAI
+        /// in the objects grid (a click on its name, F2, typed, Return), adds another Analog Value and removes it from its
+        /// menu and closes with OK: the profile written keeps the objects once synchronized, and is documented (the Word
+        /// stand-in's file) and compiled.
         /// </summary>
         [Fact]
         public void HardwarePointsAndEventsFastMappedAndAnAnalogValueLinkedInTheWindowAreSynchronizedDocumentedAndCompiled()
@@ -72,6 +73,14 @@ namespace PlugInsB.Tests
                 WndProc.Invoke(editor, new object[] { Message.Create(editor.Handle, 0x102, (IntPtr)'5', IntPtr.Zero) });
                 key = Message.Create(editor.Handle, 0x100, (IntPtr)Keys.Return, IntPtr.Zero);
                 editor.PreProcessControlMessage(ref key);
+                // The Analog Input's name clicked, F2, SupplyAI typed over it, Return.
+                Click(objects, objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.AI).Cells[0], 0x201);
+                WndProc.Invoke(objects.InnerGrid, new object[] { Message.Create(objects.InnerGrid.Handle, 0x100, (IntPtr)Keys.F2, IntPtr.Zero) });
+                editor = objects.InnerGrid.EditingControl;
+                foreach (char c in "SupplyAI")
+                    WndProc.Invoke(editor, new object[] { Message.Create(editor.Handle, 0x102, (IntPtr)c, IntPtr.Zero) });
+                key = Message.Create(editor.Handle, 0x100, (IntPtr)Keys.Return, IntPtr.Zero);
+                editor.PreProcessControlMessage(ref key);
                 RightClick(objects, template().Cells[0], "Add");
                 RightClick(objects, objects.Rows.Cast<JALBERIOGridRow>().Last(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.AV).Cells[0], "Remove");
 
@@ -87,6 +96,7 @@ namespace PlugInsB.Tests
             string xml = File.ReadAllText(profile);
             Assert.Equal(@"PGeneric_Profile\NVS\NV2", Select(xml, "BACnetProfile/Objs/Obj[@Id='0']/Props/Prop[@Id='85']/@FXItmKey"));
             Assert.Equal("120", Select(xml, "BACnetProfile/Objs/Obj[@Id='0']/Props/Prop[@Id='65']/@Value"));
+            Assert.Equal("SupplyAI", Select(xml, "BACnetProfile/Objs/Obj[@Id='0']/Props/Prop[@Id='77']/@Value"));
             Assert.Equal(@"PGeneric_Profile\NVS\NV1", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='85']/@FXItmKey"));
             Assert.Equal("RoomTempAV", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='77']/@Value"));
             Assert.Equal("5", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='75']/@Value"));
@@ -94,9 +104,9 @@ namespace PlugInsB.Tests
             Assert.Contains("nvoSupplyTemp", File.ReadAllText(doc));
             Assert.Contains("nviSpaceTemp", File.ReadAllText(doc));
             Assert.Contains("RoomTempAV", File.ReadAllText(doc));
-            // The objects' names (SupplyTempSensor, RoomTempAV, HeatingMode, NC_AckNotRequired) in the string area (UTF-16).
+            // The objects' names (SupplyAI, RoomTempAV, HeatingMode, NC_AckNotRequired) in the string area (UTF-16).
             Assert.Matches("^[0-9A-F]+$", File.ReadAllText(code));
-            Assert.Contains("0053007500700070006C007900540065006D007000530065006E0073006F0072", File.ReadAllText(code));
+            Assert.Contains("0053007500700070006C007900410049", File.ReadAllText(code));
             Assert.Contains("0052006F006F006D00540065006D007000410056", File.ReadAllText(code));
             Assert.Contains("00480065006100740069006E0067004D006F00640065", File.ReadAllText(code));
             Assert.Contains("004E0043005F00410063006B004E006F007400520065007100750069007200650064", File.ReadAllText(code));
