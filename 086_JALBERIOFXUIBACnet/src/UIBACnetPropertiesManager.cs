@@ -97,6 +97,9 @@ namespace JALBERIO.FX.UI.BACnet
                         bAppOverride = (oRow.BoundItem as IFXBACnetDeviceProperty).ApplicationOverride;
                     }
                     this.ChangePropertyValue(oRow, sValue, bAppOverride);
+                    // The object's row in the objects grid shows its name again, as a typed
+                    // ObjectName changes it; the objects grid renames the object through its handler.
+                    _selectedUIObject.Cells[0].Value = (_selectedUIObject.BoundItem as IFXBACnetObject).Name;
                 }
             }
             else

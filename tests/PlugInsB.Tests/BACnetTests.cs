@@ -20,11 +20,11 @@ namespace PlugInsB.Tests
         /// The host's bacnet verb on the sample: in the BACnet window the user, with the device's name being edited,
         /// fast-maps the hardware points (the window stays; the sample's AI gives an Analog Input on nvoSupplyTemp) and
         /// the events (the HeatingMode event gives an Event Enrollment and its Notification Class, each shown by a
-        /// click), adds an Analog Value from the template's menu, links its Present Value to nviSpaceTemp, names it
-        /// (typed, Return), types its identifier 5 (a click on the cell, typed, Return), renames the Analog Input SupplyAI
-        /// in the objects grid (a click on its name, F2, typed, Return), adds another Analog Value and removes it from its
-        /// menu and closes with OK: the profile written keeps the objects once synchronized, and is documented (the Word
-        /// stand-in's file) and compiled.
+        /// click), adds an Analog Value from the template's menu, links its Present Value to nviSpaceTemp, names it in
+        /// the properties grid (a click, typed, Return; its row in the objects grid shows the name), types its identifier
+        /// 5 (a click on the cell, typed, Return), renames the Analog Input SupplyAI in the objects grid (a click on its
+        /// name, F2, typed, Return), adds another Analog Value and removes it from its menu and closes with OK: the profile
+        /// written keeps the objects once synchronized, and is documented (the Word stand-in's file) and compiled.
         /// </summary>
         [Fact]
         public void HardwarePointsAndEventsFastMappedAndAnAnalogValueLinkedInTheWindowAreSynchronizedDocumentedAndCompiled()
@@ -59,14 +59,15 @@ namespace PlugInsB.Tests
                 typeof(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(properties.InnerGrid, new object[] {
                     new DataGridViewCellMouseEventArgs(button.ColumnIndex, presentValue.Index, button.Size.Width - 2, 5, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)) });
                 Host.ThrowIfFailed();
-                // Its name typed, Return; another Analog Value added and removed through the menu.
-                properties.InnerGrid.CurrentCell = properties.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.ObjectName).Cells[1];
-                properties.InnerGrid.BeginEdit(true);
+                // Its name clicked, RoomTempAV typed, Return: the objects grid shows it as the Analog Value's name.
+                Click(properties, properties.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.ObjectName).Cells[1], 0x201);
                 Control editor = properties.InnerGrid.EditingControl;
-                editor.Text = "RoomTempAV";
+                foreach (char c in "RoomTempAV")
+                    WndProc.Invoke(editor, new object[] { Message.Create(editor.Handle, 0x102, (IntPtr)c, IntPtr.Zero) });
                 Message key = Message.Create(editor.Handle, 0x100, (IntPtr)Keys.Return, IntPtr.Zero);
                 editor.PreProcessControlMessage(ref key);
                 Assert.False(properties.InnerGrid.IsCurrentCellInEditMode);
+                Assert.Equal("RoomTempAV", objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.AV).Cells[0].Value);
                 // Its identifier clicked, 5 typed, Return.
                 Click(objects, objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.AV).Cells[1], 0x201);
                 editor = objects.InnerGrid.EditingControl;
