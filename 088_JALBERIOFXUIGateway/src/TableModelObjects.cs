@@ -44,6 +44,9 @@ namespace JALBERIO.FX.UI.Gateway
         {
             JALBERIOGridCellStyle oCellStyle = new JALBERIOGridCellStyle();
             oCellStyle.ReadOnly = true;
+            // The tree cell draws its text in its own style's font and colour.
+            oCellStyle.Font = new System.Drawing.Font("Microsoft Sans Serif", 8, System.Drawing.FontStyle.Regular);
+            oCellStyle.ForeColor = System.Drawing.Color.Black;
             if (oJALBERIOGridRow.BoundItem is GwObjectPV)
                 oCellStyle.BackColor = System.Drawing.Color.LightGray;
             return oCellStyle;

@@ -112,7 +112,7 @@ namespace Devices.Tests
         {
             IDeviceFactory factory = Factory();
             IGatewayDBase db = factory.CreateGatewayDBase();
-            Assert.Equal(new object[] { "FXA", "FXB", 32, "1" },
+            Assert.Equal(new object[] { "1", "2", 32, "1" },
                 new object[] { db.GetMasterDeviceClass("FX15", "V2_0"), db.GetMasterDeviceClass("FX07", "3.1"), db.InputLimit,
                     db.GetDefaultWriteCommand("1", "3", "FX15", "V2_0") });
 

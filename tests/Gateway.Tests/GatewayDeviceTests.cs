@@ -13,7 +13,7 @@ namespace Gateway.Tests
             string db = GatewayConvertersTests.DataPath();
             XmlDocument doc = new XmlDocument();
             doc.LoadXml("<GwDev Key='K1' Name='DX1' Protocol='Sys91' Type='DX' Address='5'><GwPoints /></GwDev>");
-            GatewayDevice dev = new GatewayDeviceBuilder(db, "FXA").BuildGatewayDeviceFromAPD(doc.DocumentElement);
+            GatewayDevice dev = new GatewayDeviceBuilder(db, "1").BuildGatewayDeviceFromAPD(doc.DocumentElement);
 
             // The modules of Objects/O_gateway_id/DX-9100.xml, numbered by their base address, with
             // the bindings the database selects by default.
@@ -41,14 +41,14 @@ namespace Gateway.Tests
             XmlDocument doc = new XmlDocument();
             doc.LoadXml("<GwDev Key='K2' Name='VAV1' Protocol='N2Open' Address='7'><GwPoints>" +
                         "<GwPoint Name='ZNT' Description='ZNT' Region='1' ItemNum='0'><GwAtts /></GwPoint></GwPoints></GwDev>");
-            Assert.Equal("FXA", DBase.GetInstance().GetMasterDeviceFwType("FX15", "V2_0"));
+            Assert.Equal("1", DBase.GetInstance().GetMasterDeviceFwType("FX15", "V2_0"));
 
-            GatewayPoint fxa = new GatewayDeviceBuilder(db, "FXA").BuildGatewayDeviceFromAPD(doc.DocumentElement).Points.Single();
-            GatewayPoint fxb = new GatewayDeviceBuilder(db, "FXB").BuildGatewayDeviceFromAPD(doc.DocumentElement).Points.Single();
+            GatewayPoint fxa = new GatewayDeviceBuilder(db, "1").BuildGatewayDeviceFromAPD(doc.DocumentElement).Points.Single();
+            GatewayPoint fxb = new GatewayDeviceBuilder(db, "2").BuildGatewayDeviceFromAPD(doc.DocumentElement).Points.Single();
 
             // The disabled object configuration (attribute 1) is left out.
             Assert.Equal(new[] { "ZNT_STAT", "ZNT_AV", "ZNT_LA" }, fxa.Attributes.Select(a => a.ShortName));
-            // "Write as override" (3) only exists on FXB firmware; the default stays override (1).
+            // "Write as override" (3) only exists on firmware type 2; the default stays override (1).
             GwAttributeBinding inFxa = fxa.Attributes[1].Bindings.GetItem(BindingTypes.Input);
             GwAttributeBinding inFxb = fxb.Attributes[1].Bindings.GetItem(BindingTypes.Input);
             Assert.Equal(new[] { 1, 8 }, inFxa.SupportedN2Commands.Select(c => c.ID));

@@ -55,7 +55,8 @@ namespace PlugInsB.Tests
 
         /// <summary>
         /// An N2Open device made from a PRN file (the gateway window's PRN menu): a point per PRN point, named by the
-        /// file's header; XML back for FX Builder.
+        /// file's header; XML back for FX Builder. The host's gateway verb on the sample gives FX Builder's XML of its
+        /// N2 Open VAV1, whose gateway window on the sample's FX15 (V2_0, firmware type 1) hides the Write Cmd column.
         /// </summary>
         [Fact]
         public void N2OpenDeviceComesFromThePrnFile()
@@ -71,6 +72,19 @@ namespace PlugInsB.Tests
             // The analog data points (ADF, ADI) get the attributes of their region in the gateway database.
             Assert.Equal(new[] { "ISPCTemp_STAT", "ISPCTemp_CV" }, manager.GwDevice.Points[0].Attributes.Select(a => a.ShortName));
             Assert.Equal("N2Open", saved.Attributes["Protocol"].Value);
+
+            string output = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
+            Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "gateway", System.IO.Path.Combine(Host.DataPath, "Samples", "AHUSampleGateway.apd"), output + ".apd", output + ".xml" }));
+            XmlDocument gateways = new XmlDocument();
+            gateways.Load(output + ".xml");
+            System.IO.File.Delete(output + ".apd");
+            System.IO.File.Delete(output + ".xml");
+            frmGatewayPlugin form = new frmGatewayPlugin(gateways.SelectSingleNode("Gateways/Gateway[GwDev/@Name='VAV1']").OuterXml, "N2Open", "", "GwVAV1", Host.DataPath, "SI", "FX15", "V2_0");
+            form.Show();
+            Application.DoEvents();
+            DataGridViewColumn command = Host.Find<JALBERIOGrid>(form, "jalberioGridDev").InnerGrid.Columns[5];
+            Assert.Equal(new object[] { "Write Cmd", false }, new object[] { command.HeaderText, command.Visible });
+            form.Dispose();
         }
 
         static string Attribute(string xml, string path, string name)
