@@ -85,15 +85,21 @@ namespace N2UI.Tests
             Directory.CreateDirectory(folder);
             try
             {
-                _app.Select("1");
+                ListViewItem upload = null;
                 _app.Answer<frmTrendUpload>(f =>
                 {
                     N2Program.Find(f, "txtFolder").Text = folder;
                     ((Button)N2Program.Find(f, "btOk")).PerformClick();
                 });
-                _app.Answer<frmUploadProgress>(f => CloseWhenDone(f));
-                _app.Operate(eUIOperationType.UploadTrend);
+                _app.Answer<frmUploadProgress>(f =>
+                {
+                    upload = ((ListView)N2Program.Find(f, "lvUploads")).Items[0];
+                    CloseWhenDone(f);
+                });
+                // The device's menu item as shown, and the upload's state as the window ends it.
+                _app.DeviceMenu("1", "Upload trends...");
 
+                Assert.True(_app.WaitFor(() => Directory.GetFiles(folder, "*.jtf").Length == 1 && upload.SubItems[2].Text == "Done", 20));
                 string jtf = Assert.Single(Directory.GetFiles(folder, "*.jtf"));
                 Assert.Contains("nvoSupplyTemp", Encoding.ASCII.GetString(File.ReadAllBytes(jtf)));
             }

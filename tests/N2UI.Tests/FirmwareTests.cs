@@ -100,7 +100,7 @@ namespace N2UI.Tests
                 });
                 _app.Click("KEY_MNUBAR_TOOLS_FW_RECOVERY");
                 Assert.True(_app.WaitFor(() => ended, 120));
-                Assert.Equal("Fx15", family);
+                Assert.Equal("FX15", family);
 
                 // The code records (128 bytes, the last filled up with 0xFF) are in the controller's flash.
                 byte[] code = new MotorolaInterpreter().GetByteArray(a37, true);
