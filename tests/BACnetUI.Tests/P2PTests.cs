@@ -445,7 +445,9 @@ namespace BACnetUI.Tests
                 driver.DoubleClickMode();
                 Assert.True(probe.PumpUntil(() => driver.Editor() != null));
                 Assert.Equal("Pull", driver.Editor());
-                driver.Press(Keys.Down, Keys.Enter);
+                driver.Press(Keys.Down);
+                Assert.True(probe.PumpUntil(() => driver.Editor() == "Push"));
+                driver.Press(Keys.Enter);
                 Assert.True(probe.PumpUntil(() => driver.Editor() == null));
                 Assert.Equal(eP2PDirection.Push, probe.ServicesManager().P2PManager.Bindings[0].P2PDirection);
 
