@@ -18,27 +18,13 @@ namespace JALBERIO.FX.Displays.UI.Controls
         private Label label1;
         private AccountLevelsComboBox cboAccountLevels;
         private Label lblAccountLevel;
-        private NumericUpDown txtMin;
+        private JALBERIO.UI.Controls.NumericUpDown txtMin;
         private Label label3;
         private Label label4;
-        private NumericUpDown txtMax;
+        private JALBERIO.UI.Controls.NumericUpDown txtMax;
         private DisplayTextbox txtPointName;
         private ToolTip ttMain;
         private IContainer components = null;
-
-        /// <summary>
-        /// Mono's NumericUpDown leaves ChangingText set when UpdateEditText writes the text the box already shows (its
-        /// first 0, or a typed value just taken), and then takes the next text typed for its own: Value kept the old
-        /// number, so a Min typed over the 0 was saved as 0. ChangingText is cleared, as .NET's NumericUpDown leaves it.
-        /// </summary>
-        private class NumericUpDown : System.Windows.Forms.NumericUpDown
-        {
-            protected override void UpdateEditText()
-            {
-                base.UpdateEditText();
-                ChangingText = false;
-            }
-        }
 
         #endregion
 
@@ -203,10 +189,10 @@ namespace JALBERIO.FX.Displays.UI.Controls
             this.label1 = new System.Windows.Forms.Label();
             this.cboAccountLevels = new JALBERIO.FX.Displays.UI.Controls.AccountLevelsComboBox();
             this.lblAccountLevel = new System.Windows.Forms.Label();
-            this.txtMin = new NumericUpDown();
+            this.txtMin = new JALBERIO.UI.Controls.NumericUpDown();
             this.label3 = new System.Windows.Forms.Label();
             this.label4 = new System.Windows.Forms.Label();
-            this.txtMax = new NumericUpDown();
+            this.txtMax = new JALBERIO.UI.Controls.NumericUpDown();
             this.txtPointName = new JALBERIO.FX.Displays.UI.Controls.DisplayTextbox();
             this.ttMain = new System.Windows.Forms.ToolTip(this.components);
             ((System.ComponentModel.ISupportInitialize)(this.errProvider)).BeginInit();

@@ -14,7 +14,7 @@ namespace JALBERIO.FXCommProN2.UI
         private void InitializeComponent()
         {
             this.lblPollRate = new System.Windows.Forms.Label();
-            this.nudPollRate = new System.Windows.Forms.NumericUpDown();
+            this.nudPollRate = new JALBERIO.UI.Controls.NumericUpDown();
             this.btOk = new System.Windows.Forms.Button();
             this.btCancel = new System.Windows.Forms.Button();
             this.SuspendLayout();
@@ -52,7 +52,7 @@ namespace JALBERIO.FXCommProN2.UI
         }
 
         private System.Windows.Forms.Label lblPollRate;
-        private System.Windows.Forms.NumericUpDown nudPollRate;
+        private JALBERIO.UI.Controls.NumericUpDown nudPollRate;
         private System.Windows.Forms.Button btOk;
         private System.Windows.Forms.Button btCancel;
     }

@@ -15,9 +15,9 @@ namespace JALBERIO.FXCommProN2.UI
         {
             this.rbSingle = new System.Windows.Forms.RadioButton();
             this.rbRange = new System.Windows.Forms.RadioButton();
-            this.nudSingle = new System.Windows.Forms.NumericUpDown();
-            this.nudFrom = new System.Windows.Forms.NumericUpDown();
-            this.nudTo = new System.Windows.Forms.NumericUpDown();
+            this.nudSingle = new JALBERIO.UI.Controls.NumericUpDown();
+            this.nudFrom = new JALBERIO.UI.Controls.NumericUpDown();
+            this.nudTo = new JALBERIO.UI.Controls.NumericUpDown();
             this.lblFrom = new System.Windows.Forms.Label();
             this.lblTo = new System.Windows.Forms.Label();
             this.btOk = new System.Windows.Forms.Button();
@@ -84,9 +84,9 @@ namespace JALBERIO.FXCommProN2.UI
 
         private System.Windows.Forms.RadioButton rbSingle;
         private System.Windows.Forms.RadioButton rbRange;
-        private System.Windows.Forms.NumericUpDown nudSingle;
-        private System.Windows.Forms.NumericUpDown nudFrom;
-        private System.Windows.Forms.NumericUpDown nudTo;
+        private JALBERIO.UI.Controls.NumericUpDown nudSingle;
+        private JALBERIO.UI.Controls.NumericUpDown nudFrom;
+        private JALBERIO.UI.Controls.NumericUpDown nudTo;
         private System.Windows.Forms.Label lblFrom;
         private System.Windows.Forms.Label lblTo;
         private System.Windows.Forms.Button btOk;

@@ -14,17 +14,17 @@ namespace JALBERIO.FXCommProN2.UI
         private void InitializeComponent()
         {
             this.lblScanFrom = new System.Windows.Forms.Label();
-            this.nudScanFrom = new System.Windows.Forms.NumericUpDown();
+            this.nudScanFrom = new JALBERIO.UI.Controls.NumericUpDown();
             this.lblScanTo = new System.Windows.Forms.Label();
-            this.nudScanTo = new System.Windows.Forms.NumericUpDown();
+            this.nudScanTo = new JALBERIO.UI.Controls.NumericUpDown();
             this.lblTimeout = new System.Windows.Forms.Label();
             this.cbTimeout = new System.Windows.Forms.ComboBox();
             this.lblRetries = new System.Windows.Forms.Label();
-            this.nudRetries = new System.Windows.Forms.NumericUpDown();
+            this.nudRetries = new JALBERIO.UI.Controls.NumericUpDown();
             this.lblDevicePollRate = new System.Windows.Forms.Label();
-            this.nudDevicePollRate = new System.Windows.Forms.NumericUpDown();
+            this.nudDevicePollRate = new JALBERIO.UI.Controls.NumericUpDown();
             this.lblPointPollRate = new System.Windows.Forms.Label();
-            this.nudPointPollRate = new System.Windows.Forms.NumericUpDown();
+            this.nudPointPollRate = new JALBERIO.UI.Controls.NumericUpDown();
             this.lblUnitOfMeasure = new System.Windows.Forms.Label();
             this.cbUnitOfMeasure = new System.Windows.Forms.ComboBox();
             this.btDefault = new System.Windows.Forms.Button();
@@ -127,17 +127,17 @@ namespace JALBERIO.FXCommProN2.UI
         }
 
         private System.Windows.Forms.Label lblScanFrom;
-        private System.Windows.Forms.NumericUpDown nudScanFrom;
+        private JALBERIO.UI.Controls.NumericUpDown nudScanFrom;
         private System.Windows.Forms.Label lblScanTo;
-        private System.Windows.Forms.NumericUpDown nudScanTo;
+        private JALBERIO.UI.Controls.NumericUpDown nudScanTo;
         private System.Windows.Forms.Label lblTimeout;
         private System.Windows.Forms.ComboBox cbTimeout;
         private System.Windows.Forms.Label lblRetries;
-        private System.Windows.Forms.NumericUpDown nudRetries;
+        private JALBERIO.UI.Controls.NumericUpDown nudRetries;
         private System.Windows.Forms.Label lblDevicePollRate;
-        private System.Windows.Forms.NumericUpDown nudDevicePollRate;
+        private JALBERIO.UI.Controls.NumericUpDown nudDevicePollRate;
         private System.Windows.Forms.Label lblPointPollRate;
-        private System.Windows.Forms.NumericUpDown nudPointPollRate;
+        private JALBERIO.UI.Controls.NumericUpDown nudPointPollRate;
         private System.Windows.Forms.Label lblUnitOfMeasure;
         private System.Windows.Forms.ComboBox cbUnitOfMeasure;
         private System.Windows.Forms.Button btDefault;

@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Text;
 using System.Windows.Forms;
 using JALBERIO.FXCommProN2.Client;
@@ -31,12 +32,39 @@ namespace N2UI.Tests
 
             _app.Answer<FrmScan>(f =>
             {
-                f.IsSingleAddress = true;
-                f.SingleAddress = 3;
-                ((Button)N2Program.Find(f, "btOk")).PerformClick();
+                // Single clicked; the address double-clicked, 5 typed, Tab; double-clicked again, 3 typed (the 5
+                // corrected); OK clicked: all by their mouse, key and character messages.
+                _click(N2Program.Find(f, "rbSingle"));
+                TextBox single = N2Program.Find(f, "nudSingle").Controls.OfType<TextBox>().Single();
+                _type(single, '5');
+                Message tab = Message.Create(single.Handle, 0x100, (IntPtr)Keys.Tab, IntPtr.Zero);
+                single.PreProcessControlMessage(ref tab);
+                _type(single, '3');
+                _click(N2Program.Find(f, "btOk"));
             });
             _app.Operate(eUIOperationType.DeviceAdd);
             Assert.True(_app.WaitFor(() => _device("3") != null, 30));
+        }
+
+        /// <summary>A window message as the window system hands it to the control (a mouse message at 4, 5 of it).</summary>
+        private static void _send(Control control, int message, int wParam)
+        {
+            Message m = Message.Create(control.Handle, message, (IntPtr)wParam, (IntPtr)(5 << 16 | 4));
+            typeof(Control).GetMethod("WndProc", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(control, new object[] { m });
+        }
+
+        private static void _click(Control control)
+        {
+            _send(control, 0x201, 1);
+            _send(control, 0x202, 0);
+        }
+
+        /// <summary>A double click on the box's number (it is selected), then the digit typed over it.</summary>
+        private static void _type(TextBox box, char digit)
+        {
+            foreach (int message in new[] { 0x201, 0x202, 0x203, 0x202 })
+                _send(box, message, message == 0x202 ? 0 : 1);
+            _send(box, 0x102, digit);
         }
 
         private IN2Device _device(string address)

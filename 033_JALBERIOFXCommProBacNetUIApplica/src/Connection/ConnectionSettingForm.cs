@@ -19,9 +19,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Connection
         private Label _lblRouterIP;
         private TextBox _txtRouterIP;
         private Label _lblUDPPort;
-        private NumericUpDown _nudUDPPort;
+        private JALBERIO.UI.Controls.NumericUpDown _nudUDPPort;
         private Label _lblNetworkNumber;
-        private NumericUpDown _nudNetworkNumber;
+        private JALBERIO.UI.Controls.NumericUpDown _nudNetworkNumber;
         private Button _btnOK;
         private Button _btnCancel;
 
@@ -55,9 +55,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Connection
             this._lblRouterIP = new System.Windows.Forms.Label();
             this._txtRouterIP = new System.Windows.Forms.TextBox();
             this._lblUDPPort = new System.Windows.Forms.Label();
-            this._nudUDPPort = new System.Windows.Forms.NumericUpDown();
+            this._nudUDPPort = new JALBERIO.UI.Controls.NumericUpDown();
             this._lblNetworkNumber = new System.Windows.Forms.Label();
-            this._nudNetworkNumber = new System.Windows.Forms.NumericUpDown();
+            this._nudNetworkNumber = new JALBERIO.UI.Controls.NumericUpDown();
             this._btnOK = new System.Windows.Forms.Button();
             this._btnCancel = new System.Windows.Forms.Button();
             ((System.ComponentModel.ISupportInitialize)(this._nudUDPPort)).BeginInit();

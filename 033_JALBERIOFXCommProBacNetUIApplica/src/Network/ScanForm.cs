@@ -26,8 +26,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
         private System.Windows.Forms.Label _lbMasterToAddr;
         private System.Windows.Forms.GroupBox _gbScanNetwork;
         private System.Windows.Forms.RadioButton _rbScanMasterNetwork;
-        private System.Windows.Forms.NumericUpDown _masterNudFrom;
-        private System.Windows.Forms.NumericUpDown _masterNudTo;
+        private JALBERIO.UI.Controls.NumericUpDown _masterNudFrom;
+        private JALBERIO.UI.Controls.NumericUpDown _masterNudTo;
         private DevComponents.DotNetBar.PanelEx GradientPanel1;
         private System.Windows.Forms.Button btCancel;
         private System.Windows.Forms.PictureBox pictureBox3;
@@ -35,8 +35,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
         private System.Windows.Forms.PictureBox pictureBox1;
         private System.Windows.Forms.RadioButton _rbScanSlaveNetwork;
         private System.Windows.Forms.GroupBox _gbScanSlave;
-        private System.Windows.Forms.NumericUpDown _slaveUpDownTo;
-        private System.Windows.Forms.NumericUpDown _slaveUpDownFrom;
+        private JALBERIO.UI.Controls.NumericUpDown _slaveUpDownTo;
+        private JALBERIO.UI.Controls.NumericUpDown _slaveUpDownFrom;
         private System.Windows.Forms.Label _lbSlaveFromAddr;
         private System.Windows.Forms.Label _lbSlaveToAddr;
         private System.Windows.Forms.Label _lbNetwork;
@@ -274,8 +274,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
             this._lbMasterFromAddr = new System.Windows.Forms.Label();
             this._lbMasterToAddr = new System.Windows.Forms.Label();
             this._gbScanNetwork = new System.Windows.Forms.GroupBox();
-            this._masterNudTo = new System.Windows.Forms.NumericUpDown();
-            this._masterNudFrom = new System.Windows.Forms.NumericUpDown();
+            this._masterNudTo = new JALBERIO.UI.Controls.NumericUpDown();
+            this._masterNudFrom = new JALBERIO.UI.Controls.NumericUpDown();
             this._rbScanMasterNetwork = new System.Windows.Forms.RadioButton();
             this.bScan = new System.Windows.Forms.Button();
             this.GradientPanel1 = new DevComponents.DotNetBar.PanelEx();
@@ -285,8 +285,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
             this._lbRouter = new System.Windows.Forms.Label();
             this._cmbNetworkNum = new System.Windows.Forms.ComboBox();
             this._cmbIpRouter = new System.Windows.Forms.ComboBox();
-            this._slaveUpDownTo = new System.Windows.Forms.NumericUpDown();
-            this._slaveUpDownFrom = new System.Windows.Forms.NumericUpDown();
+            this._slaveUpDownTo = new JALBERIO.UI.Controls.NumericUpDown();
+            this._slaveUpDownFrom = new JALBERIO.UI.Controls.NumericUpDown();
             this._lbSlaveFromAddr = new System.Windows.Forms.Label();
             this._lbSlaveToAddr = new System.Windows.Forms.Label();
             this.pictureBox3 = new System.Windows.Forms.PictureBox();

@@ -335,10 +335,10 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
             this.tabContSettings = new DevComponents.DotNetBar.TabControl();
             this.tabControlPoll = new DevComponents.DotNetBar.TabControlPanel();
             this.gbObjs = new System.Windows.Forms.GroupBox();
-            this._nudObjPoll = new System.Windows.Forms.NumericUpDown();
+            this._nudObjPoll = new JALBERIO.UI.Controls.NumericUpDown();
             this.lbObjPoll = new System.Windows.Forms.Label();
             this.gbDevice = new System.Windows.Forms.GroupBox();
-            this._nudDevPoll = new System.Windows.Forms.NumericUpDown();
+            this._nudDevPoll = new JALBERIO.UI.Controls.NumericUpDown();
             this.lbDevPoll = new System.Windows.Forms.Label();
             this.tabItemPoll = new DevComponents.DotNetBar.TabItem(this.components);
             this.tabControlNetwork = new DevComponents.DotNetBar.TabControlPanel();
@@ -351,12 +351,12 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
             this.tabItemNetwork = new DevComponents.DotNetBar.TabItem(this.components);
             this.tabControlPanel1 = new DevComponents.DotNetBar.TabControlPanel();
             this.gbAPDUTimeout = new System.Windows.Forms.GroupBox();
-            this._numNofRetry = new System.Windows.Forms.NumericUpDown();
-            this._nudconfermTimeout = new System.Windows.Forms.NumericUpDown();
+            this._numNofRetry = new JALBERIO.UI.Controls.NumericUpDown();
+            this._nudconfermTimeout = new JALBERIO.UI.Controls.NumericUpDown();
             this._lbNofRetry = new System.Windows.Forms.Label();
             this._lbconfermTimeout = new System.Windows.Forms.Label();
             this.gbBACnetWritePropertyService = new System.Windows.Forms.GroupBox();
-            this._nudWritePriority = new System.Windows.Forms.NumericUpDown();
+            this._nudWritePriority = new JALBERIO.UI.Controls.NumericUpDown();
             this.lbWritePriority = new System.Windows.Forms.Label();
             this.tabBACnetProtocolSettings = new DevComponents.DotNetBar.TabItem(this.components);
             this.btSetDef = new System.Windows.Forms.Button();
@@ -927,12 +927,12 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
         private System.Windows.Forms.GroupBox gbObjs;
         private System.Windows.Forms.Label lbObjPoll;
         private System.Windows.Forms.GroupBox gbDevice;
-        private System.Windows.Forms.NumericUpDown _nudDevPoll;
+        private JALBERIO.UI.Controls.NumericUpDown _nudDevPoll;
         private System.Windows.Forms.Label lbDevPoll;
         private System.Windows.Forms.Button btSetDef;
       
         
-        private System.Windows.Forms.NumericUpDown _nudObjPoll;
+        private JALBERIO.UI.Controls.NumericUpDown _nudObjPoll;
         private System.Windows.Forms.GroupBox gbNetwork;
         private DevComponents.DotNetBar.PanelEx panelEx1;
         private DevComponents.DotNetBar.PanelEx panelEx2;
@@ -941,13 +941,13 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
         private System.Windows.Forms.PictureBox pictureBox3;
         private DevComponents.DotNetBar.TabControlPanel tabControlPanel1;
         private System.Windows.Forms.GroupBox gbBACnetWritePropertyService;
-        private System.Windows.Forms.NumericUpDown _nudWritePriority;
+        private JALBERIO.UI.Controls.NumericUpDown _nudWritePriority;
         private System.Windows.Forms.Label lbWritePriority;
         private System.Windows.Forms.GroupBox gbAPDUTimeout;
-        private System.Windows.Forms.NumericUpDown _nudconfermTimeout;
+        private JALBERIO.UI.Controls.NumericUpDown _nudconfermTimeout;
         private System.Windows.Forms.Label _lbconfermTimeout;
         private System.Windows.Forms.Label _lbNofRetry;
-        private System.Windows.Forms.NumericUpDown _numNofRetry;
+        private JALBERIO.UI.Controls.NumericUpDown _numNofRetry;
         private System.Windows.Forms.TextBox _txtSlaveWaitTimeOut;
         private System.Windows.Forms.Label _lbSlaveResponsetimeOut;
         private DevComponents.DotNetBar.TabItem tabBACnetProtocolSettings;

@@ -13,7 +13,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
     public class FrmChgPollRate : Form
     {
         private Label _lblPollRate;
-        private NumericUpDown _nudPollRate;
+        private JALBERIO.UI.Controls.NumericUpDown _nudPollRate;
         private Button _btnOK;
         private Button _btnCancel;
 
@@ -37,7 +37,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
         private void InitializeComponent()
         {
             this._lblPollRate = new System.Windows.Forms.Label();
-            this._nudPollRate = new System.Windows.Forms.NumericUpDown();
+            this._nudPollRate = new JALBERIO.UI.Controls.NumericUpDown();
             this._btnOK = new System.Windows.Forms.Button();
             this._btnCancel = new System.Windows.Forms.Button();
             ((System.ComponentModel.ISupportInitialize)(this._nudPollRate)).BeginInit();

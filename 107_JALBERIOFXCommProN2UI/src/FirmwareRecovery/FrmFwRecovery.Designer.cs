@@ -16,7 +16,7 @@ namespace JALBERIO.FXCommProN2.UI.FirmwareRecovery
             this.lblDeviceType = new System.Windows.Forms.Label();
             this.cbDeviceType = new System.Windows.Forms.ComboBox();
             this.lblAddress = new System.Windows.Forms.Label();
-            this.nudAddress = new System.Windows.Forms.NumericUpDown();
+            this.nudAddress = new JALBERIO.UI.Controls.NumericUpDown();
             this.lblFileFw = new System.Windows.Forms.Label();
             this.txtFileFw = new System.Windows.Forms.TextBox();
             this.btBrowse = new System.Windows.Forms.Button();
@@ -82,7 +82,7 @@ namespace JALBERIO.FXCommProN2.UI.FirmwareRecovery
         private System.Windows.Forms.Label lblDeviceType;
         private System.Windows.Forms.ComboBox cbDeviceType;
         private System.Windows.Forms.Label lblAddress;
-        private System.Windows.Forms.NumericUpDown nudAddress;
+        private JALBERIO.UI.Controls.NumericUpDown nudAddress;
         private System.Windows.Forms.Label lblFileFw;
         private System.Windows.Forms.TextBox txtFileFw;
         private System.Windows.Forms.Button btBrowse;
