@@ -325,8 +325,13 @@ namespace LON.Tests
             TreeNode node = null;
             Assert.True(Wait(() => nvis.Visible && (node = nvis.Nodes.Cast<TreeNode>().FirstOrDefault(n => n.Text == "nviSwitch")) != null, on: plugInWindow), "the Profile tab shows nviSwitch");
             Click(nvis, node.Bounds);
-            Post(nvis, 0x100, (int)Keys.Right, Point.Empty);
-            Assert.True(Wait(() => node.IsExpanded, on: plugInWindow), "nviSwitch opens");
+            // Mono's tree scrolls the rows below the opened node and waits for the X server's answer on the connection
+            // both windows' threads read: the loader's thread waits meanwhile, so it cannot take that answer first (hung)
+            m_App.Ui(() =>
+            {
+                Post(nvis, 0x100, (int)Keys.Right, Point.Empty);
+                Assert.True(Wait(() => node.IsExpanded, on: plugInWindow), "nviSwitch opens");
+            });
             Click(nvis, node.Nodes[0].Bounds, true);
             Control shown = null;
             Assert.True(Wait(() => (shown = (Control)Field(nvis.ContextMenu, "Wnd")) != null && shown.Visible, on: plugInWindow), "the menu is shown");
