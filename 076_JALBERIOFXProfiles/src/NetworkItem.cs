@@ -93,8 +93,11 @@ namespace JALBERIO.FX.Profiles
         {
             foreach (NetworkItem oAuxField in oFields.OfType<NetworkItem>())
             {
-                // Setting a field's Key sets its own fields' keys in turn (Key below).
                 oAuxField.Key = baseKey + "." + oAuxField.Name;
+                if (oAuxField.Fields != null)
+                {
+                    pSetInnerKeys(oAuxField.Key, oAuxField.Fields);
+                }
             }
         }
 

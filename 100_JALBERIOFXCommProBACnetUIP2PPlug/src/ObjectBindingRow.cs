@@ -203,14 +203,14 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin {
             _modeCell = new DataGridViewComboBoxCell();
             _modeCell.DisplayStyle = DataGridViewComboBoxDisplayStyle.ComboBox;
             string[] dirList = new string[] {
-                eP2PDirection.Pull.ToString(),
-                eP2PDirection.Push.ToString()
+                eP2PDirection.Push.ToString(),
+                eP2PDirection.Pull.ToString()
                 };
             _modeCell.Items.AddRange(dirList);
             if (_binding != null) {
                 _modeCell.Value = _binding.P2PDirection.ToString();
             } else {
-                // Default direction is the first item, Pull, the direction a new binding has.
+                // Default direction is the first item, ClientToServer.
                 _modeCell.Value = _modeCell.Items[0];
             }
             

@@ -440,16 +440,16 @@ namespace BACnetUI.Tests
             _run((probe, driver) =>
             {
                 // The new row shows the mode its binding has; a double click on the mode cell opens its
-                // combo on that mode, Down picks Push and Enter saves it to the binding.
-                Assert.Contains("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),Pull,16", driver.Window());
+                // combo on that mode, Down picks Pull and Enter saves it to the binding.
+                Assert.Contains("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),Push,16", driver.Window());
                 driver.DoubleClickMode();
                 Assert.True(probe.PumpUntil(() => driver.Editor() != null));
-                Assert.Equal("Pull", driver.Editor());
+                Assert.Equal("Push", driver.Editor());
                 driver.Press(Keys.Down);
-                Assert.True(probe.PumpUntil(() => driver.Editor() == "Push"));
+                Assert.True(probe.PumpUntil(() => driver.Editor() == "Pull"));
                 driver.Press(Keys.Enter);
                 Assert.True(probe.PumpUntil(() => driver.Editor() == null));
-                Assert.Equal(eP2PDirection.Push, probe.ServicesManager().P2PManager.Bindings[0].P2PDirection);
+                Assert.Equal(eP2PDirection.Pull, probe.ServicesManager().P2PManager.Bindings[0].P2PDirection);
 
                 // Network > Download: the table compiled from the bindings goes to the controller's P2P table
                 // object; the plug-in reports it and asks whether to close (No).
@@ -464,7 +464,7 @@ namespace BACnetUI.Tests
                 Assert.True(probe.PumpUntil(() => driver.Answered().Length == 1));
                 Assert.Equal(new[] { "Success" }, driver.Answered());
                 Assert.Equal(compiled, probe.ServicesManager().P2PManager.Compile());
-                Assert.Contains("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),Push,16", driver.Window());
+                Assert.Contains("binding:TempSetpoint (1),FX07 (2),SupplyTemp (1),Pull,16", driver.Window());
                 return driver;
             });
         }
@@ -484,13 +484,9 @@ namespace BACnetUI.Tests
                     Assert.True(probe.PumpUntil(() => driver.Window().Count(l => l.StartsWith("server:")) == 2 && driver.Dialogs().Length == 0));
                     driver.Bind("FanEnable");
                     Assert.True(probe.PumpUntil(() => driver.Window().Any(l => l.StartsWith("binding:FanEnable")) && driver.Dialogs().Length == 0));
-                    Assert.Contains("binding:FanEnable (1),,,", string.Join("\n", driver.Window()));
                     Assert.Single(probe.ServicesManager().P2PManager.Bindings);
-                    // Push picked in its mode combo before its server object: the binding made then is Push.
-                    driver.DoubleClickMode();
-                    Assert.True(probe.PumpUntil(() => driver.Editor() == "Pull"));
-                    driver.Press(Keys.Down, Keys.Enter);
-                    Assert.True(probe.PumpUntil(() => driver.Editor() == null));
+                    // The row shows Push, a new row's mode, before its server object: the binding made then is Push.
+                    Assert.Contains("binding:FanEnable (1),,,Push,", string.Join("\n", driver.Window()));
                     driver.PickServer("FX07 (2)");
                     Assert.True(probe.PumpUntil(() => probe.ServicesManager().P2PManager.Bindings.Count == 2 && driver.Dialogs().Length == 0));
                     Assert.Contains(driver.Window(), l => l.StartsWith("binding:FanEnable (1),FX07 (2),FanEnable (1),"));
@@ -561,13 +557,13 @@ namespace BACnetUI.Tests
                 Assert.InRange(failure, before, after);
                 Assert.Equal(new[] { "No answer", "", "", "1" }, cells.Skip(7));
 
-                // Back online: the next upload shows it pulling by read property, the last failure kept.
+                // Back online: the next upload shows it pushing, the last failure kept.
                 BacDocNetwork.Current.FindDevice(1002).Online = true;
                 driver.Click("menuItemDiagnostics");
                 Assert.True(probe.PumpUntil(() => (rows = driver.Diagnostics()) != null && rows.Any(r => r.Contains("|Idle|"))));
                 Assert.Single(rows);
                 cells = rows[0].Split('|');
-                Assert.Equal(new[] { "Pull (read property)", "Idle" }, cells.Skip(4).Take(2));
+                Assert.Equal(new[] { "Push", "Idle" }, cells.Skip(4).Take(2));
                 Assert.Equal(failure, DateTime.Parse(cells[6]));
                 Assert.Equal(new[] { "No answer", "", "", "1" }, cells.Skip(7));
 
