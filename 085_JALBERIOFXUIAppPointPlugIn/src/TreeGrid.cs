@@ -238,15 +238,15 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					IValue oValue = null;
 					try
 					{
-						oValue = oType.CreateValue(strText);
+						oValue = oType is INumericType && oItem.Value is INumericValue
+							? ((INumericType)oType).CreateValue(strText, ((INumericValue)oItem.Value).System)
+							: oType.CreateValue(strText);
 					}
 					catch (Exception)
 					{
 						e.Cancel = true;
 						break;
 					}
-					if (oValue is INumericValue && oItem.Value is INumericValue)
-						((INumericValue)oValue).System = ((INumericValue)oItem.Value).System;
 					e.Cancel = !pRaise(OnValueChanged, oValue);
 					break;
 			}

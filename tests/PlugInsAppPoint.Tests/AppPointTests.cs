@@ -30,11 +30,7 @@ namespace PlugInsAppPoint.Tests
         {
             Host.WhenShown<AppPointPlugInFrm>(form =>
             {
-                // The grids take edits once the form's first snapshot of the application is done.
-                DateTime started = DateTime.Now;
-                while (form.Cursor != Cursors.Default && (DateTime.Now - started).TotalSeconds < 20)
-                    Application.DoEvents();
-                TreeGrid grid = form.SupervisorGrid;
+                TreeGrid grid = Ready(form);
                 Assert.NotNull(Row(grid, "nciSetpoint"));
                 Assert.NotNull(Row(grid, "nciHvacMode"));
                 DataGridViewCell type = Row(grid, "nciNew").Cells[(int)AppPointGridCells.Type];
@@ -83,6 +79,31 @@ namespace PlugInsAppPoint.Tests
         }
 
         /// <summary>
+        /// The apppoints verb under US units: nciSetpoint's 21 °C shows as 69.8; 70 typed into its value is taken in the
+        /// unit shown, shows 70 and comes back 70.
+        /// </summary>
+        [Fact]
+        public void LaunchUnderUSUnitsTakesATypedValueInTheUnitShown()
+        {
+            Host.WhenShown<AppPointPlugInFrm>(form =>
+            {
+                TreeGrid grid = Ready(form);
+                DataGridViewCell value = Row(grid, "nciSetpoint").Cells[(int)AppPointGridCells.Value];
+                Assert.Equal("69.8", value.FormattedValue);
+                TypeIn(grid, value, "70");
+                Assert.Equal("70", value.FormattedValue);
+                Host.Find<Button>(form, "btnOk").PerformClick();
+            });
+            string items = Path.GetTempFileName(), events = Path.GetTempFileName(), trends = Path.GetTempFileName();
+            int result = FxBuilderHost.Program.Main(new[] { "apppoints", Path.Combine(Host.DataPath, "Samples", "AHUSample.apd"), items, events, trends, "US" });
+            Host.ThrowIfFailed();
+            Assert.Equal(0, result);
+            Assert.Contains("P4\tnciSetpoint\tNETWORK_ITEM\t105\t1\t70\t", File.ReadAllLines(items));
+            foreach (string file in new[] { items, events, trends })
+                File.Delete(file);
+        }
+
+        /// <summary>
         /// FX Builder's other calls: the sample is within the device's limits, the first of a list of types is the one
         /// the type defaults rank first, an enum's default comes as its state "(value,name)" or, flat, as its number, and the start-up
         /// application is written out.
@@ -105,6 +126,17 @@ namespace PlugInsAppPoint.Tests
             startup.Load(file);
             File.Delete(file);
             Assert.Equal("Configuration", startup.DocumentElement.Name);
+        }
+
+        /// <summary>
+        /// The form's grid, once its first snapshot of the application is done (the grids take edits from then on).
+        /// </summary>
+        private static TreeGrid Ready(AppPointPlugInFrm form)
+        {
+            DateTime started = DateTime.Now;
+            while (form.Cursor != Cursors.Default && (DateTime.Now - started).TotalSeconds < 20)
+                Application.DoEvents();
+            return form.SupervisorGrid;
         }
 
         private static TreeGridNode Row(TreeGrid grid, string name)
