@@ -813,9 +813,8 @@ namespace JALBERIO.FX.UI.BACnet
                             // Item properties are only changed through the selection button. They
                             // are greyed when nothing is linked, when the parent object is not
                             // there, on an alternate schedule, or, for child rows, when the linked
-                            // item is an output. The child row test casts the item to
-                            // IFXBACnetNetworkItem.
-                            if (bacItem == null || !HasFatherObject(bacProp.Parent) || IsAlternateSchedule(bacProp.Parent) || !oJALBERIOGridRow.IsRootNode() && ((IFXBACnetNetworkItem)bacItem).Direction == eDirection.Output)
+                            // item is an output or an event (whose child check box stays disabled).
+                            if (bacItem == null || !HasFatherObject(bacProp.Parent) || IsAlternateSchedule(bacProp.Parent) || !oJALBERIOGridRow.IsRootNode() && (!(bacItem is IFXBACnetNetworkItem) || ((IFXBACnetNetworkItem)bacItem).Direction == eDirection.Output))
                             {
                                 oCellStyle.BackColor = Color.LightGray;
                                 oCellStyle.SelectionBackColor = Color.LightGray;

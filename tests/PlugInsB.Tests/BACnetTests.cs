@@ -20,8 +20,9 @@ namespace PlugInsB.Tests
         /// The host's bacnet verb on the sample: in the BACnet window the user, with the device's name being edited,
         /// fast-maps the hardware points (the window stays; the sample's AI gives an Analog Input on nvoSupplyTemp) and
         /// the events (the HeatingMode event gives an Event Enrollment and its Notification Class, each shown by a
-        /// click), adds an Analog Value from the template's menu, links its Present Value to nviSpaceTemp, names it in
-        /// the properties grid (a click, typed, Return; its row in the objects grid shows the name), types its identifier
+        /// click, the Multi-state Value EE_nciHvacMode by a mouse click), adds an Analog Value from the template's menu,
+        /// links its Present Value to nviSpaceTemp, names it in the properties grid (a click, typed, Return; its row in
+        /// the objects grid shows the name), finds its RelinquishDefault not open for typing, types its identifier
         /// 5 (a click on the cell, typed, Return), renames the Analog Input SupplyAI in the objects grid (a click on its
         /// name, F2, typed, Return), adds another Analog Value and removes it from its menu and closes with OK: the profile
         /// written keeps the objects once synchronized, and is documented (the Word stand-in's file) and compiled.
@@ -42,6 +43,9 @@ namespace PlugInsB.Tests
                 JALBERIOGrid objects = Host.Find<JALBERIOGrid>(form, "grdBACnetProfile");
                 foreach (JALBERIOGridRow row in objects.Rows.Cast<JALBERIOGridRow>().Where(r => r.BoundItem is IFXBACnetObject && new[] { eBACnetObjectTypes.EventEnrollment, eBACnetObjectTypes.NotificationClass }.Contains(((IFXBACnetObject)r.BoundItem).Type)).ToList())
                     objects.InnerGrid.CurrentCell = row.Cells[0];
+                // A click on the event's Multi-state Value EE_nciHvacMode shows its properties.
+                Click(objects, objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.MSV).Cells[0], 0x201);
+                Assert.Contains(properties.Rows.Cast<JALBERIOGridRow>(), r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.NumberOfStates);
 
                 // Right click on the Analog Value template, Add.
                 Func<JALBERIOGridRow> template = () => objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IBACnetObjTemplate && ((IBACnetObjTemplate)r.BoundItem).Type == eBACnetObjectTypes.AV);
@@ -68,6 +72,10 @@ namespace PlugInsB.Tests
                 editor.PreProcessControlMessage(ref key);
                 Assert.False(properties.InnerGrid.IsCurrentCellInEditMode);
                 Assert.Equal("RoomTempAV", objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.AV).Cells[0].Value);
+                // Its RelinquishDefault clicked, 2 typed: not open for typing (synchronize gives it the linked item's default).
+                Click(properties, properties.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.RelinquishDefault).Cells[1], 0x201);
+                WndProc.Invoke(properties.InnerGrid, new object[] { Message.Create(properties.InnerGrid.Handle, 0x102, (IntPtr)'2', IntPtr.Zero) });
+                Assert.False(properties.InnerGrid.IsCurrentCellInEditMode);
                 // Its identifier clicked, 5 typed, Return.
                 Click(objects, objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.AV).Cells[1], 0x201);
                 editor = objects.InnerGrid.EditingControl;
@@ -102,6 +110,7 @@ namespace PlugInsB.Tests
             Assert.Equal("RoomTempAV", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='77']/@Value"));
             Assert.Equal("5", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='75']/@Value"));
             Assert.Null(Select(xml, "BACnetProfile/Objs/Obj[@Id='2'][2]/@Id"));
+            Assert.Equal("EE_nciHvacMode", Select(xml, "BACnetProfile/Objs/Obj[@Id='19']/Props/Prop[@Id='77']/@Value"));
             Assert.Contains("nvoSupplyTemp", File.ReadAllText(doc));
             Assert.Contains("nviSpaceTemp", File.ReadAllText(doc));
             Assert.Contains("RoomTempAV", File.ReadAllText(doc));
