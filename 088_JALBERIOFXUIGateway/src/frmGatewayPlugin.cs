@@ -1757,7 +1757,7 @@ namespace JALBERIO.FX.UI.Gateway
             // frmGatewayPlugin
             // 
             this.AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
-            this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
+            this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None;
             this.ClientSize = new System.Drawing.Size(842, 589);
             this.Controls.Add(this.panelEx1);
             this.DoubleBuffered = true;

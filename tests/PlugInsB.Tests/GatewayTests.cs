@@ -1,3 +1,5 @@
+using System;
+using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
 using System.Xml;
@@ -74,7 +76,10 @@ namespace PlugInsB.Tests
             Assert.Equal("N2Open", saved.Attributes["Protocol"].Value);
 
             string output = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
+            Timer user = PressOk();
             Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "gateway", System.IO.Path.Combine(Host.DataPath, "Samples", "AHUSampleGateway.apd"), output + ".apd", output + ".xml" }));
+            user.Dispose();
+            Host.ThrowIfFailed();
             XmlDocument gateways = new XmlDocument();
             gateways.Load(output + ".xml");
             System.IO.File.Delete(output + ".apd");
@@ -85,6 +90,100 @@ namespace PlugInsB.Tests
             DataGridViewColumn command = Host.Find<JALBERIOGrid>(form, "jalberioGridDev").InnerGrid.Columns[5];
             Assert.Equal(new object[] { "Write Cmd", false }, new object[] { command.HeaderText, command.Visible });
             form.Dispose();
+        }
+
+        /// <summary>
+        /// The README's gateway verb opens the gateway window on each device of the sample: on DX1 the user opens the
+        /// Analog input 2 module (its glyph), ticks Use of AI2_AI and clicks OK (mouse), and OK on VAV1; the gateway
+        /// XML written keeps AI2_AI selected in a gateway object.
+        /// </summary>
+        [Fact]
+        public void GatewayVerbOpensTheWindowAndAPointTickedThereIsWritten()
+        {
+            string output = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
+            Timer user = PressOk(form =>
+            {
+                JALBERIOGrid grid = Host.Find<JALBERIOGrid>(form, "jalberioGridDev");
+                JALBERIOGridRow module = grid.Rows.Cast<JALBERIOGridRow>().Single(r => r.BoundItem is GatewayPoint && ((GatewayPoint)r.BoundItem).ShortName == "AI2");
+                Rectangle cell = grid.InnerGrid.GetCellDisplayRectangle(0, module.Index, false);
+                Click(grid.InnerGrid, new Rectangle(cell.X + 20 * module.IndentationLevel, cell.Y, 18, cell.Height));
+                JALBERIOGridRow point = grid.Rows.Cast<JALBERIOGridRow>().Single(r => r.BoundItem is GatewayDeviceAttribute && ((GatewayDeviceAttribute)r.BoundItem).ShortName == "AI2_AI");
+                Until(() => point.Visible);
+                Click(grid.InnerGrid, grid.InnerGrid.GetCellDisplayRectangle(1, point.Index, false));
+                Until(() => ((GatewayDeviceAttribute)point.BoundItem).Selected);
+                // OK shows: in the window's client area, nothing over it.
+                Button ok = Host.Find<Button>(form, "btOk");
+                Assert.Same(ok, ok.Parent.GetChildAtPoint(new Point(ok.Left + ok.Width / 2, ok.Top + ok.Height / 2)));
+                Assert.True(form.ClientRectangle.Contains(form.RectangleToClient(ok.RectangleToScreen(ok.ClientRectangle))));
+            });
+            Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "gateway", System.IO.Path.Combine(Host.DataPath, "Samples", "GatewaySampleOld.apd"), output + ".apd", output + ".xml" }));
+            user.Dispose();
+            Host.ThrowIfFailed();
+
+            XmlDocument gateways = new XmlDocument();
+            gateways.Load(output + ".xml");
+            System.IO.File.Delete(output + ".apd");
+            System.IO.File.Delete(output + ".xml");
+            XmlElement written = (XmlElement)gateways.SelectSingleNode("Gateways/GwDev[@Name='DX1']/GwPoints/GwPoint[@Name='AI2']/GwAtts/GwAtt[@Name='AI2_AI']");
+            Assert.Equal(new[] { "1", "1" }, new[] { written.GetAttribute("Selected"), written.GetAttribute("GwObjID") });
+        }
+
+        /// <summary>
+        /// The user of the gateway windows the verb opens one after the other: on each, once its rows are shown, the
+        /// next of these actions, then OK clicked. What fails cancels the window and is thrown by Host.ThrowIfFailed.
+        /// </summary>
+        static Timer PressOk(params Action<frmGatewayPlugin>[] actions)
+        {
+            Host.Failure = null;
+            int shown = 0;
+            frmGatewayPlugin last = null;
+            Timer timer = new Timer();
+            timer.Interval = 100;
+            timer.Tick += delegate
+            {
+                frmGatewayPlugin form = Application.OpenForms.OfType<frmGatewayPlugin>().FirstOrDefault(f => f != last && f.Visible && Host.Find<JALBERIOGrid>(f, "jalberioGridDev").Rows.Count > 0);
+                if (form == null)
+                    return;
+                last = form;
+                try
+                {
+                    if (shown < actions.Length)
+                        actions[shown++](form);
+                    Button ok = Host.Find<Button>(form, "btOk");
+                    Click(ok, ok.ClientRectangle);
+                }
+                catch (Exception e)
+                {
+                    Host.Failure = e;
+                    form.DialogResult = DialogResult.Cancel;
+                }
+            };
+            timer.Start();
+            return timer;
+        }
+
+        /// <summary>A left click in the middle of this place of the control, by its mouse messages as X11 delivers them.</summary>
+        static void Click(Control control, Rectangle place)
+        {
+            Type msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
+            System.Reflection.MethodInfo post = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage",
+                System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static, null, new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null);
+            IntPtr at = (IntPtr)(((place.Y + place.Height / 2) << 16) | (place.X + place.Width / 2));
+            post.Invoke(null, new object[] { control.Handle, Enum.ToObject(msg, 0x201), (IntPtr)1, at });
+            post.Invoke(null, new object[] { control.Handle, Enum.ToObject(msg, 0x202), IntPtr.Zero, at });
+        }
+
+        /// <summary>Lets the window take the input posted until done is true (20 seconds at most).</summary>
+        static void Until(Func<bool> done)
+        {
+            DateTime end = DateTime.Now.AddSeconds(20);
+            while (!done())
+            {
+                if (DateTime.Now > end)
+                    throw new TimeoutException();
+                Application.DoEvents();
+                System.Threading.Thread.Sleep(20);
+            }
         }
 
         static string Attribute(string xml, string path, string name)
