@@ -603,7 +603,7 @@ Public Class WatchManager
                 ' externally set, so the next save writes it again, and it is reset to its default
                 ' value.
                 If Not oAIP.CompList Is Nothing Then
-                  oType = oAIP.CompList(sType)
+                  oType = oAIP.CompList.Find(Function(s) s.ID = sType)
                 End If
                 If Not oType Is Nothing Then
                   oPort.SignalType = oType
@@ -714,7 +714,7 @@ Public Class WatchManager
       If TypeOf oItem Is AIPort Then
         Dim oAIP As AIPort = CType(oItem, AIPort)
         If Not oAIP.CompList Is Nothing Then
-          bCanAddWatch = Not (oAIP.CompList(sType) Is Nothing)
+          bCanAddWatch = Not (oAIP.CompList.Find(Function(s) s.ID = sType) Is Nothing)
         End If
       End If
       If bCanAddWatch AndAlso TypeOf oItem Is DeviceItem Then

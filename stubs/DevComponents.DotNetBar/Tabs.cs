@@ -172,6 +172,7 @@ namespace DevComponents.DotNetBar
         {
             if (tab == null || !m_List.Remove(tab)) return;
             tab.m_Parent = null;
+            if (tab.AttachedControl != null) tab.AttachedControl.Visible = false;
             m_Owner.TabsChanged();
         }
 

@@ -128,11 +128,11 @@ Public Class SimulatorWindowTests
         Return Nothing
     End Function
 
-    ' The rows of the watch list that the sheet tabs show.
+    ' The rows of the watch list that the sheet tabs show on top.
     Private Shared Function ShownWatches(ByVal frm As FrmMain) As String()
         Dim tabs As DevComponents.DotNetBar.TabControl = FindControl(Of DevComponents.DotNetBar.TabControl)(frm)
-        Return (From list In tabs.Controls.OfType(Of ListView)() Where list.Visible
-                From row In list.Items.Cast(Of ListViewItem)() Select row.Text).ToArray()
+        Dim list As ListView = CType(tabs.GetChildAtPoint(New System.Drawing.Point(tabs.Width \ 2, tabs.Height \ 2), GetChildAtPointSkip.Invisible), ListView)
+        Return (From row In list.Items.Cast(Of ListViewItem)() Select row.Text).ToArray()
     End Function
 
     Private Shared Function Sheets(ByVal session As XmlDocument) As String()
@@ -172,6 +172,31 @@ Public Class SimulatorWindowTests
                                                           CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
                                                       End Sub)
         setValue.RaiseClick()
+    End Sub
+
+    ''' <summary>A click (left unless told) in the middle of this place of the control, by the mouse messages that bring it.</summary>
+    Private Shared Sub Click(ByVal control As Control, ByVal place As System.Drawing.Rectangle, Optional ByVal right As Boolean = False)
+        Dim at As New IntPtr((place.Y + place.Height \ 2) << 16 Or (place.X + place.Width \ 2))
+        For Each code As Integer In If(right, {&H200, &H204, &H205}, {&H200, &H201, &H202})
+            GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(control, _
+                New Object() {Message.Create(control.Handle, code, New IntPtr(If(code = &H200, 0, If(right, 2, 1))), at)})
+        Next
+    End Sub
+
+    ' Clicks the item where the window shows it: its button on a tool bar, its line in the menu open.
+    Private Shared Sub Click(ByVal item As BaseItem)
+        Dim view As ToolStripItem = CType(GetType(BaseItem).GetField("m_View", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(item), ToolStripItem)
+        Click(view.Owner, view.Bounds)
+    End Sub
+
+    ' Right-clicks the node of the tree and clicks the item of the menu that opens.
+    Private Shared Sub Choose(ByVal frm As FrmMain, ByVal treeName As String, ByVal path As String, ByVal menuItem As String)
+        Dim tree As TreeView = Control(Of TreeView)(frm, treeName)
+        tree.ExpandAll()
+        Dim node As TreeNode = FindNode(tree.Nodes, Function(n) n.FullPath = path)
+        node.EnsureVisible()
+        Click(tree, node.Bounds, True)
+        Click(Bars(frm).ContextMenus("cTreeMenu").SubItems(menuItem))
     End Sub
 
     <Fact>
@@ -418,6 +443,78 @@ Public Class SimulatorWindowTests
         Assert.Equal("SupplyTempSensor", channel.Nodes(0).Text)
         Assert.Equal(New String() {"Simulation Time: 0.5", "Simulation Time: 1.5"}, {stepped, ran})
         Assert.Equal(New String() {"SupplyTempSensor", "18.5"}, {watch.Text, watch.SubItems(1).Text})
+    End Sub
+
+    <Fact>
+    Public Sub AChannelTypeSetAndSavedIsTheChannelsTypeWhenTheSessionIsLoadedAgainAndTheSessionRuns()
+        ' AI2 holds a 0-10 V transmitter and an NTC 10K sensor: its type is the transmitter's until Set type.
+        Dim app As XmlDocument = SampleApplication()
+        Dim sensor As XmlNode = app.SelectSingleNode("//O_AI_ID")
+        For Each setup As String In {"1", "39"}
+            Dim other As XmlNode = sensor.Clone()
+            other.SelectSingleNode("UserName").InnerText = "Return" & setup
+            other.SelectSingleNode("Attributes/Channel").InnerText = "2"
+            other.SelectSingleNode("Attributes/Setup").InnerText = setup
+            sensor.ParentNode.AppendChild(other)
+        Next
+        Const AI2 As String = "Device Hardware\HW Inputs\Analog\AI2"
+        Dim frm As FrmMain = Open(Nothing, Nothing, app)
+        Answer(Of FrmSelectType)(Sub(dialog)
+                                     CType(dialog.Controls.Find("cmbTypes", True)(0), ComboBox).SelectedItem = "AI_NTC10K"
+                                     Dim ok As Control = dialog.Controls.Find("btnOk", True)(0)
+                                     Click(ok, ok.ClientRectangle)
+                                 End Sub)
+        Choose(frm, "tvHardware", AI2, "bSetType")
+        Answer(Of JALBERIO.Common.Types.UI.FrmNumeric)(Sub(dialog)
+                                                          CType(dialog.Controls.Find("chkInvalid", True)(0), CheckBox).Checked = False
+                                                          dialog.Controls.Find("txtValue", True)(0).Text = "18.5"
+                                                          Dim ok As Control = dialog.Controls.Find("btnOK", True)(0)
+                                                          Click(ok, ok.ClientRectangle)
+                                                      End Sub)
+        Choose(frm, "tvHardware", AI2, "bSetValue")
+        Click(Item(frm, "tlbSession", "bSave"))
+        Dim saved As XmlDocument = frm.SessionDoc
+        frm.Close()
+
+        frm = Open(saved, Nothing, app)
+        Dim shown As String = Nothing
+        Answer(Of FrmSelectType)(Sub(dialog)
+                                     shown = dialog.Controls.Find("cmbTypes", True)(0).Text
+                                     Dim cancel As Control = dialog.Controls.Find("btnCancel", True)(0)
+                                     Click(cancel, cancel.ClientRectangle)
+                                 End Sub)
+        Choose(frm, "tvHardware", AI2, "bSetType")
+        Dim watched As String() = ShownWatches(frm)
+        Click(Item(frm, "tlbProcessor", "bRun"))
+        Pump(Function() Item(frm, "stbMain", "lblSimTime").Text = "Simulation Time: 1.0")
+        Dim running As String = Item(frm, "stbMain", "lblSimTime").Text
+        Halt(frm)
+        frm.Close()
+
+        Assert.Equal("AI_NTC10K", shown)
+        Assert.Equal(New String() {"Return1"}, watched)
+        Assert.Equal("Simulation Time: 1.0", running)
+    End Sub
+
+    <Fact>
+    Public Sub ASheetAddedAfterASheetWasRemovedShowsItsOwnWatch()
+        Dim frm As FrmMain = Open(Nothing)
+        For Each sheet As String In {"A", "B"}
+            Answer(Of FrmNameSheet)(Sub(dialog)
+                                         dialog.Controls.Find("txtSheetName", True)(0).Text = sheet
+                                         dialog.DialogResult = DialogResult.OK
+                                     End Sub)
+            Click(Item(frm, "tlbSheet", "btnAddBasket"))
+            If sheet = "A" Then Click(Item(frm, "tlbSheet", "btnRemoveBasket"))
+        Next
+        Choose(frm, "tvApplication", "Objects\SupplyTempSensor\Outputs\Value", "bAddWatch")
+        Dim shown As String() = ShownWatches(frm)
+        Click(Item(frm, "tlbSession", "bSave"))
+        Dim session As XmlDocument = frm.SessionDoc
+        frm.Close()
+
+        Assert.Equal(New String() {"Default", "B"}, Sheets(session))
+        Assert.Equal(New String() {"SupplyTempSensor.Value"}, shown)
     End Sub
 
 End Class
