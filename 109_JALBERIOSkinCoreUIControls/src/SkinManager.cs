@@ -436,7 +436,8 @@ namespace JALBERIO.Skin.Core.UI.Controls
 
         internal void OnWriteFailed(object sender, ExceptionArgs e)
         {
-            e.Cancel = MessageBox.Show(e.Exception.Message, "Write failed", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) == DialogResult.Cancel;
+            // No Cancel: ignore mode is for an offline device, and a refused value is not one.
+            MessageBox.Show(e.Exception.Message, "Write failed", MessageBoxButtons.OK, MessageBoxIcon.Warning);
         }
 
         #endregion

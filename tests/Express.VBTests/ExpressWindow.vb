@@ -69,6 +69,53 @@ Friend Class ExpressWindow
         End Set
     End Property
 
+    ''' <summary>
+    ''' Types into the value of the shown skin tab's selected row and presses Return: the value
+    ''' clicked, emptied and typed into by the messages the window system hands over, one at a time.
+    ''' </summary>
+    Public Sub TypeValue(ByVal text As String)
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Dim view As Control = CType(GetType(PropertyGrid).GetField("property_grid_view", flags).GetValue(Controls(Skins).OfType(Of PropertyGrid)().First()), Control)
+        Dim editor As Control = CType(view.GetType().GetField("grid_textbox", flags).GetValue(view), Control)
+        Dim box As Control = CType(editor.GetType().GetField("textbox", flags).GetValue(editor), Control)
+        Dim send As Action(Of Control, Integer, Integer, Integer) = Sub(c, m, w, l)
+                                                                       Post(c, m, w, l)
+                                                                       Application.DoEvents()
+                                                                   End Sub
+        ' Mono's grid hides the row's text box once it refused a value, until a row is selected
+        ' again: the category row above is clicked, then the row. The value is clicked on the text box.
+        If Not editor.Visible Then
+            Dim row As Integer = CInt(view.GetType().GetField("row_height", flags).GetValue(view))
+            For Each y As Integer In New Integer() {row \ 2, row + row \ 2}
+                send(view, &H201, 1, (y << 16) Or (view.Width - 20))
+                send(view, &H202, 0, (y << 16) Or (view.Width - 20))
+            Next
+        End If
+        send(box, &H201, 1, &H40004)
+        send(box, &H202, 0, &H40004)
+        send(box, &H100, Keys.End, 0)
+        For Each c As Char In box.Text
+            send(box, &H100, Keys.Back, 0)
+        Next
+        For Each c As Char In text
+            send(box, &H102, AscW(c), 0)
+        Next
+        ' Return is a dialog key: the message loop hands it to the grid before the text box.
+        Dim key As Message = Message.Create(box.Handle, &H100, New IntPtr(Keys.Return), IntPtr.Zero)
+        box.PreProcessControlMessage(key)
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>
+    ''' A window message to the control through the window system's queue, as X11 hands over the mouse and keys.
+    ''' </summary>
+    Public Shared Sub Post(ByVal control As Control, ByVal message As Integer, ByVal wParam As Integer, ByVal lParam As Integer)
+        Dim xplat As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI")
+        Dim msg As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.Msg")
+        xplat.GetMethod("PostMessage", BindingFlags.NonPublic Or BindingFlags.Static, Nothing, New Type() {GetType(IntPtr), msg, GetType(IntPtr), GetType(IntPtr)}, Nothing) _
+            .Invoke(Nothing, New Object() {control.Handle, [Enum].ToObject(msg, message), New IntPtr(wParam), New IntPtr(lParam)})
+    End Sub
+
 #Region " Dialogs "
 
     Public Shared Function Controls(ByVal parent As Control) As IEnumerable(Of Control)

@@ -145,7 +145,17 @@ Public Class FrmMainTests
     Public Sub ExportCompilesAndWritesTheApplicationWithTheChangedValue()
         Dim target As String = Path.Combine(mDir, "Plant.apd")
         Using window As ExpressWindow = SelectAHU()
-            window.Value("Comfort", "Setpoint") = 23.5F
+            ' 45 °C is above the setpoint's 30 °C limit: the box that tells so is left by Escape (Cancel's key).
+            Dim told As New List(Of String)
+            ExpressWindow.Answer(Function(f) f.GetType().Name = "MessageBoxForm",
+                                 Sub(f)
+                                     told.Add(f.Text)
+                                     ExpressWindow.Post(f, &H100, Keys.Escape, 0)
+                                 End Sub)
+            window.TypeValue("45")
+            Assert.Equal(New String() {"Write failed"}, told)
+            window.TypeValue("23.5")
+            Assert.Equal(23.5F, window.Value("Comfort", "Setpoint"))
             ExpressWindow.AnswerFile(target)
             window.Click("btnExport")
         End Using
