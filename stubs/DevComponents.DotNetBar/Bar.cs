@@ -366,6 +366,9 @@ namespace DevComponents.DotNetBar
                 bool shown = i == m_SelectedDockTab;
                 if (page.Control != null)
                 {
+                    // Mono parks the window of a control moved into a panel that has no window yet and puts it back only
+                    // if the control is shown when the panel is (a page hidden then stayed off screen): the panel's window first.
+                    if (page.Control.Parent != m_Content && page.Control.IsHandleCreated) m_Content.Handle.ToString();
                     if (page.Control.Parent != m_Content) m_Content.Controls.Add(page.Control);
                     page.Control.Dock = DockStyle.Fill;
                     page.Control.Visible = shown;

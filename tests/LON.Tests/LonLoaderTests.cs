@@ -131,6 +131,18 @@ namespace LON.Tests
             Post(control, right ? 0x205 : 0x202, 0, at);
         }
 
+        /// <summary>Whether the middle of the control, where its page area has it, shows its background on the screen.</summary>
+        static bool OnScreen(Control control)
+        {
+            Control area = control.Parent.Parent;
+            using (Bitmap shot = new Bitmap(1, 1))
+            using (Graphics g = Graphics.FromImage(shot))
+            {
+                g.CopyFromScreen(area.PointToScreen(new Point(control.Parent.Left + control.Left + control.Width / 2, control.Parent.Top + control.Top + control.Height / 2)), Point.Empty, shot.Size);
+                return shot.GetPixel(0, 0).ToArgb() == control.BackColor.ToArgb();
+            }
+        }
+
         BaseItem Item(string name) { return ((DotNetBarManager)Field(m_App.Form, "dnbManager")).GetItem(name); }
         void Click(string name) { m_App.Post(() => Item(name).RaiseClick()); }
         ListView Devices { get { return (ListView)Field(m_App.Form, "devicesLV"); } }
@@ -357,6 +369,28 @@ namespace LON.Tests
             Assert.True(Wait(() => shownValue() == "SW_ON", on: plugInWindow));
             Click(nvis, node.Nodes[0].Bounds);
             Assert.True(Wait(() => shownValue() == "50", on: plugInWindow));
+            // D14: the profile pane's Outputs page clicked (the pointer moved there first, as X11 tells it) shows its tree
+            // on screen, where nvoSpaceTemp, clicked, reads 23.45 from the node; the Configuration properties page shows its tree
+            BelraVexNetwork.Change(m => m.Find(NODE).Nvs.First(n => n.Name == "nvoSpaceTemp").Value = new byte[] { 0x09, 0x29 });
+            ToolStrip pages = (ToolStrip)Field(((DotNetBarManager)Field(viewer, "dotNetBarManager")).Bars[0], "m_Tabs");
+            Func<string, string, TreeView> showPage = (text, treeName) =>
+            {
+                TreeView tree = (TreeView)Field(viewer, treeName);
+                m_App.Ui(() =>
+                {
+                    Rectangle tab = (Rectangle)plugInWindow.Invoke(new Func<Rectangle>(() => pages.Items.Cast<ToolStripItem>().Single(i => i.Text == text).Bounds));
+                    Post(pages, 0x200, 0, new Point(tab.X + tab.Width / 2, tab.Y + tab.Height / 2));
+                    Click(pages, tab);
+                    Assert.True(Wait(() => tree.Visible && tree.Nodes.Count > 0 && OnScreen(tree), on: plugInWindow), "the " + text + " page shows its tree");
+                });
+                return tree;
+            };
+            TreeView nvos = showPage("Outputs", "nvoTreeView");
+            node = nvos.Nodes.Cast<TreeNode>().Single(n => n.Text == "nvoSpaceTemp");
+            Click(nvos, node.Bounds);
+            values = (ListView)Field(viewer, "nvoListView");
+            Assert.True(Wait(() => shownValue() == "23.45", on: plugInWindow));
+            Assert.Equal("nciMaxSendT", showPage("Configuration properties", "cpTreeView").Nodes[0].Text);
             // D13: the plug-in window's Wink command reaches the node
             int winks = BelraVexNetwork.Use(m => m.Find(NODE).Winks, false);
             DotNetBarManager bars = (DotNetBarManager)Field(plugInWindow, "dotNetBarManager");
