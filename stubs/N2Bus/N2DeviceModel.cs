@@ -367,14 +367,15 @@ namespace N2Bus
         }
 
         /// <summary>
-        /// The slave that answers for the address through this master: pass-through on, attached.
+        /// The slave that answers for the address through this master: pass-through on, attached or
+        /// detached (a detached slave still answers; the slave list reports its detached flag).
         /// </summary>
         public N2Device Slave(byte address)
         {
             if (!PassThrough)
                 return null;
             foreach (N2Device slave in SubNet)
-                if (slave.Address == address && (SubNetFlags[address] & 0x80) == 0)
+                if (slave.Address == address)
                     return slave;
             return null;
         }

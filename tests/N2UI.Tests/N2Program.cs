@@ -455,6 +455,26 @@ namespace N2UI.Tests
             });
         }
 
+        /// <summary>
+        /// A left click on the device in the device or sub-net list (on no device: its corner), as X11
+        /// delivers it to the list's items.
+        /// </summary>
+        public void ClickItem(string view, string n2Address)
+        {
+            Run(() =>
+            {
+                ListView list = Get<ListView>(Get<object>("_UINetMngr"), view);
+                ListViewItem item = Items(view).FirstOrDefault(i => i.N2Device.N2Address == n2Address);
+                Control items = Get<Control>(list, "item_control");
+                System.Drawing.Point p = items.PointToClient(list.PointToScreen(item != null ? item.Bounds.Location : new System.Drawing.Point(list.ClientSize.Width - 10, list.ClientSize.Height - 10)));
+                Type msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
+                MethodInfo post = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.NonPublic | BindingFlags.Static, null,
+                    new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null);
+                foreach (int message in new[] { 0x201, 0x202 })
+                    post.Invoke(null, new object[] { items.Handle, Enum.ToObject(msg, message), (IntPtr)(message == 0x201 ? 1 : 0), (IntPtr)(((p.Y + 4) << 16) | (p.X + 4)) });
+            });
+        }
+
         public static Control Find(Control parent, string name)
         {
             Control[] found = parent.Controls.Find(name, true);
