@@ -204,15 +204,15 @@ namespace JALBERIO.FXCommProN2.UI
         /// </summary>
         protected override void Dispose(bool disposing)
         {
-            // Resources are released only when components exist. The closing path also releases
-            // them, so event unsubscription may run twice.
+            // The client's events are released also when the form ends without its closing path
+            // (a firmware download whose connection is lost), so event unsubscription may run twice.
             if (disposing)
             {
                 if (components != null)
                 {
                     components.Dispose();
-                    _releaseAllResources();
                 }
+                _releaseAllResources();
             }
             base.Dispose(disposing);
         }

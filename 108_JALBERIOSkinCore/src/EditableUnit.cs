@@ -81,6 +81,10 @@ namespace JALBERIO.Skin.Core
 
         // The custom property descriptors built for the grid.
         private PropertyDescriptor[] mNewProps;
+
+        // A value is being typed in the grid: set by a key typed there, cleared by Return or Escape,
+        // by its write or by another row selected.
+        private bool mTyping;
         #endregion
 
         #region DYNAMIC CONFIGURATION
@@ -132,6 +136,8 @@ namespace JALBERIO.Skin.Core
                 // sorting is only useful with the toolbar visible.
                 mGrid.ToolbarVisible = mHasCategories;
                 if (mHasCategories) mGrid.PropertySort = PropertySort.CategorizedAlphabetical;
+                mGrid.SelectedGridItemChanged += delegate { mTyping = false; };
+                ListenToTyping(mGrid);
             }
         }
 
@@ -244,6 +250,7 @@ namespace JALBERIO.Skin.Core
             // While a failed read or write has been cancelled, every write is dropped. The
             // "SchedulerItem" property is never written through the channel.
             if (mIgnoreMode || propertyName == "SchedulerItem") return;
+            mTyping = false;
 
             try
             {
@@ -596,11 +603,11 @@ namespace JALBERIO.Skin.Core
             {
                 try
                 {
-                    // Just to avoid grid refresh out of focus
-                    bool focus = mGrid.ContainsFocus;
                     // The refresh makes the grid re-read each property, and NoCache properties
-                    // read from the device. ContainsFocus is captured, but nothing reads it.
-                    mGrid.Refresh();
+                    // read from the device; it puts the values read back in the grid's value box,
+                    // so it waits while a value is being typed there.
+                    if (!mTyping)
+                        mGrid.Refresh();
 
                     // Sets the cache property into the condition store
                     mConditionStore.Channel.Mode = ProxyMode.Cache;
@@ -621,6 +628,16 @@ namespace JALBERIO.Skin.Core
             // Queries the polled items for grid updation out of context.
             else if (QueryPolledItems != null)
                 QueryPolledItems(this, EventArgs.Empty);
+        }
+
+        /// <summary>
+        /// A key typed in the control or its children (the grid's value box) marks a value being typed.
+        /// </summary>
+        private void ListenToTyping(Control control)
+        {
+            control.KeyPress += delegate(object sender, KeyPressEventArgs e) { mTyping = e.KeyChar != '\r' && e.KeyChar != (char)Keys.Escape; };
+            foreach (Control child in control.Controls)
+                ListenToTyping(child);
         }
 
         /// <summary>

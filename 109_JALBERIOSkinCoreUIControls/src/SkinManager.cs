@@ -214,6 +214,15 @@ namespace JALBERIO.Skin.Core.UI.Controls
         }
 
         /// <summary>
+        /// Loads SkinFile and shows its tabs, with the NoCache rule on: the NoCache variables are read
+        /// again through the provider on their interval and shown every PollingInterval.
+        /// </summary>
+        public void Start()
+        {
+            mEngine.Start(SkinEngine.RunMode.Normal);
+        }
+
+        /// <summary>
         /// Unloads the skin and its tabs.
         /// </summary>
         public void Stop()

@@ -1,10 +1,13 @@
 using System;
-using System.CodeDom.Compiler;
 using System.IO;
 using System.Linq;
+using System.Reflection;
+using System.Resources;
 using System.Windows.Forms;
+using JALBERIO.FXCommProN2.Client;
 using JALBERIO.FXCommProN2.UI;
 using JALBERIO.Skin.Core.UI.Controls;
+using N2Bus;
 using Xunit;
 
 namespace N2UI.Tests
@@ -33,80 +36,87 @@ namespace N2UI.Tests
         }
 
         /// <summary>
-        /// A commissioning skin as the skin compiler makes one: one tab over the supply temperature
-        /// of the FX15's profile (ADF 2).
+        /// Graphic commissioning of the FX15 explored from the N2 sample, with the sample's skin
+        /// (Data/Samples/AHUSampleN2.skc): a wrong skin file is reported; the skin shows the device's
+        /// values (21 and 16 °F) in °C, follows a value changed on the device, and a setpoint typed in
+        /// it is written to the device.
         /// </summary>
-        private const string SKIN_SOURCE = @"
-using System;
-using System.ComponentModel;
-using JALBERIO.Skin.Core;
-
-namespace JALBERIO
-{
-    public class MainSkin : SkinBase
-    {
-        public override void Initialize()
-        {
-            base.Initialize(""1.0.0.0"", ""1.0.0.0"", ""Tests"", ""{0B5E3F0C-2D41-4C7A-9E0B-5A1D7C3E2F40}"");
-            Tabs.Add(new SupplyTab(ConditionStore));
-        }
-    }
-
-    public class SupplyUnit : EditableUnit
-    {
-        public SupplyUnit(ConditionStore store) : base(store) { }
-
-        protected override string[] GetPropertiesOrder() { return new string[] { ""Supply"" }; }
-
-        [DisplayDetails(""n2://prn?adf=2"", ""Supply temperature"", true, null, false)]
-        [Primary(-40, 100, 0.1, 1, false, ""°C"")]
-        [Secondary(-40, 212, 1, 0, false, ""°F"")]
-        [TypeConverter(typeof(FloatConverter))]
-        public float Supply
-        {
-            get { return Convert.ToSingle(Read(""Supply"", ""n2://prn?adf=2"")); }
-        }
-    }
-
-    public class SupplyTab : Tab
-    {
-        public SupplyTab(ConditionStore store) : base(""Supply"", ""Supply air"", ""Supply temperature"", 0)
-        {
-            SetEditableUnit(new SupplyUnit(store));
-        }
-    }
-}";
-
         [Fact]
         public void GraphicCommissioningRunsTheSkinOnTheExploredDevice()
         {
-            string skc = Path.Combine(Path.GetTempPath(), "N2UI." + Guid.NewGuid().ToString("N") + ".skc");
-            CompilerParameters parameters = new CompilerParameters(new[] { "System.dll", "System.Drawing.dll", "System.Windows.Forms.dll",
-                Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "JALBERIO.Skin.Core.dll"), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "JALBERIO.Common.dll") });
-            parameters.OutputAssembly = skc;
-            using (CodeDomProvider compiler = CodeDomProvider.CreateProvider("CSharp"))
-                Assert.False(compiler.CompileAssemblyFromSource(parameters, SKIN_SOURCE).Errors.HasErrors);
+            string samples = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples");
+            _app.AnswerFileDialog(Path.Combine(samples, "AHUSampleN2.apd"));
+            _app.DeviceMenu("1", "KEY_CM_DEV_EXPLORE_PROFILE");
+            IN2Device device = N2Program.Get<IN2Device>(_app.Get<object>("_UIProfMngr"), "_currentDevice");
+            N2Point setpoint = _app.Bus.Model.Devices[1].GetPoint(5, 3), supply = _app.Bus.Model.Devices[1].GetPoint(5, 1);
+            setpoint.Value = N2BusModel.Float(21f);
+            supply.Value = N2BusModel.Float(16f);
+            SkinManager skin = null;
             try
             {
-                _app.Select("1");
-                _app.AnswerFileDialog(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "FX15.PRN"));
-                _app.Operate(eUIOperationType.ExploreProfile);
+                string wrong = N2Program.Get<ResourceManager>(_app.Get<object>("_UINetMngr"), "_rsM").GetString("KEY_MSGBOX_SKIN_ERROR1");
+                _app.AnswerFileDialog(Path.Combine(samples, "FX15.PRN"));
+                _app.DeviceMenu("1", "KEY_GRAPHIC_COMMISSIONING");
+                Assert.True(_app.WaitFor(() => _app.Messages.Any(m => m.Contains(wrong)), 30));
 
-                _app.AnswerFileDialog(skc);
-                _app.Operate(eUIOperationType.GraphicCommissioning);
+                _app.AnswerFileDialog(Path.Combine(samples, "AHUSampleN2.skc"));
+                _app.DeviceMenu("1", "KEY_GRAPHIC_COMMISSIONING");
+                Assert.True(_app.WaitFor(() => (skin = Application.OpenForms.Cast<Form>().SelectMany(f => f.Controls.OfType<SkinManager>()).FirstOrDefault()) != null, 30), string.Join(" | ", _app.Messages));
+                PropertyGrid grid = null;
+                _app.Run(() => grid = skin.Skin.Tabs.SelectedTab.EditableUnit.Grid);
+                // The rows' texts as the grid shows them (read on the window's thread).
+                string last = null;
+                Func<string, string> shown = label =>
+                {
+                    GridItem row = _entries(grid).First(i => i.Label.Trim() == label);
+                    return last = label + " " + row.GetType().GetProperty("ValueText").GetValue(row);
+                };
+                Assert.True(_app.WaitFor(() => shown("Setpoint") == "Setpoint -6.1 °C" && shown("Supply temperature") == "Supply temperature -8.9 °C", 30), last);
 
-                SkinManager skin = null;
-                _app.Run(() => skin = Application.OpenForms.Cast<Form>().SelectMany(f => f.Controls.OfType<SkinManager>()).FirstOrDefault());
-                Assert.True(skin != null, string.Join(" | ", _app.Messages));
-                string tab = null;
-                _app.Run(() => tab = skin.Skin.Tabs.SelectedTab.Name);
-                Assert.Equal("Supply", tab);
-                _app.Run(() => skin.FindForm().Close());
+                supply.Value = N2BusModel.Float(50f);
+                Assert.True(_app.WaitFor(() => shown("Supply temperature") == "Supply temperature 10.0 °C", 30), last);
+
+                // The setpoint's value box clicked, its text deleted, 22 typed, Return: by their mouse and key messages.
+                TextBox box = N2Program.Get<TextBox>(N2Program.Get<Control>(N2Program.Get<Control>(grid, "property_grid_view"), "grid_textbox"), "textbox");
+                _app.Run(() =>
+                {
+                    Assert.Equal("Setpoint", grid.SelectedGridItem.Label.Trim());
+                    _post(box, 0x201, 1);
+                    _post(box, 0x202, 0);
+                    _post(box, 0x100, (int)Keys.End);
+                    foreach (char c in box.Text)
+                        _post(box, 0x102, '\b');
+                    _post(box, 0x102, '2');
+                    _post(box, 0x102, '2');
+                });
+                Assert.True(_app.WaitFor(() => (last = box.Text) == "22", 30), last);
+                _app.Run(() => _post(box, 0x100, (int)Keys.Return));
+                Assert.True(_app.WaitFor(() => setpoint.Value.SequenceEqual(N2BusModel.Float(71.6f)), 30), BitConverter.ToString(setpoint.Value));
+                Assert.True(_app.WaitFor(() => shown("Setpoint") == "Setpoint 22.0 °C", 30), last);
+                Assert.Empty(_app.Errors);
             }
             finally
             {
-                File.Delete(skc);
+                // The other tests explore the FX15 from its .prn.
+                _app.Run(() => { if (skin != null) skin.FindForm().Close(); device.DiscardProfile(); });
             }
+        }
+
+        /// <summary>The rows of the grid (its categories' entries).</summary>
+        private static GridItem[] _entries(PropertyGrid grid)
+        {
+            GridItem root = grid.SelectedGridItem;
+            while (root.Parent != null)
+                root = root.Parent;
+            return root.GridItems.Cast<GridItem>().SelectMany(c => c.GridItems.Cast<GridItem>()).ToArray();
+        }
+
+        /// <summary>A window message to the control, through the window system's queue as the mouse and keys send theirs.</summary>
+        private static void _post(Control control, int message, int wParam)
+        {
+            Type msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
+            typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.NonPublic | BindingFlags.Static, null,
+                new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null).Invoke(null, new object[] { control.Handle, Enum.ToObject(msg, message), (IntPtr)wParam, (IntPtr)(5 << 16 | 4) });
         }
 
         private static TreeNode[] _all(TreeNodeCollection nodes)

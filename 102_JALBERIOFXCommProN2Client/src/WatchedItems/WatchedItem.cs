@@ -53,8 +53,7 @@ namespace JALBERIO.FXCommProN2.Client.WatchedItems
         }
 
         /// <summary>
-        /// Keeps the value read from the device and raises ItemEvent with it; a value the item
-        /// cannot take raises ItemException.
+        /// Keeps the value read from the device; a value the item cannot take raises ItemException.
         /// </summary>
         public void UpdateValue(IValue value)
         {
@@ -66,10 +65,17 @@ namespace JALBERIO.FXCommProN2.Client.WatchedItems
             {
                 if (ItemException != null)
                     ItemException(this, new WatchedItemExceptionArgs(this, ex));
-                return;
             }
+        }
+
+        /// <summary>
+        /// The skin's read (Read) or write (Write, with the value) of the item, raised as ItemEvent for
+        /// the device to carry out; what the device answers comes back through UpdateValue.
+        /// </summary>
+        public void Request(SkinAction action, IValue value)
+        {
             if (ItemEvent != null)
-                ItemEvent(this, new WatchedItemActionAndValueEventArgs(_action, this, value));
+                ItemEvent(this, value == null ? new WatchedItemActionEventArgs(action, this) : new WatchedItemActionAndValueEventArgs(action, this, value));
         }
     }
 

@@ -34,10 +34,12 @@ namespace JALBERIO.FXCommProN2.Skin
     /// <summary>
     /// Graphic commissioning of a device: a window running the skin (.skc) on the device's explored
     /// profile. The skin reads and writes the profile's points, and the device hands these requests
-    /// to the client's queue. The window stays open until the user closes it or the plug-in is disposed.
+    /// to the client's queue; the skin's NoCache values are read again and shown every POLLING_INTERVAL.
+    /// The window stays open until the user closes it or the plug-in is disposed.
     /// </summary>
     public class SkinPlugIn : IDisposable
     {
+        private const int POLLING_INTERVAL = 1000;
         private Form _form;
         private SkinManager _skinManager;
 
@@ -48,6 +50,7 @@ namespace JALBERIO.FXCommProN2.Skin
             _skinManager.Unit = measureSystem == eMeasureSystem.SI ? MeasurementSystem.Primary : MeasurementSystem.Secondary;
             _skinManager.Provider = ((IN2Device)device).GetSkinDataProvider(measureSystem);
             _skinManager.SkinFile = skinFile;
+            _skinManager.PollingInterval = POLLING_INTERVAL;
 
             _form = new Form();
             _form.Text = ((IN2Device)device).Name + " - " + Path.GetFileName(skinFile);
@@ -56,7 +59,7 @@ namespace JALBERIO.FXCommProN2.Skin
             _form.Controls.Add(_skinManager);
             try
             {
-                _skinManager.StartTest();
+                _skinManager.Start();
             }
             catch (Exception ex)
             {
