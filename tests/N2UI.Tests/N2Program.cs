@@ -467,12 +467,17 @@ namespace N2UI.Tests
                 ListViewItem item = Items(view).FirstOrDefault(i => i.N2Device.N2Address == n2Address);
                 Control items = Get<Control>(list, "item_control");
                 System.Drawing.Point p = items.PointToClient(list.PointToScreen(item != null ? item.Bounds.Location : new System.Drawing.Point(list.ClientSize.Width - 10, list.ClientSize.Height - 10)));
-                Type msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
-                MethodInfo post = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.NonPublic | BindingFlags.Static, null,
-                    new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null);
                 foreach (int message in new[] { 0x201, 0x202 })
-                    post.Invoke(null, new object[] { items.Handle, Enum.ToObject(msg, message), (IntPtr)(message == 0x201 ? 1 : 0), (IntPtr)(((p.Y + 4) << 16) | (p.X + 4)) });
+                    Post(items, message, message == 0x201 ? 1 : 0, ((p.Y + 4) << 16) | (p.X + 4));
             });
+        }
+
+        /// <summary>A window message to the control, through the window system's queue as the mouse and keys send theirs.</summary>
+        public static void Post(Control control, int message, int wParam, int lParam)
+        {
+            Type msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
+            typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.NonPublic | BindingFlags.Static, null,
+                new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null).Invoke(null, new object[] { control.Handle, Enum.ToObject(msg, message), (IntPtr)wParam, (IntPtr)lParam });
         }
 
         public static Control Find(Control parent, string name)

@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Resources;
 using System.Windows.Forms;
 using JALBERIO.FXCommProN2.Client;
@@ -111,12 +110,10 @@ namespace N2UI.Tests
             return root.GridItems.Cast<GridItem>().SelectMany(c => c.GridItems.Cast<GridItem>()).ToArray();
         }
 
-        /// <summary>A window message to the control, through the window system's queue as the mouse and keys send theirs.</summary>
+        /// <summary>A window message to the control at its point (4, 5).</summary>
         private static void _post(Control control, int message, int wParam)
         {
-            Type msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
-            typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.NonPublic | BindingFlags.Static, null,
-                new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null).Invoke(null, new object[] { control.Handle, Enum.ToObject(msg, message), (IntPtr)wParam, (IntPtr)(5 << 16 | 4) });
+            N2Program.Post(control, message, wParam, 5 << 16 | 4);
         }
 
         private static TreeNode[] _all(TreeNodeCollection nodes)

@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Windows.Forms;
 using JALBERIO.FXCommProN2.UI;
 using Xunit;
@@ -34,9 +33,7 @@ namespace N2UI.Tests
                     TextBox box = N2Program.Get<TextBox>(N2Program.Get<object>(view, "item_control"), "edit_text_box");
                     box.Text = "AHU 1";
                     box.SelectionStart = 5;
-                    Type msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
-                    typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage", BindingFlags.NonPublic | BindingFlags.Static, null,
-                        new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null).Invoke(null, new object[] { box.Handle, Enum.ToObject(msg, 0x100), (IntPtr)(int)Keys.Return, IntPtr.Zero });
+                    N2Program.Post(box, 0x100, (int)Keys.Return, 0);
                 });
                 Assert.True(_app.WaitFor(() => _app.DeviceItems().First(i => i.N2Device.N2Address == "1").N2Device.Name != before, 20));
                 _app.AnswerFileDialog(file);

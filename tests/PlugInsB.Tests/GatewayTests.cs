@@ -75,15 +75,7 @@ namespace PlugInsB.Tests
             Assert.Equal(new[] { "ISPCTemp_STAT", "ISPCTemp_CV" }, manager.GwDevice.Points[0].Attributes.Select(a => a.ShortName));
             Assert.Equal("N2Open", saved.Attributes["Protocol"].Value);
 
-            string output = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
-            Timer user = PressOk();
-            Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "gateway", System.IO.Path.Combine(Host.DataPath, "Samples", "AHUSampleGateway.apd"), output + ".apd", output + ".xml" }));
-            user.Dispose();
-            Host.ThrowIfFailed();
-            XmlDocument gateways = new XmlDocument();
-            gateways.Load(output + ".xml");
-            System.IO.File.Delete(output + ".apd");
-            System.IO.File.Delete(output + ".xml");
+            XmlDocument gateways = GatewayVerb("AHUSampleGateway.apd", PressOk());
             frmGatewayPlugin form = new frmGatewayPlugin(gateways.SelectSingleNode("Gateways/Gateway[GwDev/@Name='VAV1']").OuterXml, "N2Open", "", "GwVAV1", Host.DataPath, "SI", "FX15", "V2_0");
             form.Show();
             Application.DoEvents();
@@ -100,8 +92,7 @@ namespace PlugInsB.Tests
         [Fact]
         public void GatewayVerbOpensTheWindowAndAPointTickedThereIsWritten()
         {
-            string output = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
-            Timer user = PressOk(form =>
+            XmlDocument gateways = GatewayVerb("GatewaySampleOld.apd", PressOk(form =>
             {
                 JALBERIOGrid grid = Host.Find<JALBERIOGrid>(form, "jalberioGridDev");
                 JALBERIOGridRow module = grid.Rows.Cast<JALBERIOGridRow>().Single(r => r.BoundItem is GatewayPoint && ((GatewayPoint)r.BoundItem).ShortName == "AI2");
@@ -115,17 +106,23 @@ namespace PlugInsB.Tests
                 Button ok = Host.Find<Button>(form, "btOk");
                 Assert.Same(ok, ok.Parent.GetChildAtPoint(new Point(ok.Left + ok.Width / 2, ok.Top + ok.Height / 2)));
                 Assert.True(form.ClientRectangle.Contains(form.RectangleToClient(ok.RectangleToScreen(ok.ClientRectangle))));
-            });
-            Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "gateway", System.IO.Path.Combine(Host.DataPath, "Samples", "GatewaySampleOld.apd"), output + ".apd", output + ".xml" }));
+            }));
+            XmlElement written = (XmlElement)gateways.SelectSingleNode("Gateways/GwDev[@Name='DX1']/GwPoints/GwPoint[@Name='AI2']/GwAtts/GwAtt[@Name='AI2_AI']");
+            Assert.Equal(new[] { "1", "1" }, new[] { written.GetAttribute("Selected"), written.GetAttribute("GwObjID") });
+        }
+
+        /// <summary>The host's gateway verb on the sample, its windows answered by the user given; the gateway XML written.</summary>
+        static XmlDocument GatewayVerb(string sample, Timer user)
+        {
+            string output = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName());
+            Assert.Equal(0, FxBuilderHost.Program.Main(new[] { "gateway", System.IO.Path.Combine(Host.DataPath, "Samples", sample), output + ".apd", output + ".xml" }));
             user.Dispose();
             Host.ThrowIfFailed();
-
             XmlDocument gateways = new XmlDocument();
             gateways.Load(output + ".xml");
             System.IO.File.Delete(output + ".apd");
             System.IO.File.Delete(output + ".xml");
-            XmlElement written = (XmlElement)gateways.SelectSingleNode("Gateways/GwDev[@Name='DX1']/GwPoints/GwPoint[@Name='AI2']/GwAtts/GwAtt[@Name='AI2_AI']");
-            Assert.Equal(new[] { "1", "1" }, new[] { written.GetAttribute("Selected"), written.GetAttribute("GwObjID") });
+            return gateways;
         }
 
         /// <summary>

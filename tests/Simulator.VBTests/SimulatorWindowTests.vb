@@ -174,19 +174,10 @@ Public Class SimulatorWindowTests
         setValue.RaiseClick()
     End Sub
 
-    ''' <summary>A click (left unless told) in the middle of this place of the control, by the mouse messages that bring it.</summary>
-    Private Shared Sub Click(ByVal control As Control, ByVal place As System.Drawing.Rectangle, Optional ByVal right As Boolean = False)
-        Dim at As New IntPtr((place.Y + place.Height \ 2) << 16 Or (place.X + place.Width \ 2))
-        For Each code As Integer In If(right, {&H200, &H204, &H205}, {&H200, &H201, &H202})
-            GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(control, _
-                New Object() {Message.Create(control.Handle, code, New IntPtr(If(code = &H200, 0, If(right, 2, 1))), at)})
-        Next
-    End Sub
-
     ' Clicks the item where the window shows it: its button on a tool bar, its line in the menu open.
     Private Shared Sub Click(ByVal item As BaseItem)
         Dim view As ToolStripItem = CType(GetType(BaseItem).GetField("m_View", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(item), ToolStripItem)
-        Click(view.Owner, view.Bounds)
+        Mouse.Click(view.Owner, view.Bounds)
     End Sub
 
     ' Right-clicks the node of the tree and clicks the item of the menu that opens.
@@ -195,7 +186,7 @@ Public Class SimulatorWindowTests
         tree.ExpandAll()
         Dim node As TreeNode = FindNode(tree.Nodes, Function(n) n.FullPath = path)
         node.EnsureVisible()
-        Click(tree, node.Bounds, True)
+        Mouse.Click(tree, node.Bounds, True)
         Click(Bars(frm).ContextMenus("cTreeMenu").SubItems(menuItem))
     End Sub
 
@@ -462,14 +453,14 @@ Public Class SimulatorWindowTests
         Answer(Of FrmSelectType)(Sub(dialog)
                                      CType(dialog.Controls.Find("cmbTypes", True)(0), ComboBox).SelectedItem = "AI_NTC10K"
                                      Dim ok As Control = dialog.Controls.Find("btnOk", True)(0)
-                                     Click(ok, ok.ClientRectangle)
+                                     Mouse.Click(ok, ok.ClientRectangle)
                                  End Sub)
         Choose(frm, "tvHardware", AI2, "bSetType")
         Answer(Of JALBERIO.Common.Types.UI.FrmNumeric)(Sub(dialog)
                                                           CType(dialog.Controls.Find("chkInvalid", True)(0), CheckBox).Checked = False
                                                           dialog.Controls.Find("txtValue", True)(0).Text = "18.5"
                                                           Dim ok As Control = dialog.Controls.Find("btnOK", True)(0)
-                                                          Click(ok, ok.ClientRectangle)
+                                                          Mouse.Click(ok, ok.ClientRectangle)
                                                       End Sub)
         Choose(frm, "tvHardware", AI2, "bSetValue")
         Click(Item(frm, "tlbSession", "bSave"))
@@ -481,7 +472,7 @@ Public Class SimulatorWindowTests
         Answer(Of FrmSelectType)(Sub(dialog)
                                      shown = dialog.Controls.Find("cmbTypes", True)(0).Text
                                      Dim cancel As Control = dialog.Controls.Find("btnCancel", True)(0)
-                                     Click(cancel, cancel.ClientRectangle)
+                                     Mouse.Click(cancel, cancel.ClientRectangle)
                                  End Sub)
         Choose(frm, "tvHardware", AI2, "bSetType")
         Dim watched As String() = ShownWatches(frm)

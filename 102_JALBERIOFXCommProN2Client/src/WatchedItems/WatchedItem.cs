@@ -7,7 +7,7 @@ namespace JALBERIO.FXCommProN2.Client.WatchedItems
 {
     /// <summary>
     /// Copy of a network item of the device profile, which keeps the value read from the device and
-    /// tells its listeners (the skin) when the value changes.
+    /// hands the skin's reads and writes of it to its listeners (ItemEvent).
     /// </summary>
     [Serializable]
     public class WatchedItem : NetworkItem
