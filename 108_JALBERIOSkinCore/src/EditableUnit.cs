@@ -603,9 +603,12 @@ namespace JALBERIO.Skin.Core
             {
                 try
                 {
+                    // Just to avoid grid refresh out of focus
+                    bool focus = mGrid.ContainsFocus;
                     // The refresh makes the grid re-read each property, and NoCache properties
-                    // read from the device; it puts the values read back in the grid's value box,
-                    // so it waits while a value is being typed there.
+                    // read from the device. ContainsFocus is captured, but nothing reads it.
+                    // The refresh puts the values read back in the grid's value box: it waits while
+                    // a value is being typed there.
                     if (!mTyping)
                         mGrid.Refresh();
 
