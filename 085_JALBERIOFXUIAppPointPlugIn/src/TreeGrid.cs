@@ -6,6 +6,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 	using JALBERIO.FX.Common;
 	using JALBERIO.FX.Profiles;
 	using JALBERIO.Common.Types;
+	using JALBERIO.Common.UoM;
 	using JALBERIO.UI.UserControls.TableDataGridView;
 
 	using BaseItem = JALBERIO.FX.Common.BaseItem;
@@ -396,6 +397,10 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 						return oSvr.TypeOverrideToString((NetworkItem)oNode.BoundItem);
 					if (oNode.BoundItem is DeviceItem)
 						return oSvr.TypeOverrideToString((DeviceItem)oNode.BoundItem);
+					return "";
+				case AppPointGridCells.Unit:
+					if (oNode.ItemDataType is INumericType)
+						return ((INumericType)oNode.ItemDataType).UnitsOfMeasures[(eMeasureSystem)oSvr.MeasureSystem].Unit.Label;
 					return "";
 				case AppPointGridCells.Permanent:
 					return oNode.IsPermanent() ? 1 : 0;

@@ -17,7 +17,7 @@ namespace PlugInsAppPoint.Tests
     {
         /// <summary>
         /// The host's apppoints verb on the sample with a new CP nciNew of type 105 or 81: the supervisor grid lists the
-        /// application's CPs; nciNew's Type cell shows its type's name, its type list the types' names and opens on its type,
+        /// application's CPs, nciSetpoint's unit °C; nciNew's Type cell shows its type's name, its type list the types' names and opens on its type,
         /// and the user picks 81 in it (its linked items' events and trends are looked up through its targets; the cell then
         /// shows lev_percent), ticks Permanent on the input nviSpaceTemp, types its value 22.5 and its new name, ticks the
         /// trend of nvoValvePos, then OK: the points come back with nciNew of type 81, the input permanent under its new
@@ -33,6 +33,7 @@ namespace PlugInsAppPoint.Tests
                 TreeGrid grid = Ready(form);
                 Assert.NotNull(Row(grid, "nciSetpoint"));
                 Assert.NotNull(Row(grid, "nciHvacMode"));
+                Assert.Equal("°C", Row(grid, "nciSetpoint").Cells[(int)AppPointGridCells.Unit].FormattedValue);
                 DataGridViewCell type = Row(grid, "nciNew").Cells[(int)AppPointGridCells.Type];
                 Assert.Equal("temp_p", type.FormattedValue);
                 Click(grid, type);
@@ -79,7 +80,7 @@ namespace PlugInsAppPoint.Tests
         }
 
         /// <summary>
-        /// The apppoints verb under US units: nciSetpoint's 21 °C shows as 69.8; 70 typed into its value is taken in the
+        /// The apppoints verb under US units: nciSetpoint's 21 °C shows as 69.8 °F; 70 typed into its value is taken in the
         /// unit shown, shows 70 and comes back 70.
         /// </summary>
         [Fact]
@@ -90,6 +91,7 @@ namespace PlugInsAppPoint.Tests
                 TreeGrid grid = Ready(form);
                 DataGridViewCell value = Row(grid, "nciSetpoint").Cells[(int)AppPointGridCells.Value];
                 Assert.Equal("69.8", value.FormattedValue);
+                Assert.Equal("°F", Row(grid, "nciSetpoint").Cells[(int)AppPointGridCells.Unit].FormattedValue);
                 TypeIn(grid, value, "70");
                 Assert.Equal("70", value.FormattedValue);
                 Host.Find<Button>(form, "btnOk").PerformClick();
