@@ -142,6 +142,9 @@ namespace JALBERIO.FX.UI.BACnet
 
         private void BACnetFrmMain_Load(object sender, EventArgs e)
         {
+            // Mono creates the form's binding context on the first list edit and rebinds both grids there,
+            // which ended that edit: it is created here.
+            this.BindingContext = new BindingContext();
             // The profile loads on Load rather than in the constructor, so the owner can assign
             // the delegates first.
             _UIBACnetProfileManager.LoadProfile();

@@ -163,7 +163,9 @@ namespace JALBERIO.FX.UI.BACnet
                 // confirming the same entry causes no refresh.
                 if (sValue != ((DataGridViewRow)oRow).Cells[1].Value.ToString())
                 {
-                    this.ShowProperties();
+                    // The rebuild ends the edit, and Mono then disposes the list: it runs once the list has handled
+                    // the key or click that picked the value.
+                    _grdBACnetProperties.BeginInvoke(new MethodInvoker(this.ShowProperties));
                 }
             }
         }

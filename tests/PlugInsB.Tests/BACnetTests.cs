@@ -20,7 +20,8 @@ namespace PlugInsB.Tests
         /// The host's bacnet verb on the sample: in the BACnet window the user, with the device's name being edited,
         /// fast-maps the hardware points (the window stays; the sample's AI gives an Analog Input on nvoSupplyTemp) and
         /// the events (the HeatingMode event gives an Event Enrollment and its Notification Class, each shown by a
-        /// click, the Multi-state Value EE_nciHvacMode by a mouse click), adds an Analog Value from the template's menu,
+        /// click, the Multi-state Value EE_nciHvacMode by a mouse click, its RelinquishDefault not open to a click; the
+        /// event's NotifyType list opened by a click, Event picked with the Down key), adds an Analog Value from its menu,
         /// links its Present Value to nviSpaceTemp, names it in the properties grid (a click, typed, Return; its row in
         /// the objects grid shows the name), finds its RelinquishDefault not open for typing, types its identifier
         /// 5 (a click on the cell, typed, Return), renames the Analog Input SupplyAI in the objects grid (a click on its
@@ -46,6 +47,17 @@ namespace PlugInsB.Tests
                 // A click on the event's Multi-state Value EE_nciHvacMode shows its properties.
                 Click(objects, objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.MSV).Cells[0], 0x201);
                 Assert.Contains(properties.Rows.Cast<JALBERIOGridRow>(), r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)eBACnetPropertyIdentifier.NumberOfStates);
+                Func<eBACnetPropertyIdentifier, DataGridViewCell> value = id => properties.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is FXBACnetProperty && ((FXBACnetProperty)r.BoundItem).BACnetPropertyIdentifier == (int)id).Cells[1];
+                // Its RelinquishDefault clicked: not open (synchronize gives it the point's value).
+                Click(properties, value(eBACnetPropertyIdentifier.RelinquishDefault), 0x201);
+                Assert.False(properties.InnerGrid.IsCurrentCellInEditMode);
+                // The event enrollment clicked, its NotifyType clicked: the list opens; Down picks Event, which it shows.
+                Click(objects, objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IFXBACnetObject && ((IFXBACnetObject)r.BoundItem).Type == eBACnetObjectTypes.EventEnrollment).Cells[0], 0x201);
+                Click(properties, value(eBACnetPropertyIdentifier.NotifyType), 0x201);
+                Control list = properties.InnerGrid.EditingControl;
+                WndProc.Invoke(list, new object[] { Message.Create(list.Handle, 0x100, (IntPtr)Keys.Down, IntPtr.Zero) });
+                System.Windows.Forms.Application.DoEvents();
+                Assert.Equal("Event", value(eBACnetPropertyIdentifier.NotifyType).Value);
 
                 // Right click on the Analog Value template, Add.
                 Func<JALBERIOGridRow> template = () => objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IBACnetObjTemplate && ((IBACnetObjTemplate)r.BoundItem).Type == eBACnetObjectTypes.AV);
@@ -111,6 +123,7 @@ namespace PlugInsB.Tests
             Assert.Equal("5", Select(xml, "BACnetProfile/Objs/Obj[@Id='2']/Props/Prop[@Id='75']/@Value"));
             Assert.Null(Select(xml, "BACnetProfile/Objs/Obj[@Id='2'][2]/@Id"));
             Assert.Equal("EE_nciHvacMode", Select(xml, "BACnetProfile/Objs/Obj[@Id='19']/Props/Prop[@Id='77']/@Value"));
+            Assert.Equal("1", Select(xml, "BACnetProfile/Objs/Obj[@Id='9']/Props/Prop[@Id='72']/@Value"));
             Assert.Contains("nvoSupplyTemp", File.ReadAllText(doc));
             Assert.Contains("nviSpaceTemp", File.ReadAllText(doc));
             Assert.Contains("RoomTempAV", File.ReadAllText(doc));
