@@ -106,6 +106,8 @@ namespace JALBERIO.FX.Profiles
         #region JALBERIO.FX simulation (the simulator window and its dispatcher)
         vbfx::JALBERIO.FX.FWContext vbfx::JALBERIO.FX.ISimulableItem.GetFWContext()
         {
+            if (ExportIndex < 0)
+                return null;
             return new vbfx::JALBERIO.FX.FWVariableDesc(System.Convert.ToUInt16(ExportIndex), 0, m_Direction, vbfx::JALBERIO.FX.eVarType.NV);
         }
 

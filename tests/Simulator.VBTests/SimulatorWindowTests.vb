@@ -508,4 +508,29 @@ Public Class SimulatorWindowTests
         Assert.Equal(New String() {"SupplyTempSensor.Value"}, shown)
     End Sub
 
+    <Fact>
+    Public Sub AProfileWatchRemovedBeforeTheFirstRunLeavesTheOtherWatchAndAfterNewTheApplicationRuns()
+        Dim frm As FrmMain = Open(Nothing)
+        For Each output As String In {"ValvePos", "SupplyTemp"}
+            Choose(frm, "tvProfile", "Profile\Volatile Outputs\" & output, "bAddWatch")
+        Next
+        Dim list As ListView = FindControl(Of ListView)(frm)
+        Mouse.Click(list, list.Items(0).Bounds, True)
+        Click(Bars(frm).ContextMenus("cWatchMenu").SubItems("bRemoveWatchItem"))
+        Click(Item(frm, "tlbSession", "bSave"))
+        Dim kept As String() = Watches(frm.SessionDoc)
+        ' New leaves the dispatcher the watches of the application before, never compiled.
+        Click(Item(frm, "tlbSession", "bNew"))
+        Click(Item(frm, "tlbProcessor", "bRun"))
+        Pump(Function() Item(frm, "stbMain", "lblSimTime").Text = "Simulation Time: 1.0")
+        Dim running As String = Item(frm, "stbMain", "lblSimTime").Text
+        Halt(frm)
+        Click(Item(frm, "tlbSession", "bSave"))
+        frm.Close()
+
+        Assert.Equal(New String() {"SupplyTemp D1\ROU\SupplyTemp"}, kept)
+        Assert.Equal("Simulation Time: 1.0", running)
+        Assert.Equal(New String() {"Default"}, Sheets(frm.SessionDoc))
+    End Sub
+
 End Class
