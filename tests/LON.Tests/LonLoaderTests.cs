@@ -323,8 +323,8 @@ namespace LON.Tests
             Assert.Equal(22.5, setpoint.Value.ToNumeric(), 2);
             Assert.Equal(new byte[] { 0x08, 0xCA }, BelraVexNetwork.Use(m => m.Find(NODE).Nvs.First(n => n.Name == "nviSetpoint").Value, false));
             Assert.Equal(1, setpoint.CPs.Count);
-            // D14: nviSwitch written whole (SW_ON), then its value field in the plug-in window: the Profile tab, nviSwitch
-            // opened by the Right key, a right click on its value, Edit... in the menu shown, 50 typed, OK
+            // D14: nviSwitch written whole (SW_ON), then its value field in the plug-in window: the Profile tab, nviSwitch and
+            // nviSetpoint opened and closed by mouse, a right click on nviSwitch's value, Edit... in the menu shown, 50 typed, OK
             ILonNV nviSwitch = profile.NVs.Cast<ILonNV>().First(nv => nv.Name == "nviSwitch");
             nviSwitch.Value = nviSwitch.VarType.createInstance(new byte[] { 0, 1 });
             Form plugInWindow = managed.plugIn.getMainForm();
@@ -336,14 +336,17 @@ namespace LON.Tests
             Click(tabs, profileTab);
             TreeNode node = null;
             Assert.True(Wait(() => nvis.Visible && (node = nvis.Nodes.Cast<TreeNode>().FirstOrDefault(n => n.Text == "nviSwitch")) != null, on: plugInWindow), "the Profile tab shows nviSwitch");
-            Click(nvis, node.Bounds);
-            // Mono's tree scrolls the rows below the opened node and waits for the X server's answer on the connection
-            // both windows' threads read: the loader's thread waits meanwhile, so it cannot take that answer first (hung)
-            m_App.Ui(() =>
+            // the + / - boxes left of the nodes' images clicked in turn, the loader's window thread running (Mono's tree scrolled
+            // the rows below a node opened or closed and waited for the X server's answer, which that thread took now and then)
+            for (int i = 0; i < 21; i++)
             {
-                Post(nvis, 0x100, (int)Keys.Right, Point.Empty);
-                Assert.True(Wait(() => node.IsExpanded, on: plugInWindow), "nviSwitch opens");
-            });
+                TreeNode toggled = i % 2 == 0 ? node : nvis.Nodes[0];
+                bool open = toggled.IsExpanded;
+                Rectangle text = toggled.Bounds;
+                Click(nvis, new Rectangle(text.X - nvis.Indent - nvis.ImageList.ImageSize.Width, text.Y, 10, text.Height));
+                Assert.True(Wait(() => toggled.IsExpanded != open, on: plugInWindow), "a click on its box opens or closes " + toggled.Text);
+                plugInWindow.Invoke(new Action(() => { })); // the tree laid out again once the click is handled
+            }
             Click(nvis, node.Nodes[0].Bounds, true);
             Control shown = null;
             Assert.True(Wait(() => (shown = (Control)Field(nvis.ContextMenu, "Wnd")) != null && shown.Visible, on: plugInWindow), "the menu is shown");

@@ -134,6 +134,11 @@ namespace JALBERIO.PlugIns.LON.Common
             nviTreeView.AfterSelect += new TreeViewEventHandler(nviTreeView_AfterSelect);
             nciTreeView.AfterSelect += new TreeViewEventHandler(nciTreeView_AfterSelect);
             cpTreeView.AfterSelect += new TreeViewEventHandler(cpTreeView_AfterSelect);
+            foreach (TreeView tree in new TreeView[] { nvoTreeView, nviTreeView, nciTreeView, cpTreeView })
+            {
+                tree.BeforeExpand += new TreeViewCancelEventHandler(treeView_BeforeToggle);
+                tree.BeforeCollapse += new TreeViewCancelEventHandler(treeView_BeforeToggle);
+            }
 
             _createContextMenus();
 
@@ -1181,6 +1186,18 @@ namespace JALBERIO.PlugIns.LON.Common
                 TreeNode node = tree.GetNodeAt(e.X, e.Y);
                 if (node != null) tree.SelectedNode = node;
             }
+        }
+        /// <summary>
+        /// A node about to open or close: Mono scrolls the rows below it and waits for the X server's answer on the connection
+        /// that the loader's window thread reads too, which took it now and then (both windows hung). The tree's drawing is
+        /// held until the click or key that opens or closes the node is handled (Mono scrolls after AfterExpand and
+        /// AfterCollapse), then the tree is laid out and drawn again in place.
+        /// </summary>
+        private void treeView_BeforeToggle(object sender, TreeViewCancelEventArgs e)
+        {
+            TreeView tree = (TreeView)sender;
+            tree.BeginUpdate();
+            tree.BeginInvoke(new MethodInvoker(tree.EndUpdate));
         }
         private void nviTreeView_AfterSelect(object sender, TreeViewEventArgs e)
         {
