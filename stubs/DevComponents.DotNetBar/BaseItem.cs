@@ -69,16 +69,18 @@ namespace DevComponents.DotNetBar
 
         public object Tag { get; set; }
 
+        /// <summary>Shared by the items of this name in the manager (a menu entry and its tool bar button).</summary>
         public bool Enabled
         {
             get { return m_Enabled; }
-            set { m_Enabled = value; UpdateView(); }
+            set { foreach (BaseItem item in Namesakes()) { item.m_Enabled = value; item.UpdateView(); } }
         }
 
+        /// <summary>Shared as Enabled is.</summary>
         public bool Visible
         {
             get { return m_Visible; }
-            set { m_Visible = value; UpdateView(); }
+            set { foreach (BaseItem item in Namesakes()) { item.m_Visible = value; item.UpdateView(); } }
         }
 
         public bool BeginGroup
@@ -178,6 +180,27 @@ namespace DevComponents.DotNetBar
                 if (found != null) return found;
             }
             return null;
+        }
+
+        /// <summary>This item and the other items of its name on the bars and context menus of its manager.</summary>
+        private List<BaseItem> Namesakes()
+        {
+            List<BaseItem> items = new List<BaseItem>();
+            items.Add(this);
+            IItemHost host = Host;
+            if (host == null || host.Manager == null || m_Name.Length == 0) return items;
+            foreach (Bar bar in host.Manager.Bars) AddNamesakes(bar.Items, items);
+            AddNamesakes(host.Manager.ContextMenus, items);
+            return items;
+        }
+
+        private void AddNamesakes(SubItemsCollection list, List<BaseItem> items)
+        {
+            foreach (BaseItem item in list)
+            {
+                if (item.m_Name == m_Name && item != this) items.Add(item);
+                AddNamesakes(item.SubItems, items);
+            }
         }
 
         /// <summary>Tells the holder of the item that what it shows has changed.</summary>

@@ -533,4 +533,36 @@ Public Class SimulatorWindowTests
         Assert.Equal(New String() {"Default"}, Sheets(frm.SessionDoc))
     End Sub
 
+    ' Opens the menu of the menu bar by mouse and reads the entries it shows, " (greyed)" after each one greyed out.
+    Private Shared Function Shown(ByVal frm As FrmMain, ByVal menu As String) As String()
+        Dim header As BaseItem = Item(frm, "brMainMenu", menu)
+        Click(header)
+        Dim view As ToolStripMenuItem = CType(GetType(BaseItem).GetField("m_View", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(header), ToolStripMenuItem)
+        Dim entries As String() = (From entry In view.DropDownItems.Cast(Of ToolStripItem)() Where entry.Visible AndAlso Not TypeOf entry Is ToolStripSeparator
+                                   Select entry.Text.Replace("&", "") & If(entry.Enabled, "", " (greyed)")).ToArray()
+        Click(header)
+        Return entries
+    End Function
+
+    <Fact>
+    Public Sub TheSessionAndProcessorMenusOfferWhatTheToolBarsOfferBeforeDuringAndAfterARun()
+        Dim frm As FrmMain = Open(Nothing)
+        Dim before As String()() = {Shown(frm, "bSessionMenu"), Shown(frm, "bProcessorMenu")}
+        Click(Item(frm, "brMainMenu", "bProcessorMenu"))
+        Click(Item(frm, "brMainMenu", "bProcessorMenu").SubItems("bRun"))
+        Pump(Function() Item(frm, "stbMain", "lblSimTime").Text = "Simulation Time: 1.0")
+        Dim running As String()() = {Shown(frm, "bSessionMenu"), Shown(frm, "bProcessorMenu")}
+        Click(Item(frm, "brMainMenu", "bProcessorMenu"))
+        Click(Item(frm, "brMainMenu", "bProcessorMenu").SubItems("bStop"))
+        Pump(Function() False)
+        Dim after As String()() = {Shown(frm, "bSessionMenu"), Shown(frm, "bProcessorMenu")}
+        frm.Close()
+
+        Assert.Equal(New String() {"New", "Save", "Exit"}, before(0))
+        Assert.Equal(New String() {"Run", "Stop (greyed)", "Step"}, before(1))
+        Assert.Equal(New String() {"New (greyed)", "Save (greyed)", "Exit"}, running(0))
+        Assert.Equal(New String() {"Run (greyed)", "Stop", "Step (greyed)"}, running(1))
+        Assert.Equal(before, after)
+    End Sub
+
 End Class
