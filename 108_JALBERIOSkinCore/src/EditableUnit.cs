@@ -635,10 +635,12 @@ namespace JALBERIO.Skin.Core
 
         /// <summary>
         /// A key typed in the control or its children (the grid's value box) marks a value being typed.
+        /// Return and Escape end it: the value box handles them itself, and raises only PreviewKeyDown for them.
         /// </summary>
         private void ListenToTyping(Control control)
         {
             control.KeyPress += delegate(object sender, KeyPressEventArgs e) { mTyping = e.KeyChar != '\r' && e.KeyChar != (char)Keys.Escape; };
+            control.PreviewKeyDown += delegate(object sender, PreviewKeyDownEventArgs e) { if (e.KeyCode == Keys.Return || e.KeyCode == Keys.Escape) mTyping = false; };
             foreach (Control child in control.Controls)
                 ListenToTyping(child);
         }

@@ -37,8 +37,8 @@ namespace N2UI.Tests
         /// <summary>
         /// Graphic commissioning of the FX15 explored from the N2 sample, with the sample's skin
         /// (Data/Samples/AHUSampleN2.skc): a wrong skin file is reported; the skin shows the device's
-        /// values (21 and 16 °F) in °C, follows a value changed on the device, and a setpoint typed in
-        /// it is written to the device.
+        /// values (21 and 16 °F) in °C, follows a value changed on the device, follows it again after a
+        /// digit typed over the setpoint and Escape, and a setpoint typed in it is written to the device.
         /// </summary>
         [Fact]
         public void GraphicCommissioningRunsTheSkinOnTheExploredDevice()
@@ -75,8 +75,18 @@ namespace N2UI.Tests
                 supply.Value = N2BusModel.Float(50f);
                 Assert.True(_app.WaitFor(() => shown("Supply temperature") == "Supply temperature 10.0 °C", 30), last);
 
-                // The setpoint's value box clicked, its text deleted, 22 typed, Return: by their mouse and key messages.
+                // The setpoint's value box clicked, 2 typed, Escape: by the mouse and keys through X. The old value
+                // is back and the skin follows the device again (68 °F set on the stand-in).
                 TextBox box = N2Program.Get<TextBox>(N2Program.Get<Control>(N2Program.Get<Control>(grid, "property_grid_view"), "grid_textbox"), "textbox");
+                System.Drawing.Point at = System.Drawing.Point.Empty;
+                _app.Run(() => at = box.PointToScreen(new System.Drawing.Point(4, 5)));
+                _xdotool("mousemove " + at.X + " " + at.Y + " click 1 key End type 2");
+                Assert.True(_app.WaitFor(() => (last = box.Text).EndsWith("2"), 30), last);
+                _xdotool("key Escape");
+                setpoint.Value = N2BusModel.Float(68f);
+                Assert.True(_app.WaitFor(() => (last = shown("Setpoint") + " | " + box.Text) == "Setpoint 20.0 °C | 20.0 °C", 10), last);
+
+                // The setpoint's value box clicked, its text deleted, 22 typed, Return: by their mouse and key messages.
                 _app.Run(() =>
                 {
                     Assert.Equal("Setpoint", grid.SelectedGridItem.Label.Trim());
@@ -108,6 +118,13 @@ namespace N2UI.Tests
             while (root.Parent != null)
                 root = root.Parent;
             return root.GridItems.Cast<GridItem>().SelectMany(c => c.GridItems.Cast<GridItem>()).ToArray();
+        }
+
+        /// <summary>Mouse and keys through the X server (the tests run under Xvfb), by xdotool.</summary>
+        private static void _xdotool(string args)
+        {
+            using (System.Diagnostics.Process x = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("xdotool", args) { UseShellExecute = false }))
+                x.WaitForExit();
         }
 
         /// <summary>A window message to the control at its point (4, 5).</summary>
