@@ -21,7 +21,8 @@ namespace PlugInsB.Tests
         /// fast-maps the hardware points (the window stays; the sample's AI gives an Analog Input on nvoSupplyTemp) and
         /// the events (the HeatingMode event gives an Event Enrollment and its Notification Class, each shown by a
         /// click, the Multi-state Value EE_nciHvacMode by a mouse click, its RelinquishDefault not open to a click; the
-        /// event's NotifyType list opened by a click, Event picked with the Down key), adds an Analog Value from its menu,
+        /// event's NotifyType list opened by a click, Event picked with the Down key; then, by the mouse and keys through X,
+        /// the list clicked open and Alarm picked with Up, clicked open again and Event picked with Down), adds an Analog Value from its menu,
         /// links its Present Value to nviSpaceTemp, names it in the properties grid (a click, typed, Return; its row in
         /// the objects grid shows the name), finds its RelinquishDefault not open for typing, types its identifier
         /// 5 (a click on the cell, typed, Return), renames the Analog Input SupplyAI in the objects grid (a click on its
@@ -58,6 +59,14 @@ namespace PlugInsB.Tests
                 WndProc.Invoke(list, new object[] { Message.Create(list.Handle, 0x100, (IntPtr)Keys.Down, IntPtr.Zero) });
                 System.Windows.Forms.Application.DoEvents();
                 Assert.Equal("Event", value(eBACnetPropertyIdentifier.NotifyType).Value);
+                // Through X: the list clicked open, Up picks Alarm; clicked open again, Down picks Event (each shown once the rows are rebuilt).
+                foreach (string pick in new[] { "Up Alarm", "Down Event" })
+                {
+                    DataGridViewCell notifyType = value(eBACnetPropertyIdentifier.NotifyType);
+                    System.Drawing.Point at = properties.InnerGrid.PointToScreen(properties.InnerGrid.GetCellDisplayRectangle(notifyType.ColumnIndex, notifyType.RowIndex, false).Location);
+                    Assert.True(X("mousemove " + (at.X + 20) + " " + (at.Y + 5) + " click 1", () => properties.InnerGrid.EditingControl is ComboBox && ((ComboBox)properties.InnerGrid.EditingControl).DroppedDown), pick);
+                    Assert.True(X("key " + pick.Split(' ')[0], () => value(eBACnetPropertyIdentifier.NotifyType) != notifyType && (string)value(eBACnetPropertyIdentifier.NotifyType).Value == pick.Split(' ')[1]), pick);
+                }
 
                 // Right click on the Analog Value template, Add.
                 Func<JALBERIOGridRow> template = () => objects.Rows.Cast<JALBERIOGridRow>().First(r => r.BoundItem is IBACnetObjTemplate && ((IBACnetObjTemplate)r.BoundItem).Type == eBACnetObjectTypes.AV);
@@ -147,6 +156,18 @@ namespace PlugInsB.Tests
             ToolStripItem click = (ToolStripItem)view.GetValue(menuItem);
             Assert.True(click.Enabled && click.Available, item);
             click.PerformClick();
+        }
+
+        /// <summary>
+        /// The user's mouse or keys through X (xdotool with these arguments), then the window's messages handled until
+        /// done holds, 5 seconds at most.
+        /// </summary>
+        static bool X(string xdotool, Func<bool> done)
+        {
+            System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("xdotool", xdotool) { UseShellExecute = false }).WaitForExit();
+            for (DateTime start = DateTime.Now; !done() && DateTime.Now - start < TimeSpan.FromSeconds(5); System.Threading.Thread.Sleep(20))
+                System.Windows.Forms.Application.DoEvents();
+            return done();
         }
 
         static readonly MethodInfo WndProc = typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance);

@@ -290,9 +290,12 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
         {
             this.m_oRootJALBERIOGridRows.Clear();
             // Mono's Rows.Clear keeps the current cell, and its edit, on the rows it removes: the edit is dropped
-            // and the cell left first.
+            // and the cell left first. Mono leaves no control with the keyboard focus that the editor had, as .NET
+            // gives it to the grid, and a click does not give it back: the grid takes it.
+            bool v_bFocused = this.DataGrid.ContainsFocus;
             this.DataGrid.CancelEdit();
             this.DataGrid.CurrentCell = null;
+            if (v_bFocused) this.DataGrid.Focus();
             this.DataGrid.Rows.Clear();
         }
 
