@@ -1073,6 +1073,7 @@ Public Class NewUIWatchManager
 
                     UpdateWatch(si, eSimulDir.Input)
                 End If
+                CType(editor, Form).Dispose()
             Else
                 Dim item As JALBERIO.FX.ISimulableItem = pGetSimulableItem(moListItem)
 
@@ -1091,6 +1092,7 @@ Public Class NewUIWatchManager
 
                             UpdateWatch(item, eSimulDir.Input)
                         End If
+                        CType(editor, Form).Dispose()
                     End If
                 End If
 

@@ -1683,6 +1683,7 @@ Partial Public Class FrmMain : Inherits Form
             moItemValuesManager.ChangeItemValue(item)
 
         End If
+        CType(uft, Form).Dispose()
 
         ' This is set even when the editor is cancelled.
         moSession.NeedSave = True

@@ -533,4 +533,48 @@ Public Class SimulatorWindowTests
         Assert.Equal(New String() {"Default"}, Sheets(frm.SessionDoc))
     End Sub
 
+    <Fact>
+    Public Sub AValueOutOfRangeIsRefusedAndTheValueTakenThenRunsAndNewLeaveTheWindowUp()
+        Dim frm As FrmMain = Open(Nothing)
+        Dim refused As String = Nothing
+        Answer(Of JALBERIO.Common.Types.UI.FrmNumeric)(Sub(dialog)
+                                                          Dim ok As Control = dialog.Controls.Find("btnOK", True)(0)
+                                                          Dim invalid As Control = dialog.Controls.Find("chkInvalid", True)(0)
+                                                          Mouse.Click(invalid, invalid.ClientRectangle)
+                                                          dialog.Controls.Find("txtValue", True)(0).Text = "400"
+                                                          ' The warning that OK brings, owned by the editor: its OK clicked.
+                                                          Dim timer As New System.Windows.Forms.Timer()
+                                                          timer.Interval = 50
+                                                          AddHandler timer.Tick, Sub()
+                                                                                     Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.Owner Is dialog)
+                                                                                     If box Is Nothing Then Return
+                                                                                     timer.Stop()
+                                                                                     Dim shut As Button = box.Controls.OfType(Of Button)().First()
+                                                                                     Mouse.Click(shut, shut.ClientRectangle)
+                                                                                 End Sub
+                                                          timer.Start()
+                                                          Mouse.Click(ok, ok.ClientRectangle)
+                                                          refused = dialog.Controls.Find("txtValue", True)(0).Text
+                                                          dialog.Controls.Find("txtValue", True)(0).Text = "22"
+                                                          Mouse.Click(ok, ok.ClientRectangle)
+                                                      End Sub)
+        Choose(frm, "tvProfile", "Profile\Volatile Inputs\Setpoint", "bSetValue")
+        Dim shown As String = FindControl(Of ListView)(frm).Items(0).SubItems(1).Text
+        For i As Integer = 1 To 5
+            Click(Item(frm, "tlbProcessor", "bRun"))
+            Pump(Function() Item(frm, "stbMain", "lblSimTime").Text = "Simulation Time: 1.0")
+            Halt(frm)
+            Click(Item(frm, "tlbSession", "bSave"))
+            Click(Item(frm, "tlbSession", "bNew"))
+            ' What the window no longer holds is finalized now, as Mono's finalizer thread does a little later.
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
+        Next
+        Click(Item(frm, "tlbSession", "bSave"))
+        frm.Close()
+
+        Assert.Equal(New String() {"327.66", "22"}, {refused, shown})
+        Assert.Equal(New String() {"Default"}, Sheets(frm.SessionDoc))
+    End Sub
+
 End Class
