@@ -209,8 +209,8 @@ namespace JALBERIO.Skin.Core
 		{
 			try
 			{
-				// The loop does not sleep between passes; each item's own interval decides whether
-				// Update fetches anything.
+				// The loop sleeps the shortest interval of its items between passes; each item's own
+				// interval decides whether Update fetches anything.
 				while( !mCancel )
 				{
 					if( mSemaphore.WaitOne( WAIT_TIME, false ) )
@@ -231,6 +231,7 @@ namespace JALBERIO.Skin.Core
 							}
 						}
 					}
+					Thread.Sleep( mMinExpireTime );
 				}
 				mIsRunning = false;
 			}

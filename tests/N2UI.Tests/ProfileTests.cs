@@ -37,8 +37,9 @@ namespace N2UI.Tests
         /// <summary>
         /// Graphic commissioning of the FX15 explored from the N2 sample, with the sample's skin
         /// (Data/Samples/AHUSampleN2.skc): a wrong skin file is reported; the skin shows the device's
-        /// values (21 and 16 °F) in °C, follows a value changed on the device, and a setpoint typed in
-        /// it is written to the device.
+        /// values (21 and 16 °F) in °C, left open asks the device for its points every second (its polling
+        /// interval) with the process near idle, follows a value changed on the device within seconds, and
+        /// a setpoint typed in it is written to the device.
         /// </summary>
         [Fact]
         public void GraphicCommissioningRunsTheSkinOnTheExploredDevice()
@@ -72,8 +73,21 @@ namespace N2UI.Tests
                 };
                 Assert.True(_app.WaitFor(() => shown("Setpoint") == "Setpoint -6.1 °C" && shown("Supply temperature") == "Supply temperature -8.9 °C", 30), last);
 
+                // Six seconds with nothing typed: about six reads of each of the skin's points, and under a quarter
+                // of that time in CPU (the skin's value cache went over its values without a pause: a core busy).
+                int before;
+                lock (_app.Bus.Model)
+                    before = _app.Bus.Model.Requests.Count;
+                TimeSpan cpu = System.Diagnostics.Process.GetCurrentProcess().TotalProcessorTime;
+                System.Threading.Thread.Sleep(6000);
+                double used = (System.Diagnostics.Process.GetCurrentProcess().TotalProcessorTime - cpu).TotalSeconds;
+                lock (_app.Bus.Model)
+                    foreach (string read in new[] { ">011501", ">011503", ">011600" })
+                        Assert.InRange(_app.Bus.Model.Requests.Skip(before).Count(r => r.StartsWith(read)), 4, 8);
+                Assert.True(used < 1.5, used + " s of CPU in 6 s");
+
                 supply.Value = N2BusModel.Float(50f);
-                Assert.True(_app.WaitFor(() => shown("Supply temperature") == "Supply temperature 10.0 °C", 30), last);
+                Assert.True(_app.WaitFor(() => shown("Supply temperature") == "Supply temperature 10.0 °C", 5), last);
 
                 // The setpoint's value box clicked, its text deleted, 22 typed, Return: by their mouse and key messages.
                 TextBox box = N2Program.Get<TextBox>(N2Program.Get<Control>(N2Program.Get<Control>(grid, "property_grid_view"), "grid_textbox"), "textbox");
