@@ -55,13 +55,13 @@ Public Class SimulatorWindowTests
         Return frm
     End Function
 
-    ''' <summary>Answers the next dialog of type T as the user would.</summary>
-    Private Shared Sub Answer(Of T As Form)(ByVal action As Action(Of T))
+    ''' <summary>Answers the next dialog of type T (one that matches, where a match is given) as the user would.</summary>
+    Private Shared Sub Answer(Of T As Form)(ByVal action As Action(Of T), Optional ByVal match As Func(Of T, Boolean) = Nothing)
         Dim timer As New System.Windows.Forms.Timer()
         timer.Interval = 50
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms
-                                       If TypeOf f Is T AndAlso f.Visible Then
+                                       If TypeOf f Is T AndAlso f.Visible AndAlso (match Is Nothing OrElse match(CType(f, T))) Then
                                            timer.Stop()
                                            action(CType(f, T))
                                            Return
@@ -575,16 +575,10 @@ Public Class SimulatorWindowTests
                                                           Mouse.Click(invalid, invalid.ClientRectangle)
                                                           dialog.Controls.Find("txtValue", True)(0).Text = "400"
                                                           ' The warning that OK brings, owned by the editor: its OK clicked.
-                                                          Dim timer As New System.Windows.Forms.Timer()
-                                                          timer.Interval = 50
-                                                          AddHandler timer.Tick, Sub()
-                                                                                     Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.Owner Is dialog)
-                                                                                     If box Is Nothing Then Return
-                                                                                     timer.Stop()
-                                                                                     Dim shut As Button = box.Controls.OfType(Of Button)().First()
-                                                                                     Mouse.Click(shut, shut.ClientRectangle)
-                                                                                 End Sub
-                                                          timer.Start()
+                                                          Answer(Of Form)(Sub(box)
+                                                                              Dim shut As Button = box.Controls.OfType(Of Button)().First()
+                                                                              Mouse.Click(shut, shut.ClientRectangle)
+                                                                          End Sub, Function(box) box.Owner Is dialog)
                                                           Mouse.Click(ok, ok.ClientRectangle)
                                                           refused = dialog.Controls.Find("txtValue", True)(0).Text
                                                           dialog.Controls.Find("txtValue", True)(0).Text = "22"
