@@ -82,7 +82,7 @@ namespace JALBERIO.Skin.Core
         // The custom property descriptors built for the grid.
         private PropertyDescriptor[] mNewProps;
 
-        // A value is being typed in the grid: set by a key typed there, cleared by Return or Escape,
+        // A value is being typed in the grid's value box: set by a key typed there, cleared by Return or Escape,
         // by its write or by another row selected.
         private bool mTyping;
         #endregion
@@ -634,12 +634,12 @@ namespace JALBERIO.Skin.Core
         }
 
         /// <summary>
-        /// A key typed in the control or its children (the grid's value box) marks a value being typed.
+        /// A key typed in the grid's value box (a text box among the control's children) marks a value being typed.
         /// Return and Escape end it: the value box handles them itself, and raises only PreviewKeyDown for them.
         /// </summary>
         private void ListenToTyping(Control control)
         {
-            control.KeyPress += delegate(object sender, KeyPressEventArgs e) { mTyping = e.KeyChar != '\r' && e.KeyChar != (char)Keys.Escape; };
+            control.KeyPress += delegate(object sender, KeyPressEventArgs e) { mTyping = sender is TextBox && e.KeyChar != '\r' && e.KeyChar != (char)Keys.Escape; };
             control.PreviewKeyDown += delegate(object sender, PreviewKeyDownEventArgs e) { if (e.KeyCode == Keys.Return || e.KeyCode == Keys.Escape) mTyping = false; };
             foreach (Control child in control.Controls)
                 ListenToTyping(child);

@@ -39,7 +39,8 @@ namespace N2UI.Tests
         /// (Data/Samples/AHUSampleN2.skc): a wrong skin file is reported; the skin shows the device's
         /// values (21 and 16 °F) in °C, left open asks the device for its points every second (its polling
         /// interval) with the process near idle, follows a value changed on the device within seconds, follows it
-        /// again after a digit typed over the setpoint and Escape, and a setpoint typed in it is written to the device.
+        /// again after a digit typed over the setpoint, Escape and a digit typed on the grid, and a setpoint typed
+        /// in it is written to the device.
         /// </summary>
         [Fact]
         public void GraphicCommissioningRunsTheSkinOnTheExploredDevice()
@@ -89,14 +90,15 @@ namespace N2UI.Tests
                 supply.Value = N2BusModel.Float(50f);
                 Assert.True(_app.WaitFor(() => shown("Supply temperature") == "Supply temperature 10.0 °C", 5), last);
 
-                // The setpoint's value box clicked, 2 typed, Escape: by the mouse and keys through X. The old value
-                // is back and the skin follows the device again (68 °F set on the stand-in).
+                // The setpoint's value box clicked, 2 typed, Escape, then 5 typed on the grid itself (no value box open):
+                // by the mouse and keys through X. The old value is back and the skin follows the device again (68 °F
+                // set on the stand-in).
                 TextBox box = N2Program.Get<TextBox>(N2Program.Get<Control>(N2Program.Get<Control>(grid, "property_grid_view"), "grid_textbox"), "textbox");
                 System.Drawing.Point at = System.Drawing.Point.Empty;
                 _app.Run(() => at = box.PointToScreen(new System.Drawing.Point(4, 5)));
                 _xdotool("mousemove " + at.X + " " + at.Y + " click 1 key End type 2");
                 Assert.True(_app.WaitFor(() => (last = box.Text).EndsWith("2"), 30), last);
-                _xdotool("key Escape");
+                _xdotool("key Escape type 5");
                 setpoint.Value = N2BusModel.Float(68f);
                 Assert.True(_app.WaitFor(() => (last = shown("Setpoint") + " | " + box.Text) == "Setpoint 20.0 °C | 20.0 °C", 10), last);
 
