@@ -71,6 +71,13 @@ Public Class SimulatorWindowTests
         timer.Start()
     End Sub
 
+    ''' <summary>Types over the text of the box (selected) as the user does: the pointer on it, the keys through X.</summary>
+    Private Shared Sub Type(ByVal box As Control, ByVal text As String)
+        Dim at As Drawing.Point = box.PointToScreen(New Drawing.Point(4, 5))
+        Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("xdotool", "mousemove " & at.X & " " & at.Y & " type " & text) With {.UseShellExecute = False}).WaitForExit()
+        Pump(Function() box.Text = text)
+    End Sub
+
     Private Shared Function Control(Of T)(ByVal frm As FrmMain, ByVal name As String) As T
         Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm, Nothing), T)
     End Function
@@ -191,8 +198,9 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
-    Public Sub LaunchSimulatorShowsTheApplicationAndReturnsTheSessionSaved()
+    Public Sub LaunchSimulatorShowsTheApplicationAndItsAboutBoxByMenuAndF1AndReturnsTheSessionSaved()
         Dim session As String = ""
+        Dim about As New List(Of String)
         Dim timer As New System.Windows.Forms.Timer()
         timer.Interval = 100
         AddHandler timer.Tick, Sub()
@@ -200,6 +208,19 @@ Public Class SimulatorWindowTests
                                        Dim frm As FrmMain = TryCast(f, FrmMain)
                                        If frm IsNot Nothing AndAlso Item(frm, "tlbProcessor", "bRun").Enabled Then
                                            timer.Stop()
+                                           ' Help > About... by mouse, then F1 as Windows brings it (WM_HELP; Mono's X11 driver sends
+                                           ' none for the key): each About box read and its OK clicked.
+                                           For Each help As Action In {Sub()
+                                                                          Click(Item(frm, "brMainMenu", "bHelp"))
+                                                                          Click(Item(frm, "brMainMenu", "bHelp").SubItems("bAbout"))
+                                                                      End Sub,
+                                                                      Sub() GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm, New Object() {Message.Create(frm.Handle, &H53, IntPtr.Zero, IntPtr.Zero)})}
+                                               Answer(Of FrmAbout)(Sub(box)
+                                                                       about.Add(box.Controls("lblTitle").Text & ", " & box.Controls("lblVersion").Text)
+                                                                       Mouse.Click(box.Controls("btnOK"), box.Controls("btnOK").ClientRectangle)
+                                                                   End Sub)
+                                               help()
+                                           Next
                                            Item(frm, "tlbSession", "bSave").RaiseClick()
                                            Item(frm, "brMainMenu", "bSessionMenu").SubItems("bExit").RaiseClick()
                                            Return
@@ -214,6 +235,7 @@ Public Class SimulatorWindowTests
         doc.LoadXml(session)
         Assert.Equal(1, Sheets(doc).Length)
         Assert.Equal("US", doc.SelectSingleNode("/Session/UnitSystem").InnerText)
+        Assert.Equal(New String() {"SimulatorPlugin, Version: Beta 0.0.0", "SimulatorPlugin, Version: Beta 0.0.0"}, about.ToArray())
     End Sub
 
     <Fact>
@@ -569,11 +591,15 @@ Public Class SimulatorWindowTests
     Public Sub AValueOutOfRangeIsRefusedAndTheValueTakenThenRunsAndNewLeaveTheWindowUp()
         Dim frm As FrmMain = Open(Nothing)
         Dim refused As String = Nothing
+        Dim window As Thread = Thread.CurrentThread, laidOutElsewhere As Boolean = False
         Answer(Of JALBERIO.Common.Types.UI.FrmNumeric)(Sub(dialog)
+                                                          ' Once gone, the editor is laid out again only where its warning box, disposed on the
+                                                          ' finalizer thread, leaves it: there with its fonts finalized (GDI+ InvalidParameter, host ended).
+                                                          AddHandler dialog.Layout, Sub() laidOutElsewhere = laidOutElsewhere OrElse Thread.CurrentThread IsNot window
                                                           Dim ok As Control = dialog.Controls.Find("btnOK", True)(0)
                                                           Dim invalid As Control = dialog.Controls.Find("chkInvalid", True)(0)
                                                           Mouse.Click(invalid, invalid.ClientRectangle)
-                                                          dialog.Controls.Find("txtValue", True)(0).Text = "400"
+                                                          Type(dialog.Controls.Find("txtValue", True)(0), "400")
                                                           ' The warning that OK brings, owned by the editor: its OK clicked.
                                                           Answer(Of Form)(Sub(box)
                                                                               Dim shut As Button = box.Controls.OfType(Of Button)().First()
@@ -581,7 +607,7 @@ Public Class SimulatorWindowTests
                                                                           End Sub, Function(box) box.Owner Is dialog)
                                                           Mouse.Click(ok, ok.ClientRectangle)
                                                           refused = dialog.Controls.Find("txtValue", True)(0).Text
-                                                          dialog.Controls.Find("txtValue", True)(0).Text = "22"
+                                                          Type(dialog.Controls.Find("txtValue", True)(0), "22")
                                                           Mouse.Click(ok, ok.ClientRectangle)
                                                       End Sub)
         Choose(frm, "tvProfile", "Profile\Volatile Inputs\Setpoint", "bSetValue")
@@ -601,6 +627,7 @@ Public Class SimulatorWindowTests
 
         Assert.Equal(New String() {"327.66", "22"}, {refused, shown})
         Assert.Equal(New String() {"Default"}, Sheets(frm.SessionDoc))
+        Assert.False(laidOutElsewhere)
     End Sub
 
 End Class
