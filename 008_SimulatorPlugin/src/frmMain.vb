@@ -2544,6 +2544,12 @@ Partial Public Class FrmMain : Inherits Form
         hevent.Handled = True
 
     End Sub
+
+    Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
+        ' F1 in any control of the window brings the About box (Mono raises HelpRequested only on the focused control).
+        If keyData = Keys.F1 Then OnHelpRequested(New HelpEventArgs(MousePosition)) : Return True
+        Return MyBase.ProcessCmdKey(msg, keyData)
+    End Function
 #End Region
 #End Region
 

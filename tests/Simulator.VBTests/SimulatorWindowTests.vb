@@ -71,10 +71,15 @@ Public Class SimulatorWindowTests
         timer.Start()
     End Sub
 
+    ''' <summary>Mouse moves and keys through X, as the user gives them (xdotool's commands).</summary>
+    Private Shared Sub Xdotool(ByVal commands As String)
+        Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("xdotool", commands) With {.UseShellExecute = False}).WaitForExit()
+    End Sub
+
     ''' <summary>Types over the text of the box (selected) as the user does: the pointer on it, the keys through X.</summary>
     Private Shared Sub Type(ByVal box As Control, ByVal text As String)
         Dim at As Drawing.Point = box.PointToScreen(New Drawing.Point(4, 5))
-        Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("xdotool", "mousemove " & at.X & " " & at.Y & " type " & text) With {.UseShellExecute = False}).WaitForExit()
+        Xdotool("mousemove " & at.X & " " & at.Y & " type " & text)
         Pump(Function() box.Text = text)
     End Sub
 
@@ -200,29 +205,35 @@ Public Class SimulatorWindowTests
     <Fact>
     Public Sub LaunchSimulatorShowsTheApplicationAndItsAboutBoxByMenuAndF1AndReturnsTheSessionSaved()
         Dim session As String = ""
-        Dim about As New List(Of String)
+        Dim about As New List(Of String), waited As New Diagnostics.Stopwatch()
         Dim timer As New System.Windows.Forms.Timer()
         timer.Interval = 100
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms
                                        Dim frm As FrmMain = TryCast(f, FrmMain)
-                                       If frm IsNot Nothing AndAlso Item(frm, "tlbProcessor", "bRun").Enabled Then
-                                           timer.Stop()
-                                           ' Help > About... by mouse, then F1 as Windows brings it (WM_HELP; Mono's X11 driver sends
-                                           ' none for the key): each About box read and its OK clicked.
-                                           For Each help As Action In {Sub()
-                                                                          Click(Item(frm, "brMainMenu", "bHelp"))
-                                                                          Click(Item(frm, "brMainMenu", "bHelp").SubItems("bAbout"))
-                                                                      End Sub,
-                                                                      Sub() GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm, New Object() {Message.Create(frm.Handle, &H53, IntPtr.Zero, IntPtr.Zero)})}
-                                               Answer(Of FrmAbout)(Sub(box)
-                                                                       about.Add(box.Controls("lblTitle").Text & ", " & box.Controls("lblVersion").Text)
-                                                                       Mouse.Click(box.Controls("btnOK"), box.Controls("btnOK").ClientRectangle)
-                                                                   End Sub)
-                                               help()
-                                           Next
-                                           Item(frm, "tlbSession", "bSave").RaiseClick()
-                                           Item(frm, "brMainMenu", "bSessionMenu").SubItems("bExit").RaiseClick()
+                                       ' Once the window has loaded the application (FrmMain_Shown done, no longer in its DoEvents).
+                                       If frm IsNot Nothing AndAlso Item(frm, "tlbProcessor", "bRun").Enabled AndAlso
+                                           Not CBool(GetType(FrmMain).GetField("mbFirstActivation", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)) Then
+                                           ' F1 by key in the profile tree, through X and the window's own loop, then Help > About...
+                                           ' by mouse: each About box read and its OK clicked.
+                                           Dim readAbout As Action = Sub() Answer(Of FrmAbout)(Sub(box)
+                                                                                               about.Add(box.Controls("lblTitle").Text & ", " & box.Controls("lblVersion").Text)
+                                                                                               Mouse.Click(box.Controls("btnOK"), box.Controls("btnOK").ClientRectangle)
+                                                                                           End Sub)
+                                           If Not waited.IsRunning Then
+                                               readAbout()
+                                               Dim tree As TreeView = Control(Of TreeView)(frm, "tvProfile")
+                                               Dim at As Drawing.Point = tree.PointToScreen(tree.Nodes(0).Bounds.Location + New Drawing.Size(5, 5))
+                                               Xdotool("mousemove " & at.X & " " & at.Y & " click 1 key F1")
+                                               waited.Start()
+                                           ElseIf about.Count = 1 OrElse waited.ElapsedMilliseconds > 5000 Then
+                                               timer.Stop()
+                                               readAbout()
+                                               Click(Item(frm, "brMainMenu", "bHelp"))
+                                               Click(Item(frm, "brMainMenu", "bHelp").SubItems("bAbout"))
+                                               Item(frm, "tlbSession", "bSave").RaiseClick()
+                                               Item(frm, "brMainMenu", "bSessionMenu").SubItems("bExit").RaiseClick()
+                                           End If
                                            Return
                                        End If
                                    Next
