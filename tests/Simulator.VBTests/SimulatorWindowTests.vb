@@ -71,6 +71,18 @@ Public Class SimulatorWindowTests
         timer.Start()
     End Sub
 
+    ''' <summary>Mouse moves and keys through X, as the user gives them (xdotool's commands).</summary>
+    Private Shared Sub Xdotool(ByVal commands As String)
+        Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("xdotool", commands) With {.UseShellExecute = False}).WaitForExit()
+    End Sub
+
+    ''' <summary>Types over the text of the box (selected) as the user does: the pointer on it, the keys through X.</summary>
+    Private Shared Sub Type(ByVal box As Control, ByVal text As String)
+        Dim at As Drawing.Point = box.PointToScreen(New Drawing.Point(4, 5))
+        Xdotool("mousemove " & at.X & " " & at.Y & " type " & text)
+        Pump(Function() box.Text = text)
+    End Sub
+
     Private Shared Function Control(Of T)(ByVal frm As FrmMain, ByVal name As String) As T
         Return CType(GetType(FrmMain).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm, Nothing), T)
     End Function
@@ -191,17 +203,37 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
-    Public Sub LaunchSimulatorShowsTheApplicationAndReturnsTheSessionSaved()
+    Public Sub LaunchSimulatorShowsTheApplicationAndItsAboutBoxByMenuAndF1AndReturnsTheSessionSaved()
         Dim session As String = ""
+        Dim about As New List(Of String), waited As New Diagnostics.Stopwatch()
         Dim timer As New System.Windows.Forms.Timer()
         timer.Interval = 100
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms
                                        Dim frm As FrmMain = TryCast(f, FrmMain)
-                                       If frm IsNot Nothing AndAlso Item(frm, "tlbProcessor", "bRun").Enabled Then
-                                           timer.Stop()
-                                           Item(frm, "tlbSession", "bSave").RaiseClick()
-                                           Item(frm, "brMainMenu", "bSessionMenu").SubItems("bExit").RaiseClick()
+                                       ' Once the window has loaded the application (FrmMain_Shown done, no longer in its DoEvents).
+                                       If frm IsNot Nothing AndAlso Item(frm, "tlbProcessor", "bRun").Enabled AndAlso
+                                           Not CBool(GetType(FrmMain).GetField("mbFirstActivation", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)) Then
+                                           ' F1 by key in the profile tree, through X and the window's own loop, then Help > About...
+                                           ' by mouse: each About box read and its OK clicked.
+                                           Dim readAbout As Action = Sub() Answer(Of FrmAbout)(Sub(box)
+                                                                                               about.Add(box.Controls("lblTitle").Text & ", " & box.Controls("lblVersion").Text)
+                                                                                               Mouse.Click(box.Controls("btnOK"), box.Controls("btnOK").ClientRectangle)
+                                                                                           End Sub)
+                                           If Not waited.IsRunning Then
+                                               readAbout()
+                                               Dim tree As TreeView = Control(Of TreeView)(frm, "tvProfile")
+                                               Dim at As Drawing.Point = tree.PointToScreen(tree.Nodes(0).Bounds.Location + New Drawing.Size(5, 5))
+                                               Xdotool("mousemove " & at.X & " " & at.Y & " click 1 key F1")
+                                               waited.Start()
+                                           ElseIf about.Count = 1 OrElse waited.ElapsedMilliseconds > 5000 Then
+                                               timer.Stop()
+                                               readAbout()
+                                               Click(Item(frm, "brMainMenu", "bHelp"))
+                                               Click(Item(frm, "brMainMenu", "bHelp").SubItems("bAbout"))
+                                               Item(frm, "tlbSession", "bSave").RaiseClick()
+                                               Item(frm, "brMainMenu", "bSessionMenu").SubItems("bExit").RaiseClick()
+                                           End If
                                            Return
                                        End If
                                    Next
@@ -214,6 +246,7 @@ Public Class SimulatorWindowTests
         doc.LoadXml(session)
         Assert.Equal(1, Sheets(doc).Length)
         Assert.Equal("US", doc.SelectSingleNode("/Session/UnitSystem").InnerText)
+        Assert.Equal(New String() {"SimulatorPlugin, Version: Beta 0.0.0", "SimulatorPlugin, Version: Beta 0.0.0"}, about.ToArray())
     End Sub
 
     <Fact>
@@ -569,11 +602,15 @@ Public Class SimulatorWindowTests
     Public Sub AValueOutOfRangeIsRefusedAndTheValueTakenThenRunsAndNewLeaveTheWindowUp()
         Dim frm As FrmMain = Open(Nothing)
         Dim refused As String = Nothing
+        Dim window As Thread = Thread.CurrentThread, laidOutElsewhere As Boolean = False
         Answer(Of JALBERIO.Common.Types.UI.FrmNumeric)(Sub(dialog)
+                                                          ' Once gone, the editor is laid out again only where its warning box, disposed on the
+                                                          ' finalizer thread, leaves it: there with its fonts finalized (GDI+ InvalidParameter, host ended).
+                                                          AddHandler dialog.Layout, Sub() laidOutElsewhere = laidOutElsewhere OrElse Thread.CurrentThread IsNot window
                                                           Dim ok As Control = dialog.Controls.Find("btnOK", True)(0)
                                                           Dim invalid As Control = dialog.Controls.Find("chkInvalid", True)(0)
                                                           Mouse.Click(invalid, invalid.ClientRectangle)
-                                                          dialog.Controls.Find("txtValue", True)(0).Text = "400"
+                                                          Type(dialog.Controls.Find("txtValue", True)(0), "400")
                                                           ' The warning that OK brings, owned by the editor: its OK clicked.
                                                           Answer(Of Form)(Sub(box)
                                                                               Dim shut As Button = box.Controls.OfType(Of Button)().First()
@@ -581,7 +618,7 @@ Public Class SimulatorWindowTests
                                                                           End Sub, Function(box) box.Owner Is dialog)
                                                           Mouse.Click(ok, ok.ClientRectangle)
                                                           refused = dialog.Controls.Find("txtValue", True)(0).Text
-                                                          dialog.Controls.Find("txtValue", True)(0).Text = "22"
+                                                          Type(dialog.Controls.Find("txtValue", True)(0), "22")
                                                           Mouse.Click(ok, ok.ClientRectangle)
                                                       End Sub)
         Choose(frm, "tvProfile", "Profile\Volatile Inputs\Setpoint", "bSetValue")
@@ -601,6 +638,7 @@ Public Class SimulatorWindowTests
 
         Assert.Equal(New String() {"327.66", "22"}, {refused, shown})
         Assert.Equal(New String() {"Default"}, Sheets(frm.SessionDoc))
+        Assert.False(laidOutElsewhere)
     End Sub
 
 End Class
