@@ -16,6 +16,9 @@ namespace JALBERIO.FX.UI.N2
         {
             _controller = controller;
             InitializeComponent();
+            // Mono creates the form's binding context on the first list edit and rebinds the grids there,
+            // which ended that edit with no point type: it is created here.
+            BindingContext = new BindingContext();
             gridStandardPoint.InitializeComponent();
             gridStandardPoint.Controller = controller;
             gridCustomPoint.InitializeComponent();

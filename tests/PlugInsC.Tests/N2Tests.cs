@@ -21,11 +21,7 @@ namespace PlugInsC.Tests
         [Fact]
         public void EditedProfileSynchronizesWritesThePrnAndIsDocumentedAndCompiled()
         {
-            // The sample with two switch outputs (struct SNVT 95): their fields are N2 points of their own.
-            string apd = File.ReadAllText(Host.SampleApd).Replace("<ApPoint Key=\"PGeneric_Profile\\CPS\\CP1\"",
-                "<ApPoint Key=\"PGeneric_Profile\\NVS\\NV4\" Name=\"nvoFanCmd\" Direction=\"Out\" Type=\"95\"><ExtendedInfo Location=\"0;0\" ExportIndex=\"3\" /></ApPoint>"
-                + "<ApPoint Key=\"PGeneric_Profile\\NVS\\NV5\" Name=\"nvoPumpCmd\" Direction=\"Out\" Type=\"95\"><ExtendedInfo Location=\"0;0\" ExportIndex=\"4\" /></ApPoint>"
-                + "<ApPoint Key=\"PGeneric_Profile\\CPS\\CP1\"");
+            string apd = TwoSwitches();
             WrapperPlugInN2 n2 = new WrapperPlugInN2();
             n2.Initialize("FX15", "V2_0", "SI", Path.Combine(Host.DataPath, "Types", "SNVTs.xml"));
             Assert.True(n2.IsDeviceSupported("FX15"));
@@ -79,6 +75,71 @@ namespace PlugInsC.Tests
             Assert.Equal(profile, File.ReadAllText(Path.Combine(folder, "n2.xml")));
             Assert.Equal("\n" + extended + "\n", File.ReadAllText(Path.Combine(folder, "n2.hex")));
             Directory.Delete(folder, true);
+        }
+
+        /// <summary>
+        /// The sample with two switch outputs (struct SNVT 95): their fields are N2 points of their own.
+        /// </summary>
+        static string TwoSwitches()
+        {
+            return File.ReadAllText(Host.SampleApd).Replace("<ApPoint Key=\"PGeneric_Profile\\CPS\\CP1\"",
+                "<ApPoint Key=\"PGeneric_Profile\\NVS\\NV4\" Name=\"nvoFanCmd\" Direction=\"Out\" Type=\"95\"><ExtendedInfo Location=\"0;0\" ExportIndex=\"3\" /></ApPoint>"
+                + "<ApPoint Key=\"PGeneric_Profile\\NVS\\NV5\" Name=\"nvoPumpCmd\" Direction=\"Out\" Type=\"95\"><ExtendedInfo Location=\"0;0\" ExportIndex=\"4\" /></ApPoint>"
+                + "<ApPoint Key=\"PGeneric_Profile\\CPS\\CP1\"");
+        }
+
+        /// <summary>
+        /// The host's n2 verb on the sample with two switches: by mouse (X), each switch's state point's Point Type
+        /// clicked, clicked again to edit, its list pressed open and BI picked with the button released on it, then OK:
+        /// the editor stays up, and the profile written holds both points in the BI region (2).
+        /// </summary>
+        [Fact]
+        public void PointTypesPickedByMouseOnTwoPointsAreWritten()
+        {
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName;
+            File.WriteAllText(Path.Combine(folder, "app.apd"), TwoSwitches());
+            Host.WhenShown<N2PlugInForm>(form =>
+            {
+                GridStandardPoint grid = form.GridStandardPoint;
+                foreach (string point in new[] { "nvoFanCmd.state", "nvoPumpCmd.state" })
+                {
+                    DataGridViewCell type = grid.Rows.Cast<DataGridViewRow>().Single(r => Convert.ToString(r.Cells[0].Value) == point).Cells[(int)GridStandardPoint.eColumnType.Region];
+                    System.Drawing.Rectangle at = grid.RectangleToScreen(grid.GetCellDisplayRectangle(type.ColumnIndex, type.RowIndex, false));
+                    Assert.True(X("mousemove " + (at.X + 10) + " " + (at.Y + at.Height / 2) + " click 1", () => grid.CurrentCell == type), point);
+                    Assert.True(X("click 1", () => grid.EditingControl is ComboBox), point);
+                    ComboBox list = (ComboBox)grid.EditingControl;
+                    // The list's button pressed, the pointer dragged to BI and released there.
+                    Assert.True(X("mousemove " + (at.Right - 6) + " " + (at.Y + at.Height / 2) + " mousedown 1", () => list.DroppedDown), point);
+                    Assert.True(X("mousemove " + (at.X + 10) + " " + (at.Bottom + list.ItemHeight * list.Items.IndexOf("BI") + list.ItemHeight / 2) + " mouseup 1", () => !list.DroppedDown && list.Text == "BI"), point);
+                }
+                Button ok = form.Controls.OfType<Button>().Single(b => b.Text == "OK");
+                System.Drawing.Point okAt = ok.PointToScreen(new System.Drawing.Point(ok.Width / 2, ok.Height / 2));
+                Assert.True(X("mousemove " + okAt.X + " " + okAt.Y + " click 1", () => form.DialogResult == DialogResult.OK), "OK");
+            });
+            // An exception the editor leaves unhandled fails the test: Mono's own handler would close the window from within
+            // X's message loop, and the dialog's loop would then never return.
+            System.Threading.ThreadExceptionEventHandler unhandled = (sender, e) => System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(e.Exception).Throw();
+            Application.ThreadException += unhandled;
+            int exit = FxBuilderHost.Program.Main(new[] { "n2", Path.Combine(folder, "app.apd"), "-", Path.Combine(folder, "n2.xml") });
+            Application.ThreadException -= unhandled;
+            Host.ThrowIfFailed();
+            Assert.Equal(0, exit);
+            XmlDocument profile = new XmlDocument();
+            profile.Load(Path.Combine(folder, "n2.xml"));
+            Assert.Equal(2, profile.SelectNodes("/N2Profile/Region[@ID='2']/Point[@LName='nvoFanCmd.state' or @LName='nvoPumpCmd.state']").Count);
+            Directory.Delete(folder, true);
+        }
+
+        /// <summary>
+        /// The user's mouse through X (xdotool with these arguments), then the window's messages handled until done
+        /// holds, 5 seconds at most.
+        /// </summary>
+        static bool X(string xdotool, Func<bool> done)
+        {
+            System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("xdotool", xdotool) { UseShellExecute = false }).WaitForExit();
+            for (DateTime start = DateTime.Now; !done() && DateTime.Now - start < TimeSpan.FromSeconds(5); System.Threading.Thread.Sleep(20))
+                Application.DoEvents();
+            return done();
         }
     }
 }
