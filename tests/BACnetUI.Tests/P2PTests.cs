@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.InteropServices;
 using System.Threading;
 using System.Windows.Forms;
 using System.Drawing;
@@ -402,24 +401,19 @@ namespace BACnetUI.Tests
             }
         }
 
-        [DllImport("libX11")] private static extern IntPtr XOpenDisplay(IntPtr name);
-        [DllImport("libX11")] private static extern IntPtr XDefaultRootWindow(IntPtr display);
-        [DllImport("libX11")] private static extern int XQueryTree(IntPtr display, IntPtr window, out IntPtr root, out IntPtr parent, out IntPtr children, out int count);
-        [DllImport("libX11")] private static extern int XFetchName(IntPtr display, IntPtr window, out IntPtr name);
-        [DllImport("libX11")] private static extern int XCloseDisplay(IntPtr display);
-
-        /// <summary>The titles of the windows on the screen (the X server's top windows).</summary>
+        /// <summary>
+        /// The titles of the windows on the screen, as another X client (xdotool) reads them: a window closing
+        /// meanwhile would give an X error in this process, where the X error handler is the plug-in domain's
+        /// (its Windows Forms set it last), and one that reaches it while that domain unloads or after ends the process.
+        /// </summary>
         private static string[] _screenWindows()
         {
-            IntPtr display = XOpenDisplay(IntPtr.Zero), root, parent, children, name;
-            int count;
-            XQueryTree(display, XDefaultRootWindow(display), out root, out parent, out children, out count);
-            List<string> titles = new List<string>();
-            for (int i = 0; i < count; i++)
-                if (XFetchName(display, Marshal.ReadIntPtr(children, i * IntPtr.Size), out name) != 0 && name != IntPtr.Zero)
-                    titles.Add(Marshal.PtrToStringAnsi(name));
-            XCloseDisplay(display);
-            return titles.ToArray();
+            using (System.Diagnostics.Process x = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("xdotool", "search --name . getwindowname %@") { UseShellExecute = false, RedirectStandardOutput = true }))
+            {
+                string[] titles = x.StandardOutput.ReadToEnd().Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries);
+                x.WaitForExit();
+                return titles;
+            }
         }
 
         /// <summary>The driver of the plug-in window open last.</summary>
