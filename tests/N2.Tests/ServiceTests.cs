@@ -34,7 +34,7 @@ namespace N2.Tests
                 IN2Device fx = Scan(net, 1);
                 Assert.True(net.Client.SendTimeSynchronization(new List<IN2Device> { fx }), "queue");
                 WaitResult(net, ProcedureType.TimeSynch, 10);
-                Assert.True(net.Model.Devices[1].Clock.HasValue, string.Join(" | ", net.Model.Requests.Where(q => !q.StartsWith(">0183") && !q.StartsWith(">0109"))));
+                Assert.True(net.Model.Devices[1].Clock.HasValue, string.Join(" | ", net.Model.Requests.ToArray().Where(q => !q.StartsWith(">0183") && !q.StartsWith(">0109"))));
                 Assert.True(Math.Abs((net.Model.Devices[1].Clock.Value - DateTime.Now).TotalMinutes) < 1);
             }
         }
@@ -49,7 +49,7 @@ namespace N2.Tests
                 IFxMasterDevice fx = Assert.IsAssignableFrom<IFxMasterDevice>(Scan(net, 1));
 
                 Assert.True(net.Client.ForceApplicationRunStatus(fx, eForceApplicationStatus.Stop));
-                Assert.True(net.WaitFor(() => (net.Model.Devices[1].StatusWord & 0x0003) == 0, 10), string.Join(" | ", net.Model.Requests.Where(q => !q.StartsWith(">0183") && !q.StartsWith(">0109"))));
+                Assert.True(net.WaitFor(() => (net.Model.Devices[1].StatusWord & 0x0003) == 0, 10), string.Join(" | ", net.Model.Requests.ToArray().Where(q => !q.StartsWith(">0183") && !q.StartsWith(">0109"))));
                 Assert.Equal(new byte[] { 0x00, 0x00 }, net.Model.Devices[1].Records[0xFFF8]);
 
                 Assert.True(net.Client.ForceApplicationRunStatus(fx, eForceApplicationStatus.Start));
