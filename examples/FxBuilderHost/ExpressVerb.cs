@@ -1,3 +1,4 @@
+using System;
 using System.IO;
 using JALBERIO.FX.Interop.ExpressPlusLoader;
 
@@ -10,7 +11,8 @@ namespace FxBuilderHost
         /// then LaunchAppFromTemplate (the express wizard) on a catalogue template and its skin into the output folder;
         /// or, with "select" and a templates folder, LaunchExpress with the application models: the application
         /// selector (067), whose template goes on to the wizard. Writes the status and the application file that
-        /// come back.
+        /// come back, into the output folder when there is one; or the message of the error the call fails with (FX
+        /// Builder gets it as the COM error's description).
         /// </summary>
         private static int Express(string[] args)
         {
@@ -18,21 +20,30 @@ namespace FxBuilderHost
                 return Usage();
             ExpressPlusLoader loader = new ExpressPlusLoader();
             IExpressResult result;
-            if (args[0] == "select")
+            try
             {
-                loader.Initialize(DatabasePath(), Path.GetFullPath(args[1]), "SI");
-                result = loader.LaunchExpress(Path.Combine(DatabasePath(), "Configurations", "ApplicationModels.xml"), Path.GetFullPath(args[2]));
+                if (args[0] == "select")
+                {
+                    loader.Initialize(DatabasePath(), Path.GetFullPath(args[1]), "SI");
+                    result = loader.LaunchExpress(Path.Combine(DatabasePath(), "Configurations", "ApplicationModels.xml"), Path.GetFullPath(args[2]));
+                }
+                else
+                {
+                    string template = Path.GetFullPath(args[0]);
+                    string skin = args[1] == "-" ? "" : Path.GetFullPath(args[1]);
+                    loader.Initialize(DatabasePath(), Path.GetDirectoryName(Path.GetDirectoryName(Path.GetDirectoryName(template))), "SI");
+                    result = loader.LaunchAppFromTemplate(template, skin, Path.GetFullPath(args[2]), null);
+                }
             }
-            else
+            catch (ExpressProxyException e)
             {
-                string template = Path.GetFullPath(args[0]);
-                string skin = args[1] == "-" ? "" : Path.GetFullPath(args[1]);
-                loader.Initialize(DatabasePath(), Path.GetDirectoryName(Path.GetDirectoryName(Path.GetDirectoryName(template))), "SI");
-                result = loader.LaunchAppFromTemplate(template, skin, Path.GetFullPath(args[2]), null);
+                Console.Error.WriteLine(e.Message);
+                return 1;
             }
 
             AppFromTemplateResult app = result as AppFromTemplateResult;
-            File.WriteAllText(Path.Combine(args[2], "express-result.txt"), result.Status + " " + (app == null ? "" : app.ApplicationFile));
+            if (Directory.Exists(args[2]))
+                File.WriteAllText(Path.Combine(args[2], "express-result.txt"), result.Status + " " + (app == null ? "" : app.ApplicationFile));
             return result.Status;
         }
     }

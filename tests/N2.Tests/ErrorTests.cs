@@ -17,7 +17,7 @@ namespace N2.Tests
                 net.Client.AddDevice(5, 7, net.Port);
                 Assert.True(net.WaitFor(() => net.Results.Any(r => r.ProcedureType == ProcedureType.Scan), 20));
                 Assert.Empty(net.Client.Devices);
-                Assert.Equal(3, net.Model.Requests.Count(r => r.Length == 7 && r[3] == 'F'));
+                Assert.Equal(3, net.Requests().Count(r => r.Length == 7 && r[3] == 'F'));
             }
         }
 
@@ -43,7 +43,7 @@ namespace N2.Tests
                 Assert.True(net.WaitFor(() => net.Results.Count(r => r.ProcedureType == ProcedureType.PointRead) == 2, 20));
                 Assert.NotEqual(ProcedureResult.Success, net.Results.Last(r => r.ProcedureType == ProcedureType.PointRead).Result);
                 Assert.False(setpoint.IsValueValid);
-                Assert.Contains(net.Model.Requests, r => r.StartsWith(">011503"));
+                Assert.Contains(net.Requests(), r => r.StartsWith(">011503"));
             }
         }
     }

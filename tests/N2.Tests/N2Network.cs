@@ -38,6 +38,13 @@ namespace N2.Tests
             get { return Bus.Model; }
         }
 
+        /// <summary>The requests the stand-in has answered, copied under its lock (its bus thread adds to them).</summary>
+        public string[] Requests()
+        {
+            lock (Bus.Model)
+                return Bus.Model.Requests.ToArray();
+        }
+
         public void Open()
         {
             Client.Open(Port, ConnectionType.N2Connection, eBaudRate.BaudRate_9600);

@@ -16,7 +16,7 @@ namespace N2.Tests
             int before = net.Results.Count(r => r.ProcedureType == type);
             operation();
             Assert.True(net.WaitFor(() => net.Results.Count(r => r.ProcedureType == type) > before, 10));
-            Assert.True(ProcedureResult.Success == net.Results.Last(r => r.ProcedureType == type).Result, type + ": " + net.Results.Last(r => r.ProcedureType == type).Message + " " + string.Join(" | ", net.Model.Requests.ToArray().Where(q => !q.StartsWith(">0183") && !q.StartsWith(">0109"))));
+            Assert.True(ProcedureResult.Success == net.Results.Last(r => r.ProcedureType == type).Result, type + ": " + net.Results.Last(r => r.ProcedureType == type).Message + " " + string.Join(" | ", net.Requests().Where(q => !q.StartsWith(">0183") && !q.StartsWith(">0109"))));
         }
 
         private static ICommProN2Point ExplorePoint(N2Network net, string shortName)

@@ -14,7 +14,7 @@ namespace N2.Tests
                 Assert.NotNull(net.Port);
                 net.Open();
                 net.Client.AddDevice(1, 4, net.Port);
-                Assert.True(net.WaitFor(() => net.Added.Count == 3, 30), string.Join("\n", net.Model.Requests.ToArray()));
+                Assert.True(net.WaitFor(() => net.Added.Count == 3, 30), string.Join("\n", net.Requests()));
                 IN2Device[] devices = net.Added.OrderBy(d => d.N2Address).ToArray();
                 Assert.IsAssignableFrom<IFxDevice>(devices[0]);
                 Assert.Equal("0x0401", ((IFxDevice)devices[0]).FamilyID);

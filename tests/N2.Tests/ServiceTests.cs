@@ -15,7 +15,7 @@ namespace N2.Tests
         {
             net.Open();
             net.Client.AddDevice(address, net.Port);
-            Assert.True(net.WaitFor(() => net.Added.Count == 1, 20), string.Join(" | ", net.Results.Select(r => r.ProcedureType + ":" + r.Result + ":" + r.Message)) + " // " + string.Join(" | ", net.Model.Requests.Take(30)));
+            Assert.True(net.WaitFor(() => net.Added.Count == 1, 20), string.Join(" | ", net.Results.Select(r => r.ProcedureType + ":" + r.Result + ":" + r.Message)) + " // " + string.Join(" | ", net.Requests().Take(30)));
             return net.Added[0];
         }
 
@@ -34,7 +34,7 @@ namespace N2.Tests
                 IN2Device fx = Scan(net, 1);
                 Assert.True(net.Client.SendTimeSynchronization(new List<IN2Device> { fx }), "queue");
                 WaitResult(net, ProcedureType.TimeSynch, 10);
-                Assert.True(net.Model.Devices[1].Clock.HasValue, string.Join(" | ", net.Model.Requests.ToArray().Where(q => !q.StartsWith(">0183") && !q.StartsWith(">0109"))));
+                Assert.True(net.Model.Devices[1].Clock.HasValue, string.Join(" | ", net.Requests().Where(q => !q.StartsWith(">0183") && !q.StartsWith(">0109"))));
                 Assert.True(Math.Abs((net.Model.Devices[1].Clock.Value - DateTime.Now).TotalMinutes) < 1);
             }
         }
@@ -49,7 +49,7 @@ namespace N2.Tests
                 IFxMasterDevice fx = Assert.IsAssignableFrom<IFxMasterDevice>(Scan(net, 1));
 
                 Assert.True(net.Client.ForceApplicationRunStatus(fx, eForceApplicationStatus.Stop));
-                Assert.True(net.WaitFor(() => (net.Model.Devices[1].StatusWord & 0x0003) == 0, 10), string.Join(" | ", net.Model.Requests.ToArray().Where(q => !q.StartsWith(">0183") && !q.StartsWith(">0109"))));
+                Assert.True(net.WaitFor(() => (net.Model.Devices[1].StatusWord & 0x0003) == 0, 10), string.Join(" | ", net.Requests().Where(q => !q.StartsWith(">0183") && !q.StartsWith(">0109"))));
                 Assert.Equal(new byte[] { 0x00, 0x00 }, net.Model.Devices[1].Records[0xFFF8]);
 
                 Assert.True(net.Client.ForceApplicationRunStatus(fx, eForceApplicationStatus.Start));
@@ -160,7 +160,7 @@ namespace N2.Tests
                 string apd = Path.Combine(Path.GetDirectoryName(typeof(ServiceTests).Assembly.Location), "Data", "Samples", "AHUSample.apd");
                 ApplicationDownloadException e = Assert.Throws<ApplicationDownloadException>(() => net.Client.DownloadApplication(new List<IN2Device> { fx }, apd));
                 Assert.Equal(AppDownloadCheckFailure.CustomerID_ByteStream_Mismatch, e.CheckFailure);
-                Assert.DoesNotContain(net.Model.Requests, r => r.StartsWith(">0190"));
+                Assert.DoesNotContain(net.Requests(), r => r.StartsWith(">0190"));
             }
         }
     }

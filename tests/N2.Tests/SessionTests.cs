@@ -41,7 +41,7 @@ namespace N2.Tests
                 Assert.Equal("0x0A01", ((IFxDevice)net.Client.Devices.First(d => d.N2Address == "2")).FamilyID);
                 Assert.IsAssignableFrom<I3rdPartyDevice>(net.Client.Devices.First(d => d.N2Address == "3"));
                 // The devices come from the file: nobody is asked to identify itself again.
-                Assert.DoesNotContain(net.Model.Requests.Skip(requests), r => r.Length == 7 && r[3] == 'F');
+                Assert.DoesNotContain(net.Requests().Skip(requests), r => r.Length == 7 && r[3] == 'F');
             }
         }
     }

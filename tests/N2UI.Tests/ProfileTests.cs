@@ -39,8 +39,8 @@ namespace N2UI.Tests
         /// (Data/Samples/AHUSampleN2.skc): a wrong skin file is reported; the skin shows the device's
         /// values (21 and 16 °F) in °C, left open asks the device for its points every second (its polling
         /// interval) with the process near idle, follows a value changed on the device within seconds, follows it
-        /// again after a digit typed over the setpoint, Escape and a digit typed on the grid, and a setpoint typed
-        /// in it is written to the device.
+        /// again after a digit typed over the setpoint (kept there while the device's value changes), Escape and a
+        /// digit typed on the grid, and a setpoint typed in it is written to the device.
         /// </summary>
         [Fact]
         public void GraphicCommissioningRunsTheSkinOnTheExploredDevice()
@@ -98,6 +98,10 @@ namespace N2UI.Tests
                 _app.Run(() => at = box.PointToScreen(new System.Drawing.Point(4, 5)));
                 _xdotool("mousemove " + at.X + " " + at.Y + " click 1 key End type 2");
                 Assert.True(_app.WaitFor(() => (last = box.Text).EndsWith("2"), 30), last);
+                // The device's value changed while it is typed over: the typed text stays in the box past two polls.
+                setpoint.Value = N2BusModel.Float(50f);
+                System.Threading.Thread.Sleep(2500);
+                Assert.Equal(last, box.Text);
                 _xdotool("key Escape type 5");
                 setpoint.Value = N2BusModel.Float(68f);
                 Assert.True(_app.WaitFor(() => (last = shown("Setpoint") + " | " + box.Text) == "Setpoint 20.0 °C | 20.0 °C", 10), last);
