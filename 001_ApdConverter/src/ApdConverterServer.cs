@@ -749,9 +749,9 @@ namespace ApdConverter
                         
                     string strNew = _getNewKey(strOld);
                     keyNode.InnerText = strNew;
-                    // Add throws if the same GlobalKey occurs twice on one page, and the exception
-                    // ends the save.
-                    dictKeys.Add(strOld, strNew);
+                    // A GlobalKey that occurs twice on one page maps to the same new key, so it is
+                    // stored once.
+                    dictKeys[strOld] = strNew;
                 }
                 XmlNode c = page.SelectSingleNode("Code");
                 if (c != null && dictKeys.Count > 0)
