@@ -130,6 +130,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
 
             // A separate device object built from the same neuron ID carries the whole sequence,
             // and abort() acts on it while it is set.
+            _bAbort = false;
             _clonedDevice = new LoomNetworkDevice(device.neuronID);
             System.Diagnostics.Trace.WriteLine("Starting download using a cloned loom from thread=" + System.Threading.Thread.CurrentThread.GetHashCode());
 
@@ -200,10 +201,12 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
                 StreamReader sr = null;
                 // Waits until the service pin file exists and its first line is either empty or a
                 // time more than 5 s old. A line that fails to parse leaves DateTime.MinValue,
-                // which also ends the wait. There is no timeout and no abort check, so a file that
-                // never reappears blocks here.
+                // which also ends the wait. There is no timeout, so unless the operation is aborted,
+                // a file that never reappears blocks here.
                 bool bWait = true;
                 while (bWait) {
+                    if (_bAbort)
+                        throw new DownloadException(-1, STR_WAIT_FOR_DEVICE_START_UP);
                     fLock = pBlockingLockFile(servicePinLockFile);
                     if (File.Exists(servicePinFile)) {
                         sr = File.OpenText(servicePinFile);
