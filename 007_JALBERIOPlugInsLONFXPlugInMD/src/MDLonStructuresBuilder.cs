@@ -24,7 +24,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
         public byte[] ApplicationByteStream
         {
             get { return appDBBytes; }
-            set { appDBBytes = value; scpt1 = null; scpt2 = null; nvConfig = null; sisd = null; }
+            set { appDBBytes = value; scpt1 = null; scpt2 = null; scpt2_nl = null; nvConfig = null; sisd = null; }
         }
         private int getSCPT1FileSize()
         {
@@ -202,6 +202,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
         {
             scpt1 = null;
             scpt2 = null;
+            scpt2_nl = null;
             nvConfig = null;
             sisd = null;
         }
