@@ -29,7 +29,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
 		#region ILonPlugInInfo Members
 		protected override string getPlugInImageRootPath()
 		{
-			string codebaseDirectory = System.Reflection.Assembly.GetExecutingAssembly().CodeBase;
+			string codebaseDirectory = new Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath;
 			string result = Path.GetDirectoryName(codebaseDirectory);
 			return result;
 		}
