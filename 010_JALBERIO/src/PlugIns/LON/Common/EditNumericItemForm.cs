@@ -369,9 +369,9 @@ namespace JALBERIO.PlugIns.LON.Common
 					{
 						// With limits 0 and 100, "150" becomes "100" and "-5" becomes "0". Text
 						// that fails to parse becomes the minimum.
-						if(Single.Parse(this.newValueTB.Text) > 0)
+						if(Single.Parse(this.newValueTB.Text) > _maxValue)
 							this.newValueTB.Text = _maxValue.ToString();
-						else if(Single.Parse(this.newValueTB.Text) < 0)
+						else if(Single.Parse(this.newValueTB.Text) < _minValue)
 							this.newValueTB.Text = _minValue.ToString();
 					}
 					catch (Exception)
