@@ -1345,7 +1345,17 @@ namespace JALBERIO.PlugIns.LON.Common
             if (_asynchValueProvider == null)
             {
                 // Get item value now
-                IJCIValue val = ibitem.Value;
+                IJCIValue val;
+                try
+                {
+                    val = ibitem.Value;
+                }
+                catch (Exception ex)
+                {
+                    notifyError(STR_FAILED_TO_READ_VALUE, ex);
+                    _safeUpdateListView(listView, new String[1, 2] { { "Error", ex.Message } });
+                    return;
+                }
                 _onTreeItemSelected(listView, ibitem,val);
             }
             else
