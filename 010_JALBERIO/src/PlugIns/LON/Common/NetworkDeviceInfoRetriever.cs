@@ -221,7 +221,7 @@ namespace JALBERIO.PlugIns.LON.Common
                 string logicalAddress = (string)eventParameters;
 
                 updateLogicalAddress(logicalAddress);
-                asynchGetRoundRobinIndex++;
+                asynchGetRoundRobinIndex = 0;
             }
             else
             {
