@@ -188,10 +188,18 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                 for (int fileIdx=0; fileIdx<toBeUploadedFileIDs.Length; fileIdx++)
                 {
                     int fileID = toBeUploadedFileIDs[fileIdx];
-                    // uploadFile is given the loop position, not fileID, so the device's file at
-                    // that index is read. The output name uses the ID from the array. These two
-                    // agree only when the array follows the device's file order.
-                    opRes = uploadFile(fileIdx, tmpLonDev, out byte[] fileContent);
+                    // uploadFile is given the device's index of fileID, so the file read is the
+                    // one whose ID names the output file, whatever the array's order.
+                    byte[] fileContent = null;
+                    opRes = LongOperationResult.FAILED_OTHER;
+                    for (int devIdx = 0; devIdx < tmpLonDev.filesCount; devIdx++)
+                    {
+                        if (tmpLonDev.getFileID(devIdx) == fileID)
+                        {
+                            opRes = uploadFile(devIdx, tmpLonDev, out fileContent);
+                            break;
+                        }
+                    }
 
                     // The first file that fails after its retries stops the loop. Files written
                     // before it stay in the folder.
