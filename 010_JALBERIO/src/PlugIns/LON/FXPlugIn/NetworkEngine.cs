@@ -50,6 +50,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn
                 _bResult = isManageableDevice(networkDevice);
                 networkDevice.Dispose();
             }
+            catch (Exception) { _bResult = false; }
             finally { _bRun = false; }
         }
     }
