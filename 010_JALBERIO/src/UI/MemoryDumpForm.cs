@@ -102,7 +102,16 @@ namespace JALBERIO.UI
 			string addressStr = addressTB.Text;
 			// Text is parsed as plain hex. The "0x" prefix sits in a separate read-only box, and
 			// typing it here makes Parse throw FormatException.
-			int address       = Int32.Parse(addressStr,System.Globalization.NumberStyles.AllowHexSpecifier);
+			int address;
+			try
+			{
+				address       = Int32.Parse(addressStr,System.Globalization.NumberStyles.AllowHexSpecifier);
+			}
+			catch (FormatException ex)
+			{
+				MessageBox.Show(this, ex.Message, this.Text);
+				return;
+			}
 
 			// Always reads 256 bytes, shown as 16 rows of 16.
 			byte[] bytes   = _memoryDumper.readMemory((uint)address, 256);
