@@ -12,7 +12,7 @@ using System.Collections;
 /// 
 /// PROBLEMS
 /// - no way to pass more parameters to method (sender and arg is already two) 
-/// - no thread safe
+/// - thread safe only through Enqueue (handler, sender, args) and ExecuteAllUIAction
 /// </summary>
 namespace JALBERIO.UI
 {
@@ -49,7 +49,10 @@ namespace JALBERIO.UI
 			UIAction action = new UIAction (handler, sender, args);
 			// Only UIAction items may enter the queue; anything added through the base Enqueue
 			// makes the cast in Dequeue throw.
-			base.Enqueue (action);
+			lock (SyncRoot)
+			{
+				base.Enqueue (action);
+			}
 		}
 
 		/// <summary>
@@ -63,7 +66,10 @@ namespace JALBERIO.UI
 			{
 				// An empty Queue throws InvalidOperationException, which becomes null here to end
 				// the drain loop.
-				ret = base.Dequeue ();
+				lock (SyncRoot)
+				{
+					ret = base.Dequeue ();
+				}
 			}
 			catch (System.InvalidOperationException)
 			{
