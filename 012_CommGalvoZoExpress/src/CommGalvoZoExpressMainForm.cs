@@ -563,11 +563,9 @@ namespace CommGalvoZoExpress {
                     // try to open the chosen network
                     bNetIfOpen = Engine.networkInterface.OpenNetwork(ifName, Engine.DBOpenMode);
 
-                    // The flag is set before the result is checked. If OpenNetwork returns false
-                    // without throwing, it stays true and the menus act as if the interface were
-                    // open. Only the catch block clears it, and only when the open did not
-                    // succeed.
-                    bInterfaceOpened = true;
+                    // The flag follows the result of OpenNetwork. The catch block also clears it
+                    // when the open did not succeed.
+                    bInterfaceOpened = bNetIfOpen;
                     if(bNetIfOpen){// if the network opening went smoothly then add all the discovered devices
                         // set the logical address
                         bSetLogAddrOK = Engine.networkInterface.SetLogicalAddress(Engine.HostAddress);
@@ -698,11 +696,11 @@ namespace CommGalvoZoExpress {
 
         /// <summary>
         /// May run on a worker thread. Every UI call here goes through marshalling helpers, apart
-        /// from MessageBox and the uiStatus setter.
+        /// from MessageBox.
         /// </summary>
         private void _asynchScanNetwork_result(Object sender, long requestID, LongOperationResult opStatus, Object eventParameters){ 
             LongOperationProgress progrDetails = new LongOperationProgress();
-            uiStatus = UIStatus.IDLE;
+            _setUIIdle();
             VeryLongWaiting = false;
             _pendingScanRequestID = -1;
 
@@ -744,6 +742,13 @@ namespace CommGalvoZoExpress {
             _progress_update(this, progrDetails);
         }
         
+        private void _setUIIdle(){
+            if(this.InvokeRequired) // call recursively in the correct thread
+                _uiInvoker.addRequest(this, "_setUIIdle");
+            else
+                uiStatus = UIStatus.IDLE;
+        }
+
         private void _handleLaunchPlugIn(){
 
             ListView.SelectedListViewItemCollection selItems = devicesLV.SelectedItems;
