@@ -142,13 +142,14 @@ namespace CommGalvoZoExpress
 			return System.IO.Path.Combine(exploreDevDir,fileName);
 		}
 		/// <summary>
-		/// Retries every 50 ms with no timeout until it opens the file with FileShare.None. While
-		/// another process holds the lock, this call never returns.
+		/// Retries every 50 ms with no timeout while opening the file with FileShare.None fails
+		/// with an I/O error. While another process holds the lock, this call never returns.
 		/// </summary>
 		private FileStream pBlockingLockFile(string strLockFile)
 		{
 			FileStream fs=null;
 			bool bFileLocked=false;
+			Directory.CreateDirectory(Path.GetDirectoryName(strLockFile));
 			while (bFileLocked==false)
 			{
 				try
@@ -156,7 +157,7 @@ namespace CommGalvoZoExpress
 					fs=System.IO.File.Open(strLockFile, FileMode.Create, FileAccess.Write, FileShare.None);
 					bFileLocked=true;
 				}
-				catch
+				catch (IOException)
 				{
 					bFileLocked=false;
 					System.Threading.Thread.Sleep(50);
