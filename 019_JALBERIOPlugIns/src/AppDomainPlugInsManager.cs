@@ -25,7 +25,7 @@ namespace JALBERIO.PlugIns
 		public AppDomainPlugInsManager(String plugInFolder)
 		{
 			_createLogFile();
-			this.plugInsFolder = "plug-ins";
+			this.plugInsFolder = plugInFolder;
 			this.plugInManagedDllName = "PlugInMgr.dll";
 			pOperationStatus = LongOperationResult.workable;
 		}
@@ -131,6 +131,7 @@ namespace JALBERIO.PlugIns
 			// WriteLine already ends the line, so the extra "\n" leaves a blank line after each
 			// entry.
 			_logger.WriteLine(DateTime.Now.ToShortTimeString() + ":" + loggedInfo + "\n");
+			_logger.Flush();
 		}
 
 		/// <summary> rescan the plugins directory and  fires a newPlugInFound event for each newPlugInFound found
@@ -290,7 +291,7 @@ namespace JALBERIO.PlugIns
 			writer.WriteLine("Dumping available plug-ins");
 			int count=0;
 			// Each access to availablePlugIns builds a fresh array.
-			for(int i=0;i<availablePlugIns.Length;++i)
+			for(int i=0;availablePlugIns != null && i<availablePlugIns.Length;++i)
 			{
 				if(availablePlugIns[i] != null)
 				{
@@ -390,6 +391,7 @@ namespace JALBERIO.PlugIns
 			if( disposing )
 			{
 				unloadAllPlugIns();
+				_logger.Close();
 			}
 			bDisposed = true;
 		}
