@@ -279,7 +279,14 @@ namespace JALBERIO.PlugIns
 			}							
 			if (this._closedEventProxy != null)
 			{
-				this._closedEventProxy.Dispose();
+				try
+				{
+					this._closedEventProxy.Dispose();
+				}
+				catch(System.Exception e)
+				{
+					System.Diagnostics.Trace.WriteLine(e.StackTrace);
+				}
 				this._closedEventProxy = null;
 			}
 		}
