@@ -96,6 +96,7 @@ namespace JALBERIO.Network.LON
                 statusIDtoStringDict.Add(NODE_STATE_NO_APPL_UNCONFIG, STR_NODE_STATE_NO_APPL_UNCONFIG);
                 statusIDtoStringDict.Add(NODE_STATE_CFG_ONLINE, STR_NODE_STATE_CFG_ONLINE);
                 statusIDtoStringDict.Add(NODE_STATE_CFG_OFFLINE, STR_NODE_STATE_CFG_OFFLINE);
+                statusIDtoStringDict.Add(NODE_STATE_SOFT_OFFLINE, STR_NODE_STATE_SOFT_OFFLINE);
                 statusIDtoStringDict.Add(NODE_STATE_CFG_BYPASS, STR_NODE_STATE_CFG_BYPASS);
                 statusIDtoStringDict.Add(NODE_STATE_ABSENT, STR_NODE_STATE_ABSENT);
                 statusIDtoStringDict.Add(NODE_STATE_UNKNOWN, STR_NODE_STATE_UNKNOWN);
