@@ -54,8 +54,8 @@ namespace JALBERIO.Network.LON
                     return pduData;
 
                 byte[] newPDU = new byte[_length + 5];
-                // With maxLength 251 or more, _length + 5 exceeds 255 and the byte counter wraps.
-                for ( byte i = 0 ; i < _length + 5 ; i++ )
+                // With maxLength 251 or more, _length + 5 exceeds 255, so the counter is an int.
+                for ( int i = 0 ; i < _length + 5 ; i++ )
                     newPDU[i] = pduData[i];
                 return newPDU;
             }
