@@ -374,10 +374,17 @@ namespace JALBERIO.Network.LON.LoomWrapper
 			// attached.
 			if(args != null) progress = (LongOperationProgressUpdate)args[0];
 			if(progress != null)loomDevice.progress += progress;
-			// The handler is detached only when reloadProfile returns, so an exception leaves it
+			// The handler is detached in finally, so an exception does not leave it
 			// attached.
-			bool res = loomDevice.reloadProfile();
-			if(progress != null)loomDevice.progress -= progress;
+			bool res;
+			try
+			{
+				res = loomDevice.reloadProfile();
+			}
+			finally
+			{
+				if(progress != null)loomDevice.progress -= progress;
+			}
 			// The native boolean is mapped to Success or Failure; exceptions propagate to the
 			// engine caller.
 			return res ? LongOperationResult.SUCCESS : LongOperationResult.FAILED;
