@@ -280,7 +280,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 
                 NLX.Converter.StructuredValue field = getNLXField(indexes);
 
-                return field.Items.Count;
+                return field.Items == null ? 0 : field.Items.Count;
             }
 		}
 
@@ -591,13 +591,10 @@ namespace JALBERIO.Network.LON.LoomWrapper
         //call from only a lock context 
         private static NLX.Converter _createConverter()
         {
-            // When no catalog path has been set, the fixed folder on the next lines is used, after
-            // a message box is shown.
+            // When no catalog path has been set, the default catalog path is used.
             if (_catalogPath == null)
             {
                 _catalogPath = DEFAULT_CATALOG_PATH;
-                System.Windows.Forms.MessageBox.Show("remove this code");
-                _catalogPath = @"C:\LonWorks\types";
             }
             return new NLX.Converter(CatalogPath, CATALOG_FILE, Converter.UnitFormats.Neuron);
         }
@@ -702,7 +699,10 @@ namespace JALBERIO.Network.LON.LoomWrapper
                 byte[] rawData = NLXSynchroValue.MakeRawDataForTextual(valueAsString, this.typeIndex);
                 return new NLXValue(this, rawData);
             }
-            return createInstance(_nlxSynchroValue.getRawDataFromString(valueAsString));
+            byte[] rawFromString = _nlxSynchroValue.getRawDataFromString(valueAsString);
+            if (rawFromString == null)
+                throw new Exception(STR_NOTYPEINFO);
+            return createInstance(rawFromString);
         }
 
 		public IJCIValue Max
@@ -981,9 +981,8 @@ namespace JALBERIO.Network.LON.LoomWrapper
 			if (_type.category != TypeCategory.NUMERIC)
 				throw new Exception ("ToNumeric method not supported.\nOnly numeric type can be converted to double.");
 
-			// Reads the shared decoded value, which holds whatever bytes were decoded last on this
-			// type, not necessarily this instance's _rawData.
-			NLX.Converter.StructuredValue field = _type._nlxSynchroValue._nlxValue[0];
+			// Decodes this instance's own _rawData into a separate value and reads its first item.
+			NLX.Converter.StructuredValue field = _type._nlxSynchroValue.getStructuredValue(_rawData, null);
 
             double d = NLXSynchroValue.FieldToDouble (field);
 
