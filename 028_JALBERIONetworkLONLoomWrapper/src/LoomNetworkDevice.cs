@@ -301,7 +301,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 						throw new InvalidOperationException("The neuron ID property can set only one time and only if it has not been set in the constructor (when AllowJumpingOnDifferentDevice==false");
 					invalidateCachedData();
 				}
-				_sharedInfo.neuronID=value;	
+				_sharedInfo.neuronID=value==null?null:value.ToLower();	
 			}
 		}
 		/// <summary>
@@ -922,8 +922,8 @@ namespace JALBERIO.Network.LON.LoomWrapper
 			if(nvIndex>=MAX_NV_FOR_HOST_BASED_NODE)
 				throw new ArgumentException("Max nv index for a LON node is "+(MAX_NV_FOR_HOST_BASED_NODE-1));
 			
-			// Host nodes are limited to MAX_NV_FOR_HOSTED_NODE variables.
-			if(nvIndex>=MAX_NV_FOR_HOSTED_NODE &&loomDevice.isHost)
+			// Nodes that are not host-based are limited to MAX_NV_FOR_HOSTED_NODE variables.
+			if(nvIndex>=MAX_NV_FOR_HOSTED_NODE &&!loomDevice.isHost)
 				throw new ArgumentException("Max nv index for a not MIP node is "+(MAX_NV_FOR_HOSTED_NODE-1));
 			int rCode=0, rLength=0;
 			object rData=null;
@@ -1528,7 +1528,7 @@ namespace JALBERIO.Network.LON.LoomWrapper
 					Wrap.BelraVexDevice device=proj.devices[i];
 					string id=device.neuronId.ToLower();
 					// neuronID is compared against the lower-cased id, so it must be stored
-					// lower-case; the constructor lowers it but the neuronID setter does not.
+					// lower-case; the constructor and the neuronID setter both lower it.
 					if(neuronID.Equals(id))
 					{
 						_device=device;
