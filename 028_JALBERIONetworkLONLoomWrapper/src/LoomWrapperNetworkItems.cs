@@ -800,9 +800,9 @@ namespace JALBERIO.Network.LON.LoomWrapper
             {
                 get
                 {
-                    // Always fires an assertion on every read of Current; with a debugger or the
-                    // default listener this can stop or interrupt iteration.
-                    Trace.Assert(false, "VERIFICARE ITERATORE??");
+                    // Fires an assertion only when Current is read outside a valid position; with a
+                    // debugger or the default listener this can stop or interrupt iteration.
+                    Trace.Assert(_currentIndex >= 1 && _currentIndex <= _confs[_interfaceIndex].count, "VERIFICARE ITERATORE??");
                     BelraVexConfiguration conf = _confs[_interfaceIndex][_currentIndex];
                     return new LoomLonCP(conf, _programID, _measurementSystemIndex);
                 }
@@ -810,15 +810,15 @@ namespace JALBERIO.Network.LON.LoomWrapper
 
             public bool MoveNext()
             {
-                // Moving to the next interface sets the position straight to 1. An interface whose
-                // collection is empty still yields one Current at position 1.
+                // Moving to the next interface restarts the position and moves on from there. An
+                // interface whose collection is empty is skipped.
                 if (_currentIndex >= _confs[_interfaceIndex].count) // we are at the end of the COLLECTION
                 {
                     if (_interfaceIndex < _confs.Length - 1) // 0 based index...
                     {
                         _interfaceIndex++;
-                        _currentIndex = 1;
-                        return true;
+                        _currentIndex = 0;
+                        return MoveNext();
                     }
                     else
                         return false;
