@@ -73,12 +73,12 @@ namespace JALBERIO.Network.LON.LoomWrapper
 		}
 
 		/// <summary>
-		/// Moves pending Add entries into the array and clears the table; with nothing pending the
+		/// Copies the Add entries into the array when new ones are present; otherwise the
 		/// current array is kept.
 		/// </summary>
 		private void synchArray()
 		{
-			if(cpTable != null && cpTable.Count != 0)
+			if(cpTable != null && cpTable.Count != cps.Length)
 			{
 				cps = new ILonCP[cpTable.Values.Count];
 				int i = 0;
@@ -87,9 +87,8 @@ namespace JALBERIO.Network.LON.LoomWrapper
 					cps[i] = cp;
 					i++;
 				}
-				// Clearing keeps the table non-null, so later Adds still work, but a later sync
-				// replaces the array with only the newly added entries.
-				cpTable.Clear();
+				// The table is kept whole, so later Adds still merge duplicates and a later sync
+				// rebuilds the array from all entries.
 			}
 		}
 
