@@ -17,7 +17,7 @@ namespace WelviLia
     /// <summary>
     /// Holds one sink per live subscription, across every event of the server, not per event. It is
     /// null until Init runs and is set back to null when the last sink is removed. The remove
-    /// methods read its Count without a null check.
+    /// methods treat a null list as empty.
     /// </summary>
     private System.Collections.ArrayList m_aEventSinkHelpers;
     /// <summary>
@@ -101,7 +101,7 @@ namespace WelviLia
         // Count is read before anything is removed, and it covers the sinks for all events
         // together. Example: with three sinks, one of which holds this handler, nCount is 3. One
         // sink is removed, two stay advised, and the connection point is kept.
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -178,7 +178,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -239,7 +239,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -300,7 +300,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -360,7 +360,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -421,7 +421,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -481,7 +481,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -542,7 +542,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -603,7 +603,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -664,7 +664,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -723,7 +723,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -784,7 +784,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -844,7 +844,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -904,7 +904,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -964,7 +964,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1024,7 +1024,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1084,7 +1084,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1144,7 +1144,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1204,7 +1204,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1264,7 +1264,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1323,7 +1323,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1382,7 +1382,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1443,7 +1443,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1503,7 +1503,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1562,7 +1562,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1621,7 +1621,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1681,7 +1681,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1740,7 +1740,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1799,7 +1799,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1858,7 +1858,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1918,7 +1918,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -1977,7 +1977,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -2036,7 +2036,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -2095,7 +2095,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -2155,7 +2155,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -2214,7 +2214,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -2274,7 +2274,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -2334,7 +2334,7 @@ namespace WelviLia
       System.Threading.Monitor.Enter(this);
       try
       {
-        int nCount = m_aEventSinkHelpers.Count;
+        int nCount = m_aEventSinkHelpers == null ? 0 : m_aEventSinkHelpers.Count;
         for (int i = 0; i < nCount; i++)
         {
           __BelraVexObjectsServer_SinkHelper eventSinkHelper = (__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i];
@@ -2371,9 +2371,30 @@ namespace WelviLia
 
     #region IDisposable Members
 
+    // Unadvises every live sink and releases the connection point.
+    private void ReleaseSinks()
+    {
+      System.Threading.Monitor.Enter(this);
+      try
+      {
+        if (m_ConnectionPoint != null)
+        {
+          for (int i = 0; i < m_aEventSinkHelpers.Count; i++)
+            m_ConnectionPoint.Unadvise(((__BelraVexObjectsServer_SinkHelper)m_aEventSinkHelpers[i]).m_dwCookie);
+          System.Runtime.InteropServices.Marshal.ReleaseComObject(m_ConnectionPoint);
+          m_ConnectionPoint = null;
+          m_aEventSinkHelpers = null;
+        }
+      }
+      finally
+      {
+        System.Threading.Monitor.Exit(this);
+      }
+    }
+
     public void Dispose()
     {
-      this.Finalize();
+      ReleaseSinks();
       // After Dispose has run, the garbage collector no longer calls this object's finalizer.
       System.GC.SuppressFinalize(this);
     }
