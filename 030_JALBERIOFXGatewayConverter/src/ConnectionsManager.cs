@@ -85,8 +85,8 @@ namespace JALBERIO.FX.GatewayConverter
 
             foreach (Interlink oInterlink in m_oListInterlinks)
             {
-                // bLinkReplaced is shared by the source and target blocks. If the source was
-                // replaced, a target with no match does not trigger the warning below.
+                // bLinkReplaced is reset before the source and the target blocks, so a target
+                // with no match triggers the warning below even if the source was replaced.
                 bLinkReplaced = false;
 
                 if (false == oInterlink.ToBeMoved)
@@ -131,6 +131,7 @@ namespace JALBERIO.FX.GatewayConverter
                 // Target
                 if (oInterlink.TargetObject.IsGateway)
                 {
+                    bLinkReplaced = false;
                     oGwObject = (GwObject)oInterlink.TargetObject;
 
                     oGwDevice = Utility.GetDeviceFromObjectItem(oGwObject, oInterlink.TargetItem, out strDeviceName);
@@ -143,8 +144,8 @@ namespace JALBERIO.FX.GatewayConverter
                         if (null != oObjectItem)
                         {
                             // An input can take only one link. A second link to an already
-                            // connected input is dropped without a warning, because bLinkReplaced
-                            // stays false only when no item matched at all.
+                            // connected input is removed, with the warning below, because
+                            // bLinkReplaced stays false.
                             if (oObjectItem.IsConnected)
                             {
                                 oInterlink.SetRemoved();
