@@ -144,8 +144,8 @@ namespace JALBERIO.FX.GatewayConverter
             {
                 XmlNode oXmlNode_EventsApp = oXmlNode_Display.SelectSingleNode("Application/Events");
                 // SelectSingleNode returns null when a display has no Application/Events node, and
-                // this line would then throw.
-                if (oXmlNode_EventsApp.Attributes["Index"] != null)
+                // such a display is then skipped.
+                if (oXmlNode_EventsApp != null && oXmlNode_EventsApp.Attributes["Index"] != null)
                 {
                     oXmlNode_EventsApp.Attributes["Index"].Value = m_oEventsManager.GetEventCount().ToString();
                 }
