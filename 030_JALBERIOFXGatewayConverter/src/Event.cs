@@ -31,8 +31,9 @@ namespace JALBERIO.FX.GatewayConverter
             {
                 // The object key runs from index 3 to the next separator, whether that is a slash
                 // or a backslash. For example "D1/12\ROU\X" gives "12". If there is no separator,
-                // nIndex is -1 and Substring throws.
+                // the object key runs to the end of the string.
                 int nIndex = strItemKey.Replace('/', '\\').IndexOf('\\', 3);
+                if (nIndex < 0) nIndex = strItemKey.Length;
                 String strObjectKey = strItemKey.Substring(3, nIndex - 3);
                 nIndex = strItemKey.IndexOf("\\ROU\\");
                 // The output name follows the first "\ROU\". If that marker is absent, the index
