@@ -101,7 +101,7 @@ namespace JALBERIO.FX.GatewayConverter
                 XmlNodeList ObjectListNode = m_oXmlDocApd.SelectSingleNode("Configuration/AppObjects/O_Macro/I_Configuration/AppObjects").ChildNodes;
                 foreach (XmlNode objectNode in ObjectListNode)
                 {
-                    if (objectNode.Name.ToUpper() == "O_GATEWAY_ID")
+                    if (objectNode.Name.ToUpper() == "O_GATEWAY_ID" && objectNode.SelectSingleNode("N2Devices") != null)
                     {
                         nDeletedObjects++;
                         GwObject oGwObject = new GwObject(m_oAppObjects, objectNode);
