@@ -44,10 +44,10 @@ namespace JALBERIO.FX.GatewayConverter
             m_strUserName = strUserName;
             m_oListUserNames.Add(strUserName);
 
-            // The stored name is uppercased, but the switch below tests the name as passed, so for
-            // example "dx-9100" leaves Type and SubType null.
+            // The stored name is uppercased, and the switch below tests the stored name, so for
+            // example "dx-9100" matches "DX-9100".
             m_strDeviceName = strDeviceName.ToUpper();
-            switch (strDeviceName)
+            switch (m_strDeviceName)
             {
                 case "DX-9100":
                     m_strType = K_TYPE_SYS91;
