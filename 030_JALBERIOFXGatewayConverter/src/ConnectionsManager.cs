@@ -225,7 +225,9 @@ namespace JALBERIO.FX.GatewayConverter
                                     oObjectItem.SetConnected();
 
                                     bLinkReplaced = true;
-                                    oListToAdd.Add(new MacroLink(oMacroItem, oAppObject2, oObjectItem.Name));
+                                    MacroLink oNewLink = new MacroLink(oMacroItem, oAppObject2, oObjectItem.Name);
+                                    oMacroItem.MoveContinuations(oMacroLink, oNewLink);
+                                    oListToAdd.Add(oNewLink);
                                     break;
                                 }
                             }
@@ -237,7 +239,9 @@ namespace JALBERIO.FX.GatewayConverter
                                     oObjectItem.SetConnected();
 
                                     bLinkReplaced = true;
-                                    oListToAdd.Add(new MacroLink(oMacroItem, oAppObject2, oObjectItem.Name));
+                                    MacroLink oNewLink = new MacroLink(oMacroItem, oAppObject2, oObjectItem.Name);
+                                    oMacroItem.MoveContinuations(oMacroLink, oNewLink);
+                                    oListToAdd.Add(oNewLink);
                                     break;
                                 }
                             }

@@ -13,7 +13,7 @@ namespace JALBERIO.FX.GatewayConverter
         private Directions m_eDirection;
         private List<MacroLink> m_oListMacroLinks = new List<MacroLink>();
         private XmlNode m_oXmlNode = null;
-        private string m_strContinuationsXmlStream = null;
+        private Dictionary<MacroLink, string> m_oDictContinuations = new Dictionary<MacroLink, string>();
 
         /// <summary>
         /// Must run before RemapKeys, since links are resolved through the pre-remap GlobalKey.
@@ -37,15 +37,15 @@ namespace JALBERIO.FX.GatewayConverter
 
                 // The link keeps the object reference, so later renumbering is picked up through
                 // GlobalKey.
-                m_oListMacroLinks.Add(new MacroLink(this, oAppObject, strItemName));
+                MacroLink oMacroLink = new MacroLink(this, oAppObject, strItemName);
+                m_oListMacroLinks.Add(oMacroLink);
 
                 // Holds list of 'Continuations' for converting VisiWin 6.2 to 6.2S:
                 XmlNode oXmlNodeContinuations = oXmlNodeRefersTo.SelectSingleNode("Continuations");
                 if (oXmlNodeContinuations != null)
                 {
-                    // Only the last link's Continuations is kept, and it is copied onto every
-                    // rewritten link.
-                    m_strContinuationsXmlStream = oXmlNodeContinuations.InnerXml;
+                    // Each link's Continuations is kept and restored onto that link only.
+                    m_oDictContinuations[oMacroLink] = oXmlNodeContinuations.InnerXml;
                 }
             }
         }
@@ -53,6 +53,14 @@ namespace JALBERIO.FX.GatewayConverter
         internal List<MacroLink> Links { get { return m_oListMacroLinks; } }
         internal string Name { get { return m_strName; } }
         internal Directions Direction { get { return m_eDirection; } }
+
+        // A link that replaces another takes over that link's Continuations.
+        internal void MoveContinuations(MacroLink oOldLink, MacroLink oNewLink)
+        {
+            string strContinuations;
+            if (m_oDictContinuations.TryGetValue(oOldLink, out strContinuations))
+                m_oDictContinuations[oNewLink] = strContinuations;
+        }
 
         internal void RemoveXmlNode()
         {
@@ -98,10 +106,11 @@ namespace JALBERIO.FX.GatewayConverter
                     oXmlUtils.AppendValueNode(oXmlNodeLink, "LinkKey", strLinkKey);
 
                     // Restores 'Continuations':
-                    if (m_strContinuationsXmlStream != null)
+                    string strContinuations;
+                    if (m_oDictContinuations.TryGetValue(oLink, out strContinuations))
                     {
                         XmlNode oXmlNodeContinuations = oXmlUtils.AppendNode(oXmlNodeLink, "Continuations");
-                        oXmlNodeContinuations.InnerXml = m_strContinuationsXmlStream;
+                        oXmlNodeContinuations.InnerXml = strContinuations;
                     }
                 }
             }
@@ -118,10 +127,11 @@ namespace JALBERIO.FX.GatewayConverter
                      oXmlUtils.AppendValueNode(oXmlNodeLink, "LinkKey", strLinkKey);
 
                      // Restores 'Continuations':
-                     if (m_strContinuationsXmlStream != null)
+                     string strContinuations;
+                     if (m_oDictContinuations.TryGetValue(oLink, out strContinuations))
                      {
                          XmlNode oXmlNodeContinuations = oXmlUtils.AppendNode(oXmlNodeLink, "Continuations");
-                         oXmlNodeContinuations.InnerXml = m_strContinuationsXmlStream;
+                         oXmlNodeContinuations.InnerXml = strContinuations;
                      }
                  }
             }
