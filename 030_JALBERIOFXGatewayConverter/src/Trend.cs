@@ -32,7 +32,7 @@ namespace JALBERIO.FX.GatewayConverter
                 // separator makes nIndex -1, and Substring throws.
                 int nIndex = strItemKey.Replace('/', '\\').IndexOf('\\', 3);
                 String strObjectKey = strItemKey.Substring(3, nIndex - 3);              
-                nIndex = strItemKey.IndexOf("\\ROU\\");
+                nIndex = strItemKey.Replace('/', '\\').IndexOf("\\ROU\\");
                 // With no "\ROU\" in the key, the index is -1, and the whole key less its first 4
                 // characters is taken as the output name.
                 String strOutputName = strItemKey.Substring(nIndex+5);
