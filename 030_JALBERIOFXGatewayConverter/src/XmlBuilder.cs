@@ -189,8 +189,8 @@ namespace JALBERIO.FX.GatewayConverter
                                 Devices.Gateway.DBase.GetInstance().GetSupportedWriteCommands(oNewGwAttrib.GwPoint.TypeID, oNewGwAttrib.AttributeNumber);
 
                             // Picks the first write command with ID 0 or 3 that the master device
-                            // firmware supports. If none qualifies, the ID read below fails on
-                            // null in a release build.
+                            // firmware supports. If none qualifies, ProtocolCommand is 0, as for
+                            // the other devices.
                             foreach (N2CmdExtendedInfo oN2CmdExt in oListWriteCommands)
                             {
                                 if (oN2CmdExt.IsDevFwSupported(strMasterDeviceFwCode))
@@ -207,7 +207,7 @@ namespace JALBERIO.FX.GatewayConverter
                             Debug.Assert(null != oN2Command,
                                 "XmlBuilder.BuildDeviceXmlStream() - Can't find an available write command");
 
-                            oXmlUtility.AppendAttribute(oGwBind, "ProtocolCommand", oN2Command.ID.ToString());
+                            oXmlUtility.AppendAttribute(oGwBind, "ProtocolCommand", (null != oN2Command ? oN2Command.ID : 0).ToString());
                         }
                         else
                         {
@@ -242,10 +242,11 @@ namespace JALBERIO.FX.GatewayConverter
                 oXmlDoc.LoadXml(strGwDevice);
 
                 oGwObjs = oXmlUtility.AppendNode(oXmlDoc.DocumentElement, "GwObjs");
+                iAppObjectID = 0;
                 foreach (AppObject oAppObject in oGwDevice.NewAppObjects)
                 {
-                    // GwObj IDs are 1-based and keep counting across all devices rather than
-                    // restarting for each device.
+                    // GwObj IDs are 1-based and restart for each device, matching the
+                    // per-device positions used for GwAtt GwObjID.
                     iAppObjectID++;
                     oGwObj = oXmlUtility.AppendNode(oGwObjs, "GwObj");
                     oXmlUtility.AppendAttribute(oGwObj, "ID", iAppObjectID.ToString());
