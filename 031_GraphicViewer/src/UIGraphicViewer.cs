@@ -87,7 +87,7 @@ namespace GraphicViewer
         /// currently zoomed range inside them.
         /// </summary>
         private double mViewMax;
-        private double mViewStart;
+        private double mViewStart = double.NaN;
         private double mViewEnd;
         // Attached Logging Session
         private Session moSession;
@@ -519,7 +519,7 @@ namespace GraphicViewer
                         break;
                     case (int)CustomCommands.Zoom:
                         // Forces the next ZoomIn or ZoomOut to capture the bounds again.
-                        mViewStart = 0.0;
+                        mViewStart = double.NaN;
                         chart.Zoom =
                             chart.ToolBarObj.Commands[(int)CustomCommands.Zoom].Checked;
                         break;
@@ -631,9 +631,9 @@ namespace GraphicViewer
 
         private void ZoomX(ZoomMode mode)
         {
-            // 0.0 in mViewStart means the outer zoom bounds are not captured yet; the Zoom command
+            // NaN in mViewStart means the outer zoom bounds are not captured yet; the Zoom command
             // resets it.
-            if (mViewStart == 0.0)
+            if (double.IsNaN(mViewStart))
             {
                 moUCLogViewer.Chart.AxisX.GetScrollView(out mViewStart, out mViewEnd);
                 mViewMin = mViewStart;
@@ -1004,18 +1004,21 @@ namespace GraphicViewer
                         // Look for min in enum track
                         int iMinVal = Int32.MaxValue;
                         int iMaxVal = 0;
-                        // FEASABLE_TRACK is left out of the maximum, so that enumerate alone
-                        // cannot widen the range.
+                        // Plotted values are enumerate positions, so the range is taken over the
+                        // positions. FEASABLE_TRACK is left out of the maximum, so that enumerate
+                        // alone cannot widen the range.
+                        int iPos = -1;
                         foreach (Track.EnumValue item in objTrk.Enumerates)
                         {
+                            iPos++;
                             // For the 'no data' enumerate case, 
                             // because FormFeasableGroup have a big size enazm table
                             // thus a big .Value, where enazm is only populated at 
                             // the begining and the end, but never in between.
-                            if (item.Value > iMaxVal && (item.Value != FEASABLE_TRACK))
-                                iMaxVal = item.Value;
-                            else if (item.Value < iMinVal)
-                                iMinVal = item.Value;
+                            if (iPos > iMaxVal && (item.Value != FEASABLE_TRACK))
+                                iMaxVal = iPos;
+                            if (iPos < iMinVal)
+                                iMinVal = iPos;
                         }
                         objAxe.PixPerUnit = 10;
                         // Delta to see in the graphic is to big ?
@@ -1358,6 +1361,7 @@ namespace GraphicViewer
             ClearFXChart();
             // Clear local member buffers
             ClearRealTimeBuffers();
+            iTrackRegister.Clear();
             moRTBufferMtx.ReleaseMutex();
         }
         #endregion
