@@ -202,7 +202,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Connection
             // Both checks must pass: the adapter must be on the router's subnet, and the port must
             // equal the router's port.
             result[0] = CommProUtility.CheckSubNetCompatibility(_networkInterfaceSettings.IPAddress, netInfo.IpAddress);
-            result[1] = (Convert.ToInt32(_txtUDPPort.Text) == _networkInterfaceSettings.UDPPort);
+            int udpPort;
+            result[1] = int.TryParse(_txtUDPPort.Text, out udpPort) && udpPort == _networkInterfaceSettings.UDPPort;
             if (result[0] && result[1])
             {
                 // Set ConenctionParams
