@@ -153,6 +153,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
 
             if (_controllerList != null)
             {
+                // Only non-null online controllers get a row, so the download list is kept to the same set.
+                _controllerList = _controllerList.Where(c => c != null && c.NetworkStatus == NetworkStatus.Online).ToList();
                 _numDevs = _controllerList.Count;
                 _DownloadOkFlags = new bool[_numDevs];
                 _DeviceIdxInDownloading = 0;
@@ -502,14 +504,14 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
             XmlDocument doc = new XmlDocument();
             // With no resolver, external DTDs and entities referenced by the file are not fetched.
             doc.XmlResolver = null;
-            // Load is outside the try, so a missing or malformed file throws to the caller rather
-            // than falling back to the question below.
-            doc.Load(_FileName);
-
-            XmlElement root = doc.DocumentElement;
-
+            // Load is inside the try, so a missing or malformed file falls back to the question
+            // below.
             try
             {
+                doc.Load(_FileName);
+
+                XmlElement root = doc.DocumentElement;
+
                 XmlNode node = root.SelectSingleNode(XML_ELEM_NETWORK_PROFILES);
                 if (node != null)
                 {
