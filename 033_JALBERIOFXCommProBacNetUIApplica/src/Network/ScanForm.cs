@@ -173,7 +173,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
         private void bScan_Click(object sender, EventArgs e)
         {
             DialogResult ret = DialogResult.OK;
-            if (_isOrdered(_masterNudFrom.Value, _masterNudTo.Value))
+            if (_rbScanMasterNetwork.Checked ? _isOrdered(_masterNudFrom.Value, _masterNudTo.Value) : _isOrdered(_slaveUpDownFrom.Value, _slaveUpDownTo.Value))
             {
                 if (_rbScanMasterNetwork.Checked)
                 {
@@ -200,6 +200,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
                 }
                 
             }
+            else
+                ret = DialogResult.None;
 
             this.DialogResult = ret;
         }
