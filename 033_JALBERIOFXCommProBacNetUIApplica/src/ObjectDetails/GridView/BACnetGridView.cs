@@ -201,7 +201,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ObjectDetails.GridView
 
 
                 //create the context menu
-                DataGridViewCell cell = _dataGridView.InnerGrid[e.ColumnIndex, e.RowIndex];
+                DataGridViewCell cell = e.ColumnIndex >= 0 ? _dataGridView.InnerGrid[e.ColumnIndex, e.RowIndex] : null;
                 // The "as" cast gives null for rows that are not BACnetGridRow, and the next line
                 // would then throw.
                 BACnetGridRow gridRow = _dataGridView.InnerGrid.Rows[e.RowIndex] as BACnetGridRow;
