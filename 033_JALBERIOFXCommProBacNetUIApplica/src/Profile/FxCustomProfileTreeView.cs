@@ -124,8 +124,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
         }
 
         /// <summary>
-        /// Calendars are matched on the custom item at index 0 only: a group lists every calendar
-        /// whose first custom item has the key. Every object is cast to IFxCustomPoint without a
+        /// Calendars are matched by position: a group lists every calendar whose custom item at the
+        /// same index has the key. Every object is cast to IFxCustomPoint without a
         /// null check.
         /// </summary>
         private void _makeCalendarCustomPoints(TreeNode parent, List<ICommProObject> listobjs)
@@ -134,8 +134,10 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
             {
                 IFxCustomPoint point = obj as IFxCustomPoint;
 
-                foreach (IFxCustomItem i in point.FxCustomItems())
+                for (int j = 0; j < point.FxCustomItems().Count; j++)
                 {
+                    IFxCustomItem i = point.FxCustomItems()[j];
+
                     bool bfind = _findCustomItemTreeNode(i.ReferenceKey);
 
                     if (!bfind)
@@ -143,7 +145,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
                         // Example: if calendars A and B both have key K at index 0, one K node is
                         // added with A and B as children, and when B is reached later K is already
                         // found.
-                        List<IFxCustomPoint> listpoints = _findCustomPointByRefKey(listobjs, i.ReferenceKey, 0);
+                        List<IFxCustomPoint> listpoints = _findCustomPointByRefKey(listobjs, i.ReferenceKey, j);
 
                         if (listpoints.Count > 0)
                         {
