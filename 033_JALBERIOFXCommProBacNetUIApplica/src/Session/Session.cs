@@ -60,9 +60,16 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
 
         ~Session()
         {
-            // Runs on the finalizer thread at an unpredictable time; exceptions other than the two
-            // caught types would surface there.
-            _SaveLocalSettings(_settingsPath);
+            // Runs on the finalizer thread at an unpredictable time; a read-only or denied file is
+            // logged here, the types _SaveLocalSettings catches are logged there.
+            try
+            {
+                _SaveLocalSettings(_settingsPath);
+            }
+            catch (UnauthorizedAccessException ex)
+            {
+                LogTracer.WriteException("SaveLocalSettings->", ex);
+            }
         }
 
         #endregion
@@ -244,6 +251,12 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
 
                 }
 
+                LogTracer.WriteException("SaveLocalSettings->", ex);
+                needSave = false;
+
+            }
+            catch (XmlException ex)
+            {
                 LogTracer.WriteException("SaveLocalSettings->", ex);
                 needSave = false;
 
