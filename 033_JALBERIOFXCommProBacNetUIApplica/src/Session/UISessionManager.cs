@@ -247,14 +247,19 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Session
         /// </summary>
         public void ShowSettingsForm()
         {
-            NetworkInterfaceSettings currentNetworkInterfaceSettings = (NetworkInterfaceSettings)_currentSession.NetworkInterfaceSettings.Clone();
+            NetworkInterfaceSettings liveNetworkInterfaceSettings = _currentSession.NetworkInterfaceSettings;
+            NetworkInterfaceSettings currentNetworkInterfaceSettings = (NetworkInterfaceSettings)liveNetworkInterfaceSettings.Clone();
             ProtocolSettings currentProtocolSettings = (ProtocolSettings)_currentSession.ProtocolSettings.Clone();
             ObjectSettings currentObjectSettings = (ObjectSettings)_currentSession.ObjectSettings.Clone();
 
-            // The network interface clone is not passed in, so the dialog edits that part through
-            // the session object itself.
+            // The network interface clone is not passed in, so it is placed on the session while
+            // the dialog edits that part through the session object itself.
+            _currentSession.NetworkInterfaceSettings = currentNetworkInterfaceSettings;
             FrmSettings f = new FrmSettings(currentProtocolSettings, currentObjectSettings, _currentSession, _engineManager.ConnectionManager.IsConnected());
-            if (f.ShowDialog() == DialogResult.OK)
+            DialogResult dialogResult = f.ShowDialog();
+            currentNetworkInterfaceSettings = _currentSession.NetworkInterfaceSettings;
+            _currentSession.NetworkInterfaceSettings = liveNetworkInterfaceSettings;
+            if (dialogResult == DialogResult.OK)
             {
                 bool update = false;
 
