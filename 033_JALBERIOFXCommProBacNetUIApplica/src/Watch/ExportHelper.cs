@@ -80,7 +80,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 					// Field tags
 					string strFieldTag = dt.Columns[i].ColumnName;
 					dt.Columns[i].ColumnName = strFieldTag;
-					fields[i] = strFieldTag;
+					fields[i] = ReplaceWithXMLChars(strFieldTag);
 
 				}//endfor
                 // Headers come from column captions and fields from column names. Each field is
@@ -302,7 +302,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
 			try
 			{
 				// Make output file.
-				FileStream	fsStyleSheet = new FileStream(filePath, FileMode.OpenOrCreate); 
+				FileStream	fsStyleSheet = new FileStream(filePath, FileMode.Create); 
 
 				// Write the output stylesheet
 				XmlTextWriter	writer = new XmlTextWriter (fsStyleSheet, Encoding.UTF8);
