@@ -542,7 +542,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                             row.Highlighted = false;
                     }
                 }
-                _dgvWatchView.PerformLayout();
+                _dgvWatchView.ResumeLayout();
             }
         }
 
@@ -1239,9 +1239,10 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
             bool status = false;
             try {
                 RemoveDeviceTemplate();
-                _deviceTemplate = _templateManager.DeserializeTemplate(reader);
-                if (_deviceTemplate != null)
+                DeviceTemplate template = _templateManager.DeserializeTemplate(reader);
+                if (template != null)
                 {
+                    _deviceTemplate = template;
                     _initializeDeviceTemplate();
                 }
                 status = true;
