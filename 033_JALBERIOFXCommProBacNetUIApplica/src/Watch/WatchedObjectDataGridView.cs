@@ -452,7 +452,12 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Watch
                         break;
                     case (int)eColumnHeader.KEY_COLUMN_POLL_RATE:
                         {
-                            double newPollRate = Convert.ToDouble(strVal);
+                            double newPollRate;
+                            if (!double.TryParse(strVal, out newPollRate))
+                            {
+                                cell.Value = pollRate.ToString();
+                                break;
+                            }
 
                             if (newPollRate != pollRate)
                             {
