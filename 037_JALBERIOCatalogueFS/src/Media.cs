@@ -199,9 +199,10 @@ namespace JALBERIO.Catalogue.FS
 				reader.XmlResolver = null;
 				while (reader.Read())
 				{
-					// Matches the binding name whether the node is a start or an end tag, and
-					// attribute lookups on a closing tag come back null, which then binds the skin
-					// to every program or application.
+					// Matches the binding name on start tags only, since a closing tag carries no
+					// attributes.
+					if(reader.NodeType != XmlNodeType.Element)
+						continue;
 					switch(reader.LocalName.ToLower())
 					{
 						case(NODE_SKIN_BINDING):
