@@ -971,6 +971,7 @@ namespace JALBERIO.Common.Types
 							snvtID = "SNVT_"+childNode.FirstChild.Value;
 							snvt = doc.DocumentElement.SelectSingleNode(snvtID);
 
+							myType.size = 0;
 							if(snvt.SelectSingleNode(XML_ELEM_SNVT_SIZE)!=null)
 							{
 								myType.size = short.Parse(snvt.SelectSingleNode(XML_ELEM_SNVT_SIZE).FirstChild.Value);
