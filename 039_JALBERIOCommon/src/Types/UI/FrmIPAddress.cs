@@ -86,7 +86,7 @@ namespace JALBERIO.Common.Types.UI
 		private void btnOK_Click(object sender, System.EventArgs e)
 		{
             // On parse failure the dialog stays open and _numValue keeps the value it had.
-            if (IPAddress.TryParse (txtIP.Text, out _ipAddress))
+            if (IPAddress.TryParse (txtIP.Text, out _ipAddress) && _ipAddress.AddressFamily == System.Net.Sockets.AddressFamily.InterNetwork)
             {
                 long ip = _ipAddress.Address;
                 // The new value is built from the item's type, so the caller must read Value after
