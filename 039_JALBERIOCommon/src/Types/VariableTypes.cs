@@ -30,11 +30,13 @@ namespace JALBERIO.Common.Types
     }
     /// <summary>
     /// Output is comma-separated NumericIDs with no trailing comma, for example "1,2,3". An empty
-    /// list throws on base[-1], and every item must be castable to Type.
+    /// list returns an empty string, and every item must be castable to Type.
     /// </summary>
     public override string ToString()
     {
       System.Text.StringBuilder sb = new System.Text.StringBuilder();
+      if (base.Count == 0)
+        return sb.ToString();
       
       for (int i = 0; i <= base.Count -2; i++)
       {
