@@ -399,11 +399,16 @@ namespace JALBERIO.Common.UI.UserControls.TableDataGridView
         }
 
         /// <summary>
-        /// Claims every key for the editor, so keys such as the arrows, Home and End act inside the
-        /// text instead of moving the grid's current cell.
+        /// Claims every key except Enter, Escape and Tab for the editor, so keys such as the arrows,
+        /// Home and End act inside the text instead of moving the grid's current cell.
         /// </summary>
         public bool EditingControlWantsInputKey(Keys keyData, bool dataGridViewWantsInputKey)
         {
+            Keys keyCode = keyData & Keys.KeyCode;
+            if (keyCode == Keys.Enter || keyCode == Keys.Escape || keyCode == Keys.Tab)
+            {
+                return false;
+            }
             return true;
         }
 
