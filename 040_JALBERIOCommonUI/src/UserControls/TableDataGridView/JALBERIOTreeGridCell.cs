@@ -183,14 +183,14 @@ namespace JALBERIO.Common.UI.UserControls.TableDataGridView
                 graphics.DrawImage(m_oItemImage, newX,cellBounds.Y+m_nYoffset);
                 newX += m_oItemImage.Width;
             }
-            // The text is drawn with the cell's own Style, 5 px below the top edge. Example: level
+            // The text is drawn with the effective cell style, 5 px below the top edge. Example: level
             // 1 with a 16 px indicator and a 16 px item image starts the text at X + 20 + 16 + 16
             // = X + 52.
             if (value != null)
             {
                 graphics.DrawString(value.ToString(),
-                    Style.Font,
-                    new SolidBrush(Style.ForeColor),
+                    cellStyle.Font,
+                    new SolidBrush(cellStyle.ForeColor),
                     newX,
                     cellBounds.Y + 5);
             }
