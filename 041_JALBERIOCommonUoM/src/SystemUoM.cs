@@ -174,14 +174,14 @@ namespace JALBERIO.Common.UoM
                         double maxCond = _invalid - Max - increment;
 
                         // The invalid value collides when it lies no more than one step outside
-                        // the range [Min, Max]. It is then moved one step off from _max, going up
-                        // when it is closer to Max and down otherwise.
+                        // the range [Min, Max]. It is then moved one step outside the range, above
+                        // _max when it is closer to Max and below _min otherwise.
                         if ((minCond <= 0) && (maxCond <= 0))
                         {
                             if (minCond < maxCond)
                                 _invalid = _max + increment;
                             else
-                                _invalid = _max - increment;
+                                _invalid = _min - increment;
                         }
                     }
                     
