@@ -8,8 +8,10 @@ namespace JALBERIO.Common.Utilities
         {
             Type t = value.GetType();
             // A value not defined in the enum, such as a combination of flags, gives a null name,
-            // and GetField then throws.
+            // and its plain ToString() text is returned instead.
             string name = Enum.GetName(t, value);                   // On recupere un element du type T
+            if (name == null)
+                return value.ToString();
             System.Reflection.FieldInfo fi = t.GetField(name);      // On recupere les infos dessus (par Reflection)
             if (fi != null)
             {
