@@ -29,14 +29,24 @@ namespace JALBERIO.CommPro.Connection
                     if (ipProperties.UnicastAddresses.Count > 0 &&
                         !String.IsNullOrEmpty(nic.GetPhysicalAddress().ToString()))
                     {
-                        // Only the first unicast address is reported, whatever its address family.
+                        // The first IPv4 unicast address is reported, or the first address when
+                        // there is none.
+                        System.Net.NetworkInformation.UnicastIPAddressInformation unicast = ipProperties.UnicastAddresses[0];
+                        foreach (System.Net.NetworkInformation.UnicastIPAddressInformation ua in ipProperties.UnicastAddresses)
+                        {
+                            if (ua.Address.AddressFamily == System.Net.Sockets.AddressFamily.InterNetwork)
+                            {
+                                unicast = ua;
+                                break;
+                            }
+                        }
                         // The MAC text is twelve hex digits without separators, and the gateway is
                         // always empty.
                         EthernetNetworkInterface etherNetworkInterface = new EthernetNetworkInterface(
                             nic.Description,                                    // caption
                             nic.GetPhysicalAddress().ToString(),                // macAddress
-                            ipProperties.UnicastAddresses[0].Address.ToString(),      // ipAddress
-                            ipProperties.UnicastAddresses[0].IPv4Mask.ToString(),     // subnetAddress
+                            unicast.Address.ToString(),      // ipAddress
+                            (unicast.IPv4Mask != null ? unicast.IPv4Mask.ToString() : String.Empty),     // subnetAddress
                             String.Empty,                                       // gatewayAddress
                             oper);
                         retVal.Add(etherNetworkInterface);
@@ -470,11 +480,12 @@ namespace JALBERIO.CommPro.Connection
                     Microsoft.Win32.RegistryKey k = LMSybSskey_e.OpenSubKey(LMSybSskey_e.GetSubKeyNames()[i]);
 
                     // AttachedTo may be stored as a single string or as a multi-string; for the
-                    // latter only the first entry is used. A subkey without AttachedTo throws
-                    // here, outside the inner try, and ends the whole scan.
-                    if (k.GetValue("AttachedTo").GetType().ToString().ToLower().Equals("system.string"))
+                    // latter only the first entry is used. A subkey without AttachedTo is
+                    // attached to no port.
+                    asdf = "";
+                    if (k.GetValue("AttachedTo") is string)
                         asdf = (string)k.GetValue("AttachedTo");
-                    else if (k.GetValue("AttachedTo").GetType().ToString().ToLower().Equals("system.string[]"))
+                    else if (k.GetValue("AttachedTo") is string[])
                         asdf = ((string[])k.GetValue("AttachedTo"))[0];
 
                     // A subkey whose DeviceType is missing or not binary is skipped. Missing
