@@ -193,6 +193,9 @@ namespace JALBERIO.CommPro.Device.Motorola
             string read = String.Empty;
 
 
+            //Start each build from a fresh 0xFF-filled array.
+            this._InitArray();
+
             // This holds the current record, which is null for S0, S8 and S9 lines; record_1 keeps
             // the record with the highest address seen so far.
             SRecord record = null;
@@ -254,8 +257,8 @@ namespace JALBERIO.CommPro.Device.Motorola
             }
             else
             {
-                // After this line _bytes is shortened, so a second build on the same instance
-                // starts from a smaller array, and addresses past its end then throw.
+                // After this line _bytes is shortened; the next build on the same instance
+                // starts again from a full-size array.
                 length = calculatedLength;
             }
 
