@@ -1915,8 +1915,9 @@ namespace JALBERIO.CommPro.UI.Layout
             oXmlDocument.XmlResolver = null;
             // Loading happens outside the try block, so malformed XML surfaces as the XML parser's
             // own exception rather than as a SerializeLayoutException. Setting XmlResolver to null
-            // stops external resources named in the file from being fetched.
-            oXmlDocument.Load(stream);
+            // stops external resources named in the file from being fetched. The stream carries no
+            // declaration and is read with the system default code page, as SaveLayout writes it.
+            oXmlDocument.Load(new System.IO.StreamReader(stream, System.Text.Encoding.Default));
             // The path starts with //, so a Layout element is found anywhere in the document, not
             // only at the root.
             XmlNode oXmlNodeLayout = oXmlDocument.FirstChild.SelectSingleNode("//Layout");
