@@ -68,7 +68,7 @@ namespace JALBERIO.CommPro.UI.Layout
             if (_TabControl.Tabs[i].Visible == true)
               AllFalse = false;
           }
-          if (AllFalse == true) _TabControl.Visible = false;  
+          _TabControl.Visible = !AllFalse;
         }
         /// <summary>
         /// GetString gives null for a missing key; only a lookup exception falls back to the key.
