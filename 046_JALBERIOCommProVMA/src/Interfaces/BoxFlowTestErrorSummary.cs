@@ -28,7 +28,7 @@ namespace JALBERIO.CommPro.VMA.Interfaces
             _value = v;
         }
 
-        public string ToString()
+        public override string ToString()
         {
             return _value.ToString();
         }
