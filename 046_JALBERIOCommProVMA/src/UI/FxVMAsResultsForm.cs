@@ -268,7 +268,7 @@ namespace JALBERIO.CommPro.VMA.UI
 			
 			int errCode = Convert.ToInt32(errSum);
 			// Each mask has every bit but one set, so the OR reaches 255 only when that bit is set
-			// in errCode. 254 tests bit 0, 253 bit 1, up to 191 for bit 6; e.g. 5 | 254 = 255 but
+			// in errCode. 254 tests bit 0, 253 bit 1, up to 127 for bit 7; e.g. 5 | 254 = 255 but
 			// 5 | 253 = 253. Matching labels are joined with ", " in this order, and a code with
 			// none of them set gives an empty string.
 			if ((errCode | 254) == 255)
@@ -322,7 +322,7 @@ namespace JALBERIO.CommPro.VMA.UI
 				_errors.AppendFormat("{0}", 
 					FxVMAUtils.GetConstFromResx(eFxVMALocalization.GENERIC_BOX_FLOW_TEST_ERROR_SUMMARY_NOT_INCREASING_FLOW.ToString()));
 			}
-			if ((errCode | 137) == 255)
+			if ((errCode | 127) == 255)
 			{
 				if (_errors.Length > 0)
 					_errors.Append(", ");				
