@@ -151,6 +151,11 @@ namespace JALBERIO.CommPro.VMA.UI
 
         private void _testEndEvent(object sender, EventArgs e)
         {
+            if (InvokeRequired == true)
+            {
+                this.Invoke(new EventHandler<EventArgs>(_testEndEvent), new object[] { sender, e });
+                return;
+            }
             _isTesting = false;
             string startMessage = string.Empty;
             string message = string.Empty;
