@@ -149,6 +149,10 @@ namespace JALBERIO.FX.Applications
             m_oPorts = CloningUtility.Clone(oDevApp.m_oPorts);
             m_oAppObjects = CloningUtility.Clone(oDevApp.m_oAppObjects);
             m_N2Address = oDevApp.m_N2Address;
+            m_Location = oDevApp.m_Location;
+            m_PositionIndex = oDevApp.m_PositionIndex;
+            m_ContainerIndex = oDevApp.m_ContainerIndex;
+            m_IOMList = new List<IIOMDevice>(oDevApp.m_IOMList);
             m_strUserName = oDevApp.m_strUserName;
             m_strDescription = oDevApp.m_strDescription;
             m_oGraphicObjectList = CloningUtility.Clone(oDevApp.m_oGraphicObjectList);
