@@ -77,6 +77,7 @@ namespace JALBERIO.FX.Applications.Ports
         {
             moSignalType = signType;
             mbIsXTXP = isXTXP;
+            m_bIsXTXP = isXTXP;
         }
 
         /// <summary>
