@@ -186,7 +186,7 @@ namespace JALBERIO.Common.Conditions
                 do
                 {
                     index = 0;
-                    mc = Regex.Matches(tempStringBuilder.ToString(), variable);
+                    mc = Regex.Matches(tempStringBuilder.ToString(), "\\b" + Regex.Escape(variable) + "\\b");
                     if (mc.Count == 0)
                     {
                         break;
@@ -258,12 +258,12 @@ namespace JALBERIO.Common.Conditions
 
         public List<String> ExtractVariableNames(String source)
         {
-            String condRegex = "\\b[\\w]+\\s?[=><]";
+            String condRegex = "\\b[\\w]+\\s?[=><]|(?<=[=><]\\s?)[A-Za-z_][\\w]*";
             StringBuilder condToBeEvaluated = new StringBuilder();
             MatchCollection mc = Regex.Matches(source, condRegex, RegexOptions.CultureInvariant);
             foreach (Match m in mc)
             {
-                condToBeEvaluated.Append(m.Value);
+                condToBeEvaluated.Append(m.Value + " ");
             }
             string tempBuff = condToBeEvaluated.ToString();
             condRegex = "[\\w]+\\s?";            
@@ -406,11 +406,11 @@ namespace JALBERIO.Common.Conditions
             {
                 if ( i == 0 )
                 {
-                    sb.Append("double " + v + "=0");
+                    sb.Append("double __" + v + "=0");
                 }
                 else
                 {
-                    sb.Append(v + "=0");
+                    sb.Append("__" + v + "=0");
                 }
                 sb.Append(i++ == variables.Count-1 ? ";" : ",");
             }
@@ -448,7 +448,7 @@ namespace JALBERIO.Common.Conditions
         {
             foreach (String reservedWord in variables)
             {
-                String strReservedWordRegex = String.Format("\\b{0}", reservedWord.ToLower());
+                String strReservedWordRegex = String.Format("\\b{0}\\b", Regex.Escape(reservedWord));
                 MatchCollection specials = Regex.Matches(source.ToString(), strReservedWordRegex, RegexOptions.CultureInvariant);
                 int iInsertPoint = 0;
                 foreach (Match special in specials)
@@ -469,9 +469,9 @@ namespace JALBERIO.Common.Conditions
             int i = 0;
             foreach (String sub in subtitutionStrings)
             {
-                srcStringBuilder.Replace(sub, replacementStrings[i]);
-                srcStringBuilder.Replace(sub.ToLower(), replacementStrings[i]);
-                srcStringBuilder.Replace(sub.ToUpper(), replacementStrings[i++]);
+                String wordEnd = Char.IsLetter(sub[sub.Length - 1]) ? "\\b" : "";
+                String subPattern = String.Format("{0}{3}|{1}{3}|{2}{3}", Regex.Escape(sub), Regex.Escape(sub.ToLower()), Regex.Escape(sub.ToUpper()), wordEnd);
+                srcStringBuilder = new StringBuilder(Regex.Replace(srcStringBuilder.ToString(), subPattern, replacementStrings[i++]));
             }
             String examplePattern = @"\b\s*=\s*";
             int index = 0;
