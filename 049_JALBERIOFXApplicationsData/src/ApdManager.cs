@@ -132,9 +132,9 @@ namespace JALBERIO.FX.Applications.Data
             // The document is not null-checked here, so an unhandled eFormat throws on OuterXml.
             XmlDocument oXmlDocApp = pSaveApplication(oFxApp, eFormat, oXmlNodeExport, oTemplateInfoNode, true);
 
-            // ASCII encoding turns every non-ASCII character in the XML into '?', and the XML
+            // UTF-8 encoding keeps every character in the XML, and the XML
             // declaration is copied as it stands. The caller owns the returned MemoryStream.
-            oStream = new MemoryStream(System.Text.Encoding.ASCII.GetBytes(oXmlDocApp.OuterXml));
+            oStream = new MemoryStream(System.Text.Encoding.UTF8.GetBytes(oXmlDocApp.OuterXml));
 
             return oStream;
         }
