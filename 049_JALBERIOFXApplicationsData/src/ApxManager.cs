@@ -71,9 +71,9 @@ namespace JALBERIO.FX.Applications.Data
 			Stream oStream = null;
 			XmlDocument oXmlDoc = ApdManager.pSaveApplication(oFxApp, eFormat,oXmlNodeExport,oTemplateInfoNode, bRemapKeys);
 
-			// ASCII encoding turns any non-ASCII character in the XML into '?', so names or
-			// expressions with such characters do not round-trip through this stream.
-			oStream = new MemoryStream(System.Text.Encoding.ASCII.GetBytes(oXmlDoc.OuterXml));
+			// UTF-8 encoding keeps every character of the XML, so names and expressions
+			// round-trip through this stream.
+			oStream = new MemoryStream(System.Text.Encoding.UTF8.GetBytes(oXmlDoc.OuterXml));
 			return oStream;
 		}
 
