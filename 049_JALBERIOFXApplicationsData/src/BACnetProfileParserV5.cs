@@ -127,9 +127,11 @@ namespace JALBERIO.FX.Applications.Data
 				// throws here.
 				eBACnetPropertyIdentifier	ePropId =  (eBACnetPropertyIdentifier)System.Convert.ToInt32(strPropId);
 
-				// Looking up an Id the object does not define may give null. A null matches none
-				// of the interface tests and falls through to the last branch.
+				// Looking up an Id the object does not define may give null. Such a property is
+				// skipped.
 				property = obj.GetPropertyById(ePropId);
+				if(property == null)
+					continue;
 
 				// The order of the type tests matters. A property that implements more than one of
 				// these interfaces is handled only by the first branch it matches.
