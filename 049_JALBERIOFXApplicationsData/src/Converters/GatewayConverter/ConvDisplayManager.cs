@@ -126,9 +126,9 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
             foreach (XmlNode oXmlNodeDisplay in oXmlNodeList)
             {
                 XmlNode oXmlNodeEvents = oXmlNodeDisplay.SelectSingleNode("Application/Events");
-                // Throws when a display has no Application/Events node. The Index attribute is set
+                // Displays without an Application/Events node are skipped. The Index attribute is set
                 // to the number of surviving events.
-                if (oXmlNodeEvents.Attributes["Index"] != null)
+                if (oXmlNodeEvents != null && oXmlNodeEvents.Attributes["Index"] != null)
                 {
                     oXmlNodeEvents.Attributes["Index"].Value = m_oEventsManager.GetEventCount().ToString();
                 }
