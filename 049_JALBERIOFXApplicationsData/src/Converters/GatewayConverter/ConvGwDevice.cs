@@ -54,9 +54,9 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 
             m_strDeviceName = strDeviceName.ToUpper();
 
-            // The switch uses the name as given, but DeviceName stores it upper-cased, so a
-            // lower-case name throws here.
-            switch(strDeviceName)
+            // The switch uses the upper-cased name stored in DeviceName, so the case of the
+            // given name does not matter.
+            switch(m_strDeviceName)
             {
                 case "DX-9100":
                     m_strType = K_TYPE_SYS91;
