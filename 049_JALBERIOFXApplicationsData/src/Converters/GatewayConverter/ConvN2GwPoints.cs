@@ -38,6 +38,9 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 				XmlNode oXmlNodeType     = oXmlNodeN2Object.SelectSingleNode("N2Points/Item/ItemType");
 				XmlNode oXmlNodeID       = oXmlNodeN2Object.SelectSingleNode("N2Points/Item/ItemNumber");
 
+				if (oXmlNodeType == null)
+					continue;
+
 				string strGwPointName = ConvUtility.GetObjectItemPart(m_oGwDevice, oXmlNodeUserName.InnerText);
 				Check.Assert(strGwPointName != null, "N2GwPoints.Build() - Can't retrieve ObjectItem part from \"" + oXmlNodeUserName.InnerText + "\"");
 
