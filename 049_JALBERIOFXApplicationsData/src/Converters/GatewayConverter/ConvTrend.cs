@@ -52,6 +52,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 
                     // The first new application object whose profile has the remaining output name
                     // wins.
+                    if (oOldDevice != null)
                     foreach (ConvAppObject oNewAppObject in oOldDevice.NewAppObjects)
                     {
                         m_oOutput = oNewAppObject.Profile.FindOutput(strRemainder);
