@@ -38,16 +38,16 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 			oXmlUtility.AppendAttribute(oXmlGwDev, "Type", oGwDevice.SubType);
             oXmlUtility.AppendAttribute(oXmlGwDev, "Key", oGwDevice.Key);
 
-			// With a null or empty point list, the document is returned instead of the GwDev
-			// element just built, and no GwPoints child is written.
+			// With a null or empty point list, the GwDev element just built is returned
+			// and no GwPoints child is written.
 			if (oGwDevice.GwPoints == null)
 			{
-				return oXmlDoc;
+				return oXmlGwDev;
 			}
 
 			if (oGwDevice.GwPoints.Count == 0)
 			{
-				return oXmlDoc;
+				return oXmlGwDev;
 			}
 
 			oXmlGwPoints = oXmlUtility.AppendNode(oXmlGwDev, "GwPoints");
