@@ -299,8 +299,8 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 
             foreach (ConvInterlink oLink in m_oListInterlinks)
             {
-                // Reset once per link, so a successful source move also counts as done for the
-                // target check. A target that fails to move after that is therefore not reported.
+                // Reset before each end is checked, so an end that fails to move is reported on
+                // its own.
                 bLinkDone = false;
 
                 if (oLink.ToBeMoved)
@@ -341,6 +341,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                         oGwObject = (ConvGwObject)oLink.TargetObject;
                         oGwDevice = ConvUtility.GetDeviceFromObjectItem(oGwObject, oLink.TargetItem, out strName);
                         Check.Assert(oGwDevice != null, "pMoveInterlinks() - Can't retrieve Gateway Device");
+                        bLinkDone = false;
 
                         foreach (ConvAppObject oAppObject in oGwDevice.NewAppObjects)
                         {
@@ -349,8 +350,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                             if (oObjItem != null)
                             {
                                 // Each input takes only one link. A second link to an already
-                                // connected input is dropped without a warning, and bLinkDone may
-                                // already be true from the source end.
+                                // connected input is dropped and reported as removed.
                                 if (oObjItem.IsConnected)
                                 {
                                     oLink.SetRemoved();
@@ -404,12 +404,10 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                         ConvGwDevice oGwDevice = ConvUtility.GetDeviceFromObjectItem(oConvGwObject, oLink.ItemName, out strName);
                         Check.Assert(oGwDevice != null, "pMoveMacroLinks() - Can't retrieve Gateway Device");
 
+                        // The old link is queued once, whether or not a new object matches.
+                        oListToBeRemoved.Add(oLink);
                         foreach (ConvAppObject oAppObject in oGwDevice.NewAppObjects)
                         {
-                            // Added once per candidate object, so the same link can be queued
-                            // several times. A device with no new objects queues nothing, and its
-                            // old link stays.
-                            oListToBeRemoved.Add(oLink);
                             if (oConvMacroItem.Direction == eDirection.Input)
                             {
                                 ConvObjectItem oObjItem = oAppObject.Profile.FindInput(strName);
