@@ -234,9 +234,9 @@ namespace JALBERIO.FX.Applications.Data
                     System.Drawing.ContentAlignment oContentAlignement = pParseLabelTextAlignement(strTextAlignement);
 
                     System.Drawing.Rectangle oRectangle = pParseLabelBounds(strPosition);
-                    // Convert.ToSingle uses the current culture, so a size such as "8.25" depends
-                    // on the decimal separator.
-                    float fSize = Convert.ToSingle(strFontSize);
+                    // The size is read with the invariant culture, so a size such as "8.25" always
+                    // uses a dot as decimal separator.
+                    float fSize = Convert.ToSingle(strFontSize, System.Globalization.CultureInfo.InvariantCulture);
 
                     System.Drawing.Font oFont = new System.Drawing.Font(strFontName, fSize, oFontStyle);
                     // Labels are always drawn with black text on a transparent background. Only
