@@ -64,8 +64,8 @@ namespace JALBERIO.FX.Applications.Data
 
 			// 5. Network Target devices에 AppObject안에 있는 애플리케이션을 계층구조에 추가
 			XPathNavigator oNavigatorAppObjects = oNavigatorRoot.SelectSingleNode( "Configuration/AppObjects/O_Macro/I_Configuration/AppObjects" );
-			// SelectSingleNode returns null when the path is missing, and MoveToFirstChild on null
-			// then throws.
+			// SelectSingleNode returns null when the path is missing, and no objects are added
+			// then.
 			pParseNetworkAppObjects( oNetworkStructureBuilder, oNavigatorAppObjects, oParentDeviceHandle, strMyKey );
 
 			// 6. Network Target devices에 Display를 추가
@@ -114,7 +114,7 @@ namespace JALBERIO.FX.Applications.Data
 
 			// Moves the passed navigator itself onto its children, so it no longer points at the
 			// AppObjects node afterwards.
-			if ( oNavigatorAppObjects.MoveToFirstChild() )
+			if ( oNavigatorAppObjects != null && oNavigatorAppObjects.MoveToFirstChild() )
 			{
 				do 
 				{
