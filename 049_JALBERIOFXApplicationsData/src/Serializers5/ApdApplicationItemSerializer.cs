@@ -203,6 +203,11 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
                             oFieldsElement = doc.CreateElement(XML_ELEM_APPLICATIONITEM_FIELDS);
                             nodeFldElem.AppendChild(oFieldsElement);
                         }
+                        else if (oFieldsElement == null)
+                        {
+                            // The wrapper was created in a nested call; it is the last child added here.
+                            oFieldsElement = (XmlElement)oExtElement.LastChild.FirstChild;
+                        }
 
                         nodeFieldsElem = doc.CreateElement(XML_ELEM_APPLICATIONITEM_FIELD);
                         nodeFieldsElem.SetAttribute(XML_ATTR_APPLICATIONITEM_NAME, parentName + netItem.Name);
@@ -215,9 +220,9 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
                 }
                 else
                 {
-                    // Only the immediate parent's name plus "." is used as the prefix, so deeper
-                    // paths keep just the last level.
-                    _saveFieldsOverride(doc, oExtElement, oFieldsElement, netItem.Fields, netItem.Name + ".", ref count);
+                    // The full parent path plus this name and "." is used as the prefix, so deeper
+                    // paths keep every level.
+                    _saveFieldsOverride(doc, oExtElement, oFieldsElement, netItem.Fields, parentName + netItem.Name + ".", ref count);
                 }
             }
         }
