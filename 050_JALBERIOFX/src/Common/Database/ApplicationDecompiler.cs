@@ -416,8 +416,8 @@ namespace JALBERIO.FX.Common.Database
         private void _buildN2Table(byte[] stream, int offset, IFwDatabase fwDb)
         {
             int n2tableLength = 0;
-            // The three leading counts are summed into a byte, so a sum above 255 wraps around.
-            byte n2tableLengthPoints = _extractBytes(stream, offset, 1, false)[0];
+            // The three leading counts are summed into an int, so a sum above 255 does not wrap.
+            int n2tableLengthPoints = _extractBytes(stream, offset, 1, false)[0];
             n2tableLengthPoints += _extractBytes(stream, offset + 1, 1, false)[0];
             n2tableLengthPoints += _extractBytes(stream, offset + 2, 1, false)[0];
             // Three count bytes plus 4 bytes per entry: counts 2, 3 and 1 give 6*4+3 = 27 bytes.
