@@ -90,8 +90,9 @@ namespace JALBERIO.FX.Common.Database
                         break;
                 }
 
-                // For ExtendedN2 the key stays ePointer.None. That entry is not among the
-                // pre-added keys, so it would be added as an extra entry at the end of the table.
+                // For ExtendedN2 the key stays ePointer.None. Keys that are not among the
+                // pre-added keys are skipped so the table keeps its fixed length.
+                if (!m_Pointers.ContainsKey(key)) return;
                 Pointer p = pCreatePointer(key, (UInt32)oTable.Size);
                 m_Pointers[key] = p;
                 pRefreshTable();
