@@ -109,13 +109,14 @@ namespace JALBERIO.FX.Common.Database
       #region protected methods
 
       /// <summary>
-      /// The mask keeps bits 16 to 31. Casting to short then drops those bits, so for any size this
-      /// returns the low 16 bits of the masked value, which are zero.
+      /// The mask keeps bits 16 to 31. They are then shifted into the low 16 bits before the cast to
+      /// short, so this returns the high word of the size.
       /// </summary>
       protected virtual short CalculateHighWordOfDBSize()
       {
          long size = Size - DISTRIB_HEADER_DIM - sizeof(short);
          size &= 0xffff0000;
+         size >>= 16;
 
          return (short)size;
       }
