@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Services;
 using JALBERIO.Common.Types;
@@ -58,7 +59,7 @@ namespace JALBERIO.FX.Common
 
             if (sTypeName == typeof(int).Name)
             {
-                oResult = (T)Convert.ChangeType(int.Parse(sValue), typeof(T));
+                oResult = (T)Convert.ChangeType(int.Parse(sValue, NumberStyles.Float), typeof(T));
             }
             else if (sTypeName == typeof(byte).Name)
             {
@@ -70,7 +71,7 @@ namespace JALBERIO.FX.Common
             }
             else if (sTypeName == typeof(long).Name)
             {
-                oResult = (T)Convert.ChangeType(long.Parse(sValue), typeof(T));
+                oResult = (T)Convert.ChangeType(long.Parse(sValue, NumberStyles.Float), typeof(T));
             }
             else if (sTypeName == typeof(float).Name)
             {
