@@ -58,8 +58,8 @@ namespace JALBERIO.FX.Common.Simulator
             if (oObj is FWContext) 
             {
                 FWContext oContext = (FWContext)oObj;
-                // Convert.ToInt16 throws for base indexes above 32767.
-                if ((Convert.ToInt16(oContext.BaseIndex) == Convert.ToInt16(BaseIndex)) &&
+                // Base indexes are compared over the full unsigned 16-bit range.
+                if ((oContext.BaseIndex == BaseIndex) &&
                     (oContext.DeviceIndex == DeviceIndex))
                 {
                     return 0;
@@ -102,7 +102,7 @@ namespace JALBERIO.FX.Common.Simulator
                 FWObjectItemDesc oFWObj = (FWObjectItemDesc)oObj;
                 if (base.CompareTo(oObj) == 0)
                 {
-                    if ((Convert.ToInt16(oFWObj.Offset) == Convert.ToInt16(Offset)))
+                    if ((oFWObj.Offset == Offset))
                     {
                         return 0;
                     }
