@@ -200,9 +200,11 @@ namespace JALBERIO.FX.Compilers
             : this(app,devApp,isSlave)
         {
             // The chained constructor has already built the table translators around the database
-            // from the three-argument overload. Replacing m_fwDb here means the translators and
-            // the database returned by GetResult can be different objects.
+            // from the three-argument overload. After replacing m_fwDb here, the translators are
+            // rebuilt so they use the same database that GetResult returns.
             m_fwDb = (FwDatabase)DatabaseFactory.CreateDatabase(forcedFormat);
+            m_TableTranslators.Clear();
+            AddTranslators();
         }
 
         public void ForceApplicationID(string guuid)
