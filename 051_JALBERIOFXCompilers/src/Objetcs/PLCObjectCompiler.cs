@@ -97,9 +97,9 @@ namespace JALBERIO.FX.Compilers.Objetcs
 
             #endregion
 
-            // The code arrives as hex text, so 2 characters make 1 byte. If spaces are present, as
-            // the note below says, they inflate this count.
-            nCDBdim = (strCode.Length / 2);
+            // The code arrives as hex text, so 2 characters make 1 byte. Spaces, as the note below
+            // says, are left out of this count.
+            nCDBdim = (strCode.Replace(" ", "").Length / 2);
 
             // 7 fixed bytes, 3 per counted input, and a 2-byte size. Example: 2 inputs gives 7+6+2
             // = 15.
