@@ -186,10 +186,12 @@ namespace JALBERIO.FX.Compilers.Objetcs
                 // produces.
                 byte[] AI_pidb = new byte[14 * XTXP.NumAIs];
                 int indx = 0;
-                // Every input point of the first module is written here; more points than NumAIs
-                // would overflow AI_pidb.
+                // Every analog input point of the first module is written here; more analog points
+                // than NumAIs would overflow AI_pidb.
                 foreach (IXPInputPoint p in XTXP.ExpModules[0].XPInputPoints)
                 {
+                    if (p.PointType != eChannelType.Analog)
+                        continue;
                     byte[] aiconfig = Build_AIConfig(p).ToArray();
                     aiconfig.CopyTo(AI_pidb, indx);
                     indx += 14;
