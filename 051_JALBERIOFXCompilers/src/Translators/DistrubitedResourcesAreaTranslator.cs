@@ -19,7 +19,7 @@ namespace JALBERIO.FX.Compilers.Translators
         private const byte FAX_FIXEDAREA_SIZE           = 10;
         private const byte SMS_FIXEDAREA_SIZE           = 10;
         private const byte PRINTER_FIXEDAREA_SIZE       = 4 ;
-        private const byte MODEM_FIXEDAREA_SIZE         = 4 ;
+        private const byte MODEM_FIXEDAREA_SIZE         = 10;
         private const byte RS232_FIXEDAREA_SIZE         = 4 ;
         private const byte WEB_FIXEDAREA_SIZE           = 8 ;
 
@@ -114,10 +114,10 @@ namespace JALBERIO.FX.Compilers.Translators
                 {
                     foreach (IContact contact in group.Contacts)
                     {
-                        // Each user reference points at the current end of the variable table and
-                        // declares 16 bytes, matching the 15-character name written below plus one
-                        // more byte.
-                        referenceTable.AddBytes("User " + i++, m_helper.TranslateReference((short)resourcesVariableArea.Size, 16, eParameterType.String, ref m_numDisplayableParameter));
+                        // Each user reference points at where its name will land in the variable
+                        // table and declares 16 bytes, matching the 15-character name written below
+                        // plus one more byte.
+                        referenceTable.AddBytes("User " + i++, m_helper.TranslateReference((short)(resourcesVariableArea.Size + userData.Count), 16, eParameterType.String, ref m_numDisplayableParameter));
                         userData.AddRange(m_helper.TranslateString (contact.Name, 15));
                     }
                 }
@@ -286,11 +286,10 @@ namespace JALBERIO.FX.Compilers.Translators
                 switch (hwResource.Type)
                 {
                     case eResourceType.Modem:
-                        // This adds 10 per modem, while pTranslateModemArea writes only 4
-                        // fixed-area bytes (2 ID, 1 size byte, 1 byte of padding per the dim value
-                        // passed) plus offsets; the number fed into VarDataOffset comes from this
-                        // literal, so the variable area starts after whatever this switch totals,
-                        // not after what the modem writer emits.
+                        // This adds 10 per modem, matching the 10 fixed-area bytes that
+                        // pTranslateModemArea writes (ID, size byte and four offsets); the number
+                        // fed into VarDataOffset comes from this
+                        // literal.
                         size += 10;
                         break;
 
