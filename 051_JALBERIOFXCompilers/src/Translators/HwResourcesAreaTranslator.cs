@@ -130,8 +130,8 @@ namespace JALBERIO.FX.Compilers.Translators{
 
         private void pBuildHwResourcesVariableInfo(DBTable oHwResourcesVariableSection, IHWResources hwResources)
         {
-            // Shared across every modem resource, so fields left unwritten keep bytes from an
-            // earlier modem; a longer init string or PIN than its buffer throws.
+            // Shared across every modem resource; the init string and PIN buffers are cleared for
+            // each modem. A longer init string or PIN than its buffer throws.
             byte[] arrData = new byte[DIM_HW_MODEM_DATA_STRUCT];
 
             byte[] bModemConfiguration = new byte[DIM_HW_MODEM_CONFIGURATION];
@@ -165,11 +165,13 @@ namespace JALBERIO.FX.Compilers.Translators{
                     bModemConfiguration.CopyTo(arrData, 0);
 
                     sInitString = modemResource.InitString.Value.ToString();
+                    Array.Clear(bInitString, 0, bInitString.Length);
                     BaseConverter.StringToByte(sInitString).CopyTo(bInitString, 0);
                     
                     bInitString.CopyTo(arrData, 2);
 
                     sPin = modemResource.CardPin.Value.ToString();
+                    Array.Clear(bPin, 0, bPin.Length);
                     BaseConverter.StringToByte(sPin).CopyTo(bPin, 0);
                     bPin.CopyTo(arrData, 34);
 
