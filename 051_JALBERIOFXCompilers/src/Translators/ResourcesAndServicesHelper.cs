@@ -151,9 +151,8 @@ namespace JALBERIO.FX.Compilers.Translators
                                     aContactBuffer.AddRange(TranslateString(oContactProperty.Address,
                                                                         oContactProperty.Type.Length));
                                     // IP telephone entries are one group byte plus a string of
-                                    // length + 1, so the next entry starts length + 2 bytes later,
-                                    // yet the offset advances only by length + 1.
-                                    initOffset += (short)(oContactProperty.Type.Length + 1);
+                                    // length + 1, so the next entry starts length + 2 bytes later.
+                                    initOffset += (short)(oContactProperty.Type.Length + 2);
                                 }
                                 else
                                 {
