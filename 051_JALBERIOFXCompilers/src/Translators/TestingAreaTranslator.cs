@@ -539,13 +539,13 @@ namespace JALBERIO.FX.Compilers.Translators
                 arrParamTotal = (byte)oBoxFlowObjectCompilingInfoList.Count;
 
                 // Params total Bytes
-                nObjectsTotalBytes = arrParamTotal * 20;
+                nObjectsTotalBytes = oBoxFlowObjectCompilingInfoList.Count * 20;
 
                 // Object total
                 arrObjectTotal = (byte)(oBoxFlowObjectCompilingInfoList[0].BoxFlowItemCompilingInfos.Count * arrParamTotal);
 
                 // Object TOtal bytes
-                nParamsTotalBytes = arrObjectTotal * 24;
+                nParamsTotalBytes = oBoxFlowObjectCompilingInfoList[0].BoxFlowItemCompilingInfos.Count * oBoxFlowObjectCompilingInfoList.Count * 24;
 
                 // Total Bytes in array
                 nTotalBytes = 4 + nObjectsTotalBytes + nParamsTotalBytes;
