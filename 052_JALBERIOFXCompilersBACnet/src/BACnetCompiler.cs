@@ -389,6 +389,10 @@ namespace JALBERIO.FX.Compilers.BACnet
             // Services are compiled before objects, so strings met first in services take the
             // lower string-area offsets. Strings met later that are already present reuse those
             // offsets.
+            this._MultiStateAreaExp = null;
+            this._StringAreaExp = null;
+            this._VariableAreaExp = null;
+
             this._ServiceAreaExp = this._CompileBACnetServices(CompilerInfo.Services);
             this._ObjectAreaExp = this._CompileBACnetObjects(CompilerInfo.BACnetObjects);
             
