@@ -189,8 +189,8 @@ namespace JALBERIO.FX.Compilers.BACnet
             {
                 bool Result = false;
 
-                // A ushort index wraps after 65535, so Src must be shorter than that.
-                for (ushort sl = 0; sl < Src.Length; sl++)
+                // Only even character positions start a match, so each match begins on a byte.
+                for (int sl = 0; sl < Src.Length; sl += 2)
                 {
                     if (Src[sl] == Pattern[0])
                     {
