@@ -120,6 +120,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
             int NumTasks = 0;
             int NumButtons = 0;
+            int NumWrittenButtons = 0;
 
             // Подсчитываем число кнопок и их задач
             foreach (IApplicationButton btn in _appl.ApplicationButtons)
@@ -129,6 +130,8 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                     NumTasks += btn.TaskOnPress.Count;
                     NumTasks += btn.TaskOnRelease.Count;
                     NumButtons++;
+                    if (!_isDefaultButton(btn))
+                        NumWrittenButtons++;
                 }
             }
             ICompilableCharactersInfo characters = _appl.Display.CharactersInfo as ICompilableCharactersInfo;
@@ -183,9 +186,8 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
                     // Task lists begin after the 4-byte header and the button records. For
                     // example, with offset 100 and 3 buttons, the task data starts at 100+3*8+4 =
-                    // 128. NumButtons still changes during this loop when default buttons are
-                    // skipped.
-                    long taskAreaOffset = TableOffset + (NumButtons * 8 + 4);
+                    // 128. Default buttons, which are skipped, are left out of this count.
+                    long taskAreaOffset = TableOffset + (NumWrittenButtons * 8 + 4);
                     string tasksOnPress = this._buildButtonTasksAreas(btn.TaskOnPress, ref TaskTable, (int)taskAreaOffset);
                     PacketBuffer.Append(tasksOnPress);
 
@@ -312,6 +314,22 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             }
 
             return res;
+        }
+
+        /// <summary>
+        /// Checks whether the button holds only the default fixed task and is not written
+        /// </summary>
+        private bool _isDefaultButton(IApplicationButton btn)
+        {
+            foreach (IApplicationTask task in btn.TaskOnPress)
+            {
+                if (task.Task.IsFixedTask)
+                {
+                    return ((task.Task as IFirmwareTask).FirmwareCode == 0)
+                        && (btn.TaskOnPress.Count <= 1) && (btn.TaskOnRelease.Count <= 1);
+                }
+            }
+            return false;
         }
 
         /// <summary>
