@@ -124,7 +124,14 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                 // for this folder. The flag is cleared only after a page has actually been
                 // emitted.
                 Boolean isFirstInFolder = true;
-                nPagesInFolder = f.Pages.Count;
+                nPagesInFolder = 0;
+                foreach (IPage p in f.Pages)
+                {
+                    if (p.IsActive)
+                    {
+                        nPagesInFolder++;
+                    }
+                }
 
                 switch (f.Type.Id)
                 {
@@ -220,10 +227,9 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                             nPages += numPage;
                             isFirstInFolder = false;                            
                         }                     
-                        // nTotalPages counts every page in the folder, inactive ones included,
-                        // while nPages counts only pages actually emitted. The header below uses
-                        // nTotalPages.
-                        nTotalPages += f.Pages.Count;
+                        // nTotalPages, like nPages, counts only pages actually emitted. The header
+                        // below uses nTotalPages.
+                        nTotalPages += numPage;
                         break;
 
                     case FolderTypeEnum.MATH_LOGIC:
@@ -236,7 +242,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                             nPages += num1;
                             isFirstInFolder = false;
                         }
-                        nTotalPages += f.Pages.Count;
+                        nTotalPages += num1;
                         break;
 
                     default:
@@ -247,7 +253,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                             nPages += num;
                             isFirstInFolder = false;
                         }
-                        nTotalPages += f.Pages.Count;
+                        nTotalPages += num;
                         break;
                 }
 
