@@ -74,15 +74,16 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
                 if (nbTrends > 0)
                 {
-                    // Items prefix: a zero byte and then the menu count. Only the menus whose
-                    // folder exists are counted.
+                    // Items prefix: a zero byte and then the menu count.
                     items.Append(info.ToHex(0, 2));
-                    items.Append(info.ToHex(nbTrends, 2));
                     // If a folder exists but has no page of the requested type, CompileMenu
-                    // returns an empty string while nbTrends still counts that folder, so the
-                    // count can exceed the number of menu entries written.
-                    items.Append(CompileMenu(trendLogFolder, PageTypeEnum.TREND_LOGS_MENU));
-                    items.Append(CompileMenu(trendActivationFolder, PageTypeEnum.TREND_ACTIVATIONS_MENU));
+                    // returns an empty string, so only the menu entries actually written are counted.
+                    string logMenu = CompileMenu(trendLogFolder, PageTypeEnum.TREND_LOGS_MENU);
+                    string activationMenu = CompileMenu(trendActivationFolder, PageTypeEnum.TREND_ACTIVATIONS_MENU);
+                    int nbMenus = (logMenu.Length > 0 ? 1 : 0) + (activationMenu.Length > 0 ? 1 : 0);
+                    items.Append(info.ToHex(nbMenus, 2));
+                    items.Append(logMenu);
+                    items.Append(activationMenu);
                 }
             }
 
