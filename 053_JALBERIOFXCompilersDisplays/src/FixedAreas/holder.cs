@@ -23,6 +23,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
         bool _logEnabled;
         DisplayApplicationDB _container;
         IDisplayApplication _appl;
+        List<UserTextInfo> _sharedTexts = new List<UserTextInfo>();
 
         #endregion
 
@@ -99,7 +100,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 
             public Int32 CompareTo(object obj)
             {
-                return CompareTo(obj as UserTextInfo);
+                return _offset.CompareTo((obj as UserTextInfo)._offset);
             }
 
             public override string ToString()
@@ -145,6 +146,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 			{
 				IApplicationLanguage masterLangTexts = _appl.Languages.GetMasterLanguage();
 				offset = (CompileSingleLanguageTexts(offset, texts, charsInfo, optimizedTexts, masterLangTexts));
+				_setSharedOffsets(charsInfo, masterLangTexts);
 			}
 			else //multiple languages, get the language preference point and compile all languages from there
 			{
@@ -157,6 +159,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 					{
 						IApplicationLanguage l = _appl.Languages[langId];
 						offset = CompileSingleLanguageTexts(offset, texts, charsInfo, optimizedTexts, l);
+						_setSharedOffsets(charsInfo, l);
 					}
 				}
 			}
@@ -225,6 +228,23 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 			return offset;
 		}
 
+		private void _setSharedOffsets(ICompilableCharactersInfo charsInfo, IApplicationLanguage langTexts)
+		{
+			foreach (UserTextInfo info in _sharedTexts)
+			{
+				IUserText iLText = null;
+				if (info.IsSystemText)
+				{
+					iLText = langTexts.GetSystemText(info.ID);
+				}
+				else
+				{
+					iLText = langTexts[info.ID];
+				}
+				((iLText as ICompile)).SetOffset(EDBT.TextTable, charsInfo.ToHex(info.Offset, 4));
+			}
+		}
+
 		#endregion
 
 		#region Logging
@@ -241,12 +261,14 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 		/// <summary>
 		/// Builds the shared slot layout from the master language. Slots are deduplicated by each
 		/// text's concatenation across all languages, so two ids share a slot only if every
-		/// language has identical text for both. A duplicate is not added, and the first entry
-		/// keeps the slot.
+		/// language has identical text for both. A duplicate is not added: it takes the first
+		/// entry's slot offset.
 		/// </summary>
 		private IEnumerable<UserTextInfo> _OptimizeLanguages()
 		{
 			ObservableSet<UserTextInfo> combined = new ObservableSet<UserTextInfo>();
+			Dictionary<string, UserTextInfo> slots = new Dictionary<string, UserTextInfo>();
+			_sharedTexts.Clear();
 
 			IApplicationLanguage masterLangTexts = _appl.Languages.GetMasterLanguage();
 
@@ -275,9 +297,15 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 					{
 						combined.Add(uti);
 						uti.Offset = offset;
+						slots[compText] = uti;
 						// Each slot takes the text length plus one extra byte. For example,
 						// "Start" at offset 0 moves the next slot to offset 6.
 						offset += (txt.Value.Text.Length + 1);
+					}
+					else
+					{
+						uti.Offset = slots[compText].Offset;
+						_sharedTexts.Add(uti);
 					}
 				}
 			}
@@ -302,7 +330,13 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 				{
 					combined.Add(uti);
 					uti.Offset = offset;
+					slots[compText] = uti;
 					offset += (txt.Text.Length + 1);
+				}
+				else
+				{
+					uti.Offset = slots[compText].Offset;
+					_sharedTexts.Add(uti);
 				}
 			}
 
@@ -585,11 +619,14 @@ namespace JALBERIO.FX.Compilers.Displays.VariableAreas
 				//login:    ASCII (8 Bytes)
 				string user = account.UserName;
 				Int32 NAME_TABLE_SIZE = 8;
-				// Names longer than 8 characters are not cut, so the record grows past the 8-byte
-				// field.
+				// Names longer than 8 characters are cut to fit the 8-byte field.
 				if (user.Length <= NAME_TABLE_SIZE)
 				{
 					user = account.UserName + new string(' ', NAME_TABLE_SIZE - user.Length);
+				}
+				else
+				{
+					user = user.Substring(0, NAME_TABLE_SIZE);
 				}
 				for (int i = 0; i < user.Length; i++)
 				{
