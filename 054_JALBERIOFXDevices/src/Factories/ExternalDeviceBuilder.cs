@@ -43,8 +43,8 @@ namespace JALBERIO.FX.Devices.Factories
     private ExternalDeviceRepository m_repository;
     /// <summary>
     /// Static, so it outlives FreeInstance. A builder created after FreeInstance clears the
-    /// repository in its constructor, but LoadDevices will not reload it while this flag is still
-    /// true.
+    /// repository in its constructor and resets this flag, so LoadDevices reads the file
+    /// again.
     /// </summary>
     private static Boolean m_DeviceLoaded = false;
     private static ExternalDeviceBuilder _theInstance;
@@ -58,6 +58,7 @@ namespace JALBERIO.FX.Devices.Factories
       ExternalDeviceRepository.CreateInstance();
       m_repository = (ExternalDeviceRepository) ExternalDeviceRepository.GetInstance();
       m_repository.ClearAll();
+      m_DeviceLoaded = false;
     }
     
     static public ExternalDeviceBuilder GetInstance()
