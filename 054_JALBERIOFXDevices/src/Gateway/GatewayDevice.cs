@@ -221,9 +221,9 @@ namespace JALBERIO.FX.Devices.Gateway
 
                 oTargetBinding.Selected = oSourceBinding.Selected;
                 // Commands and modes are looked up by ID again in the shared tables, so the clone
-                // refers to the table instances rather than to the source's objects. The source
-                // N2Cmd must be non-null, and for an Input binding it starts out null.
-                oTargetBinding.N2Cmd = N2Commands.Instance[oSourceBinding.N2Cmd.ID];
+                // refers to the table instances rather than to the source's objects. A null source
+                // N2Cmd, as an Input binding starts out with, is copied as null.
+                oTargetBinding.N2Cmd = (oSourceBinding.N2Cmd == null) ? null : N2Commands.Instance[oSourceBinding.N2Cmd.ID];
 
                 switch (oSourceBinding.BindingType)
                 {
