@@ -277,7 +277,9 @@ namespace JALBERIO.FX.Devices.Parsers
                     foreach (XmlNode devNode in slavesNode.ChildNodes)
                     {
                         // Each supported device's first child holds the family ID used to build
-                        // its template. Comment children would be read the same way.
+                        // its template. Comment children are skipped.
+                        if (devNode.NodeType == XmlNodeType.Comment)
+                            continue;
                         String devFamilyID = devNode.FirstChild.InnerText;
                         IDeviceTemplate template = m_DeviceBuilder.BuildTemplate(devFamilyID);
                         slaves.Add(template);
@@ -390,8 +392,8 @@ namespace JALBERIO.FX.Devices.Parsers
             // receives null rather than an empty list.
             List<IService> oServiceLst = null;
             String sName = null;
-            // These fields are not reset between services. A service missing an element, such as
-            // Parameters, inherits the value from the previous service.
+            // These fields are reset for each service. A service missing an element, such as
+            // Parameters, gets the default value.
             Int16 iDefPriority = 0;
             Boolean hasDestinations = false;
             String sDefMessage = null;
@@ -411,6 +413,10 @@ namespace JALBERIO.FX.Devices.Parsers
                 foreach (XmlNode oNd in oTypeNd)
                 {
                     oServiceObj = null;
+                    iDefPriority = 0;
+                    hasDestinations = false;
+                    sDefMessage = null;
+                    parameters = null;
 
                     if (oNd.NodeType != XmlNodeType.Comment)
                     {
