@@ -251,6 +251,8 @@ namespace JALBERIO.FX.Devices.Gateway
                                                                     strName,
                                                                     strType);
                     oGwDevice.DevSubType = strType ;
+                    if (oXmlNodeRoot.Attributes["Address"] != null)
+                        oGwDevice.Address = oXmlNodeRoot.Attributes["Address"].Value;
                     pUpdateSys91GatewayDevice(oGwDevice, oXmlNodeRoot) ;
                     break ;
             }
