@@ -371,7 +371,7 @@ namespace JALBERIO.FX.Displays.Buttons
 		/// </summary>
 		private void _tasksOnRelease_Adding(object sender , NotifyCollectionEventArgs args)
 		{
-			if (_tasksOnRelease.Count > _maxTasksOnRelease)
+			if (_tasksOnRelease.Count >= _maxTasksOnRelease)
 			{
 				args.Cancel = true ;
 			}
@@ -382,7 +382,7 @@ namespace JALBERIO.FX.Displays.Buttons
 		/// </summary>
 		private void _tasksOnPress_Adding(object sender , NotifyCollectionEventArgs args)
 		{
-			if (_tasksOnPress.Count > _maxTasksOnPress)
+			if (_tasksOnPress.Count >= _maxTasksOnPress)
 			{
 				args.Cancel = true ;
 			}
