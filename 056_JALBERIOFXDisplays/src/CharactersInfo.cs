@@ -110,7 +110,10 @@ namespace JALBERIO.FX.Displays
             if (specVal == null || specVal.Equals(""))
                 return ToHex(intc, places);
             else
+            {
+                specVal = specVal.PadLeft(places, '0');
                 return specVal.Substring((specVal.Length - places));
+            }
         }
 
         /// <summary>
