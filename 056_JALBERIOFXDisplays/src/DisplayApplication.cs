@@ -818,6 +818,7 @@ namespace JALBERIO.FX.Displays
             TrendsBuilder trendBuilder = new TrendsBuilder(this);
             trendBuilder.BuildTrends();
             _schedulerContainer = new SchedulerContainer();
+            ((SchedulerContainer) _schedulerContainer).ActiveSchedulersChanged += _appSchedulers_Changed;
             SchedulerBuilder schedulerBuilder = new SchedulerBuilder(this);
             schedulerBuilder.BuildSchedulers();
             _appType = app._appType;
@@ -1295,8 +1296,8 @@ namespace JALBERIO.FX.Displays
         private void _enCondition_Adding(object sender, NotifyCollectionEventArgs args)
         {
             IEnableCondition _enCond = args.Item as IEnableCondition;
-            if (_enablingConditions.Count >= m_oDisplayWrapper.Object.EnableConditionInfo.MaxEnablingConditions &&
-                _enCond.States.Count >= m_oDisplayWrapper.Object.EnableConditionInfo.MaxEnablingConditionStates)
+            if (_enablingConditions.Count >= m_oDisplayWrapper.Object.EnableConditionInfo.MaxEnablingConditions ||
+                _enCond.States.Count > m_oDisplayWrapper.Object.EnableConditionInfo.MaxEnablingConditionStates)
             {
                 args.Cancel = true;
             }
