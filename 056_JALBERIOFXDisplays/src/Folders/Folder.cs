@@ -104,7 +104,7 @@ namespace JALBERIO.FX.Displays.Folders
 
 			// Goes through the setter so the name is entered in the language table. The index is
 			// still 0 here, so the entry is always added. This must follow the _appl assignment.
-			MenuName = name;
+			MenuName = menuName;
 
 			_orderInList = _appl.Display.FoldersInfo.MaxFolders;
 		}
@@ -495,11 +495,13 @@ namespace JALBERIO.FX.Displays.Folders
 				// The ID is read before Add because the Added handler replaces it. It must be a
 				// single letter followed by digits, or int.Parse throws.
 				string id = clonedPage.ID;
+				string name = clonedPage.Name;
 				int pos = int.Parse(id.Substring(1));
 				if( pos > max )
 					max = pos;
 
 				_pages.Add(clonedPage);
+				clonedPage.Name = name;
 			}
 
 			// For example, clones carrying P1 and P4 are renumbered P1 and P2 on add, and the next
