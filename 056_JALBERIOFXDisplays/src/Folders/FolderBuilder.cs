@@ -521,8 +521,9 @@ namespace JALBERIO.FX.Displays.Folders
             //remove separators duplicated
 
             int ixPnt = 0;
-            foreach (IPoint ipnt in ps)
+            while (ixPnt < ps.Count)
             {
+                IPoint ipnt = ps[ixPnt];
                 if (ixPnt < ps.Count - 1)
                 {
                     var ipntNext = ps[ixPnt + 1];
@@ -530,6 +531,7 @@ namespace JALBERIO.FX.Displays.Folders
                     if ((ipnt.Type.Id == PointTypeEnum.Separator) && (ipntNext.Type.Id == PointTypeEnum.Separator))
                     {
                         page.Points.Remove(ipnt);
+                        continue;
                     }
                 }
 
@@ -1003,7 +1005,7 @@ namespace JALBERIO.FX.Displays.Folders
                         case 0:
                             foreach (IParameter param in state.EventParameters)
                             {
-                                if ((param.Key == "11") && (param.GetValue<int>() == 2))
+                                if ((_baseKey(param.Key) == "11") && (param.GetValue<int>() == 2))
                                     tagEnabled = true;
                             }
                             break;
@@ -1018,23 +1020,23 @@ namespace JALBERIO.FX.Displays.Folders
                         {
                             // These checks see the flags as set by the states already visited, so
                             // state order matters.
-                            if (tagEnabled && (param.Key == "10"))
+                            if (tagEnabled && (_baseKey(param.Key) == "10"))
                                 continue;
 
-                            if (!enableShortTermTrend && (param.Key == "20"))
+                            if (!enableShortTermTrend && (_baseKey(param.Key) == "20"))
                                 continue;
 
                             IApplicationItem tmp = param;
 
                             // Parameter "20" is keyed under "TE2", all others under "TE1". For
                             // example, "10" becomes "TE1\10".
-                            if (tmp.Key == "20")
+                            if (_baseKey(tmp.Key) == "20")
                             {
-                                tmp.Key = "TE2" + @"\" + tmp.Key;
+                                tmp.Key = "TE2" + @"\" + _baseKey(tmp.Key);
                             }
                             else
                             {
-                                tmp.Key = "TE1" + @"\" + tmp.Key;
+                                tmp.Key = "TE1" + @"\" + _baseKey(tmp.Key);
                             }
 
                             IPoint point = _createTrendConfigPoint(tmp, pntBuilder, 3);
@@ -1135,6 +1137,11 @@ namespace JALBERIO.FX.Displays.Folders
         private IPoint _createTrendConfigPoint(IApplicationItem trendedPoint, IPointsBuilder ptBuilder, int datasize)
         {
             return _createTrendPoint(trendedPoint, null, ptBuilder, datasize, 3, 8);
+        }
+
+        private static string _baseKey(string key)
+        {
+            return key.Substring(key.LastIndexOf('\\') + 1);
         }
 
         /// <summary>
