@@ -56,7 +56,9 @@ namespace JALBERIO.FX.Displays.Languages
                         
             foreach (KeyValuePair<string, IApplicationLanguage> keyValPair in originalLanguages._languages)
             {
-                _languages.Add(keyValPair.Key, (IApplicationLanguage)((ICloneable)keyValPair.Value).Clone());
+                IApplicationLanguage clonedLang = (IApplicationLanguage)((ICloneable)keyValPair.Value).Clone();
+                (clonedLang as ApplicationLanguage).InnerTextChanged += new EventHandler(master_InnerTextChanged);
+                _languages.Add(keyValPair.Key, clonedLang);
             }
         }
 
