@@ -136,20 +136,19 @@ namespace JALBERIO.FX.Displays.Languages
             // Each pass first skips the row just closed, so the first row found is never kept;
             // together with the count check this drops the six instruction rows. The first kept
             // row is the column headers, matching index 1 of the XML parser.
-            while ((nextRowIndex > 0) && (nextRowClosure > 0))
+            while ((nextRowIndex >= 0) && (nextRowClosure >= 0))
             {
                 theTable = theTable.Substring(nextRowClosure + ExcelLanguagesReport.DEFAULT_ROW_FOOTER.Length);
                 nextRowIndex = theTable.IndexOf("<Row");
                 nextRowClosure = theTable.IndexOf(ExcelLanguagesReport.DEFAULT_ROW_FOOTER);
-                if ((nextRowIndex > 0) && (nextRowClosure >0))
+                if ((nextRowIndex >= 0) && (nextRowClosure >= 0))
                 {
                     count++;
                     if (count >= 6)
                     {
                         index++;
-                        // The substring runs from the next "<Row" to the end of its "</Row>". If
-                        // the next "<Row" starts at index 0 the loop stops, but the earlier
-                        // Replace and skip keep leading text before it.
+                        // The substring runs from the next "<Row" to the end of its "</Row>". The
+                        // next "<Row" may start at index 0 once line breaks have been removed.
                         String nextRow = theTable.Substring(nextRowIndex, nextRowClosure + ExcelLanguagesReport.DEFAULT_ROW_FOOTER.Length - nextRowIndex);
                         String[] tableRow = _getNextRow(nextRow);
                         objectsByRow.Add(index, tableRow);
@@ -215,22 +214,35 @@ namespace JALBERIO.FX.Displays.Languages
             {
                 count++;
                 // Skips the first six rows, the instructions, so rowIndex 1 is the column header
-                // row. Unlike the string parser, a row's array length equals its cell count, so a
-                // row written with fewer cells can be too short for later indexing.
+                // row. Each row holds at least COLUMNS_NUMBER entries; omitted cells, placed by
+                // their ss:Index, and cells without data are stored as empty.
                 if (count > 6)
                 {
                     rowIndex++;
                     System.Xml.XmlNodeList rowData = nextRow.ChildNodes;
                     int size = rowData.Count;
-                    string[] tableRow = new string[size];
+                    string[] tableRow = new string[Math.Max(size, ExcelLanguagesReport.COLUMNS_NUMBER)];
+                    for (int k = 0; k < tableRow.Length; k++)
+                    {
+                        tableRow[k] = "";
+                    }
                     int arrayCount = 0;
 
                     foreach (System.Xml.XmlNode nextData in rowData)
                     {
                         // Each cell's first child is taken as its Data element; a cell without one
                         // gives a null node here.
+                        System.Xml.XmlElement cell = nextData as System.Xml.XmlElement;
+                        string cellIndex = (cell != null) ? cell.GetAttribute("Index", "urn:schemas-microsoft-com:office:spreadsheet") : "";
+                        if (cellIndex.Length > 0)
+                        {
+                            arrayCount = int.Parse(cellIndex) - 1;
+                        }
                         System.Xml.XmlNode theNode = nextData.FirstChild;
-                        tableRow[arrayCount] = theNode.InnerText;
+                        if (arrayCount >= 0 && arrayCount < tableRow.Length)
+                        {
+                            tableRow[arrayCount] = (theNode != null) ? theNode.InnerText : "";
+                        }
                         arrayCount++;
                     }
                     objectsByRow.Add(rowIndex, tableRow);
@@ -451,8 +463,8 @@ namespace JALBERIO.FX.Displays.Languages
             {
                 RowData nextRow = _rows[i];
                 outputFile.WriteLine(ExcelLanguagesReport.DEFAULT_ROW_HEADER);
-                // Texts are written without XML escaping, so "<" or "&" in a text makes the XML
-                // invalid; the string fallback parser exists for such files.
+                // Texts are written with XML escaping, so "<" or "&" in a text keeps the XML
+                // valid; the string fallback parser handles files that still fail to load.
                 outputFile.WriteLine(ExcelLanguagesReport.DEFAULT_CELL_HEADER + nextRow.Type + ExcelLanguagesReport.DEFAULT_CELL_FOOTER);
                 outputFile.WriteLine(ExcelLanguagesReport.DEFAULT_CELL_HEADER + nextRow.ID + ExcelLanguagesReport.DEFAULT_CELL_FOOTER);
                 outputFile.WriteLine(ExcelLanguagesReport.DEFAULT_CELL_HEADER + nextRow.CapId + ExcelLanguagesReport.DEFAULT_CELL_FOOTER);
@@ -465,7 +477,7 @@ namespace JALBERIO.FX.Displays.Languages
                 // enumeration order, so header and row column order must agree.
                 foreach (KeyValuePair<string, IUserText> text in nextRow.Texts)
                 {
-                    string theText = text.Value.Text;
+                    string theText = System.Security.SecurityElement.Escape(text.Value.Text);
                     outputFile.WriteLine(ExcelLanguagesReport.DEFAULT_CELL_HEADER + theText + ExcelLanguagesReport.DEFAULT_CELL_FOOTER);
                 }
                 // Pads the row to COLUMNS_NUMBER cells: five fixed columns plus the texts, for
@@ -574,13 +586,13 @@ namespace JALBERIO.FX.Displays.Languages
             s.WriteLine("<Cell><Data ss:Type=\"String\">SwId</Data></Cell>");
             s.WriteLine("<Cell><Data ss:Type=\"String\">MaxLength</Data></Cell>");
 
-            s.WriteLine(ExcelLanguagesReport.DEFAULT_CELL_HEADER + masterLanguage.Description + ExcelLanguagesReport.DEFAULT_CELL_FOOTER);
+            s.WriteLine(ExcelLanguagesReport.DEFAULT_CELL_HEADER + System.Security.SecurityElement.Escape(masterLanguage.Description) + ExcelLanguagesReport.DEFAULT_CELL_FOOTER);
 
             foreach (KeyValuePair<string, string> lang in langs)
             {
                 if (!lang.Key.Equals(masterLanguage.LanguageID))
                 {
-                    s.WriteLine(ExcelLanguagesReport.DEFAULT_CELL_HEADER + lang.Value + ExcelLanguagesReport.DEFAULT_CELL_FOOTER);
+                    s.WriteLine(ExcelLanguagesReport.DEFAULT_CELL_HEADER + System.Security.SecurityElement.Escape(lang.Value) + ExcelLanguagesReport.DEFAULT_CELL_FOOTER);
                 }
             }
             s.WriteLine(ExcelLanguagesReport.DEFAULT_ROW_FOOTER);
