@@ -166,9 +166,9 @@ namespace JALBERIO.FX.Displays.Pages
                 if (value != _name)
                 {
                     _name = value;
-                    // Only virtual pages re-register their name: the old translation entry is
-                    // released and the new text gets a fresh id.
-                    if (_isVirtual)
+                    // Virtual pages and pages with a registered name re-register it: the old
+                    // translation entry is released and the new text gets a fresh id.
+                    if (_isVirtual || _nameUTId > 0)
                     {
                         (_appl.Languages as ApplicationLanguageSet).RemoveTextByIndex(_nameUTId, value);
                         _nameUTId = (_appl.Languages as ApplicationLanguageSet).AddTextAndGetIndex(value, _appl);
