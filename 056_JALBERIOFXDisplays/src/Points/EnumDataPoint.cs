@@ -82,7 +82,21 @@ namespace JALBERIO.FX.Displays.Points
             get { return _statuses; }
             set
             {
+                if (_statuses != null)
+                {
+                    foreach (IEnumStatus o in _statuses)
+                    {
+                        ((EnumStatus)o).PointStatusChanged -= new EventHandler(Point_ValueChanged);
+                    }
+                }
                 _statuses = value;
+                if (_statuses != null)
+                {
+                    foreach (IEnumStatus o in _statuses)
+                    {
+                        ((EnumStatus)o).PointStatusChanged += new EventHandler(Point_ValueChanged);
+                    }
+                }
                 //fire a point value changed event to cause recalculation of overlaps on display
                 this.OnPointValueChanging(this);
             }
