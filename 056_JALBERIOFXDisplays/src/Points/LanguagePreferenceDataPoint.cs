@@ -104,17 +104,19 @@ namespace JALBERIO.FX.Displays.Points
 
                 if (tmpLP.AssociatedLanguage == languageId)
                 {
-                    // New objects replace the shifted slots, so event handlers attached to the old
-                    // states no longer fire.
+                    // New objects replace the shifted slots; each is subscribed to this point's
+                    // change handler, as the states given at construction are.
                     for (int i = j; i < size - 1; i++)
                     {
                         _renamedStatuses[i] = new LanguagePreferenceStatus(_renamedStatuses[i + 1].Name,
                             _renamedStatuses[i].Value, _renamedStatuses[i + 1].IsSelected, _appl);
                         (_renamedStatuses[i] as ILanguagePreferenceStatus).AssociatedLanguage =
                             (_renamedStatuses[i + 1] as ILanguagePreferenceStatus).AssociatedLanguage;
+                        (_renamedStatuses[i] as LogicStatus).PointStatusChanged += Point_ValueChanged;
                     }
                     _renamedStatuses[size - 1] = new LanguagePreferenceStatus("", size - 1,
                         false, _appl);
+                    (_renamedStatuses[size - 1] as LogicStatus).PointStatusChanged += Point_ValueChanged;
                 }
             }
         }
@@ -199,8 +201,9 @@ namespace JALBERIO.FX.Displays.Points
         internal void CompactStates()
         {
             int size = _renamedStatuses.Count;
+            int remaining = size;
 
-            for (int j = 0; j < size; j++)
+            for (int j = 0; j < remaining; j++)
             {
                 ILanguagePreferenceStatus tmpLP = _renamedStatuses[j] as ILanguagePreferenceStatus;
 
@@ -217,6 +220,8 @@ namespace JALBERIO.FX.Displays.Points
                     }
                     _renamedStatuses[size - 1] = new LanguagePreferenceStatus("", size - 1,
                         false, _appl);
+                    j--;
+                    remaining--;
                 }
             }
 
