@@ -87,8 +87,8 @@ namespace JALBERIO.FX.Displays.Points
 			bool IsOverlapped = false;
 			
 			// Labels on different rows never overlap. The other label overlaps if its start or end
-			// column falls strictly inside this one, or if it starts at or before this one and is
-			// at least as wide.
+			// column falls strictly inside this one, or if it starts at or before this one and
+			// ends at or after it.
 			if (y == this._location.Y) {
 				Location location = new Location(x, y);
 				if (this.IsLocationInside(location) == true)
@@ -101,7 +101,7 @@ namespace JALBERIO.FX.Displays.Points
 					if (this.IsLocationInside(location) == true)
 						IsOverlapped = true;
 					
-					else if (x <= this._location.X && other._width >= this._width)
+					else if (x <= this._location.X && x + other._width >= this._location.X + this._width)
 						IsOverlapped = true;
 				}
 			}
