@@ -34,6 +34,7 @@ namespace JALBERIO.FX.Displays.Points
         {
             this._uomSystem = copy._uomSystem;
             this._uomLabel = copy._uomLabel;
+            this._uomLabelUTId = copy._uomLabelUTId;
             this._min = copy._min;
             this._max = copy._max;
             this._maxDataSize = copy._maxDataSize;
