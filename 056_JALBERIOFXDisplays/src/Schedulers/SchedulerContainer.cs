@@ -37,6 +37,11 @@ namespace JALBERIO.FX.Displays.Schedulers
          // The handler is attached again so that schedulers added to the copy report changes
          // through this container.
          _schedulers.Added += new EventHandler<NotifyCollectionEventArgs>(Schedulers_Added);
+         foreach (var existing in _schedulers)
+         {
+            ApplicationScheduler appScheduler = existing as ApplicationScheduler;
+            if (appScheduler != null) appScheduler.ApplicationSchedulerChanged += new EventHandler(ApplicationSchedulerChanged);
+         }
       }
 
       private ObservableSet<IApplicationScheduler> _schedulers;
@@ -47,8 +52,12 @@ namespace JALBERIO.FX.Displays.Schedulers
       public ObservableSet<IApplicationScheduler> ApplicationSchedulers
       {
          get { return this._schedulers; }
-         // Assigning a new set here does not attach Schedulers_Added to it.
-         set { this._schedulers = value; }
+         // Assigning a new set here attaches Schedulers_Added to it.
+         set
+         {
+            this._schedulers = value;
+            if (value != null) value.Added += new EventHandler<NotifyCollectionEventArgs>(Schedulers_Added);
+         }
       }
 
 
