@@ -304,7 +304,7 @@ namespace JALBERIO.FX.Displays
             {
                 ip = null;
                 //Create a placeholder
-                CreatePlaceholder(key, dpEl, dispApp, pointLocation);
+                ip = CreatePlaceholder(key, dpEl, dispApp, pointLocation);
             }
             else
             {
