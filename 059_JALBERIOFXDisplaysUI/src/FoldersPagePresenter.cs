@@ -1236,7 +1236,7 @@ namespace JALBERIO.FX.Displays.UI
         {
             mExplorer.SetContent(mApplication);
             mPageEditor.SetContents(mApplication.Display.PagesInfo.SupportedTimeouts, mApplication.Display.PagesInfo.SupportedEntryStates, mApplication.Display.CharactersInfo);
-            mFolderEditor.SetContents(mApplication.EnableConditions, mApplication.AvailablePasswordLevels, mApplication.Display.ButtonsInfo.SupportedButtons, mApplication.Display.CharactersInfo, mApplication.Display.MaxStringLength);
+            mFolderEditor.SetContents(mApplication.EnableConditions, mApplication.AvailablePasswordLevels, mApplication.Display.ButtonsInfo.SupportedButtons, mApplication.Display.CharactersInfo, mApplication.Display.FoldersInfo.MaxMenuNameLength);
             mExplorer.SelectHomePage();
         }
 
