@@ -74,6 +74,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
             // always shows a selection; an empty list leaves none.
             if (this.SelectedIndex == -1 && this.Items.Count > 0)
                 this.SelectedIndex = 0;
+            mSelectedLevel = (ILevel)this.SelectedItem;
         }
 
         #endregion
