@@ -38,6 +38,22 @@ namespace JALBERIO.FX.Displays.UI.Controls
                     this.mClientArea = null;
                 base.RemoveItem(index);
             }
+
+            protected override void ClearItems()
+            {
+                base.ClearItems();
+                this.mClientArea = null;
+            }
+
+            protected override void SetItem(int index, DisplayArea item)
+            {
+                if (base[index] == this.mClientArea)
+                    this.mClientArea = null;
+                base.SetItem(index, item);
+
+                if (item is ClientArea)
+                    this.mClientArea = item;
+            }
         }
     }
 }
