@@ -44,9 +44,8 @@ namespace JALBERIO.FX.Displays.UI.Controls
         {
             /// frozen the control
             mTarget.SuspendLayout();
-            // This always removes the first child, whatever it is. Calling Hide without a matching
-            // Show removes a real child, and calling it on an empty collection throws.
-            mTarget.Controls.RemoveAt(0);
+            // This removes only the content panel; when it is not present nothing is removed.
+            mTarget.Controls.Remove(mPnl);
             /// unfreezie the control
             mTarget.ResumeLayout();
         }
