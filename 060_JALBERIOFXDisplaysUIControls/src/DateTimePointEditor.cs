@@ -56,7 +56,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
 
         private void txtPointName_TextChanged(object sender, EventArgs e)
         {
-            IsValid = true;
+            IsValid = !string.IsNullOrEmpty(txtPointName.Text);
 
             if (!IsValid)
                 errProvider.SetError(txtPointName, "Please provide a point name");
