@@ -68,7 +68,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
                             break;
 
                         case Alignment.Bottom:
-                            canDrag = CanMoveTo(element, element.Area.X, baseElement.Area.Y + baseElement.Area.Height - 1);
+                            canDrag = CanMoveTo(element, element.Area.X, baseElement.Area.Y + baseElement.Area.Height - element.Area.Height);
                             if (canDrag)
                                 element.Align(baseElement.Area, Alignment.Bottom);
                             break;
@@ -77,7 +77,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
                             // The right edges meet: a base at X 10 with Width 20 and an element of
                             // Width 5 give x = 25.
                             int x = (baseElement.Area.X + baseElement.Area.Width) - element.Area.Width;
-                            canDrag = CanMoveTo(element, x, baseElement.Area.Y);
+                            canDrag = CanMoveTo(element, x, element.Area.Y);
                             if (canDrag)
                                 element.Align(baseElement.Area, Alignment.Right);
                             break;
@@ -464,7 +464,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
 
         private bool TryShiftElementDown(UIElement element, int y, int rows)
         {
-            if (element.Area.Y + rows + element.Area.Height <= DisplaySize.Height)
+            if (element.Area.Y < y || element.Area.Y + rows + element.Area.Height <= DisplaySize.Height)
             {
                 return true;
             }
