@@ -107,12 +107,17 @@ namespace JALBERIO.FX.Displays.UI.Controls.Designer
 
                 // BeginDrag must have supplied the callback before MoveRelative is called.
                 bool fOk = mDragConfirm(element);
-                // Only this element is moved back. The drag position is not advanced, so the next
+                // Every element moved so far is moved back. The drag position is not advanced, so the next
                 // call measures its offset from the same point.
                 if (fOk == false)
                 {
-                    // We can't move there, undo the move of this element
-                    element.OffsetTo(-offx, -offy);
+                    // We can't move there, undo the move of this element and of those moved before it
+                    foreach (UIElement moved in Items)
+                    {
+                        ((DragElement)moved).OffsetTo(-offx, -offy);
+                        if (ReferenceEquals(moved, item))
+                            break;
+                    }
 
                     // We return false so we can interrup next move
                     return false;
