@@ -123,9 +123,9 @@ namespace JALBERIO.FX.Displays.UI.Controls
                         parameters.Style = base.CreateParams.Style;
                         break;
                     case AccountPasswordTypeEnum.Visible:
-                        // Adds a style bit to the native edit window in Visible mode; NotVisible
-                        // keeps the base style.
-                        parameters.Style |= 0x2000;
+                        // Clears the numeric-only style bit on the native edit window in Visible mode;
+                        // NotVisible keeps the base style.
+                        parameters.Style &= ~0x2000;
                         break;
                 }
                 return parameters;
