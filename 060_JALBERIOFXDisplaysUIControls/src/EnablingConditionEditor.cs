@@ -248,7 +248,9 @@ namespace JALBERIO.FX.Displays.UI.Controls
                 // Items beyond mMaxItems, or not present in the list, are skipped silently, so the
                 // stored set can be smaller than the value given.
                 int count = 0;
-                // Earlier check marks in the list are not cleared, only the stored set.
+                // Earlier check marks in the list are cleared along with the stored set.
+                for (int i = 0; i < clbStatus.Items.Count; i++)
+                    clbStatus.SetItemChecked(i, false);
                 mSelectedStates.Clear();
                 foreach (IState state in value)
                 {
