@@ -100,7 +100,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
                 cboAccountLevels.Enabled = cboAccountLevels.Enabled && !chkReadOnly.Checked; 
                 
                 // Move the edited states into their container
-                IEnumType type = (IEnumType)point.ReferencedItem.Type;
+                IEnumType type = point.ReferencedItem != null ? (IEnumType)point.ReferencedItem.Type : null;
                 // When TypeOverride is set, it replaces the referenced item's own type as the
                 // source of the state list.
                 if (point.ReferencedItem != null &&
