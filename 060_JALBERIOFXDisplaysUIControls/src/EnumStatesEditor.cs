@@ -199,8 +199,8 @@ namespace  JALBERIO.FX.Displays.UI.Controls
 			{
 				disable = item.ItemLanguageId == null;
 				dgvMain["dgcText", index].ReadOnly = disable;
-				// Assumes the option column that single-selection mode inserts is present.
-				dgvMain["dgcIsSelectedSingle", index].ReadOnly = disable;
+				// The option column is present only in single-selection mode.
+				if (mSingleSelectionMode) dgvMain["dgcIsSelectedSingle", index].ReadOnly = disable;
 				index++;
 			}
 		}
