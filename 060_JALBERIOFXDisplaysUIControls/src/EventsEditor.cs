@@ -116,6 +116,8 @@ namespace JALBERIO.FX.Displays.UI.Controls
 				var len = m_TextLength;
 				if (e.Event.VisualizationModality == EventsDisplayMode.StateName)
 					len = m_StateLength;
+				if (len <= 0)
+					return;
 				var t = dgvStates.Tag as DisplayTextboxDto;
 				if (t != null)
 					t.MaxLength = len;
@@ -123,7 +125,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
 				// text is shortened, not just the view. With len 8, "OVERHEATED" becomes
 				// "OVERHEAT".
 				foreach (DataGridViewRow x in dgvStates.Rows) {
-					var s = x.Cells[1].Value.ToString();
+					var s = Convert.ToString(x.Cells[1].Value);
 					if (s.Length > len)
 						x.Cells[1].Value = s.Substring(0, len);
 				}
