@@ -465,9 +465,9 @@ namespace JALBERIO.FX.Displays.UI.Controls
             {
                 foreach ( DataGridViewRow row in dgvMain.Rows )
                 {
-                    // Only the first cell of each row is checked. The method returns true at the
+                    // Only the displayed name cell of each row is checked. The method returns true at the
                     // first non-empty error text it finds.
-                    if ( !String.IsNullOrEmpty( row.Cells[0].ErrorText ) )
+                    if ( !String.IsNullOrEmpty( row.Cells[1].ErrorText ) )
                         return true;
                 }
                 return false;
@@ -564,7 +564,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
            
 
             // Clearing first makes the grid rebind even when the same list object is assigned
-            // again. RowsAdded then runs once for every row.
+            // again. RowsAdded then covers every row.
             dgvMain.DataSource = null;
             dgvMain.DataSource = mEditableItems;
 
@@ -670,11 +670,14 @@ namespace JALBERIO.FX.Displays.UI.Controls
         private void dgvMain_RowsAdded( object sender, DataGridViewRowsAddedEventArgs e )
         {   
             // Each row gets its own DTO, so a length change in one row does not affect another.
-            DataGridViewRow row = dgvMain.Rows[e.RowIndex];
-            row.Tag = new DisplayTextboxDto( m_CharInfo, m_TextLength );
-            // 2 is the display mode column. This applies the length limit to the loaded text as
-            // soon as the row is created.
-            pSetCellLength( e.RowIndex, 2 );
+            for ( int i = e.RowIndex; i < e.RowIndex + e.RowCount; i++ )
+            {
+                DataGridViewRow row = dgvMain.Rows[i];
+                row.Tag = new DisplayTextboxDto( m_CharInfo, m_TextLength );
+                // 2 is the display mode column. This applies the length limit to the loaded text as
+                // soon as the row is created.
+                pSetCellLength( i, 2 );
+            }
         }
 
         private int m_NameLength;
