@@ -174,9 +174,10 @@ namespace JALBERIO.FX.Displays.UI.Controls
 		public void UpdateContents()
 		{
 			FillTree();
-			// Assumes the tree holds the application node with at least one folder; an empty
-			// application or one with no visible folder throws here.
-			tvMain.SelectedNode = tvMain.Nodes[0].Nodes[0];
+			// Selects the first folder only when the tree holds the application node with at
+			// least one folder.
+			if (tvMain.Nodes.Count > 0 && tvMain.Nodes[0].Nodes.Count > 0)
+				tvMain.SelectedNode = tvMain.Nodes[0].Nodes[0];
 		}
 
 		/// <summary>
