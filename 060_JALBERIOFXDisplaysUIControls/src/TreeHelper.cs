@@ -73,10 +73,10 @@ namespace JALBERIO.FX.Displays.UI.Controls
                         if (target != mDragSourceNode)
                         {
                             //---
-                            mDragSourceNode.Parent.Nodes.Remove(mDragSourceNode); // always on the parent...
+                            mDragSourceNode.Remove(); // always on the parent...
                             // The node is inserted before the target among the target's siblings,
-                            // not as its child; a root target has no parent and throws.
-                            target.Parent.Nodes.Insert(target.Index, mDragSourceNode);
+                            // not as its child; a root target's siblings are the tree's root nodes.
+                            (target.Parent != null ? target.Parent.Nodes : mTree.Nodes).Insert(target.Index, mDragSourceNode);
                         }
                     }
                     mDragSourceNode = null;
