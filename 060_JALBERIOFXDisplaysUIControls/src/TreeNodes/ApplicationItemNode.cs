@@ -44,7 +44,7 @@ namespace JALBERIO.FX.Displays.UI.Controls.TreeNodes
             // Kept as "(Type)" for callers that need the type without the name.
             this.mPointType = string.Format("({0})", applicationItem.Type.ToString());
 
-            if (applicationItem.IsFieldItem.GetType() is IFieldItem)
+            if (applicationItem.IsFieldItem)
             {
                 if (applicationItem.Direction == eDirection.Input)
                     base.ImageIndex = 5;
