@@ -38,13 +38,13 @@ namespace JALBERIO.FX.Interop.Builders
             // share the last type builder set.
             m_oTypeBuilder = TypeBuilderEx.GetInstance(sDBConn.SNVTFile);
 
-            // The foreach dereferences the devices before the null check further down, so a null
-            // device list fails here.
-            foreach (IDevice oDevice in oVbDevices)
-            {
-                sProgName = oDevice.Configuration.Name;
-                break;
-            }
+            // The program name is taken from the first device, when a device list is given.
+            if (oVbDevices != null)
+                foreach (IDevice oDevice in oVbDevices)
+                {
+                    sProgName = oDevice.Configuration.Name;
+                    break;
+                }
 
             Application oApplication = new Application(sProgName);
 
