@@ -39,6 +39,12 @@ namespace JALBERIO.FX.Interop.ExpressPlusLoader.ApplicationSelector.UI
             }
         }
 
+        private void _btnOk_Click(object sender, EventArgs e)
+        {
+            _userRequestCloseFromButtons = true;
+            this.DialogResult = DialogResult.OK;
+        }
+
         protected override void Dispose(bool disposing)
         {
             if (disposing && (components != null))
@@ -84,6 +90,7 @@ namespace JALBERIO.FX.Interop.ExpressPlusLoader.ApplicationSelector.UI
             this._btnOk.TabIndex = 5;
             this._btnOk.Text = "&Ok";
             this._btnOk.UseVisualStyleBackColor = true;
+            this._btnOk.Click += new System.EventHandler(this._btnOk_Click);
             // 
             // _lbOverLapLabel
             // 
