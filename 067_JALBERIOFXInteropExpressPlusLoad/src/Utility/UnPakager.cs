@@ -40,6 +40,7 @@ namespace JALBERIO.FX.Interop.ExpressPlusLoader.ApplicationSelector.Utility
                         z.Close();
                         throw new InvalidDataException("Archive entry is outside the destination folder: " + e.Name);
                     }
+                    if (e.IsDirectory) { Directory.CreateDirectory(sFileName); continue; }
                     s = z.GetInputStream(e);
                     string sPath = Path.GetDirectoryName(sFileName);
                     // Parent folders are created on demand because entries can be listed without
