@@ -46,6 +46,7 @@ namespace JALBERIO.FX.Interop.NetworkViewer
         public void Init(string strFXBuilderRootDir)
         {
             m_oNetworkViewFrm = new NetworkViewFrm(strFXBuilderRootDir);
+            m_oNetworkViewFrm.SetMeasureSystem(m_strMeasureSystem);
         }
 
         [ComVisible(true)]
@@ -65,8 +66,8 @@ namespace JALBERIO.FX.Interop.NetworkViewer
         {
             m_strMeasureSystem = strMeasureSystem;
 
-            // Stored even when no form exists yet, but the stored value is not pushed to a form
-            // that Init creates later.
+            // Stored even when no form exists yet; Init applies the stored value to the form it
+            // creates.
             if (m_oNetworkViewFrm != null)
             {
                 m_oNetworkViewFrm.SetMeasureSystem(m_strMeasureSystem);
@@ -78,8 +79,12 @@ namespace JALBERIO.FX.Interop.NetworkViewer
         {
             m_oNetworkViewFrm.SetParentWnd(hWndParent);
             m_oNetworkViewFrm.SetBounds(nXpos, nYpos, nWidth, nHeight);
-            // Handlers are attached on every call, so calling Show twice makes each form event
-            // reach the host twice.
+            // Handlers are detached before being attached, so calling Show twice still makes each
+            // form event reach the host once.
+            m_oNetworkViewFrm.OnDeviceAdded -= new NetworkViewFrm.NetworkChangeDelegate(m_oNetworkViewFrm_OnDeviceAdded);
+            m_oNetworkViewFrm.OnDeviceChanged -= new NetworkViewFrm.NetworkChangeDelegate(m_oNetworkViewFrm_OnDeviceChanged);
+            m_oNetworkViewFrm.OnDeviceAddressChanged -= new NetworkViewFrm.NetworkChangeDelegate(m_oNetworkViewFrm_OnDeviceAddressChanged);
+            m_oNetworkViewFrm.OnDeviceRemoved -= new NetworkViewFrm.NetworkChangeDelegate(m_oNetworkViewFrm_OnDeviceRemoved);
             m_oNetworkViewFrm.OnDeviceAdded += new NetworkViewFrm.NetworkChangeDelegate(m_oNetworkViewFrm_OnDeviceAdded);
             m_oNetworkViewFrm.OnDeviceChanged += new NetworkViewFrm.NetworkChangeDelegate(m_oNetworkViewFrm_OnDeviceChanged);
             m_oNetworkViewFrm.OnDeviceAddressChanged += new NetworkViewFrm.NetworkChangeDelegate(m_oNetworkViewFrm_OnDeviceAddressChanged);
@@ -127,9 +132,8 @@ namespace JALBERIO.FX.Interop.NetworkViewer
             // while the XML loads.
             xmlDoc.XmlResolver = null;
             xmlDoc.LoadXml(strXml);
-            // Expects the tree root as the first child of the document's first node; a leading
-            // declaration or comment node would be taken as the root instead.
-            NetworkViewItem oNetworkViewItem = pCreateNetworkItem(xmlDoc.FirstChild.FirstChild, null);
+            // Expects the tree root as the first child of the document element.
+            NetworkViewItem oNetworkViewItem = pCreateNetworkItem(xmlDoc.DocumentElement.FirstChild, null);
             // Runs after the whole tree is built, so every sibling list is complete before
             // addresses are checked.
             pMakeAddressConsistent(oNetworkViewItem);
