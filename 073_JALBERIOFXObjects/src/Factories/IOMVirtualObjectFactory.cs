@@ -52,17 +52,17 @@ namespace JALBERIO.FX.Objects.Factories
             var doc = new XPathDocument(objectConfigsFile);
             var objNavigator = doc.CreateNavigator();
 
-            // If the file has no AppObject/IOMConfig node, configNav is null and the
-            // SelectSingleNode calls below throw.
+            // If the file has no AppObject/IOMConfig node, configNav is null and every item
+            // gets the default flags.
             var configNav = objNavigator.SelectSingleNode("AppObject/IOMConfig");
             var TypedObject = (IOMVirtualObject)appObj;
 
-            pLoadAttributes(TypedObject.Profile.Attributes, objNavigator.SelectSingleNode("AppObject/Attributes"), configNav.SelectSingleNode(XML_ELEM_OBJ_ATTS));
-            pLoadInputs(TypedObject.Profile.Inputs, objNavigator.SelectSingleNode("AppObject/InReferences"), configNav.SelectSingleNode("InReferences"));
+            pLoadAttributes(TypedObject.Profile.Attributes, objNavigator.SelectSingleNode("AppObject/Attributes"), configNav == null ? null : configNav.SelectSingleNode(XML_ELEM_OBJ_ATTS));
+            pLoadInputs(TypedObject.Profile.Inputs, objNavigator.SelectSingleNode("AppObject/InReferences"), configNav == null ? null : configNav.SelectSingleNode("InReferences"));
             // Outputs are filtered twice against the same OutReferences config; the oNavigator and
             // isExternal arguments are not read by pLoadOutputs, so both passes do the same work.
-            pLoadOutputs(TypedObject.Profile.Outputs, objNavigator.SelectSingleNode("AppObject/OutReferences"), configNav.SelectSingleNode("OutReferences"), true);
-            pLoadOutputs(TypedObject.Profile.Outputs, objNavigator.SelectSingleNode("AppObject/InternalValues"), configNav.SelectSingleNode("OutReferences"), false);
+            pLoadOutputs(TypedObject.Profile.Outputs, objNavigator.SelectSingleNode("AppObject/OutReferences"), configNav == null ? null : configNav.SelectSingleNode("OutReferences"), true);
+            pLoadOutputs(TypedObject.Profile.Outputs, objNavigator.SelectSingleNode("AppObject/InternalValues"), configNav == null ? null : configNav.SelectSingleNode("OutReferences"), false);
         }
 
         protected override void CalculateCDBSize(IAppObject obj)
