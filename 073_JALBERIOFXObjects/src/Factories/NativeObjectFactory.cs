@@ -469,7 +469,8 @@
                           }
                       }
 
-                      units = pCreateUnitIDList(xAttNode);
+                      if (xAttNode.Name == XML_ELEM_ATT_UNITS)
+                          units = pCreateUnitIDList(xAttNode);
                       // Replaces the type built from the type ID element with one that also holds
                       // the behaviour choices from this node.
                       snvt = tpbldr.BuildBehaviorAttribute(xAttNode, snvtType, appObj.SwID);
@@ -515,6 +516,7 @@
                   snvt = null;
                   attDependent = "";
                   cdbPos = 0;
+                  fwInfo = null;
                   bunitd = false;
                   btypedep = false;
                   bIsTool = false;
@@ -579,6 +581,8 @@
                                   tDef = new Dictionary<string, float>();
                                   foreach (XmlNode xTmpNode in currentNode.ChildNodes)
                                   {
+                                      if (xTmpNode.NodeType != XmlNodeType.Element)
+                                          continue;
                                       float def = float.Parse(xTmpNode.FirstChild.Value.FixDecimal());
                                       tDef.Add(xTmpNode.Name, def);
                                   }
@@ -587,6 +591,8 @@
                                   tMin = new Dictionary<string, float>();
                                   foreach (XmlNode xTmpNode in currentNode.ChildNodes)
                                   {
+                                      if (xTmpNode.NodeType != XmlNodeType.Element)
+                                          continue;
                                       float temp = float.Parse(xTmpNode.FirstChild.Value.FixDecimal());
                                       tMin.Add(xTmpNode.Name, temp);
                                   }
@@ -595,6 +601,8 @@
                                   tMax = new Dictionary<string, float>();
                                   foreach (XmlNode xTmpNode in currentNode.ChildNodes)
                                   {
+                                      if (xTmpNode.NodeType != XmlNodeType.Element)
+                                          continue;
                                       float temp = float.Parse(xTmpNode.FirstChild.Value.FixDecimal());
                                       tMax.Add(xTmpNode.Name, temp);
                                   }
