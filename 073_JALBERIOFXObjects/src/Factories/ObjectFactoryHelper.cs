@@ -132,9 +132,9 @@ public class ObjectFactoryHelper
   int cntDI = 0;
   int cntDO = 0;
   int cntAI = 0;
-  int startDI = 0;
-  int startDO = 0;
-  int startAI = 0;
+  int startDI = 1;
+  int startDO = 1;
+  int startAI = 1;
 
 
   if (outs != null)
@@ -144,20 +144,20 @@ public class ObjectFactoryHelper
     if (objItem.FWInfo.Type == eFwDBType.DDB)
     {
       cntDI++;
-      // This records min(position, 1) of the last item seen of that type, so it is 1 for any
-      // positive position and the position itself if 0 or negative; this decides between 1-based
+      // This records min(position, 1) over all items seen of that type, so it is 1 when every
+      // position is positive and the lowest position otherwise; this decides between 1-based
       // and 0-based indexing.
-      startDI = Math.Min(objItem.FWInfo.Position, (short)1);
+      startDI = Math.Min(startDI, (int)objItem.FWInfo.Position);
     }
     else if (objItem.FWInfo.Type == eFwDBType.SDB)
     {
       cntDO++;
-      startDO = Math.Min(objItem.FWInfo.Position, (short)1);
+      startDO = Math.Min(startDO, (int)objItem.FWInfo.Position);
     }
     else if (objItem.FWInfo.Type == eFwDBType.ADB)
     {
       cntAI++;
-      startAI = Math.Min(objItem.FWInfo.Position, (short)1);
+      startAI = Math.Min(startAI, (int)objItem.FWInfo.Position);
     }
     }
    
