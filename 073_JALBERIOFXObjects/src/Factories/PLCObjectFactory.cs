@@ -628,6 +628,7 @@ namespace JALBERIO.FX.Objects.Factories
             if (statesNode.ChildNodes == null) return;
             foreach (XmlNode stateElement in statesNode.ChildNodes)
             {
+                if (stateElement.NodeType == XmlNodeType.Comment) continue;
                 pBuildFSMStates(FSMStates, stateElement);
             }
 
@@ -636,6 +637,7 @@ namespace JALBERIO.FX.Objects.Factories
             if (linksNode.ChildNodes == null) return;
             foreach (XmlNode linkElement in linksNode.ChildNodes)
             {
+                if (linkElement.NodeType == XmlNodeType.Comment) continue;
                 pBuildFSMLinks(FSMLinks, linkElement, FSMStates);
             }
         }
@@ -712,10 +714,10 @@ namespace JALBERIO.FX.Objects.Factories
                 //Agregar las variables internas al objeto.
                 List<IPLCInternalVariable> intVars = new System.Collections.Generic.List<IPLCInternalVariable>();
                 
-                // Every child counts as a variable. A comment node here has no VarType, so
-                // SelectSingleNode returns null and the read throws.
+                // Comment nodes are skipped. Every other child counts as a variable.
                 foreach (XmlNode oIntVarNode in oIntVarsNode.ChildNodes)
                 {
+                    if (oIntVarNode.NodeType == XmlNodeType.Comment) continue;
                     //Obtener el tipo de la variable interna.
                     eIntVarType varType = (eIntVarType)
                         Int32.Parse(oIntVarNode.SelectSingleNode(XML_ELEM_PLC_ITEM_VAR_TYPE).FirstChild.Value);
