@@ -208,9 +208,9 @@ namespace JALBERIO.FX.Objects.Factories
 
         private static void pBuildOuts(XTXPObject xtxpObj, ObjectItemList<IOutput> outputs)
         {
-            // Point outputs start after a space of 3 bytes per counter; with 2 counters and an
-            // outputs offset of 40, the first point output is at 46.
-            int byteNum = xtxpObj.GetObjectOutputsOffset() + xtxpObj.NumberOfCounters * 3;
+            // Point outputs start after the alarm output, if any, and a space of 4 bytes per counter;
+            // with 2 counters, no alarm and an outputs offset of 40, the first point output is at 48.
+            int byteNum = xtxpObj.GetObjectOutputsOffset() + pGetAlarmLength(xtxpObj) + xtxpObj.NumberOfCounters * 4;
 
             foreach (XPModule module in xtxpObj.ExpModules)
             {
@@ -254,7 +254,7 @@ namespace JALBERIO.FX.Objects.Factories
 				}
 
                 FWInfo fwInfo = new FWInfo(eFwDBType.Output, (byte)len, 0);
-				// The alarm output sits at the outputs offset, the same offset as counter 0.
+				// The alarm output sits at the outputs offset, ahead of the counters.
 				fwInfo.SetOffset(xtxpObj.GetObjectOutputsOffset());
 
                 Output alarmOutput = new Output(name, typeBuilder.Build(type), true, fwInfo, false, false, true);
@@ -271,10 +271,10 @@ namespace JALBERIO.FX.Objects.Factories
                     string type = "51";
                     
                     IType idType;
-                    // Each counter is 4 bytes long at outputs offset plus 4*i; counter 2 at offset
-                    // 40 lands at 48.
+                    // Each counter is 4 bytes long at outputs offset plus the alarm length plus 4*i;
+                    // with no alarm, counter 2 at offset 40 lands at 48.
                     FWInfo fwInfo = new FWInfo(eFwDBType.Output, (byte)4, (short)i);
-                    fwInfo.SetOffset((short)(xtxpObj.GetObjectOutputsOffset()+i*4));
+                    fwInfo.SetOffset((short)(xtxpObj.GetObjectOutputsOffset()+pGetAlarmLength(xtxpObj)+i*4));
                     
                     idType = typeBuilder.Build(type);
 			        Output output = new Output(name, idType, true, fwInfo, false, false, true);
@@ -349,7 +349,7 @@ namespace JALBERIO.FX.Objects.Factories
                 }
 			}
 
-		    if (hasCounters)
+		    if (hasCounters && Atts.GetItemByName(XP_ATTR_COUNTER_LENGTH) == null)
 		    {
                 // The counter length type is read from the first module's own XML file, under the
                 // XT/XP object folder.
@@ -369,6 +369,15 @@ namespace JALBERIO.FX.Objects.Factories
                 Atts.Add(att);
             }
 		}
+
+        private static int pGetAlarmLength(XTXPObject xtxpObj)
+        {
+            if (xtxpObj.ExpModules.Count > 0 && xtxpObj.ExpModules[0].Name == "XP102")
+            {
+                return xtxpObj.ExpModules[0].XPInputPoints.Count > 8 ? 4 : 2;
+            }
+            return 0;
+        }
 
         private static byte pGetNumPoints(XmlElement oXmlElem, string pointType)
 		{
@@ -413,10 +422,10 @@ namespace JALBERIO.FX.Objects.Factories
             oModulesEl = (XmlElement)oXmlNode.SelectSingleNode(XML_ELEM_OBJ_XTXP_MODULES);
             oOutputsEl = (XmlElement)oXmlNode.SelectSingleNode(XML_ELEM_OBJ_XTXP_OUTPUTS);
             pUpdateInps(oXtXpObj, inputs, oModulesEl);
-            // The special outputs must be added before pUpdateOuts, because its offset steps use
-            // the size of the last item in the list.
-            pBuildSpecialOuts(oXtXpObj, outputs);
+            // The special outputs are added after pUpdateOuts, as in the create path, so the
+            // point outputs keep the same offsets and indexes.
             pUpdateOuts(oXtXpObj, outputs, oModulesEl, oOutputsEl);
+            pBuildSpecialOuts(oXtXpObj, outputs);
 
 			// Create the profile
 			profile = new ObjectProfile(inputs, outputs, atts);
@@ -488,7 +497,7 @@ namespace JALBERIO.FX.Objects.Factories
 			string strValue;
 			XPInputPoint inPt;
 			int k=0, i, j;
-            int byteNum = (int)(oXtXpObj.GetObjectOutputsOffset() + oXtXpObj.NumberOfCounters * 3);
+            int byteNum = (int)(oXtXpObj.GetObjectOutputsOffset() + pGetAlarmLength(oXtXpObj) + oXtXpObj.NumberOfCounters * 4);
 			XmlElement nodeOut;
 
             foreach (XmlNode node in oAppElem.ChildNodes)
