@@ -303,8 +303,8 @@ namespace JALBERIO.FX.Objects.Items
 		{
 			get
 			{
-				// Starts true, so this getter reports true whether or not any target is visible.
-				bool ret = true;
+				// Reports true only if at least one target that is an object item is visible.
+				bool ret = false;
 				if (m_Targets != null)
 				{
 					foreach (ITarget target in m_Targets)
@@ -362,9 +362,9 @@ namespace JALBERIO.FX.Objects.Items
 		{
 			get
 			{
-				// Starts true as in TargetsVisibility, so the result is true regardless of the
-				// targets.
-				bool ret = true;
+				// As in TargetsVisibility, reports true only if at least one target that is an
+				// object item is UI-visible.
+				bool ret = false;
 				if (m_Targets != null)
 				{
 					foreach (ITarget target in m_Targets)
