@@ -105,7 +105,7 @@ namespace JALBERIO.FX.Objects.Items
             this.FWInfo.SetSize((byte)oType.Length);
             this.Type = oType;
 
-            this.pCreateFields(oType, this.mbVisible, this.moFWInfo, this.mbInternal, this.IsUIWritable, this.mbTypeDependent);
+            this.pCreateFields(oType, this.mbVisible, (FWInfo)this.FWInfo, this.mbInternal, this.IsUIWritable, this.mbTypeDependent);
         }
         #region Private Methods
 
