@@ -89,15 +89,15 @@ namespace JALBERIO.FX.Objects.Items
                         if (child != null)
                         {
                             String min = child.FirstChild.Value;
-                            // Parsed with the current culture, so a decimal separator differing
-                            // from the XML text throws or misreads the value.
-                            attribute.mfMin = Single.Parse(min);
+                            // Parsed with the invariant culture, matching the XML text regardless
+                            // of the machine's decimal separator.
+                            attribute.mfMin = Single.Parse(min, System.Globalization.CultureInfo.InvariantCulture);
                         }
                         child = fieldNode.SelectSingleNode("Max");
                         if (child != null)
                         {
                             String max = child.FirstChild.Value;
-                            attribute.mfMax = Single.Parse(max);
+                            attribute.mfMax = Single.Parse(max, System.Globalization.CultureInfo.InvariantCulture);
                         }
                     }
                 }
