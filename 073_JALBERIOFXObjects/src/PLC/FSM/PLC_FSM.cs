@@ -144,18 +144,19 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 			
 			lstrBDR.Append(((FSMState)loIdleState).BuildStateUserCode());
 
-			// Every link leaving the idle state writes output code for its destination, but only
-			// the last destination is kept as loStateOne and gets the full block below. When no
-			// link leaves idle, loStateOne stays null and the next test throws.
+			// Only the last destination of a link leaving the idle state is kept as loStateOne
+			// and gets the full block below. When no
+			// link leaves idle, loStateOne stays null and the code below throws.
 			foreach(IFSMLink loFSMLink in moFSMLinks)
 			{
 				if(Object.ReferenceEquals(loFSMLink.OriginState, loIdleState))
 				{
 					loStateOne = loFSMLink.DestinationState;
 				 
-					lstrBDR.Append(((FSMState)loStateOne).BuildStateOutsConfigCode(Profile.Outputs));
 				}
 			}
+
+			lstrBDR.Append(((FSMState)loStateOne).BuildStateOutsConfigCode(Profile.Outputs));
 
 			if(loStateOne.UserCodePosition == eUserCodePosition.During_Output_Update)
 			{
@@ -659,8 +660,8 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 								oneStepElements.Insert(loAuxElement);
 
 								// The returned index is absolute, while i here is an offset from
-								// el. The next read uses el+i, so this mixes the two.
-								i = pCopyLinkElements(zeroStepElements, oneStepElements, loNewElement.Key);
+								// el, so it is converted; the next read is the element after the group.
+								i = pCopyLinkElements(zeroStepElements, oneStepElements, loNewElement.Key) + 1 - Int32.Parse(el.Key.Substring(1));
 							}
 						}
 				
@@ -673,7 +674,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 						loAuxElement = new FSMLinkElement(loElement.Name, eLinkElementType.Open_Parenthesis);
 						oneStepElements.Insert(loAuxElement);
 
-						i = pCopyLinkElements(zeroStepElements, oneStepElements, loElement.Key);
+						i = pCopyLinkElements(zeroStepElements, oneStepElements, loElement.Key) + 1 - Int32.Parse(el.Key.Substring(1));
 						break;
 
 					case eLinkElementType.Close_Parenthesis:
@@ -698,7 +699,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 		/// <returns></returns>
 		private Int32 pCopyLinkElements(FSMLinkElements zeroStepElements, FSMLinkElements oneStepElements, String skey)
 		{
-			int count = 0;
+			int count = 1;
 
 			foreach(FSMLinkElement element in zeroStepElements)
 			{
@@ -720,8 +721,7 @@ namespace JALBERIO.FX.Objects.PLC.FSM
 							count = count - 1;
 						}
 
-						// Besides the matching parenthesis, a closing parenthesis with no open
-						// count also ends the copy.
+						// Only the matching parenthesis brings the count to 0 and ends the copy.
 						if(count == 0)
 						{
 							//when the count is at 0 means the parenthesis found right now is the one which closes 
