@@ -135,7 +135,7 @@ namespace JALBERIO.FX.Objects.PLC
         /// <summary>
         /// Writes variable definitions: inputs get addresses counting down from 255, CDB outputs
         /// are addressed by their position in the list, and internal variables continue after the
-        /// last address written.
+        /// last CDB output address.
         /// </summary>
         public string CreateVarFile(string filePath)
         {
@@ -194,6 +194,8 @@ namespace JALBERIO.FX.Objects.PLC
                 }
             }
 
+            byteArray[0] = 0;
+
             //PLC Internal INTS:
             for (int intCounLoop = 0; intCounLoop <= Outputs.Count - 1; intCounLoop++)
             {
@@ -230,8 +232,8 @@ namespace JALBERIO.FX.Objects.PLC
 
             //PLC Internal Variables:
             bIntConst = false;
-            // Internal variables start one past the address last placed in the byte buffer,
-            // whichever section wrote it last.
+            // Internal variables start one past the last CDB output address placed in the byte
+            // buffer, or at 1 when there is no CDB output.
             nCounterAddress = byteArray[0] + 1;
 
             if (moPLCIntVars != null)
