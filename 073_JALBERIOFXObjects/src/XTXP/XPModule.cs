@@ -364,8 +364,8 @@ namespace JALBERIO.FX.Objects.XTXP
             {
                 name = el.Name;
                 typeObj = null;
-                // min and max are reset for each attribute, but dVal is not, so an attribute
-                // without DefaultValue takes the previous attribute's default.
+                // min, max and dVal are reset for each attribute.
+                dVal = null;
                 max = 0; min = 0;
                 foreach (XmlNode eChild in el.ChildNodes)
                 {
