@@ -84,9 +84,9 @@ namespace JALBERIO.FX.Objects.XTXP
             this.aTab[3,5] = new XTXPConfigTabElement("3F0030", strXT105C,strXT105values,  strXT107, strXT106values, (byte)8);
             this.aTab[3,6] = new XTXPConfigTabElement("FF00F0", strXT105C,strXT105values,  strXT106, strXT106values, strXT106, strXT106values, (byte)8);
             this.aTab[3,7] = new XTXPConfigTabElement("FF00F0", strXT105C,strXT105values,  strXT107, strXT106values, strXT107, strXT106values, (byte)8);
-            // Unlike the rest of row 3, this entry leads with XP105 and not XP105C, yet it still
+            // Like the rest of row 3, this entry leads with XP105C and
             // carries 8 counters.
-            this.aTab[3,8] = new XTXPConfigTabElement("FF00F0", strXT105,strXT105values,  strXT106, strXT106values, strXT107, strXT106values, (byte)8);
+            this.aTab[3,8] = new XTXPConfigTabElement("FF00F0", strXT105C,strXT105values,  strXT106, strXT106values, strXT107, strXT106values, (byte)8);
             this.aTab[4,0] = new XTXPConfigTabElement("030003", strXT106,strXT106values, 0);
             this.aTab[4,1] = new XTXPConfigTabElement("F300F3", strXT106,strXT106values,  strXT103, strXT103values, 0);
             this.aTab[4,2] = new XTXPConfigTabElement("F300C3", strXT106,strXT106values,  strXT104, strXT104values, 0);
