@@ -250,8 +250,12 @@ namespace JALBERIO.FX.Objects.XTXP
 		/// <param name="colIndex"></param>
         public void CreateModules(byte rowIndex, byte colIndex)
         {
-            // This overload does not reset the AI, AO, DI and DO totals, so calling it again on
-            // the same object adds onto the previous totals.
+            // The AI, AO, DI and DO totals are reset first, so calling it again on the same
+            // object does not add onto the previous totals.
+            this.mbtNumAIs = 0;
+            this.mbtNumAOs = 0;
+            this.mbtNumDIs = 0;
+            this.mbtNumDOs = 0;
             this.moConfigurationElement = moConfigTab.LoadTabElement(rowIndex, colIndex);
             this.msXTIOMAP = this.moConfigurationElement.XTIOMAP;
             this.msXTIOTYP = this.moConfigurationElement.XTIOTYP;
