@@ -327,6 +327,8 @@ namespace JALBERIO.FX.Objects.Gateway
                             {
                                 if (!oSim.CanAddInput())
                                     bObjFull = true;
+                                else
+                                    oSim.IncrementInputs();
 
                                 break;
                             }
@@ -367,8 +369,9 @@ namespace JALBERIO.FX.Objects.Gateway
 
                     }
 
-                    // Counters are only raised here, after the fullness check, so the check sees
-                    // the state before this attribute.
+                    // Output and attribute counters are only raised here, after the fullness check,
+                    // so the check sees the state before this attribute; inputs are counted by the
+                    // check unless a new object was opened.
                     foreach(GwAttributeBinding oBinding in oAttribute.Bindings)
                     {
                         if (!oBinding.Selected)
@@ -377,9 +380,9 @@ namespace JALBERIO.FX.Objects.Gateway
                         switch(oBinding.BindTypeEnum)
                         { 
                             case BindingTypes.INPUT:
-                                // The increment result is not checked, so an attribute needing
-                                // more slots than the check reserved still adds its items.
-                                oSim.IncrementInputs();
+                                // The check already counted this input on the current object.
+                                if (bObjFull)
+                                    oSim.IncrementInputs();
                                 oItem = new GatewayInput(oAttribute.ShortName, oAttribute.SNVTCompatibleList, oBinding);
                                 oProfile.Add(oItem);
                                 break;
