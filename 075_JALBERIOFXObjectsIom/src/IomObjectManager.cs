@@ -351,8 +351,9 @@ namespace JALBERIO.FX.Objects.Iom
                         foreach (XmlNode childAttribute in node.ChildNodes)
                         {
                             logAddress = string.Empty;
-                            // permanent is not reset here, so an attribute without isPermanent
-                            // inherits the last value read, including one from an input.
+                            // Reset per attribute so that an attribute without isPermanent is not
+                            // permanent.
+                            permanent = string.Empty;
                             type = string.Empty;
                             value = string.Empty;
                             attribute = null;
