@@ -146,13 +146,14 @@ namespace JALBERIO.FX.Profiles.BACnet
 		#region Overrides
 
 		/// <summary>
-		/// Shows the linked object's name, not the identifier stored in Value; it expects an object
-		/// to have been assigned.
+		/// Shows the linked object's name, not the identifier stored in Value; it shows an empty
+		/// string while no object is assigned.
 		/// </summary>
 		internal override string PresentationValue()
 		{
 			string presValue = string.Empty;
-			presValue = _obj.Name.ToString();
+			if (_obj != null)
+				presValue = _obj.Name.ToString();
 			return presValue;
 		}
 		#endregion Overrides
