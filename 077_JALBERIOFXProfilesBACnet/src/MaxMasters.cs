@@ -10,9 +10,9 @@ namespace JALBERIO.FX.Profiles.BACnet
         #region Constants
 
         /// <summary>
-        /// The default of 255 lies above MAX_VALUE, so it does not fall in the 1 to 127 range.
+        /// The default equals MAX_VALUE, so it falls in the 1 to 127 range.
         /// </summary>
-        private const byte DEFAULT_VALUE = 255;
+        private const byte DEFAULT_VALUE = MAX_VALUE;
         private const byte    MAX_VALUE = 127;
         private const byte    MIN_VALUE = 1;
 
