@@ -107,9 +107,9 @@ namespace JALBERIO.FX.Profiles.Displays
             // twice and leaves index 0.
             if (ctrApp.DeviceApplications[0].CalendarSchedulers.Count > 1)
             {
-                // The bound is read again on every pass while the list shrinks: for 3 calendars it
-                // is 2, then 1, so only one RemoveAt runs and two calendars remain.
-                for (int i = 0; i < (ctrApp.DeviceApplications[0].CalendarSchedulers.Count - 1); i++)
+                // The bound is read once before the list shrinks: for 3 calendars it is 2, so two
+                // RemoveAt calls run and one calendar remains.
+                for (int i = 0, n = (ctrApp.DeviceApplications[0].CalendarSchedulers.Count - 1); i < n; i++)
                 {
                     ((WritableList<JALBERIO.Common.Items.IDeviceItem>)ctrApp.DeviceApplications[0].CalendarSchedulers).RemoveAt(1);
                 }
@@ -129,8 +129,9 @@ namespace JALBERIO.FX.Profiles.Displays
                 JALBERIO.Common.Items.ISource source = item as JALBERIO.Common.Items.ISource;
                 // Keeps only calendars whose first connected device item has a key starting with
                 // "D1". A source with no device-item target makes GetConnectedDeviceItem return
-                // null, and reading Key then throws.
-                if (!this.GetConnectedDeviceItem(source).Key.StartsWith("D1"))
+                // null, and such a calendar is removed as well.
+                JALBERIO.Common.Items.IDeviceItem devItem = this.GetConnectedDeviceItem(source);
+                if (devItem == null || !devItem.Key.StartsWith("D1"))
                 {
                     itemsToRemove.Add(source as JALBERIO.Common.Items.IApplicationItem);
                 }
