@@ -61,11 +61,10 @@ namespace JALBERIO.FX.Profiles.LON
         /// <returns>If found the ILONNetworkCP that matches the given key or null if not found.</returns>
         public ILONNetworkCP GetLONNetworkCPFromPointKey(string pointKey)
         {
-            // As with NVs, every CP must have a linked item, since NetworkItem is read without a
-            // check.
+            // CPs without a linked item are skipped, since they have no point key to compare.
             foreach (ILONNetworkCP oLonCP in m_oLONProfile.CPItems)
             {
-                if (oLonCP.NetworkItem.Key == pointKey)
+                if (oLonCP.NetworkItem != null && oLonCP.NetworkItem.Key == pointKey)
                     return oLonCP;
             }
 
