@@ -35,6 +35,18 @@ namespace Gateway.Tests
         }
 
         [Fact]
+        public void ASys91DeviceLoadedFromAProjectIsSavedWithItsAddress()
+        {
+            string db = GatewayConvertersTests.DataPath();
+            XmlDocument doc = new XmlDocument();
+            doc.LoadXml("<GwDev Key='K1' Name='DX1' Protocol='Sys91' Type='DX' Address='5'><GwPoints /></GwDev>");
+            GatewayDevice dev = new GatewayDeviceBuilder(db, "1").BuildGatewayDeviceFromAPD(doc.DocumentElement);
+
+            XmlNode saved = new GatewayDeviceManager(db, "SI").SaveGatewayForAPD(dev);
+            Assert.Equal("5", saved.Attributes["Address"].Value);
+        }
+
+        [Fact]
         public void N2OpenWriteCommandsFollowTheMasterDeviceFirmware()
         {
             string db = GatewayConvertersTests.DataPath();
