@@ -704,9 +704,9 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
 
             ApxManager apxManager = new ApxManager();
             IParseContext context = new ParseContext(true);
-            // The saved text is read back as ASCII, so characters outside ASCII in the saved XML
-            // do not round-trip.
-            Stream saved = new MemoryStream(Encoding.ASCII.GetBytes(m_SavedApplication));
+            // The saved text is read back as UTF-8, so every character of the saved XML
+            // round-trips.
+            Stream saved = new MemoryStream(Encoding.UTF8.GetBytes(m_SavedApplication));
             IApplicationTemplate appTemplate = apxManager.LoadTemplateApplication(saved, context, new ParseEventHandler());
             // The reloaded template keeps the candidate name instead of the name from the stream.
             appTemplate.FileName = m_CandidateFileName;
