@@ -50,7 +50,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers
             if (oLabel.Font != null)
             {
                 XmlUtility.AddNode(destDoc, oLabelEl, "FontName", oLabel.Font.Name);
-                XmlUtility.AddNode(destDoc, oLabelEl, "FontSize", oLabel.Font.Size.ToString(CultureInfo.CurrentCulture));
+                XmlUtility.AddNode(destDoc, oLabelEl, "FontSize", oLabel.Font.Size.ToString(CultureInfo.InvariantCulture));
                 XmlUtility.AddNode(destDoc, oLabelEl, "FontStyle", oLabel.Font.Style.ToString());
             }
             XmlUtility.AddNode(destDoc, oLabelEl, "BorderStyle", oLabel.BorderStyle.ToString());
