@@ -42,6 +42,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                 if (m_oOldGwObject != null)
                 {
                     ConvGwDevice oModifiedDevice = ConvUtility.GetDeviceFromObjectItem(m_oOldGwObject, strOutputName, out strOutputName);
+                    if (oModifiedDevice != null)
                     foreach (ConvAppObject oNewAppObject in oModifiedDevice.NewAppObjects)
                     {
                         m_oOutput = oNewAppObject.Profile.FindOutput(strOutputName);
