@@ -51,6 +51,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                 {
                     ConvGwDevice oGwDevice = ConvUtility.GetDeviceFromObjectItem(m_oOldGwObject, strItemKeyPart, out strItemKeyPart);
 
+                    if (oGwDevice != null)
                     foreach (ConvAppObject oNewGwObj in oGwDevice.NewAppObjects)
                     {
                         m_oOutput = oNewGwObj.Profile.FindOutput(strItemKeyPart);
