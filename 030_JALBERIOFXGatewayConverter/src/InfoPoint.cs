@@ -44,6 +44,7 @@ namespace JALBERIO.FX.GatewayConverter
 					GwDevice oGwDevice = Utility.GetDeviceFromObjectItem(m_oOldGwObject, strOutputName, out strNewOutputName);
 					// The first new application object whose profile has the output wins. That
 					// object becomes the new Gateway object.
+					if (oGwDevice != null)
 					foreach (AppObject oAppObject in oGwDevice.NewAppObjects)
 					{
 						m_oOutput = oAppObject.Profile.FindOutput(strNewOutputName);
