@@ -36,6 +36,13 @@ namespace JALBERIO.FX.GatewayConverter
                 XmlNode oItemTypeNode = oNode.SelectSingleNode("N2Points/Item/ItemType");
                 XmlNode oItemNumberNode = oNode.SelectSingleNode("N2Points/Item/ItemNumber");
 
+                if (null == oItemTypeNode)
+                {
+                    // Gateway Device Imports can be build from a Trend Study export
+                    // For a Trend point, there is no protocol info furnished
+                    continue;
+                }
+
                 string strShortName = Utility.GetObjectItemPart(m_oGwDevice, oUserNameNode.InnerText);
                 Debug.Assert(null != strShortName, "N2GwPoints.Build() - Can't retrieve ObjectItem part from \"" + oUserNameNode.InnerText + "\"");
 
@@ -45,13 +52,6 @@ namespace JALBERIO.FX.GatewayConverter
                 int indexOf = strShortName.LastIndexOf('_');
                 Debug.Assert(-1 != indexOf, "N2GwPoints.Build() - Gateway Point \"" + strShortName + "\" doesn't contain the expected underscore");
                 strShortName = strShortName.Substring(0, indexOf);
-
-                if (null == oItemTypeNode)
-                {
-                    // Gateway Device Imports can be build from a Trend Study export
-                    // For a Trend point, there is no protocol info furnished
-                    continue;
-                }
 
                 string strItemType = oItemTypeNode.InnerText;
                 string strItemNumber = oItemNumberNode.InnerText;
