@@ -56,8 +56,8 @@ Namespace JALBERIO.FX
             Public Overridable Function CompareTo(ByVal oObj As Object) As Integer Implements IComparable.CompareTo
 			If TypeOf oObj Is FWContext Then
 				Dim obj As FWContext = CType(oObj, FWContext)
-				' Convert.ToInt16 throws OverflowException for a BaseIndex above 32767.
-				If Convert.ToInt16(obj.BaseIndex) = Convert.ToInt16(Me.BaseIndex) And obj.DeviceIndex = Me.DeviceIndex Then
+				' Base indexes are compared over the full unsigned 16-bit range.
+				If obj.BaseIndex = Me.BaseIndex And obj.DeviceIndex = Me.DeviceIndex Then
 					Return 0
 				End If
 			Else
@@ -165,7 +165,7 @@ Namespace JALBERIO.FX
         Public Overrides Function CompareTo(ByVal oObj As Object) As Integer
             If TypeOf oObj Is FWObjectItemDesc Then
                 Dim obj As FWObjectItemDesc = CType(oObj, FWObjectItemDesc)
-                If MyBase.CompareTo(oObj) = 0 And Convert.ToInt16(obj.Offset) = Convert.ToInt16(Me.Offset) Then
+                If MyBase.CompareTo(oObj) = 0 And obj.Offset = Me.Offset Then
                     Return 0
                 End If
             Else
