@@ -128,6 +128,17 @@ namespace ApplicationsData.Tests
             Assert.Same(Object(app, "O_AI_ID").Outputs.First(o => o.Name == "Value"), app.DeviceApplications[0].TrendContainer.Trends[0].TrendedItem);
         }
 
+        [Fact]
+        public void SerializeKeepsANameWithNonAsciiCharacters()
+        {
+            string apd = File.ReadAllText(Sample.File).Replace("<Name>AHU Sample</Name>", "<Name>Lüftung Süd</Name>");
+            IApplication app = new ApdManager().LoadApplication(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(apd)), new ParseContext(true), null);
+
+            IApplication reloaded = new ApdManager().LoadApplication(ApdManager.Serialize(app, eFileFormat.WCIIaSsc5XP, null, null), new ParseContext(true), null);
+
+            Assert.Equal("Lüftung Süd", reloaded.Header.Name);
+        }
+
         private static string Regions(IApplication app)
         {
             IN2Profile n2 = (IN2Profile)app.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2Open);
