@@ -139,6 +139,26 @@ namespace ApplicationsData.Tests
             Assert.Equal("Lüftung Süd", reloaded.Header.Name);
         }
 
+        [Fact]
+        public void ALabelFontSizeWithADecimalPointLoadsOnACommaCulture()
+        {
+            string apd = File.ReadAllText(Sample.File).Replace("</Configuration>", "<Labels><Label><Text>AHU</Text><Position>0,0,80,20</Position>" +
+                "<TextAlignement>0</TextAlignement><FontName>Arial</FontName><FontSize>8.25</FontSize><FontStyle>Regular</FontStyle>" +
+                "<BorderStyle>Solid</BorderStyle><BorderColor>-16777216</BorderColor></Label></Labels></Configuration>");
+            System.Globalization.CultureInfo culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try
+            {
+                IApplication app = new ApdManager().LoadApplication(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(apd)), new ParseContext(true), null);
+
+                Assert.Equal(8.25f, ((JALBERIO.Common.Drawing.IGraphicLabel)((IContainerElement)app).GraphicElements.Single()).Font.Size);
+            }
+            finally
+            {
+                System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+            }
+        }
+
         private static string Regions(IApplication app)
         {
             IN2Profile n2 = (IN2Profile)app.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2Open);
