@@ -83,6 +83,24 @@ namespace Gateway.Tests
                 .Select(p => link.SelectSingleNode(p).InnerText));
         }
 
+        [Fact]
+        public void GwConverterSkipsAnN2ObjectWithoutItems()
+        {
+            string input = CopyOfSample(), output = input + ".new";
+            XmlDocument apd = new XmlDocument();
+            apd.Load(input);
+            XmlNode n2Objects = apd.SelectSingleNode("//N2Open_Device/N2Objects");
+            n2Objects.AppendChild(apd.CreateElement("Item")).AppendChild(apd.CreateElement("UserName")).InnerText = "DAT";
+            apd.Save(input);
+            GwConverter.Init(DataPath(), "SI", "FX15", "V2_0");
+
+            GwConverter converter = new GwConverter(input, output);
+            converter.ConvertAPD();
+            File.Delete(input);
+
+            Assert.True(converter.ErrorsCount == 0, converter.GetErrorsDescription());
+        }
+
         static string[] Binds(XmlNode gwDev, string attribute)
         {
             return gwDev.SelectNodes("GwPoints/GwPoint/GwAtts/GwAtt[@Name='" + attribute + "']/GwBinds/GwBind").Cast<XmlNode>()
