@@ -217,9 +217,11 @@ namespace JALBERIO.FX.Displays.Points
                             _renamedStatuses[i].Value, _renamedStatuses[i + 1].IsSelected, _appl);
                         (_renamedStatuses[i] as ILanguagePreferenceStatus).AssociatedLanguage =
                             (_renamedStatuses[i + 1] as ILanguagePreferenceStatus).AssociatedLanguage;
+                        (_renamedStatuses[i] as LogicStatus).PointStatusChanged += Point_ValueChanged;
                     }
                     _renamedStatuses[size - 1] = new LanguagePreferenceStatus("", size - 1,
                         false, _appl);
+                    (_renamedStatuses[size - 1] as LogicStatus).PointStatusChanged += Point_ValueChanged;
                     j--;
                     remaining--;
                 }
