@@ -79,6 +79,24 @@ namespace Displays.Tests
             Assert.Matches(new Regex("^([0-9A-F]{2})+$"), new DisplaysCompiler(display, new CompileDictionary("<Points/>"), "GUID").Compile(false));
         }
 
+        private static IDisplayApplication LoadDisplayWith(string text, string replacement)
+        {
+            string apd = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.Guid.NewGuid() + ".apd");
+            System.IO.File.WriteAllText(apd, System.IO.File.ReadAllText(Sample.File).Replace(text, replacement));
+            IDisplayApplication display = LoadDisplay(apd);
+            System.IO.File.Delete(apd);
+            return display;
+        }
+
+        [Fact]
+        public void AFolderKeepsAMenuNameThatDiffersFromItsName()
+        {
+            IDisplayApplication display = LoadDisplayWith(@"<UserText Id=""1"" Text=""AHU"" />", @"<UserText Id=""1"" Text=""Air unit"" />");
+
+            Assert.Equal("AHU", display.Folders[0].Name);
+            Assert.Equal("Air unit", display.Folders[0].MenuName);
+        }
+
         [Fact]
         public void APointOnAnItemTheControllerNoLongerHasIsLeftOut()
         {
