@@ -4,6 +4,7 @@ using JALBERIO.Common.Application;
 using JALBERIO.Common.Application.Compiler;
 using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Pages;
+using JALBERIO.Common.Displays.Languages;
 using JALBERIO.Common.Displays.Points;
 using JALBERIO.Common.Items;
 using JALBERIO.FX.Applications.Data;
@@ -95,6 +96,20 @@ namespace Displays.Tests
 
             Assert.Equal("AHU", display.Folders[0].Name);
             Assert.Equal("Air unit", display.Folders[0].MenuName);
+        }
+
+        [Fact]
+        public void ALanguagesReportOfATextWithAnAmpersandIsAWorkbookThatLoads()
+        {
+            IDisplayApplication display = LoadDisplayWith(@"Text=""Supply air""", @"Text=""Supply &amp; return""");
+            string file = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.Guid.NewGuid() + ".xml");
+
+            display.BuildersPool.GetBuilder<IApplicationLanguagesReportBuilder>().SaveLanguagesReport(display, file);
+
+            System.Xml.XmlDocument report = new System.Xml.XmlDocument();
+            report.Load(file);
+            Assert.Contains("Supply & return", report.DocumentElement.InnerText);
+            System.IO.File.Delete(file);
         }
 
         [Fact]
