@@ -6,6 +6,7 @@ using JALBERIO.Common.Displays;
 using JALBERIO.Common.Displays.Pages;
 using JALBERIO.Common.Displays.Languages;
 using JALBERIO.Common.Displays.Points;
+using JALBERIO.Common.Displays.Templates;
 using JALBERIO.Common.Items;
 using JALBERIO.FX.Applications.Data;
 using JALBERIO.FX.Common;
@@ -109,6 +110,23 @@ namespace Displays.Tests
             System.Xml.XmlDocument report = new System.Xml.XmlDocument();
             report.Load(file);
             Assert.Contains("Supply & return", report.DocumentElement.InnerText);
+            System.IO.File.Delete(file);
+        }
+
+        [Fact]
+        public void ATemplateEnumPointOnAMissingItemBecomesAPlaceholder()
+        {
+            IDisplayApplication display = LoadDisplay(Sample.File);
+            // As the display plug-in manager opens it: with its compiler.
+            display.AcceptCompiler(new DisplaysCompiler(display, new CompileDictionary("<Points/>"), "GUID"));
+            string file = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.Guid.NewGuid() + ".display");
+            ITemplateBuilder templates = display.BuildersPool.GetBuilder<ITemplateBuilder>();
+            display.SaveTemplate(templates.BuildTemplate("AHU", "", file));
+            System.IO.File.WriteAllText(file, System.IO.File.ReadAllText(file).Replace(@"AppItemKey=""PGeneric_Profile\CPS\CP2""", @"AppItemKey=""PGeneric_Profile\CPS\CP9"""));
+
+            display.LoadTemplate(templates.BuildTemplate("AHU", "", file));
+
+            Assert.Equal(new[] { PointTypeEnum.Text, PointTypeEnum.N2, PointTypeEnum.Text }, display.Folders[0].Pages[0].Points.Select(p => p.Type.Id).ToArray());
             System.IO.File.Delete(file);
         }
 
