@@ -103,6 +103,9 @@ namespace JALBERIO.FX.Interop.Builders
                 m_oDictionary.Add(oNetworkCP.Key, oNetworkCP);
             }
         //--------------------devices---------------------------------------
+            // A null device list adds no device items.
+            if (oVbDevices == null)
+                return;
             foreach (IDevice oVbDevice in oVbDevices)
             {
                 // This is reassigned for each input and output. It is declared outside so it can
