@@ -330,7 +330,7 @@ namespace  JALBERIO.FX.Displays.UI.Controls
 			{
 				bool disable = mEditableItems[e.RowIndex].ItemLanguageId == null;
 				dgvMain["dgcText", e.RowIndex].ReadOnly = disable;
-				dgvMain["dgcIsSelectedSingle", e.RowIndex].ReadOnly = disable;
+				if (mSingleSelectionMode) dgvMain["dgcIsSelectedSingle", e.RowIndex].ReadOnly = disable;
 			}
 		}
 
