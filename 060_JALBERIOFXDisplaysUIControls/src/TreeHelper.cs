@@ -165,7 +165,7 @@ namespace JALBERIO.FX.Displays.UI.Controls
         public void RemoveCuttedNode()
         {
             // The cut node reference is kept after removal; call SetCutMode(false) to clear it.
-            if (mCutNode != null) mCutNode.Parent.Nodes.Remove(mCutNode);
+            if (mCutNode != null) mCutNode.Remove();
         }                
         #endregion
 
