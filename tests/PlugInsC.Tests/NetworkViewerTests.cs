@@ -67,6 +67,50 @@ namespace PlugInsC.Tests
         }
 
         /// <summary>
+        /// The host's tree as XmlDocument.Save writes it, with an XML declaration: the grid shows it.
+        /// </summary>
+        [Fact]
+        public void ANetworkWithAnXmlDeclarationIsShown()
+        {
+            NetworkViewerInterop viewer = NewViewer();
+            viewer.RefreshGrid("<?xml version=\"1.0\" encoding=\"utf-8\"?>" + NETWORK);
+            viewer.Show(IntPtr.Zero, 0, 0, 300, 200);
+            NetworkViewFrm form = Application.OpenForms.OfType<NetworkViewFrm>().Single();
+            try
+            {
+                Assert.Equal(4, Grid(form).Rows.Count);
+            }
+            finally
+            {
+                form.Close();
+            }
+        }
+
+        /// <summary>
+        /// The host calls Show again on the same viewer: an IOM the user adds reaches the host once.
+        /// </summary>
+        [Fact]
+        public void AViewerShownTwiceReportsAnAddedIomOnce()
+        {
+            NetworkViewerInterop viewer = NewViewer();
+            viewer.RefreshGrid(NETWORK);
+            viewer.Show(IntPtr.Zero, 0, 0, 300, 200);
+            viewer.Show(IntPtr.Zero, 0, 0, 300, 200);
+            NetworkViewFrm form = Application.OpenForms.OfType<NetworkViewFrm>().Single();
+            try
+            {
+                m_events.Clear();
+                JALBERIOGrid grid = Grid(form);
+                ((ToolStripMenuItem)RightClick(grid, Row(grid, "D1")).Items["mnuAddIom"]).DropDownItems["XM14"].PerformClick();
+                Assert.Single(m_events);
+            }
+            finally
+            {
+                form.Close();
+            }
+        }
+
+        /// <summary>
         /// The host's tree, read from its file, is shown with its duplicate address made free (DeviceAddressChanged);
         /// adding an IOM from the controller's menu (right click), readdressing it and removing it from its menu each
         /// reach the host, and the grid follows; a gateway the host disables is renamed as disabled; the host's
