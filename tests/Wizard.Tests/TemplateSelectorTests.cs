@@ -145,6 +145,32 @@ namespace Wizard.Tests
             Assert.Contains(((IContainerElement)app.DeviceApplications[0]).AppElements, e => e.SwID == "O_AI_ID");
         }
 
+        /// <summary>
+        /// Install of a template package as zip tools write it, with an entry for its Skin folder: the template and its
+        /// skin are registered.
+        /// </summary>
+        [Fact]
+        public void APackageWithAFolderEntryIsRegistered()
+        {
+            string templates = Path.Combine(Path.GetTempPath(), "RegisterTests_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(templates);
+            string package = Path.Combine(templates, "AHU.dbe");
+            byte[] apx = File.ReadAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "AHUTemplate.apx"));
+            using (ICSharpCode.SharpZipLib.Zip.ZipOutputStream zip = new ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(package)))
+            {
+                zip.PutNextEntry(new ICSharpCode.SharpZipLib.Zip.ZipEntry("AHU.apx"));
+                zip.Write(apx, 0, apx.Length);
+                zip.PutNextEntry(new ICSharpCode.SharpZipLib.Zip.ZipEntry("Skin/"));
+                zip.PutNextEntry(new ICSharpCode.SharpZipLib.Zip.ZipEntry("Skin/Standard.skc"));
+            }
+
+            Type registrar = typeof(TemplatesRepository).Assembly.GetType("JALBERIO.FX.Interop.ExpressPlusLoader.ApplicationSelector.Utility.TemplateRegistrar");
+            Assert.True((bool)registrar.GetMethod("Register").Invoke(null, new object[] { package, TemplatesRepository.CreateInstance(templates) }));
+            Assert.True(File.Exists(Path.Combine(templates, "cat_HVAC", "AHU", "AHU.apx")));
+            Assert.True(File.Exists(Path.Combine(templates, "cat_HVAC", "AHU", "Skins", "Standard", "Standard.skc")));
+            Directory.Delete(templates, true);
+        }
+
         static T Field<T>(object owner, string name)
         {
             return (T)owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
