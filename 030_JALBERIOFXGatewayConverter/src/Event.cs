@@ -35,7 +35,7 @@ namespace JALBERIO.FX.GatewayConverter
                 int nIndex = strItemKey.Replace('/', '\\').IndexOf('\\', 3);
                 if (nIndex < 0) nIndex = strItemKey.Length;
                 String strObjectKey = strItemKey.Substring(3, nIndex - 3);
-                nIndex = strItemKey.IndexOf("\\ROU\\");
+                nIndex = strItemKey.Replace('/', '\\').IndexOf("\\ROU\\");
                 // The output name follows the first "\ROU\". If that marker is absent, the index
                 // is -1 and the whole key, less its first 4 characters, is used instead.
                 String strOutputName = strItemKey.Substring(nIndex + 5);
