@@ -29,8 +29,9 @@ namespace JALBERIO.FX.GatewayConverter
             if (strItemKey.StartsWith("D1/"))
             {
                 // The object key lies between "D1/" and the next separator. A key with no
-                // separator makes nIndex -1, and Substring throws.
+                // separator has its object key run to the end of the string.
                 int nIndex = strItemKey.Replace('/', '\\').IndexOf('\\', 3);
+                if (nIndex < 0) nIndex = strItemKey.Length;
                 String strObjectKey = strItemKey.Substring(3, nIndex - 3);              
                 nIndex = strItemKey.Replace('/', '\\').IndexOf("\\ROU\\");
                 // With no "\ROU\" in the key, the index is -1, and the whole key less its first 4
