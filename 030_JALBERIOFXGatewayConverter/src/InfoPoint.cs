@@ -23,11 +23,12 @@ namespace JALBERIO.FX.GatewayConverter
 
 				// Gets the key of the Gateway Object
 				n = m_strItemKey.Replace('/', '\\').IndexOf('\\', 3);
+				if (n < 0) n = m_strItemKey.Length;
 				// Both '/' and '\' count as separators, and the search starts after "D1/". For
 				// "D1/0001_FFE\ROU\D1/0001_FFA_FFD", n is 11 and strObject is "0001_FFE".
 				string strObject = m_strItemKey.Substring(3, n - 3);
 				// Gets the output name
-				n = m_strItemKey.IndexOf("\\ROU\\");
+				n = m_strItemKey.Replace('/', '\\').IndexOf("\\ROU\\");
 				// This is everything after the first "\ROU\". In the example above it is
 				// "D1/0001_FFA_FFD".
 				string strOutputName = m_strItemKey.Substring(n + 5);
