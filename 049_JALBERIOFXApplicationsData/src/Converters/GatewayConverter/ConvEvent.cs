@@ -30,12 +30,14 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 
             String strTemp = m_strItemKey;
             // The expected form is "D1/<object>\...\ROU\<output>", with either slash kind after
-            // the object name. A key without a separator or without "\ROU\" makes Substring throw.
+            // the object name. A key without a separator has its object name run to the end; in
+            // one without "\ROU\" the output name is the whole key less its first 4 characters.
             if (strTemp.StartsWith("D1/"))
             {
                 int nPos = strTemp.Replace('/', '\\').IndexOf('\\', 3);
+                if (nPos < 0) nPos = strTemp.Length;
                 String strObjectName = strTemp.Substring(3, nPos - 3);
-                nPos = strTemp.IndexOf("\\ROU\\");
+                nPos = strTemp.Replace('/', '\\').IndexOf("\\ROU\\");
                 String strOutputName = strTemp.Substring(nPos + 5);
 
                 m_oOldGwObject = (ConvGwObject)oGwDevices.GetOldGatewayObject(strObjectName);
