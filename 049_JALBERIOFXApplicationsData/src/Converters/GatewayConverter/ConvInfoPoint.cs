@@ -40,10 +40,11 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
             if (strAlarmManagerItemKey.StartsWith("D1/"))
             {
                 int nIndex = strAlarmManagerItemKey.Replace('/', '\\').IndexOf('\\', 3);
+                if (nIndex < 0) nIndex = strAlarmManagerItemKey.Length;
                 string strObjKey = strAlarmManagerItemKey.Substring(3, nIndex - 3);
 
                 // Assumes a "\ROU\" segment is present for gateway items; +5 skips that segment.
-                nIndex = strAlarmManagerItemKey.IndexOf("\\ROU\\");
+                nIndex = strAlarmManagerItemKey.Replace('/', '\\').IndexOf("\\ROU\\");
                 string strItemKeyPart = strAlarmManagerItemKey.Substring(nIndex + 5);
 
                 m_oOldGwObject = (ConvGwObject)oGwDevices.GetOldGatewayObject(strObjKey);
