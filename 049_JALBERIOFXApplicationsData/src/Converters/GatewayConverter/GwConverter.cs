@@ -115,7 +115,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                 {
                     // Name comparison is case-insensitive here, while the new nodes are written as
                     // "O_gateway_id".
-                    if (oXmlNodeMacroObj.Name.ToUpper() == "O_GATEWAY_ID")
+                    if (oXmlNodeMacroObj.Name.ToUpper() == "O_GATEWAY_ID" && oXmlNodeMacroObj.SelectSingleNode("N2Devices") != null)
                     {
                         nGatewayObjExpected++;
 
