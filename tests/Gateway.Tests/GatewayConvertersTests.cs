@@ -101,6 +101,50 @@ namespace Gateway.Tests
             Assert.True(converter.ErrorsCount == 0, converter.GetErrorsDescription());
         }
 
+        [Fact]
+        public void GwConverterKeepsAGatewayObjectAlreadyInTheNewFormat()
+        {
+            string input = CopyOfSample(), output = input + ".new";
+            XmlDocument apd = new XmlDocument();
+            apd.Load(input);
+            XmlNode done = apd.CreateElement("O_gateway_id");
+            done.InnerXml = "<UserName>GatewayDone</UserName><X_Position>0</X_Position><Y_Position>0</Y_Position>";
+            Objects(apd)[0].ParentNode.AppendChild(done);
+            apd.SelectSingleNode("Configuration/AppObjects/O_Macro/NumberOfObjects").InnerText = "4";
+            apd.Save(input);
+            GwConverter.Init(DataPath(), "SI", "FX15", "V2_0");
+
+            GwConverter converter = new GwConverter(input, output);
+            converter.ConvertAPD();
+            Assert.True(converter.ErrorsCount == 0, converter.GetErrorsDescription());
+            converter.Save();
+
+            apd.Load(output);
+            File.Delete(input);
+            File.Delete(output);
+            Assert.Equal(new[] { "AverageTemp", "GatewayDone", "DX1", "VAV1" },
+                Objects(apd).Cast<XmlNode>().Select(n => n.SelectSingleNode("UserName").InnerText));
+        }
+
+        [Fact]
+        public void GwConverterNumbersTheObjectsOfEachDeviceAsItsAttributesReferToThem()
+        {
+            string input = CopyOfSample(), output = input + ".new";
+            GwConverter.Init(DataPath(), "SI", "FX15", "V2_0");
+            GwConverter converter = new GwConverter(input, output);
+            converter.ConvertAPD();
+            converter.Save();
+
+            XmlDocument apd = new XmlDocument();
+            apd.Load(output);
+            File.Delete(input);
+            File.Delete(output);
+            // VAV1, the second device, has one new object: its attributes and its object list say 1.
+            XmlNode vav = apd.SelectSingleNode("Configuration/GatewayDevices/GwDev[@Name='VAV1']");
+            Assert.Equal("1", vav.SelectSingleNode("GwPoints/GwPoint/GwAtts/GwAtt[@Name='ZNT_STAT']/@GwObjID").Value);
+            Assert.Equal("1", vav.SelectSingleNode("GwObjs/GwObj/@ID").Value);
+        }
+
         static string[] Binds(XmlNode gwDev, string attribute)
         {
             return gwDev.SelectNodes("GwPoints/GwPoint/GwAtts/GwAtt[@Name='" + attribute + "']/GwBinds/GwBind").Cast<XmlNode>()
