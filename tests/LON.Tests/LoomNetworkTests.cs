@@ -59,6 +59,20 @@ namespace LON.Tests
         }
 
         [Fact]
+        public void ADeviceGivenAnUpperCaseNeuronIdIsExplored()
+        {
+            Assert.True(m_Interface.OpenNetwork("LON1", 0));
+            LoomNetworkDevice md20 = new LoomNetworkDevice();
+            try
+            {
+                md20.neuronID = "04A1B2C3D401";
+                Assert.True(m_Interface.ExploreDevice(md20));
+                Assert.Equal(8, md20.filesCount);
+            }
+            finally { md20.Dispose(); }
+        }
+
+        [Fact]
         public void FileTransferReadsBackWhatWasWritten()
         {
             Assert.True(m_Interface.OpenNetwork("LON1", 0));
