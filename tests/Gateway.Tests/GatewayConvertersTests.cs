@@ -145,6 +145,38 @@ namespace Gateway.Tests
             Assert.Equal("1", vav.SelectSingleNode("GwObjs/GwObj/@ID").Value);
         }
 
+        [Fact]
+        public void GwConverterKeepsTheContinuationsOfEachMacroLink()
+        {
+            string input = CopyOfSample(), output = input + ".new";
+            XmlDocument apd = new XmlDocument();
+            apd.Load(input);
+            // The macro output SupplyTemp refers to the DX1 output of the old gateway object (O1) and to the average (O3).
+            XmlNode macro = apd.SelectSingleNode("Configuration/AppObjects/O_Macro");
+            XmlNode app = apd.CreateElement("I_AppObject");
+            app.InnerXml = "<OutReferences><SupplyTemp><RefersTo>" +
+                "<Link><LinkKey>O1\\ROU\\DX1_AI1_AI</LinkKey><Continuations><Page>1</Page></Continuations></Link>" +
+                "<Link><LinkKey>O3\\ROU\\Output</LinkKey><Continuations><Page>2</Page></Continuations></Link>" +
+                "</RefersTo></SupplyTemp></OutReferences>";
+            macro.InsertBefore(app, macro.SelectSingleNode("I_Configuration"));
+            apd.Save(input);
+            GwConverter.Init(DataPath(), "SI", "FX15", "V2_0");
+
+            GwConverter converter = new GwConverter(input, output);
+            converter.ConvertAPD();
+            Assert.True(converter.ErrorsCount == 0, converter.GetErrorsDescription());
+            converter.Save();
+
+            apd.Load(output);
+            File.Delete(input);
+            File.Delete(output);
+            // The average is now O1, the new DX1 object O2.
+            Assert.Equal(new[] { "O1\\ROU\\Output:2", "O2\\ROU\\AI1_AI:1" },
+                apd.SelectNodes("Configuration/AppObjects/O_Macro/I_AppObject/OutReferences/SupplyTemp/RefersTo/Link").Cast<XmlNode>()
+                    .Select(l => l.SelectSingleNode("LinkKey").InnerText + ":" + l.SelectSingleNode("Continuations/Page")?.InnerText)
+                    .OrderBy(l => l));
+        }
+
         static string[] Binds(XmlNode gwDev, string attribute)
         {
             return gwDev.SelectNodes("GwPoints/GwPoint/GwAtts/GwAtt[@Name='" + attribute + "']/GwBinds/GwBind").Cast<XmlNode>()
