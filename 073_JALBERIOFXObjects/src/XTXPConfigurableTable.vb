@@ -55,7 +55,7 @@ Namespace JALBERIO.FX.Objects
         aTab(3, 5) = New XTXPConfigTabElement("3F0030", "XP105C", "0,0,8,0", "XP107", "0,0,0,4", 8)
         aTab(3, 6) = New XTXPConfigTabElement("FF00F0", "XP105C", "0,0,8,0", "XP106", "0,0,0,4", "XP106", "0,0,0,4", 8)
         aTab(3, 7) = New XTXPConfigTabElement("FF00F0", "XP105C", "0,0,8,0", "XP107", "0,0,0,4", "XP107", "0,0,0,4", 8)
-        aTab(3, 8) = New XTXPConfigTabElement("FF00F0", "XP105", "0,0,8,0", "XP106", "0,0,0,4", "XP107", "0,0,0,4", 8)
+        aTab(3, 8) = New XTXPConfigTabElement("FF00F0", "XP105C", "0,0,8,0", "XP106", "0,0,0,4", "XP107", "0,0,0,4", 8)
 
         aTab(4, 0) = New XTXPConfigTabElement("030003", "XP106", "0,0,0,4", 0)
         aTab(4, 1) = New XTXPConfigTabElement("F300F3", "XP106", "0,0,0,4", "XP103", "0,0,0,8", 0)
