@@ -182,13 +182,13 @@ namespace JALBERIO.FX.Objects.Gateway
                                 else
                                 {
                                     // Each binding is checked against the counts before this
-                                    // attribute is added. So any one binding that does not fit
-                                    // moves the whole attribute to a new object, and its bindings
-                                    // stay together.
+                                    // attribute is added, inputs counting as they are checked. So
+                                    // any one binding that does not fit moves the whole attribute
+                                    // to a new object, and its bindings stay together.
                                     switch (oBind.BindingType)
                                     {
                                         case eBindingType.IN:
-                                            if (oSim.CanAddInput())
+                                            if (oSim.IncrementInputs())
                                                 break;
                                             else
                                                 bNewGwObject = true;
@@ -223,9 +223,10 @@ namespace JALBERIO.FX.Objects.Gateway
                                 switch (oBind.BindingType)
                                 {
                                     case eBindingType.IN:
-                                        // The Increment results are ignored, so an item is added
-                                        // even when its count has reached the limit.
-                                        oSim.IncrementInputs();
+                                        // The check already counted this input, unless a new
+                                        // object was opened.
+                                        if (bNewGwObject)
+                                            oSim.IncrementInputs();
                                         oItem = new GatewayInput(oAttr.ShortName, 
                                                                     oAttr.SNVTCompatibleList,
                                                                     oBind);
@@ -290,7 +291,7 @@ namespace JALBERIO.FX.Objects.Gateway
 
                         if (oGwObj == null)
                             bNewGwObject = true;
-                        else if (oBind.BindTypeEnum == BindingTypes.Input && !oSim.CanAddInput())
+                        else if (oBind.BindTypeEnum == BindingTypes.Input && !oSim.IncrementInputs())
                             bNewGwObject = true;
                         else if (oBind.BindTypeEnum == BindingTypes.Output && !oSim.CanAddOutput())
                             bNewGwObject = true;
@@ -315,7 +316,8 @@ namespace JALBERIO.FX.Objects.Gateway
                         switch (oBind.BindTypeEnum)
                         {
                             case BindingTypes.Input:
-                                oSim.IncrementInputs();
+                                if (bNewGwObject)
+                                    oSim.IncrementInputs();
                                 oItem = new GatewayInput(oAttr.ShortName, oAttr.SNVTCompatibleList, oBind);
                                 break;
                             case BindingTypes.Output:
