@@ -129,8 +129,8 @@ Namespace JALBERIO.FX.Objects
             'Alarm of all AOs and DOs -> to be placed as the second output
             Call pBuildInps(xtxpObj, inps)
             Call pBuildOuts(xtxpObj, outs)
-            ' Here point outputs come first and special outputs are appended after them, which is
-            ' the reverse of the order in pBuildObjectProfile.
+            ' Here point outputs come first and special outputs are appended after them, as in
+            ' pBuildObjectProfile.
             Call pBuildSpecialOuts(xtxpObj, outs)
 
             ' set correct flag, if there are counters
@@ -172,9 +172,9 @@ Namespace JALBERIO.FX.Objects
 
         Private Sub pBuildOuts(ByVal xtxpObj As XTXPObject, _
                                      ByVal Outs As Outputs)
-            ' Point outputs start after the object outputs offset plus 3 per counter. For example,
-            ' an offset of 20 with 2 counters gives 26.
-            Dim lOffset As Integer = xtxpObj.GetObjectOutputsOffset() + (xtxpObj.NumberOfCounters * 3)
+            ' Point outputs start after the object outputs offset, the alarm output, if any, and 4
+            ' per counter. For example, an offset of 20 with 2 counters and no alarm gives 28.
+            Dim lOffset As Integer = xtxpObj.GetObjectOutputsOffset() + pGetAlarmLength(xtxpObj) + (xtxpObj.NumberOfCounters * 4)
             For Each oModule As XPModule In xtxpObj.ExpModules
                 For Each input As XPInputPoint In oModule.XPInputPoints
                     If Outs.Count > 0 Then lOffset += Outs(Outs.Count - 1).FWInfo.Size
@@ -224,9 +224,9 @@ Namespace JALBERIO.FX.Objects
                     Dim strDesc As String = "Binary (" & i & ") Counter"
                     Dim strType As String = "51"
                     Dim fw As New FWInfo(JALBERIO.Common.Objects.eFwDBType.Output, 4, CType(i, Int16))
-                    ' Counter i sits 4 past counter i-1. With an outputs offset of 20, counters 0,
-                    ' 1 and 2 sit at 20, 24 and 28.
-                    fw.SetOffset(xtxpObj.GetObjectOutputsOffset + CType(i * 4, Int16))
+                    ' Counter i sits 4 past counter i-1, after the alarm output. With an outputs
+                    ' offset of 20 and no alarm, counters 0, 1 and 2 sit at 20, 24 and 28.
+                    fw.SetOffset(xtxpObj.GetObjectOutputsOffset + CType(pGetAlarmLength(xtxpObj) + i * 4, Int16))
                     Dim oType As JALBERIO.Common.Types.Type = moTypeBuilder.Build(strType)
                     Dim output As New Output(strDesc, oType, True, fw, False, False, True)
                     output.SetIndex(CInt(i))
@@ -237,6 +237,14 @@ Namespace JALBERIO.FX.Objects
             End If
 
         End Sub
+
+        Private Function pGetAlarmLength(ByVal xtxpObj As XTXPObject) As Integer
+            If xtxpObj.ExpModules.Count > 0 AndAlso xtxpObj.ExpModules.Item(0).Name = "XP102" Then
+                If xtxpObj.ExpModules.Item(0).XPInputPoints.Count > 8 Then Return 4
+                Return 2
+            End If
+            Return 0
+        End Function
 
         Private Sub pBuildAtts(ByVal Atts As Attributes, ByVal AttsEl As Xml.XmlElement, _
                                ByVal hasCounters As Boolean)
@@ -279,7 +287,7 @@ Namespace JALBERIO.FX.Objects
             End If
 
             'count what counters are set to and create attributes accordingly
-            If hasCounters Then
+            If hasCounters AndAlso Atts.Item(XP_ATTR_COUNTER_LENGTH) Is Nothing Then
                 ' This runs after both the fresh and the reloaded branch.
                 Dim sCounterLengths As String
 
@@ -469,15 +477,12 @@ Namespace JALBERIO.FX.Objects
             oOutputsEl = CType(oEl.SelectSingleNode(XML_ELEM_OBJ_XTXP_OUTPUTS), Xml.XmlElement)
             pUpdateInps(oXTXPObj, Inps, oAppElem)
 
-            ' Special outputs are added before the point outputs here, so the first AI or DI
-            ' output gets an index equal to the number of special outputs. Its offset also
-            ' includes the size of the last special output. For example, with an outputs offset of
-            ' 20, 2 counters and no alarm, the first point output starts at 26 + 4 = 30 with index
-            ' 2.
-            Call pBuildSpecialOuts(oXTXPObj, Outs)
-
             'Updates the outputs.
             pUpdateOuts(oXTXPObj, Outs, oAppElem, oOutputsEl)
+
+            ' Special outputs are added after the point outputs, as in CreateProfile, so the point
+            ' outputs keep the same offsets and indexes.
+            Call pBuildSpecialOuts(oXTXPObj, Outs)
 
             'Put together all the object's profile.
             Return New ObjectProfile(Inps, Outs, atts)
@@ -559,7 +564,7 @@ Namespace JALBERIO.FX.Objects
                                 ByVal oAppElem As Xml.XmlElement, _
                                 ByVal oOutputsEl As Xml.XmlElement)
 
-            Dim lOffset As Integer = xtxpObj.GetObjectOutputsOffset() + (xtxpObj.NumberOfCounters * 3)
+            Dim lOffset As Integer = xtxpObj.GetObjectOutputsOffset() + pGetAlarmLength(xtxpObj) + (xtxpObj.NumberOfCounters * 4)
             Dim sDesc As String = Nothing
             Dim oXTXP_Doc As Xml.XmlDocument = New Xml.XmlDocument
             Dim iMds As Integer = 0
