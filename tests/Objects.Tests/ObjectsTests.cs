@@ -136,5 +136,28 @@ namespace Objects.Tests
             Assert.Equal(new[] { eIntVarType.Int_Constant, eIntVarType.Int_Bit }, plc.PLCIntVars.Select(v => v.IntVarType).ToArray());
             Assert.Equal(10, plc.PLCIntVars[0].Value);
         }
+
+        [Fact]
+        public void PlcInternalVariablesDoNotTakeTheInputsAddressesWhenNoOutputIsInTheCdb()
+        {
+            IObjectFactory factory = Factory();
+            IPLCObject plc = factory.CreatePLCObject(ePLCType.PLC_IL);
+            plc.Key = "P1";
+            XmlDocument doc = new XmlDocument();
+            // Both inputs are typed (addresses FF and FE); both outputs go to the DDB.
+            doc.LoadXml("<O_PLC_ID><PLC_Extensions><Environment>2</Environment><TextData>\tLOAD\tIn1\n</TextData><Inputs>" +
+                "<In1><Alias>Start</Alias><SNVTType>95</SNVTType><Bits /></In1><In2><Alias>Stop</Alias><SNVTType>95</SNVTType><Bits /></In2></Inputs><Outputs>" +
+                "<Out1><Alias>Fan</Alias><ConnectionType>5</ConnectionType><Bits /></Out1><Out2><Alias>Pump</Alias><ConnectionType>5</ConnectionType><Bits /></Out2></Outputs>" +
+                "<Internals><Flag><VarType>4</VarType></Flag></Internals></PLC_Extensions></O_PLC_ID>");
+            factory.UpdatePLCObject(plc, doc.DocumentElement);
+
+            string dir = Path.Combine(Path.GetTempPath(), "PlcVarFile" + System.Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            string[] lines = File.ReadAllLines(plc.CreateVarFile(dir));
+            Directory.Delete(dir, true);
+
+            string flag = lines.Single(l => l.StartsWith("#defb") && l.Contains("Flag"));
+            Assert.Equal("01", flag.Split(new[] { '\t', ' ', ';' }, System.StringSplitOptions.RemoveEmptyEntries)[2]);
+        }
     }
 }
