@@ -249,7 +249,7 @@ Namespace JALBERIO.FX.Objects
                      If (oElement1.Type = eLinkElementType.Open_Parenthesis) Then
                         oElement2 = New FSMLinkElement(oElement1.Name, eLinkElementType.Open_Parenthesis)
                         oneStepElements.Insert(oElement2)
-                        iKey = pCopyLinkElements(zeroStepElements, oneStepElements, oElement1.Key)
+                        iKey = pCopyLinkElements(zeroStepElements, oneStepElements, oElement1.Key) + 1 - CInt(Right(el.Key, Len(el.Key) - 1))
                      End If
                   End If
 
@@ -260,7 +260,7 @@ Namespace JALBERIO.FX.Objects
                   oElement2 = New FSMLinkElement(oElement0.Name, eLinkElementType.Open_Parenthesis)
                   oneStepElements.Insert(oElement2)
 
-                  iKey = pCopyLinkElements(zeroStepElements, oneStepElements, oElement0.Key)
+                  iKey = pCopyLinkElements(zeroStepElements, oneStepElements, oElement0.Key) + 1 - CInt(Right(el.Key, Len(el.Key) - 1))
 
                Case eLinkElementType.Close_Parenthesis
                   oElement2 = New FSMLinkElement(oElement0.Name, eLinkElementType.Close_Parenthesis)
@@ -281,7 +281,7 @@ Namespace JALBERIO.FX.Objects
       ''' </summary>
       Private Function pCopyLinkElements(ByVal zeroStepElements As FSMLinkElements, _
                                          ByVal oneStepElements As FSMLinkElements, ByVal skey As String) As Integer
-         Dim iLevel As Integer = 0
+         Dim iLevel As Integer = 1
          Dim el As FSMLinkElement
 
          For Each el In zeroStepElements
