@@ -125,9 +125,9 @@ Namespace JALBERIO.FX.Objects
                 For Each tmpLink As FSMLink In moFSMLinks
                     If tmpLink.OriginState Is idleState Then
                         state = tmpLink.DestinationState
-                        .Append(state.BuildStateOutsConfigCode(Me.Outputs))
                     End If
                 Next
+                .Append(state.BuildStateOutsConfigCode(Me.Outputs))
 
                 If state.UserCodePosition = eUserCodePosition.During_Output_Update Then
                     .Append(state.BuildStateUserCode())
