@@ -277,6 +277,7 @@ Namespace JALBERIO.FX.Objects
                 Dim oBits As PLCBit()
 
                 For Each node As Xml.XmlNode In oIntVarsNode.ChildNodes
+                    If node.NodeType = Xml.XmlNodeType.Comment Then Continue For
                     ' VarType text is converted to eIntVarType implicitly, so it must be the
                     ' numeric enum value.
                     type = node.SelectSingleNode(XML_ELEM_PLC_ITEM_VAR_TYPE).FirstChild.Value
@@ -436,6 +437,7 @@ Namespace JALBERIO.FX.Objects
             End If
 
             For Each stateNode As Xml.XmlNode In statesNode.ChildNodes
+                If stateNode.NodeType = Xml.XmlNodeType.Comment Then Continue For
                 pBuildFSMStates(FSMStates, stateNode)
             Next
 
@@ -444,6 +446,7 @@ Namespace JALBERIO.FX.Objects
             End If
 
             For Each linkNode As Xml.XmlNode In linksNode.ChildNodes
+                If linkNode.NodeType = Xml.XmlNodeType.Comment Then Continue For
                 pBuildFSMLinks(FSMLinks, linkNode, FSMStates)
             Next
         End Sub
