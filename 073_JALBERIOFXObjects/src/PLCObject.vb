@@ -272,8 +272,8 @@ Namespace JALBERIO.FX.Objects
 
         ''' <summary>
         ''' Writes input definitions first (last input first), then output definitions, then
-        ''' internal variables. Internal variables start at the byte after the last address written
-        ''' for an input or output.
+        ''' internal variables. Internal variables start at the byte after the last output address
+        ''' written, or at 1 when no output is written.
         ''' </summary>
         Friend Function CreateVarFile(ByVal filePath As String) As String
             Dim tmpByte(0) As Byte
@@ -312,6 +312,7 @@ Namespace JALBERIO.FX.Objects
                 End If
                 If mainBit Then iOutByte += 1
             Next
+            tmpByte(0) = 0
             For outNum As Integer = 0 To Outputs.Count - 1
                 Dim tmpOutput As PLCOutput = CType(Me.Outputs(outNum), PLCOutput)
                 If Not tmpOutput.ConnectionType = PLC_Connection_Type.Is_Not_Connected Then
@@ -338,9 +339,8 @@ Namespace JALBERIO.FX.Objects
                 End If
             Next
             mainBit = False
-            ' tmpByte(0) holds the last address written. That is the last output index, or the
-            ' last input's complemented address if no output was written. If it holds 255,
-            ' iOutByte becomes 256 and the first BIT, BITFIELD or WRD variable throws
+            ' tmpByte(0) holds the last output index written, or 0 if no output was written. If it
+            ' holds 255, iOutByte becomes 256 and the first BIT, BITFIELD or WRD variable throws
             ' OverflowException on the Byte conversion.
             iOutByte = tmpByte(0) + 1
 
