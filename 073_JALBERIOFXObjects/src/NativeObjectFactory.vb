@@ -439,22 +439,22 @@ Partial Friend Class NativeObjectFactory
     ''' Sets DB offsets and endian modes for all outputs
     ''' </summary>
     Private Sub pSetOffset(ByVal outs As Outputs)
-        Dim lastDPIndex As Integer, lastAPIndex As Integer, lastSPIndex As Integer, numDP As Integer, numSP As Integer, numAP As Integer
+        Dim lastDPIndex As Integer = 1, lastAPIndex As Integer = 1, lastSPIndex As Integer = 1, numDP As Integer, numSP As Integer, numAP As Integer
 
         If Not outs Is Nothing Then
             'count number of each type of database
             For Each oOut As Output In outs
                 If oOut.FWInfo.Type = CType(MLmrOutputDbTypes.Display, eFWDBType) Then
                     numDP += 1
-                    ' Math.Min leaves 1 for any position of 1 or more and keeps 0 or less as is.
-                    ' The last output of this type decides the value passed as startIndex.
-                    lastDPIndex = Math.Min(oOut.FWInfo.Position, 1)
+                    ' Math.Min over all outputs of this type gives 1 when every position is 1 or
+                    ' more and the lowest position otherwise; that is passed as startIndex.
+                    lastDPIndex = Math.Min(oOut.FWInfo.Position, lastDPIndex)
                 ElseIf oOut.FWInfo.Type = CType(MLmrOutputDbTypes.SNVT, eFWDBType) Then
                     numSP += 1
-                    lastSPIndex = Math.Min(oOut.FWInfo.Position, 1)
+                    lastSPIndex = Math.Min(oOut.FWInfo.Position, lastSPIndex)
                 ElseIf oOut.FWInfo.Type = CType(MLmrOutputDbTypes.Alarm, eFWDBType) Then
                     numAP += 1
-                    lastAPIndex = Math.Min(oOut.FWInfo.Position, 1)
+                    lastAPIndex = Math.Min(oOut.FWInfo.Position, lastAPIndex)
                 End If
             Next
 
