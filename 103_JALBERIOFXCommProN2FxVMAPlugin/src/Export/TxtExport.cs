@@ -118,7 +118,7 @@ namespace JALBERIO.FXCommProN2.FxVMAPlugin.Export
 
         /// <summary>
         /// Turns the error byte into a comma-separated list of localized names. Returns an empty
-        /// string when no tested bit is set; bit 7 is never checked.
+        /// string when no bit is set.
         /// </summary>
         private string DescritTestErrorSummary(byte errSum)
         {
@@ -126,7 +126,7 @@ namespace JALBERIO.FXCommProN2.FxVMAPlugin.Export
             int intErrSum = Convert.ToInt32(errSum);
 
             // (x | m) == 255 holds only when every bit that is 0 in m is set in x. So 254 tests
-            // bit 0 (value 1), 253 bit 1, up to 191 for bit 6.
+            // bit 0 (value 1), 253 bit 1, up to 127 for bit 7.
             if ((intErrSum | 254) == 255)
             {
                 retValue.AppendFormat("{0}", FxVMAUtils.GetGenericConstFromResx(_rsm, "EN2BOXFLOWTESTERRORSUMMARY.ELARGEDPOFFSET"));
@@ -176,7 +176,7 @@ namespace JALBERIO.FXCommProN2.FxVMAPlugin.Export
                 retValue.AppendFormat("{0}", FxVMAUtils.GetGenericConstFromResx(_rsm, "EN2BOXFLOWTESTERRORSUMMARY.ENOTINCREASINGFLOW"));
             }
 
-            if ((intErrSum | 137) == 255)
+            if ((intErrSum | 127) == 255)
             {
                 if (retValue.Length > 0)
                     retValue.Append(", ");
