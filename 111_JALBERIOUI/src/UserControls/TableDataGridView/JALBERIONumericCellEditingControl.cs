@@ -353,11 +353,16 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
             }
 
         /// <summary>
-        /// Claims every key, so arrow keys, Home and End move inside the text instead of moving to
-        /// another cell.
+        /// Claims every key except Enter, Escape and Tab, so arrow keys, Home and End move inside the
+        /// text instead of moving to another cell.
         /// </summary>
         public bool EditingControlWantsInputKey(System.Windows.Forms.Keys keyData, bool dataGridViewWantsInputKey)
             {
+            System.Windows.Forms.Keys keyCode = keyData & System.Windows.Forms.Keys.KeyCode;
+            if (keyCode == System.Windows.Forms.Keys.Enter || keyCode == System.Windows.Forms.Keys.Escape || keyCode == System.Windows.Forms.Keys.Tab)
+                {
+                return false;
+                }
             return true;
             }
 
