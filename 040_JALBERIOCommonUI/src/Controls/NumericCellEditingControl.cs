@@ -427,15 +427,20 @@ namespace JALBERIO.Common.UI.Controls
         /// <summary>
         /// Determines whether the specified key is a regular input key that the editing control
         /// should process or a special key that the DataGridView should process
-        /// Always return true.
+        /// Returns false for Enter, Escape and Tab, true for every other key.
         /// </summary>
         /// <param name="keyData">Key to pass to the control</param>
-        /// <param name="dataGridViewWantsInputKey">Always return true for this control</param>
+        /// <param name="dataGridViewWantsInputKey">Not used by this control</param>
         /// <returns></returns>
         public bool EditingControlWantsInputKey(Keys keyData, bool dataGridViewWantsInputKey)
         {
-            // Every key the grid asks about stays with the text box, so arrow, Home and End keys
-            // edit the text instead of moving the grid's current cell.
+            // Every key but Enter, Escape and Tab stays with the text box, so arrow, Home and End
+            // keys edit the text instead of moving the grid's current cell.
+            Keys keyCode = keyData & Keys.KeyCode;
+            if (keyCode == Keys.Enter || keyCode == Keys.Escape || keyCode == Keys.Tab)
+            {
+                return false;
+            }
             return true;
         }
         /// <summary>
