@@ -298,8 +298,13 @@ namespace JALBERIO.UI.Controls
 
 		public bool EditingControlWantsInputKey(Keys keyData, bool dataGridViewWantsInputKey)
 		{
-			// The editor claims every key, so the grid does not handle arrows or Enter while
-			// editing.
+			// The editor claims every key but Enter, Escape and Tab, so the grid does not handle
+			// arrows while editing.
+			Keys keyCode = keyData & Keys.KeyCode;
+			if (keyCode == Keys.Enter || keyCode == Keys.Escape || keyCode == Keys.Tab)
+			{
+				return false;
+			}
 			return true;
 		}
 
