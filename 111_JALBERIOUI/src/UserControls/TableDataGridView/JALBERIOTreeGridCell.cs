@@ -110,7 +110,7 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
 			if (value!=null)
 			{
 				// Text is drawn 5 pixels below the cell top, after the glyph and the item image.
-				graphics.DrawString(value.ToString(),this.Style.Font,new SolidBrush(this.Style.ForeColor),nLevelOffset,cellBounds.Y+5);
+				graphics.DrawString(value.ToString(),cellStyle.Font,new SolidBrush(cellStyle.ForeColor),nLevelOffset,cellBounds.Y+5);
 			}
 			graphics.Clip=oCliRegionOri;
 		}
