@@ -17,5 +17,14 @@ namespace Applications.Tests
             Assert.False(evaluator.Validate("(Fan = 1 And Mode <> 2"));
             Assert.False(evaluator.Validate("Fan = 1 And Or Mode > 2"));
         }
+
+        [Fact]
+        public void AConditionComparingTwoPointsOrNamingOneInLowercaseIsValid()
+        {
+            IConditionEvaluator evaluator = FactoryRepository.GetFactory<IConditionFactory>().CreateEvaluator();
+
+            Assert.True(evaluator.Validate("Temp > Setpoint"));
+            Assert.True(evaluator.Validate("fan = 1 And Order > 2"));
+        }
     }
 }
