@@ -158,7 +158,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.ObjectModel
             _value = v;
         }
 
-        public string ToString()
+        public override string ToString()
         {
             return _value.ToString();
         }
