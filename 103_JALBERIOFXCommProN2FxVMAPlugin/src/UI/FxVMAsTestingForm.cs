@@ -125,6 +125,10 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.UI {
 
 
         private void _testEndEvent(object sender, EventArgs e) {
+            if (this.InvokeRequired) {
+                this.Invoke(new EventHandler<EventArgs>(_testEndEvent), new object[] { sender, e });
+                return;
+            }
 
             _isTesting = false;
             string message = string.Empty;
