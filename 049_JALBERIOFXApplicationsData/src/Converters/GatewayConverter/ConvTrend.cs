@@ -33,12 +33,13 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 				int        nIndex;
 				
 				nIndex         = strItemKey.Replace('/', '\\').IndexOf('\\', 3);
+				if (nIndex < 0) nIndex = strItemKey.Length;
 
 				// Get Old Gw Object
 				string strOldGwObjectKey = strItemKey.Substring(3, nIndex - 3);
 				// If "\ROU\" is missing, nIndex is -1 and the output text becomes the key minus
 				// its first four characters.
-				nIndex         = strItemKey.IndexOf("\\ROU\\");
+				nIndex         = strItemKey.Replace('/', '\\').IndexOf("\\ROU\\");
 
                 string strOntject = strItemKey.Substring(nIndex + 5);
 
