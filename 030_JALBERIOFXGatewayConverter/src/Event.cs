@@ -46,6 +46,7 @@ namespace JALBERIO.FX.GatewayConverter
                     GwDevice oGwDevice = Utility.GetDeviceFromObjectItem(m_oOldGwObject, strOutputName, out strOutputName);
 
                     // Find out which new object will replace the old one
+                    if (oGwDevice != null)
                     foreach (AppObject oNewGwObject in oGwDevice.NewAppObjects)
                     {
                         m_oOutput = oNewGwObject.Profile.FindOutput(strOutputName);
