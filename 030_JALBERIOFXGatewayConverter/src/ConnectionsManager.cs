@@ -202,13 +202,12 @@ namespace JALBERIO.FX.GatewayConverter
                         GwDevice oGwDevice = Utility.GetDeviceFromObjectItem(oGwObject, oMacroLink.ItemName, out strDeviceName);
                         Debug.Assert(null != oGwDevice, "pMoveMacroLinks() - Can't retrieve Gateway Device");
 
+                        // The link is queued for removal once, before the search, so a gateway
+                        // link is always dropped, also when no replacement is found or the device
+                        // has no new objects.
+                        oListToRemove.Add(oMacroLink);
                         foreach (AppObject oAppObject2 in oGwDevice.NewAppObjects)
                         {
-                            // The link is queued for removal on every pass, so a gateway link is
-                            // always dropped even when no replacement is found. Duplicates in the
-                            // list are harmless, because Remove deletes one occurrence per call.
-                            oListToRemove.Add(oMacroLink);
-
                             if (Directions.Input == oMacroItem.Direction)
                             {
                                 ObjectItem oObjectItem = oAppObject2.Profile.FindInput(strDeviceName);
