@@ -13,7 +13,7 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
         private eDirection m_eDirection;
         private XmlNode m_oXmlNode;
         List<ConvMacroLink> m_oListMacroLinks = new List<ConvMacroLink>();
-        string m_strContinuationsXmlStream;
+        Dictionary<ConvMacroLink, string> m_oDictContinuations = new Dictionary<ConvMacroLink, string>();
 
 
         /// <summary>
@@ -36,14 +36,14 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                 ConvAppObject oAppObject = oAppObjects.GetItem(strAppObject);
                 string strItemName = pGetObjectItemFromLinkKey(strLinkKey);
 
-                m_oListMacroLinks.Add(new ConvMacroLink(this, oAppObject, strItemName));
+                ConvMacroLink oMacroLink = new ConvMacroLink(this, oAppObject, strItemName);
+                m_oListMacroLinks.Add(oMacroLink);
 
-                // Only one Continuations stream is kept per macro item; if several links carry
-                // one, the last link read wins and is later copied onto every rewritten link.
+                // Each link's Continuations stream is kept and written back onto that link only.
                 XmlNode oXmlNodeContinuations = oXmlNodeLink.SelectSingleNode("Continuations");
                 if (oXmlNodeContinuations != null)
                 {
-                    m_strContinuationsXmlStream = oXmlNodeContinuations.InnerXml;
+                    m_oDictContinuations[oMacroLink] = oXmlNodeContinuations.InnerXml;
                 }
             }
         }
@@ -63,6 +63,18 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
         internal eDirection Direction
         {
             get { return m_eDirection; }
+        }
+
+        /// <summary>
+        /// A link that replaces another takes over that link's Continuations.
+        /// </summary>
+        internal void MoveContinuations(ConvMacroLink oOldLink, ConvMacroLink oNewLink)
+        {
+            string strContinuations;
+            if (m_oDictContinuations.TryGetValue(oOldLink, out strContinuations))
+            {
+                m_oDictContinuations[oNewLink] = strContinuations;
+            }
         }
 
         internal void RemoveXmlNode()
@@ -106,11 +118,12 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                         XmlNode oXmlNodeLink = oXmlUtility.AppendNode(oXmlNodeRefersTo, "Link");
                         oXmlUtility.AppendValueNode(oXmlNodeLink, "LinkKey", strLink);
 
-                        if (m_strContinuationsXmlStream != null)
+                        string strContinuations;
+                        if (m_oDictContinuations.TryGetValue(oMacroLink, out strContinuations))
                         {
                             // Continuations
                             XmlNode oXmlNodeContinuations = oXmlUtility.AppendNode(oXmlNodeLink, "Continuations");
-                            oXmlNodeContinuations.InnerXml = m_strContinuationsXmlStream;
+                            oXmlNodeContinuations.InnerXml = strContinuations;
                         }
                     }
                 }
@@ -129,11 +142,12 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                     XmlNode oXmlNodeLink = oXmlUtility.AppendNode(oXmlNodeRefersTo, "Link");
                     oXmlUtility.AppendValueNode(oXmlNodeLink, "LinkKey", strLink);
 
-                    if (m_strContinuationsXmlStream != null)
+                    string strContinuations;
+                    if (m_oDictContinuations.TryGetValue(oMacroLink, out strContinuations))
                     {
                         // Continuations
                         XmlNode oXmlNodeContinuations = oXmlUtility.AppendNode(oXmlNodeLink, "Continuations");
-                        oXmlNodeContinuations.InnerXml = m_strContinuationsXmlStream;
+                        oXmlNodeContinuations.InnerXml = strContinuations;
                     }
                 }
             }

@@ -424,7 +424,9 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                                 }
                                 oObjItem.SetConnected();
                                 bLinkDone = true;
-                                oListToBeAdded.Add(new ConvMacroLink(oConvMacroItem, oAppObject, oObjItem.Name));
+                                ConvMacroLink oNewLink = new ConvMacroLink(oConvMacroItem, oAppObject, oObjItem.Name);
+                                oConvMacroItem.MoveContinuations(oLink, oNewLink);
+                                oListToBeAdded.Add(oNewLink);
                                 break;
                             }
                             else
@@ -434,7 +436,9 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                                 {
                                     oObjItem.SetConnected();
                                     bLinkDone = true;
-                                    oListToBeAdded.Add(new ConvMacroLink(oConvMacroItem, oAppObject, oObjItem.Name));
+                                    ConvMacroLink oNewLink = new ConvMacroLink(oConvMacroItem, oAppObject, oObjItem.Name);
+                                    oConvMacroItem.MoveContinuations(oLink, oNewLink);
+                                    oListToBeAdded.Add(oNewLink);
                                     break;
                                 }
                             }
