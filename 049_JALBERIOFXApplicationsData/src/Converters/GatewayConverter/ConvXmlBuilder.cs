@@ -195,7 +195,8 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 																					   oGwAttrib.AttributeNumber);
 
 								// The first supported command with ID 0 or 3 wins, so the order
-								// returned by the database decides the result when both exist.
+								// returned by the database decides the result when both exist. If
+								// none qualifies, ProtocolCommand is 0, as for the other devices.
 								foreach (IN2CmdExtendedInfo extended in arrWriteCommands)
 								{
 									if (extended.IsMasterDeviceClassSupported(strMasterDeviceClass))
@@ -209,10 +210,10 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
 									}
 								}
 
-								Utilities.DesignByContract.Check.Assert(oWriteDefCmd != null, 
+								System.Diagnostics.Debug.Assert(oWriteDefCmd != null, 
 									"XmlBuilder.BuildDeviceXmlStream() - Can't find an available write command");
 
-								oXmlUtility.AppendAttribute(oXmlGwBind, "ProtocolCommand", oWriteDefCmd.ID.ToString());
+								oXmlUtility.AppendAttribute(oXmlGwBind, "ProtocolCommand", (oWriteDefCmd != null ? oWriteDefCmd.ID : 0).ToString());
 							}
 							else
 							{
