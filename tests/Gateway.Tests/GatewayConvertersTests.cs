@@ -177,6 +177,29 @@ namespace Gateway.Tests
                     .OrderBy(l => l));
         }
 
+        [Fact]
+        public void GwConverterDropsATrendOnAnOutputThatNamesNoDevice()
+        {
+            string input = CopyOfSample(), output = input + ".new";
+            XmlDocument apd = new XmlDocument();
+            apd.Load(input);
+            // O1 is the old DX1 gateway object; no device of it is named NONE.
+            XmlNode trends = apd.DocumentElement.AppendChild(apd.CreateElement("Trends_Area")).AppendChild(apd.CreateElement("Trends"));
+            ((XmlElement)trends.AppendChild(apd.CreateElement("Trend"))).SetAttribute("ItemKey", "D1/O1\\ROU\\NONE_AI");
+            apd.Save(input);
+            GwConverter.Init(DataPath(), "SI", "FX15", "V2_0");
+
+            GwConverter converter = new GwConverter(input, output);
+            converter.ConvertAPD();
+            Assert.True(converter.ErrorsCount == 0, converter.GetErrorsDescription());
+            converter.Save();
+
+            apd.Load(output);
+            File.Delete(input);
+            File.Delete(output);
+            Assert.Null(apd.SelectSingleNode("Configuration/Trends_Area/Trends/Trend"));
+        }
+
         static string[] Binds(XmlNode gwDev, string attribute)
         {
             return gwDev.SelectNodes("GwPoints/GwPoint/GwAtts/GwAtt[@Name='" + attribute + "']/GwBinds/GwBind").Cast<XmlNode>()
