@@ -29,7 +29,7 @@ namespace JALBERIO.PlugIns.LON.GenericPlugIn
         protected override string getPlugInImageRootPath()
         {
             //search on plug-ins directory.
-            string location = System.Reflection.Assembly.GetExecutingAssembly().CodeBase;
+            string location = new Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath;
             string pathAssembly = Path.GetDirectoryName(location);
             return pathAssembly;
         }
