@@ -95,18 +95,19 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
 
         /// <summary>
         /// Spins every 50 ms until the lock file can be created with no sharing. That shuts out
-        /// every other opener, across processes too, until the returned stream is closed. Any
-        /// failure, including a missing folder, is retried with no limit.
+        /// every other opener, across processes too, until the returned stream is closed. A missing
+        /// folder is created first; an I/O failure is retried with no limit.
         /// </summary>
         private FileStream pBlockingLockFile(string strLockFile)
         {
             FileStream fOut = null;
             bool bExit = false;
+            Directory.CreateDirectory(Path.GetDirectoryName(strLockFile));
             while (!bExit) {
                 try {
                     fOut = File.Open(strLockFile, FileMode.Create, FileAccess.Write, FileShare.None);
                     bExit = true;
-                } catch { bExit = false; Thread.Sleep(50); }
+                } catch (IOException) { bExit = false; Thread.Sleep(50); }
             }
             return fOut;
         }
