@@ -97,6 +97,28 @@ namespace Converters.Tests
         }
 
         /// <summary>
+        /// A web page showing one point twice is converted with the file: both of its variables take the new key.
+        /// </summary>
+        [Fact]
+        public void WebPageWithAPointTwiceIsConverted()
+        {
+            string file = CopyToTemp("AHUSampleV3.apd");
+            XmlDocument old = new XmlDocument();
+            old.Load(file);
+            XmlElement web = old.CreateElement("Web_Area");
+            web.InnerXml = "<PAGE><VARIABLE><GlobalKey>PAHU\\NVS\\NV2</GlobalKey></VARIABLE><VARIABLE><GlobalKey>PAHU\\NVS\\NV2</GlobalKey></VARIABLE></PAGE>";
+            old.DocumentElement.AppendChild(web);
+            old.Save(file);
+
+            Server(file).Convert(eConversionType.LON, true, "");
+
+            XmlDocument doc = new XmlDocument();
+            doc.Load(file);
+            Assert.EndsWith(" 4.0.0", doc.SelectSingleNode("Configuration/Tool").InnerText);
+            Assert.Equal(new[] { "P2", "P2" }, doc.SelectNodes("Configuration/Web_Area/PAGE/VARIABLE/GlobalKey").Cast<XmlNode>().Select(k => k.InnerText));
+        }
+
+        /// <summary>
         /// A file of 4.0 or later is not converted: the server throws and leaves the file as it is.
         /// </summary>
         [Fact]
