@@ -235,6 +235,20 @@ namespace LON.Tests
         }
 
         [Fact]
+        public void ServicePinWritesItsFileForAUserWithoutTheFolder()
+        {
+            // a user other than the one who ran the setup: no folder for the service-pin files yet
+            string folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "CommGalvoZoExpress");
+            Directory.Delete(folder, true);
+            if (!m_App.Ui(() => (bool)Field(m_App.Form, "bInterfaceOpened")))
+                OpenInterface();
+            Assert.True(Wait(() => (bool)Field(m_App.Form, "bServicePinEnabled")));
+
+            BelraVexNetwork.PressServicePin(NODE);
+            Assert.True(Wait(() => File.Exists(Path.Combine(folder, "ServicePin_" + NODE + ".txt"))), "the service pin writes its file");
+        }
+
+        [Fact]
         public void AddByNeuronIdRemoveAndScanAgain()
         {
             OpenInterface();
