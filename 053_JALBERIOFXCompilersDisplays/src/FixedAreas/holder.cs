@@ -187,15 +187,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 			//compile user texts first
 			foreach (UserTextInfo info in optimizedTexts)
 			{
-				IUserText iLText = null;
-				if (info.IsSystemText)
-				{
-					iLText = langTexts.GetSystemText(info.ID);
-				}
-				else
-				{
-					iLText = langTexts[info.ID];
-				}
+				IUserText iLText = _getLanguageText(info, langTexts);
 
 				//get info about text size
 				string compText = "";
@@ -228,19 +220,19 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 			return offset;
 		}
 
+		/// <summary>
+		/// The text of the slot in the given language: a system text or a user text by its ID.
+		/// </summary>
+		private static IUserText _getLanguageText(UserTextInfo info, IApplicationLanguage langTexts)
+		{
+			return info.IsSystemText ? langTexts.GetSystemText(info.ID) : langTexts[info.ID];
+		}
+
 		private void _setSharedOffsets(ICompilableCharactersInfo charsInfo, IApplicationLanguage langTexts)
 		{
 			foreach (UserTextInfo info in _sharedTexts)
 			{
-				IUserText iLText = null;
-				if (info.IsSystemText)
-				{
-					iLText = langTexts.GetSystemText(info.ID);
-				}
-				else
-				{
-					iLText = langTexts[info.ID];
-				}
+				IUserText iLText = _getLanguageText(info, langTexts);
 				((iLText as ICompile)).SetOffset(EDBT.TextTable, charsInfo.ToHex(info.Offset, 4));
 			}
 		}

@@ -163,7 +163,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                         specialCode = ((fixedTask as IFirmwareTask).FirmwareCode);
                         // проверяем то, является ли набор заданных на кнопку задач дефолтным, в этом 
                         // случае мы не пишем данные про кнопку и уменьшаем её количество
-                        if ((specialCode == 0) && (btn.TaskOnPress.Count <= 1) && (btn.TaskOnRelease.Count <= 1))
+                        if (_isDefaultButton(btn))
                         {
                             NumButtons--;
                             continue;
