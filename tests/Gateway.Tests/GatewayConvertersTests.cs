@@ -83,34 +83,15 @@ namespace Gateway.Tests
                 .Select(p => link.SelectSingleNode(p).InnerText));
         }
 
-        [Fact]
-        public void GwConverterSkipsAnN2ObjectWithoutItems()
+        /// <summary>
+        /// The sample, changed by edit, converted by GwConverter without errors and saved: the converted project.
+        /// </summary>
+        static XmlDocument Converted(System.Action<XmlDocument> edit)
         {
             string input = CopyOfSample(), output = input + ".new";
             XmlDocument apd = new XmlDocument();
             apd.Load(input);
-            XmlNode n2Objects = apd.SelectSingleNode("//N2Open_Device/N2Objects");
-            n2Objects.AppendChild(apd.CreateElement("Item")).AppendChild(apd.CreateElement("UserName")).InnerText = "DAT";
-            apd.Save(input);
-            GwConverter.Init(DataPath(), "SI", "FX15", "V2_0");
-
-            GwConverter converter = new GwConverter(input, output);
-            converter.ConvertAPD();
-            File.Delete(input);
-
-            Assert.True(converter.ErrorsCount == 0, converter.GetErrorsDescription());
-        }
-
-        [Fact]
-        public void GwConverterKeepsAGatewayObjectAlreadyInTheNewFormat()
-        {
-            string input = CopyOfSample(), output = input + ".new";
-            XmlDocument apd = new XmlDocument();
-            apd.Load(input);
-            XmlNode done = apd.CreateElement("O_gateway_id");
-            done.InnerXml = "<UserName>GatewayDone</UserName><X_Position>0</X_Position><Y_Position>0</Y_Position>";
-            Objects(apd)[0].ParentNode.AppendChild(done);
-            apd.SelectSingleNode("Configuration/AppObjects/O_Macro/NumberOfObjects").InnerText = "4";
+            edit(apd);
             apd.Save(input);
             GwConverter.Init(DataPath(), "SI", "FX15", "V2_0");
 
@@ -122,6 +103,29 @@ namespace Gateway.Tests
             apd.Load(output);
             File.Delete(input);
             File.Delete(output);
+            return apd;
+        }
+
+        [Fact]
+        public void GwConverterSkipsAnN2ObjectWithoutItems()
+        {
+            Converted(apd =>
+            {
+                XmlNode n2Objects = apd.SelectSingleNode("//N2Open_Device/N2Objects");
+                n2Objects.AppendChild(apd.CreateElement("Item")).AppendChild(apd.CreateElement("UserName")).InnerText = "DAT";
+            });
+        }
+
+        [Fact]
+        public void GwConverterKeepsAGatewayObjectAlreadyInTheNewFormat()
+        {
+            XmlDocument apd = Converted(sample =>
+            {
+                XmlNode done = sample.CreateElement("O_gateway_id");
+                done.InnerXml = "<UserName>GatewayDone</UserName><X_Position>0</X_Position><Y_Position>0</Y_Position>";
+                Objects(sample)[0].ParentNode.AppendChild(done);
+                sample.SelectSingleNode("Configuration/AppObjects/O_Macro/NumberOfObjects").InnerText = "4";
+            });
             Assert.Equal(new[] { "AverageTemp", "GatewayDone", "DX1", "VAV1" },
                 Objects(apd).Cast<XmlNode>().Select(n => n.SelectSingleNode("UserName").InnerText));
         }
@@ -129,16 +133,7 @@ namespace Gateway.Tests
         [Fact]
         public void GwConverterNumbersTheObjectsOfEachDeviceAsItsAttributesReferToThem()
         {
-            string input = CopyOfSample(), output = input + ".new";
-            GwConverter.Init(DataPath(), "SI", "FX15", "V2_0");
-            GwConverter converter = new GwConverter(input, output);
-            converter.ConvertAPD();
-            converter.Save();
-
-            XmlDocument apd = new XmlDocument();
-            apd.Load(output);
-            File.Delete(input);
-            File.Delete(output);
+            XmlDocument apd = Converted(sample => { });
             // VAV1, the second device, has one new object: its attributes and its object list say 1.
             XmlNode vav = apd.SelectSingleNode("Configuration/GatewayDevices/GwDev[@Name='VAV1']");
             Assert.Equal("1", vav.SelectSingleNode("GwPoints/GwPoint/GwAtts/GwAtt[@Name='ZNT_STAT']/@GwObjID").Value);
@@ -148,28 +143,17 @@ namespace Gateway.Tests
         [Fact]
         public void GwConverterKeepsTheContinuationsOfEachMacroLink()
         {
-            string input = CopyOfSample(), output = input + ".new";
-            XmlDocument apd = new XmlDocument();
-            apd.Load(input);
-            // The macro output SupplyTemp refers to the DX1 output of the old gateway object (O1) and to the average (O3).
-            XmlNode macro = apd.SelectSingleNode("Configuration/AppObjects/O_Macro");
-            XmlNode app = apd.CreateElement("I_AppObject");
-            app.InnerXml = "<OutReferences><SupplyTemp><RefersTo>" +
-                "<Link><LinkKey>O1\\ROU\\DX1_AI1_AI</LinkKey><Continuations><Page>1</Page></Continuations></Link>" +
-                "<Link><LinkKey>O3\\ROU\\Output</LinkKey><Continuations><Page>2</Page></Continuations></Link>" +
-                "</RefersTo></SupplyTemp></OutReferences>";
-            macro.InsertBefore(app, macro.SelectSingleNode("I_Configuration"));
-            apd.Save(input);
-            GwConverter.Init(DataPath(), "SI", "FX15", "V2_0");
-
-            GwConverter converter = new GwConverter(input, output);
-            converter.ConvertAPD();
-            Assert.True(converter.ErrorsCount == 0, converter.GetErrorsDescription());
-            converter.Save();
-
-            apd.Load(output);
-            File.Delete(input);
-            File.Delete(output);
+            XmlDocument apd = Converted(sample =>
+            {
+                // The macro output SupplyTemp refers to the DX1 output of the old gateway object (O1) and to the average (O3).
+                XmlNode macro = sample.SelectSingleNode("Configuration/AppObjects/O_Macro");
+                XmlNode app = sample.CreateElement("I_AppObject");
+                app.InnerXml = "<OutReferences><SupplyTemp><RefersTo>" +
+                    "<Link><LinkKey>O1\\ROU\\DX1_AI1_AI</LinkKey><Continuations><Page>1</Page></Continuations></Link>" +
+                    "<Link><LinkKey>O3\\ROU\\Output</LinkKey><Continuations><Page>2</Page></Continuations></Link>" +
+                    "</RefersTo></SupplyTemp></OutReferences>";
+                macro.InsertBefore(app, macro.SelectSingleNode("I_Configuration"));
+            });
             // The average is now O1, the new DX1 object O2.
             Assert.Equal(new[] { "O1\\ROU\\Output:2", "O2\\ROU\\AI1_AI:1" },
                 apd.SelectNodes("Configuration/AppObjects/O_Macro/I_AppObject/OutReferences/SupplyTemp/RefersTo/Link").Cast<XmlNode>()
@@ -180,23 +164,12 @@ namespace Gateway.Tests
         [Fact]
         public void GwConverterDropsATrendOnAnOutputThatNamesNoDevice()
         {
-            string input = CopyOfSample(), output = input + ".new";
-            XmlDocument apd = new XmlDocument();
-            apd.Load(input);
-            // O1 is the old DX1 gateway object; no device of it is named NONE.
-            XmlNode trends = apd.DocumentElement.AppendChild(apd.CreateElement("Trends_Area")).AppendChild(apd.CreateElement("Trends"));
-            ((XmlElement)trends.AppendChild(apd.CreateElement("Trend"))).SetAttribute("ItemKey", "D1/O1\\ROU\\NONE_AI");
-            apd.Save(input);
-            GwConverter.Init(DataPath(), "SI", "FX15", "V2_0");
-
-            GwConverter converter = new GwConverter(input, output);
-            converter.ConvertAPD();
-            Assert.True(converter.ErrorsCount == 0, converter.GetErrorsDescription());
-            converter.Save();
-
-            apd.Load(output);
-            File.Delete(input);
-            File.Delete(output);
+            XmlDocument apd = Converted(sample =>
+            {
+                // O1 is the old DX1 gateway object; no device of it is named NONE.
+                XmlNode trends = sample.DocumentElement.AppendChild(sample.CreateElement("Trends_Area")).AppendChild(sample.CreateElement("Trends"));
+                ((XmlElement)trends.AppendChild(sample.CreateElement("Trend"))).SetAttribute("ItemKey", "D1/O1\\ROU\\NONE_AI");
+            });
             Assert.Null(apd.SelectSingleNode("Configuration/Trends_Area/Trends/Trend"));
         }
 
