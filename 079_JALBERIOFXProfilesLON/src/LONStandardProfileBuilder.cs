@@ -120,8 +120,8 @@ namespace JALBERIO.FX.Profiles.LON
                 oNV.LONIndex = lHelper.GetLonIndexMaxValueNVs() + 1;
                 oUserProfile.NVItems.Add(oNV);
                 // The heartbeat CP is added once, on the first NV with heartbeat, and then linked
-                // to every such NV; if no system CP receives heartbeat, this dereferences null.
-                if (oNV.HasHeartBeat)
+                // to every such NV; if no system CP receives heartbeat, nothing is linked.
+                if (oNV.HasHeartBeat && oLONTuningCPHeartbeat != null)
                 {
                     if (!bFound)
                     {
