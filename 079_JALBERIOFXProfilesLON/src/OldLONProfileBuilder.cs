@@ -214,6 +214,7 @@ namespace JALBERIO.FX.Profiles.LON
                     }   // end of if
                 }   // end of if .. else
 
+                _countPoint = 0;
                 AddPoints(networkProfile, profile, xNav.Select("NVs"), "NV");
 
                 // CPs are parsed into a separate profile so each one can be checked and, if it is
@@ -334,8 +335,7 @@ namespace JALBERIO.FX.Profiles.LON
             while (iterator.MoveNext())
             {
                 // The counter is an instance field, so tags run on across the NV and CP calls
-                // (P1..Pn for NVs, then Pn+1.. for CPs) and across repeated builds on the same
-                // builder.
+                // (P1..Pn for NVs, then Pn+1.. for CPs); InnerBuild resets it for each build.
                 _countPoint++;
                 string tag = "P" + _countPoint;
 
