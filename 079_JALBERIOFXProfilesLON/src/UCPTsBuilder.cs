@@ -99,13 +99,13 @@ namespace JALBERIO.FX.Profiles.LON
                         if (!bScope5HasItems)
                         {
                             oSope5RootNode = XmlUtility.AddNode(oXMLDoc, rootNode, XML_SCOPE_5);
-                            // oUCPTsNode is shared by both scopes. It is repointed whenever a
-                            // scope's first item appears, so SNVT and Configuration items
-                            // interleaved in CPItems still land under the parent that was created
-                            // most recently.
+                            // oUCPTsNode is shared by both scopes. It is repointed to this scope's
+                            // ProgramID node for every item, so SNVT and Configuration items
+                            // interleaved in CPItems each land under their own scope.
                             oUCPTsNode = XmlUtility.AddNode(oXMLDoc, oSope5RootNode, "_" + m_oLONProfile.ProgramID.ToString());
                             bScope5HasItems = true;
                         }
+                        oUCPTsNode = oSope5RootNode.FirstChild;
 
                         // Element names follow the pattern "UCPT_" plus the ResourceIndex, for
                         // example index 7 gives "UCPT_7". Two CPs with the same index produce
@@ -133,6 +133,7 @@ namespace JALBERIO.FX.Profiles.LON
                             oUCPTsNode = XmlUtility.AddNode(oXMLDoc, oSope6RootNode, "_" + m_oLONProfile.ProgramID.ToString());
                             bScope6HasItems = true;
                         }
+                        oUCPTsNode = oSope6RootNode.FirstChild;
 
                         oUCPTNode = XmlUtility.AddNode(oXMLDoc, oUCPTsNode, XML_UCPT + oLONItem.ResourceIndex.ToString());
 
