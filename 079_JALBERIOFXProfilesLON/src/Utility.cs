@@ -360,8 +360,8 @@ namespace JALBERIO.FX.Profiles.LON
                 {
                     string[] arrParsedSelfDoc;
                     // If both separators are present, Shared wins. MemberIndex is read from the
-                    // second split part, so "@1#4" gives 4. A trailing ";alias" makes
-                    // Convert.ToInt32 throw.
+                    // second split part, so "@1#4" gives 4. A trailing ";alias" is
+                    // ignored.
                     if (selfDoc.IndexOf(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Manufacturer)) != -1)
                     {
                         arrParsedSelfDoc = selfDoc.Split(Convert.ToChar(JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.Manufacturer));
@@ -373,7 +373,7 @@ namespace JALBERIO.FX.Profiles.LON
                         item.SelfDocumentationSeparator = JALBERIO.Common.Network.LON.eSelfDocumentationSeparator.ProfileDefined;
                     }
 
-                    item.MemberIndex = Convert.ToInt32(arrParsedSelfDoc[1]);
+                    item.MemberIndex = Convert.ToInt32(arrParsedSelfDoc[1].Split(';')[0]);
                 }
             }
         }
