@@ -43,7 +43,7 @@ namespace JALBERIO.FX.Profiles.N2
             // Units end three characters before the key column; that column must lie past
             // UomColumnPosition + 3 or Substring throws.
             if (line.Length >= UomColumnPosition)
-                _uomLabel = line.Substring(UomColumnPosition, KeyColumnPosition - UomColumnPosition - 3).Trim();
+                _uomLabel = line.Substring(UomColumnPosition, Math.Min(KeyColumnPosition - 3, line.Length) - UomColumnPosition).Trim();
 
             if (_uomLabel == "C" || _uomLabel == "F")
                 _uomLabel = "°" + _uomLabel;
