@@ -80,12 +80,19 @@ namespace FXSimulatorEngine
             get { return moCorDevState; }
             set
             {
-                // Writes are serialised by the writer lock. The compound |= and &= updates read
-                // through the getter first.
+                // Writes are serialised by the writer lock. Compound flag updates go through
+                // pUpdateState, which reads and writes under the same lock.
                 rwlState.AcquireWriterLock(-1);
                 moCorDevState = value;
                 rwlState.ReleaseWriterLock();
             }
+        }
+
+        private void pUpdateState(eCoreDeviceState setFlags, eCoreDeviceState clearFlags)
+        {
+            rwlState.AcquireWriterLock(-1);
+            moCorDevState = (moCorDevState | setFlags) & ~clearFlags;
+            rwlState.ReleaseWriterLock();
         }
         /// <summary>
         /// Constructor
@@ -358,7 +365,7 @@ namespace FXSimulatorEngine
             {
                 if (disposing)
                 {
-                    CorDevState |= (eCoreDeviceState.CorDevClose);
+                    pUpdateState(eCoreDeviceState.CorDevClose, 0);
                     // Both threads may be parked in Suspend. Resuming them lets each loop re-read
                     // the state, see CorDevClose and leave.
                     suspenderHwIo.Resume();
@@ -366,12 +373,11 @@ namespace FXSimulatorEngine
                     if ((CorDevState & eCoreDeviceState.CorDevHwStopped) != 0) suspenderHwIo .Resume(); 
                     if ((CorDevState & eCoreDeviceState.CorDevObjStopped) != 0) suspenderObjProc .Resume(); 
 
-                    // Spins until a thread reports ObjStopped or HwStopped, or the state equals
-                    // CorDevClose exactly. OE_Terminate must not run while a cycle may still call
-                    // into the handle.
+                    // Spins until both threads have left their loops. OE_Terminate must not run
+                    // while a cycle may still call into the handle.
                     do
                     {
-                    } while ((CorDevState & (eCoreDeviceState.CorDevObjStopped|eCoreDeviceState.CorDevHwStopped)) == 0x00 && CorDevState != eCoreDeviceState.CorDevClose);
+                    } while (mthObjProcThd.IsAlive || mthHwIoThd.IsAlive);
                     // Only the disposing path terminates the handle. The finalizer path sets the
                     // flag and does nothing else.
                     PI_CoreDeviceAPI.OE_Terminate(handle);
@@ -400,6 +406,8 @@ namespace FXSimulatorEngine
                 // The hardware cycle runs five times per object cycle, e.g. every 100 ms when
                 // TimeSlice is 500.
                 Thread.Sleep(TimeSlice / 5);
+                // A close that comes during the pause ends the loop before the cycle uses the handle.
+                if ((CorDevState & eCoreDeviceState.CorDevClose) != 0) break;
                 //Inputの更新
                 pHwWriteValue();
                 //ObjectProcessor Command
@@ -411,14 +419,14 @@ namespace FXSimulatorEngine
                 // reports HwStopped first so Dispose can tell it has parked.
                 if ((CorDevState & eCoreDeviceState.CorDevStopping) != 0)
                 {
-                    CorDevState |= eCoreDeviceState.CorDevHwStopped;
+                    pUpdateState(eCoreDeviceState.CorDevHwStopped, 0);
                     suspenderHwIo.Suspend();
-                    CorDevState &= ~eCoreDeviceState.CorDevStopping;
+                    pUpdateState(0, eCoreDeviceState.CorDevStopping);
                 }
             }
 
             // Set only after the loop ends, marking the hardware thread as finished.
-            CorDevState |= eCoreDeviceState.CoreHwIoOffLine;
+            pUpdateState(eCoreDeviceState.CoreHwIoOffLine, 0);
         }
         #endregion
 
@@ -443,6 +451,7 @@ namespace FXSimulatorEngine
             while ((CorDevState & eCoreDeviceState.CorDevClose ) == 0)               //Closeが立つまで一定時間ごとに処理を実行する。
             {
                 Thread.Sleep(TimeSlice);                        //TimeSlice周期でこの中の処理が実行される
+                if ((CorDevState & eCoreDeviceState.CorDevClose) != 0) break;
                 pSetTimeStamp (moDateTime, Fuse);                   //Set Clock of Control Device
 
                 //Inputの更新
@@ -470,19 +479,19 @@ namespace FXSimulatorEngine
                 // A single STEP runs exactly one object cycle. Here Step turns into Stopping, so
                 // the same check below parks this thread.
                 if (CorDevState == eCoreDeviceState.CorDevStep)
-                    CorDevState = eCoreDeviceState.CorDevStopping;
+                    pUpdateState(eCoreDeviceState.CorDevStopping, eCoreDeviceState.CorDevStep);
                 // ObjStopped is set before suspending, and Stopping is cleared only after Resume
                 // returns. The hardware thread therefore still sees Stopping if it has not parked
                 // yet.
                 if ((CorDevState & eCoreDeviceState.CorDevStopping) != 0)
                 {
-                    CorDevState |= eCoreDeviceState.CorDevObjStopped;
+                    pUpdateState(eCoreDeviceState.CorDevObjStopped, 0);
                     suspenderObjProc.Suspend() ;
-                    CorDevState &= ~eCoreDeviceState.CorDevStopping;
+                    pUpdateState(0, eCoreDeviceState.CorDevStopping);
                 }
             }
 
-            CorDevState |= eCoreDeviceState.CoreObjOffLine;
+            pUpdateState(eCoreDeviceState.CoreObjOffLine, 0);
         }
         #endregion
         #endregion
@@ -573,7 +582,7 @@ namespace FXSimulatorEngine
                             poOe.IsChanged();
                             poOe.Changed = true; //FX:TRG01-05
                             poOe.Priority = ePriority.Fired;
-                            ChangeWatchList(moWatchList, eWatchMode.HighPriorityItemFired);
+                            ChangeWatchList(moHwWatchList, eWatchMode.HighPriorityItemFired);
                             moHwWatchList.mtWatchListMtx.ReleaseMutex();
                             return;
                         }
