@@ -400,7 +400,7 @@ namespace FXSimulatorEngine
                     ocd.InstantValueOnRun(ocd.WatchList, varWatchEntry);
                     break;
                 case eListableType.Object:
-                    ObjOutWritableEntry objWatchEntry = new ObjOutWritableEntry((ushort)cntxt.Size,
+                    ObjOutWritableEntry objWatchEntry = new ObjOutWritableEntry(cntxt.Index,
                                                                                  cntxt.Offset,
                                                                                  (ushort)cntxt.Size,
                                                                                  cntxt.DBType
