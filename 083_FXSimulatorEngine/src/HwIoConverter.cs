@@ -113,7 +113,7 @@ namespace FXSimulatorEngine
                     float fDat = (float)nv.InternalValue;
                     float fOffs;
                     float fMaxVal;
-                    switch ((peSetup)SignalType)
+                    switch (SignalType == (byte)peSetup.SENS_NI1000 ? (peSetup)(SignalType | (hInd << 5)) : (peSetup)SignalType)
                     {
                         case peSetup.VOLT_V10:
                         case peSetup.VOLT_V10_SUPP:
