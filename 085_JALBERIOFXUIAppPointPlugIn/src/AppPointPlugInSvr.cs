@@ -1111,6 +1111,36 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			}
 		}
 
+		private void pRemovePropagation(TreeGridNode oTreeGridNode, List<BaseEvent> oAllEvents, List<Trend> oAllTrends, int nEventsPropagation, int nTrendPropagation, int nConditionPropagation)
+		{
+			int n = -1;
+			string strDevAppKey = null;
+			if (nEventsPropagation > 0)
+			{
+				pRemoveEvents(oTreeGridNode);
+				foreach (BaseEvent oEvt in oAllEvents)
+				{
+					// Events of other devices are removed from the dictionary entry named
+					// by the device part of their key.
+					n = oEvt.EventKey.Replace("/", "\\").IndexOf("\\");
+					strDevAppKey = oEvt.EventKey.Substring(0, n);
+					m_oTempDictOtherEvents[strDevAppKey].Remove(oEvt);
+				}
+			}
+			if (nTrendPropagation > 0)
+			{
+				pRemoveTrends(oTreeGridNode);
+				foreach (Trend oTrd in oAllTrends)
+				{
+					n = oTrd.Key.Replace("/", "\\").IndexOf("\\");
+					strDevAppKey = oTrd.Key.Substring(0, n);
+					m_oTempDictOtherTrends[strDevAppKey].Remove(oTrd);
+				}
+			}
+			if (nConditionPropagation > 0)
+				this.pRemoveCondition(oTreeGridNode);
+		}
+
 		private void pCountExistingConditions(TreeGridNode oTreeGridNode, ref int nCounter)
 		{
 			string strItemKey = oTreeGridNode.ItemKey;
@@ -1510,9 +1540,11 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					if (oAppObject is MacroObject)
 					{
 						MacroObject oMacroObject = (MacroObject)oAppObject;
-						// The first macro object found ends the search with the result of its
-						// subtree, so objects listed after it are not searched.
-						return pRetrieveObjectOutput(oMacroObject.AppObjects, strKey);
+						// The subtree of a macro object is searched first. If the output is not
+						// there, the search goes on with the objects listed after it.
+						Output oFoundOut = pRetrieveObjectOutput(oMacroObject.AppObjects, strKey);
+						if (oFoundOut != null)
+							return oFoundOut;
 					}
 					else
 					{
@@ -2515,33 +2547,6 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					eHandlerRetValue = ValueChangedEventHandlerReturnValues.UserAborted;
 					return;
 				}
-				else
-				{
-					if (nEventsPropagation > 0)
-					{
-						pRemoveEvents(oCurrTreeGridNode);
-						foreach (BaseEvent oEvt in oAllEvents)
-						{
-							// Events of other devices are removed from the dictionary entry named
-							// by the device part of their key.
-							n = oEvt.EventKey.Replace("/", "\\").IndexOf("\\");
-							strDevAppKey = oEvt.EventKey.Substring(0, n);
-							m_oTempDictOtherEvents[strDevAppKey].Remove(oEvt);
-						}
-					}
-					if (nTrendPropagation > 0)
-					{
-						pRemoveTrends(oCurrTreeGridNode);
-						foreach (Trend oTrd in oAllTrends)
-						{
-							n = oTrd.Key.Replace("/", "\\").IndexOf("\\");
-							strDevAppKey = oTrd.Key.Substring(0, n);
-							m_oTempDictOtherTrends[strDevAppKey].Remove(oTrd);
-						}
-					}
-					if (nConditionPropagation > 0)
-						this.pRemoveCondition(oCurrTreeGridNode);
-				}
 			}
 			// Sends the item changed event
 			if (this.OnItemChanged != null)
@@ -2581,6 +2586,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			if (oTreeGrid.CurrentNode.ItemType == ItemTypes.DeviceItem)
 			{
 				oOldItem = (DeviceItem)oTreeGrid.CurrentNode.BoundItem;
+				pRemovePropagation(oCurrTreeGridNode, oAllEvents, oAllTrends, nEventsPropagation, nTrendPropagation, nConditionPropagation);
 				if (oOldItem is DeviceNV)
 				{
 					// A type change replaces the item with a new one of the new type. pReplaceItem
@@ -2627,6 +2633,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 						eHandlerRetValue = ValueChangedEventHandlerReturnValues.LimitsOverflow;
 						return;
 					}
+					pRemovePropagation(oCurrTreeGridNode, oAllEvents, oAllTrends, nEventsPropagation, nTrendPropagation, nConditionPropagation);
 					oTreeGrid.CurrentNode.BoundItem = oNetNewItem;
 					// Linked device items take the new type as well, so both ends of a link keep
 					// the same type.
@@ -2677,6 +2684,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 						eHandlerRetValue = ValueChangedEventHandlerReturnValues.LimitsOverflow;
 						return;
 					}
+					pRemovePropagation(oCurrTreeGridNode, oAllEvents, oAllTrends, nEventsPropagation, nTrendPropagation, nConditionPropagation);
 					oTreeGrid.CurrentNode.BoundItem = oNetNewCP;
 					foreach (ITarget oNetTarget in ((NetworkCP)oNetOldItem).Targets)
 					{
