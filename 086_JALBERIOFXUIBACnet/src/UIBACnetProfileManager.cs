@@ -509,10 +509,11 @@ namespace JALBERIO.FX.UI.BACnet
                             break;
 
                         bool allDelete = false;
+                        List<JALBERIOGridRow> triedRows = new List<JALBERIOGridRow>();
 
                         // Removing a row changes ChildrenNodes while it is being enumerated. So
                         // after each removal the scan starts again, and it ends only when every
-                        // remaining child has a parent object.
+                        // remaining child has a parent object or has already been tried once.
                         do
                         {
                             allDelete       = true;
@@ -522,8 +523,9 @@ namespace JALBERIO.FX.UI.BACnet
                                 // Children that have a parent object are skipped. They are left in
                                 // place, and the parent decides whether they go.
                                 ret = this.HasFatherObject((IFXBACnetObject)child.BoundItem);
-                                if (ret == false)
+                                if (ret == false && !triedRows.Contains(child))
                                 {
+                                    triedRows.Add(child);
                                     _removeObject(child, false);
                                     allDelete   = false;
                                     break;
@@ -606,7 +608,13 @@ namespace JALBERIO.FX.UI.BACnet
                         if (_currentId > 0)
                             _currentId--;
                         else
+                        {
+                            eBACnetObjectTypes prevType = _currentType;
                             _retriveCurrentType();
+                            // No other type to move to, so the search stops here.
+                            if (_currentType == prevType)
+                                break;
+                        }
                     }
 
                     if (found)
