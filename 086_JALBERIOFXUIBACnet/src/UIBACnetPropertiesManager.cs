@@ -976,7 +976,7 @@ namespace JALBERIO.FX.UI.BACnet
                                         if (bacItem != null)
                                         {
                                             // On désactive pas lorsque l'objet pére n'est pas créé, ni alternative schedule
-                                            if (HasFatherObject(bacProp.Parent) || IsAlternateSchedule(bacProp.Parent))
+                                            if (HasFatherObject(bacProp.Parent) && !IsAlternateSchedule(bacProp.Parent))
                                             {
                                                 ((JALBERIOSelectionCell)oCell).ButtonState = System.Windows.Forms.VisualStyles.PushButtonState.Disabled;
                                             }
