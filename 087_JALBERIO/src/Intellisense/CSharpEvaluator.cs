@@ -30,7 +30,7 @@ namespace Intellisense
             code.Append("{\n");
             code.Append("  public bool Eval()\n");
             code.Append("   {\n");
-            code.Append("      bool[" + cnt + "] __CND__EX = new bool[" + cnt + "];\n ");
+            code.Append("      bool[] __CND__EX = new bool[" + cnt + "];\n ");
             code.Append(GenerateVariableList(variables));
             for (int i = 0; i < cnt; i++)
             {
@@ -38,7 +38,7 @@ namespace Intellisense
                 // lines follows the order of the expressions.
                 code.Append("      __CND__EX[" + i + "] = " + expressions[i] + ";\n");
             }
-            code.Append("  return 0;");
+            code.Append("  return true;");
             code.Append("  }\n");
             code.Append("}\n");
 
@@ -82,7 +82,7 @@ namespace Intellisense
                 // Escaped so that a name equal to a C# keyword, such as "class", becomes "@class"
                 // and still compiles.
                 builder.Append(m_Provider.CreateEscapedIdentifier(c.Name));
-                builder.Append(";\n");
+                builder.Append(" = 0;\n");
             }
             return builder;
         }
