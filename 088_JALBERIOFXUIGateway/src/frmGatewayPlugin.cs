@@ -699,6 +699,7 @@ namespace JALBERIO.FX.UI.Gateway
                 // The grid cells are updated by hand because changing the model does not refresh
                 // the child rows.
                 oRow.Cells[1].Value = (bCheckAll ? 1 : 0);
+                RefreshRow(oRow);
             }
 
             RefreshRow(this.jalberioGridDev.SelectedRow);            
