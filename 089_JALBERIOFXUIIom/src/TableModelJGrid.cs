@@ -374,7 +374,9 @@ namespace JALBERIO.FX.UI.Iom
         {
             // The cell object is replaced, not updated. Style and ReadOnly are set next, and the
             // value is set last because the new cell starts without one.
-            oJALBERIOGridRow.Cells[column] = GetGridCell(oJALBERIOGridRow, column);
+            DataGridViewCell oNewCell = GetGridCell(oJALBERIOGridRow, column);
+            if (oNewCell == null) return;
+            oJALBERIOGridRow.Cells[column] = oNewCell;
             JALBERIOGridCellStyle oStyle = GetCellStyle(oJALBERIOGridRow, column);
             oJALBERIOGridRow.Cells[column].Style = oStyle;
             // ReadOnly is copied from the style onto the cell, since the style object alone does
