@@ -77,6 +77,7 @@ namespace JALBERIO.FX.UI.LON.Control
             DataGridViewColumn oColumn = new DataGridViewColumn();
 
             oColumn = new DataGridViewColumn();
+            oColumn.CellTemplate = new DataGridViewTextBoxCell();
             oColumn.HeaderText = "Self Documentation";
             oColumn.Name = "columnSelfDoc";
             oColumn.Resizable = DataGridViewTriState.True;
