@@ -290,7 +290,7 @@ namespace JALBERIO.FX.UI.LON.Control
 					{
 						DataGridViewCell cell = new DataGridViewTextBoxCell();
 						this.Cells.Add(cell);
-						cell.Value = lonItem.FunctionalBlock.Name;
+						cell.Value = lonItem.FunctionalBlock != null ? lonItem.FunctionalBlock.Name : "";
 						cell.ReadOnly = true;
 						pDisableCell(cell);
 					}
@@ -525,11 +525,11 @@ namespace JALBERIO.FX.UI.LON.Control
                 DataGridViewCell cellFBIndex = Cells[10];
                 DataGridViewCell cellSelfDoc = Cells[11];
 
-                // The check box exists only for non-permanent, non-system inputs, and the item is
-                // then expected to be a LONNetworkNV.
+                // The check box exists only for non-permanent, non-system inputs, and only a
+                // LONNetworkNV carries a heartbeat flag.
                 if (cellReceiveOnHB is DataGridViewCheckBoxCellExt)
 				{
-					cellReceiveOnHB.Value = ((LONNetworkNV)loriginator).HasHeartBeat ? 1 : 0;
+					cellReceiveOnHB.Value = (loriginator is LONNetworkNV && ((LONNetworkNV)loriginator).HasHeartBeat) ? 1 : 0;
 				}
 
 				// Off the network, values are cleared and cells disabled. The LON name keeps its
