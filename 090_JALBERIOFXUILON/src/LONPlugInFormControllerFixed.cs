@@ -305,11 +305,12 @@ namespace JALBERIO.FX.UI.LON
 		private INetworkItem pGetNetworkItemFromName(String itemName)
 		{
 			int i;
-			// Points are matched by display Name, not PointKey; the first item with that name
-			// wins.
+			// Points are matched by display Name, not PointKey; the first free item with that
+			// name wins.
 			for(i=0; i<((NetworkProfile)this._networkProfile).NetworkItems.Count; i++)
 			{
-				if(((NetworkProfile)this._networkProfile).NetworkItems[i].Name == itemName)
+				if(((NetworkProfile)this._networkProfile).NetworkItems[i].Name == itemName &&
+				   _networkItemsFree.ContainsKey(((NetworkProfile)this._networkProfile).NetworkItems[i].PointKey))
 				{
 					return ((NetworkProfile)this._networkProfile).NetworkItems[i];
 				}
