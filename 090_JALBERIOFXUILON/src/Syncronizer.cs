@@ -275,10 +275,9 @@ namespace JALBERIO.FX.UI.LON
 
         public virtual void SyncronizeNVSelfDocs(MeasureSystem oMeasureSystem)
         {
-            LONNetworkFactory oFactory;
+            LONNetworkFactory oFactory = new LONNetworkFactory(oMeasureSystem);
             foreach (LONNetworkNV oNetItem in m_oLONProfile.NVItems)
             {
-                oFactory = new LONNetworkFactory(MeasureSystem.English);
                 oNetItem.SelfDocumentation = oFactory.BuildSelfDocumentation(oNetItem, this.m_oLONProfile);
             }
         }
