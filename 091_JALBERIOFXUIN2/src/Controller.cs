@@ -262,7 +262,8 @@ namespace JALBERIO.FX.UI.N2
 
                     // A kept number that collides with another point in the same region is dropped
                     // in the same way.
-                    duplicatePoint = pGetDuplicateNumberForRegion(row.Point, row.Point.Region.Index, row.Point.ObjectNumber);
+                    duplicatePoint = pGetDuplicateNumberForRegion(row.Point, row.Point.Region.Index,
+                        row.Point.ObjectNumber == POINT_NOT_VALID ? POINT_NOT_VALID : (UInt16)(row.Point.ObjectNumber + 1));
                     if (duplicatePoint != null)
                     {
                         row.Point.ObjectNumber = POINT_NOT_VALID;
@@ -286,6 +287,10 @@ namespace JALBERIO.FX.UI.N2
                 DataGridViewCell DataGridCell;
                 
                 row.Point = pBuildPoint((INetworkItem)row.Tag);
+                if (row.Point == null)
+                {
+                    return;
+                }
                 pEnableCell(row.Cells[5], true);
                 pEnableCell(row.Cells[6], true);
 
@@ -425,19 +430,20 @@ namespace JALBERIO.FX.UI.N2
                     }
                     else
                     {
-                        newValue = row.Point.ObjectNumber;
+                        newValue = (UInt16)(row.Point.ObjectNumber + 1);
                     }
                 }
             }
 
             // it is not necessary check the "onTheNetwork", because if == 65535 is a point not previously present on the network
+            onTheNetwork = pGetPointsOnTheNetwork(row.Point.Region);
             if (row.Point.ObjectNumber == POINT_NOT_VALID  && onTheNetwork >= maxPoints)
             {
                 MessageBox.Show("The number of points for the Point Type exceeds the limit!", "Warning", MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 row.Cells[8].Value = "";
                 return;
             }
-            row.Point.ObjectNumber = newValue;
+            row.Point.ObjectNumber = (UInt16)(newValue - 1);
             row.Cells[8].Value = (newValue == 0) ? "" : Convert.ToString(row.Point.PRNNumber);
         }
 
