@@ -165,9 +165,9 @@ namespace JALBERIO.FX.UI.N2
 
                 point.X += cellBounds.Width / 2;
                 point.Y += cellBounds.Height / 2;
-                // A null value converts to false and paints unchecked. A value that cannot convert
-                // to bool throws here.
-                if (Convert.ToBoolean(value))
+                // A null or database null value paints unchecked. Any other value that cannot
+                // convert to bool throws here.
+                if (!(value is DBNull) && Convert.ToBoolean(value))
                 {
                     Size glyphSize = CheckBoxRenderer.GetGlyphSize(graphics, System.Windows.Forms.VisualStyles.CheckBoxState.CheckedDisabled);
                     point.X -= glyphSize.Width / 2;
