@@ -171,9 +171,10 @@ namespace JALBERIO.FX.UI.NetworkViewer
                 // Every Category needs a FwVersions element, or SelectSingleNode returns null and
                 // the next line throws.
                 XPathNavigator FwVersionNav = modelIterator.Current.SelectSingleNode("FwVersions");
-                FwVersionNav.MoveToFirstChild ();
-                // The do-while runs at least once and visits every child of FwVersions, each of
-                // which is treated as one firmware version.
+                if (!FwVersionNav.MoveToChild (XPathNodeType.Element))
+                    continue;
+                // The do-while runs at least once and visits every element child of FwVersions,
+                // each of which is treated as one firmware version.
                 do
                 {
                     // Built before moving on, because IOMDevData reads the channel count from the
@@ -183,7 +184,7 @@ namespace JALBERIO.FX.UI.NetworkViewer
                     // A repeated (Name, Id) pair makes Dictionary.Add throw ArgumentException,
                     // which aborts the whole load.
                     _iomDevicesData.Add (kvp, iomDevData);
-                } while (FwVersionNav.MoveToNext ());
+                } while (FwVersionNav.MoveToNext (XPathNodeType.Element));
 
             }
         }
