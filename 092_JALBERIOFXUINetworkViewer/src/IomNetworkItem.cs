@@ -88,7 +88,7 @@ namespace JALBERIO.FX.UI.NetworkViewer
 
         #region Methods
         /// <summary>
-        /// Enable is always written as "true", whatever _bEnable holds. IomFwVersion is not
+        /// Enable is written as "true" or "false" from _bEnable. IomFwVersion is not
         /// written.
         /// </summary>
         public override string Serialize()
@@ -97,7 +97,7 @@ namespace JALBERIO.FX.UI.NetworkViewer
             oXmlDoc.LoadXml(base.Serialize());
             XmlNode oXmlNode = oXmlDoc.SelectSingleNode("Network/NetItem");
             //at this Position you need to add all Attributes of the derived class 
-            ptAddXmlAttribute(oXmlNode, "Enable", "true"); 
+            ptAddXmlAttribute(oXmlNode, "Enable", _bEnable ? "true" : "false"); 
             ptAddXmlAttribute(oXmlNode, "Device", _sDevice);
             // Iom Extended info
             if (ExtendedInfo != null)
