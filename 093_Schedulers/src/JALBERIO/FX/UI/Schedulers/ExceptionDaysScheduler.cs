@@ -282,9 +282,14 @@ namespace JALBERIO.FX.UI.Schedulers
                         // year later. Example: today in May, a record for 10 March is added for
                         // this year and for next year.
                         if (startMonth <= DateTime.Today.Month)
-                            _addEvent(year1 + 1, startMonth, day, year2 + 1, endMonth, endDay, status);
-                        // Only the this-year copy gets the wrapped end year. The next-year copy
-                        // above was already added with year + 1 for both ends.
+                        {
+                            int nextEndYear = startMonth > endMonth ? year2 + 2 : year2 + 1;
+                            bool nextBeginMoved = startMonth == 2 && day == 29 && !DateTime.IsLeapYear(year1 + 1);
+                            bool nextEndMoved = endMonth == 2 && endDay == 29 && !DateTime.IsLeapYear(nextEndYear);
+                            _addEvent(year1 + 1, nextBeginMoved ? 3 : startMonth, nextBeginMoved ? 1 : day, nextEndYear, nextEndMoved ? 3 : endMonth, nextEndMoved ? 1 : endDay, status);
+                        }
+                        // The this-year copy gets the wrapped end year here. The next-year copy
+                        // above already got its own end year, including the wrap.
                         if (startMonth > endMonth)
                             ++year2;
                         _addEvent(year1, startMonth, day, year2, endMonth, endDay, status);
@@ -728,6 +733,9 @@ namespace JALBERIO.FX.UI.Schedulers
         private void MonthlyCalendar_MouseDown(object sender, MouseEventArgs e)
         {
             clickPoint = new Point(e.X, e.Y);
+            Appointment pressed = MonthlyCalendar.HitAppointmentTest(clickPoint);
+            if (pressed != null)
+                _selectedApp = pressed.Clone();
         }
 
         /// <summary>
@@ -739,26 +747,36 @@ namespace JALBERIO.FX.UI.Schedulers
         {
             DateTime dateBegin = args.Appointment.DateBegin;
             DateTime dateEnd = args.Appointment.DateEnd;
-            DateTime d1 = new DateTime(dateBegin.Year - 1, dateBegin.Month, dateBegin.Day, dateBegin.Hour, dateBegin.Minute, dateBegin.Second);
-            DateTime d2 = new DateTime(dateEnd.Year - 1, dateEnd.Month, dateEnd.Day, dateEnd.Hour, dateEnd.Minute, dateEnd.Second);
+            DateTime d1 = shiftYear(dateBegin, -1);
+            DateTime d2 = shiftYear(dateEnd, -1);
             if (args.Reason == AppointmentChangeReason.Move)
             {
                 dateBegin = _selectedApp.DateBegin;
                 dateEnd = _selectedApp.DateEnd;
-                d1 = new DateTime(dateBegin.Year - 1, dateBegin.Month, dateBegin.Day, dateBegin.Hour, dateBegin.Minute, dateBegin.Second);
-                d2 = new DateTime(dateEnd.Year - 1, dateEnd.Month, dateEnd.Day, dateEnd.Hour, dateEnd.Minute, dateEnd.Second);
+                d1 = shiftYear(dateBegin, -1);
+                d2 = shiftYear(dateEnd, -1);
                 // Re-arms SelectionChanged so the next selected appointment is captured as a fresh
                 // pre-move snapshot.
                 appMoved = true;
             }
             if (!RelocateAppointment(MonthlyCalendar.Appointments.Find(d1), args.Appointment) && !RelocateAppointment(MonthlyCalendar.Appointments.Find(d2), args.Appointment))
             {
-                DateTime d1_1 = new DateTime(dateBegin.Year + 1, dateBegin.Month, dateBegin.Day, dateBegin.Hour, dateBegin.Minute, dateBegin.Second);
-                DateTime d2_1 = new DateTime(dateEnd.Year + 1, dateEnd.Month, dateEnd.Day, dateEnd.Hour, dateEnd.Minute, dateEnd.Second);
+                DateTime d1_1 = shiftYear(dateBegin, 1);
+                DateTime d2_1 = shiftYear(dateEnd, 1);
                 if (!RelocateAppointment(MonthlyCalendar.Appointments.Find(d1_1), args.Appointment))
                     RelocateAppointment(MonthlyCalendar.Appointments.Find(d2_1), args.Appointment);
             }
             Rebuild_SchedEventCollection();
+        }
+
+        /// <summary>
+        /// A date that does not exist in the other year has no copy there.
+        /// </summary>
+        private DateTime shiftYear(DateTime d, int years)
+        {
+            if (d.Month == 2 && d.Day == 29 && !DateTime.IsLeapYear(d.Year + years))
+                return DateTime.MinValue;
+            return new DateTime(d.Year + years, d.Month, d.Day, d.Hour, d.Minute, d.Second);
         }
 
         /// <summary>
