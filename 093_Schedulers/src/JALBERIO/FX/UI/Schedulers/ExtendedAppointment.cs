@@ -22,9 +22,9 @@ namespace JALBERIO.FX.UI.Schedulers
         public ExtendedAppointment(DateTime StartTime, DateTime StopTime, int Status)
         {
             base.DateBegin = StartTime;
-            // This compares day-of-month numbers only, so an entry ending at midnight on the first
-            // of a new month is not rewritten.
-            if ((StopTime.Day - StartTime.Day == 1) && (StopTime.Hour == 0) && (StopTime.Minute == 0))
+            // This compares calendar dates, so only an end at midnight on the day after the start
+            // is rewritten.
+            if ((StopTime.Date == StartTime.Date.AddDays(1)) && (StopTime.Hour == 0) && (StopTime.Minute == 0))
             {
                 StopTime = WOCompiler.GetTime(StartTime.Year, StartTime.Month, StartTime.Day, 24, 0);
             }
@@ -47,7 +47,7 @@ namespace JALBERIO.FX.UI.Schedulers
                 StopTime = new DateTime(2000, 1, 1);
             }
             base.DateBegin = StartTime;
-            if ((StopTime.Day - StartTime.Day == 1) && (StopTime.Hour == 0) && (StopTime.Minute == 0))
+            if ((StopTime.Date == StartTime.Date.AddDays(1)) && (StopTime.Hour == 0) && (StopTime.Minute == 0))
             {
                 StopTime = WOCompiler.GetTime(StartTime.Year, StartTime.Month, StartTime.Day, 24, 0);
             }
@@ -106,6 +106,7 @@ namespace JALBERIO.FX.UI.Schedulers
                 if (this.IsSingleDay)
                 {
                     if (value.Date.Day != UniqueDate.Date.Day && IsSingleDay ) base.DateEnd = new DateTime(UniqueDate.Date.Year, UniqueDate.Date.Month, UniqueDate.Date.Day, 23, 59, 0, 0);
+                    else base.DateEnd = value;
                 }
                 else
                 {
