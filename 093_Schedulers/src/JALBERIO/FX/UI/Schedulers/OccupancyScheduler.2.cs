@@ -299,7 +299,7 @@ namespace JALBERIO.FX.UI.Schedulers
 					default: // do something to get not conflicting colors
 						// For other values, the color is made from i*255, so each index gets a
 						// different ARGB value.
-						ResColor[i]=Color.FromArgb(i*255);
+						ResColor[i]=Color.FromArgb(255, Color.FromArgb(i*255));
 						break;
 				}
 			}
@@ -1476,7 +1476,7 @@ namespace JALBERIO.FX.UI.Schedulers
 				result.counter[GroupIndex]=j;
 				// At least 7 slots are allocated, so AddAnEventAt00 and RemoveFirstEvent have room
 				// beyond the five allowed records.
-				result.eventArray[GroupIndex]=new IValue[j>7?j:7][];
+				result.eventArray[GroupIndex]=new IValue[j>6?j+1:7][];
 				for(int i=0;i<j;i++)result.eventArray[GroupIndex][i]=new IValue[5];
 				for(int i=0;i<j;i++)
 				{
