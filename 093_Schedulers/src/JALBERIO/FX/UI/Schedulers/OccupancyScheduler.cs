@@ -56,7 +56,7 @@ internal class WOCompiler
 			h ++;
 		}
 
-		return new DateTime (dt.Year, dt.Month, dt.Day, h, m, 0);
+		return new DateTime (dt.Year, dt.Month, dt.Day, 0, 0, 0).AddHours (h).AddMinutes (m);
 	}
 
 	public static ArrayList DeCalcDayMask (int inDayMask)
@@ -139,6 +139,7 @@ internal class WOCompiler
 			this.dateBegin = new DateTime (originalSchedEvent.dateBegin.Ticks);
 			this.dateEnd = new DateTime (originalSchedEvent.dateEnd.Ticks);
 			this.Value = originalSchedEvent.Value;
+			this.group = originalSchedEvent.group;
             foreach (object item in originalSchedEvent.IdArray)
             {
                 this.IdArray.Add(item);
