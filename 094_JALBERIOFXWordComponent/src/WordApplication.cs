@@ -110,12 +110,12 @@ namespace JALBERIO.FX.WordComponent
             if (_wordApplication == null)
                 throw new WordException(WordException.eWordExceptionType.WordNotInstalled);
             object gotoWhat = Word.WdGoToItem.wdGoToPage;
-            object goToDirection = Word.WdGoToDirection.wdGoToNext;
-            object goToIndex = 1;
-            object goToTarget = page;
+            object goToDirection = Word.WdGoToDirection.wdGoToAbsolute;
+            object goToIndex = page;
+            object goToTarget = _missingValue;
 
-            // GoTo is called with wdGoToNext relative to the current selection, so resetting to
-            // the start first makes the target page absolute rather than relative.
+            // GoTo is called with wdGoToAbsolute, so the target page number is counted from the
+            // start of the document.
             MoveHome();
             _wordApplication.Selection.GoTo(ref gotoWhat, ref goToDirection, ref goToIndex, ref goToTarget);
         }
@@ -128,9 +128,10 @@ namespace JALBERIO.FX.WordComponent
         {
             if (_wordApplication == null)
                 throw new WordException(WordException.eWordExceptionType.WordNotInstalled);
-            // Only Start is moved, one character before the current End, so the selection is
-            // extended backwards over the last character instead of being collapsed after it.
-            _wordApplication.Selection.Start = _wordApplication.Selection.End - 1;
+            // The selection is collapsed to an insertion point at the end of the main document.
+            object unit = Word.WdUnits.wdStory;
+            object extend = Word.WdMovementType.wdMove;
+            _wordApplication.Selection.EndKey(ref unit, ref extend);
         }
 
         /** 

@@ -3,7 +3,11 @@ namespace Microsoft.Office.Interop.Word
 {
     public enum WdGoToItem { wdGoToPage = 1, wdGoToLine = 3 }
 
-    public enum WdGoToDirection { wdGoToNext = 2 }
+    public enum WdGoToDirection { wdGoToAbsolute = 1, wdGoToNext = 2 }
+
+    public enum WdUnits { wdStory = 6 }
+
+    public enum WdMovementType { wdMove = 0, wdExtend = 1 }
 
     public enum WdSaveOptions { wdPromptToSaveChanges = -2, wdSaveChanges = -1, wdDoNotSaveChanges = 0 }
 

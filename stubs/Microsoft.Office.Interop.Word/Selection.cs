@@ -172,6 +172,21 @@ namespace Microsoft.Office.Interop.Word
             return Range;
         }
 
+        /// <summary>
+        /// Moves the end of the selection to the end of the story it stands in (wdStory), leaving
+        /// a table; wdMove (or no argument) collapses the selection there, wdExtend keeps its start.
+        /// Returns how many characters the end moved.
+        /// </summary>
+        public int EndKey(ref object Unit, ref object Extend)
+        {
+            LeaveTable();
+            int moved = m_story.Length - m_end;
+            m_end = m_story.Length;
+            if (!(Extend is WdMovementType) || (WdMovementType)Extend == WdMovementType.wdMove)
+                m_start = m_end;
+            return moved;
+        }
+
         internal void EnterTable(Table table)
         {
             m_table = table;
