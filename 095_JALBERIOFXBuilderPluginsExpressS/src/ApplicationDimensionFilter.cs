@@ -28,8 +28,6 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
         {
             // Resets the cache on every run, so sizes are reused only within a single filtering
             // pass.
-            Check.UseAssertions = true;
-            System.Diagnostics.Trace.Listeners.Clear();
             m_DimensionsMap = new Dictionary<DimensionMappingItem, int>();
             return base.ExecuteFiltering(inputList, oApplication);
         }
