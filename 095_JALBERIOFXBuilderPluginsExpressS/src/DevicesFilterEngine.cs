@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Linq;
 using JALBERIO.Utilities.Collections.Generics;
 using JALBERIO.Common.Macro;
 using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
@@ -90,10 +91,11 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                 }
                 // The non-short-circuit &= runs every filter even after one fails, so each reason
                 // is collected.
+                int before = filter.GetExclusionList().Count();
                 ret &= filter.CheckDevice(oDevIOM, oApplication, stopAtFirstError);
-                // A filter's own list also keeps reasons from earlier devices, so those may be
-                // added again here.
-                ExlusionInfo.AddRange(filter.GetExclusionList());
+                // A filter's own list also keeps reasons from earlier devices, so only the
+                // entries added by this check are taken here.
+                ExlusionInfo.AddRange(filter.GetExclusionList().Skip(before));
                 
             }
             return ret;
