@@ -192,9 +192,9 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Distillers
 
             if ((src as IApplicationItem).IsFieldItem)
             {
-                // The root is computed but not used; both branches collect from src itself.
+                // A field item collects from its struct root, so consumers of sibling fields count.
                 ISource root = (ISource)(((IStructItem)(src as IApplicationItem)).RetrieveRoot());
-                pAddDrainObjects(oDrainObjects, oDrainItems, src);
+                pAddDrainObjects(oDrainObjects, oDrainItems, root);
             }
             else
             {
