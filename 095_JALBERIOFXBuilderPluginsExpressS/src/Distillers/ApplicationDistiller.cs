@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Linq;
 using JALBERIO.FXBuilder.Plugins.Express.Server.Manupulators;
 using JALBERIO.Common.Items;
 using JALBERIO.Common.Application;
@@ -62,7 +63,8 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Distillers
                     ICondition condition = oConditionContainer.Conditions[i];
                     // i*100/count stays below 100; the loop body never runs when count is 0, so
                     // there is no division by zero.
-                    m_ProgressHandler.HandleEvent("Evaluating Condition", i * 100 / count);
+                    if (m_ProgressHandler != null)
+                        m_ProgressHandler.HandleEvent("Evaluating Condition", i * 100 / count);
                     bool result = evaluator.EvaluateCondition(i);
                     if (result == false)
                     {
@@ -125,7 +127,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server.Distillers
             int i = 0;
             int childCount = oContainer.AppElements.Count;
 
-            foreach (IApplicationElement appEl in oContainer.AppElements)
+            foreach (IApplicationElement appEl in oContainer.AppElements.Cast<IApplicationElement>().ToList())
             {
                 i++;
                 if (m_ProgressHandler != null)
