@@ -47,15 +47,15 @@ namespace JALBERIO.FXBuilder.Express.Server.HwObjects
                     if (iCurrentChannelIndex < (channels.Count-1))
                     {
                         int iChildIndex = index + 1;
-                        // Every child gets the same next channel, e.g. master on position 2 puts
-                        // all children on position 3; each child then passes its own index to its
+                        // Each child gets the following channel, e.g. master on position 2 puts
+                        // the children on positions 3, 4, ...; each child then passes its own index to its
                         // own SetChannel.
-                        int iNextChannel = channels[iCurrentChannelIndex + 1].ChannelNumber;
+                        int iNextChannelIndex = iCurrentChannelIndex + 1;
                         foreach (DO oChild in m_ObjectContainer.DOs)
                         {
-                            if (oChild.m_wrappedObject == this.m_wrappedObject && oChild.IsChild)
+                            if (oChild.m_wrappedObject == this.m_wrappedObject && oChild.IsChild && iNextChannelIndex < channels.Count)
                             {
-                                oChild.SetChannel(iChildIndex++, iNextChannel);
+                                oChild.SetChannel(iChildIndex++, channels[iNextChannelIndex++].ChannelNumber);
                             }
 
                         }
