@@ -59,14 +59,14 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
             JALBERIOGridRow lastRow = null;
             foreach (DO oDO in targetObjects)
             {
-                // A DO with children becomes the parent for the next added row; any other DO
-                // resets the parent, so only rows right after a parent are nested.
+                // A DO with children becomes the parent for the rows that follow; a DO that is
+                // not a child resets the parent, so the children after a parent are nested.
                 JALBERIOGridRow currentRow = m_Grid.AddRow(lastRow, oDO);
                 if (oDO.HasChildren)
                 {
                     lastRow = currentRow;
                 }
-                else
+                else if (!oDO.IsChild)
                 {
                     lastRow = null;
                 }
