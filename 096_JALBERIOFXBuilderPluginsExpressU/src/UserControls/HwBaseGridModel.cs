@@ -384,8 +384,8 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.UserControls
                 });
 
                 // A stored setup that is no longer valid on the new channel is replaced by the
-                // first valid one and written back; this throws if validSetups is empty.
-                if (obj == null)
+                // first valid one and written back; with no valid setups the value stays empty.
+                if (obj == null && validSetups.Count > 0)
                 {
                     obj = validSetups[0];
                     oHwObj.SetSetup(oHwObj.MappedChannelIndex, ((IAnalogExternalDeviceType)obj).FwId);
