@@ -133,7 +133,10 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.Workflow
 		#region Implementation of IWorkflowProgressHandler
 		public void HandleEvent(string msg, int percent)
 		{
-			this.m_actionCommitting(this, new ProgressEventsArgs(percent, msg));
+			if (this.m_actionCommitting != null)
+			{
+				this.m_actionCommitting(this, new ProgressEventsArgs(percent, msg));
+			}
 		}
 		#endregion
 
