@@ -415,7 +415,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc
         #endregion
         #region private method
         /// <summary>
-        /// Only timeouts and retry count are read back; vendor, instance and APDU keys are written
+        /// Only timeouts, retry count and instance are read back; vendor and APDU keys are written
         /// by _storeData but never loaded.
         /// </summary>
         private bool _loadData(string filename)
@@ -423,8 +423,8 @@ namespace JALBERIO.BACnet.Driver.BacDoc
             bool ret = true;
             
             StringBuilder sb = new StringBuilder(255);
-            // Convert.ToInt32 throws FormatException, which is not an ApplicationException, so a
-            // bad value escapes this catch.
+            // Convert.ToInt32 throws FormatException for a non-numeric value, which these catches
+            // turn into the fallback value.
             try
             {
                 // The INI default here is 4 while the catch fallback is 2; the same kind of
@@ -432,7 +432,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc
                 SerializeFileIni.GetPrivateProfileString("General", kBACnetTseg, "4", sb, 255, filename);
                 _segmentTimeout = Convert.ToInt32(sb.ToString());
             }
-            catch (ApplicationException)
+            catch (FormatException)
             {
                 _segmentTimeout = 2;
             }
@@ -441,7 +441,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc
                 SerializeFileIni.GetPrivateProfileString("General", kBACnetTout, "15", sb, 255, filename);
                 _confirmRequestTimeout = Convert.ToInt32(sb.ToString());
             }
-            catch (ApplicationException)
+            catch (FormatException)
             {
                 _confirmRequestTimeout = 20;
             }
@@ -450,9 +450,17 @@ namespace JALBERIO.BACnet.Driver.BacDoc
                 SerializeFileIni.GetPrivateProfileString("General", kBACnetNretry, "3", sb, 255, filename);
                 _Nretry = Convert.ToInt32(sb.ToString());
             }
-            catch (ApplicationException)
+            catch (FormatException)
             {
                 _Nretry = 3;
+            }
+            try
+            {
+                SerializeFileIni.GetPrivateProfileString("General", kOurInstance, _ourInstance.ToString(), sb, 255, filename);
+                _ourInstance = Convert.ToInt32(sb.ToString());
+            }
+            catch (FormatException)
+            {
             }
             return ret;
         }
