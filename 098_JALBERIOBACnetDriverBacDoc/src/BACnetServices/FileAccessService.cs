@@ -43,11 +43,12 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
             try
             {
                 Object oData = (Object)pData;
-                // The native call may update the start position, but the new value is not copied
+                // The native call may update the start position; the new value is copied
                 // back to start.
                 uint   tmp   = (uint)start;
                 // Neither file call sets the busy flag, so Close does not wait for them.
                 ret = _driver.AtomicWriteFile((uint)deviceId, (uint)objInstance, ref tmp, count, ref oData);
+                start = (int)tmp;
             }
             catch (System.AccessViolationException e) { LogTracer.WriteException("AtomicWriteFile", e); }
             return     ret;
