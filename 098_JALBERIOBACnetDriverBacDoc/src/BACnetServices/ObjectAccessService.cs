@@ -310,7 +310,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                         }
                         else
                         {
-                            bResult = true;
+                            bResult = (completed == 0);
                         }
 
                     }
