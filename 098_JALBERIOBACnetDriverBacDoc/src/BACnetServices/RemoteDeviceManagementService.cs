@@ -15,7 +15,6 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
 
         private IBacDocDriver _driver;
         private WeakReference _weakRefDriver;
-        private bool _isConnected;
         private bool _elapsed;
         private string _serviceType = ServiceTypeEnum.RemoteDeviceManagement.ToString();
         private int _serviceTimeout = 1000;
@@ -398,9 +397,9 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
             {
                 _elapsed = false;
                 _timer.Start();
-                // _isConnected is never set to true in this class, so while it stays false the
-                // loop body does not run and only the first poll result counts.
-                while (_isConnected && completed > 0 && !_elapsed)
+                // IsConnected is the driver status set on every service, so the loop keeps polling
+                // until the result is final, the timer fires or the driver closes.
+                while (IsConnected && completed > 0 && !_elapsed)
                 {
                     System.Threading.Thread.Sleep(10);
                     if (_weakRefDriver.IsAlive)
