@@ -174,7 +174,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
                 else
                 {
                     // queue is full inform client
-                    _queueFullHandler(this);
+                    if (_queueFullHandler != null) _queueFullHandler(this);
                     bSema = false;
                     // bSema is cleared before throwing so a full queue does not leave it set.
                     throw new Exception("Queue is full!");
@@ -200,11 +200,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
                     _list.RemoveAt(0);
                     return req;
                 }
-                catch (ApplicationException)
+                catch (ArgumentOutOfRangeException)
                 {
                     // client requested an element, but queue was empty
                     // better inform him
-                    _queueEmptyHandler(this);
+                    if (_queueEmptyHandler != null) _queueEmptyHandler(this);
                     throw new Exception("Queue is empty!");
                 }
             }
