@@ -213,9 +213,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         status = Convert.ToInt32(((INameValueCouple<int, string>)((IEnumValue)value).ToState()).Value);
 
                         //Test Status: 7 = Test complete! Pass Transaction, 6 = Test complete! Fail Transaction, and 5 = Test complete! No Transaction.
-                        if (status == 7 || status == 6 || status == 5)        
-                            readingFinished = true;
-                        else
+                        if (!(status == 7 || status == 6 || status == 5))
                             readingFinished = false;
 
 
