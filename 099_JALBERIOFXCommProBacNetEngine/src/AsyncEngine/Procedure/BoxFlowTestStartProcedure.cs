@@ -135,13 +135,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                     bAllOk = false;
                     break;
                 }
-                // _writeVMATestParmas writes every marked device, not only the one passed, so each
-                // call repeats the whole set.
+                // _writeVMATestParmas writes only the device passed.
                 if (fxVmaDev.ToBeTested && !_writeVMATestParmas(fxVmaDev))
                 {
                     bAllOk = false;
-                    // A device is added once per failing call, so the same device can appear more
-                    // than once.
+                    // A device is added once when its own write fails.
                     _params.FxVmaDevsNotStarted.Add(fxVmaDev);
                 }
             }
@@ -156,7 +154,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 IController iCntrl;
                 IBoxFlowTestObject iCipObj;
                 IFxCustomNetworkItem cipItem;
-                foreach (IFxVMADeviceData fxVmaDev in _params.FxVmaDevs)
+                foreach (IFxVMADeviceData fxVmaDev in new[] { dev })
                 {
                     if (_worker.CancellationPending)
                     {
@@ -167,7 +165,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                     if (fxVmaDev.ToBeTested)
                     {
                         // Convert.ToByte throws on addresses above 255, which fails the write for
-                        // all devices.
+                        // this device.
                         byte bAddress = Convert.ToByte(fxVmaDev.Address);
                         iCntrl = _deviceProvider(fxVmaDev.Address);
                         iCipObj = fxVmaDev.IBoxFlowTestObjects[0];
