@@ -124,6 +124,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 						{
 							// Exceptions from the transfer are swallowed here, so the device is
 							// still reinitialized below.
+							resUpload = -1;
 							PrivateTransfertWrapper.SetSpecialTimeoutForDownloadProcedure(initialTimeout, initialNumberOfRetry);
 						}
 						finally
@@ -150,7 +151,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 						if (resUpload == 0)
 						{
 							resUpload = _completeDownload(_params.Controller);
-                            resUpload = _genericWait(5000, 5, _params.Controller, _isControllerOperational);
+                            if (resUpload == 0)
+                            {
+                                resUpload = _genericWait(5000, 5, _params.Controller, _isControllerOperational);
+                            }
                             res = resUpload == 0 ? true : false;
 						}
 
