@@ -81,6 +81,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                }
                catch (Exception)
                {
+                   erroCode = -1001;
                    // Restore the previous timeout/retry number
                    PrivateTransfertWrapper.SetSpecialTimeoutForDownloadProcedure(oldTimeout, oldNumberOfRetry);
                }
