@@ -202,6 +202,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
                     result = _readSingleObjectProperty(commproObj, deviceId);
                     
                     if (!result || _worker.CancellationPending) {
+                        result = false;
                         break;
                     } else {
                         if (reportProgressStep == progressCounter) {
