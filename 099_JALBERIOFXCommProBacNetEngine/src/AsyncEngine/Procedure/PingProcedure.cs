@@ -459,7 +459,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 {
                     //Because IPC2 and NS3 have router restrictions, is necessary sleep some time between sequence of 20 whoHas
                     //to avoid the saturate the router and interrupt the communication with all devices
-                    if (!bfirstHalfDone && index >= 20)
+                    if (index > 0 && index % 20 == 0)
                     {
                         bfirstHalfDone = true;
                         Thread.Sleep(pdp.SequentialWhoHasTimeOut);
