@@ -673,11 +673,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 {
                     int propertyId = prop.BACnetPropertyIdentifier;
 
-                    // For Fx properties on the single-read path this tests ReadOnInit rather than
-                    // ReadOnPoll, so the per-property and multi-read paths can choose different Fx
-                    // sets.
+                    // For Fx properties on the single-read path this tests ReadOnPoll, so the
+                    // per-property and multi-read paths choose the same Fx set.
                     if (!prop.CommissioningQualifiers.IsSupported ||
-                         !prop.CommissioningQualifiers.ReadOnInit)
+                         !prop.CommissioningQualifiers.ReadOnPoll)
                         continue;
 
                     if (prop.GenericQualifiers.IsFx)
