@@ -304,6 +304,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 count2 = count / 100;
             }
 
+            bool bAnyReadFailed = false;
             for (int iCnt = 0; iCnt < objects.Count(); iCnt++)
                 {
                     if (_worker.CancellationPending == true)
@@ -374,7 +375,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                     }
                             }
 
-                            result = resReadPS == 0 ? true : false;
+                            if (resReadPS != 0)
+                            {
+                                bAnyReadFailed = true;
+                            }
+                            result = !bAnyReadFailed;
                             switch (resReadPS)
                             {
                                 case 0:
