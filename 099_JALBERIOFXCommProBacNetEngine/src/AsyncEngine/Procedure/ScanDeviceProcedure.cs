@@ -306,7 +306,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 IPropertyData data = new PropertyData(devobjid, (int)BACnetUtility.eBACnetPropertyIdentifier.kOBJIDProperty);
 
 
-                if (!mac_list.Contains(mac))
+                if (!_IsIdentified(mac, pars.NetworkParams.NetworkNumber))
                 {
                     DirectAddressParameter directAdd = new DirectAddressParameter(pars.DirectAddressPars);
 
