@@ -74,7 +74,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 				JALBERIO.Utilities.DesignByContract.Check.Invariant(controller != null);
 
 				// The main table is always uploaded first, from file instance 1; its result is
-				// overwritten if the diagnostic upload runs.
+				// combined with the diagnostic upload result if that upload runs.
 				returnValue = this._beginProcedure(System.Convert.ToInt32(FILE_INSTANCE_P2P_TABLE), controller, Parameters);
 
 				// Pause between the two uploads so the controller can settle before the next
@@ -85,7 +85,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 				if (e.Argument is P2PDiagnosticParams)
 				{
 					Parameters = Parameters as P2PDiagnosticParams;
-					returnValue = this._beginProcedure(System.Convert.ToInt32(FILE_INSTANCE_P2P_DIAGNOSTIC_TABLE), controller, Parameters);
+					returnValue = this._beginProcedure(System.Convert.ToInt32(FILE_INSTANCE_P2P_DIAGNOSTIC_TABLE), controller, Parameters) && returnValue;
 				}
 			}
 			// Returns false and leaves Cancel true when nothing was attempted.
@@ -133,6 +133,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 					return false;
 				}
 				_updateProgressBar(50, ProcedureProgressState.eUploading);
+				returnValue = true;
 				//2)Send continue seq upload request
 				errorCode = this._performUpload(fileInstance,controller, p2pObjId, pars);
 				// A failed transfer still falls through to the end request so that the sequence on
@@ -152,10 +153,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 					returnValue = false;
 				}
 
-				// Progress is reported as OK and true is returned even when the transfer or the
-				// end step failed; the caller can tell only from pars.ErrorCode.
-				_updateProgressBar(30, ProcedureProgressState.eUploadOK);
-				returnValue = true;
+				// Progress is reported as OK and true is returned only when the transfer and the
+				// end step succeeded; on failure pars.ErrorCode holds the error.
+				if (returnValue)
+				{
+					_updateProgressBar(30, ProcedureProgressState.eUploadOK);
+				}
 			}
 			else
 			{
