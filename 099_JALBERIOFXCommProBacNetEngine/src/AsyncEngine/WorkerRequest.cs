@@ -112,9 +112,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine
 		public Boolean Equals(WorkerRequest Request)
 		{
 			Boolean returnValue = false;
-			// Passes a RequestKey to Equals on this request, which resolves to object reference
-			// equality, so this never matches a key.
-			if (this.Equals(Request.Key) && this.Priority == Request.Priority)
+			// Compares the key of this request with the key of the other request.
+			if (this.Key.Equals(Request.Key) && this.Priority == Request.Priority)
 			{
 				returnValue = true;
 			}
