@@ -46,6 +46,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
                 throw new ArgumentOutOfRangeException("No buffer set");
             }
 
+            if (_currentPos >= _polledDevicesList.Count)
+            {
+                _currentPos = 0;
+            }
+
             if (_currentPos < _polledDevicesList.Count)
             {
                 dev = _polledDevicesList[_currentPos];
