@@ -340,6 +340,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
         {
             bool returnValue = true;
             SerializeOperationStatus opStatus = SerializeOperationStatus.eSuccess;
+            bool requestSent = false;
 
             //Every object load into the new session will be append to the delevice list 
             List<IController> devList = new List<IController>();
@@ -407,6 +408,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
                             // The load goes to the worker asynchronously. Its outcome arrives in
                             // _worker_ResultEvent, not in this method's return value.
                             _sendLoadSessionRequest(devList, devsInfo);
+                            requestSent = true;
                             break;
                             
                     }
@@ -415,14 +417,26 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
                         SerializeSessionEvent(this, new SerializeEventArgs(SerializeMode.eLoad,
                                        opStatus));
                         _restorePreviousParameters();
+                        _pollingManager.StartPolling();
+                        _operationProgressCallBack = null;
                         break;
                     }
                 } while (!(xmlReader.Name == XML_EL_UI_TXT || xmlReader.EOF));
+
+                if (!requestSent && opStatus != SerializeOperationStatus.eError)
+                {
+                    SerializeSessionEvent(this, new SerializeEventArgs(SerializeMode.eLoad,
+                                   opStatus));
+                    _pollingManager.StartPolling();
+                    _operationProgressCallBack = null;
+                }
 
             }
             catch (Exception)
             {
                 returnValue = false;
+                _restorePreviousParameters();
+                _pollingManager.StartPolling();
                 SerializeSessionEvent(this, new SerializeEventArgs(SerializeMode.eLoad,
                                SerializeOperationStatus.eOperationFailed));
                 SerializeSessionEvent(this, new SerializeEventArgs(SerializeMode.eLoad,
@@ -893,10 +907,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
                     if (obj is IFxCustomPoint)
                     {
                         customPoint = ((IFxCustomPoint)obj);
-                        // Each CustomPoint child becomes one custom item on this point. The Read
-                        // after it moves past the empty element so the next ReadToDescendant can
-                        // find a sibling.
-                        while (xmlReader.ReadToDescendant(XML_EL_CUSTOM_POINT_TXT))
+                        // Each CustomPoint child becomes one custom item on this point. The first
+                        // is found as a descendant, the following ones as siblings.
+                        if (xmlReader.ReadToDescendant(XML_EL_CUSTOM_POINT_TXT))
+                        do
                         {
                             customItemRef = new byte[3];
                             // The saved reference is hex text, so it is parsed in base 16 and cut
@@ -909,8 +923,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
 
                             customPoint.FxCustomItems().Add(new ObjectModel.Objects.FxCustomItem(customItemRef, customPoint));
                             
-                            xmlReader.Read();
-                        }
+                        } while (xmlReader.ReadToNextSibling(XML_EL_CUSTOM_POINT_TXT));
                     }
 
                     if (watched)
