@@ -208,6 +208,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
             {
                 LogTracer.WriteMessage("_deviceTimer_Elapsed no controllers");
                 _devicesTimer.Stop();
+                _devicePollingRunning = false;
              
                 _polledDevicesList.Clear();
 
@@ -234,6 +235,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
         public void AddObject(ICommProObject obj)
         {
             _objectsTimer.Stop();
+            lock (this)
             {
                 string key = obj.UniqueIdentifier();
                 if (!_polledObjectsMap.ContainsKey(key))
@@ -251,6 +253,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
         public void AddObjects(List<ICommProObject> list)
         {
             _objectsTimer.Stop();
+            lock (this)
             {
                 foreach (ICommProObject obj in list)
                 {
@@ -276,6 +279,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
         public void RemoveObject(ICommProObject obj)
         {
             _objectsTimer.Stop();
+            lock (this)
             {
                 string key = obj.UniqueIdentifier();
 
@@ -300,6 +304,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
         public void RemoveAllObjects()
         {
             _objectsTimer.Stop();
+            lock (this)
             {
                 _polledObjectsMap.Clear();
 
@@ -466,9 +471,9 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
                                     obj.Counter++;
                                 }
 
-                                // Keeps the counter in range 1..100, e.g. when the polling rate is
-                                // larger than 100 or is raised while an object is waiting.
-                                if (obj.Counter > 100)
+                                // Keeps the counter in range 1..100, or up to the polling rate
+                                // when that is larger than 100.
+                                if (obj.Counter > 100 && obj.Counter > obj.PollingRate)
                                 {
                                     obj.Counter = 1;
                                 }
@@ -544,23 +549,26 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
         /// </summary>
         private void _removePolledObjectByController(IController controller)
         {
-            List<String> _key2RemoveList = new List<string>();
-            foreach (ICommProObject obj in _polledObjectsMap.Values)
+            lock (this)
             {
-                if (obj.Owner.DeviceId == controller.DeviceId)
+                List<String> _key2RemoveList = new List<string>();
+                foreach (ICommProObject obj in _polledObjectsMap.Values)
                 {
-                    _key2RemoveList.Add(obj.UniqueIdentifier());
+                    if (obj.Owner.DeviceId == controller.DeviceId)
+                    {
+                        _key2RemoveList.Add(obj.UniqueIdentifier());
+                    }
                 }
-            }
 
-            //Remove\Abort
-            foreach (string key in _key2RemoveList)
-            {
-                if (_polledObjectsMap.ContainsKey(key))
+                //Remove\Abort
+                foreach (string key in _key2RemoveList)
                 {
-                    _polledObjectsMap.Remove(key);
-                    _abortCurrentWorkerProcedure(key.GetHashCode());
-                    _worker.RemoveRequestByHash(key.GetHashCode());
+                    if (_polledObjectsMap.ContainsKey(key))
+                    {
+                        _polledObjectsMap.Remove(key);
+                        _abortCurrentWorkerProcedure(key.GetHashCode());
+                        _worker.RemoveRequestByHash(key.GetHashCode());
+                    }
                 }
             }
         }
