@@ -412,10 +412,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.FxVMA
                 _isTestCompleted = true;
                 //Abort
             }
-
-            // This line runs after either catch, so the handler is also removed when the thread is
-            // aborted. ThreadAbortException is rethrown at the end of its catch block.
-            _completeTestProc.ProgressMessageEvent -= new VMAPMessageHandler(_completeTestProc_ProgressMessageEvent);
+            finally
+            {
+                // This runs on every exit, so the handler is also removed when the thread is
+                // aborted, even though ThreadAbortException is rethrown at the end of its catch block.
+                _completeTestProc.ProgressMessageEvent -= new VMAPMessageHandler(_completeTestProc_ProgressMessageEvent);
+            }
 
         }
 
