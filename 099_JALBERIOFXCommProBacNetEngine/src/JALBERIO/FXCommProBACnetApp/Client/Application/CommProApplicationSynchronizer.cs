@@ -261,9 +261,10 @@ namespace JALBERIO.FXCommProBACnetApp.Client.Application
                         if (((JALBERIO.Common.Items.INetworkItem)source).ItemCategory == JALBERIO.Common.Items.eItemCategory.eOport)
                         {
                             JALBERIO.Common.Items.INetworkItem nitem = source as JALBERIO.Common.Items.INetworkItem;
-                            // The linked output port receives the same value, which may be null if
-                            // decoding failed.
-                            nitem.Value = newValue;
+                            // The linked output port receives the same value, and keeps its own
+                            // value if decoding failed.
+                            if (null != newValue)
+                                nitem.Value = newValue;
                         }
                     }
                 }
