@@ -263,7 +263,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Object {
         }
 
         void _worker_ResultEvent(object sender, WorkerEventArgs wea) {
-            // Results that are not OK raise no event at all.
+            // Read results that are not OK raise no event at all.
             if (wea.Status == ProcedureStatus.Completed) {
                 if (wea.ProcedureType == ProcedureType.ReadExplore
                     || wea.ProcedureType == ProcedureType.ReadExploreLight) {
@@ -302,9 +302,20 @@ namespace JALBERIO.FXCommProBacNet.Engine.Object {
                         }
                     }
                     if (UpdateObjectEvent != null) {
-                        // The event carries the current selected object, which may differ from the
-                        // written object if the selection changed while the write was in flight.
-                        UpdateObjectEvent(this, new ObjectPropertyEventArgs(_currentSelectedObject, paramz.PropertyId, paramz.WriteResult(), paramz.ValueAfterWrite, ObjectOperation.eObjectPropertyUpdated, status));
+                        // The event carries the written object, which may differ from the current
+                        // selected object if the selection changed while the write was in flight.
+                        UpdateObjectEvent(this, new ObjectPropertyEventArgs(paramz.Object, paramz.PropertyId, paramz.WriteResult(), paramz.ValueAfterWrite, ObjectOperation.eObjectPropertyUpdated, status));
+                    }
+                }
+            } else if (wea.ProcedureType == ProcedureType.WriteProperty) {
+                WritePropertyProcedureParams paramz = wea.ProcedureParam as WritePropertyProcedureParams;
+                if (paramz != null) {
+                    BACnetProperty commProperty = CommProUtility.FindBACnetPropertyById(paramz.PropertyId, paramz.Object.Properties);
+                    if (commProperty != null && !paramz.Relinquish) {
+                        commProperty.CommissioningQualifiers.IsOverride = false;
+                    }
+                    if (UpdateObjectEvent != null) {
+                        UpdateObjectEvent(this, new ObjectPropertyEventArgs(paramz.Object, paramz.PropertyId, paramz.WriteResult(), paramz.ValueAfterWrite, ObjectOperation.eObjectPropertyUpdated, OperationStatus.eError));
                     }
                 }
             }
