@@ -57,10 +57,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.ObjectModel.Objects
 
         public String UniqueIdentifier()
         {
-            // Owner must be set before this is called. The MAC and identifier are joined with no
-            // separator, so MAC 1 with id 23 and MAC 12 with id 3 both give "123".
+            // Owner must be set before this is called. The MAC and identifier are joined with a
+            // separator, so MAC 1 with id 23 and MAC 12 with id 3 give different results.
             int mac = _controllerOwner.MacAddress;
-            return ( mac.ToString() + _owner.BACnetObjectIdentifier().ToString());
+            return ( mac.ToString() + ":" + _owner.BACnetObjectIdentifier().ToString());
         }
 
         public String Name()
