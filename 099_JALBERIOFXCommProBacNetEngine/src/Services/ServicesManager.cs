@@ -241,6 +241,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
                 ret = ret && _performeDownloadApplication(c as Controller, appFilePath);
             }
 
+            if (0 == _enqueedRequest)
+            {
+                _pollingManager.StartPolling();
+            }
+
             return ret;
         }
 
@@ -277,6 +282,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
                 }
             }
 
+            if (0 == _enqueedRequest)
+            {
+                _pollingManager.StartPolling();
+            }
+
             // The callback is registered only when every controller was enqueued. On partial
             // failure, queued requests run without progress reporting.
             if (ret)
@@ -308,6 +318,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
                 Check.Require(c is IFxController);
 
                 ret = ret && _performeDownloadApplication(c as Controller, appFilePath);
+            }
+
+            if (0 == _enqueedRequest)
+            {
+                _pollingManager.StartPolling();
             }
 
             if (ret)
@@ -566,6 +581,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
             bool ret = false;
 
             Controller controller = c as Controller;
+            if (null == controller)
+            {
+                return ret;
+            }
 
             _currentRequest = controller.CreateExploreDeviceProfileRequest(0);
             ExploreProfileProcedureParams p = _currentRequest.ProcedureParameters as ExploreProfileProcedureParams;
@@ -615,7 +634,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
         public bool DownloadFirmware(List<IController> controllers, string appFilePath, OperationServiceProgressCallBack pCallBack)
         {
             // ret reflects only the last online controller. If none is online, nothing is enqueued
-            // and false is returned after polling was stopped.
+            // and false is returned with polling started again.
             bool ret = false;
             _enqueedRequest = 0;
 
@@ -651,6 +670,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
                     ret = _enqueueRequest(_currentRequest);
                 } //End if
             } //End foreach
+
+            if (0 == _enqueedRequest)
+            {
+                _pollingManager.StartPolling();
+            }
 
             if (ret)
             {
