@@ -273,9 +273,8 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
 
                 if (r != null && binding != null)
                 {
-                    // r.Binding is compared without a null check, so every ObjectBindingRow
-                    // reached here is expected to carry a binding whenever binding is not null.
-                    if (r.Binding.Equals(binding))
+                    // Rows still waiting for a server object carry no binding and are skipped.
+                    if (r.Binding != null && r.Binding.Equals(binding))
                     {
                         r.DefaultCellStyle.BackColor = Color.LightGray;
                     }
@@ -403,6 +402,11 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
                 {
                     // For a type that has no predefined category, _GetCategory returns null.
                     objCategory = _GetCategory(objInfo);
+                    if (objCategory == null)
+                    {
+                        objCategory = new TreeNode(objInfo.Type.ToString(), index, index);
+                        objCategory.Name = objInfo.Type.ToString();
+                    }
                     deviceNode.Nodes.Add(objCategory);
                 }
 
@@ -695,6 +699,10 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
                                                 _selectedRow.Binding = newBinding;
                                                 _selectedRow.ServerObject = frmObj.ServerObject;
                                                 _bindingGrid.ClearSelection();
+                                            }
+                                            else if (_selectedRow.Binding != null)
+                                            {
+                                                _serviceManager.P2PManager.AddBinding(_selectedRow.Binding);
                                             }
                                         }
                                     }
