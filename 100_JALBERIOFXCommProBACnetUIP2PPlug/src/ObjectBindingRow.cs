@@ -97,7 +97,11 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin {
         public IP2PObjectInfo ServerObject {
             set {
                 _serverObject = value;
-                CheckValidity(_binding);
+                if (_binding != null) {
+                    CheckValidity(_binding);
+                } else if (_serverObject != null) {
+                    _CheckObjects(_clientObject, _serverObject);
+                }
                 _UpdateServerObject();
             }
             get {
@@ -277,6 +281,18 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin {
                 }
             } else {
                 _serverObjCell.Value = String.Empty;
+            }
+        }
+
+        private void _CheckObjects(IP2PObjectInfo client, IP2PObjectInfo server) {
+            bool isValid = true;
+            isValid &= Validator.CheckTypes(client, server);
+            isValid &= Validator.CheckUnits(client, server);
+            isValid &= Validator.CheckNumberOfStates(client, server);
+            if (isValid) {
+                _Validate();
+            } else {
+                _Invalidate();
             }
         }
 
