@@ -109,10 +109,16 @@ namespace JALBERIO.FXCommProBacNet.UI.PluginLoader
         /// </summary>
         public void Close()
         {
-            // Only clears the loop flag. The plugin thread may still be pumping when _Unload runs
-            // here, and it runs _Unload again after its loop ends.
+            // Clears the loop flag. A running plugin thread unloads after its loop ends, so it is
+            // awaited here; otherwise the unload runs here.
             this._Synch();
-            this._Unload();
+            Thread pluginThread = this._pluginThread;
+            if (pluginThread != null && pluginThread == Thread.CurrentThread)
+                return;
+            if (pluginThread != null && pluginThread.IsAlive)
+                pluginThread.Join();
+            else
+                this._Unload();
         }
 
         void _Load(object args)
@@ -142,13 +148,20 @@ namespace JALBERIO.FXCommProBacNet.UI.PluginLoader
 
             try
             {
-                // A null from the loader is cast without error, so an unusable plugin first fails
-                // at the event wiring below.
+                // A null from the loader is cast without error, so it is checked below.
                 this._plugin = (IPlugin)loaderAssembly.CreateInstance(pluginAPath, IPLUGIN, pArgs.Arguments);
             }
             catch(Exception e)
             {
                 throw new InvalidPlugInInizializationException("Failed load plugin assembly", e);
+            }
+
+            if (this._plugin == null)
+            {
+                this._fireUnloadEvent();
+                pArgs.AutoResetEvent.Set();
+                this._Unload();
+                return;
             }
             
             #region thread-synch events mapping
