@@ -20,12 +20,13 @@ namespace JALBERIO.FXCommProN2.Client
 
             try
             {
-                // The bound is inclusive, so the loop also tries one value past the defined names.
-                for (int i = 0; i <= System.Enum.GetNames(typeof(eBaudRate)).Length; i++)
+                // The loop tries one value per defined name.
+                for (int i = 0; i < System.Enum.GetNames(typeof(eBaudRate)).Length; i++)
                 {
                     // Assumes the names carry a 9-character prefix before the number. A shorter
-                    // name makes Substring throw, which is rethrown as InvalidCastException.
-                    if (((eBaudRate)i).ToString().Substring(9).Equals(intBaudRate.ToString()))
+                    // name is skipped.
+                    string name = ((eBaudRate)i).ToString();
+                    if (name.Length >= 9 && name.Substring(9).Equals(intBaudRate.ToString()))
                     {
                         commProBaudRate = (eBaudRate)i;
                         break;
