@@ -90,6 +90,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.DirectModeCommands
             //
             // Upload FW records
             _downloadFWRecords(fwCode);
+            success = true;
             // With checksum read enabled, record 0xFDFB is requested from the device after all
             // code records have been sent.
             if (_withChecksumRead)
