@@ -56,6 +56,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.DirectModeCommands
 
             Thread.Sleep(100);
 
+            success = true;
             return success;
         }
     }
