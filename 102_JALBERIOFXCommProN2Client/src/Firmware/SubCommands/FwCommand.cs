@@ -68,8 +68,8 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands
             
             // The test uses the first hex digit with no leading zeros. Example: 0x1234 gives "1"
             // and returns true, while 0x0345 gives "3" and returns false. A first digit from A to
-            // F makes Convert.ToInt32 throw FormatException.
-            if (Convert.ToInt32(customerIdHex.Substring(0,1)) <= 2)
+            // F is read as 10 to 15 and returns false.
+            if (Convert.ToInt32(customerIdHex.Substring(0,1), 16) <= 2)
             {
                 returnedValue = true;
             }
