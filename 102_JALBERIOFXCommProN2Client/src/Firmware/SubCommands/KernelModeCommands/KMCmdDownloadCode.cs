@@ -155,9 +155,9 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.KernelModeCommands
             int iValidChunk = 0;
             for (iChunk = 0; iChunk <= noOfChunks - 1; iChunk++)
             {
-                // The final chunk is flagged even when skipped, so then no sent record carries the
+                // The last valid chunk is flagged, so the final sent record carries the
                 // last flag.
-                if (iChunk == noOfChunks - 1)
+                if (!FwRecordList[iChunk].invalidChunk && iValidChunk == validChuncks - 1)
                     lastChunk = true;
 
                 offsetAddress = chunkLength * iChunk;
