@@ -137,7 +137,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.SeqFwDwnldCommands
                             chunk[k] = (byte)0xFF;
                     }
 
-                    invalid = Array.TrueForAll(chunk, delegate(byte by) { return by == (byte)0xFF; });
+                    invalid = (i < (totalOfChunks - 1)) && Array.TrueForAll(chunk, delegate(byte by) { return by == (byte)0xFF; });
 
                     sFwRecord record = new sFwRecord(chunk, j, invalid);
                     fwRecords.Add(record);
