@@ -149,9 +149,9 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.SeqFwDwnldCommands
 
                 for (int chunkIdx = 0; chunkIdx <= lastUpDwnChunk - 1; chunkIdx++)
                 {
-                    // The last-record flag is tied to the last chunk index. If that chunk is all
-                    // 0xFF it is skipped, and no record goes out with the flag set.
-                    if (chunkIdx == lastUpDwnChunk - 1)
+                    // The last-record flag is tied to the last chunk that is actually sent, so
+                    // trailing all-0xFF chunks that are skipped do not carry it.
+                    if (chunksToBeSent == downloadedCount - 1)
                     {
                         isLastRecord = true;
                     }
