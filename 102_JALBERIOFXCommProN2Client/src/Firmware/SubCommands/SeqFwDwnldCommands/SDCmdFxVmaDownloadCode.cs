@@ -169,9 +169,9 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.SeqFwDwnldCommands
                 int uiChunksSent = 0;
                 for (i = 0; i <= totalOfChunks - 1; ++i)
                 {
-                    // The last chunk index is flagged as final, but if that chunk is all 0xFF it
-                    // is skipped, so no sent chunk carries the flag.
-                    if (i == (totalOfChunks - 1))
+                    // The last chunk that is actually sent is flagged as final, even when
+                    // trailing all-0xFF chunks are skipped.
+                    if (!fwRecords[i].invalidChunk && (uiChunksSent == (totalChunksSent - 1)))
                         finalChunk = true;
                     else
                         finalChunk = false;
