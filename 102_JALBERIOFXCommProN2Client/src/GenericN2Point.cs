@@ -713,7 +713,7 @@ namespace JALBERIO.FXCommProN2.Client
         else
         {
           string sVal = (((oea as OperationStatusAndValueEventArgs).OperationValue).ToString());
-          if (this._item.Type is INumericType) //Enumerated or Discrete
+          if (this._item != null && this._item.Type is INumericType && _type is INumericType) //Enumerated or Discrete
             val = (_type as INumericType).CreateValue(sVal, _measureSystem);
           else
             val = _type.CreateValue(sVal);
