@@ -847,7 +847,7 @@ namespace JALBERIO.FXCommProN2.Client
             }
             else
             {
-                isExplored = false;
+                return false;
             }
             //Update device name
             _deviceProfile.DeviceName = _name;
@@ -871,7 +871,7 @@ namespace JALBERIO.FXCommProN2.Client
             }
             else
             {
-                isExplored = false;
+                return false;
             }
 
             //Update device name
