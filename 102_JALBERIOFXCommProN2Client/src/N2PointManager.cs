@@ -123,6 +123,10 @@ namespace JALBERIO.FXCommProN2.Client
                     {
                         request = (p as CommProN2Point).CreatePointPollingRequest(Priority);
                     }
+                    else
+                    {
+                        request = (p as PRNPoint).CreatePointPollingRequest(Priority);
+                    }
 
                     _worker.Enqueue(request);
                 }
