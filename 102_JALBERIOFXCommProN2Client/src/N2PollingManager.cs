@@ -178,6 +178,7 @@ namespace JALBERIO.FXCommProN2.Client
 				// StartDevicesPolling must be called again after a new list is set.
 				_devicesTimer.Stop();
 				_polledDevicesList.Clear();
+				_devicePollingRunning = false;
 			}
 		}
 
@@ -242,6 +243,8 @@ namespace JALBERIO.FXCommProN2.Client
 		{
 			bool serverIsOnline = false;
 			_pointListLocked = true;
+			try
+			{
 
 			foreach (JALBERIO.FXCommProN2.Server.Interfaces.IN2NetworkInterface networkInterface in _server.NetworkInterfaces)
 			{
@@ -281,7 +284,7 @@ namespace JALBERIO.FXCommProN2.Client
 								}
 								// Caps the counter so a point whose owner stays offline does not
 								// grow it without bound.
-								if (genericPoint.Counter > 100)
+								if (genericPoint.Counter > 100 && genericPoint.Counter > genericPoint.PollingRate)
 								{
 									genericPoint.Counter = 1;
 								}
@@ -303,9 +306,13 @@ namespace JALBERIO.FXCommProN2.Client
 			{
 				_pointsTimer.Stop();
 				_polledPointsList.Clear();
+				_pointPollingRunning = false;
 			}
-
-			_pointListLocked = false;
+			}
+			finally
+			{
+				_pointListLocked = false;
+			}
 
 		}
 
