@@ -57,8 +57,8 @@ namespace JALBERIO.FXCommProN2.Client
                         line = sr.ReadLine();
 
                         // A blank line ends the block. If the file ends inside the block, line is
-                        // null and Trim throws.
-                        if (line.Trim().Length == 0)
+                        // null and the block ends there too.
+                        if (line == null || line.Trim().Length == 0)
                         {
                             header = false;
                             break;
