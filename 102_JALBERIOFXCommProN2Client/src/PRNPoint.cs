@@ -103,9 +103,9 @@ namespace JALBERIO.FXCommProN2.Client
             if (line.Length >= UomColumnPosition)
             {
                 // The unit runs from the Units column to 3 characters before the Key column. For
-                // example, Units at 60 and Key at 70 gives 7 characters from 60. Substring throws
-                // if the row ends before that point.
-                _uomLabel = line.Substring(UomColumnPosition, (KeyColumnPosition - UomColumnPosition) - 3).Trim();
+                // example, Units at 60 and Key at 70 gives 7 characters from 60. A row that ends
+                // before that point gives the characters up to its end.
+                _uomLabel = line.Substring(UomColumnPosition, Math.Min((KeyColumnPosition - UomColumnPosition) - 3, line.Length - UomColumnPosition)).Trim();
             }
 
             if (_uomLabel == "C" || _uomLabel == "F")
