@@ -139,7 +139,8 @@ namespace JALBERIO.FXCommProN2.Client
                 else
                 {
                     //Innesto l'evento QueueFullEvent
-                    this._queueFullHandler(this);
+                    if (this._queueFullHandler != null)
+                        this._queueFullHandler(this);
                     this.bSema = false;
 					throw new WorkerException("Queue is full!");
                 }
@@ -162,9 +163,10 @@ namespace JALBERIO.FXCommProN2.Client
                     this._list.RemoveAt(0); //Lo tolgo dalla lista / coda
                     return req; //Ritorno l'elemento prelevato
                 }
-                catch (ApplicationException)
+                catch (ArgumentOutOfRangeException)
                 {
-                    this._queueEmptyHandler(this); //Innesco l'evento QueueEmptyEvent
+                    if (this._queueEmptyHandler != null)
+                        this._queueEmptyHandler(this); //Innesco l'evento QueueEmptyEvent
 					throw new WorkerException("Queue is empty!");
                 }
             }
@@ -212,6 +214,7 @@ namespace JALBERIO.FXCommProN2.Client
             // Scanning in priority order: the first UpdateIDs or FirmwareDownload starts the cut.
             // That UpdateIDs request is kept, but that FirmwareDownload is removed, and every
             // request after it is removed too.
+            lock (this)
             foreach (WorkerRequest req in _list)
             {
                 if ((trovato == false) && (req.ProcedureType == ProcedureType.UpdateIDs))
@@ -248,6 +251,7 @@ namespace JALBERIO.FXCommProN2.Client
         {
             List<WorkerRequest> ListToRemove = new List<WorkerRequest>();
             // Every request whose Priority equals prio is removed, not just the first.
+            lock (this)
             foreach (WorkerRequest req in _list)
             {
                 if (req.Priority == prio)
