@@ -259,8 +259,8 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                             if (e.IS_NackCode)
                             {
                                 // NACK code 21 means the device wants a fresh BeginDownload,
-                                // retried within the inter-block timeout. The failed block is not
-                                // resent, and the loop moves on to the next one.
+                                // retried within the inter-block timeout. The failed block is then
+                                // resent.
                                 if (e.ErrorCode == ((byte)21))
                                 {
                                     // start a new BeginDownload
@@ -286,6 +286,9 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                                     // other NACK
                                     return eDownloadingResult.DeviceHasNacked;
                                 }
+                                // resend the failed block
+                                i--;
+                                continue;
                             }
                             else
                             {
