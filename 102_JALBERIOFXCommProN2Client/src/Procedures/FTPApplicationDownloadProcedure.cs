@@ -85,7 +85,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                     /* BEGIN DOWNLOADING PROCEDURE */
                     byte[] tmpbyteStream = FTPAppDownloadParams.ApplicationByteStream;
                     ApplicationID = Utils.GetApplicationID(ref tmpbyteStream);
-                    byte[] FilesArea = CreateFilesArea(ApplicationID, FTPAppDownloadParams.StreamsToDownload);
+                    byte[] FilesArea = CreateFilesArea(ApplicationID, FTPAppDownloadParams.StreamsToDownload) ?? new byte[0];
 
                     // The packed files area is checked against the family's size limit before
                     // anything is sent.
@@ -112,9 +112,9 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
 
                         if (Result == eDownloadingResult.DownloadOperationOK)
                         {
-                            // An empty StreamsToDownload makes CreateFilesArea return null, so
-                            // reaching this point needs at least one stream. Any area it returns
-                            // is non-empty.
+                            // An empty StreamsToDownload makes CreateFilesArea return null, which
+                            // is taken here as an empty area and reported as NotHandledError. Any
+                            // area it does return is non-empty.
                             if (FilesArea.Length > 0x00)
                             {
                                 _CurrentFileType = eFTPFileType.ZippedArea;
