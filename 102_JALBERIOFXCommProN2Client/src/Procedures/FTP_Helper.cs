@@ -83,8 +83,8 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
         };
 
         /// <summary>
-        /// Cleared by the Force methods to break out of wait loops and the record loop; nothing
-        /// shown sets it back to true after that.
+        /// Cleared by the Force methods to break out of wait loops and the record loop; set back to
+        /// true when a download starts.
         /// </summary>
         private bool _bOperationRunning = true;
 
@@ -128,6 +128,8 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
         /// </summary>
         public eDownloadingResult Download(eFTPFileType FileType, byte[] ByteStream, Server.Interfaces.IN2NetworkDevice Device, bool SendDeviceToInitAfterDownload)
         {
+            _bOperationRunning = true;
+            _bProtectionTimeElapsed = false;
             try
             {
                 if (null != ByteStream && ByteStream.Length > 0)
@@ -429,6 +431,13 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
             catch
             {
                 throw new N2Exception(false);
+            }
+            finally
+            {
+                if (_ProtectionTimer != null)
+                {
+                    KillProtectionTimer();
+                }
             }
             return false;
         
