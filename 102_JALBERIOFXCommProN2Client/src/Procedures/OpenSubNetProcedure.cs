@@ -31,12 +31,12 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
         private const byte MASK_DEVICE_ATTACHED = 0x80;
         private const byte SHIFT_DEVICE_ATTACHED = 7;
         /// <summary>
-        /// Shifting the masked byte right by 3 gives the connection type; 0x1B keeps bits 4, 3, 1
-        /// and 0, so after the shift only bits 4 and 3 contribute.
+        /// Shifting the masked byte right by 3 gives the connection type; 0x78 keeps bits 6 to 3,
+        /// which all contribute after the shift.
         /// </summary>
-        private const byte MASK_CONN_TYPE = 0x1B;
+        private const byte MASK_CONN_TYPE = 0x78;
         private const byte SHIFT_CONN_TYPE = 3;
-        private const byte MASK_DEVICE_TYPE = 0x03;
+        private const byte MASK_DEVICE_TYPE = 0x07;
         private const byte SHIFT_DEVICE_TYPE = 0;
 
 
