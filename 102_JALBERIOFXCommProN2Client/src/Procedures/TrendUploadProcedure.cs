@@ -185,6 +185,11 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                                         }
                                     }
                                 }
+                                else
+                                {
+                                    TransferResult = eUploadingResult.UploadInfoFailed;
+                                    break;	// Stop the trendupload process 
+                                }
                             }
                             #endregion
 
@@ -208,6 +213,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                     }
                     catch
                     {
+                        TransferResult = eUploadingResult.NotHandledError;
                         TrendFile.Close();
                     }
                 }
