@@ -406,7 +406,11 @@ namespace JALBERIO.FXCommProN2.Client.Session {
 
             // The cursor moves from the Devices element to its first child. Each pass then reads
             // one device element and ends with MoveToNext.
-            nodes.Current.MoveToFirstChild();
+            if (!nodes.Current.MoveToFirstChild())
+            {
+                if (this.LoadDevices != null) this.LoadDevices(this, new SessMgrLoadDevicesEventArgs(new ReadOnlyCollection<IN2Device>(n2Devices)));
+                return;
+            }
 
             do
             {
