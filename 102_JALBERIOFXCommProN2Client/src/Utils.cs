@@ -707,7 +707,7 @@ namespace JALBERIO.FXCommProN2.Client
                 Chars += (Char)(ByteArray[StartPosition]);
                 MaxLen--;
                 StartPosition++;
-            } while ((ByteArray[StartPosition] != 0) && (MaxLen != 0));
+            } while ((MaxLen != 0) && (ByteArray[StartPosition] != 0));
             return Chars;
         }
         //*********************************************************
