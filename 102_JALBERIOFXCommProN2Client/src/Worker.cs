@@ -270,8 +270,8 @@ namespace JALBERIO.FXCommProN2.Client
 
         private void _bWorker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
-            // When the procedure throws, e.Error is set and no ResultEvent is raised. Only the
-            // busy flag is cleared, so subscribers see no outcome for that request.
+            // When the procedure throws, e.Error is set and ResultEvent reports an Unsuccess
+            // result carrying the error message.
             if (e.Error == null)
             {
                 if (e.Cancelled)
@@ -320,6 +320,20 @@ namespace JALBERIO.FXCommProN2.Client
                         this.ResultEvent(this, wea);
                     }
                 }
+            }
+            else
+            {
+                WorkerEventArgs wea;
+                if (_currentRequest.ProcedureType != ProcedureType.GenericCustomPlugInType)
+                {
+                    wea = new WorkerEventArgs(_currentRequest.ProcedureType, ProcedureStatus.Completed, ProcedureResult.Unsuccess, e.Error.Message);
+                }
+                else
+                {
+                    wea = new WorkerEventArgs(_currentRequest.ProcedureType, ProcedureStatus.Completed, ProcedureResult.Unsuccess, _currentRequest.ProcedureParameters, e.Error.Message);
+                }
+                _waitingForNetworkResponse = false;
+                this.ResultEvent(this, wea);
             }
             // Must run on every path, including the error path, or the timer will never start
             // another request.
