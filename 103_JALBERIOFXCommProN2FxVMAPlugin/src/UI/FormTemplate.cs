@@ -41,6 +41,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.UI
 			InitializeComponent();
 
 			_wizardManager = p;
+			_initializeControls();
 			// Starts as eCancel so that a page closed without pressing Back or Next reports
 			// Cancel.
 			_wizardPageResult = PageResult.eCancel;
