@@ -63,7 +63,7 @@ namespace JALBERIO.FxCommProN2.FxVMAPlugin.UI
         private void _dataGridViewNetwork_CellContentClick(object sender, DataGridViewCellEventArgs e)
         {
             int counter = 0;
-            if (e.ColumnIndex == 0)
+            if (e.ColumnIndex == 0 && e.RowIndex >= 0)
             {
                 // CellContentClick fires before the clicked checkbox commits its new value, so the
                 // stored value is negated to get the state the user just chose.
