@@ -353,16 +353,17 @@ namespace JALBERIO.FXCommProN2.Server
                             out bLastRecord);
 
         		    // device is expected to return 1 or 2 bytes
-			        if ((ret == 0) && ((value.Length == 1) || (value.Length == 2)))
+			        if ((ret == 0) && (_fwVersionStream != null) && ((value.Length == 1) || (value.Length == 2)))
 			        {
 				        // The 2-byte main version gets one or two build-number bytes appended,
 				        // giving 3 or 4 bytes. FwVersion still reads only the first two.
-				        byte[] newFwVersion = new byte[_fwVersionStream.Length + value.Length];
+				        int mainLength = Math.Min(_fwVersionStream.Length, (int)FW_VERSION_MSG_LEN);
+				        byte[] newFwVersion = new byte[mainLength + value.Length];
 
 				        //copy original (truncated) fw version first
-				        System.Array.Copy(_fwVersionStream, newFwVersion, _fwVersionStream.Length);
+				        System.Array.Copy(_fwVersionStream, newFwVersion, mainLength);
 				        // append the minor version bytes
-				        System.Array.Copy(value, 0, newFwVersion, _fwVersionStream.Length, value.Length);
+				        System.Array.Copy(value, 0, newFwVersion, mainLength, value.Length);
 
 				        // the stream now contains the minor version as well
 				        _fwVersionStream = newFwVersion;
