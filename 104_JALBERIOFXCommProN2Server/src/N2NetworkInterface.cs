@@ -406,6 +406,7 @@ namespace JALBERIO.FXCommProN2.Server
         }
         public void Dispose()
         {
+            Close();
         }
 
         private void invalidateContainedObject()
