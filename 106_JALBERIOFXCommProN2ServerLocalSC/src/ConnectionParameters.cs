@@ -18,7 +18,7 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 			string[] parthToken;
 			foreach (string partToken in connectionString.Split(';'))
 			{
-				parthToken = partToken.Split('=');
+				parthToken = partToken.Split(new char[] { '=' }, 2);
 				switch (parthToken[0].ToLower())
 				{
 					case (""):
