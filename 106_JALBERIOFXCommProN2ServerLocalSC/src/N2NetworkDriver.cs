@@ -82,11 +82,15 @@ public class N2NetworkDriver: IN2NetworkDriver, IDisposable
 	public int OpenInterface(int index, int baudRate, out int interfaceHandle)
 	{
 		int rc = 0;		
-		// Every call rebuilds all links at the given baud rate with default timeout and retries,
-		// but opens only the one at index. Links created by an earlier call are replaced, not
-		// disposed.
+		// Every call rebuilds all links that are not open at the given baud rate with default
+		// timeout and retries, but opens only the one at index. Closed links created by an
+		// earlier call are disposed and replaced; open links are kept.
 		for (int i = 0; i < comLinks.Length; i++)
 		{
+			if (comLinks[i] != null && ((N2SerialLink)comLinks[i]).IsOpen)
+				continue;
+			if (comLinks[i] != null)
+				((IDisposable)comLinks[i]).Dispose();
 			comLinks[i] = new N2SerialLink(portNames[i], baudRate);
 			comLinks[i].ReadTimeout = MIN_MESSAGE_TIMEOUT;
 			comLinks[i].nRetries = DEFAULT_RETRIES_VALUE;
@@ -122,7 +126,7 @@ public class N2NetworkDriver: IN2NetworkDriver, IDisposable
 			foreach (IN2DataLink link in comLinks)
 			{
                 N2SerialLink p = (N2SerialLink)link;
-				if (p.IsOpen)
+				if (p != null && p.IsOpen)
 				{
 					ret = p.PhysicalMedium;
 				}
