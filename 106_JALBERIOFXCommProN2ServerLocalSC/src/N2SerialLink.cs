@@ -419,8 +419,10 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 				}
 				else
 				{
-					// On any failure carrier monitoring is removed, so a later carrier drop raises
-					// no event for a half-made connection.
+					// On any failure after a dial the modem is hung up and carrier monitoring is
+					// removed, so a later carrier drop raises no event for a half-made connection.
+					if (bSignalMonitoringEnabled)
+						hangUp();
 					disableSignalMonitoring();
 				}
 				return errorCode;
@@ -746,7 +748,8 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 			}
 			else
 			{
-				throw new NotImplementedException();
+				if (rxBuffer != null)
+					captureRxChars();
 			}
 		}
 		/// <summary>
@@ -835,8 +838,10 @@ namespace JALBERIO.FXCommProN2.Server.LocalSCI
 			}
 			while (nRetries > 0 && !ok);
 			ReadTimeout = oldTimeOut;
-			// Returns 0 even when every reply had the wrong length, since the last read itself
-			// succeeded.
+			// Returns an error when every reply had the wrong length, even if the last read
+			// itself succeeded.
+			if (!ok && retCode == 0)
+				retCode = -1;
 			return retCode;
 		}
 		private int escapeN2GWMode()
