@@ -215,7 +215,7 @@ namespace JALBERIO.FXCommProN2.UI
                         if (_bOneDeviceSelected == true &&
                             _DeviceList[0].NetworkStatus == NetworkStatus.Online &&
                             _DeviceList[0] is IFxDevice &&
-                            (_DeviceList[0] as IFxMasterDevice).IsPassThroughEnabled == false)
+                            (!(_DeviceList[0] is IFxMasterDevice) || (_DeviceList[0] as IFxMasterDevice).IsPassThroughEnabled == false))
                         {
                             // When the device reports an error, its run mode cannot be relied on,
                             // so both Start and Stop are offered together.
