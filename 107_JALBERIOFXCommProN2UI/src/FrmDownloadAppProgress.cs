@@ -973,7 +973,8 @@ namespace JALBERIO.FXCommProN2.UI
                 _rowDeviceCrossTable = new List<int>();
                 _changeSelectedRowsSelectionBackColor(SystemColors.Window);
                 foreach (IN2Device dev in _devices)
-                    _dataGridRowSetProgress(dev, eProgressState.Waiting, 0);
+                    if (_getRowIndexByDeviceAddress(dev.N2Address) > -1)
+                        _dataGridRowSetProgress(dev, eProgressState.Waiting, 0);
                 dgDeviceList.Refresh();
 
                 foreach (DataGridViewRow row in dgDeviceList.Rows)
@@ -1030,7 +1031,8 @@ namespace JALBERIO.FXCommProN2.UI
 
                 foreach (IN2Device device in _devices)
                 {
-                    _dataGridRowSetProgress(device, eProgressState.NoState, 0);
+                    if (_getRowIndexByDeviceAddress(device.N2Address) > -1)
+                        _dataGridRowSetProgress(device, eProgressState.NoState, 0);
                 }
 
                 MessageBox.Show(errMsg, "", MessageBoxButtons.OK, MessageBoxIcon.Error);
@@ -1118,7 +1120,8 @@ namespace JALBERIO.FXCommProN2.UI
 
                 foreach (IN2Device device in _devices)
                 {
-                    _dataGridRowSetProgress(device, eProgressState.NoState, 0);
+                    if (_getRowIndexByDeviceAddress(device.N2Address) > -1)
+                        _dataGridRowSetProgress(device, eProgressState.NoState, 0);
                 }
 
                 MessageBox.Show(errMsg, "", MessageBoxButtons.OK, MessageBoxIcon.Error);
@@ -1139,9 +1142,9 @@ namespace JALBERIO.FXCommProN2.UI
             FileInfo[] fi;
             foreach (IN2Device device in _devices)
             {
-                // Devices that were not online have no entry, so fi comes back null and
-                // _canDownloadFile throws on it.
-                _filesToDownload.TryGetValue(device.N2Address, out fi);
+                // Devices that were not online have no entry and take no part in the download.
+                if (!_filesToDownload.TryGetValue(device.N2Address, out fi))
+                    continue;
                 result = _canDownloadFile(fi);
                 if ((result && req == eStartRequirement.atLeastOneCompatible) ||
                     (!result && req == eStartRequirement.wholeCompatibility))
