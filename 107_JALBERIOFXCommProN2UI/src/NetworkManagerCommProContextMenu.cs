@@ -254,8 +254,8 @@ namespace JALBERIO.FXCommProN2.UI
 
 
         /// <summary>
-        /// Checks only the first item's ImageIndex; if it is -1, every item calls SetIndexes,
-        /// otherwise none do.
+        /// Each item whose ImageIndex is -1 calls SetIndexes; items that already have an index
+        /// are left as they are.
         /// </summary>
         private void RecalculateIndexes()
         {
@@ -265,7 +265,7 @@ namespace JALBERIO.FXCommProN2.UI
                 // here.
                 foreach (DeviceListViewItem item in _ReferencedListView.Items)
                 {
-                    if (_ReferencedListView.Items[0].ImageIndex == -1)
+                    if (item.ImageIndex == -1)
                     {
                         item.SetIndexes();
                     }
