@@ -699,8 +699,9 @@ namespace JALBERIO.FXCommProN2.UI
 
 			_dev   = null;
 			_point = null;
-			// Unlike ClearDetails, this removes the rows too, but the mode flag stays unchanged. A
-			// later point refresh in point mode then skips recreating rows.
+			// Unlike ClearDetails, this removes the rows too and resets the mode flag, so a
+			// later point refresh recreates its rows.
+			_ListViewDataType = eLvDetailsType.None;
 			_lvDetailsView.Items.Clear();
 			_lvDetailsView.PerformLayout();	
 		}
