@@ -702,10 +702,9 @@ namespace JALBERIO.FXCommProN2.UI
                             _tvCustomPoints.SelectedNode = CurrentNode;
                             if (_ctxMenuEnabled && CurrentNode is N2TreeNodeItem) //The root node is just a string not a TreeNodeItem
                             {
-                                // This waits until the selection thread started in BeforeSelect is
-                                // no longer unstarted or running, so _SelPoints holds the clicked
-                                // point before the custom point menu is built from it.
-                                while (t.ThreadState == System.Threading.ThreadState.Unstarted || t.ThreadState == System.Threading.ThreadState.Running)
+                                // BeforeSelect updates _SelPoints on the UI thread, so it already
+                                // holds the clicked point before the custom point menu is built.
+                                while (t != null && (t.ThreadState == System.Threading.ThreadState.Unstarted || t.ThreadState == System.Threading.ThreadState.Running))
                                 {
                                     System.Console.WriteLine("wait...");
                                 }
@@ -739,10 +738,8 @@ namespace JALBERIO.FXCommProN2.UI
         {
                 _currentNode = e.Node;
                 // BeforeSelect sets _currentNode first and then passes the node about to be
-                // selected to a new thread, so FirePollingEvent can compare the two.
-                t = new Thread(FirePollingEvent);
-                t.Priority = ThreadPriority.Highest;
-                t.Start(e.Node);
+                // selected to FirePollingEvent on the UI thread, so it can compare the two.
+                FirePollingEvent(e.Node);
         }
 
         private void FirePollingEvent(object obj)
