@@ -791,6 +791,10 @@ namespace JALBERIO.FXCommProN2.UI
             else
             {
                 _selDevs.Clear();
+                if (sender == _dgvDeviceView)
+                {
+                    _selPoints.Clear();
+                }
                 foreach (DeviceWatchTemplateDataRow row in _dgvDeviceView.SelectedRows)
                 {
                     _selDevs.Add((IN2Device)row.Device);
@@ -819,11 +823,11 @@ namespace JALBERIO.FXCommProN2.UI
             }
             else
             {
-                // On multi-row selection, watch-view points are added to the selection list
-                // without clearing it, so the list can keep points that are no longer selected
-                // until a cell click or a key handler clears it.
+                // On multi-row selection, the selection list is rebuilt from the watch-view
+                // rows that are currently selected.
                 if (sender == _dgvWatchView)
                 {
+                    _selPoints.Clear();
                     for (int i = 0; i < _dgvWatchView.SelectedRows.Count; i++)
                     {
                         WatchedPointDataRow row = (WatchedPointDataRow)_dgvWatchView.SelectedRows[i];
