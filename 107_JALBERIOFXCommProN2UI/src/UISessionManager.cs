@@ -338,7 +338,7 @@ namespace JALBERIO.FXCommProN2.UI
                 bytesArr = new Byte[stream.Length];
                 stream.Read(bytesArr, 0, bytesArr.Length);
 
-                xmlWriter.WriteRaw(Encoding.Default.GetString(bytesArr));
+                xmlWriter.WriteRaw(Encoding.UTF8.GetString(bytesArr));
 
                 xmlWriter.WriteEndElement();
             }
@@ -435,7 +435,7 @@ namespace JALBERIO.FXCommProN2.UI
                 _uiWatchManager.SelectTab(Convert.ToInt32(iter.Current.GetAttribute(_SESSION_WATCH_VIEW_SELECTED_TAB, "")));
 
 
-                layoutStream = new MemoryStream(Encoding.Default.GetBytes(iter.Current.SelectSingleNode(_SESSION_WATCH_TEMPLATE).OuterXml));
+                layoutStream = new MemoryStream(Encoding.UTF8.GetBytes(iter.Current.SelectSingleNode(_SESSION_WATCH_TEMPLATE).OuterXml));
 
                 _uiWatchManager.UIWatchTemplateMngr.DeserializeWatchTemplate(layoutStream);    
             }

@@ -185,9 +185,8 @@ namespace JALBERIO.FXCommProN2.UI
                 attTemplName.Value = _tabWatchView.Tabs[TAB_CUSTOM_TEMPLATE_INDX].Text;
                 docMain.DocumentElement.Attributes.Append(attTemplName);
 
-                // Encoding.Default is the machine's ANSI code page, so the reader must decode with
-                // the same code page; characters outside it are lost.
-                stream = new MemoryStream(Encoding.Default.GetBytes(docMain.OuterXml));
+                // UTF-8 is what the reader assumes for a document without an encoding declaration.
+                stream = new MemoryStream(Encoding.UTF8.GetBytes(docMain.OuterXml));
             }
             catch (Exception e)
             {
