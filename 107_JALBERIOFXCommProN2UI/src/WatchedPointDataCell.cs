@@ -84,6 +84,11 @@ namespace JALBERIO.FXCommProN2.UI
 
         void point_NetworkStatusChangedEvent(object sender)
         {
+            if (this.DataGridView != null && this.DataGridView.InvokeRequired)
+            {
+                this.DataGridView.Invoke(new UpdateCellCallBack(this.Invalidate));
+                return;
+            }
             this.Invalidate();
             
         }
@@ -118,7 +123,7 @@ namespace JALBERIO.FXCommProN2.UI
         /// </summary>
         void _updateCell()
         {
-            if (this.DataGridView != null)
+            if (this.DataGridView != null && _point != null)
             {
                 if (this.DataGridView.InvokeRequired)
                 {
@@ -178,7 +183,7 @@ namespace JALBERIO.FXCommProN2.UI
         /// </summary>
         void _updateColor()
         {
-            if (!Point.IsValueValid)
+            if (_point == null || !_point.IsValueValid)
             { 
                 this.Style.ForeColor = Color.Red;
             }
