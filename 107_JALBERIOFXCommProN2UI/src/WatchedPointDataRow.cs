@@ -88,6 +88,12 @@ namespace JALBERIO.FXCommProN2.UI
 
         void _point_NetworkStatusChangedEvent(object sender)
         {
+            DataGridView grid = this.DataGridView;
+            if (grid != null && grid.InvokeRequired)
+            {
+                grid.Invoke(new UpdateRowCallBack(this.Invalidate));
+                return;
+            }
             this.Invalidate();
          
         }
