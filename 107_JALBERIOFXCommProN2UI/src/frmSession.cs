@@ -321,6 +321,11 @@ namespace JALBERIO.FXCommProN2.UI
         /// <param name="txtColor"></param>
         private void _writeReport(String operation, String text, Color txtColor)
         {
+            if (this.lstvReport.InvokeRequired)
+            {
+                this.Invoke((MethodInvoker)delegate { this._writeReport(operation, text, txtColor); });
+                return;
+            }
             ListViewItem lstvItem = null;
             lstvItem = new ListViewItem(operation);
             this.lstvReport.Items.Add(lstvItem);
