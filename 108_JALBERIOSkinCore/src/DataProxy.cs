@@ -234,7 +234,9 @@ namespace JALBERIO.Skin.Core
             // stale until the reference is written or cleared.
             if (this.Mode == ProxyMode.Cache && mTable.ContainsKey(reference))
 			{
-				return (mTable[reference] as ProxyItem).Value;
+				object cachedValue = (mTable[reference] as ProxyItem).Value;
+				mException = cachedValue as Exception;
+				return cachedValue;
 			}
             if (mMode == ProxyMode.TransparentSingleRead && mExpiringCache.Contains(reference))
 			{
