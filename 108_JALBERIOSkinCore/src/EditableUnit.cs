@@ -689,7 +689,7 @@ namespace JALBERIO.Skin.Core
             }
 
             // It's string.
-            if (source.PropertyType.BaseType == typeof(string))
+            if (source.PropertyType == typeof(string))
             {
                 return value;
             }
@@ -1105,9 +1105,9 @@ namespace JALBERIO.Skin.Core
             if (sourceType == typeof(string))
             {
                 string val = (string)value;
-                // For strings, Min and Max bound the length. A string property without units, or a
-                // null value, throws here.
-                valid = val.Length >= unit.Min && val.Length <= unit.Max;
+                // For strings, Min and Max bound the length. A string property without units throws
+                // here, and a null value is invalid.
+                valid = val != null && val.Length >= unit.Min && val.Length <= unit.Max;
 
                 // Gets first valid item.
                 if (!valid) { if (getValid) validValue = new string('-', (int)unit.Min); }
@@ -1142,9 +1142,9 @@ namespace JALBERIO.Skin.Core
                             // Clamping compares the rounded value, so the replacement is exactly
                             // Min or Max.
                             if (preFormat < unit.Min)
-                                validValue = (float)unit.Min;
+                                validValue = Convert.ChangeType(unit.Min, sourceType, CultureInfo.InvariantCulture);
                             if (preFormat > unit.Max)
-                                validValue = (float)unit.Max;
+                                validValue = Convert.ChangeType(unit.Max, sourceType, CultureInfo.InvariantCulture);
                         }
                     }
 
