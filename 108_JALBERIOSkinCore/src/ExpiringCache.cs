@@ -90,14 +90,17 @@ namespace JALBERIO.Skin.Core
 		{
 			if( mSemaphore.WaitOne( WAIT_TIME, false ) )
 			{
-				try
+				lock( mItems )
 				{
-					mSemaphore.Reset();
-					mItems.Remove( id );
-				}
-				finally
-				{
-					mSemaphore.Set();
+					try
+					{
+						mSemaphore.Reset();
+						mItems.Remove( id );
+					}
+					finally
+					{
+						mSemaphore.Set();
+					}
 				}
 			}
 			else
@@ -113,14 +116,17 @@ namespace JALBERIO.Skin.Core
 			Stop();
 			if( mSemaphore.WaitOne( WAIT_TIME, false ) )
 			{
-				try
+				lock( mItems )
 				{
-					mSemaphore.Reset();
-					mItems.Clear();
-				}
-				finally
-				{
-					mSemaphore.Set();
+					try
+					{
+						mSemaphore.Reset();
+						mItems.Clear();
+					}
+					finally
+					{
+						mSemaphore.Set();
+					}
 				}
 			}
 			else
