@@ -301,6 +301,18 @@ namespace JALBERIO.Skin.Core
             // reload the tabs ..
             foreach (Tab tab in Tabs)
             {
+                if (tab is SchedulerTab)
+                {
+                    SchedulerTab schedulerTab = (SchedulerTab)tab;
+                    foreach (Tab subtab in schedulerTab.Tabs)
+                    {
+                        if (subtab.EditableUnit != null)
+                        {
+                            subtab.EditableUnit.Reload();
+                        }
+                    }
+                }
+
                 if (tab.EditableUnit != null)
                 {
                     tab.EditableUnit.Reload();
