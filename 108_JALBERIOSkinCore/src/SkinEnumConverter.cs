@@ -18,7 +18,7 @@ namespace JALBERIO.Skin.Core
         /// </summary>
         public override object ConvertFrom(ITypeDescriptorContext context, System.Globalization.CultureInfo culture, object value)
         {
-            string name = GetEnumName(context.PropertyDescriptor.PropertyType, value.ToString());
+            string name = GetEnumName(context != null ? context.PropertyDescriptor.PropertyType : EnumType, value.ToString());
             return base.ConvertFrom(context, culture, name);
         }
 
