@@ -131,7 +131,12 @@ namespace JALBERIO.Skin.Core.UI.Controls
 		{
 			// The gradient spans the whole client area and Angle is measured clockwise from the x
 			// axis, so the default 90 runs StartColor at the top to EndColor at the bottom. An
-			// empty client area (zero width or height) makes this constructor throw.
+			// empty client area (zero width or height) gets no gradient, since the brush needs an area.
+			if (ClientRectangle.Width <= 0 || ClientRectangle.Height <= 0)
+			{
+				base.OnPaint(e);
+				return;
+			}
 			LinearGradientBrush gradientBrush = new LinearGradientBrush(ClientRectangle, this.StartColor, this.EndColor, this.Angle, false);
 
 			// The gradient is filled before base.OnPaint so the label's text and image are drawn
