@@ -47,6 +47,10 @@ namespace JALBERIO.Skin.Core.UI.Controls
 
         protected override void Dispose(bool disposing)
         {
+            if (disposing)
+            {
+                DisposeInternal();
+            }
             if (disposing && components != null)
             {
                 components.Dispose();
