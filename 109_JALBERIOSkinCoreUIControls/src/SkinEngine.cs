@@ -340,6 +340,7 @@ namespace JALBERIO.Skin.Core.UI.Controls
 
 				this.mSkin = value;
 				this.Init();
+				mHasStarted = true;
 			}
 		}
 		/// <summary>
