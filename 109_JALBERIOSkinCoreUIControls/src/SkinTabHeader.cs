@@ -145,10 +145,10 @@ namespace JALBERIO.Skin.Core.UI.Controls
                     lblText.Anchor = AnchorStyles.Top | AnchorStyles.Bottom |
                         AnchorStyles.Left | AnchorStyles.Right;
                     picHeader.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Right;
-                    // The picture starts where the label ends and stops one pixel short of the
-                    // edge: label 314 in 502 gives x 314, width 187.
-                    picHeader.Location = new Point(lblText.Width, 1);
-                    picHeader.Width = Width - picHeader.Left - 1;
+                    // The picture keeps its width and stops one pixel short of the edge, and the
+                    // label ends where it starts: picture 188 in 502 gives x 313, label 312.
+                    picHeader.Location = new Point(Width - picHeader.Width - 1, 1);
+                    lblText.Width = picHeader.Left - 1;
                 }
                 else // Left
                 {
