@@ -72,6 +72,16 @@ namespace JALBERIO.UI.Controls
         }
 
         /// <summary>
+        /// Dispose of our items when disposed through a base reference.
+        /// </summary>
+        /// <param name="disposing"></param>
+        protected override void Dispose(bool disposing)
+        {
+            this._Dispose(disposing);
+            base.Dispose(disposing);
+        }
+
+        /// <summary>
         /// Cast each object in our Items collection to an
         /// IDisposable type and call its Dispose method.
         /// </summary>
