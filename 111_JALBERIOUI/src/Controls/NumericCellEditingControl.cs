@@ -74,6 +74,14 @@ namespace JALBERIO.UI.Controls
 			return;
 		}
 
+		protected override void OnTextChanged(EventArgs e)
+		{
+			base.OnTextChanged(e);
+			this.editingControlValueChanged = true;
+			if (this.editingControlDataGridView != null)
+				this.editingControlDataGridView.NotifyCurrentCellDirty(true);
+		}
+
 		protected override void OnKeyPress(KeyPressEventArgs e)
 		{
 			base.OnKeyPress(e);
@@ -141,6 +149,8 @@ namespace JALBERIO.UI.Controls
 		{
 			TypeCode valTypeCode = System.Type.GetTypeCode(_valueType);
 			bool isValidValue = false;
+			if (_maximumValue == null || _minimumValue == null)
+				return false;
 			try
 			{
 				switch (valTypeCode)
