@@ -120,6 +120,16 @@ namespace JALBERIO.UI.DataGridViewCells
             }
         }
 
+        public override object Clone()
+        {
+            DataGridViewAdvancedCheckBoxCell cell = (DataGridViewAdvancedCheckBoxCell)base.Clone();
+            cell._valueType = _valueType;
+            cell._editingType = _editingType;
+            cell._MaxValue = _MaxValue;
+            cell._MinValue = _MinValue;
+            return cell;
+        }
+
         public override Type ValueType
         {
             get
