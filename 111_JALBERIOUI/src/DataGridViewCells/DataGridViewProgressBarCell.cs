@@ -80,10 +80,12 @@ namespace JALBERIO.UI.DataGridViewCells
 				// The bar is drawn in two half-height fills with reversed gradients, so it looks
 				// shaded toward the middle.
 				graphics.FillRectangle(oBarGradient, (int)fbarPosLeft, (int)(fbarPosTop + fbarheight / 2), (int)fbarValue, (int)(fbarheight / 2));
+				oBarGradient.Dispose();
 
 				//< second half
 				Brush oBarGradient1 = new System.Drawing.Drawing2D.LinearGradientBrush(new Rectangle((int)fbarPosLeft, (int)fbarPosTop, cellBounds.Width, (int)fbarheight), oColor, _BarColor, System.Drawing.Drawing2D.LinearGradientMode.Vertical);
 				graphics.FillRectangle(oBarGradient1, (int)fbarPosLeft, (int)fbarPosTop, (int)fbarValue, (int)(fbarheight / 2));
+				oBarGradient1.Dispose();
 
 				//<< Draw graduations
 				Pen oWhitePen = new Pen(oBrush);
@@ -103,9 +105,12 @@ namespace JALBERIO.UI.DataGridViewCells
 					nBarGraduationPos = nBarGraduationPos + nGraduationSpace + 2;
 				}
 				while (nBarGraduationPos < nBarMaxPos);
+				oWhitePen.Dispose();
+				oBrush.Dispose();
 
 				//<< draw value
-				Font oFont = new Font(new FontFamily("Microsoft Sans Serif"), (float)7, new FontStyle(), GraphicsUnit.Point, (byte)0);
+				FontFamily oFontFamily = new FontFamily("Microsoft Sans Serif");
+				Font oFont = new Font(oFontFamily, (float)7, new FontStyle(), GraphicsUnit.Point, (byte)0);
 
 				string strValue = " " + ((int)value).ToString() + "% ";
 
@@ -123,15 +128,24 @@ namespace JALBERIO.UI.DataGridViewCells
 
 				Brush oBrown = new SolidBrush(_TextColor);
 				graphics.DrawString(strValue, oFont, oBrown, fPosLeft, fPostop);
+				oBrown.Dispose();
+				oBackGroundColorBrush.Dispose();
+				oFont.Dispose();
+				oFontFamily.Dispose();
 			}
 			else if (value is string && _StringColor != SystemColors.WindowText)
 			{
 				Brush oStringColorBrush = new SolidBrush(SystemColors.Window);
 				graphics.FillRectangle(oStringColorBrush, cellBounds.X, cellBounds.Y, cellBounds.Width - 1, cellBounds.Height - 1);
 
-				Font oFont = new Font(new FontFamily("Microsoft Sans Serif"), (float)8, new FontStyle(), GraphicsUnit.Point, (byte)0);
+				FontFamily oFontFamily = new FontFamily("Microsoft Sans Serif");
+				Font oFont = new Font(oFontFamily, (float)8, new FontStyle(), GraphicsUnit.Point, (byte)0);
 				Brush oStringBrush = new SolidBrush(_StringColor);
 				graphics.DrawString((string)value, oFont, oStringBrush, cellBounds.X + 1, cellBounds.Y + 4);
+				oStringBrush.Dispose();
+				oStringColorBrush.Dispose();
+				oFont.Dispose();
+				oFontFamily.Dispose();
 			}
 			this.DataGridView.ResumeLayout();
 		}
