@@ -461,7 +461,7 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
 
             if (oLastRow != null)
             {
-                if (oLastRow.HasChildren) n_iIndex = this.pGetRowIndex(oLastRow);
+                if (oLastRow.HasChildren) n_iIndex = Math.Max(n_iIndex, this.pGetRowIndex(oLastRow));
             }
 
             return n_iIndex;
@@ -671,6 +671,9 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
                 //Hook text box control for trap keypress events.
                 tb.KeyPress -= new KeyPressEventHandler(TextBoxEditingControl_KeyPress);
                 tb.KeyPress += new KeyPressEventHandler(TextBoxEditingControl_KeyPress);
+                // A validated editor that takes the focus again is watched again.
+                tb.GotFocus -= new EventHandler(TextBoxEditingControl_GotFocus);
+                tb.GotFocus += new EventHandler(TextBoxEditingControl_GotFocus);
 
             }
             else if (e.Control is DataGridViewComboBoxEditingControl)
@@ -693,10 +696,9 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
 
             DataGridViewComboBoxEditingControl cb = (DataGridViewComboBoxEditingControl)sender;
 
-            // SelectedCell and SelectedRow are set only on mouse down. They are null if the edit
-            // started without a mouse click.
-            JALBERIOGridCellComboEventArgs v_oEventArgs = new JALBERIOGridCellComboEventArgs(SelectedCell.ColumnIndex,
-                SelectedCell.RowIndex, SelectedRow, cb.SelectedItem, cb);
+            // The cell being edited is the current cell of the grid, however the edit started.
+            JALBERIOGridCellComboEventArgs v_oEventArgs = new JALBERIOGridCellComboEventArgs(DataGrid.CurrentCell.ColumnIndex,
+                DataGrid.CurrentCell.RowIndex, DataGrid.Rows[DataGrid.CurrentCell.RowIndex] as JALBERIOGridRow, cb.SelectedItem, cb);
 
             if (OnCellPreValidating != null)
             {
@@ -717,12 +719,17 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
             }
         }
 
+        private void TextBoxEditingControl_GotFocus(object sender, EventArgs e)
+        {
+            this.pEnableTimer(true);
+        }
+
         private void TextBoxEditingControl_KeyPress(object sender, KeyPressEventArgs e)
         {
             if (OnCellKeyPress != null)
             {
-                JALBERIOGridCellEventArgs v_oEventArgs = new JALBERIOGridCellEventArgs(SelectedCell.ColumnIndex, SelectedCell.RowIndex,
-                        SelectedRow, e.KeyChar);
+                JALBERIOGridCellEventArgs v_oEventArgs = new JALBERIOGridCellEventArgs(DataGrid.CurrentCell.ColumnIndex, DataGrid.CurrentCell.RowIndex,
+                        DataGrid.Rows[DataGrid.CurrentCell.RowIndex] as JALBERIOGridRow, e.KeyChar);
                 OnCellKeyPress(this, v_oEventArgs);
                 // A cancelled event suppresses the key, so it never reaches the text box.
                 e.Handled = v_oEventArgs.Cancel;
@@ -889,8 +896,8 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
             if ((this.DataGrid.EditingControl is DataGridViewTextBoxEditingControl) &&
                 (!this.DataGrid.EditingControl.Focused))
             {
-                JALBERIOGridCellEventArgs v_oEventArgs = new JALBERIOGridCellEventArgs(SelectedCell.ColumnIndex, SelectedCell.RowIndex,
-                        SelectedRow, this.DataGrid.EditingControl.Text);
+                JALBERIOGridCellEventArgs v_oEventArgs = new JALBERIOGridCellEventArgs(DataGrid.CurrentCell.ColumnIndex, DataGrid.CurrentCell.RowIndex,
+                        DataGrid.Rows[DataGrid.CurrentCell.RowIndex] as JALBERIOGridRow, this.DataGrid.EditingControl.Text);
                 
                 if (this.OnCellValidating != null)
                 {
@@ -903,10 +910,15 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
                     if(this.DataGrid.EditingControl != null)
                         this.DataGrid.EditingControl.Focus();
                 }
+                else
+                {
+                    return;
+                }
             }
 
-            // The timer is only re-armed here. Through pEnableTimer, that has an effect only while
-            // ValidateOnLostFocus is true.
+            // The timer is re-armed while the editor keeps the focus or a rejected value gets it
+            // back; after an accepted value it waits for the editor's focus. Through pEnableTimer,
+            // that has an effect only while ValidateOnLostFocus is true.
             this.pEnableTimer(true);
         }
 
