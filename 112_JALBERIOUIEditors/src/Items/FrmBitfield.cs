@@ -167,6 +167,7 @@ namespace JALBERIO.UI.Editors.Items
    lblLSB.Location = last;
 
    int h = this.Size.Height;
+   this.MaximumSize = System.Drawing.Size.Empty;
    // The width repeats the left margin x on the right of the LSB label. The height is kept.
    this.Size = new System.Drawing.Size(last.X + lblLSB.Size.Width + x, h);
   }
@@ -344,7 +345,10 @@ namespace JALBERIO.UI.Editors.Items
 
    // An empty box counts as zero, so clearing it unchecks every bit.
    if (txtHex.Text != "") 
-    value = System.Convert.ToUInt32(txtHex.Text, 16);
+   {
+    if (!uint.TryParse(txtHex.Text, System.Globalization.NumberStyles.HexNumber, null, out value))
+     return;
+   }
    else
     value = 0x00;
   
