@@ -30,6 +30,7 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 		private string[] ResStatus = new string[]{"Holiday","Alternate"};
 		private int[] ResValue = new int[]{1,2};
 		private ComponentGo.Calendars.Appointment _selectedApp;
+		private ComponentGo.Calendars.Appointment _selectedSource;
 		internal SchedEventCollection WeekEvents;
 		private JALBERIO.Common.Types.IStructValue DefSchedVal;
 		private System.Drawing.Point clickPoint = new Point();
@@ -250,7 +251,7 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 								// one year later, so the calendar shows every date over the next
 								// twelve months starting with the current month.
 								if (iBeginMonth <= DateTime.Today.Month)
-									_addEvent(startyear+1, iBeginMonth, iBeginDay, endyear+1, iEndMonth, iEndDay, Val);
+									_addEvent(startyear+1, iBeginMonth, iBeginDay, (iBeginMonth > iEndMonth) ? endyear+2 : endyear+1, iEndMonth, iEndDay, Val);
 								// A begin month after the end month means the range wraps over New
 								// Year, e.g. Nov 1 to Jan 6 becomes Nov 1 of this year to Jan 6 of
 								// the next.
@@ -918,11 +919,12 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 
 		private void MonthlyCalendar_SelectionChanged(object sender, AppointmentEventArgs args)
 		{
-			// The snapshot is taken only once per drag, so later selection events during the move
-			// do not overwrite the dates before the move.
-			if ((appMoved == true)  && (args.Appointment != null))
+			// The snapshot is taken only once per drag of the same appointment, so later selection
+			// events during the move do not overwrite the dates before the move.
+			if (((appMoved == true) || (args.Appointment != _selectedSource)) && (args.Appointment != null))
 			{
 				_selectedApp = args.Appointment.Clone();
+				_selectedSource = args.Appointment;
 				appMoved = false;
 			}
 		}
