@@ -33,7 +33,7 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 			base.DateBegin = StartTime;
 			// An end at midnight of the next day is rewritten as 24:00 on the start day, so the
 			// appointment stays on one day.
-			if ((StopTime.Day - StartTime.Day) ==1 && StopTime.Hour == 0 && StopTime.Minute == 0)
+			if (StopTime.Date == StartTime.Date.AddDays(1) && StopTime.Hour == 0 && StopTime.Minute == 0)
 				StopTime = WOCompiler.GetTime(StartTime.Year, StartTime.Month, StartTime.Day, 24, 0);
 			base.DateEnd = StopTime;
 			this.internalStatus = Status;
@@ -50,7 +50,7 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 				StopTime = new DateTime(2000, 1, 1);
 			}
 			base.DateBegin = StartTime;
-			if ((StopTime.Day - StartTime.Day) ==1 && StopTime.Hour == 0 && StopTime.Minute == 0)
+			if (StopTime.Date == StartTime.Date.AddDays(1) && StopTime.Hour == 0 && StopTime.Minute == 0)
 				StopTime = WOCompiler.GetTime(StartTime.Year, StartTime.Month, StartTime.Day, 24, 0);
 			base.DateEnd = StopTime;
 			this.internalStatus = Status;
@@ -88,7 +88,7 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 			{
 				if (this.IsSingleDay)
 				{
-					if (base.DateBegin.Day != this.UniqueDate.Date.Day && IsSingleDay)
+					if (base.DateBegin.Date != this.UniqueDate.Date && IsSingleDay)
 					{
 						base.DateBegin = new DateTime(UniqueDate.Date.Year, UniqueDate.Date.Month, 
 							UniqueDate.Date.Day, 0, 0, 0, 0);	
@@ -115,13 +115,13 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 		}
 		/// <summary>
 		/// For a single-day appointment, an end on another day is moved to 23:59 of the pinned
-		/// date. Otherwise the setter stores nothing.
+		/// date. Otherwise the setter stores the value.
 		/// </summary>
 		public new DateTime DateEnd
 		{
 			get
 			{
-				if (base.DateEnd.Day != this.UniqueDate.Date.Day && IsSingleDay)
+				if (base.DateEnd.Date != this.UniqueDate.Date && IsSingleDay)
 				{
 					base.DateEnd = new DateTime(UniqueDate.Date.Year, UniqueDate.Date.Month, 
 						UniqueDate.Date.Day, 23, 59, 0, 0);						
@@ -134,6 +134,10 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 				{
 					base.DateEnd = new DateTime(UniqueDate.Date.Year, UniqueDate.Date.Month, 
 						UniqueDate.Date.Day, 23, 59, 0, 0);							
+				}
+				else
+				{
+					base.DateEnd = value;
 				}
 			}
 		}
