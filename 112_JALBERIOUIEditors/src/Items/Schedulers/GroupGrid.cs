@@ -1160,7 +1160,7 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 
 		/// <summary>
 		/// Holidays exist only when all 8 columns are enabled. Rows are scanned from 0 to
-		/// MaxRowIndex-1.
+		/// MaxRowIndex.
 		/// </summary>
 		public bool IsHolidaySelected()
 		{
@@ -1168,7 +1168,7 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 			{
 				return false;
 			}
-			for(int i = 0;i < MaxRowIndex;i++)
+			for(int i = 0;i <= MaxRowIndex;i++)
 			{
 				if(CheckBox_Array[i,7].Checked)
 				{
@@ -1180,12 +1180,12 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 
 		/// <summary>
 		/// Highest checked weekday column, with column 7 excluded, or -1 when none is checked. Rows
-		/// are scanned from 0 to MaxRowIndex-1.
+		/// are scanned from 0 to MaxRowIndex.
 		/// </summary>
 		public int LastDefinedDay()
 		{
 			int r = -1;
-			for(int i = 0;i < MaxRowIndex;i++)
+			for(int i = 0;i <= MaxRowIndex;i++)
 			{
 				for(int j = 0;j <= MaxColIndex;j++)
 				{
