@@ -146,6 +146,8 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 			ResStatus = ResourceStatus;
 			ResValue = ResourceValue;
 			ResColor = new Color[]{Color.LightBlue, Color.LightCoral, Color.LightSeaGreen};
+			if (ResValue != null && ResValue.Length > ResColor.Length)
+				InitColors();
 			OccupancyScheduler_Init();
 		}
 
@@ -1534,7 +1536,7 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 					eventInfo.counter[group] = count;
 					// Each group holds at least seven slots. This leaves room for AddAnEventAt00
 					// to insert entries beyond the five allowed without overrunning the array.
-					eventInfo.eventArray[group] = new IValue[count>7 ? count : 7][];
+					eventInfo.eventArray[group] = new IValue[count>=7 ? count+1 : 7][];
 					for(int i = 0; i < count; i++)
 						eventInfo.eventArray[group][i] = new IValue[5];
 					for (int i = 0; i < count; i++)
