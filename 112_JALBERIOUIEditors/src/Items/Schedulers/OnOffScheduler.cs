@@ -78,6 +78,13 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 				 {
 					 ResSched.Resources.RemoveAt(7);
 				 }
+				 else if(!value && ResSched.Resources.Count == 7)
+				 {
+					 ComponentGo.Calendars.Resource holiday = new ComponentGo.Calendars.Resource("Resource");
+					 if(pDayNames != null && pDayNames.Length > 7)
+						 holiday.Text = pDayNames[7];
+					 ResSched.Resources.Add(holiday);
+				 }
 			} 
 		}
 
@@ -189,6 +196,10 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 					if (DefSchedVal.Type.ID == "SNVT_40061")
 					{
 						this.HideHoliday = true;
+					}
+					else
+					{
+						this.HideHoliday = false;
 					}
 					this.WeekEvents.Clear();
 
@@ -516,7 +527,7 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 					default:
 						// Every status other than 1 gets a colour derived from its position in the
 						// list.
-						ResColor[i] = Color.FromArgb(i*255);
+						ResColor[i] = Color.FromArgb(255, Color.FromArgb(i*255));
 						break;
 				}
 			}
