@@ -32,8 +32,8 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 		// copy constructor
 		public SchedEvent(SchedEvent originalSchedEvent)
 		{
-			// The copy takes begin, end, value and ids; group is not copied, so the copy keeps the
-			// default group 1.
+			// The copy takes begin, end, value, ids and group.
+			group = originalSchedEvent.group;
 			dateBegin = new DateTime(originalSchedEvent.dateBegin.Ticks);
 			dateEnd = new DateTime(originalSchedEvent.dateEnd.Ticks);
 			Value = originalSchedEvent.Value;
