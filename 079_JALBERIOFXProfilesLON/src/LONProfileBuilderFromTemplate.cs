@@ -87,13 +87,12 @@ namespace JALBERIO.FX.Profiles.LON
             {
                 item.LONIndex = Utility.GetLonIndexMaxValueNVs(profile) + 1;
                 profile.NVItems.Add(item);
-                if (item.HasHeartBeat)
+                if (item.HasHeartBeat && tuningCP != null)
                 {
                     if (!HBSet)
                     {
-                        // The heartbeat CP is added once, on the first NV that needs it; this
-                        // assumes the device exposes a receive-heartbeat CP whenever the template
-                        // has heartbeat NVs.
+                        // The heartbeat CP is added once, on the first NV that needs it; if the
+                        // device exposes no receive-heartbeat CP, nothing is linked.
                         tuningCP.LONIndex = Utility.GetLonIndexMaxValueCPs(profile) + 1;
                         profile.CPItems.Add(tuningCP);
                         HBSet = true;
