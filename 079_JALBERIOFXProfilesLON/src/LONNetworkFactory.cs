@@ -387,7 +387,7 @@ namespace JALBERIO.FX.Profiles.LON
 							arr = selfDoc.Split(Convert.ToChar(eSelfDocumentationSeparator.ProfileDefined));
 							item.SelfDocumentationSeparator = eSelfDocumentationSeparator.ProfileDefined;
 						}
-						item.MemberIndex = Convert.ToInt32(arr[1]);							
+						item.MemberIndex = Convert.ToInt32(arr[1].Split(';')[0]);							
 					}
 				}
 				catch 
