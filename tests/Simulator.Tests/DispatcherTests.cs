@@ -64,6 +64,25 @@ namespace Simulator.Tests
         }
 
         [Fact]
+        public void DisposeWhileRunningEndsTheControllerAndReturns()
+        {
+            Dispatcher dispatcher = new Dispatcher();
+            int ticks = 0;
+            dispatcher.CoreDeviceClockTick += delegate(DateTime dt, int idx) { Interlocked.Increment(ref ticks); };
+            dispatcher.InitApplication(Fx15(), false);
+            dispatcher.TimeSlice = 50;
+            dispatcher.LoadApplication("0A1F2B3C", 0);
+            dispatcher.Execute(eCommand.SimRun);
+            Assert.True(WaitFor(delegate { return ticks >= 2; }));
+
+            Thread disposing = new Thread(dispatcher.Dispose);
+            disposing.IsBackground = true;
+            disposing.Start();
+
+            Assert.True(disposing.Join(5000));
+        }
+
+        [Fact]
         public void AnEmptyApplicationIsRefusedWithTheFormatMessage()
         {
             Dispatcher dispatcher = new Dispatcher();
