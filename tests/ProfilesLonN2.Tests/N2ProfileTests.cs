@@ -63,6 +63,23 @@ namespace ProfilesLonN2.Tests
         }
 
         /// <summary>
+        /// A .PRN with a Key column after Units, whose point lines with units end at them (no
+        /// trailing blanks up to the Key column), is read with its units.
+        /// </summary>
+        [Fact]
+        public void PrnWithAKeyColumnAndLinesEndingAtTheirUnitsIsReadBack()
+        {
+            string file = Sample.TempFile(".PRN");
+            File.WriteAllLines(file, File.ReadAllLines(Path.Combine(Sample.Data, "Samples", "FX15.PRN"))
+                .Select(l => l.Contains("Short Name   Units") ? l + "Key" : l.Contains("ADF") ? l.TrimEnd() : l));
+
+            IPRNProfile prn = FactoryRepository.GetFactory<IN2Factory>().CreatePRNParser(file).GetPRNProfile();
+
+            Assert.Equal("ADF-1 nviSpaceTemp ISPCTemp;ADF-2 nvoSupplyTemp OSPPLYTM;ADF-3 nvoValvePos OVLVePos;ADF-4 nciSetpoint PSTPoint;ADI-1 nciHvacMode PHVCMode", Points(prn));
+            Assert.Equal("ADF:degC,ADF:degC,ADF:%,ADF:degC,ADI:", string.Join(",", prn.Regions.SelectMany(r => r.Points.Select(p => r.Name + ":" + p.UoMLabel))));
+        }
+
+        /// <summary>
         /// Regions of the FX15 N2 configuration: an output may be exposed in a region its type lists
         /// (AI for temperatures), an input may not; AI holds at most 32 points.
         /// </summary>
