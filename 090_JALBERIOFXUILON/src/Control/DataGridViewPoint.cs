@@ -91,6 +91,7 @@ namespace JALBERIO.FX.UI.LON.Control
         private void pAddColumn(string strHeader, int nWidth)
         {
             DataGridViewColumn oColumn = new DataGridViewColumn();
+            oColumn.CellTemplate = new DataGridViewTextBoxCell();
             oColumn.HeaderText = strHeader;
             oColumn.Name = "column" + strHeader.Replace(" ", "");
             oColumn.Resizable = DataGridViewTriState.True;
