@@ -69,6 +69,7 @@ namespace JALBERIO.FX.UI.LON.Control
         protected override void pAddOtherColumns()
         {
             DataGridViewColumn oColumn = new DataGridViewColumn();
+            oColumn.CellTemplate = new DataGridViewTextBoxCell();
             oColumn.HeaderText = "Member Index";
             oColumn.Name = "columnFBIndex";
             oColumn.Resizable = DataGridViewTriState.True;
@@ -76,6 +77,7 @@ namespace JALBERIO.FX.UI.LON.Control
             Columns.Add(oColumn);
 
             oColumn = new DataGridViewColumn();
+            oColumn.CellTemplate = new DataGridViewTextBoxCell();
             oColumn.HeaderText = "Self Documentation";
             oColumn.Name = "columnSelfDoc";
             oColumn.Resizable = DataGridViewTriState.True;
