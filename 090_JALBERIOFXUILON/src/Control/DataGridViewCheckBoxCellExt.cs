@@ -56,8 +56,8 @@ namespace JALBERIO.FX.UI.LON.Control
 				pt.X += cellBounds.Width / 2;
 				pt.Y += cellBounds.Height / 2;
 
-				// A null or false value draws the unchecked glyph.
-				if (Convert.ToBoolean(value) == true)
+				// A null, database null or false value draws the unchecked glyph.
+				if (!(value is DBNull) && Convert.ToBoolean(value) == true)
 				{
 					Size szGlyph = CheckBoxRenderer.GetGlyphSize(graphics, CheckBoxState.CheckedDisabled);
 					
