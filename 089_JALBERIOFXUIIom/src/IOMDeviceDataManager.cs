@@ -172,10 +172,10 @@ namespace JALBERIO.FX.UI.Iom
             {
                 string categoryName = categories.Current.GetAttribute(ATTRIBUTE_NAME, string.Empty);
                 XPathNavigator FWVersion = categories.Current.SelectSingleNode("FwVersions");
-                // Assumes FwVersions exists and has at least one child: a missing node makes
-                // FWVersion null, and with no children the do/while still builds data from
-                // FwVersions itself.
-                FWVersion.MoveToFirstChild();
+                // Assumes FwVersions exists: a missing node makes FWVersion null. Only its element
+                // children are versions; without one the category is skipped.
+                if (!FWVersion.MoveToChild(XPathNodeType.Element))
+                    continue;
                 IOMDeviceData iomModel;
                 KeyValuePair<string, string> key;
                 do
@@ -188,7 +188,7 @@ namespace JALBERIO.FX.UI.Iom
                     // Add throws on a repeated model and version pair, which aborts loading the
                     // whole file.
                     this._iomDevicesData.Add(key, iomModel);
-                } while (FWVersion.MoveToNext());
+                } while (FWVersion.MoveToNext(XPathNodeType.Element));
             }
         }
         #endregion
