@@ -78,6 +78,38 @@ namespace PlugInsC.Tests
         }
 
         /// <summary>
+        /// The editor on the sample: a point taken off the network and put back keeps its address, and an address typed
+        /// in the grid is shown as typed and kept 0-based in the profile.
+        /// </summary>
+        [Fact]
+        public void AddressesTypedOrKeptInTheGridStay()
+        {
+            WrapperPlugInN2 n2 = new WrapperPlugInN2();
+            n2.Initialize("FX15", "V2_0", "SI", Path.Combine(Host.DataPath, "Types", "SNVTs.xml"));
+            Host.WhenShown<N2PlugInForm>(form =>
+            {
+                GridStandardPoint grid = form.GridStandardPoint;
+                int on = (int)GridStandardPoint.eColumnType.OnTheNetwork, number = (int)GridStandardPoint.eColumnType.Number;
+                DataGridViewRow second = grid.Rows.Cast<DataGridViewRow>().First(r => Convert.ToString(r.Cells[number].Value) == "2");
+                foreach (bool value in new[] { false, true })
+                {
+                    second.Cells[on].Value = value;
+                    Host.Call(grid, "OnCellContentClick", new DataGridViewCellEventArgs(on, second.Index));
+                }
+                Assert.Equal("2", Convert.ToString(second.Cells[number].Value));
+                DataGridViewRow row = grid.Rows.Cast<DataGridViewRow>().Single(r => Convert.ToString(r.Cells[0].Value) == "nviSpaceTemp");
+                row.Cells[number].Value = "9";
+                Host.Call(grid, "OnCellEnd", grid, new DataGridViewCellEventArgs(number, row.Index));
+                Assert.Equal("9", Convert.ToString(row.Cells[number].Value));
+                form.Controls.OfType<Button>().Single(b => b.Text == "OK").PerformClick();
+            });
+            string profile = "";
+            n2.LaunchPlugIn(File.ReadAllText(Host.SampleApd), ref profile);
+            Host.ThrowIfFailed();
+            Assert.Contains("Number=\"8\" SName=\"", profile);
+        }
+
+        /// <summary>
         /// The sample with two switch outputs (struct SNVT 95): their fields are N2 points of their own.
         /// </summary>
         static string TwoSwitches()
