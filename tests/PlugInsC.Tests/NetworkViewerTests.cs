@@ -111,6 +111,31 @@ namespace PlugInsC.Tests
         }
 
         /// <summary>
+        /// An IOM the host disables reaches the host disabled when the user readdresses it.
+        /// </summary>
+        [Fact]
+        public void ADisabledIomIsReportedDisabled()
+        {
+            NetworkViewerInterop viewer = NewViewer();
+            viewer.RefreshGrid(NETWORK);
+            viewer.Show(IntPtr.Zero, 0, 0, 300, 200);
+            NetworkViewFrm form = Application.OpenForms.OfType<NetworkViewFrm>().Single();
+            try
+            {
+                viewer.EnableDevice("IOM1", false);
+                JALBERIOGrid grid = Grid(form);
+                JALBERIOGridRow row = Row(grid, "IOM1");
+                m_events.Clear();
+                Host.Call(form, "m_oGrid_OnCellValidating", grid, new JALBERIOGridCellEventArgs((int)NetworkViewColumns.Address, row.Index, row, "9"));
+                Assert.Equal("false", Attribute(m_events.Single().Substring("Address ".Length), "Enable"));
+            }
+            finally
+            {
+                form.Close();
+            }
+        }
+
+        /// <summary>
         /// The host's tree, read from its file, is shown with its duplicate address made free (DeviceAddressChanged);
         /// adding an IOM from the controller's menu (right click), readdressing it and removing it from its menu each
         /// reach the host, and the grid follows; a gateway the host disables is renamed as disabled; the host's
