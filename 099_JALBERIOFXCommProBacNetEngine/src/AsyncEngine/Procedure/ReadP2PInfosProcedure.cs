@@ -192,6 +192,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 count2 = count / 100;
             }
 
+            bool bAnyReadFailed = false;
             for (int iCnt = 0; iCnt < objects.Count(); iCnt++)
             {
                 if (_worker.CancellationPending == true)
@@ -238,9 +239,13 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         }
 
 
-                        // Only the last read attempted decides the result, so an earlier failure
-                        // followed by a success still reports success.
-                        result = resReadPS == 0 ? true : false;
+                        // A failed point read makes the whole result false, even when later
+                        // points succeed.
+                        if (resReadPS != 0)
+                        {
+                            bAnyReadFailed = true;
+                        }
+                        result = !bAnyReadFailed;
                         switch (resReadPS)
                         {
                             case 0:
