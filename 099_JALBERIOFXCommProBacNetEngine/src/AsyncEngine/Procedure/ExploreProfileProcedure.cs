@@ -277,6 +277,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
                                         
                     // Thread Cancel management
                     if (!result || _worker.CancellationPending) {
+                        result = false;
                         break;
                     } else {
                         if (reportProgressStep == progressCounter) {
@@ -359,6 +360,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure {
 
                     // Thread Cancel management
                     if (!result || _worker.CancellationPending) {
+                        result = false;
                         break;
                     } else {
                         if (reportProgressStep == progressCounter) {
