@@ -567,10 +567,8 @@ namespace JALBERIO.FXCommProN2.Client
         public Boolean Equals(WorkerRequest Request)
         {
             Boolean Result = false;
-            // Passes the N2Key to Equals(object), which compares a WorkerRequest with a key. That
-            // call falls to Object.Equals, so this method returns false unless an override
-            // elsewhere says otherwise.
-            if (this.Equals(Request.Key))
+            // Compares the key of this request with the key of the other request.
+            if (this.Key.Equals(Request.Key))
             {
                 if (this.Priority == Request.Priority)
                 {
