@@ -76,5 +76,31 @@ namespace BACnetEngine.Tests
             Assert.Equal(40, written.ErrorCode);
             Assert.Equal("21.5", BacDocNetwork.Current.FindDevice(1001).FindObject(0, 1).Properties[85]);
         }
+
+        [Fact]
+        public void AWriteIsReportedForTheWrittenObjectAfterAnotherIsSelected()
+        {
+            ICommProObject setpoint = _exploredObject(eBACnetObjectTypes.AV);
+            ICommProObject input = _exploredObject(eBACnetObjectTypes.AI);
+            ObjectPropertyEventArgs written = null;
+            _host.Invoke(() =>
+            {
+                IObjectManager objects = _host.Engine.ObjectManager;
+                objects.UpdateObjectEvent += (s, e) => written = (ObjectPropertyEventArgs)e;
+                // Watched, so that the write stays queued when the selection moves on.
+                _host.Engine.WatchManager.AddWatch(setpoint);
+                objects.SelectObject(setpoint);
+                Assert.True(objects.WriteObjectProperty(setpoint, setpoint[eBACnetPropertyIdentifier.PresentValue], "22"));
+                // The user moves on to another object before the write's answer is in.
+                objects.SelectObject(input);
+            });
+            Assert.True(_host.WaitFor(() => written != null, 30));
+
+            Assert.Equal(OperationStatus.eSuccess, written.OperationStatus);
+            Assert.Same(setpoint, written.Object);
+            Assert.Equal("22", BacDocNetwork.Current.FindDevice(1001).FindObject(2, 1).PriorityArray[7]);
+            _write(setpoint, null, true);
+            _host.Invoke(() => _host.Engine.WatchManager.RemoveWatch(setpoint));
+        }
     }
 }
