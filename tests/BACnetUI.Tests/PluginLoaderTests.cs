@@ -34,6 +34,17 @@ namespace BACnetUI.Tests
         }
     }
 
+    /// <summary>Hears the provider's Unloaded from the host domain.</summary>
+    public class UnloadedProbe : MarshalByRefObject
+    {
+        public bool Unloaded;
+
+        public void OnUnloaded(object sender, EventArgs e)
+        {
+            Unloaded = true;
+        }
+    }
+
     public class PluginLoaderTests
     {
         [Fact]
@@ -65,6 +76,32 @@ namespace BACnetUI.Tests
             {
                 AppDomain.Unload(host);
                 File.Delete(marker);
+            }
+        }
+
+        [Fact]
+        public void ALibraryWithoutAPluginIsUnloadedAndReported()
+        {
+            AppDomainSetup setup = new AppDomainSetup();
+            setup.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/', '\\') + Path.DirectorySeparatorChar;
+            AppDomain host = AppDomain.CreateDomain("Host", null, setup);
+            PluginProvider provider = (PluginProvider)host.CreateInstanceAndUnwrap(typeof(PluginProvider).Assembly.FullName, typeof(PluginProvider).FullName);
+            UnloadedProbe probe = new UnloadedProbe();
+            provider.Unloaded += probe.OnUnloaded;
+            try
+            {
+                // The loader's own library holds no plug-in.
+                provider.Load("JALBERIO.FXCommProBACnet.UI.PluginLoader.dll", false);
+                for (int i = 0; i < 200 && !probe.Unloaded; i++)
+                    Thread.Sleep(50);
+
+                Assert.True(probe.Unloaded);
+                provider.Close();
+                Assert.False(provider.PluginOpen);
+            }
+            finally
+            {
+                AppDomain.Unload(host);
             }
         }
     }
