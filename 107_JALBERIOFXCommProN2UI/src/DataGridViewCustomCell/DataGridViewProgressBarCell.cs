@@ -93,9 +93,11 @@ namespace DataGridViewCustomCell
                 Color endBarColor = Color.FromArgb(100, _BarColor.R, _BarColor.G, _BarColor.B);
                 System.Drawing.Drawing2D.LinearGradientBrush gradientBarBrush1 = new System.Drawing.Drawing2D.LinearGradientBrush(new Rectangle((int)X, (int)Y, cellBounds.Width, (int)barHeight), _BarColor, endBarColor, System.Drawing.Drawing2D.LinearGradientMode.Vertical);
                 graphics.FillRectangle(gradientBarBrush1, (int)X, (int)(Y + barHeight / 2), (int)barWidth, (int)(barHeight / 2));
+                gradientBarBrush1.Dispose();
 
                 System.Drawing.Drawing2D.LinearGradientBrush gradientBarBrush2 = new System.Drawing.Drawing2D.LinearGradientBrush(new Rectangle((int)X, (int)Y, cellBounds.Width, (int)barHeight), endBarColor, _BarColor, System.Drawing.Drawing2D.LinearGradientMode.Vertical);
                 graphics.FillRectangle(gradientBarBrush2, (int)X, (int)Y, (int)barWidth, (int)(barHeight / 2));
+                gradientBarBrush2.Dispose();
 
                 Pen hachPen = new Pen(backgroundBrush);
                 // Stripes are background-coloured vertical lines that split the bar into segments.
@@ -112,6 +114,8 @@ namespace DataGridViewCustomCell
                     hpos = hpos + oneHachWidth + 2;
                 }
                 while (hpos < barEnd);
+                hachPen.Dispose();
+                backgroundBrush.Dispose();
 
                 // The label is centred horizontally and painted over a background-coloured box so
                 // that it stays readable on top of the bar.
@@ -130,6 +134,9 @@ namespace DataGridViewCustomCell
 
                 Brush textBrush = new SolidBrush(_TextColor);
                 graphics.DrawString(textToWrite, textFont, textBrush, writeX, writeY);
+                textBrush.Dispose();
+                backgroundTextBrush.Dispose();
+                textFont.Dispose();
             }
             else
             {
@@ -141,6 +148,9 @@ namespace DataGridViewCustomCell
                     Font textFont = new Font("Microsoft Sans Serif", 8, FontStyle.Regular, GraphicsUnit.Point, ((byte)(0)));
                     Brush textBrush = new SolidBrush(_StringColor);
                     graphics.DrawString((string)value, textFont, textBrush, cellBounds.X + 1, cellBounds.Y + 4);
+                    textBrush.Dispose();
+                    backgroundBrush.Dispose();
+                    textFont.Dispose();
                 }
             }
 
