@@ -384,7 +384,7 @@ namespace JALBERIO.UI.Editors.Items.Schedulers
 						ResColor[i] = Color.Goldenrod;
 						break;
 					default:
-						ResColor[i] = Color.FromArgb(i*255);
+						ResColor[i] = Color.FromArgb(255, Color.FromArgb(i*255));
 						break;
 				}
 			}
