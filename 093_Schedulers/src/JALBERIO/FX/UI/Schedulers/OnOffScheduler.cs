@@ -61,7 +61,12 @@ namespace JALBERIO.FX.UI.Schedulers
 					if (value) {
             if (ResSched.Resources.Count > 7) 
               ResSched.Resources.RemoveAt(7);
-					} else {}
+					} else if (ResSched.Resources.Count == 7) {
+              Resource holiday = new Resource("Resource");
+              if (pDayNames != null && pDayNames.Length > 7)
+                holiday.Text = pDayNames[7];
+              ResSched.Resources.Add(holiday);
+					}
         }
 		}			
 
@@ -179,6 +184,10 @@ namespace JALBERIO.FX.UI.Schedulers
 						if (((IType)DefSchedVal.Type).ID == "SNVT_40061")
 						{
 							this.HideHoliday = true;  
+						}
+						else
+						{
+							this.HideHoliday = false;
 						}
 						// The value read replaces every existing event rather than adding to them.
 						WeekEvents.Clear();
@@ -526,7 +535,7 @@ namespace JALBERIO.FX.UI.Schedulers
 				if (j == 1)
 					ResColor[i] = Color.LightBlue;
 				else
-					ResColor[i] = Color.FromArgb(i * 255);
+					ResColor[i] = Color.FromArgb(255, Color.FromArgb(i * 255));
 			}
 		}
     
