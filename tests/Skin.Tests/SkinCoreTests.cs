@@ -135,6 +135,19 @@ namespace Skin.Tests
             }
         }
 
+        [Fact]
+        public void DataProxyInCacheModeReportsAFailedReadAsFailedAlsoFromTheCache()
+        {
+            CustomEnumsFactory.Clear();
+            DataProxy proxy = new DataProxy(new ItemsProvider());
+            proxy.Mode = ProxyMode.Cache;
+            Assert.IsType<ReferenceNotFoundException>(proxy.Read("nvoMissing", null));
+            Assert.True(proxy.Failed);
+            // The second read is answered by the cache, with the same exception.
+            Assert.IsType<ReferenceNotFoundException>(proxy.Read("nvoMissing", null));
+            Assert.True(proxy.Failed);
+        }
+
         private class Above : ExpressionBase
         {
             public override bool Evaluate()
