@@ -67,6 +67,20 @@ namespace UIEditors.Tests
         }
 
         [Fact]
+        public void OnOffSchedulerShowsTheHolidayRowAgainForAScheduleWithHolidays()
+        {
+            JALBERIO.UI.Editors.Items.Schedulers.OnOffScheduler scheduler = new JALBERIO.UI.Editors.Items.Schedulers.OnOffScheduler();
+            ResourceScheduler calendar = UiDriver.Find<ResourceScheduler>(scheduler);
+            // The alternate schedule (40061) has no holiday row; the plain one (40060) has.
+            scheduler.HideHoliday = true;
+            Assert.Equal(7, calendar.Resources.Count);
+            scheduler.HideHoliday = false;
+            Assert.Equal(8, calendar.Resources.Count);
+            scheduler.DayNames = new[] { "Mon", "Tue", "Wed", "Thu", "Fri", "Sat", "Sun", "Hol" };
+            Assert.Equal("Hol", calendar.Resources[7].Text);
+        }
+
+        [Fact]
         public void OnOffSchedulerOfTheEditorWritesOneEventForTheDaysWithTheSameTimes()
         {
             // on_off: 10 records of begin hour and minute, end hour and minute, status and day mask.
