@@ -154,8 +154,9 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.DirectModeCommands
                             }
                         }
 
-                        // A chunk of nothing but 0xFF matches erased flash and can be skipped.
-                        invalidChunk = Array.TrueForAll(arrRec, delegate(byte by) { return by == 0xFF; });
+                        // A chunk of nothing but 0xFF matches erased flash and can be skipped,
+                        // except the last one, which carries the last-record flag.
+                        invalidChunk = (iIndex + _kChunkLength) <= lastGoodChunk && Array.TrueForAll(arrRec, delegate(byte by) { return by == 0xFF; });
                         if (!invalidChunk && _bootProtected && ((iIndex + 1) * _kChunkLength) >= _kBOOT_START && ((iIndex + 1) * _kChunkLength) <= _kBOOT_END)
                             invalidChunk = true;
 
@@ -196,7 +197,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.DirectModeCommands
                     }
 
                     invalidChunk = false;
-                    if (_withoutAllFFChunks)
+                    if (_withoutAllFFChunks && !lastChunk)
                         invalidChunk = Array.TrueForAll(arrRec, delegate(byte by) { return by == 0xFF; });
 
                     // This test uses the chunk counter while the first pass uses the byte offset,
