@@ -67,6 +67,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.DirectModeCommands
             //
             // START firmware downlload
             _networkDevice.EndDownload();
+            success = true;
 
             return success;
         }

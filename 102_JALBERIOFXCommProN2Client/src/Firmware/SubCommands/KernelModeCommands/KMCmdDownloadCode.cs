@@ -70,6 +70,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.KernelModeCommands
             //
             // Upload FW records
             _downloadFWRecords();
+            success = true;
 
 
             return success;

@@ -37,6 +37,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.KernelModeCommands
             //
             // Download display calibration records
             _downloadDisplayCalibrations();
+            success = true;
 
 
             return success;
