@@ -44,5 +44,29 @@ namespace N2.Tests
                 Assert.DoesNotContain(net.Requests().Skip(requests), r => r.Length == 7 && r[3] == 'F');
             }
         }
+
+        [Fact]
+        public void SessionSavedWithoutDevicesLoadsBackWithNoDevice()
+        {
+            using (N2Network net = new N2Network())
+            {
+                net.Open();
+                MemoryStream file = new MemoryStream();
+                XmlTextWriter writer = new XmlTextWriter(file, Encoding.UTF8);
+                writer.WriteStartDocument();
+                writer.WriteStartElement("Session");
+                net.Client.SessionManager.Save(writer);
+                writer.WriteEndElement();
+                writer.WriteEndDocument();
+                writer.Flush();
+                net.Client.Close(net.Port, ConnectionType.N2Connection);
+
+                int loaded = -1;
+                net.Client.SessionManager.LoadDevices += (s, e) => loaded = e.Devices.Count;
+                net.Client.SessionManager.Load(new MemoryStream(file.ToArray()));
+                Assert.Equal(0, loaded);
+                Assert.Empty(net.Client.Devices);
+            }
+        }
     }
 }
