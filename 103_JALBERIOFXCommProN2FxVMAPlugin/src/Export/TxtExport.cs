@@ -218,8 +218,8 @@ namespace JALBERIO.FXCommProN2.FxVMAPlugin.Export
             }
             // This is integer division: 3 steps gives 33, so the columns are 0%, 33%, 66% and a
             // forced 100% (3*33 would be 99). With no selected, online device, nTestSteps stays 0
-            // and this throws DivideByZeroException.
-            step = 100 / nTestSteps;
+            // and step is left at 0.
+            step = nTestSteps > 0 ? 100 / nTestSteps : 0;
             for (int i = 0; i <= nTestSteps; i++)
             {
                 if (i == nTestSteps)
