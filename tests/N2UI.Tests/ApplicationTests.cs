@@ -63,6 +63,34 @@ namespace N2UI.Tests
             }
         }
 
+        [Fact]
+        public void ApplicationDownloadStartsWhenASelectedDeviceIsOffline()
+        {
+            // The VMA stops answering: polling finds it offline; it stays selected beside the FX15.
+            N2Bus.N2Device vma = _app.Bus.Model.Devices[2];
+            IN2Device offline = _app.DeviceItems().First(i => i.N2Device.N2Address == "2").N2Device;
+            _app.Bus.Model.Devices.Remove(2);
+            _app.Bus.Model.Devices[1].Files.Remove(0);
+            try
+            {
+                Assert.True(_app.WaitFor(() => offline.NetworkStatus == NetworkStatus.Offline, 60));
+                string notes = null;
+                _app.AnswerFileDialog(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Samples", "AHUSample.apd"));
+                _app.Answer<FrmDownloadAppProgress>(f => notes = Download(f));
+                _app.Run(() => _app.DeviceItems().ForEach(i => i.Selected = i.N2Device.N2Address != "3"));
+                _app.Call("btDownloadApd_Click");
+
+                Assert.Empty(_app.Errors);
+                Assert.Equal("Compatible", notes);
+                Assert.True(_app.Bus.Model.Devices[1].Files.ContainsKey(0));
+            }
+            finally
+            {
+                _app.Bus.Model.Add(vma);
+                _app.WaitFor(() => offline.NetworkStatus == NetworkStatus.Online, 60);
+            }
+        }
+
         /// <summary>
         /// Clicks the browse button of the device's application (or firmware) cell (the file dialog is
         /// answered), Start, which must be enabled, and OK once the download ended; gives the row's notes.
