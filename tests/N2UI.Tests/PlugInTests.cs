@@ -1,5 +1,10 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
 using System.Linq;
+using System.Resources;
 using System.Windows.Forms;
+using JALBERIO.FXCommProN2.FxVMAPlugin.Export;
 using JALBERIO.FxCommProN2.FxVMAPlugin;
 using JALBERIO.FxCommProN2.FxVMAPlugin.ObjectModel;
 using JALBERIO.FxCommProN2.FxVMAPlugin.UI;
@@ -114,6 +119,25 @@ namespace N2UI.Tests
             Assert.Equal(new byte[] { 1 }, vma.Records[0x2002]);
             Assert.True(vma.BoxFlowFiles.ContainsKey(1));
             Assert.Equal(new byte[] { 0 }, vma.Records[0x2001]);
+        }
+
+        [Fact]
+        public void BoxFlowResultsSavedWithNoOnlineDeviceTestedGetTheHeaderOnly()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), "N2UI.Export." + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            try
+            {
+                ResourceManager rsm = new ResourceManager("JALBERIO.FXCommProN2.FxVMAPlugin.Resources.Resource", typeof(TxtExport).Assembly);
+                new TxtExport(folder, new List<IFxVMADeviceData>(), rsm).DoExport();
+
+                string[] lines = File.ReadAllLines(Assert.Single(Directory.GetFiles(folder)));
+                Assert.EndsWith("\tAddress\tCommand\t100%\tRated box flow\tError Summary", Assert.Single(lines));
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
         }
     }
 }
