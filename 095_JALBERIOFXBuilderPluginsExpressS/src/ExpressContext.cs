@@ -914,15 +914,16 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             }
 
             // Prepare the list.
+            oIOMs = new List<IIOMModel>(oIOMs);
             oIOMs.Add(oIOMModel);
 
             // Inductive case.
             int nDevMaxChannels = oDevice.MaxNumberOfExternalIOChannels;
             foreach (IIOMModel iom in oSupportedIOMs)
             {
-                // addedChannels is a value parameter that accumulates across iterations of this
-                // loop; pAddToList subtracts the IOM just added, so on the last level each sibling
-                // is tested against the same running total.
+                // addedChannels is a value parameter; each sibling's channels are added here and
+                // taken off again (by pAddToList on the last level), so each sibling is tested
+                // against the same running total.
                 addedChannels += iom.NumberOfPhisicalChannels;
 
                 if ( addedChannels <= nDevMaxChannels )
@@ -937,7 +938,12 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
                         // Inductive loop.
                         // 'level' is the recursion sentry, it increased by one.
                         pRecursiveAdding(level + 1, deepness, oDevice, oSupportedIOMs, oDevList, oIOMs, iom, addedChannels);
+                        addedChannels -= iom.NumberOfPhisicalChannels;
                     }
+                }
+                else
+                {
+                    addedChannels -= iom.NumberOfPhisicalChannels;
                 }
             }
         }
