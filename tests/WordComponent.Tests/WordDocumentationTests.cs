@@ -81,5 +81,34 @@ namespace WordComponent.Tests
                 app.Quit();
             }
         }
+
+        // MoveHome puts a title before the text; MoveEnd then appends after the last character.
+        [Fact]
+        public void MoveEndAppendsAfterTheLastCharacter()
+        {
+            string file = Path.Combine(Path.GetTempPath(), "WordComponentTests_" + Guid.NewGuid().ToString("N") + ".doc");
+            WordApplication app = new WordApplication();
+            try
+            {
+                WordDocument doc = app.CreateDocument(file);
+                doc.InsertText("body");
+                app.MoveHome();
+                doc.InsertText("Title");
+                app.MoveEnd();
+                doc.InsertText(" end");
+                doc.Save();
+                doc.Close();
+            }
+            finally
+            {
+                app.Quit();
+            }
+
+            string[] lines = File.ReadAllLines(file);
+            File.Delete(file);
+            int title = Array.IndexOf(lines, "Title");
+            Assert.True(title >= 0);
+            Assert.Equal("body end", lines[title + 1]);
+        }
     }
 }
