@@ -285,7 +285,8 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 					txt.Value.Text = truncatedText;
 
 					UserTextInfo uti = new UserTextInfo(txt.Key, txt.Value, false, compText);
-					if (!combined.Contains(uti))
+					UserTextInfo first;
+					if (!slots.TryGetValue(compText, out first))
 					{
 						combined.Add(uti);
 						uti.Offset = offset;
@@ -296,7 +297,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 					}
 					else
 					{
-						uti.Offset = slots[compText].Offset;
+						uti.Offset = first.Offset;
 						_sharedTexts.Add(uti);
 					}
 				}
@@ -318,7 +319,8 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 
 				// System slots follow the user slots, continuing the same running offset.
 				UserTextInfo uti = new UserTextInfo(id++, txt, true, compText);
-				if (!combined.Contains(uti))
+				UserTextInfo first;
+				if (!slots.TryGetValue(compText, out first))
 				{
 					combined.Add(uti);
 					uti.Offset = offset;
@@ -327,7 +329,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas
 				}
 				else
 				{
-					uti.Offset = slots[compText].Offset;
+					uti.Offset = first.Offset;
 					_sharedTexts.Add(uti);
 				}
 			}

@@ -120,7 +120,6 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 
             int NumTasks = 0;
             int NumButtons = 0;
-            int NumWrittenButtons = 0;
 
             // Подсчитываем число кнопок и их задач
             foreach (IApplicationButton btn in _appl.ApplicationButtons)
@@ -129,9 +128,8 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                 {
                     NumTasks += btn.TaskOnPress.Count;
                     NumTasks += btn.TaskOnRelease.Count;
-                    NumButtons++;
                     if (!_isDefaultButton(btn))
-                        NumWrittenButtons++;
+                        NumButtons++;
                 }
             }
             ICompilableCharactersInfo characters = _appl.Display.CharactersInfo as ICompilableCharactersInfo;
@@ -162,10 +160,9 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                     {
                         specialCode = ((fixedTask as IFirmwareTask).FirmwareCode);
                         // проверяем то, является ли набор заданных на кнопку задач дефолтным, в этом 
-                        // случае мы не пишем данные про кнопку и уменьшаем её количество
+                        // случае мы не пишем данные про кнопку (первый проход её не посчитал)
                         if (_isDefaultButton(btn))
                         {
-                            NumButtons--;
                             continue;
                         }
                         --tasksOnPressLen;
@@ -187,7 +184,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                     // Task lists begin after the 4-byte header and the button records. For
                     // example, with offset 100 and 3 buttons, the task data starts at 100+3*8+4 =
                     // 128. Default buttons, which are skipped, are left out of this count.
-                    long taskAreaOffset = TableOffset + (NumWrittenButtons * 8 + 4);
+                    long taskAreaOffset = TableOffset + (NumButtons * 8 + 4);
                     string tasksOnPress = this._buildButtonTasksAreas(btn.TaskOnPress, ref TaskTable, (int)taskAreaOffset);
                     PacketBuffer.Append(tasksOnPress);
 

@@ -91,7 +91,6 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             StringBuilder sbPages = new StringBuilder();
             ICompilableCharactersInfo _charsInfo = _appl.Display.CharactersInfo as ICompilableCharactersInfo;
             Int32 nPages = 0;
-            Int32 nTotalPages = 0;
             Int32 nPagesInFolder;
 
             Int32 folderIndex = 0;
@@ -124,14 +123,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                 // for this folder. The flag is cleared only after a page has actually been
                 // emitted.
                 Boolean isFirstInFolder = true;
-                nPagesInFolder = 0;
-                foreach (IPage p in f.Pages)
-                {
-                    if (p.IsActive)
-                    {
-                        nPagesInFolder++;
-                    }
-                }
+                nPagesInFolder = f.CountActivePages;
 
                 switch (f.Type.Id)
                 {
@@ -186,7 +178,6 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                             sbPages.Append(pageCalendar);
                             isFirstInFolder = false;
                             nPages++;
-                            nTotalPages++;
                         }
                         if (onOffSchedulersNum > 0)
                         {
@@ -198,7 +189,6 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                             sbPages.Append(pageOnOff);
                             isFirstInFolder = false;
                             nPages++;
-                            nTotalPages++;
                         }
                         if (weekSchedulersNum > 0)
                         {
@@ -209,7 +199,6 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                             sbPages.Append(pageWeek);
                             isFirstInFolder = false;
                             nPages++;
-                            nTotalPages++;
                         }
 
                         break;
@@ -227,9 +216,6 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                             nPages += numPage;
                             isFirstInFolder = false;                            
                         }                     
-                        // nTotalPages, like nPages, counts only pages actually emitted. The header
-                        // below uses nTotalPages.
-                        nTotalPages += numPage;
                         break;
 
                     case FolderTypeEnum.MATH_LOGIC:
@@ -242,7 +228,6 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                             nPages += num1;
                             isFirstInFolder = false;
                         }
-                        nTotalPages += num1;
                         break;
 
                     default:
@@ -253,7 +238,6 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                             nPages += num;
                             isFirstInFolder = false;
                         }
-                        nTotalPages += num;
                         break;
                 }
 
@@ -264,7 +248,7 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
             
             //Add page header
             String offset = _charsInfo.ToHex(18, 2);
-            String numberOfPages = _charsInfo.ToHex(nTotalPages, 2);                        
+            String numberOfPages = _charsInfo.ToHex(nPages, 2);                        
             sbCompile.Append(offset);
             sbCompile.Append(numberOfPages);
             sbCompile.Append(sbPages.ToString());
