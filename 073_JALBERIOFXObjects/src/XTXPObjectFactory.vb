@@ -190,32 +190,22 @@ Namespace JALBERIO.FX.Objects
                                       ByVal Outs As Outputs)
 
             'Create the Alarm_Status byte (0x52) with ID 83
-            If xtxpObj.ExpModules.Count > 0 Then
-                ' The alarm status output is only built when the first module in the stack is
-                ' named XP102; the other modules are not checked.
-                If xtxpObj.ExpModules.Item(0).Name = "XP102" Then
+            Dim iAlarmLen As Integer = pGetAlarmLength(xtxpObj)
+            If iAlarmLen > 0 Then
 
-                    'NOTE: The XP102's only input is a single alarm digital input representing 
-                    'an alarm status comprised of any one of the analog or digital inputs being
-                    'in alarm. So, it will be displayed in a byte (channel 0x52) with an ID of 
-                    '83.
+                'NOTE: The XP102's only input is a single alarm digital input representing 
+                'an alarm status comprised of any one of the analog or digital inputs being
+                'in alarm. So, it will be displayed in a byte (channel 0x52) with an ID of 
+                '83.
 
-                    Dim strDesc As String = "AI AlarmStatus"
-                    Dim strType As String = "83"
-                    Dim iFWLen As Integer
-                    ' With 8 or fewer input points the width is 2, and with 9 or more it is 4.
-                    If xtxpObj.ExpModules.Item(0).XPInputPoints.Count > 8 Then
-                        iFWLen = 4
-                    Else
-                        iFWLen = 2
-                    End If
-                    Dim fw As New FWInfo(JALBERIO.Common.Objects.eFwDBType.Output, iFWLen, 0S)
-                    fw.SetOffset(xtxpObj.GetObjectOutputsOffset)
-                    Dim output As New Output(strDesc, moTypeBuilder.Build(strType), _
-                                             True, fw, False, False, True)
-                    output.SetIndex(0)
-                    Outs.Add(output)
-                End If
+                Dim strDesc As String = "AI AlarmStatus"
+                Dim strType As String = "83"
+                Dim fw As New FWInfo(JALBERIO.Common.Objects.eFwDBType.Output, iAlarmLen, 0S)
+                fw.SetOffset(xtxpObj.GetObjectOutputsOffset)
+                Dim output As New Output(strDesc, moTypeBuilder.Build(strType), _
+                                         True, fw, False, False, True)
+                output.SetIndex(0)
+                Outs.Add(output)
             End If
 
             'Create counter words if there are any configured counters
@@ -226,7 +216,7 @@ Namespace JALBERIO.FX.Objects
                     Dim fw As New FWInfo(JALBERIO.Common.Objects.eFwDBType.Output, 4, CType(i, Int16))
                     ' Counter i sits 4 past counter i-1, after the alarm output. With an outputs
                     ' offset of 20 and no alarm, counters 0, 1 and 2 sit at 20, 24 and 28.
-                    fw.SetOffset(xtxpObj.GetObjectOutputsOffset + CType(pGetAlarmLength(xtxpObj) + i * 4, Int16))
+                    fw.SetOffset(xtxpObj.GetObjectOutputsOffset + CType(iAlarmLen + i * 4, Int16))
                     Dim oType As JALBERIO.Common.Types.Type = moTypeBuilder.Build(strType)
                     Dim output As New Output(strDesc, oType, True, fw, False, False, True)
                     output.SetIndex(CInt(i))
@@ -238,6 +228,9 @@ Namespace JALBERIO.FX.Objects
 
         End Sub
 
+        ' The alarm status output is only built when the first module in the stack is named
+        ' XP102; the other modules are not checked. With 8 or fewer input points its width is 2,
+        ' and with 9 or more it is 4; without it the length is 0.
         Private Function pGetAlarmLength(ByVal xtxpObj As XTXPObject) As Integer
             If xtxpObj.ExpModules.Count > 0 AndAlso xtxpObj.ExpModules.Item(0).Name = "XP102" Then
                 If xtxpObj.ExpModules.Item(0).XPInputPoints.Count > 8 Then Return 4

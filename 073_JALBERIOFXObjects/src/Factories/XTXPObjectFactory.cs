@@ -235,25 +235,15 @@ namespace JALBERIO.FX.Objects.Factories
             // Variables declaration
             TypeBuilder typeBuilder = TypeBuilder.GetInstance();
             
+            int alarmLen = pGetAlarmLength(xtxpObj);
+
             // Alarm point count added for XF-XP102-230 series modules
-            if (xtxpObj.ExpModules.Count > 0 && xtxpObj.ExpModules[0].Name == "XP102")
+            if (alarmLen > 0)
             {
 				string name = "AI AlarmStatus";
 				string type = "83";
-				int len;
 
-				// More than 8 input points need a 4-byte alarm field, 8 or fewer need 2; for
-				// example 12 points give 4.
-				if ( xtxpObj.ExpModules[0].XPInputPoints.Count > 8 )
-				{
-					len = 4;
-				}
-				else
-				{
-					len = 2;
-				}
-
-                FWInfo fwInfo = new FWInfo(eFwDBType.Output, (byte)len, 0);
+                FWInfo fwInfo = new FWInfo(eFwDBType.Output, (byte)alarmLen, 0);
 				// The alarm output sits at the outputs offset, ahead of the counters.
 				fwInfo.SetOffset(xtxpObj.GetObjectOutputsOffset());
 
@@ -274,7 +264,7 @@ namespace JALBERIO.FX.Objects.Factories
                     // Each counter is 4 bytes long at outputs offset plus the alarm length plus 4*i;
                     // with no alarm, counter 2 at offset 40 lands at 48.
                     FWInfo fwInfo = new FWInfo(eFwDBType.Output, (byte)4, (short)i);
-                    fwInfo.SetOffset((short)(xtxpObj.GetObjectOutputsOffset()+pGetAlarmLength(xtxpObj)+i*4));
+                    fwInfo.SetOffset((short)(xtxpObj.GetObjectOutputsOffset()+alarmLen+i*4));
                     
                     idType = typeBuilder.Build(type);
 			        Output output = new Output(name, idType, true, fwInfo, false, false, true);
@@ -370,6 +360,8 @@ namespace JALBERIO.FX.Objects.Factories
             }
 		}
 
+        // The alarm output of an XP102 module: more than 8 input points need a 4-byte alarm
+        // field, 8 or fewer need 2; for example 12 points give 4. Other modules have none (0).
         private static int pGetAlarmLength(XTXPObject xtxpObj)
         {
             if (xtxpObj.ExpModules.Count > 0 && xtxpObj.ExpModules[0].Name == "XP102")
