@@ -817,8 +817,7 @@ namespace JALBERIO.FX.Displays
             _applicationTrends = new ObservableSet<IApplicationTrend>();
             TrendsBuilder trendBuilder = new TrendsBuilder(this);
             trendBuilder.BuildTrends();
-            _schedulerContainer = new SchedulerContainer();
-            ((SchedulerContainer) _schedulerContainer).ActiveSchedulersChanged += _appSchedulers_Changed;
+            SchedulersContainer = new SchedulerContainer();
             SchedulerBuilder schedulerBuilder = new SchedulerBuilder(this);
             schedulerBuilder.BuildSchedulers();
             _appType = app._appType;

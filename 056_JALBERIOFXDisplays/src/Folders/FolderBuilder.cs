@@ -1018,25 +1018,26 @@ namespace JALBERIO.FX.Displays.Folders
                     {
                         if (param.DisplayChangeable)
                         {
+                            string baseKey = _baseKey(param.Key);
                             // These checks see the flags as set by the states already visited, so
                             // state order matters.
-                            if (tagEnabled && (_baseKey(param.Key) == "10"))
+                            if (tagEnabled && (baseKey == "10"))
                                 continue;
 
-                            if (!enableShortTermTrend && (_baseKey(param.Key) == "20"))
+                            if (!enableShortTermTrend && (baseKey == "20"))
                                 continue;
 
                             IApplicationItem tmp = param;
 
                             // Parameter "20" is keyed under "TE2", all others under "TE1". For
                             // example, "10" becomes "TE1\10".
-                            if (_baseKey(tmp.Key) == "20")
+                            if (baseKey == "20")
                             {
-                                tmp.Key = "TE2" + @"\" + _baseKey(tmp.Key);
+                                tmp.Key = "TE2" + @"\" + baseKey;
                             }
                             else
                             {
-                                tmp.Key = "TE1" + @"\" + _baseKey(tmp.Key);
+                                tmp.Key = "TE1" + @"\" + baseKey;
                             }
 
                             IPoint point = _createTrendConfigPoint(tmp, pntBuilder, 3);

@@ -104,21 +104,31 @@ namespace JALBERIO.FX.Displays.Points
 
                 if (tmpLP.AssociatedLanguage == languageId)
                 {
-                    // New objects replace the shifted slots; each is subscribed to this point's
-                    // change handler, as the states given at construction are.
-                    for (int i = j; i < size - 1; i++)
-                    {
-                        _renamedStatuses[i] = new LanguagePreferenceStatus(_renamedStatuses[i + 1].Name,
-                            _renamedStatuses[i].Value, _renamedStatuses[i + 1].IsSelected, _appl);
-                        (_renamedStatuses[i] as ILanguagePreferenceStatus).AssociatedLanguage =
-                            (_renamedStatuses[i + 1] as ILanguagePreferenceStatus).AssociatedLanguage;
-                        (_renamedStatuses[i] as LogicStatus).PointStatusChanged += Point_ValueChanged;
-                    }
-                    _renamedStatuses[size - 1] = new LanguagePreferenceStatus("", size - 1,
-                        false, _appl);
-                    (_renamedStatuses[size - 1] as LogicStatus).PointStatusChanged += Point_ValueChanged;
+                    _shiftStatesDown(j);
                 }
             }
+        }
+
+        /// <summary>
+        /// Shifts the names, selection and languages after slot j down one place; every slot keeps
+        /// its own value and the last one gets an empty, unselected state with no language. New
+        /// objects replace the shifted slots; each is subscribed to this point's change handler,
+        /// as the states given at construction are.
+        /// </summary>
+        private void _shiftStatesDown(int j)
+        {
+            int size = _renamedStatuses.Count;
+            for (int i = j; i < size - 1; i++)
+            {
+                _renamedStatuses[i] = new LanguagePreferenceStatus(_renamedStatuses[i + 1].Name,
+                    _renamedStatuses[i].Value, _renamedStatuses[i + 1].IsSelected, _appl);
+                (_renamedStatuses[i] as ILanguagePreferenceStatus).AssociatedLanguage =
+                    (_renamedStatuses[i + 1] as ILanguagePreferenceStatus).AssociatedLanguage;
+                (_renamedStatuses[i] as LogicStatus).PointStatusChanged += Point_ValueChanged;
+            }
+            _renamedStatuses[size - 1] = new LanguagePreferenceStatus("", size - 1,
+                false, _appl);
+            (_renamedStatuses[size - 1] as LogicStatus).PointStatusChanged += Point_ValueChanged;
         }
 
 
@@ -211,17 +221,7 @@ namespace JALBERIO.FX.Displays.Points
                 // place.
                 if (tmpLP.AssociatedLanguage == null)
                 {
-                    for (int i = j; i < size - 1; i++)
-                    {
-                        _renamedStatuses[i] = new LanguagePreferenceStatus(_renamedStatuses[i + 1].Name,
-                            _renamedStatuses[i].Value, _renamedStatuses[i + 1].IsSelected, _appl);
-                        (_renamedStatuses[i] as ILanguagePreferenceStatus).AssociatedLanguage =
-                            (_renamedStatuses[i + 1] as ILanguagePreferenceStatus).AssociatedLanguage;
-                        (_renamedStatuses[i] as LogicStatus).PointStatusChanged += Point_ValueChanged;
-                    }
-                    _renamedStatuses[size - 1] = new LanguagePreferenceStatus("", size - 1,
-                        false, _appl);
-                    (_renamedStatuses[size - 1] as LogicStatus).PointStatusChanged += Point_ValueChanged;
+                    _shiftStatesDown(j);
                     j--;
                     remaining--;
                 }
