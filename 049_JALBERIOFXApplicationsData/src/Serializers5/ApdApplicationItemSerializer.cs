@@ -170,7 +170,8 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
                 // wrapper and its Fields element are created once, for the first overridden leaf
                 // field.
                 int count = 0;
-                _saveFieldsOverride(destDoc, oExtEl, null, oNetAppItem.Fields, "", ref count);
+                XmlElement oFieldsEl = null;
+                _saveFieldsOverride(destDoc, oExtEl, ref oFieldsEl, oNetAppItem.Fields, "", ref count);
             }
 
             return oExtEl;
@@ -180,7 +181,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
         /// Walks nested fields depth first. Only leaf fields that have a type override are written,
         /// each named by its dotted path, e.g. "Sub.Temp".
         /// </summary>
-        private static void _saveFieldsOverride(XmlDocument doc, XmlElement oExtElement, XmlElement oFieldsElement, IFieldItems fields, string parentName, ref int count)
+        private static void _saveFieldsOverride(XmlDocument doc, XmlElement oExtElement, ref XmlElement oFieldsElement, IFieldItems fields, string parentName, ref int count)
         {
             XmlElement nodeFieldsElem, nodeFldElem;
             foreach (IFieldItem item in fields)
@@ -192,8 +193,8 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
                     if (netItem.TypeOverride != null)
                     {
                         // When count is above zero, oFieldsElement is the one created by the first
-                        // leaf. It reaches deeper levels only because it is passed down, so the
-                        // wrapper must be created before any later leaf is written.
+                        // leaf. It is passed down and back by reference, so every later leaf, at
+                        // any level, is written into it.
                         if (count == 0)
                         {
                             nodeFldElem = doc.CreateElement(XML_ATTR_APPLICATIONITEM_TYPEOVERRIDE);
@@ -202,11 +203,6 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
 
                             oFieldsElement = doc.CreateElement(XML_ELEM_APPLICATIONITEM_FIELDS);
                             nodeFldElem.AppendChild(oFieldsElement);
-                        }
-                        else if (oFieldsElement == null)
-                        {
-                            // The wrapper was created in a nested call; it is the last child added here.
-                            oFieldsElement = (XmlElement)oExtElement.LastChild.FirstChild;
                         }
 
                         nodeFieldsElem = doc.CreateElement(XML_ELEM_APPLICATIONITEM_FIELD);
@@ -222,7 +218,7 @@ namespace JALBERIO.FX.Applications.Data.Serializers5
                 {
                     // The full parent path plus this name and "." is used as the prefix, so deeper
                     // paths keep every level.
-                    _saveFieldsOverride(doc, oExtElement, oFieldsElement, netItem.Fields, parentName + netItem.Name + ".", ref count);
+                    _saveFieldsOverride(doc, oExtElement, ref oFieldsElement, netItem.Fields, parentName + netItem.Name + ".", ref count);
                 }
             }
         }
