@@ -19,12 +19,12 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
         {
             get { return netProfile; }
             // A new profile drops every cached stream, scpt2_nl included.
-            set { netProfile = value; scpt1 = null; scpt2 = null; scpt2_nl = null; nvConfig = null; sisd = null; }
+            set { netProfile = value; clearCachedData(); }
         }
         public byte[] ApplicationByteStream
         {
             get { return appDBBytes; }
-            set { appDBBytes = value; scpt1 = null; scpt2 = null; scpt2_nl = null; nvConfig = null; sisd = null; }
+            set { appDBBytes = value; clearCachedData(); }
         }
         private int getSCPT1FileSize()
         {

@@ -368,31 +368,12 @@ namespace JALBERIO.FX.Profiles.LON
 
 		public void ParseringSelfDocumentation(LONNetworkNV item) 
 		{
-			string selfDoc = item.SelfDocumentation;
-			string[] arr;
-			if(!String.IsNullOrEmpty(selfDoc) && selfDoc != "")
+			try
 			{
-				try
-				{
-					if(selfDoc.IndexOf(Convert.ToChar(eSelfDocumentationSeparator.Manufacturer)) != -1 || 
-						selfDoc.IndexOf(Convert.ToChar(eSelfDocumentationSeparator.ProfileDefined)) != -1)
-					{
-						if(selfDoc.IndexOf(Convert.ToChar(eSelfDocumentationSeparator.Manufacturer)) != -1) 
-						{
-							arr = selfDoc.Split(Convert.ToChar(eSelfDocumentationSeparator.Manufacturer));
-							item.SelfDocumentationSeparator = eSelfDocumentationSeparator.Manufacturer;
-						}
-						else 
-						{
-							arr = selfDoc.Split(Convert.ToChar(eSelfDocumentationSeparator.ProfileDefined));
-							item.SelfDocumentationSeparator = eSelfDocumentationSeparator.ProfileDefined;
-						}
-						item.MemberIndex = Convert.ToInt32(arr[1].Split(';')[0]);							
-					}
-				}
-				catch 
-				{
-				}
+				Utility.ParseSelfDocumentation(item);
+			}
+			catch 
+			{
 			}
 		}
 		

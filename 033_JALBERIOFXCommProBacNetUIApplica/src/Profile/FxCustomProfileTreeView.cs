@@ -69,11 +69,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
                 List<ICommProObject> objs = objRepo.GetObjectsByType(eBACnetObjectTypes.Calendar);
                 // Calendars are grouped first; a key already added here is skipped when schedules
                 // are grouped, so a schedule sharing that key never gets its own group.
-                _makeCalendarCustomPoints(_rootNode, objs);
+                _makeCustomPoints(_rootNode, objs);
 
                 // Shedule
                 objs = objRepo.GetObjectsByType(eBACnetObjectTypes.Schedule);
-                _makeScheduleCustomPoints(_rootNode, objs);
+                _makeCustomPoints(_rootNode, objs);
 
                 _rootNode.Expand();
             }
@@ -124,50 +124,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Profile
         }
 
         /// <summary>
-        /// Calendars are matched by position: a group lists every calendar whose custom item at the
-        /// same index has the key. Every object is cast to IFxCustomPoint without a
-        /// null check.
+        /// Calendars and schedules are matched by position: item j of one object is grouped with
+        /// the objects whose item j has the same key. Every object is cast to IFxCustomPoint
+        /// without a null check.
         /// </summary>
-        private void _makeCalendarCustomPoints(TreeNode parent, List<ICommProObject> listobjs)
-        {
-            foreach (ICommProObject obj in listobjs)
-            {
-                IFxCustomPoint point = obj as IFxCustomPoint;
-
-                for (int j = 0; j < point.FxCustomItems().Count; j++)
-                {
-                    IFxCustomItem i = point.FxCustomItems()[j];
-
-                    bool bfind = _findCustomItemTreeNode(i.ReferenceKey);
-
-                    if (!bfind)
-                    {
-                        // Example: if calendars A and B both have key K at index 0, one K node is
-                        // added with A and B as children, and when B is reached later K is already
-                        // found.
-                        List<IFxCustomPoint> listpoints = _findCustomPointByRefKey(listobjs, i.ReferenceKey, j);
-
-                        if (listpoints.Count > 0)
-                        {
-                            FxCustomPointTreeNodeItem itemcustom = new FxCustomPointTreeNodeItem(i);
-                            parent.Nodes.Add(itemcustom);
-
-                            foreach(IFxCustomPoint p in listpoints)
-                            {
-                                TreeNode item = new ObjectTreeNodeItem(p);
-                                itemcustom.Nodes.Add(item);
-                            }
-                        }
-                    }
-                }
-            }
-        }
-
-        /// <summary>
-        /// Schedules are matched by position: item j of one schedule is grouped with schedules
-        /// whose item j has the same key.
-        /// </summary>
-        private void _makeScheduleCustomPoints(TreeNode parent, List<ICommProObject> listobjs)
+        private void _makeCustomPoints(TreeNode parent, List<ICommProObject> listobjs)
         {
             foreach (ICommProObject obj in listobjs)
             {

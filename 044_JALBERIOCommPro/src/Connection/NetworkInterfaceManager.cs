@@ -483,10 +483,11 @@ namespace JALBERIO.CommPro.Connection
                     // latter only the first entry is used. A subkey without AttachedTo is
                     // attached to no port.
                     asdf = "";
-                    if (k.GetValue("AttachedTo") is string)
-                        asdf = (string)k.GetValue("AttachedTo");
-                    else if (k.GetValue("AttachedTo") is string[])
-                        asdf = ((string[])k.GetValue("AttachedTo"))[0];
+                    object attachedTo = k.GetValue("AttachedTo");
+                    if (attachedTo is string)
+                        asdf = (string)attachedTo;
+                    else if (attachedTo is string[])
+                        asdf = ((string[])attachedTo)[0];
 
                     // A subkey whose DeviceType is missing or not binary is skipped. Missing
                     // string values only leave null fields.
