@@ -134,16 +134,8 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin {
         /// </summary>
         /// <param name="binding"></param>
         public void CheckValidity(IP2PBinding binding) {
-            bool isValid = true;
             eP2PDirection dir = (eP2PDirection)Enum.Parse(typeof(eP2PDirection), _modeCell.Value.ToString());
-            isValid &= Validator.CheckTypes(binding.ClientObject, binding.ServerObject);
-            isValid &= Validator.CheckUnits(binding.ClientObject, binding.ServerObject);
-            isValid &= Validator.CheckNumberOfStates(binding.ClientObject, binding.ServerObject);
-            if (isValid) {
-                _Validate();
-            } else {
-                _Invalidate();
-            }
+            _CheckObjects(binding.ClientObject, binding.ServerObject);
         }
 
         /// <summary>

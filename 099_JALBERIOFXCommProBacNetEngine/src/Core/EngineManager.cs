@@ -355,7 +355,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.Core
             try
             {
                 // Polling is stopped and queued work dropped so nothing runs while parameters are
-                // replaced. _worker_ResultEvent or AbortCurrentService starts polling again.
+                // replaced. _worker_ResultEvent or AbortCurrentService starts polling again, or
+                // LoadSession itself when no request is sent or loading fails.
                 _pollingManager.StopPolling();
 
                 _worker.ClearQueue();

@@ -154,36 +154,32 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 IController iCntrl;
                 IBoxFlowTestObject iCipObj;
                 IFxCustomNetworkItem cipItem;
-                foreach (IFxVMADeviceData fxVmaDev in new[] { dev })
+                if (_worker.CancellationPending)
                 {
-                    if (_worker.CancellationPending)
-                    {
-                        _eDoWorkEventArgs.Cancel = true;
-                        bAllOk = false;
-                        break;
-                    }
-                    if (fxVmaDev.ToBeTested)
-                    {
-                        // Convert.ToByte throws on addresses above 255, which fails the write for
-                        // this device.
-                        byte bAddress = Convert.ToByte(fxVmaDev.Address);
-                        iCntrl = _deviceProvider(fxVmaDev.Address);
-                        iCipObj = fxVmaDev.IBoxFlowTestObjects[0];
+                    _eDoWorkEventArgs.Cancel = true;
+                    return false;
+                }
+                if (dev.ToBeTested)
+                {
+                    // Convert.ToByte throws on addresses above 255, which fails the write for
+                    // this device.
+                    byte bAddress = Convert.ToByte(dev.Address);
+                    iCntrl = _deviceProvider(dev.Address);
+                    iCipObj = dev.IBoxFlowTestObjects[0];
 
-                        // The order of these writes is cycles, start mode, settling time, then
-                        // hysteresis.
-                        cipItem = iCipObj[eBoxFlowTestItem.eStepsRequired];
-                        _writeVmaItem(iCntrl, cipItem);
+                    // The order of these writes is cycles, start mode, settling time, then
+                    // hysteresis.
+                    cipItem = iCipObj[eBoxFlowTestItem.eStepsRequired];
+                    _writeVmaItem(iCntrl, cipItem);
 
-                        cipItem = iCipObj[eBoxFlowTestItem.eStartingMode];
-                        _writeVmaItem(iCntrl, cipItem);
+                    cipItem = iCipObj[eBoxFlowTestItem.eStartingMode];
+                    _writeVmaItem(iCntrl, cipItem);
 
-                        cipItem = iCipObj[eBoxFlowTestItem.eSettlingTime];
-                        _writeVmaItem(iCntrl, cipItem);           
-                         
-                        cipItem = iCipObj[eBoxFlowTestItem.eTestHysteresis];
-                        _writeVmaItem(iCntrl, cipItem);
-                    }
+                    cipItem = iCipObj[eBoxFlowTestItem.eSettlingTime];
+                    _writeVmaItem(iCntrl, cipItem);           
+                     
+                    cipItem = iCipObj[eBoxFlowTestItem.eTestHysteresis];
+                    _writeVmaItem(iCntrl, cipItem);
                 }
             }
             catch (System.Exception)

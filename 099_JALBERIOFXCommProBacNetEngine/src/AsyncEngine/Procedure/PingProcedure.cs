@@ -454,14 +454,12 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 //Slaves are sent in a different loop cycle. This is because some controllers
                 //like NS3 have a router capacity limit that sent too much messages from this procedure
                 //can overflow the router and can't switch the NS3 from Offline to Online status
-                bool bfirstHalfDone = false;
                 for (int index = 0; index < masterCntrls.Count; index++)
                 {
                     //Because IPC2 and NS3 have router restrictions, is necessary sleep some time between sequence of 20 whoHas
                     //to avoid the saturate the router and interrupt the communication with all devices
                     if (index > 0 && index % 20 == 0)
                     {
-                        bfirstHalfDone = true;
                         Thread.Sleep(pdp.SequentialWhoHasTimeOut);
                         Utilities.Tracer.LogTracer.WriteMessage("Polling procedure: Slept " + pdp.SequentialWhoHasTimeOut +
                             " (ms) to avoid router overload");

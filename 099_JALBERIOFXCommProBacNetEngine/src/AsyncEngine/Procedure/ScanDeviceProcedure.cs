@@ -293,9 +293,6 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
         protected bool _scanForSlaveControllers(ScanDeviceProcedureParams pars)
         {
             bool ok = true;   
-    
-            //NOTE: retrive a list of controller identified plz!
-            List<int> mac_list = _retrieveAllMac();
 
             for (int mac = pars.SAddress; mac <= pars.EAddress; mac++)
             {
@@ -438,18 +435,6 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
             }
 
             return contain;
-        }
-        //----------------------------------------------------------------
-        private List<int> _retrieveAllMac()
-        {            
-            List<int> mac_list = new List<int>();
-
-            foreach (IController c in _currentSite.Controllers())
-            {
-                mac_list.Add(c.MacAddress);
-            }
-
-            return mac_list;
         }
         //----------------------------------------------------------------
         private void _retriveFxControllerInfo(IController controller) 
