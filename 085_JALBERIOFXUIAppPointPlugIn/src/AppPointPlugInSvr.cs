@@ -2485,8 +2485,6 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			int nConditionPropagation = 0;
 			int nEventsPropagation = 0;
 			int nTrendPropagation = 0;
-			int n = -1;
-			string strDevAppKey = null;
 			string strNewType = oNewValue.ToString();			
 			JALBERIO.Common.Types.Type oCurrType = m_oTypeBuilder.Build(strNewType);
 			TreeGridNode oCurrTreeGridNode = oTreeGrid.CurrentNode;

@@ -397,7 +397,6 @@ namespace JALBERIO.FX.UI.N2
             // why the range check below excludes newValue 0 explicitly.
             UInt16 value = (UInt16)(newValue - 1);                      // Convert the values from 1 <-> 255, into 0 <-> 254
             UInt32 maxPoints = (UInt32)row.Point.Region.RegionCapabilities.MaxPointsSupported;
-            UInt32 onTheNetwork = pGetPointsOnTheNetwork(row.Point.Region);
             // This rejects addresses above the region's MaxValueSupported. The cell is then put
             // back to the point's current address, or left blank if it has none, and nothing in
             // the model changes.
@@ -436,7 +435,7 @@ namespace JALBERIO.FX.UI.N2
             }
 
             // it is not necessary check the "onTheNetwork", because if == 65535 is a point not previously present on the network
-            onTheNetwork = pGetPointsOnTheNetwork(row.Point.Region);
+            UInt32 onTheNetwork = pGetPointsOnTheNetwork(row.Point.Region);
             if (row.Point.ObjectNumber == POINT_NOT_VALID  && onTheNetwork >= maxPoints)
             {
                 MessageBox.Show("The number of points for the Point Type exceeds the limit!", "Warning", MessageBoxButtons.OK, MessageBoxIcon.Warning);

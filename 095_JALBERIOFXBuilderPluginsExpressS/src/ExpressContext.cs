@@ -921,29 +921,22 @@ namespace JALBERIO.FXBuilder.Plugins.Express.Server
             int nDevMaxChannels = oDevice.MaxNumberOfExternalIOChannels;
             foreach (IIOMModel iom in oSupportedIOMs)
             {
-                // addedChannels is a value parameter; each sibling's channels are added here and
-                // taken off again (by pAddToList on the last level), so each sibling is tested
-                // against the same running total.
-                addedChannels += iom.NumberOfPhisicalChannels;
+                // Each sibling is tested against the same running total plus its own channels.
+                int nChannels = addedChannels + iom.NumberOfPhisicalChannels;
 
-                if ( addedChannels <= nDevMaxChannels )
+                if ( nChannels <= nDevMaxChannels )
                 {
                     if ( level == deepness - 1 )
                     {
                         // Last level of the recursion.
-                        pAddToList(oDevList, oDevice, iom, ref oIOMs, ref addedChannels);
+                        pAddToList(oDevList, oDevice, iom, ref oIOMs, ref nChannels);
                     }
                     else
                     {
                         // Inductive loop.
                         // 'level' is the recursion sentry, it increased by one.
-                        pRecursiveAdding(level + 1, deepness, oDevice, oSupportedIOMs, oDevList, oIOMs, iom, addedChannels);
-                        addedChannels -= iom.NumberOfPhisicalChannels;
+                        pRecursiveAdding(level + 1, deepness, oDevice, oSupportedIOMs, oDevList, oIOMs, iom, nChannels);
                     }
-                }
-                else
-                {
-                    addedChannels -= iom.NumberOfPhisicalChannels;
                 }
             }
         }

@@ -215,31 +215,30 @@ namespace JALBERIO.FXCommProN2.Client
             // That UpdateIDs request is kept, but that FirmwareDownload is removed, and every
             // request after it is removed too.
             lock (this)
-            foreach (WorkerRequest req in _list)
             {
-                if ((trovato == false) && (req.ProcedureType == ProcedureType.UpdateIDs))
+                foreach (WorkerRequest req in _list)
                 {
-                    trovato = true;
-                }
-                else
-                {
-                    if ((trovato == false) && (req.ProcedureType == ProcedureType.FirmwareDownload))
+                    if ((trovato == false) && (req.ProcedureType == ProcedureType.UpdateIDs))
                     {
                         trovato = true;
-                        ListToRemove.Add(req);
                     }
                     else
                     {
-                        if (trovato == true)
+                        if ((trovato == false) && (req.ProcedureType == ProcedureType.FirmwareDownload))
                         {
+                            trovato = true;
                             ListToRemove.Add(req);
+                        }
+                        else
+                        {
+                            if (trovato == true)
+                            {
+                                ListToRemove.Add(req);
+                            }
                         }
                     }
                 }
-            }
             
-            lock (this)
-            {
                 foreach (WorkerRequest req in ListToRemove)
                 {
                     _list.Remove(req);
@@ -252,13 +251,12 @@ namespace JALBERIO.FXCommProN2.Client
             List<WorkerRequest> ListToRemove = new List<WorkerRequest>();
             // Every request whose Priority equals prio is removed, not just the first.
             lock (this)
-            foreach (WorkerRequest req in _list)
             {
-                if (req.Priority == prio)
-                    ListToRemove.Add(req);
-            }
-            lock (this)
-            {
+                foreach (WorkerRequest req in _list)
+                {
+                    if (req.Priority == prio)
+                        ListToRemove.Add(req);
+                }
                 foreach (WorkerRequest req in ListToRemove)
                 {
                     _list.Remove(req);

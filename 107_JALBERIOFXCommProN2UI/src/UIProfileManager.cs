@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Resources;
 using System.Windows.Forms;
 using System.Drawing;
-using System.Threading;
 
 using JALBERIO.Common.Utilities;
 using JALBERIO.CommPro.UI.Layout;
@@ -78,7 +77,6 @@ namespace JALBERIO.FXCommProN2.UI
         private ProfileCommProContextMenu _ctxMenu;
         private eProfileVisualization _currentViewMode;
         private IUIWatchTemplateManager _uiWatchTemplateMngr;
-        Thread t;
 
         //flag used to disable (true) or enable (false) the context menu
         private bool _ctxMenuEnabled;
@@ -704,10 +702,6 @@ namespace JALBERIO.FXCommProN2.UI
                             {
                                 // BeforeSelect updates _SelPoints on the UI thread, so it already
                                 // holds the clicked point before the custom point menu is built.
-                                while (t != null && (t.ThreadState == System.Threading.ThreadState.Unstarted || t.ThreadState == System.Threading.ThreadState.Running))
-                                {
-                                    System.Console.WriteLine("wait...");
-                                }
                                 ProfileCustomPointsCommProContextMenu customCtxMenu = new ProfileCustomPointsCommProContextMenu(_rsM, new CommProContextMenu.SelectedOperationCallBack(HandleCtxMenuSelectedOperation), ((N2TreeNodeItem)CurrentNode).N2Point);
                                 customCtxMenu.Show();
                             }

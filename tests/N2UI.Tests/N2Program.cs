@@ -276,10 +276,6 @@ namespace N2UI.Tests
         {
             object profile = Get<object>("_UIProfMngr");
             Run(() => node.TreeView.SelectedNode = node);
-            // The operations act on the point the thread the selection starts keeps.
-            Thread selection = Get<Thread>(profile, "t");
-            if (selection != null)
-                selection.Join(10000);
             object rsM = Get<object>(profile, "_rsM");
             if (!(node is N2TreeNodeItem))
             {

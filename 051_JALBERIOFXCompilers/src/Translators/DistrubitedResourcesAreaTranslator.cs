@@ -287,10 +287,8 @@ namespace JALBERIO.FX.Compilers.Translators
                 {
                     case eResourceType.Modem:
                         // This adds 10 per modem, matching the 10 fixed-area bytes that
-                        // pTranslateModemArea writes (ID, size byte and four offsets); the number
-                        // fed into VarDataOffset comes from this
-                        // literal.
-                        size += 10;
+                        // pTranslateModemArea writes (ID, size byte and four offsets).
+                        size += MODEM_FIXEDAREA_SIZE;
                         break;
 
                     case eResourceType.RS232:

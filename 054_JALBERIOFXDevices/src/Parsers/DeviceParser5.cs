@@ -478,8 +478,8 @@ namespace JALBERIO.FX.Devices.Parsers
             XmlNode oTypeNd;
             HwResource oResourceObj = null;
             List<IHWResource> oResourceLst = null;
-            // As with services, sName and parameters carry over from the previous resource when an
-            // element is missing.
+            // sName and parameters carry over from the previous resource when an element is
+            // missing.
             String sName = null;
 
             ParameterBuilder builder;

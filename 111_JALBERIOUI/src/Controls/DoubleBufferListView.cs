@@ -64,16 +64,6 @@ namespace JALBERIO.UI.Controls
         /// <summary>
         /// Dispose of our items then call the base object.
         /// </summary>
-        public new void Dispose()
-        {
-            this._Dispose(true);
-            base.Dispose();
-            GC.SuppressFinalize(this);
-        }
-
-        /// <summary>
-        /// Dispose of our items when disposed through a base reference.
-        /// </summary>
         /// <param name="disposing"></param>
         protected override void Dispose(bool disposing)
         {
