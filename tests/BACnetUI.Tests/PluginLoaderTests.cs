@@ -47,16 +47,22 @@ namespace BACnetUI.Tests
 
     public class PluginLoaderTests
     {
+        // The provider finds its loader beside the host program: a host domain whose base is
+        // the program folder, as for FXCommProBACnet.exe.
+        private static PluginProvider NewProvider(out AppDomain host)
+        {
+            AppDomainSetup setup = new AppDomainSetup();
+            setup.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/', '\\') + Path.DirectorySeparatorChar;
+            host = AppDomain.CreateDomain("Host", null, setup);
+            return (PluginProvider)host.CreateInstanceAndUnwrap(typeof(PluginProvider).Assembly.FullName, typeof(PluginProvider).FullName);
+        }
+
         [Fact]
         public void ProviderShowsThePluginInItsOwnDomainAndUnloadsItOnClose()
         {
             string marker = Path.Combine(Path.GetTempPath(), "BACnetUI.Tests.plugin." + Guid.NewGuid().ToString("N"));
-            // The provider finds its loader beside the host program: a host domain whose base is
-            // the program folder, as for FXCommProBACnet.exe.
-            AppDomainSetup setup = new AppDomainSetup();
-            setup.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/', '\\') + Path.DirectorySeparatorChar;
-            AppDomain host = AppDomain.CreateDomain("Host", null, setup);
-            PluginProvider provider = (PluginProvider)host.CreateInstanceAndUnwrap(typeof(PluginProvider).Assembly.FullName, typeof(PluginProvider).FullName);
+            AppDomain host;
+            PluginProvider provider = NewProvider(out host);
             try
             {
                 provider.Load("BACnetUI.Tests.dll", false, marker);
@@ -82,10 +88,8 @@ namespace BACnetUI.Tests
         [Fact]
         public void ALibraryWithoutAPluginIsUnloadedAndReported()
         {
-            AppDomainSetup setup = new AppDomainSetup();
-            setup.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/', '\\') + Path.DirectorySeparatorChar;
-            AppDomain host = AppDomain.CreateDomain("Host", null, setup);
-            PluginProvider provider = (PluginProvider)host.CreateInstanceAndUnwrap(typeof(PluginProvider).Assembly.FullName, typeof(PluginProvider).FullName);
+            AppDomain host;
+            PluginProvider provider = NewProvider(out host);
             UnloadedProbe probe = new UnloadedProbe();
             provider.Unloaded += probe.OnUnloaded;
             try

@@ -133,13 +133,9 @@ namespace Displays.Tests
         [Fact]
         public void APointOnAnItemTheControllerNoLongerHasIsLeftOut()
         {
-            string apd = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.Guid.NewGuid() + ".apd");
-            System.IO.File.WriteAllText(apd, System.IO.File.ReadAllText(Sample.File).Replace(@"AppItemKey=""PGeneric_Profile\NVS\NV2""", @"AppItemKey=""PGeneric_Profile\NVS\NV9"""));
-
-            IDisplayApplication display = LoadDisplay(apd);
+            IDisplayApplication display = LoadDisplayWith(@"AppItemKey=""PGeneric_Profile\NVS\NV2""", @"AppItemKey=""PGeneric_Profile\NVS\NV9""");
 
             Assert.Equal(new[] { PointTypeEnum.Text, PointTypeEnum.Enum }, display.Folders[0].Pages[0].Points.Select(p => p.Type.Id).ToArray());
-            System.IO.File.Delete(apd);
         }
     }
 }

@@ -75,6 +75,9 @@ namespace Gateway.Tests
             // The N2Open input writes with the default command of the FX15 V2_0 firmware (override).
             Assert.Equal(new[] { "IN:1:1" }, Binds(vav, "ZNT_AV"));
             Assert.Equal(new[] { "OUT:2:1" }, Binds(vav, "ZNT_STAT"));
+            // VAV1, the second device, has one new object: its attributes and its object list say 1.
+            Assert.Equal("1", vav.SelectSingleNode("GwPoints/GwPoint/GwAtts/GwAtt[@Name='ZNT_STAT']/@GwObjID").Value);
+            Assert.Equal("1", vav.SelectSingleNode("GwObjs/GwObj/@ID").Value);
 
             // The link from the old DX1 output now leaves the new DX1 object (index 1) to the
             // average (index 0).
@@ -128,16 +131,6 @@ namespace Gateway.Tests
             });
             Assert.Equal(new[] { "AverageTemp", "GatewayDone", "DX1", "VAV1" },
                 Objects(apd).Cast<XmlNode>().Select(n => n.SelectSingleNode("UserName").InnerText));
-        }
-
-        [Fact]
-        public void GwConverterNumbersTheObjectsOfEachDeviceAsItsAttributesReferToThem()
-        {
-            XmlDocument apd = Converted(sample => { });
-            // VAV1, the second device, has one new object: its attributes and its object list say 1.
-            XmlNode vav = apd.SelectSingleNode("Configuration/GatewayDevices/GwDev[@Name='VAV1']");
-            Assert.Equal("1", vav.SelectSingleNode("GwPoints/GwPoint/GwAtts/GwAtt[@Name='ZNT_STAT']/@GwObjID").Value);
-            Assert.Equal("1", vav.SelectSingleNode("GwObjs/GwObj/@ID").Value);
         }
 
         [Fact]

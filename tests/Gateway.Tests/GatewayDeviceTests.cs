@@ -27,23 +27,14 @@ namespace Gateway.Tests
             Assert.True(DBase.GetInstance().IsDisplayWritable(hil));
             Assert.Equal(3, dev.Points[3].Attributes.Single(a => a.ShortName == "DO_DO4").BitSet);
 
+            // Saved for the APD, as loaded from a project: with its address.
+            Assert.Equal("5", new GatewayDeviceManager(db, "SI").SaveGatewayForAPD(dev).Attributes["Address"].Value);
+
             // A read attribute reads (command 2) in fast poll (read mode 3).
             XmlNode saved = new GatewayDeviceManager(db, "SI").SaveGatewayDeviceForFxBuilder(dev);
             XmlNode read = saved.SelectSingleNode("GwPoints/GwPoint[@Name='AI1']/GwAtts/GwAtt[@Name='AI1_AI']/GwBinds/GwBind");
             Assert.Equal(new[] { "OUT", "2", "3", "1", "1,32,0" },
                 new[] { "BindType", "ProtocolCommand", "Mode", "Selected", "Reference" }.Select(a => read.Attributes[a].Value));
-        }
-
-        [Fact]
-        public void ASys91DeviceLoadedFromAProjectIsSavedWithItsAddress()
-        {
-            string db = GatewayConvertersTests.DataPath();
-            XmlDocument doc = new XmlDocument();
-            doc.LoadXml("<GwDev Key='K1' Name='DX1' Protocol='Sys91' Type='DX' Address='5'><GwPoints /></GwDev>");
-            GatewayDevice dev = new GatewayDeviceBuilder(db, "1").BuildGatewayDeviceFromAPD(doc.DocumentElement);
-
-            XmlNode saved = new GatewayDeviceManager(db, "SI").SaveGatewayForAPD(dev);
-            Assert.Equal("5", saved.Attributes["Address"].Value);
         }
 
         [Fact]

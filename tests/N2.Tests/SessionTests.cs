@@ -9,6 +9,20 @@ namespace N2.Tests
 {
     public class SessionTests
     {
+        // As the program saves a session file.
+        private static byte[] SaveSession(N2Network net)
+        {
+            MemoryStream file = new MemoryStream();
+            XmlTextWriter writer = new XmlTextWriter(file, Encoding.UTF8);
+            writer.WriteStartDocument();
+            writer.WriteStartElement("Session");
+            net.Client.SessionManager.Save(writer);
+            writer.WriteEndElement();
+            writer.WriteEndDocument();
+            writer.Flush();
+            return file.ToArray();
+        }
+
         [Fact]
         public void SessionSavedLoadsBackTheDevicesWithoutScanning()
         {
@@ -19,22 +33,14 @@ namespace N2.Tests
                 Assert.True(net.WaitFor(() => net.Added.Count == 3, 20));
                 net.Added.First(d => d.N2Address == "1").Name = "AHU 1";
 
-                // As the program saves a session file.
-                MemoryStream file = new MemoryStream();
-                XmlTextWriter writer = new XmlTextWriter(file, Encoding.UTF8);
-                writer.WriteStartDocument();
-                writer.WriteStartElement("Session");
-                net.Client.SessionManager.Save(writer);
-                writer.WriteEndElement();
-                writer.WriteEndDocument();
-                writer.Flush();
+                byte[] file = SaveSession(net);
                 net.Client.StopDevicesPolling();
                 net.Client.Close(net.Port, ConnectionType.N2Connection);
 
                 int requests = net.Model.Requests.Count;
                 int loaded = 0;
                 net.Client.SessionManager.LoadDevices += (s, e) => loaded++;
-                net.Client.SessionManager.Load(new MemoryStream(file.ToArray()));
+                net.Client.SessionManager.Load(new MemoryStream(file));
                 Assert.True(net.WaitFor(() => net.Client.Devices.Count == 3 && loaded > 0, 20));
                 Assert.Equal(new[] { "1", "2", "3" }, net.Client.Devices.Select(d => d.N2Address).OrderBy(a => a).ToArray());
                 Assert.Equal("AHU 1", net.Client.Devices.First(d => d.N2Address == "1").Name);
@@ -51,19 +57,12 @@ namespace N2.Tests
             using (N2Network net = new N2Network())
             {
                 net.Open();
-                MemoryStream file = new MemoryStream();
-                XmlTextWriter writer = new XmlTextWriter(file, Encoding.UTF8);
-                writer.WriteStartDocument();
-                writer.WriteStartElement("Session");
-                net.Client.SessionManager.Save(writer);
-                writer.WriteEndElement();
-                writer.WriteEndDocument();
-                writer.Flush();
+                byte[] file = SaveSession(net);
                 net.Client.Close(net.Port, ConnectionType.N2Connection);
 
                 int loaded = -1;
                 net.Client.SessionManager.LoadDevices += (s, e) => loaded = e.Devices.Count;
-                net.Client.SessionManager.Load(new MemoryStream(file.ToArray()));
+                net.Client.SessionManager.Load(new MemoryStream(file));
                 Assert.Equal(0, loaded);
                 Assert.Empty(net.Client.Devices);
             }
