@@ -16,7 +16,7 @@ Public Class CompilersInteropTests
 
     ''' <summary>
     ''' The host's compilers verb on the sample: SetDBPath, then CompileExtendedArea with the application as FX Builder
-    ''' hands it over (services area with its address book, trends area) and its points' references; then (G13)
+    ''' hands it over (services area with its address book, trends area) and its points' references; then
     ''' CompileN2Object on its DX-9100 and N2 Open (VAV) gateway objects and CompileIomObject on its XM07 module's object.
     ''' </summary>
     <Fact()> _
@@ -62,7 +62,7 @@ Public Class CompilersInteropTests
     End Sub
 
     ''' <summary>
-    ''' G6/G13 Sys91: FX Builder compiles a DX-9100 gateway object (device address 5; an AO written from the
+    ''' Sys91: FX Builder compiles a DX-9100 gateway object (device address 5; an AO written from the
     ''' application, the AI read, its high alarm limit set to 30) with CompileN2Object: the Sys91 block comes back,
     ''' its header, counts, offsets, device selection and one descriptor per item with the module's resource number.
     ''' </summary>

@@ -8,7 +8,7 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The jobs of FX Builder Express (A1-A14), each started from its menu item in FrmMain, over a
+''' The tasks of FX Builder Express, each started from its menu item in FrmMain, over a
 ''' copy of the shipped catalogue (the AHU template and its Standard skin).
 ''' </summary>
 Public Class FrmMainTests

@@ -211,7 +211,7 @@ namespace LON.Tests
             Scan();
             Assert.True(m_App.Ui(() => Row(MD20) != null && Row(NODE) != null));
 
-            // D7: the details pane of the selected device
+            // the details pane of the selected device
             m_App.Post(() => Row(NODE).Selected = true);
             Assert.True(Wait(() => Details.Items.Cast<ListViewItem>().Any(i => i.SubItems.Cast<ListViewItem.ListViewSubItem>().Any(s => s.Text == NODE))));
 
@@ -329,7 +329,7 @@ namespace LON.Tests
                 .FirstOrDefault(d => d.device.PhysicalAddress == NODE && d.plugIn != null)) != null, 30000), "the generic plug-in opens for the node");
             Assert.Equal("Generic loom plug-in", managed.plugInInfo.getShortDescription());
 
-            // D14: an NV written through the plug-in's device engine is read back from the node
+            // an NV written through the plug-in's device engine is read back from the node
             ILonProfile profile = ((ISynchLonNetworkDeviceEngine)((JALBERIO.PlugIns.LON.FXPlugIn.CommGalvoZoPlugIn)managed.plugIn).networkEngine).getProfile(true);
             ILonNV setpoint = profile.NVs.Cast<ILonNV>().First(nv => nv.Name == "nviSetpoint");
             Assert.IsAssignableFrom<ILonNVI>(setpoint);
@@ -337,7 +337,7 @@ namespace LON.Tests
             Assert.Equal(22.5, setpoint.Value.ToNumeric(), 2);
             Assert.Equal(new byte[] { 0x08, 0xCA }, BelraVexNetwork.Use(m => m.Find(NODE).Nvs.First(n => n.Name == "nviSetpoint").Value, false));
             Assert.Equal(1, setpoint.CPs.Count);
-            // D14: nviSwitch written whole (SW_ON), then its value field in the plug-in window: the Profile tab, nviSwitch and
+            // nviSwitch written whole (SW_ON), then its value field in the plug-in window: the Profile tab, nviSwitch and
             // nviSetpoint opened and closed by mouse, a right click on nviSwitch's value, Edit... in the menu shown, 50 typed, OK
             ILonNV nviSwitch = profile.NVs.Cast<ILonNV>().First(nv => nv.Name == "nviSwitch");
             nviSwitch.Value = nviSwitch.VarType.createInstance(new byte[] { 0, 1 });
@@ -386,7 +386,7 @@ namespace LON.Tests
             Assert.True(Wait(() => shownValue() == "SW_ON", on: plugInWindow));
             Click(nvis, node.Nodes[0].Bounds);
             Assert.True(Wait(() => shownValue() == "50", on: plugInWindow));
-            // D14: the profile pane's Outputs page clicked (the pointer moved there first, as X11 tells it) shows its tree
+            // the profile pane's Outputs page clicked (the pointer moved there first, as X11 tells it) shows its tree
             // on screen, where nvoSpaceTemp, clicked, reads 23.45 from the node; the Configuration properties page shows its tree
             BelraVexNetwork.Change(m => m.Find(NODE).Nvs.First(n => n.Name == "nvoSpaceTemp").Value = new byte[] { 0x09, 0x29 });
             ToolStrip pages = (ToolStrip)Field(((DotNetBarManager)Field(viewer, "dotNetBarManager")).Bars[0], "m_Tabs");
@@ -408,12 +408,12 @@ namespace LON.Tests
             values = (ListView)Field(viewer, "nvoListView");
             Assert.True(Wait(() => shownValue() == "23.45", on: plugInWindow));
             Assert.Equal("nciMaxSendT", showPage("Configuration properties", "cpTreeView").Nodes[0].Text);
-            // D13: the plug-in window's Wink command reaches the node
+            // the plug-in window's Wink command reaches the node
             int winks = BelraVexNetwork.Use(m => m.Find(NODE).Winks, false);
             DotNetBarManager bars = (DotNetBarManager)Field(plugInWindow, "dotNetBarManager");
             plugInWindow.BeginInvoke(new Action(() => bars.GetItem("mnuWinkDevice", true).RaiseClick()));
             Assert.True(Wait(() => BelraVexNetwork.Use(m => m.Find(NODE).Winks, false) > winks));
-            // D13 node mode: Hard offline takes the node to the configured-offline state, it does not wink it
+            // node mode: Hard offline takes the node to the configured-offline state, it does not wink it
             plugInWindow.BeginInvoke(new Action(() => bars.GetItem("mnuChangeStatusHardOffline", true).RaiseClick()));
             Assert.True(Wait(() => BelraVexNetwork.Use(m => m.Find(NODE).State, false) == LonNodeStatus.NODE_STATE_CFG_OFFLINE));
             Assert.Equal(winks + 1, BelraVexNetwork.Use(m => m.Find(NODE).Winks, false));
@@ -446,7 +446,7 @@ namespace LON.Tests
                 Assert.Equal("MD-20 LON plug-in", managed.plugInInfo.getShortDescription());
                 Func<string> boxes = () => (string)domain.GetData(BoxAnswerer.KEY) ?? "";
 
-                // D12: the plug-in window's download, once its file dialog has given the APD
+                // the plug-in window's download, once its file dialog has given the APD
                 CommGalvoZoPlugIn plugIn = (CommGalvoZoPlugIn)Field(managed.plugIn, "_theRemotePlugIn");
                 Assert.Equal(DownloadResult.STARTED, plugIn.downloadApplication(apd, 1, false));
                 Assert.True(Wait(() => !plugIn.operationRunning, 180000), "the download ends");
@@ -479,7 +479,7 @@ namespace LON.Tests
                 Assert.Equal(new[] { files[1].Length, files[2].Length, files[0xEFFC].Length, files[0xEFFE].Length },
                     new[] { size(4), size(10), size(22), size(28) });
 
-                // D12: Device > Refresh profile in the plug-in window reloads the profile and logs no failure
+                // Device > Refresh profile in the plug-in window reloads the profile and logs no failure
                 domain.DoCallBack(BoxAnswerer.RefreshProfile);
                 Func<string> log = () => { domain.DoCallBack(BoxAnswerer.ReadLog); return (string)domain.GetData(BoxAnswerer.LOG); };
                 Assert.True(Wait(() => log().Contains("Reload profile completed"), 60000));

@@ -11,7 +11,7 @@ namespace PlugInsC.Tests
     public class LonSynchronizeTests
     {
         /// <summary>
-        /// G8 synchronize (FxBuilderHost's lon verb): the FX15 is supported, the generic platform device is not; a
+        /// Synchronize (FxBuilderHost's lon verb): the FX15 is supported, the generic platform device is not; a
         /// fast-mapped profile closed with OK, handed back unchanged with the same application, is
         /// reported as not synchronized and comes back equal (CP self-documentation and system CP values read back
         /// as written).

@@ -50,7 +50,7 @@ namespace Wizard.Tests
         }
 
         /// <summary>
-        /// G17 through the host's express verb with "select": FX Builder's express entry opens the application selector
+        /// Through the host's express verb with "select": FX Builder's express entry opens the application selector
         /// on the templates folder, the user picks the AHU template and Ok; the express wizard opens on it, Next to the
         /// hardware page, a click on its grid (the tab page is entered, its rows refreshed) and on its horizontal scroll
         /// arrow (the grid scrolls, its status icons come into view), Next, Finish: the application is written and its
@@ -105,7 +105,7 @@ namespace Wizard.Tests
         }
 
         /// <summary>
-        /// G17 to the end: FX Builder runs the express wizard on a template; Next through configure, interface (the
+        /// To the end: FX Builder runs the express wizard on a template; Next through configure, interface (the
         /// device filters compile the template), target device (FX15, the one approved), hardware I/O and the
         /// application name, then Finish: the application file comes back and opens on FX15 with the template's
         /// points and objects.
