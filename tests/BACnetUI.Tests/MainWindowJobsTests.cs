@@ -366,8 +366,7 @@ namespace BACnetUI.Tests
 
         private static string _temp(string name)
         {
-            string path = Path.Combine(Path.GetTempPath(), "BACnetUI." + Guid.NewGuid().ToString("N") + "." + name);
-            return path;
+            return Path.Combine(Path.GetTempPath(), "BACnetUI." + Guid.NewGuid().ToString("N") + "." + name);
         }
 
         [Fact]
