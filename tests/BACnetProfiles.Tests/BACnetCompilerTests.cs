@@ -8,7 +8,7 @@ namespace BACnetProfiles.Tests
 {
     public class BACnetCompilerTests
     {
-        static string U(string s)
+        static string Utf16Hex(string s)
         {
             StringBuilder hex = new StringBuilder();
             foreach (char c in s) hex.Append(((int)c).ToString("X4"));
@@ -45,7 +45,7 @@ namespace BACnetProfiles.Tests
                 + "0002"
                 + "000F" + "00" + "00800003" + "08" + "000E" + "0E" + "0000" + "012C"
                 + "000D" + "00" + "02000000" + "06" + "0016" + "08" + "000E"
-                + U("Outdoor") + U("Temp") + U("FX1");
+                + Utf16Hex("Outdoor") + Utf16Hex("Temp") + Utf16Hex("FX1");
             Assert.Equal(expected, table.ToString());
         }
 

@@ -62,7 +62,7 @@ namespace BACnetUI.Tests
             Assert.Equal(AppCompatibleState.ApplicationError, manager.CheckApplicationCompatibility(Write("bad.xml", "<Application/>"), Device(manager, 0x0401, 0, "4")));
         }
 
-        private static string S1(int address, params byte[] data)
+        private static string S1Record(int address, params byte[] data)
         {
             List<byte> bytes = new List<byte>();
             bytes.Add((byte)(data.Length + 3));
@@ -79,7 +79,7 @@ namespace BACnetUI.Tests
         [Fact]
         public void FirmwareFileGivesTheImageWithGapsLeftErased()
         {
-            string file = Write("fw.a37", "S0030000FC\r\n" + S1(0x0000, 0x01, 0x02) + "\r\n" + S1(0x0004, 0x03) + "\r\nS9030000FC\r\n");
+            string file = Write("fw.a37", "S0030000FC\r\n" + S1Record(0x0000, 0x01, 0x02) + "\r\n" + S1Record(0x0004, 0x03) + "\r\nS9030000FC\r\n");
 
             byte[] image = new MotorolaInterpreter().GetByteArray(file, false);
 
