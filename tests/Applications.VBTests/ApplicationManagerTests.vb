@@ -84,7 +84,7 @@ Public Class ApplicationManagerTests
     Public Sub LoadApplicationLinksTheDeviceItemsToTheObjects()
         Dim app As Application = Manager().LoadApplication(Path.Combine(DataPath, Path.Combine("Samples", "AHUSample.apd")))
 
-        Dim devApp As DeviceApplication = CType(app.DeviceApplications(0), DeviceApplication)
+        Dim devApp As DeviceApplication = app.DeviceApplications(0)
         Assert.Equal("D1", devApp.Key)
         Dim profile As DeviceProfile = CType(devApp.Profile, DeviceProfile)
         Dim setpoint As DeviceCP = CType(profile.CPs(0), DeviceCP)

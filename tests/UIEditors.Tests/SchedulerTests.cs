@@ -20,7 +20,7 @@ namespace UIEditors.Tests
 
         static IStructValue EmptyOccupancy(IStructType type)
         {
-            return (IStructValue)type.CreateValue(Enumerable.Range(0, 25).Select(i =>
+            return type.CreateValue(Enumerable.Range(0, 25).Select(i =>
                 (IValue)((IStructType)type.Fields[i]).CreateValue(new object[] { i / 5, 0, 0, 255, 0 }
                     .Select((v, f) => ((IStructType)type.Fields[i]).Fields[f].CreateValue(v)).ToArray())).ToList());
         }
