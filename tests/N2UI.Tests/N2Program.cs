@@ -364,7 +364,7 @@ namespace N2UI.Tests
             DateTime end = DateTime.Now.AddSeconds(seconds);
             while (true)
             {
-                bool done = false;
+                bool done;
                 if (onUiThread && Main != null && Main.IsHandleCreated)
                     done = (bool)Main.Invoke(condition);
                 else
