@@ -58,11 +58,11 @@ namespace InstallerHost
             try
             {
                 if (uninstall)
-                    Steps(installers, state, "OnBeforeUninstall", "Uninstall", "OnAfterUninstall");
+                    RunSteps(installers, state, "OnBeforeUninstall", "Uninstall", "OnAfterUninstall");
                 else
                 {
-                    Steps(installers, state, "OnBeforeInstall", "Install", "OnAfterInstall");
-                    Steps(installers, state, "OnCommitting", "Commit", "OnCommitted");
+                    RunSteps(installers, state, "OnBeforeInstall", "Install", "OnAfterInstall");
+                    RunSteps(installers, state, "OnCommitting", "Commit", "OnCommitted");
                 }
             }
             catch (TargetInvocationException e)
@@ -78,7 +78,7 @@ namespace InstallerHost
         /// Runs the steps on every installer. The Before/After events are raised here, as Windows' Installer base
         /// raises them around Install, Commit and Uninstall (Mono's base raises none).
         /// </summary>
-        private static void Steps(List<Installer> installers, IDictionary state, params string[] steps)
+        private static void RunSteps(List<Installer> installers, IDictionary state, params string[] steps)
         {
             foreach (Installer installer in installers)
                 foreach (string step in steps)
