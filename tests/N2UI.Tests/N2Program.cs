@@ -40,7 +40,7 @@ namespace N2UI.Tests
                 AppDomain.CurrentDomain.FirstChanceException += (s, e) => { System.Console.WriteLine("FIRST: " + e.Exception.GetType().Name + " " + e.Exception.Message + "\n" + e.Exception.StackTrace); };
             Bus = new N2BusStandIn(N2BusModel.CreateDefault());
             ManualResetEvent shown = new ManualResetEvent(false);
-            Thread ui = _ui = new Thread(() =>
+            _ui = new Thread(() =>
             {
                 Application.ThreadException += (s, e) => { Errors.Add(e.Exception); if (System.Environment.GetEnvironmentVariable("N2UI_TRACE") != null) System.Console.WriteLine(e.Exception); };
                 // Program.Main reads the plug-ins of Config\LocalSettings.xml beside the program
@@ -55,9 +55,9 @@ namespace N2UI.Tests
                 timer.Start();
                 Application.Run(Main);
             });
-            ui.SetApartmentState(ApartmentState.STA);
-            ui.IsBackground = true;
-            ui.Start();
+            _ui.SetApartmentState(ApartmentState.STA);
+            _ui.IsBackground = true;
+            _ui.Start();
             Assert.True(shown.WaitOne(60000));
             Assert.True(WaitFor(() => Get<object>("_client") != null && Get<object>("_installedInterfaces") != null, 30));
             if (System.Environment.GetEnvironmentVariable("N2UI_TRACE") != null)
