@@ -13,7 +13,7 @@ namespace LON.Tests
 {
     /// <summary>
     /// The network interface and device of the LOOM wrapper on the stand-in network: the error paths the
-    /// loader's jobs rest on.
+    /// loader's commands rest on.
     /// </summary>
     public class LoomNetworkTests : IDisposable
     {
