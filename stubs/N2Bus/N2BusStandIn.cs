@@ -63,7 +63,7 @@ namespace N2Bus
                 for (int i = 0; i < n; i++)
                 {
                     frame.Add(buffer[i]);
-                    if (buffer[i] != (byte)'\r')
+                    if (buffer[i] != '\r')
                         continue;
                     byte[] reply = _model.Answer(frame.ToArray());
                     frame.Clear();

@@ -681,7 +681,7 @@ namespace N2Bus
                 return _readPoint(dev, cmd & 0x0F, data);
             if (cmd >= 0x21 && cmd <= 0x27)
                 return _writePoint(dev, cmd & 0x0F, data);
-            if (cmd == (byte)'r' || cmd == (byte)'s')
+            if (cmd == 'r' || cmd == 's')
                 return _override(dev, (char)cmd, data);
             if (cmd == 0x83)
                 return _uploadRecord(dev, data);
@@ -804,7 +804,7 @@ namespace N2Bus
             }
             if (record == null)
                 return _nak(NAK_INVALID_DATA);
-            return _ack((last ? "01" : "00") + (record.Length).ToString("X4") + (2 * record.Length).ToString("X4") + _hexText(record));
+            return _ack((last ? "01" : "00") + record.Length.ToString("X4") + (2 * record.Length).ToString("X4") + _hexText(record));
         }
 
         private string _downloadRecord(N2Device dev, byte[] d)
@@ -875,7 +875,7 @@ namespace N2Bus
             if (mode == 0)
                 dev.StatusWord = (ushort)(dev.StatusWord & ~N2Device.RUN_MODE_MASK);
             else if (mode == 1 || mode == 5)
-                dev.StatusWord = (ushort)(dev.StatusWord | 0x0003);
+                dev.StatusWord = (ushort)(dev.StatusWord | N2Device.RUN_MODE_MASK);
         }
 
         /// <summary>
