@@ -157,7 +157,7 @@ namespace N2Bus
                 status[0] = (byte)(file != null ? 0x01 : 0x00);
                 status[1] = 1;
                 status[2] = (byte)(files != null ? files.Count : (file != null ? 1 : 0));
-                _putUInt32(status, 4, file != null ? (uint)file.Length : 0);
+                PutUInt32(status, 4, file != null ? (uint)file.Length : 0);
                 if (files != null)
                     Array.Copy(file, 6, status, 8, 4);
                 return status;
@@ -171,7 +171,7 @@ namespace N2Bus
                 for (int i = 0; i < count; i++)
                 {
                     list[2 + 6 * i] = (byte)files[i][0];
-                    _putUInt32(list, 4 + 6 * i, (uint)files[i][1]);
+                    PutUInt32(list, 4 + 6 * i, (uint)files[i][1]);
                 }
                 return list;
             }
@@ -239,7 +239,7 @@ namespace N2Bus
             {
                 byte[] info = new byte[8];
                 info[0] = (byte)(file != null ? 0x01 : 0x00);
-                _putUInt32(info, 4, file != null ? (uint)file.Length : 0);
+                PutUInt32(info, 4, file != null ? (uint)file.Length : 0);
                 return info;
             }
             if (id != 0xB001 || file == null || _boxFlowPosition < 0)
@@ -315,7 +315,7 @@ namespace N2Bus
             int samples = twoWays ? 2 * steps + 1 : steps + 1;
             float rated = _boxFlowItem("RatedBoxFlow");
             byte[] r = new byte[20 + 8 * samples];
-            _putUInt32(r, 0, (uint)(DateTime.UtcNow - new DateTime(1970, 1, 1)).TotalSeconds);
+            PutUInt32(r, 0, (uint)(DateTime.UtcNow - new DateTime(1970, 1, 1)).TotalSeconds);
             r[5] = (byte)steps;
             r[6] = (byte)(twoWays ? 1 : 0);
             r[7] = (byte)_boxFlowItem("StartingMode");
@@ -380,11 +380,6 @@ namespace N2Bus
             return null;
         }
 
-        public static void PutUInt32(byte[] b, int pos, uint v)
-        {
-            _putUInt32(b, pos, v);
-        }
-
         /// <summary>
         /// A trend record read; null when it is none.
         /// </summary>
@@ -397,7 +392,7 @@ namespace N2Bus
             return null;
         }
 
-        private static void _putUInt32(byte[] b, int pos, uint v)
+        public static void PutUInt32(byte[] b, int pos, uint v)
         {
             b[pos] = (byte)(v >> 24); b[pos + 1] = (byte)(v >> 16); b[pos + 2] = (byte)(v >> 8); b[pos + 3] = (byte)v;
         }
@@ -840,7 +835,7 @@ namespace N2Bus
             dev.BoxFlowRecordWritten(id, record);
             dev.Download.Add(record);
             if (id == 0x0000 && record.Length >= 20)
-                dev.Records[0xFFFF] = _header(record);
+                dev.Records[0xFFFF] = Header(record);
             return "A\r";
         }
 
@@ -886,11 +881,6 @@ namespace N2Bus
             byte[] header = new byte[20];
             Array.Copy(application, header, 20);
             return header;
-        }
-
-        private static byte[] _header(byte[] application)
-        {
-            return Header(application);
         }
 
         private static string _ack(string data)
