@@ -8,7 +8,7 @@ namespace Microsoft.Office.Interop.Word
 {
     /// <summary>
     /// The main story is text with '\r' between paragraphs; each table stands in it as one
-    /// TableMark character in a paragraph of its own, the tables being kept in m_tables in the
+    /// TableMark character in a paragraph of its own, the tables being kept in m_tableList in the
     /// order of their marks. The header and footer stories hold plain text.
     /// </summary>
     public class Document

@@ -83,8 +83,7 @@ namespace Microsoft.Office.Interop.Word
         {
             if (m_table != null)
             {
-                Cell cell = m_table.Cell(m_row, m_column);
-                cell.m_text += Text;
+                m_table.Cell(m_row, m_column).m_text += Text;
                 return;
             }
             int start = m_start;
