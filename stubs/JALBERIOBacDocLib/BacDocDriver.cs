@@ -45,9 +45,7 @@ namespace JALBERIOBacDocLib
         private const int ERROR_RECEIVED = -118;
         private const int NOT_OPENED = -136;
         private const int UNKNOWN_OBJECT = 31;
-        private const int UNKNOWN_PROPERTY = 32;
         private const int TIMEOUT = 30;
-        private const int WRITE_ACCESS_DENIED = 40;
         /// <summary>
         /// Returned by AtomicReadFile once the whole file has been read.
         /// </summary>
