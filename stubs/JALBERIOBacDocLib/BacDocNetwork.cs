@@ -167,7 +167,7 @@ namespace JALBERIOBacDocLib
         private const int UPLOAD_CHUNK = 200;
 
         private static readonly int[] BIT_STRINGS = new int[] { 0, 1, 35, 96, 97, 111 };
-        private static readonly int[] WRITABLE = new int[] { 22, 28, 58, 77, 81, 84, 85, 104 };
+        private static readonly int[] WRITABLE = new int[] { 22, 28, 58, OBJECT_NAME, OUT_OF_SERVICE, POLARITY, PRESENT_VALUE, RELINQUISH_DEFAULT };
         private static readonly Dictionary<int, string> ABBREVIATIONS = new Dictionary<int, string>
         {
             { 0, "AI" }, { 1, "AO" }, { 2, "AV" }, { 3, "BI" }, { 4, "BO" }, { 5, "BV" }, { 6, "CAL" },
@@ -266,7 +266,7 @@ namespace JALBERIOBacDocLib
             // alternate) and an exception days calendar, each with its custom point: the reference's third
             // byte is its kind (193 on/off, 192 weekly, 194 calendar).
             BacDocObject schedule = d.AddObject(SCHEDULE_TYPE, 1, "HeatingProgram", false);
-            _setProperties(schedule, new int[] { 85, 9110, 9111, 174, 9112, 9113, 9102 }, "0");
+            _setProperties(schedule, new int[] { PRESENT_VALUE, 9110, 9111, 174, 9112, 9113, 9102 }, "0");
             _setProperties(schedule, new int[] { 32, 123, 38, 54 }, string.Empty);
             schedule.Properties[88] = "16";
             // Monday and Tuesday (day masks 2 and 4) 07:00 to 09:00 in standby (3); the other events are
@@ -276,7 +276,7 @@ namespace JALBERIOBacDocLib
             // A weekly schedule: groups of five events (group, hour, minute, status, day mask); group 0
             // occupied (0) Monday to Friday (2 + 4 + 8 + 16 + 32) from 07:00, unoccupied (1) from 18:00.
             BacDocObject weekly = d.AddObject(SCHEDULE_TYPE, 2, "OccupancyProgram", false);
-            _setProperties(weekly, new int[] { 85, 9110, 9111, 174, 9112, 9113 }, "0");
+            _setProperties(weekly, new int[] { PRESENT_VALUE, 9110, 9111, 174, 9112, 9113 }, "0");
             _setProperties(weekly, new int[] { 32, 123, 38, 54 }, string.Empty);
             weekly.Properties[88] = "16";
             weekly.Properties[9102] = "16";
