@@ -136,7 +136,7 @@ namespace JALBERIOBacDocLib
     public class BacDocDevice
     {
         public const int JOB_SERVICE = 9000;
-        internal const uint DEVICE_TYPE = 8;
+        internal const int DEVICE_TYPE = 8;
         internal const int FILE_TYPE = 10;
         internal const int P2P_TYPE = 1023;
         internal const int BOX_FLOW_TYPE = 1000;
@@ -711,7 +711,7 @@ namespace JALBERIOBacDocLib
 
         private BacDocObject _addDevice(string name, string model, string firmware)
         {
-            BacDocObject dev = AddObject((int)DEVICE_TYPE, _instance, name, false);
+            BacDocObject dev = AddObject(DEVICE_TYPE, _instance, name, false);
             dev.Properties[SYSTEM_STATUS] = "0";
             dev.Properties[107] = "0";
             dev.Properties[62] = "480";
