@@ -58,7 +58,7 @@ namespace WelviLia
         public BelraVexFTP ftp { get { return new BelraVexFTP(this); } }
 
         /// <summary>Downloads the firmware image named by programFile; the end comes as EndAsyncDownload.</summary>
-        public void AsyncDownloadProgram(bool b)
+        public void AsyncDownloadProgram(bool refuseDifferentPID)
         {
             string file = programFile;
             BelraVexObjectsServerClass server = Project.Server;
@@ -256,7 +256,7 @@ namespace WelviLia
             _writable = access == eBelraVexFileRandomAccess.kBelraVexFileRandomAccessReadAndWrite;
         }
 
-        public void RandomClose(bool b) { _openIndex = -1; }
+        public void RandomClose(bool cancelChanges) { _openIndex = -1; }
 
         public void AsyncRandomWriteFromData(int offset, int length, object data)
         {

@@ -164,7 +164,7 @@ namespace WelviLia
         public int count { get { return BelraVexNetwork.Use(m => m.Projects.FindAll(p => !p.Removed).Count, false); } }
         public BelraVexProject this[int index] { get { return new BelraVexProject(_server, BelraVexNetwork.Use(m => m.Projects.FindAll(p => !p.Removed)[index - 1].Id, false)); } }
 
-        public BelraVexProject Add(string name, string logDir, int a, int b, string application, string networkInterface, bool c)
+        public BelraVexProject Add(string name, string logDir, int backBoneStdId, int backBoneSubnet, string description, string networkInterface, bool useExistingDatabase)
         {
             int id = BelraVexNetwork.Use(m =>
             {
