@@ -261,9 +261,7 @@ namespace WelviLia
         public void AsyncRandomWriteFromData(int offset, int length, object data)
         {
             if (_openIndex < 0 || !_writable) throw new InvalidOperationException("File not open for writing");
-            byte[] buffer = (byte[])data;
-            int index = _openIndex;
-            write(index, offset, buffer, length, false);
+            write(_openIndex, offset, (byte[])data, length, false);
         }
 
         public void AsyncSequentialWriteFromData(int index, ref object data)
