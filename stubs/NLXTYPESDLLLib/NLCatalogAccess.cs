@@ -131,18 +131,18 @@ namespace NLXTYPESDLLLib
 
         public int Field { get { return _field; } set { _field = value; } }
         public int FieldsCount { get { return _current == null ? 0 : _current.Fields.Count; } }
-        public int FieldLevel { get { return _field == 0 ? 1 : cur.Level; } }
-        public string FieldName { get { return _field == 0 ? _current.Name : cur.Name; } }
-        public int FieldType { get { return _field == 0 ? FT_STRUCT : cur.Kind; } }
-        public string FieldUnit { get { return _field == 0 ? "" : (_us && cur.UnitUS != null ? cur.UnitUS : cur.Unit); } }
-        public int EnumMembersNumber { get { return cur.Enums.Count; } }
-        public bool GetFieldNaN { get { return cur.Kind == FT_DOUBLE && cur.Size == 4 && float.IsNaN(BitConverter.ToSingle(rawBytes(cur, true), 0)); } }
+        public int FieldLevel { get { return _field == 0 ? 1 : currentField.Level; } }
+        public string FieldName { get { return _field == 0 ? _current.Name : currentField.Name; } }
+        public int FieldType { get { return _field == 0 ? FT_STRUCT : currentField.Kind; } }
+        public string FieldUnit { get { return _field == 0 ? "" : (_us && currentField.UnitUS != null ? currentField.UnitUS : currentField.Unit); } }
+        public int EnumMembersNumber { get { return currentField.Enums.Count; } }
+        public bool GetFieldNaN { get { return currentField.Kind == FT_DOUBLE && currentField.Size == 4 && float.IsNaN(BitConverter.ToSingle(rawBytes(currentField, true), 0)); } }
 
-        public void FieldRange(ref object min, ref object max) { min = cur.Min; max = cur.Max; }
+        public void FieldRange(ref object min, ref object max) { min = currentField.Min; max = currentField.Max; }
 
         public string EnumMember(int index, ref int value)
         {
-            KeyValuePair<int, string> e = cur.Enums[index - 1];
+            KeyValuePair<int, string> e = currentField.Enums[index - 1];
             value = e.Key;
             return e.Value;
         }
@@ -151,7 +151,7 @@ namespace NLXTYPESDLLLib
         {
             get
             {
-                FieldDef f = cur;
+                FieldDef f = currentField;
                 if (f.Kind == FT_DOUBLE && f.Size == 4 && f.Scale == 1 && f.Add == 0)
                     return (double)BitConverter.ToSingle(rawBytes(f, true), 0);
                 long raw = readInt(f);
@@ -161,7 +161,7 @@ namespace NLXTYPESDLLLib
             }
             set
             {
-                FieldDef f = cur;
+                FieldDef f = currentField;
                 if (f.Kind == FT_ENUM)
                 {
                     string s = Convert.ToString(value, CultureInfo.InvariantCulture);
@@ -189,7 +189,7 @@ namespace NLXTYPESDLLLib
 
         public void SelectFormatSI() { _us = false; }
         public void SelectFormatUS() { _us = true; }
-        public string GetCurrentFormat(NLX_eTypeFormat format) { return _field == 0 ? "" : cur.Format; }
+        public string GetCurrentFormat(NLX_eTypeFormat format) { return _field == 0 ? "" : currentField.Format; }
         public NLX_defaultformatsheme DefaultFormatScheme
         {
             get { return _scheme; }
@@ -212,7 +212,7 @@ namespace NLXTYPESDLLLib
         }
 
         #region private
-        FieldDef cur { get { return _current.Fields[_field - 1]; } }
+        FieldDef currentField { get { return _current.Fields[_field - 1]; } }
 
         static string key(string program, bool cp, int index)
         {
