@@ -165,7 +165,7 @@ int OE_GetVarValue(uint16_t handle, uint8_t type, uint16_t number, uint8_t *valu
     return ERR_NO;
 }
 
-/* Object areas: object u16Obj's record lies in database yType at the object's slot (maxNumObjs equal slots). */
+/* Object areas: object obj's record lies in database type at the object's slot (maxNumObjs equal slots). */
 static uint8_t *object_area(DEVICE *d, uint8_t type, uint16_t obj, uint16_t offset, uint16_t length)
 {
     if (type >= DB_COUNT || !d->db[type] || d->cfg.maxNumObjs == 0 || obj >= d->cfg.maxNumObjs) return NULL;
