@@ -4,7 +4,7 @@ using JALBERIO.UI.Controls;
 namespace JALBERIO.FX.UI
 {
     /// <summary>
-    /// The host's splash screen (SplashInterop), shown through the common splash dialog (111) in the
+    /// The host's splash screen (SplashInterop), shown through the common SplashDialog in the
     /// host's own UI culture.
     /// </summary>
     internal static class Splasher
