@@ -114,7 +114,7 @@ namespace JALBERIO.BACnet.Core
         FakePresentValue = 9101,
         WeeklySchedule = 123,
         ExceptionSchedule = 38,
-        // The time program of a scheduler (086 shows it as a state of the present value); no object has it yet.
+        // The time program of a scheduler (UIBACnetPropertiesManager shows it as a state of the present value); no object has it yet.
         TimeProgram = 9114,
     }
 }
