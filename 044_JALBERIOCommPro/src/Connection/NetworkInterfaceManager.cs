@@ -467,7 +467,7 @@ namespace JALBERIO.CommPro.Connection
         /// </summary>
         private List<Sys_Info> _Create_Sys_Info()
         {
-            string asdf = "";
+            string attachedPort = "";
             List<Sys_Info> List_SYS_Info = new List<Sys_Info>();
             try
             {
@@ -482,12 +482,12 @@ namespace JALBERIO.CommPro.Connection
                     // AttachedTo may be stored as a single string or as a multi-string; for the
                     // latter only the first entry is used. A subkey without AttachedTo is
                     // attached to no port.
-                    asdf = "";
+                    attachedPort = "";
                     object attachedTo = k.GetValue("AttachedTo");
                     if (attachedTo is string)
-                        asdf = (string)attachedTo;
+                        attachedPort = (string)attachedTo;
                     else if (attachedTo is string[])
-                        asdf = ((string[])attachedTo)[0];
+                        attachedPort = ((string[])attachedTo)[0];
 
                     // A subkey whose DeviceType is missing or not binary is skipped. Missing
                     // string values only leave null fields.
@@ -495,7 +495,7 @@ namespace JALBERIO.CommPro.Connection
                     {
                         // DeviceType becomes the decimal text of its first byte, e.g. byte 2 gives
                         // "2", which is what SetModemInfo switches on.
-                        List_SYS_Info.Add(new Sys_Info(asdf,
+                        List_SYS_Info.Add(new Sys_Info(attachedPort,
                             ((byte[])k.GetValue("DeviceType"))[0].ToString(),
                             (string)k.GetValue("DriverDesc"),
                             (string)k.GetValue("DriverVersion"),
