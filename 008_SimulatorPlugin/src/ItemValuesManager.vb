@@ -203,7 +203,7 @@ Friend Class ItemValuesManager
                     outSource.Value = outDevice.Value
                 End If
             Else
-                Dim itemToSet As Object = CType(item, Object)
+                Dim itemToSet As Object = item
                 If value <> "Invalid" Then
                     itemToSet.Value = Items.Converter.GetValue(CType(itemToSet.Type, Common.Types.IType), value)
                 Else
@@ -330,8 +330,8 @@ Friend Class ItemValuesManager
         ElseIf TypeOf item Is Applications.Ports.DOPort Then
             Return eSimulDir.Output
         ElseIf TypeOf item Is Items.IFieldItem Then
-            Dim field As Object = CType(item, Object)
-            Dim rootItem As Object = CType(CType(field, Items.StructItem).RetrieveRoot, Object)
+            Dim field As Object = item
+            Dim rootItem As Object = CType(field, Items.StructItem).RetrieveRoot
             If TypeOf rootItem Is JALBERIO.FX.ISimulableItem Then
                 Return RetrieveSimulDir(CType(rootItem, JALBERIO.FX.ISimulableItem))
             Else

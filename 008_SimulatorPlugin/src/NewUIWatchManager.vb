@@ -639,7 +639,7 @@ Public Class NewUIWatchManager
         ' The field check comes first, so anything flagged IsFieldItem gets a FieldListItem
         ' whatever its class. Unlisted types give Nothing.
         If TypeOf item Is JALBERIO.Common.Items.IApplicationItem Then
-            Dim logicItem As Object = CType(item, Object)
+            Dim logicItem As Object = item
 
             If logicItem.IsFieldItem Then
                 Return New FieldListItem(CType(item, JALBERIO.Common.Items.IFieldItem))
@@ -665,7 +665,7 @@ Public Class NewUIWatchManager
         If TypeOf item Is SWPort Then
             value = item.GetValue
         ElseIf TypeOf item Is JALBERIO.Common.Items.IApplicationItem Then
-            Dim logicItem As Object = CType(item, Object)
+            Dim logicItem As Object = item
 
             If logicItem.IsFieldItem Then
                 'field 
@@ -677,7 +677,7 @@ Public Class NewUIWatchManager
                     Dim oob, baToRetrieve As Object
 
                     'Gets the basket if it's a field (Output root)
-                    oob = CType(CType(logicItem, StructItem).RetrieveRoot, Object)
+                    oob = CType(logicItem, StructItem).RetrieveRoot
                     If TypeOf oob Is Output AndAlso TypeOf CType(oob, ObjectItem).ContainerObject Is IMacroObject Then
                         'gets the basket if it's an Embroiled field (get the Connector)
                         baToRetrieve = Connector.GetOutputSource(CType(oob, Output))
@@ -758,7 +758,7 @@ Public Class NewUIWatchManager
             Dim obj As Object = Nothing
             Dim sp As SWPort
             If TypeOf listItem Is FieldListItem Then
-                obj = CType(CType(listItem, FieldListItem).Field, Object)
+                obj = CType(listItem, FieldListItem).Field
             ElseIf TypeOf listItem Is NVListItem Then
                 obj = CType(listItem, NVListItem).NV
             ElseIf TypeOf listItem Is CPListItem Then
@@ -794,8 +794,8 @@ Public Class NewUIWatchManager
                     pUpdateListItem(listItem, item)
                 Else
                     'Verify if the item is an embroiled field
-                    Dim fli As Object = CType(CType(listItem, FieldListItem).Field, Object)
-                    fli = CType(CType(fli, StructItem).RetrieveRoot, Object)
+                    Dim fli As Object = CType(listItem, FieldListItem).Field
+                    fli = CType(fli, StructItem).RetrieveRoot
                     ' This is the same embedded-field case as in pFillUpListItem. The row is
                     ' refreshed when the updated item has the same name as the field and its root
                     ' is the output's connector source.
@@ -803,8 +803,8 @@ Public Class NewUIWatchManager
                         output = CType(fli, Output)
                         Dim outputParent As Object = Connector.GetOutputSource(output)
                         If TypeOf item Is JALBERIO.Common.Items.IApplicationItem Then
-                            outputItem = CType(item, Object)
-                            If CType(outputParent, Object) Is CType(outputItem, JALBERIO.Common.Items.StructItem).RetrieveRoot Then
+                            outputItem = item
+                            If outputParent Is CType(outputItem, JALBERIO.Common.Items.StructItem).RetrieveRoot Then
                                 If CType(outputItem, JALBERIO.Common.Items.Item).Name = CType(CType(listItem, FieldListItem).Field, JALBERIO.Common.Items.IItem).Name Then
                                     If item.GetValue() IsNot Nothing Then
                                         'Update the suitable field
@@ -932,7 +932,7 @@ Public Class NewUIWatchManager
 
         If Not item Is Nothing Then
             If TypeOf item Is JALBERIO.Common.Items.IApplicationItem Then
-                Dim ba As Object = CType(item, Object)
+                Dim ba As Object = item
 
                 ' Structured items are expanded into their fields, one watch per field, and the
                 ' struct itself isn't watched.
@@ -1056,7 +1056,7 @@ Public Class NewUIWatchManager
             ' The form editor is offered only for input NVs, CPs, and fields whose root is an
             ' input NV or a CP. Other rows fall through to the SWPort input path.
             si = pGetSimulableInput(moListItem)
-            logicItem = CType(si, Object)
+            logicItem = si
 
             If Not logicItem Is Nothing Then
                 Dim editor As IFormEditor = FormManager.GetEditor(UnitsSystem, CType(logicItem, IItem))
@@ -1186,7 +1186,7 @@ Public Class NewUIWatchManager
         ElseIf TypeOf listItem Is FieldListItem Then
             ' A field row yields the field itself when it is one of these four classes, and
             ' Nothing otherwise.
-            Dim oob As Object = CType(CType(listItem, FieldListItem).Field, Object)
+            Dim oob As Object = CType(listItem, FieldListItem).Field
 
             If TypeOf oob Is DeviceNV Then
                 Return CType(oob, DeviceNV)
@@ -1209,9 +1209,9 @@ Public Class NewUIWatchManager
         ElseIf TypeOf listItem Is CPListItem Then
             Return CType(listItem, CPListItem).CP
         ElseIf TypeOf listItem Is FieldListItem Then
-            Dim oob As Object = CType(CType(listItem, FieldListItem).Field, Object)
+            Dim oob As Object = CType(listItem, FieldListItem).Field
             ' The direction is tested on the field's root, but the field itself is returned.
-            Dim oobb As Object = CType(CType(oob, StructItem).RetrieveRoot, Object)
+            Dim oobb As Object = CType(oob, StructItem).RetrieveRoot
             If TypeOf oobb Is DeviceNV AndAlso CType(oobb, DeviceNV).Direction = eDirection.INPUT Then
                 Return CType(oob, DeviceNV)
             ElseIf TypeOf oobb Is DeviceCP Then
@@ -1224,7 +1224,7 @@ Public Class NewUIWatchManager
 
     Private Function pGetSimItemUnit(ByVal simulableItem As JALBERIO.FX.ISimulableItem) As String
         If TypeOf simulableItem Is JALBERIO.Common.Items.IApplicationItem Then
-            Dim bi As Object = CType(simulableItem, Object)
+            Dim bi As Object = simulableItem
             If TypeOf bi.Type Is NumericType Then
                 ' The unit label comes from the item's numeric type for the current UnitsSystem.
                 ' Analog ports use their SignalType instead.

@@ -483,7 +483,7 @@ Public Class WatchManager
             If TypeOf oWatch.Item Is JALBERIO.FX.Objects.Output Then
                 XMLUtility.AddNode(xmlDoc, watchNode, XML_ELEM_WATCH_SNVT, CType(oWatch.Item, JALBERIO.FX.Objects.Output).Type.NumericID.ToString)
             ElseIf TypeOf oWatch.Item Is JALBERIO.Common.Items.IApplicationItem Then
-                Dim oItem As Object = CType(oWatch.Item, Object)
+                Dim oItem As Object = oWatch.Item
                 If Not oItem.IsFieldItem Then
                     XMLUtility.AddNode(xmlDoc, watchNode, XML_ELEM_WATCH_SNVT, oWatch.Item.GetTypeInfo.NumericID.ToString)
                 Else

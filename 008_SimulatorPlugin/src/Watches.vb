@@ -171,7 +171,7 @@ Public Class Watch
 
            ' BaseItem is tested first, so an item that is also an SWPort uses the BaseItem key.
            If TypeOf (item) Is JALBERIO.Common.Items.IApplicationItem Then
-               biItem = CType(item, Object)
+               biItem = item
                Return biItem.Key
            ElseIf TypeOf (item) Is FX.Applications.Ports.SWPort Then
                currentPort = CType(item, FX.Applications.Ports.SWPort)

@@ -487,7 +487,7 @@ Partial Public Class FrmMain : Inherits Form
         ' own watch update.
         If wmMode = eWatchMode.Add Then
             If TypeOf simOutput.GetTypeInfo Is StructType Then
-                pUpdateFieldWatch(CType(simOutput, Object))
+                pUpdateFieldWatch(simOutput)
             Else
                 Me.moWatchMngr.UpdateWatch(simOutput, eSimulDir.Output)
             End If
@@ -538,7 +538,7 @@ Partial Public Class FrmMain : Inherits Form
     Private Sub pUpdateFieldWatch(ByVal item As Object)
         For Each itm As IFieldItem In CType(item, StructItem).Fields
             If TypeOf itm.Type Is StructType Then
-                pUpdateFieldWatch(CType(itm, Object))
+                pUpdateFieldWatch(itm)
             Else
                 Me.moWatchMngr.UpdateWatch(CType(itm, JALBERIO.FX.ISimulableOutput), eSimulDir.Output)
             End If
@@ -652,7 +652,7 @@ Partial Public Class FrmMain : Inherits Form
         ' The item must be either a BaseItem or an SWPort. Any other type fails the cast to
         ' SWPort.
         If TypeOf item Is JALBERIO.Common.Items.IApplicationItem Then
-            objItm = CType(item, Object)
+            objItm = item
             sKey = objItm.Key
         Else
             oSWPort = CType(item, SWPort)
@@ -681,7 +681,7 @@ Partial Public Class FrmMain : Inherits Form
             moDetailMngr.ShowDetail(item, Nothing)
         ElseIf TypeOf (item) Is NetworkItem Or TypeOf (item) Is DeviceItem Then
 
-            Dim oSubNodeItem As Object = CType(item, Object)
+            Dim oSubNodeItem As Object = item
 
             If TypeOf oSubNodeItem.RetrieveRoot Is DeviceItem Then
                 tvTree = Me.tvProfile
@@ -2051,7 +2051,7 @@ Partial Public Class FrmMain : Inherits Form
 
             Dim oItem As Object = pRetrieveItem(mynode)
             If TypeOf oItem Is JALBERIO.Common.Items.IApplicationItem Then
-                Dim oBaseItem As Object = CType(oItem, Object)
+                Dim oBaseItem As Object = oItem
 
                 If TypeOf oBaseItem.Value Is NumericValue Then
                     Dim tmpVal As NumericValue = DirectCast(oBaseItem.Value, NumericValue)
@@ -2100,7 +2100,7 @@ Partial Public Class FrmMain : Inherits Form
 
             If (e.Button = MouseButtons.Right) Then
                 If TypeOf oItem Is JALBERIO.Common.Items.IApplicationItem Then
-                    Dim bTemp As Object = CType(oItem, Object)
+                    Dim bTemp As Object = oItem
 
                     If TypeOf bTemp.Value Is NumericValue Then
                         DirectCast(bTemp.Value, NumericValue).System = moUnitsSystem
