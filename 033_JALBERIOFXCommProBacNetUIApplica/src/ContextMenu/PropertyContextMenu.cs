@@ -59,7 +59,7 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.ContextMenu
 
             if (objects.Count > 0)
             {
-                _bacnetProperty = objects[0][(eBACnetPropertyIdentifier)eBACnetPropertyIdentifier.PresentValue];
+                _bacnetProperty = objects[0][eBACnetPropertyIdentifier.PresentValue];
             }
 
             CreateContextMenu();
