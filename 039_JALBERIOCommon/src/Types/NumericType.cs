@@ -270,11 +270,11 @@ namespace JALBERIO.Common.Types
                 case eNativeType.Float:
                     if (HasInvalid && BitConverter.ToInt32(bytes, 0) == (int)invalid)
                         return Invalid;
-                    return CreateValue((double)BitConverter.ToSingle(bytes, 0));
+                    return CreateValue(BitConverter.ToSingle(bytes, 0));
                 case eNativeType.ShortFloat:
                     if (HasInvalid && BitConverter.ToUInt16(bytes, 0) == (ushort)invalid)
                         return Invalid;
-                    return CreateValue((double)Converter.FromShortFloat(bytes));
+                    return CreateValue(Converter.FromShortFloat(bytes));
                 default:
                     long raw = 0;
                     for (int i = 0; i < size; i++)
