@@ -3,7 +3,7 @@ using Editors = JALBERIO.UI.Editors.Items.Schedulers;
 namespace JALBERIO.FX.UI.Schedulers
 {
 	/// <summary>
-	/// 112's day-group grid reads 112's events; 093's schedulers hand it their own.
+	/// The editors' day-group grid reads the editors' events; these schedulers hand it their own.
 	/// </summary>
 	internal static class GroupGridEvents
 	{
