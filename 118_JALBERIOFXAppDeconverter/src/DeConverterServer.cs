@@ -11,7 +11,7 @@ namespace JALBERIO.FX.AppDeconverter
     /// <summary>
     /// Gives the LON profile of an application file in the format of the files written before
     /// 4.0: the application points and the LON section are read as the application loader reads
-    /// them, then written as one old Profile element. A file it cannot write so is reported as 001's converter
+    /// them, then written as one old Profile element. A file it cannot write so is reported as the ApdConverter
     /// reports one: an ApdFormatException that says why.
     /// </summary>
     public static class DeConverterServer
