@@ -27,10 +27,9 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                 ret = _driver.AtomicReadFile((uint)deviceId, (uint)objInstance, (uint)start, ref count, ref data);
                 if(ret == 0)
                 {
-                    Array a = (Array)data;
                     // Only valid when the returned variant is a byte array; other array types fail
                     // the cast, and the exception is not caught here.
-                    pData=(byte[])(object)a;
+                    pData=(byte[])data;
                 }
             }
             catch (System.AccessViolationException e) { LogTracer.WriteException("AtomicReadFile", e); }
@@ -42,7 +41,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
             int ret = -1;
             try
             {
-                Object oData = (Object)pData;
+                Object oData = pData;
                 // The native call may update the start position; the new value is copied
                 // back to start.
                 uint   tmp   = (uint)start;

@@ -95,7 +95,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                 // An object id of -1 tells the driver to search by the name passed in the ref
                 // argument instead of by id.
                 int objId = -1;
-                object unknownObject = (object)objName;
+                object unknownObject = objName;
                 _driver.WhoHas((uint)sAddress, (uint)eAddress, objId, ref unknownObject);
             }
         }
@@ -225,7 +225,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
                 int completed = 0;
                 try
                 {
-                    object pwdObj = (object)pwd;
+                    object pwdObj = pwd;
                     // The password is passed by ref as an object because the COM signature takes a
                     // VARIANT; the enum value is narrowed to ushort.
                     int handle = _driver.ReinitializeDevice((uint)deviceid, (ushort)start, ref pwdObj);
@@ -259,7 +259,7 @@ namespace JALBERIO.BACnet.Driver.BacDoc.BACnetServices
             lock (this)
             {
                 int err = 0;
-                object objSeq = (object)payload;
+                object objSeq = payload;
                 try
                 {
                     err = _driver.UnConfirmPrivateTransfer((uint)deviceId, (uint)serviceNumber, ref objSeq);
