@@ -372,7 +372,7 @@ namespace JALBERIO.FX.UI.LON
                 {
                     // CPs recognized by IsCPMinSenTime are switched off and lose their links.
                     oCP.Applicability = JALBERIO.Common.Network.LON.eLONApplicability.Off;
-                    ((JALBERIO.FX.Profiles.LON.LONNetworkTuningCP)(object)oCP).LinkedItem.Clear();
+                    ((JALBERIO.FX.Profiles.LON.LONNetworkTuningCP)oCP).LinkedItem.Clear();
                 }
             }
         }

@@ -308,10 +308,10 @@ namespace JALBERIO.FX.UI.LON {
                 } else {
                     // For non-SI systems the stored SI value is converted and shown with three
                     // decimals, while SI values are shown as stored.
-                    double valueCalc = Utility.ConvertFromInternalValueToMeasureSystem((JALBERIO.Common.UoM.eMeasureSystem)LONPlugInFormController.MeasureSystem, (NumericType)(object)networkTuningVariable.Type, (NumericValue)(object)networkTuningVariable.Value);
+                    double valueCalc = Utility.ConvertFromInternalValueToMeasureSystem((JALBERIO.Common.UoM.eMeasureSystem)LONPlugInFormController.MeasureSystem, (NumericType)networkTuningVariable.Type, (NumericValue)networkTuningVariable.Value);
                     txtDeltaValue.Text = valueCalc.ToString("0.000");
                 }
-                lbDeltaUnit.Text = ((NumericType)(object)networkTuningVariable.Type).UnitsOfMeasures[(JALBERIO.Common.UoM.eMeasureSystem)LONPlugInFormController.MeasureSystem].Unit.Label;
+                lbDeltaUnit.Text = ((NumericType)networkTuningVariable.Type).UnitsOfMeasures[(JALBERIO.Common.UoM.eMeasureSystem)LONPlugInFormController.MeasureSystem].Unit.Label;
             }
             pUpdateLinkedItems(networkTuningVariable);
         }
