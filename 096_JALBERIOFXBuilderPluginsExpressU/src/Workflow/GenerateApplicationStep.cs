@@ -10,7 +10,6 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.Workflow
     public class GenerateApplicationStep : BaseStep
     {
         private TextBox txtFileName;
-        private ExpressContext m_Context;
 
         public GenerateApplicationStep()
         {
@@ -36,7 +35,6 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.Workflow
 
         public override void LoadData(ExpressContext data)
         {
-            m_Context = data;
             txtFileName.Text = Path.GetFileNameWithoutExtension(data.CandidateFileName);
         }
 
