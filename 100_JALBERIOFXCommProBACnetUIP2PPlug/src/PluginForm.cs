@@ -146,7 +146,7 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
             foreach (ushort id in DevicesInfoManager.GetFamilyIds())
             {
                 // Image keys are the family id followed by the state name, so family 12 in
-                // DEVICE_INACTIVE gives "12DEVICE_INACTIVE". Any lookup must build its key the
+                // eOffLine gives "12eOffLine". Any lookup must build its key the
                 // same way.
                 devicesFamilyId = id.ToString();
                 _controllersImgList.Images.Add(devicesFamilyId + eDevicesStates.eRunning.ToString(), devicesImagesLoader.GetDeviceImage(id, eDevicesStates.eRunning));
