@@ -46,7 +46,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware
         ExecutingDeviceCalDownload,
 
         // Members the callers use under these names.
-        // Steps of the display (MUI) download.,
+        // Steps of the display (MUI) download.
         Init = 100,
         OpeningDevice,
         ReadBootFwVersion,
