@@ -113,7 +113,7 @@ namespace JALBERIO.FXCommProN2.UI
             }
             catch (Exception)
             {
-                // A file that cannot be loaded ends the load as a failed step of it does.
+                // A file that cannot be loaded ends the load as a failed step of the load does.
                 this.SessionManager_SessMgrLoadEvent(this, new SessMgrLoadEventArgs("KEY_SESSION_EXECUTE", "KEY_SESSION_OPERATION_FAILED", Color.Red));
                 this.SessionManager_LoadAbortEvent(this, EventArgs.Empty);
             }
