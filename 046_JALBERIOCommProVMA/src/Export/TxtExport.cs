@@ -240,7 +240,7 @@ namespace JALBERIO.CommPro.VMA.Export
             // Integer step: testSteps 3 gives 33, so the labels are 0%, 33%, 66%, 100%, and the
             // last one is forced to 100%. If testSteps is 0, including when no device is eligible,
             // step is left at 0.
-            step = testSteps > 0 ? (int)(100 / testSteps) : 0;
+            step = testSteps > 0 ? 100 / testSteps : 0;
             for (int count = 0; count <= testSteps; count++)
             {
                 if (count == testSteps)
