@@ -33,7 +33,7 @@ namespace JALBERIO.FX.Applications
                     //key
                     sb.Append(((IApplicationItem)ni).Key);
                     //direction, by its own name (ToString may give one of its aliases)
-                    eDirection dir = ((IApplicationItem)ni).Direction;
+                    eDirection dir = ni.Direction;
                     sb.Append(dir == eDirection.Input ? "Input" : dir == eDirection.Output ? "Output" : dir == eDirection.Undefined ? "Undefined" : dir.ToString());
                     //type
                     sb.Append(((IApplicationItem)ni).Type.ID.ToString());
