@@ -556,7 +556,7 @@ namespace JALBERIO.FX.Applications.Data
                 return pResolveIndexKey(oContainer, strKey, bSource);
             }
 
-            IApplicationItem oItem = null;
+            IApplicationItem oItem;
             pGetItemsByKey().TryGetValue(strKey, out oItem);
             return oItem;
         }
@@ -581,7 +581,7 @@ namespace JALBERIO.FX.Applications.Data
                 {
                     return null;
                 }
-                return pGetAt((astrParts[0] == K_NV_ID) ? (IList<INetworkItem>)pToList(oNetworkProfile.VolatilesItems) : pToList(oNetworkProfile.PermanentItems), nIndex);
+                return pGetAt((astrParts[0] == K_NV_ID) ? pToList(oNetworkProfile.VolatilesItems) : pToList(oNetworkProfile.PermanentItems), nIndex);
             }
 
             List<IApplicationElement> oElements = new List<IApplicationElement>();
