@@ -86,7 +86,7 @@ Public Class N2Compiler
                 ' When optimized, only the BI and AI regions are counted; every other type writes
                 ' a zero length and contributes no records.
                 If bOptimized Then
-                    If nTypeDefinition = N2Types.Region_2 Or nTypeDefinition = N2Types.MinValue Then
+                    If nTypeDefinition = N2Types.Region_2 Or nTypeDefinition = N2Types.Region_1 Then
                         oRegion = New N2Region(nTypeDefinition)
                         oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
                         If oRegion IsNot Nothing Then
@@ -117,7 +117,7 @@ Public Class N2Compiler
             ' records stop matching both the header lengths and the buffer size.
             For nTypeDefinition = N2Types.MinValue To N2Types.MaxValue
                 If bOptimized Then
-                    If nTypeDefinition = N2Types.Region_2 Or nTypeDefinition = N2Types.MinValue Then
+                    If nTypeDefinition = N2Types.Region_2 Or nTypeDefinition = N2Types.Region_1 Then
                         oRegion = New N2Region(nTypeDefinition)
                         oRegion = CType(oProfile, IN2Profile).GetN2Region(oRegion.Name)
                         If oRegion IsNot Nothing Then
