@@ -411,7 +411,7 @@ namespace JALBERIO.FX.Displays
                     continue;
                 }
                 Location location = GetLocation(pointEl, PointsInfo.APD_POINT_NAME);
-                InfoPoint point = null;
+                InfoPoint point;
                 if (PointsInfo.IsNumericPoint(pointType.Id))
                 {
                     point = ParseNumericPoint(dispApp, pointType, location, pointEl, dpEl);

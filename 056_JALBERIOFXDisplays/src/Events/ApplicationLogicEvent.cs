@@ -45,7 +45,7 @@ namespace JALBERIO.FX.Displays.Events
         /// New event for a control event: every enabled state of the event gets its status text.
         /// </summary>
         internal ApplicationLogicEvent(string name, ILogicEvent ctrlEvent, ILevel passwordLevel, ILevel priority, DisplayApplication app)
-            : this(name, false, ((IEvent)ctrlEvent).ExportIndex, true, EventsDisplayMode.None, passwordLevel, priority, new ObservableSet<IUserText>(), app)
+            : this(name, false, ctrlEvent.ExportIndex, true, EventsDisplayMode.None, passwordLevel, priority, new ObservableSet<IUserText>(), app)
         {
             _relatedEvent = ctrlEvent;
             if (ctrlEvent.States != null)

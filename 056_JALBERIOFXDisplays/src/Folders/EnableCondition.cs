@@ -94,7 +94,7 @@ namespace JALBERIO.FX.Displays.Folders
 
         public string ItemKey
         {
-            get { return _relatedItem != null ? ((IApplicationRelatedItem)_relatedItem).ItemKey : String.Empty; }
+            get { return _relatedItem != null ? _relatedItem.ItemKey : String.Empty; }
         }
 
         public object Clone()
