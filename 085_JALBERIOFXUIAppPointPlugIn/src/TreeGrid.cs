@@ -236,7 +236,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 					if (oItem == null || oItem.Value == null || strText == oItem.Value.ToString())
 						break;
 					IType oType = oNode.ItemTypeOverride ?? oNode.ItemDataType;
-					IValue oValue = null;
+					IValue oValue;
 					try
 					{
 						oValue = oType is INumericType && oItem.Value is INumericValue
@@ -347,7 +347,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 		public DataGridViewCell GetGridCell(JALBERIOGridRow oJALBERIOGridRow, int column)
 		{
 			TreeGridNode oNode = (TreeGridNode)oJALBERIOGridRow;
-			DataGridViewCell oCell = null;
+			DataGridViewCell oCell;
 			switch ((AppPointGridCells)column)
 			{
 				case AppPointGridCells.Name:

@@ -222,7 +222,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			IValue oValue = ((BaseItem)BoundItem).Value;
 			if (oEnumType == null || !(oValue is IEnumValue) || Cells.Count <= (int)AppPointGridCells.Value)
 				return;
-			int nValue = (int)((IEnumValue)oValue).ToNumeric();
+			int nValue = ((IEnumValue)oValue).ToNumeric();
 			foreach (IState oState in oEnumType.States)
 			{
 				if (oState.Value == nValue)
@@ -239,7 +239,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 			IEnumValue oValue = ((BaseItem)BoundItem).Value as IEnumValue;
 			if (oValue == null)
 				return CheckEnumValueAfterTypeOverrideRetValues.Undefined;
-			int nValue = (int)oValue.ToNumeric();
+			int nValue = oValue.ToNumeric();
 			foreach (IState oState in oNewEnumType.States)
 			{
 				if (oState.Value == nValue)
