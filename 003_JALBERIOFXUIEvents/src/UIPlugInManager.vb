@@ -308,8 +308,8 @@ Public Class UIPlugInManager
             If Not bFound Then
                 oStateRow = New StateRow(oSysState, aSer, _createStateRowTemplate(nNumServices))
             End If
-            ' A system state with value 17 is never added to the grid.
-            If oEvent.Type = JALBERIO.Common.Events.eEventType.System_event AndAlso oStateRow.StateItem.Value = 17 Then
+            ' The trend buffer full system state is never added to the grid.
+            If oEvent.Type = JALBERIO.Common.Events.eEventType.System_event AndAlso oStateRow.StateItem.Value = TREND_BUFF_FULL Then
                 'Do nothing
             Else
                 RaiseEvent AddStateGridRow(oStateRow)
