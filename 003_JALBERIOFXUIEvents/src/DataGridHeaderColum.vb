@@ -12,8 +12,13 @@ Public Class DataGridHeaderColum
         _image = im
     End Sub
 
+    Public Sub New()
+        MyBase.new()
+    End Sub
+
     Public Overrides Function Clone() As Object
         Dim dataGridViewCell As DataGridHeaderColum = CType(MyBase.Clone(), DataGridHeaderColum)
+        dataGridViewCell._image = _image
         Return dataGridViewCell
     End Function
 
@@ -40,11 +45,14 @@ Public Class DataGridHeaderColum
         ' Nothing extra is drawn for a null value. The text starts 30 pixels right of the cell
         ' edge, so a wider image is overlapped.
         If (value IsNot Nothing) Then
-            graphics.Clip = New Drawing.Region(cellBounds)
+            Using CellClip As New Drawing.Region(cellBounds)
+                graphics.Clip = CellClip
+            End Using
             graphics.DrawImage(_image, cellBounds.X, cellBounds.Y + 2)
             graphics.DrawString(formattedValue.ToString, Me.DataGridView.DefaultCellStyle.Font, Drawing.Brushes.Black, New PointF(CSng(cellBounds.X + 30), CSng(cellBounds.Y + 10)))
         End If
 
         graphics.Clip = PreserveClip
+        PreserveClip.Dispose()
     End Sub
 End Class
