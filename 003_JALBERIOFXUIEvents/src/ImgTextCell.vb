@@ -43,7 +43,9 @@ Public Class ImgTextCell
         If Not value Is Nothing Then
             ' Clipping to the cell keeps the icon and text out of neighbouring cells. The previous
             ' clip is restored below.
-            graphics.Clip = New Region(cellBounds)
+            Using cellClip As New Region(cellBounds)
+                graphics.Clip = cellClip
+            End Using
             ' Without an icon, only the background is drawn and no text appears.
             If Not m_oIcon Is Nothing Then
                 ' At level 2 the icon sits at X+45 and the text at X+70.
@@ -54,6 +56,7 @@ Public Class ImgTextCell
             End If
         End If
         graphics.Clip = oldClip
+        oldClip.Dispose()
     End Sub
 
 End Class
