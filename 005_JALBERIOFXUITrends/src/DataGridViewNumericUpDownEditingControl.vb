@@ -27,14 +27,14 @@ Public Class DataGridViewNumericUpDownEditingControl
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
         MyBase.OnKeyPress(e)
 
-        ' For example, Maximum 255 is three characters, so digits are accepted while the text is
-        ' shorter than three. Minus signs, separators and letters are always refused.
+        ' For example, Maximum 255 is three characters, so digits are accepted while the text, less
+        ' any selected part, is shorter than three. Minus signs, separators and letters are always refused.
         Dim acceptableKey As Boolean = False
 
         ' Rule is:
-        '   If value has fewer digits than number of characters in greatest allowed, accept numbers
+        '   If value, less the selected text, has fewer digits than number of characters in greatest allowed, accept numbers
         '   Backspaces are always accepted
-        If Text.Length < Maximum.ToString().Length AndAlso Char.IsDigit(e.KeyChar) Then
+        If Text.Length - DirectCast(Controls(1), TextBox).SelectionLength < Maximum.ToString().Length AndAlso Char.IsDigit(e.KeyChar) Then
             acceptableKey = True
         ElseIf Asc(e.KeyChar) = 8 Then
             acceptableKey = True
@@ -52,10 +52,11 @@ Public Class DataGridViewNumericUpDownEditingControl
         With e.Graphics
             ' A 4-pixel frame in the grid's background colour is drawn around each child, covering
             ' their own borders.
-            Dim borderPen As New Pen(_dataGridView.BackgroundColor, 4)
-            For Each ctrl As Control In Me.Controls
-                .DrawRectangle(borderPen, New Rectangle(ctrl.Location, ctrl.Size))
-            Next
+            Using borderPen As New Pen(_dataGridView.BackgroundColor, 4)
+                For Each ctrl As Control In Me.Controls
+                    .DrawRectangle(borderPen, New Rectangle(ctrl.Location, ctrl.Size))
+                Next
+            End Using
         End With
     End Sub
 
