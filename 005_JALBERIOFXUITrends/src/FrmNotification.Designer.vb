@@ -132,6 +132,7 @@ Partial Class FrmNotification
         '
         Me.cbcEnable.HeaderText = ""
         Me.cbcEnable.Name = "cbcEnable"
+        Me.cbcEnable.ReadOnly = True
         Me.cbcEnable.Width = 25
         '
         'tbcContact

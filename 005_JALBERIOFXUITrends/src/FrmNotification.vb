@@ -177,7 +177,7 @@ Public Class FrmNotification
     End Sub
 
 
-    Private Sub dgvContacts_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+    Private Sub dgvContacts_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvContacts.CellClick
         'A contact has been clicked.  If we clicked on the check box part, then
         'set it activated and set all subscribers unactive
         Dim ValueChangedCell As DataGridViewCell
