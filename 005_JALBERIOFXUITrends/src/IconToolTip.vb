@@ -36,7 +36,9 @@ Public Class IconToolTip
         e.DrawBackground()
 
         e.Graphics.DrawIcon(_Icon, (e.Bounds.X + newRectX), (e.Bounds.Y + newRectX))
-        e.Graphics.DrawString(e.ToolTipText, e.Font, New SolidBrush(Me.ForeColor), _
-        (e.Bounds.X + _Icon.Width + newRectX), (e.Bounds.Y + (newRectY \ 2)))
+        Using textBrush As New SolidBrush(Me.ForeColor)
+            e.Graphics.DrawString(e.ToolTipText, e.Font, textBrush, _
+            (e.Bounds.X + _Icon.Width + newRectX), (e.Bounds.Y + (newRectY \ 2)))
+        End Using
     End Sub
 End Class
