@@ -58,7 +58,7 @@ Public Class PrioritiesRow
 
         'Manipulating cmbO Items if necessary
         strNumbers(0) = "1 (Highest)"
-        strNumbers(strNumbers.Length - 1) &= " (Lowest)"
+        If strNumbers.Length > 1 Then strNumbers(strNumbers.Length - 1) &= " (Lowest)"
 
         ' The upper bound is Length, giving the header cell plus one cell per priority.
         Dim dgvCells(strNumbers.Length) As DataGridViewCell
@@ -80,13 +80,13 @@ Public Class PrioritiesRow
 
         ' The lowest priority equals the number of entries, for example 4 services give 4.
         m_nLowestPriority = CShort(strNumbers.Length)
-        ' If a non-email service holds the lowest priority in the saved data, all saved
-        ' priorities are dropped and every service falls back to its default.
+        ' If a non-email service holds the lowest priority or a number past it in the saved data,
+        ' all saved priorities are dropped and every service falls back to its default.
         If bHasEmailService And priority IsNot Nothing Then
             'Once the user assigns a log priority to the e-mail service, the email service can no longer be assigned to the lowest priority.
             'The only comfortable fix is this one, enabling the lastpriority this late in the game when this condition is met
             For Each prio As NotificationPriority In priority
-                If prio.priority = m_nLowestPriority Then
+                If prio.priority >= m_nLowestPriority Then
                     If prio.serviceType <> eServiceType.Email Then
                         priority = Nothing
                     End If
@@ -139,13 +139,13 @@ Public Class PrioritiesRow
         Dim found As Boolean
         Dim cellstring As String = cellChanged.Value.ToString
         For Each cell As DataGridViewCell In Cells
-            If cell IsNot cellChanged AndAlso cell.Value.ToString = cellstring Then
+            If cell IsNot cellChanged AndAlso cell.Value IsNot Nothing AndAlso cell.Value.ToString = cellstring Then
                 Do
                     found = False
                     For x As Integer = 1 To Cells.Count - 1
                         ' Only the first character is compared, so matching holds for
                         ' priorities 1 to 9.
-                        If GetChar(Cells(x).Value.ToString, 1) = nextPriority.ToString Then
+                        If Cells(x).Value IsNot Nothing AndAlso GetChar(Cells(x).Value.ToString, 1) = nextPriority.ToString Then
                             found = True
                             nextPriority += 1
                             Exit For
