@@ -134,6 +134,7 @@ Public Class UIPlugInManager : Inherits PlugInManager
 
     ' Load Configuration
     LoadTrends()
+    _UoM = TrendUoM
 
     'Attach Items to Trends
     AttachItemToTrends()
@@ -172,8 +173,8 @@ Public Class UIPlugInManager : Inherits PlugInManager
   '+:		   frmMain Class
   Private Sub _SaveTrends()
 
-    ' _UoM is assigned only by _SetTrendsUoMLabel. Until a unit system is picked from the menu
-    ' it holds the field's initial value.
+    ' _UoM starts from TrendUoM at load and changes only through _SetTrendsUoMLabel when a unit
+    ' system is picked from the menu.
     TrendUoM = _UoM
 
     For Each row As TrendGridRow In _dgvTrends.Rows
@@ -295,8 +296,10 @@ Public Class UIPlugInManager : Inherits PlugInManager
       frmCondition = New frmCondition(NetworkProfile, cell)
       If frmCondition.ShowDialog() = DialogResult.OK Then
         For Each row As TrendGridRow In _dgvTrends.Rows
-          row.Cells(cellPoint.Y).Value = frmCondition.Condition.ToString
-          row.Cells(cellPoint.Y).Tag = frmCondition.Condition
+          If Not row.Cells(cellPoint.Y).ReadOnly Then
+            row.Cells(cellPoint.Y).Value = frmCondition.Condition.ToString
+            row.Cells(cellPoint.Y).Tag = frmCondition.Condition
+          End If
         Next
       End If
 
@@ -326,8 +329,10 @@ Public Class UIPlugInManager : Inherits PlugInManager
     If cellPoint.X = COL_HEADER_INDX Then
 
       For Each row As TrendGridRow In _dgvTrends.Rows
-        row.Cells(cellPoint.Y).Value = "(none)"
-        row.Cells(cellPoint.Y).Tag = Nothing
+        If Not row.Cells(cellPoint.Y).ReadOnly Then
+          row.Cells(cellPoint.Y).Value = "(none)"
+          row.Cells(cellPoint.Y).Tag = Nothing
+        End If
       Next
 
     Else
@@ -457,9 +462,9 @@ Public Class UIPlugInManager : Inherits PlugInManager
     Select Case e.ColumnIndex
       Case eDgvTrendsColumns.UserName
         Dim cell As DataGridViewCell = _dgvTrends.Rows(e.RowIndex).Cells(e.ColumnIndex)
-        ' An emptied name commits as Nothing. The name kept in Tag by _TrendCellValidating is
-        ' restored.
-        If cell.Value Is Nothing Then
+        ' An emptied name commits as Nothing, DBNull or an empty string (Mono). The name kept in
+        ' Tag by _TrendCellValidating is restored.
+        If cell.Value Is Nothing OrElse cell.Value.ToString.Length = 0 Then
           cell.Value = cell.Tag
         End If
 
@@ -1060,9 +1065,8 @@ Public Class UIPlugInManager : Inherits PlugInManager
     ' CInt(True) is -1, so a broadcast state maps to index 0 (Broadcast) and a prioritized one
     ' to index 1. _SaveTrendEvent reverses this with CBool(SelectedIndex - 1).
     _cmbBFNotMode.SelectedIndex = CInt(eventState.IsBroadcast) + 1
-    ' And binds tighter than Or, so the service count only matters when circular buffers are
-    ' supported.
-    _cmbBFNotMode.Enabled = Not circularBuffer Or _cmbCircBuffer.SelectedIndex < 1 And NumOfServices > 1
+    ' The service count applies whether or not circular buffers are supported.
+    _cmbBFNotMode.Enabled = (Not circularBuffer Or _cmbCircBuffer.SelectedIndex < 1) And NumOfServices > 1
 
   End Sub
 #End Region
