@@ -33,11 +33,11 @@ Public Class frmSPeriod
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub frmSPeriod_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        ' A digit is accepted only while the value has fewer digits than Maximum, and backspace
-        ' (code 8) always passes. For example, with Maximum 1440 the value 120 accepts another
-        ' digit but 1200 does not.
-        If Not (udSPeriod.Value.ToString.Length < udSPeriod.Maximum.ToString.Length AndAlso System.Char.IsDigit(e.KeyChar)) AndAlso Asc(e.KeyChar) <> 8 Then
+    Private Sub frmSPeriod_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles udSPeriod.KeyPress
+        ' A digit is accepted only while the value, less any selected part, has fewer digits than
+        ' Maximum, and backspace (code 8) always passes. For example, with Maximum 1440 the value
+        ' 120 accepts another digit but 1200 does not, unless it is selected to be typed over.
+        If Not (udSPeriod.Value.ToString.Length - DirectCast(udSPeriod.Controls(1), TextBox).SelectionLength < udSPeriod.Maximum.ToString.Length AndAlso System.Char.IsDigit(e.KeyChar)) AndAlso Asc(e.KeyChar) <> 8 Then
             e.Handled = True
         End If
     End Sub
