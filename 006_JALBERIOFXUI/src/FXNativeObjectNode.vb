@@ -265,7 +265,7 @@ Public Class FXNativeObjectNode
 
 		If arrInvisibleItem IsNot Nothing AndAlso objItemsNode IsNot Nothing Then
             For i As Integer = 0 To arrInvisibleItem.Length - 1
-                For Each node As System.Windows.Forms.TreeNode In objItemsNode.Nodes
+                For Each node As System.Windows.Forms.TreeNode In New System.Collections.ArrayList(objItemsNode.Nodes)
                     ' The child is cast according to the collection's type, so every child in the
                     ' folder must be that node kind.
                     If TypeOf (objItems) Is JALBERIO.FX.Objects.Inputs AndAlso DirectCast(node, FXInputNode).Input Is arrInvisibleItem(i) Then
