@@ -204,6 +204,7 @@ Public Class NativeObjNode
         Dim oItem As ObjectItem
         Dim i As Integer
         Dim iCount As Integer
+        Dim iNode As Integer
         Dim oNode As TreeNode
 
         If Not objItems Is Nothing Then
@@ -218,7 +219,8 @@ Public Class NativeObjNode
 
         If Not arrInvisible Is Nothing AndAlso Not objItemsNode Is Nothing Then
             For iCount = 0 To arrInvisible.Length - 1
-                For Each oNode In objItemsNode.Nodes
+                For iNode = objItemsNode.Nodes.Count - 1 To 0 Step -1
+                    oNode = objItemsNode.Nodes(iNode)
                     If DirectCast(oNode, BaseItemNode).BaseItem Is arrInvisible(iCount) Then
                         objItemsNode.Nodes.Remove(oNode)
                     End If
