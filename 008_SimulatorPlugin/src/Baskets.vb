@@ -73,12 +73,12 @@ Public Class Baskets
 
     Public Sub Remove(ByVal basket As Basket)
         Dim i As Integer
-        For i = 0 To InnerList.Count
+        For i = 0 To InnerList.Count - 1
             If CType(InnerList(i), Basket) Is basket Then
                 Exit For
             End If
         Next
-        InnerList.RemoveAt(i)
+        If i < InnerList.Count Then InnerList.RemoveAt(i)
     End Sub
 
 End Class
