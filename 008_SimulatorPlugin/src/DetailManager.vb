@@ -231,7 +231,7 @@ Public Class UIDetailManager
             oItem.SubItems.Add(sValue)
         End If
 
-        If (TypeOf deviceItem.Type Is JALBERIO.Common.Types.NumericType) Then
+        If (TypeOf deviceItem.Type Is JALBERIO.Common.Types.NumericType) AndAlso (oValue IsNot Nothing) Then
             Dim nt As JALBERIO.Common.Types.NumericType = CType(deviceItem.Type, JALBERIO.Common.Types.NumericType)
             Dim nv As JALBERIO.Common.Types.NumericValue = CType(oValue, JALBERIO.Common.Types.NumericValue)
 
