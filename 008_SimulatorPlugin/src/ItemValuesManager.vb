@@ -87,7 +87,7 @@ Friend Class ItemValuesManager
     ''' are registered again as changed values, so a later save writes them back.
     ''' </summary>
     Friend Function LoadFromXml(ByVal node As XmlNode) As MeasureSystem
-        Dim result As MeasureSystem
+        Dim result As MeasureSystem = m_unit
         ' recupera eventuali variabili salvate
         Dim parentChangesValues As XmlNode = node.SelectSingleNode("ChangedValues")
         If Not parentChangesValues Is Nothing Then
@@ -166,13 +166,15 @@ Friend Class ItemValuesManager
             End If
         End If
         ' An output inside a macro object reports its source output's value. That source is reset
-        ' to invalid before it is read.
+        ' to invalid only when it has no value yet.
         If TypeOf oItem Is Output Then
             Dim out As Output = CType(oItem, Output)
             If TypeOf out.ContainerObject Is MacroObject Then
                 '' prende il valore dell'output sorgente
                 Dim outSource As Output = JALBERIO.FX.Objects.Connector.GetOutputSource(CType(out, JALBERIO.FX.ITarget))
-                outSource.ResetToInvalid()
+                If outSource.GetValue Is Nothing Then
+                    outSource.ResetToInvalid()
+                End If
                 oVal = outSource.GetValue
             End If
         End If
@@ -196,6 +198,9 @@ Friend Class ItemValuesManager
                 Else
                     outDevice.Value = Items.Converter.GetInvalid(CType(outDevice.Type, Common.Types.IType))
                 End If
+                If TypeOf outDevice.Value Is NumericValue Then
+                    CType(outDevice.Value, NumericValue).System = oUnit
+                End If
                 ' A device output also pushes its new value to its source output so the connected
                 ' side sees it. Field items keep the value only on themselves.
                 Dim outSource As Output = JALBERIO.FX.Objects.Connector.GetOutputSource(CType(outDevice, JALBERIO.FX.ITarget))
@@ -208,6 +213,9 @@ Friend Class ItemValuesManager
                     itemToSet.Value = Items.Converter.GetValue(CType(itemToSet.Type, Common.Types.IType), value)
                 Else
                     itemToSet.Value = Items.Converter.GetInvalid(CType(itemToSet.Type, Common.Types.IType))
+                End If
+                If TypeOf itemToSet.Value Is NumericValue Then
+                    CType(itemToSet.Value, NumericValue).System = oUnit
                 End If
             End If
         ElseIf TypeOf item Is SWPort Then
