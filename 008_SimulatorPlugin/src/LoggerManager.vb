@@ -124,8 +124,10 @@ Public MustInherit Class LoggerManager
     ''' </summary>
     Public Overridable Function UpdateTimeFrame(ByVal dt As Date) As JALBERIO.Loggers.TimeFrameLogger.TimeFrame
         ' New data are flushed to the time frame queue
-        moTfQueue.Enqueue(moCurrTimeFrame)
-        moPreviousDt = moCurrTimeFrame.TimeStamp
+        If moCurrTimeFrame IsNot Nothing Then
+            moTfQueue.Enqueue(moCurrTimeFrame)
+            moPreviousDt = moCurrTimeFrame.TimeStamp
+        End If
         ' Create a new time frame
         moCurrTimeFrame = New TimeFrameLogger.TimeFrame(dt)
         Return moCurrTimeFrame
