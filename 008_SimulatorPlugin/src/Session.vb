@@ -216,14 +216,16 @@ Public Class Session
 
       ' SwID is compared in lower case, so any casing matches. Each match adds one CRLF-ended
       ' line; one gateway named GW1 gives the header plus "- the Gateway named GW1".
-      For Each oAppObj As AppObject In moApp.AppObjects
-         If oAppObj.SwID.ToLower = "o_gateway_id" Then
-            sReturn &= "- the Gateway named " + oAppObj.UserName & vbCrLf
-         End If
-         If oAppObj.SwID.ToLower = "o_nrmsens_id" Then
-            sReturn &= "- the Room Sensor named " & oAppObj.UserName & vbCrLf
-         End If
-      Next
+      If moApp.AppObjects IsNot Nothing Then
+         For Each oAppObj As AppObject In moApp.AppObjects
+            If oAppObj.SwID.ToLower = "o_gateway_id" Then
+               sReturn &= "- the Gateway named " + oAppObj.UserName & vbCrLf
+            End If
+            If oAppObj.SwID.ToLower = "o_nrmsens_id" Then
+               sReturn &= "- the Room Sensor named " & oAppObj.UserName & vbCrLf
+            End If
+         Next
+      End If
       ' The result stays an empty string when nothing is unsupported, so callers can test for "".
       If sReturn <> "" Then sReturn = "The simulation doesn't support these objects:" & vbCrLf & sReturn
       Return sReturn
