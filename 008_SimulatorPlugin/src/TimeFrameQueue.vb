@@ -46,6 +46,9 @@ Public Class TimeFrameQueue
 
       End While
 
+      ' The queue thread is the last user of the mutex, so it releases the handle on exit.
+      mtQueue.Close()
+
    End Sub
 
 
