@@ -167,6 +167,8 @@ Public Class UILoggerManager
       If moLstView.InvokeRequired Then
          ' Invoke waits for the UI thread, so each value is placed before the next one arrives.
          moLstView.Invoke(New UpdateValueOverTrackCallback(AddressOf pUpdateValueOverTrack), New Object() {oWatch, value})
+      Else
+         pUpdateValueOverTrack(oWatch, value)
       End If
 
    End Sub
@@ -179,6 +181,8 @@ Public Class UILoggerManager
          ' The frame row is written before that frame's values arrive, so values attach to the
          ' right timestamp.
          moLstView.Invoke(New TimeFrameWriter(AddressOf pWriteTimeFrame), New Object() {timeFrame})
+      Else
+         pWriteTimeFrame(timeFrame)
       End If
    End Sub
 
