@@ -245,7 +245,7 @@ Public Class Watches
            For i = 0 To MyBase.InnerList.Count - 1
                If CType(MyBase.InnerList(i), Watch).Item Is item Then Exit For
            Next i
-           MyBase.InnerList.RemoveAt(i)
+           If i < MyBase.InnerList.Count Then MyBase.InnerList.RemoveAt(i)
        End Sub
 
 #End Region
