@@ -21,6 +21,7 @@ Friend Class ExpressFileDialog
             dialog = New System.Windows.Forms.SaveFileDialog()
         End If
 
+        Try
         With dialog
             .Title = title
             .Filter = filter
@@ -34,6 +35,9 @@ Friend Class ExpressFileDialog
                 Return True
             End If
         End With
+        Finally
+            If dialog IsNot Nothing Then dialog.Dispose()
+        End Try
 
         Return False
     End Function
