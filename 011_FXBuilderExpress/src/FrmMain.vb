@@ -296,9 +296,10 @@ Public Class FrmMain
 
         Catch ex As Exception
 
-            ' Any other error is only reported; the method carries on and still loads and checks
-            ' the skin.
+            ' Any other error is reported, the cursor is restored and the skin is never loaded.
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Unknown error")
+            Me.Cursor = Cursors.Default
+            Exit Sub
 
         End Try
 
