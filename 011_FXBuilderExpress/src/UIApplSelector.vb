@@ -520,6 +520,9 @@ Public Class UIApplSelector
             msCategoryName = oAplcats(0).Name
         End If
 
+        If moFrmNew IsNot Nothing Then
+            moFrmNew.Dispose()
+        End If
         moFrmNew = New FrmNew(oAplcats)
         moFrmNew.ShowDialog()
 
