@@ -490,6 +490,7 @@ Public Class CompilersInterop
 		Dim unitID As Integer
 
 		For Each trend As JALBERIO.FX.Trends.Trend In trends
+			unitConvID = "0"
 			itemType = typeBuilder.Build(compInfo.GetItemType(trend.Key))
 			If TypeOf itemType Is JALBERIO.Common.Types.NumericType Then
 				unitID = CType(itemType, INumericType).UnitsOfMeasures(_GetUoM(UoM)).UnitID
