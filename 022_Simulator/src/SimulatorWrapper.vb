@@ -52,6 +52,7 @@ Imports System.Xml
         Else
             sessionXmlStream = ""
         End If
+        moFrmMain.Dispose()
         moFrmMain = Nothing
     End Sub
 End Class
