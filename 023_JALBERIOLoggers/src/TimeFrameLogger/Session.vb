@@ -17,6 +17,7 @@ Namespace TimeFrameLogger
         Private mMemoryPercent As Integer = -1
         Private mSerializer As ISessionSerializer
         Private mTimeFrames As TimeFrames
+        Private mLowMemory As LowMemorySubscriber
 
         ''' <summary>
         ''' Gets the timeframes collection. 
@@ -135,7 +136,7 @@ Namespace TimeFrameLogger
         ''' <remarks>
         ''' You can use this event in the loading process to get back the raw data of the frame.
         ''' </remarks>
-        Public Event FrameParse As FrameFormatEventHandler
+        Public Event FrameParse As FrameParseEventHandler
 
         ''' <summary>
         ''' Represents the method that will handle the NewData event of a session.
@@ -178,8 +179,38 @@ Namespace TimeFrameLogger
         ''' </summary>
         Public Sub New()
             mTracks = New Tracks()
-            AddHandler Microsoft.Win32.SystemEvents.LowMemory, AddressOf LowMemHandler
+            mLowMemory = New LowMemorySubscriber(Me)
         End Sub
+
+        Protected Overrides Sub Finalize()
+            If Not mLowMemory Is Nothing Then mLowMemory.Detach()
+            MyBase.Finalize()
+        End Sub
+
+        ''' <summary>
+        ''' Forwards the system low-memory notification to the session without keeping it alive.
+        ''' </summary>
+        Private NotInheritable Class LowMemorySubscriber
+            Private mTarget As WeakReference
+
+            Public Sub New(ByVal target As Session)
+                mTarget = New WeakReference(target)
+                AddHandler Microsoft.Win32.SystemEvents.LowMemory, AddressOf OnLowMemory
+            End Sub
+
+            Public Sub Detach()
+                RemoveHandler Microsoft.Win32.SystemEvents.LowMemory, AddressOf OnLowMemory
+            End Sub
+
+            Private Sub OnLowMemory(sender As Object, e As EventArgs)
+                Dim s As Session = TryCast(mTarget.Target, Session)
+                If s Is Nothing Then
+                    Detach()
+                Else
+                    s.LowMemHandler(sender, e)
+                End If
+            End Sub
+        End Class
 
         ''' <summary>
         ''' With memoryPercent at 10, TimeFrames.Add throws LowMemoryException once available memory
@@ -249,7 +280,7 @@ Namespace TimeFrameLogger
                 mInfos = mSerializer.Info
 
             Catch ex As Exception
-                Throw New ApplicationException("Error loading saved infos.", ex.InnerException)
+                Throw New ApplicationException("Error loading saved infos.", ex)
             Finally
                 ' The serializer is closed whether loading succeeded or not.
                 mSerializer.Close()
@@ -292,13 +323,17 @@ Namespace TimeFrameLogger
         Private Structure MEMORYSTATUS
             Public dwLength As Integer
             Public dwMemoryLoad As Integer
-            Public dwTotalPhys As Integer
-            Public dwAvailPhys As Integer
-            Public dwTotalPageFile As Integer
-            Public dwAvailPageFile As Integer
-            Public dwTotalVirtual As Integer
-            Public dwAvailVirtual As Integer
+            Public dwTotalPhys As UIntPtr
+            Public dwAvailPhys As UIntPtr
+            Public dwTotalPageFile As UIntPtr
+            Public dwAvailPageFile As UIntPtr
+            Public dwTotalVirtual As UIntPtr
+            Public dwAvailVirtual As UIntPtr
         End Structure
+
+        Private Shared Function ToInt(ByVal value As UIntPtr) As Integer
+            Return CInt(Math.Min(value.ToUInt64(), CULng(Integer.MaxValue)))
+        End Function
 
         ''' <summary>
         ''' Gets the current memory info.
@@ -310,7 +345,7 @@ Namespace TimeFrameLogger
                 ' dwMemoryLoad is the percentage of memory in use, so a load of 73 gives
                 ' PercentAvailable 27. Total and Available are in bytes.
                 Return New MemoryInfo With {.PercentAvailable = 100 - msg.dwMemoryLoad, _
-                        .Total = msg.dwTotalPhys, .Available = msg.dwAvailPhys}
+                        .Total = ToInt(msg.dwTotalPhys), .Available = ToInt(msg.dwAvailPhys)}
             End Get
         End Property
 
