@@ -56,7 +56,7 @@ Namespace TimeFrameLogger
         Friend Function IndexOf(ByVal item As ILoggedItem) As Integer
             Dim ix As Integer = 0
             For Each trk As Track In List
-                If trk.Item.Key = item.Key Then
+                If trk.Item IsNot Nothing AndAlso trk.Item.Key = item.Key Then
                     Return ix
                 End If
                 ix += 1
