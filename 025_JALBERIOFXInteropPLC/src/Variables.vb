@@ -46,14 +46,14 @@ Public Class Variables
         Dim oPLCVariable As JALBERIO.FX.Objects.PLC.PlcVariable
         Clear()
         If (oPLCVariables.Count = 0) Then Exit Sub
-        Try
-            For Each oPLCVariable In oPLCVariables
+        For Each oPLCVariable In oPLCVariables
+            Try
                 Create(oPLCVariable)
-            Next
-        Catch ex As Exception
-            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Update")
+            Catch ex As Exception
+                MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Update")
 
-        End Try
+            End Try
+        Next
     End Sub
 
     ''' <summary>
