@@ -270,12 +270,17 @@ Partial Public Class XmlSerializer
 
             ' Cells are matched by position, not by element name. Add writes them in column
             ' order, the same order as FramesStruct. Each InnerText string is converted to the
-            ' column type when assigned, and the row is not added to mTFTable.
+            ' column type when assigned, an empty one in a column typed other than String or
+            ' Object becomes DBNull, and the row is not added to mTFTable.
             dr = mSerializer.mTFTable.NewRow
 
             Dim node As Xml.XmlNode
             For Each node In frameNode.ChildNodes
-                dr(c) = node.InnerText
+                If node.InnerText.Length = 0 AndAlso mSerializer.mTFTable.Columns(c).DataType IsNot GetType(String) AndAlso mSerializer.mTFTable.Columns(c).DataType IsNot GetType(Object) Then
+                    dr(c) = DBNull.Value
+                Else
+                    dr(c) = node.InnerText
+                End If
                 c += 1
             Next
 
