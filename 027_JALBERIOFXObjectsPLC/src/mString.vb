@@ -11,9 +11,10 @@ Module mString
         If (c >= Len(s)) Then Return (-2)
         '/
         If (c = 0) Then
+            s = ""
             Return (0)
         Else
-            s = Mid(s, c, Len(s) - c)
+            s = Mid(s, 1, c)
             '/
             Return (c)
         End If
