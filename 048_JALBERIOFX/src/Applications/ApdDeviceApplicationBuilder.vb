@@ -147,7 +147,7 @@ Namespace JALBERIO.FX.Applications
             oDevice = InnerBuildDevice(moDevBuilder, el)
             ' The enum types built here must exist before LoadTypes, which the object builder
             ' needs before BuildObjects.
-            enType = moDevBuilder.BuildHwEnumTypes(moTypeBuilder, oDevice.Name)
+            If oDevice IsNot Nothing Then enType = moDevBuilder.BuildHwEnumTypes(moTypeBuilder, oDevice.Name)
 
             RaiseEvent ApplicationLoading(eLoadingState.StopLoadingDeviceInfo, 10)
 
