@@ -75,7 +75,7 @@ Public Class ApxDeviceApplicationBuilder
 
         oDev = InnerBuildDevice(moDevBuilder, el)
 
-        oVts = moDevBuilder.BuildHwEnumTypes(moTypeBuilder, oDev.Name)
+        If (oDev IsNot Nothing) Then oVts = moDevBuilder.BuildHwEnumTypes(moTypeBuilder, oDev.Name)
 
         RaiseEvent ApplicationLoading(eLoadingState.StopLoadingDeviceInfo, 10)
 
@@ -122,7 +122,7 @@ Public Class ApxDeviceApplicationBuilder
 
             RaiseEvent ApplicationLoading(eLoadingState.StopLoadingConnections, 90)
 
-            RaiseEvent ApplicationLoading(eLoadingState.StopLoadingPorts, 90)
+            RaiseEvent ApplicationLoading(eLoadingState.StartLoadingPorts, 90)
 
             InnerBuildPorts(oDev, objs, devApp)
 
