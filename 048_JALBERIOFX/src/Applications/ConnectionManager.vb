@@ -67,6 +67,9 @@ Public Class ConnectionManager
 
             For Each infoNode In el.ChildNodes
 
+                src = Nothing
+                trg = Nothing
+
                 'arma el source
                 xmlSource = infoNode.SelectSingleNode(XML_ELEM_CONN_SOURCE)
                 tipo = CType(xmlSource.SelectSingleNode(XML_ELEM_CONN_ITEM_TYPE).FirstChild.Value, Short)
@@ -159,7 +162,7 @@ Public Class ConnectionManager
         Dim fieldNode As XmlNode
         Dim oBaseItem As BaseItem
 
-        If Not (devItem.Fields Is Nothing) Then
+        If Not (devItem.Fields Is Nothing) AndAlso Not (itemNode Is Nothing) Then
             For Each oBaseItem In devItem.Fields
 
                 fieldNode = itemNode.SelectSingleNode(XML_ELEM_FIELDS + "/" + oBaseItem.Name)
