@@ -356,7 +356,7 @@ Namespace JALBERIO.FX
             ' Short default of 0. Nothing entries fail the TypeOf test and are skipped.
             Dim area2 As ControlApplicationArea
             Dim devIndex As Short
-            Dim eFWDBFormat As Common.Types.eCDBApplicationFormat
+            Dim eFWDBFormat As Common.Types.eCDBApplicationFormat = cdbFormat
             For Each area In res
                 If TypeOf area Is ControlApplicationArea Then
                     area2 = area
