@@ -1,7 +1,7 @@
 Namespace JALBERIO.FX
     ''' <summary>
     ''' Built empty and filled through AddTable. Area returns all tables joined in the order they
-    ''' were added.
+    ''' were added, or the bytes given to the byte-array constructor.
     ''' </summary>
     Public Class BACnetArea
         Inherits CDBArea
@@ -24,6 +24,8 @@ Namespace JALBERIO.FX
         Public Sub New(ByVal area As Byte(), ByVal fwCode As Short, ByVal description As String)
             MyBase.new(fwCode, description)
             maArea = area
+            moTables = New CDBTables
+            miAreaLength = -1
         End Sub
 
         Public Sub AddTable(ByVal table As CDBTable)
@@ -35,6 +37,8 @@ Namespace JALBERIO.FX
 
         Public Overrides ReadOnly Property Area() As Byte()
             Get
+                If maArea IsNot Nothing Then Return maArea
+
                 Dim fullArea As Byte()
                 Dim index As Integer
 
