@@ -15,6 +15,8 @@ Public Class CDBStringsArea
     Public Sub New(ByVal area() As Byte, ByVal fwCode As Int16, ByVal description As String)
         MyBase.New(fwCode, description)
 
+        moTables = New CDBTables
+        miAreaLength = -1
         maArea = area
     End Sub
 
@@ -26,6 +28,8 @@ Public Class CDBStringsArea
 
     Public Overrides ReadOnly Property Area() As Byte()
         Get
+            If maArea IsNot Nothing Then Return maArea
+
             Dim aArea(miAreaLength) As Byte
             Dim iCurrent As Integer
 
