@@ -105,8 +105,8 @@ Namespace JALBERIO.FX
 
         ''' <summary>
         ''' Puts the new table at the list position of the first table of the same type, so Area
-        ''' keeps the original order. miAreaLength is left unchanged, so the image is still sized
-        ''' for the old table's length. A Nothing argument does nothing.
+        ''' keeps the original order. miAreaLength is adjusted by the difference in length, so the
+        ''' image is sized for the new table's length. A Nothing argument does nothing.
         ''' </summary>
         Public Sub ReplaceTable(ByVal newTable As CDBApplicationTable)
             Dim _Enumerator As IEnumerator
@@ -129,6 +129,7 @@ Namespace JALBERIO.FX
 
                 moTables.RemoveAt(currentIndex)
                 moTables.Add(newTable, currentIndex)
+                miAreaLength += newTable.Area.GetLength(0) - currentTab.Area.GetLength(0)
             End If
 
         End Sub
