@@ -21,6 +21,8 @@ Namespace JALBERIO.FX
             MyBase.new(fwCode, description)
             ' The bytes are kept as given and are not split into tables.
             maArea = area
+            moTables = New CDBTables
+            miAreaLength = -1
         End Sub
 
         Public Sub AddTable(ByVal table As CDBTable)
@@ -30,6 +32,10 @@ Namespace JALBERIO.FX
 
         Public Overrides ReadOnly Property Area() As Byte()
             Get
+                If maArea IsNot Nothing Then
+                    Return maArea
+                End If
+
                 Dim fullArea As Byte()
                 Dim index As Integer
 
