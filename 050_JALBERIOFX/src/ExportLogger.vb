@@ -204,7 +204,7 @@ Namespace JALBERIO.FX
       oFI = New IO.FileInfo(filename)
       ' Cuts the extension off. For a full path such as C:\data\app.exp the log goes to
       ' C:\data\app_Simul.txt.
-      sNewFileName = LSet(filename, oFI.FullName.Length - oFI.Extension.Length)
+      sNewFileName = LSet(oFI.FullName, oFI.FullName.Length - oFI.Extension.Length)
       ' A StreamWriter opened on a path replaces any existing file of that name.
       oLOGGER = New IO.StreamWriter(String.Format("{0}{1}{2}", sNewFileName, LOGGER_ID, LOGGER_EXTENSION))
 
@@ -230,12 +230,12 @@ Namespace JALBERIO.FX
       iStart += DEV_ADR_LEN * 2
 
       'Create Descritptors Table In Logger
-      iNum = Val(HEX_FORM & Mid(sHeader, HEADER_OF_DIST_LENGTH - 3, 2))
+      iNum = Val(HEX_FORM & Mid(sHeader, (HEADER_OF_DIST_LENGTH - 3) * 2 + 1, 2))
 
-      sDescritors = Mid(export, iStart, DESCRIPTOR_LEN * iNum)
+      sDescritors = Mid(export, iStart, DESCRIPTOR_LEN * 2 * iNum)
       createDescriptorsLogger(sDescritors, oLOGGER, iNum)
       ' From here on, iStart is a position inside sPointers, not inside export.
-      iStart = 3 * PNTR_DIST_LIST
+      iStart = 1
 
       iTran = Val(HEX_FORM & Mid(sPointers, iStart, 2 * PNTR_GLOBALREF_DIST_TABLE))
       iStart += 2 * PNTR_GLOBALREF_DIST_TABLE
@@ -249,13 +249,13 @@ Namespace JALBERIO.FX
       iArrStruct = Val(HEX_FORM & Mid(sPointers, iStart, 2 * PNTR_ARRAYSTRUCT_DIST_TABLE))
 
 
-      sTranlation = Mid(export, iTran, iN2Table - 1)
+      sTranlation = Mid(export, iTran * 2 + 1, (iN2Table - iTran) * 2)
       createTranlationTableLogger(sTranlation, oLOGGER)
 
-      sN2Table = Mid(export, iN2Table, iLON - 1)
+      sN2Table = Mid(export, iN2Table * 2 + 1, (iLON - iN2Table) * 2)
       CreateN2Table(sN2Table, oLOGGER)
 
-      sLonTable = Mid(export, iLON, iArrStruct - 1)
+      sLonTable = Mid(export, iLON * 2 + 1, (iArrStruct - iLON) * 2)
       CreateLONTable(sLonTable, oLOGGER)
 
       ''*****************************************************************************
@@ -281,6 +281,8 @@ Namespace JALBERIO.FX
       ' written unparsed.
       oLOGGER.WriteLine(Mid(export, iControlAreaStart + iControlAreaDim - 1))
 
+      oLOGGER.Close()
+
 
     End Sub
 
@@ -297,18 +299,21 @@ Namespace JALBERIO.FX
 
       oLOGGER = New IO.StreamWriter(String.Format("{0}{1}{2}", sNewFileName, LOGGER_ID, LOGGER_EXTENSION))
 
-      With oLOGGER
-        .WriteLine("SINGLE APPLICATION EXPORT")
-        .WriteLine()
-        .WriteLine(export)
-      End With
+      Try
+        With oLOGGER
+          .WriteLine("SINGLE APPLICATION EXPORT")
+          .WriteLine()
+          .WriteLine(export)
+        End With
 
-      '*****************************************************************************
-      'Create signle appl. file
-      '*****************************************************************************
-      _createControlAppAreaLogger(export, oLOGGER)
-      ' Close flushes the buffered writer. Without it, the tail of the log can be lost.
-      oLOGGER.Close()
+        '*****************************************************************************
+        'Create signle appl. file
+        '*****************************************************************************
+        _createControlAppAreaLogger(export, oLOGGER)
+      Finally
+        ' Close flushes the buffered writer. Without it, the tail of the log can be lost.
+        oLOGGER.Close()
+      End Try
 
     End Sub
 
@@ -499,7 +504,7 @@ Namespace JALBERIO.FX
         .WriteLine()
         .WriteLine(expPointers)
 
-        .WriteLine(String.Format("{0}{1}", PNTR_GLOBALREF_LABEL, Mid(expPointers, iStart, PNTR_GLOBALREF_DIST_TABLE)))
+        .WriteLine(String.Format("{0}{1}", PNTR_GLOBALREF_LABEL, Mid(expPointers, iStart, PNTR_GLOBALREF_DIST_TABLE * 2)))
         iStart += PNTR_GLOBALREF_DIST_TABLE * 2
 
         .WriteLine(String.Format("{0}{1}", PNTR_N2_DIST_LABEL, Mid(expPointers, iStart, PNTR_N2_DIST_TABLE * 2)))
@@ -633,7 +638,7 @@ Namespace JALBERIO.FX
         .WriteLine()
         .WriteLine(expCPValsTable)
 
-        For iChar = iIndex * 2 To Len(expCPValsTable)
+        For iChar = iIndex * 2 To Len(expCPValsTable) Step 2
 
           ' Each entry is one byte, two hex characters, numbered from 1.
           .WriteLine(String.Format("{0}{1}", CP_VAL_LABEL & iIndex.ToString & ":", Mid(expCPValsTable, iStart, 2)))
@@ -710,12 +715,13 @@ Namespace JALBERIO.FX
 
       ' Reset so the count covers only the descriptors of this call.
       iNDevice = 0
+      iControlAreaDim = 0
 
       With logger
         .WriteLine()
         .WriteLine(DESC_TABLE_LABEL)
         .WriteLine()
-        For iIndex = 0 To iNDesc
+        For iIndex = 0 To iNDesc - 1
           .WriteLine(String.Format("{0}{1}", DESC_ID_LABEL, Mid(expDesc, iStart, DESC_ID * 2)))
           ' The ID is compared as text. Each descriptor with ID "20" adds one to iNDevice, which
           ' sets how many times the control application area is logged.
@@ -1049,6 +1055,9 @@ Namespace JALBERIO.FX
               ' Six characters past the start skip the zero marker (2) and the object ID (4).
               sSize = Mid(objsConfig, iStart + 6, 4)
               iObjSize = Val(HEX_FORM & sSize) * 2
+              If sObjId = "0515" Then
+                iObjSize += Val(HEX_FORM & Mid(objsConfig, iStart + 10, 4)) * 2
+              End If
 
             End If
 
@@ -1181,7 +1190,7 @@ Namespace JALBERIO.FX
         '   Extract CP values table [String]
         ' ************************************************************************
 
-        sCPVals = Right(export, Len(export) - iCPValsFrom * 2)
+        sCPVals = Right(sFreeSpace, Len(sFreeSpace) - iCPValsFrom * 2)
         CreateCPValsTable(sCPVals, oLogger)
 
       End If
