@@ -38,6 +38,7 @@ Public Class FXTargets : Inherits FXBaseSet
             End If
             i += 1
         Next
+        Return -1
     End Function
 
     ''' <summary>
