@@ -98,6 +98,8 @@ Public Class ParameterBuilder
 
             If Not param.Type Is Nothing Then
                 oTypeValue = DirectCast(param.Type, AbstractType).CreateValue(strValue)
+            Else
+                oTypeValue = Nothing
             End If
 
             param.Value = DirectCast(oTypeValue, Value)
