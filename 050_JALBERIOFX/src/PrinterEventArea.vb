@@ -18,6 +18,8 @@ Public Class PrinterEventArea
     Public Sub New(ByVal area() As Byte, ByVal fwCode As Int16, ByVal description As String)
         MyBase.New(fwCode, description)
         maArea = area
+        moTables = New CDBTables
+        miAreaLength = -1
     End Sub
     Public Sub AddTable(ByVal table As CDBTable)
         moTables.Add(table)
@@ -26,6 +28,7 @@ Public Class PrinterEventArea
 
     Public Overloads Overrides ReadOnly Property Area() As System.Byte()
         Get
+            If maArea IsNot Nothing Then Return maArea
             ' The buffer is sized from the table lengths recorded at add time, not measured again
             ' here.
             Dim buffer(miAreaLength) As Byte, pos As Integer
