@@ -225,6 +225,7 @@ Public Class StructManager
                 SetValues(field.Fields, tmpArr)
             Else
                 field.Value = Converter.GetValue(field.VarType, CStr(values(field.Index)))
+                index += 1
             End If
         Next
     End Sub
