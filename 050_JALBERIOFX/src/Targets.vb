@@ -41,6 +41,7 @@ Public Class Targets
             If t Is target Then Return i
             i += 1
         Next
+        Return -1
     End Function
 
     Public Overloads ReadOnly Property Item(ByVal Index As Integer) As ITarget
