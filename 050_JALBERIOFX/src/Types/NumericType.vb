@@ -274,6 +274,10 @@ Namespace JALBERIO.FX.Types
 					mfMinVal = MIN_SN2
 					mfMaxVal = MAX_SN2
 					mfInvalidVal = Single.NaN
+				Case eNativeType.ShortFloat
+					mfMinVal = Single.MinValue
+					mfMaxVal = Single.MaxValue
+					mfInvalidVal = Single.NaN
 				Case eNativeType.Float
 					mfMinVal = Single.MinValue
 					mfMaxVal = Single.MaxValue
