@@ -77,9 +77,11 @@ Namespace JALBERIO.FX.Types
 		Public Overrides ReadOnly Property Size() As Short
 			Get
 				Dim sh As Short
-				For Each oField As Field In moFields
-					sh += oField.Size
-				Next
+				If moFields IsNot Nothing Then
+					For Each oField As Field In moFields
+						sh += oField.Size
+					Next
+				End If
 				Size = sh
 			End Get
 		End Property
