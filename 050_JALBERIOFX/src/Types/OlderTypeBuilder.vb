@@ -103,9 +103,11 @@ Partial Public Class TypeBuilder
         Dim index As Integer
         moSNVTsList = New ArrayList
         Dim oTxtreader As XmlTextReader
+        Dim bRead As Boolean
         oTxtreader = New XmlTextReader(msFileName)
         oTxtreader.XmlResolver = Nothing
-        While oTxtreader.Read
+        bRead = oTxtreader.Read
+        While bRead
             Select Case oTxtreader.NodeType
                 Case XmlNodeType.Element
                     sTemp = oTxtreader.Name
@@ -119,8 +121,11 @@ Partial Public Class TypeBuilder
                         ' Skip moves past the element's whole subtree, so SNVT-named elements
                         ' nested inside a listed type are never listed.
                         oTxtreader.Skip()
+                        bRead = Not oTxtreader.EOF
+                        Continue While
                     End If
             End Select
+            bRead = oTxtreader.Read
         End While
 
         ' Remove the last comma for the String
