@@ -170,6 +170,7 @@ Namespace JALBERIO.FX.Types
 					NVOTableXmlDoc.Load(msNVOTableFileName)
 				End If
 			Catch
+				NVOTableXmlDoc = Nothing
 
 			End Try
 
