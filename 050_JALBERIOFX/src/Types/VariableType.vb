@@ -13,6 +13,7 @@ Namespace JALBERIO.FX.Types
 #Region "Declarations"
 
 		Private miIndex As Integer
+		Private mbIndexSet As Boolean
 		Private mbtFactor As Byte
 #End Region
 
@@ -26,6 +27,7 @@ Namespace JALBERIO.FX.Types
 		Public Sub New(ByVal name As String, ByVal index As Integer)
 			MyBase.New(name)
 			miIndex = index
+			mbIndexSet = True
 		End Sub
 
 		Public Sub New(ByVal name As String, ByVal ID As String, ByVal factor As Byte)
@@ -36,6 +38,7 @@ Namespace JALBERIO.FX.Types
 		Public Sub New(ByVal name As String, ByVal index As Integer, ByVal factor As Byte)
 			MyBase.New(name)
 			miIndex = index
+			mbIndexSet = True
 			mbtFactor = factor
 		End Sub
 
@@ -44,11 +47,14 @@ Namespace JALBERIO.FX.Types
 		'-------------------------------------------------------------------------------
 #Region "Public Properties"
 		''' <summary>
-		''' Parsed from ID rather than read from miIndex, so ID must hold a number. SetIndex and the
-		''' index constructors do not change this value.
+		''' Read from miIndex when set by SetIndex or an index constructor; otherwise parsed from ID,
+		''' so ID must then hold a number.
 		''' </summary>
 		Public ReadOnly Property Index() As Integer
 			Get
+				If mbIndexSet Then
+					Return (miIndex)
+				End If
 				Return (CInt(ID))
 			End Get
 		End Property
@@ -88,6 +94,7 @@ Namespace JALBERIO.FX.Types
 #Region "Internal Sub"
 		Friend Sub SetIndex(ByVal Index As Integer)
 			miIndex = Index
+			mbIndexSet = True
 		End Sub
 #End Region
 		'-------------------------------------------------------------------------------
