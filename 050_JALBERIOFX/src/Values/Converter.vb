@@ -31,7 +31,7 @@ Namespace JALBERIO.FX.Values
                 If TypeOf varType Is NumericType Then
                     Select Case varASType.NativeType
                         Case eNativeType.SN1
-                            dValue = Convert.ToSingle(Convert.ToSByte(rawValue(0)))
+                            dValue = Convert.ToSingle((CInt(rawValue(0)) Xor &H80) - &H80)
                         Case eNativeType.UN1
                             dValue = Convert.ToSingle(rawValue(0))
                         Case eNativeType.SN2
@@ -155,7 +155,7 @@ Namespace JALBERIO.FX.Values
                         ' OverflowException outside the target range.
                         Case eNativeType.SN1
                             ReDim bRawValShort(0)
-                            bRawValShort(0) = Convert.ToByte(dValue)
+                            bRawValShort(0) = Convert.ToByte(CInt(Convert.ToSByte(dValue)) And &HFF)
                             bRawVal = bRawValShort
                         Case eNativeType.UN1
                             ReDim bRawValShort(0)
