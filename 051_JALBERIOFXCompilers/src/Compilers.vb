@@ -213,12 +213,12 @@ Public Class LONCompiler
         aTableWord = BaseConverter.HexToByte("FFFF")
         aTableWord.CopyTo(aTable, 6)
         'DESCRIPTION: Binding NV
-        For nNVHi = 0 To aTableNV.Length - 1
+        For nNVHi = 0 To nvCount * 2 - 1
             aTableWord = BaseConverter.HexToByte(String.Format("{0:X2}", aTableNV(nNVHi)))
             aTableWord.CopyTo(aTable, LON_HEADER_EXTENDED + nNVHi)
         Next
         'DESCRIPTION: Binding CP
-        For nCPHi = 0 To aTableCP.Length - 1
+        For nCPHi = 0 To cpCount * 2 - 1
             aTableWord = BaseConverter.HexToByte(String.Format("{0:X2}", aTableCP(nCPHi)))
             ' The CP block starts after the header and the full NV block, at 8 + nvCount * 2.
             aTableWord.CopyTo(aTable, LON_HEADER_EXTENDED + nvCount * 2 + nCPHi)
@@ -246,7 +246,7 @@ Public Class LONCompiler
         'DESCRIPTION: sum of NVs + CPs
         nCheckSum = nCheckSum + cpCount
         nCheckSum = nCheckSum Mod 65536
-        If aItemNV.Length > 0 Then
+        If aItemNV IsNot Nothing AndAlso aItemNV.Length > 0 Then
             For nLoop = 0 To aItemNV.Length - 1
                 ' In the extended layout each two-byte entry adds its two bytes separately, so
                 ' export index &H0123 adds 1 + &H23 = 36, not 291.
@@ -254,7 +254,7 @@ Public Class LONCompiler
                 nCheckSum = nCheckSum Mod 65536
             Next
         End If
-        If aItemCP.Length > 0 Then
+        If aItemCP IsNot Nothing AndAlso aItemCP.Length > 0 Then
             For nLoop = 0 To aItemCP.Length - 1
                 nCheckSum = nCheckSum + aItemCP(nLoop)
                 nCheckSum = nCheckSum Mod 65536
