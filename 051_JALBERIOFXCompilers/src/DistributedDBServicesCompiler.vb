@@ -77,9 +77,9 @@ Namespace JALBERIO.FX.Compilers
                 Return Nothing
             End If
 
-            ' ReDim takes an upper bound, so this array holds messageTable.Length - 1 bytes.
-            ReDim destinationTable(messageTable.Length - destination.Length)
-            System.Array.Copy(messageTable, 2, destinationTable, FIRST_INDEX, messageTable.Length - 3)
+            ' ReDim takes an upper bound, so this array holds messageTable.Length - 2 bytes.
+            ReDim destinationTable(messageTable.Length - destination.Length - 1)
+            System.Array.Copy(messageTable, 2, destinationTable, FIRST_INDEX, messageTable.Length - destination.Length)
 
             ' HEADER TABLE
             smsEventsArea = New SmsEventArea(SMS_AREA_IDX, SMS_AREA_DESC)
@@ -146,9 +146,9 @@ Namespace JALBERIO.FX.Compilers
                             ' OverflowException once the offset passes 65535.
                             Dim maxOff As Integer = StringsArea.Offset
                             msMessageIndex = ExportManager.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(maxOff)))
-                            ' The offset takes bytes 2 and 3 of the descriptor. Bytes 4 and 5 are
-                            ' never written and stay 0.
-                            msMessageIndex.CopyTo(mMessageDescriptor, 2)    ' message0
+                            ' The offset takes bytes 4 and 5 of the descriptor. Byte 3 is
+                            ' always 0.
+                            msMessageIndex.CopyTo(mMessageDescriptor, 4)    ' message0
                             miMsgTableRunIndex = miMsgTableRunIndex + 6
                             ' The table grows by exactly one descriptor per message. After three
                             ' messages it is 18 bytes, and miMsgCount, the next write position, is
@@ -199,10 +199,10 @@ Namespace JALBERIO.FX.Compilers
             ' DESCRIPTION STRUCTURE
             Dim totalMessagesTable() As Byte = Nothing
             Dim miNoOfMessages As Integer = 0
-            ' The length starts at 5 and grows by 6, and it is used as a ReDim upper bound. So n
-            ' messages give a table of 6n + 6 bytes whose last six bytes stay 0; for example, two
-            ' messages give 18 bytes.
-            Dim miCalcTableLen As Integer = 5
+            ' The length starts at 0 and grows by 6, and one less is used as the ReDim upper
+            ' bound. So n messages give a table of exactly 6n bytes; for example, two
+            ' messages give 12 bytes.
+            Dim miCalcTableLen As Integer = 0
             Dim miMsgCount As Integer = 0
             Dim mMessageDescriptor(5) As Byte
             Dim msMessageIndex(1) As Byte
@@ -231,7 +231,7 @@ Namespace JALBERIO.FX.Compilers
                             ' Byte 3 of the fax descriptor is never written and stays 0, and the
                             ' offset goes to bytes 4 and 5.
                             msMessageIndex.CopyTo(mMessageDescriptor, 4)    ' message0
-                            ReDim Preserve totalMessagesTable(miCalcTableLen)
+                            ReDim Preserve totalMessagesTable(miCalcTableLen - 1)
                             mMessageDescriptor.CopyTo(totalMessagesTable, miMsgCount)
                             miMsgCount = miMsgCount + 6
                         End If
@@ -360,10 +360,10 @@ Namespace JALBERIO.FX.Compilers
                             miCalcTableLen = miCalcTableLen + 4
                             msMessageIndex = ExportManager.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(maxOff)))
                             msMessageIndex.CopyTo(mMessageDescriptor, 2)    ' message0
-                            ' miCalcTableLen already equals the new size but is used as the upper
-                            ' bound. So n messages give 4n + 1 bytes with the last byte left 0;
-                            ' for example, two messages give 9 bytes.
-                            ReDim Preserve totalMessagesTable(miCalcTableLen)
+                            ' miCalcTableLen already equals the new size, so one less is used as
+                            ' the upper bound. So n messages give exactly 4n bytes;
+                            ' for example, two messages give 8 bytes.
+                            ReDim Preserve totalMessagesTable(miCalcTableLen - 1)
                             mMessageDescriptor.CopyTo(totalMessagesTable, miMsgCount)
                             miMsgCount = miMsgCount + 4
                         End If
