@@ -136,6 +136,7 @@ Namespace JALBERIO.FX.Compilers
                         ' CByte throws OverflowException if a state value is outside 0 to 255.
                         lsEventIndex(0) = CByte(eventState.Value)
 
+                        lsBitMap.SetAll(False)
                         treatedState = eventState
                         ' Build the treatment array and save each treatment that is configured 
                         ' contains an index of the treatment
