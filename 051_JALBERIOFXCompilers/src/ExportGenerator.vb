@@ -204,6 +204,7 @@ Public Class ExportGenerator
         Dim sNV As String
         Dim aPreID(1) As Byte
         Dim snNVNTotal As Short
+        Dim snNVNFirst As Short
         Dim snOffsetIn As Int16
         Dim snOffsetOut As Int16
         Dim oNV As DeviceNV
@@ -212,9 +213,14 @@ Public Class ExportGenerator
 
         aPreID(0) = 0
         If Not profile Is Nothing AndAlso Not profile.NVs Is Nothing Then
-            ' The count byte covers every NV in the profile, including ones skipped below. CByte
-            ' throws OverflowException above 255.
-            aPreID(1) = CByte(profile.NVs.Count)
+            ' The count byte covers only the NVs written below, and device outputs are counted
+            ' apart because their group comes first. CByte throws OverflowException above 255.
+            For Each oNV In profile.NVs
+                If Not oNV.Type Is Nothing And oNV.IsConnected Then
+                    aPreID(1) = CByte(aPreID(1) + 1)
+                    If oNV.Direction = eDirection.Output Then snNVNFirst += 1
+                End If
+            Next
         Else
             aPreID(1) = 0
         End If
@@ -233,15 +239,18 @@ Public Class ExportGenerator
                         sNV = Me.pExportNV(oNV, snOffsetIn)
                         sbNVsIn.Append(sNV)
                         snOffsetIn += CShort(oNV.Type.Length)
+                        oNV.ExportIndex = snNVNTotal
+                        snNVNTotal += 1
                     Else
                         sbNVsOut.Append(Me.pExportNV(oNV, snOffsetOut))
                         snOffsetOut += CShort(oNV.Type.Length)
+                        oNV.ExportIndex = snNVNFirst
+                        snNVNFirst += 1
                     End If
 
-                    ' Export indexes follow profile order across both groups. Unconnected or
-                    ' untyped NVs get -1, and FillUpObjInputs reads these indexes later.
-                    oNV.ExportIndex = snNVNTotal
-                    snNVNTotal += 1
+                    ' Export indexes above follow table order: device outputs from 0, then the
+                    ' other NVs after them. Unconnected or untyped NVs get -1, and
+                    ' FillUpObjInputs reads these indexes later.
                 Else
                     oNV.ExportIndex = -1
                 End If
@@ -268,9 +277,11 @@ Public Class ExportGenerator
 
         aPreID(0) = 0
         If Not profile Is Nothing AndAlso Not profile.CPs Is Nothing Then
-            ' The count byte covers all CPs, not only connected ones. CByte throws
+            ' The count byte covers only connected CPs. CByte throws
             ' OverflowException above 255.
-            aPreID(1) = CByte(profile.CPs.Count)
+            For Each oCP In profile.CPs
+                If oCP.IsConnected Then aPreID(1) = CByte(aPreID(1) + 1)
+            Next
         Else
             aPreID(1) = 0
         End If
