@@ -495,8 +495,8 @@ Namespace JALBERIO.FX.Compilers
 
                         ' The buffers are reused per contact, and CopyTo overwrites only as many
                         ' bytes as the new string has, so they are cleared first.
-                        Array.Clear(baTelephoneNum, 0, DIM_TELEPHONE_NUMBER - 1)
-                        Array.Clear(baContactName, 0, DIM_TELEPHONE_NUMBER - 1)
+                        Array.Clear(baTelephoneNum, 0, DIM_TELEPHONE_NUMBER)
+                        Array.Clear(baContactName, 0, DIM_CONTACT_NAME)
 
                         iOffset = iOffset + DIM_PHONE_NUMBER_DESCRIPTOR
                     Else
