@@ -94,6 +94,7 @@ Namespace JALBERIO.FX.Compilers
             End If
 
 
+            Try
             'CDB calculation
             Dim activeAppObj As AppObject
 
@@ -250,12 +251,20 @@ Namespace JALBERIO.FX.Compilers
             End If
 
             Return byTempCompiledStream
+            Finally
+                If swDebugOutput IsNot Nothing Then
+                    swDebugOutput.Dispose()
+                End If
+                If msDebugOutput IsNot Nothing Then
+                    msDebugOutput.Dispose()
+                End If
+            End Try
         End Function
 
         ''' <summary>
         ''' Splits the object into what gets compiled. Connected inputs, outputs and attributes are
         ''' queued in m_arrVarObjItem in that order, which the offsets in the general configuration
-        ''' rely on. Counts and lists are only added to here, never cleared.
+        ''' rely on. Counts, lists and the address/enable inputs are reset at the start of each call.
         ''' </summary>
         Protected Sub BuildItem(ByVal appObj As JALBERIO.FX.Objects.AppObject)
             Dim input As Input
@@ -265,6 +274,13 @@ Namespace JALBERIO.FX.Compilers
             Dim iomInput As IomInput
             Dim iomOutput As IomOutput
 
+            m_nNumInps = 0
+            m_nNumOuts = 0
+            m_nNumAtts = 0
+            m_arrFixObjItem.Clear()
+            m_arrVarObjItem.Clear()
+            m_oInputAddress = Nothing
+            m_oInputEnable = Nothing
             m_nConnectedDevice = K_NUM_DEVICES
             m_nFixCDBLen = 5
             ' This is the only entry of m_arrFixObjItem; CompileDeviceInfo writes it as byte 2.
@@ -420,6 +436,7 @@ Namespace JALBERIO.FX.Compilers
             iCalculatedDDBSize += Convert.ToInt32(Math.Floor((i + 7) / 8))
 
 
+            numout = 0
             For Each outju As ObjectItem In appObj.Outputs
                 If CType(outju, IomOutput).Connected Then
                     numout += 1

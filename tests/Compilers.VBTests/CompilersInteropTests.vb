@@ -56,7 +56,7 @@ Public Class CompilersInteropTests
         Assert.EndsWith("1400000300", vav)
         ' The module at address 3: no input linked, its two outputs and its setup attribute (value 3).
         Dim iom As XmlElement = CType(result.SelectSingleNode("Objects/IomObject[@Name='AHU inputs']"), XmlElement)
-        Assert.Equal(New String() {"56", "34"}, New String() {iom.GetAttribute("CDB"), iom.GetAttribute("DDB")})
+        Assert.Equal(New String() {"46", "34"}, New String() {iom.GetAttribute("CDB"), iom.GetAttribute("DDB")})
         Assert.Contains("FF000201", iom.InnerText)
         Assert.EndsWith("03", iom.InnerText)
     End Sub
