@@ -78,7 +78,7 @@ Namespace JALBERIO.FX.Compilers
                         End If
                         ' FWInfo.Raw is overwritten with the compiled value, so the attribute
                         ' keeps these bytes after compiling.
-                        System.Array.Clear(oAttribute.FWInfo.Raw, 0, oAttribute.FWInfo.Size - 1)
+                        System.Array.Clear(oAttribute.FWInfo.Raw, 0, oAttribute.FWInfo.Size)
                         arrAttVal.CopyTo(oAttribute.FWInfo.Raw, 0)
 
                         oAttribute.FWInfo.Raw.CopyTo(arrCDB, CInt(CType(oAttribute, JALBERIO.FX.Objects.ObjectItem).FWInfo.Offset) + 3)
@@ -98,7 +98,11 @@ Namespace JALBERIO.FX.Compilers
 
         Private Shared Function _getAttFieldValue(ByVal [field] As JALBERIO.Common.Items.IFieldItem) As Byte()
             If TypeOf [field].Type Is JALBERIO.Common.Types.StructType = True Then
-                _getAttFieldValue([field])
+                Dim lstRaw As New List(Of Byte)
+                For Each subField As IFieldItem In DirectCast([field], JALBERIO.Common.Items.StructItem).Fields
+                    lstRaw.AddRange(_getAttFieldValue(subField))
+                Next
+                Return lstRaw.ToArray()
             Else
                 Return JALBERIO.Common.Items.Converter.ValueToRaw([field], True)
             End If
