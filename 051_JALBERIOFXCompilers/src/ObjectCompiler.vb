@@ -59,6 +59,7 @@ Namespace JALBERIO.FX.Compilers
 
                     reader = fi.OpenText
                     strStream = reader.ReadToEnd()
+                    reader.Close()
                     Return strStream
                 End If
 
@@ -86,6 +87,7 @@ Namespace JALBERIO.FX.Compilers
 
                     reader = fi.OpenText
                     strStream = reader.ReadToEnd()
+                    reader.Close()
                     bLoad = True
                     Exit For
                 End If
