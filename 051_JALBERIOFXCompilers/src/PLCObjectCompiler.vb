@@ -165,7 +165,7 @@ Namespace JALBERIO.FX.Compilers
 
         Private Sub _setValue(ByVal att As JALBERIO.FX.Objects.Attribute, ByVal numItems As Byte)
             If TypeOf att.Type Is NumericType Then
-                CType(att.Type, AbstractType).CreateValue(numItems)
+                att.Value = CType(att.Type, AbstractType).CreateValue(numItems)
             End If
         End Sub
 
