@@ -143,10 +143,12 @@ Namespace JALBERIO.FX.Compilers
                     ' compila init string
                     init = CType(hwRes, JALBERIO.FX.Devices.ModemResource).InitString.Value.ToString
                     ' CopyTo throws if the encoded string is longer than the 33-byte buffer.
+                    Array.Clear(codeInitString, 0, codeInitString.Length)
                     ExportManager.StringToByte(init).CopyTo(codeInitString, 0)
                     codeInitString.CopyTo(rawResListRaw, 2)
 
                     ' compila Pin
+                    Array.Clear(pinCode, 0, pinCode.Length)
                     ExportManager.StringToByte(CType(hwRes, JALBERIO.FX.Devices.ModemResource).CardPin.Value.ToString).CopyTo(pinCode, 0)
                     ' The 9-byte pin lands at 34-42, so byte 34 holds the pin's first byte; bytes
                     ' 43-49 are never written and stay 0.
