@@ -39,7 +39,7 @@ Namespace JALBERIO.FX.Compilers
         Private m_nNumAtts As Integer = 0
 
         ''' <summary>
-        ''' Each attribute adds 4 head bytes plus the length of its Type string to the CDB size.
+        ''' Each attribute adds 4 head bytes plus the SizeArea1 of its data size to the CDB size.
         ''' </summary>
         Private m_nAttribsSize As Integer = 0
 
@@ -86,6 +86,13 @@ Namespace JALBERIO.FX.Compilers
 
             Dim nItemOffset As Integer
 
+            m_nNumInps = 0
+            m_nNumOuts = 0
+            m_nNumAtts = 0
+            m_nAttribsSize = 0
+            m_oInputAddress = Nothing
+            m_oInputEnable = Nothing
+
 
             For Each oInp As JALBERIO.FX.Objects.Items.Input In appObj.Inputs
                 Dim oGtwInput As JALBERIO.FX.Objects.Gateway.GatewayInput = DirectCast(oInp, JALBERIO.FX.Objects.Gateway.GatewayInput)
@@ -116,7 +123,7 @@ Namespace JALBERIO.FX.Compilers
             For Each oAtt As JALBERIO.FX.Objects.Items.Attribute In appObj.Attributes
                 m_nNumAtts += 1
                 oItems.Add(oAtt)
-                m_nAttribsSize += 4 + oAtt.Type.Length
+                m_nAttribsSize += 4 + pGetSizeArea1(pGetSys91ItemSizeID(DirectCast(oAtt, JALBERIO.Common.Items.IN2ObjectItem)))
             Next
 
             ' Calculate CDB Size.
@@ -139,7 +146,7 @@ Namespace JALBERIO.FX.Compilers
             nOffset += 2
 
             ' CShort throws OverflowException above 32767. Example: 2 inputs, 1 output and one
-            ' attribute with a 2-character Type give 26 + 16 + 5 + 6 = 53.
+            ' attribute with a SizeArea1 of 2 give 26 + 16 + 5 + 6 = 53.
             yCDBSize = ExportManager.SwapBytes(BitConverter.GetBytes(CShort(appObj.FWDimension.CDB)))
             yCDBSize.CopyTo(yHeader, nOffset)
             nOffset += 2
