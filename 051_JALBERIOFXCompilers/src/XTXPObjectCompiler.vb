@@ -174,13 +174,15 @@ Public Class XTXPObjectCompiler
 
 
         If oXTXP.NumAIs > 0 Then
-            ' Every input point of the first module is written as a 14-byte block, so that module
-            ' may hold no more inputs than NumAIs.
+            ' Every analog input point of the first module is written as a 14-byte block, so that
+            ' module may hold no more analog inputs than NumAIs.
             Dim bAIConfig(14 * oXTXP.NumAIs - 1) As Byte
             iLen = 0
             For Each ai As XPInputPoint In oXTXP.ExpModules(0).XPInputPoints
-                _build_AIConfig(ai).CopyTo(bAIConfig, iLen)
-                iLen += 14
+                If ai.PointType = ePortType.Analog Then
+                    _build_AIConfig(ai).CopyTo(bAIConfig, iLen)
+                    iLen += 14
+                End If
             Next
 
             bAIConfig.CopyTo(bCDB, lastCDBByte)
@@ -237,9 +239,9 @@ Public Class XTXPObjectCompiler
 
         If oXTXP.NumberOfCounters > 0 Then
             Dim bDIPrescaler() As Byte = _build_DIPrescaler()
-            bDIPrescaler.CopyTo(bCDB, lastCDBByte)
-            ' Advances by NumberOfCounters although the copied array is sized by the first
-            ' module's DI count; the two must agree.
+            Array.Copy(bDIPrescaler, 0, bCDB, lastCDBByte, Math.Min(bDIPrescaler.Length, CInt(oXTXP.NumberOfCounters)))
+            ' Advances by NumberOfCounters; at most that many of the first module's prescaler
+            ' bytes are copied.
             lastCDBByte += oXTXP.NumberOfCounters
         End If
 
