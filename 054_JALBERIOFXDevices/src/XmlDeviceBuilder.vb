@@ -254,7 +254,7 @@ Namespace JALBERIO.FX.Devices
 					Select Case oFWVersionNode.Name
 						Case XML_ELEM_DEV_FW_VERSION
 							For Each oFWVer As XmlNode In oFWVersionNode.ChildNodes
-								sFWVersions.Add(oFWVer.Name)
+								If oFWVer.NodeType = XmlNodeType.Element Then sFWVersions.Add(oFWVer.Name)
 							Next
 					End Select
 				End If
@@ -438,6 +438,8 @@ Namespace JALBERIO.FX.Devices
 
                 For Each oNode As XmlNode In oServicesNode
                     oService = Nothing
+                    oParameters = Nothing
+                    sMessage = Nothing
 
                     ' Load discards insignificant whitespace by default, so comments are the only
                     ' non-element children expected here.
@@ -521,6 +523,9 @@ Namespace JALBERIO.FX.Devices
                 oHWResources = New HWResources
 
                 For Each oNode As XmlNode In devConfigFWNode
+                    oHwResource = Nothing
+                    oParameters = Nothing
+                    sResourceName = Nothing
                     If oNode.NodeType <> XmlNodeType.Comment Then 'pass the comment
                         For Each oResourceElem As XmlNode In oNode.ChildNodes
                             Select Case oResourceElem.Name
@@ -538,7 +543,7 @@ Namespace JALBERIO.FX.Devices
                             Case RS232_HW_RESOURCE_ID
                                 oHwResource = New RS232Resource(sResourceName, oParameters)
                         End Select
-                        oHWResources.Add(oHwResource)
+                        If oHwResource IsNot Nothing Then oHWResources.Add(oHwResource)
                     End If
                 Next
             End If
@@ -629,6 +634,7 @@ Namespace JALBERIO.FX.Devices
             ' order. Ports from repeated channel groups are appended, not merged.
             For Each oChannelNode As XmlNode In oPortEl.ChildNodes
                 If oChannelNode.NodeType = XmlNodeType.Element Then
+                    nPinNumber = 0
                     channelName = oChannelNode.Name
                     sChannelNodeVal = oChannelNode.FirstChild.Value
                     'Get the number of channel
