@@ -89,9 +89,9 @@ Public MustInherit Class EventManager
                                 If lf.FirstChild IsNot Nothing Then description = lf.FirstChild.Value
                         End Select
                     Next
+                    t = New NotificationTag(_FW_Name, _Tool_Name, description)
+                    ts.Add(t)
                 End If
-                t = New NotificationTag(_FW_Name, _Tool_Name, description)
-                ts.Add(t)
             Next
         End If
         Return ts
