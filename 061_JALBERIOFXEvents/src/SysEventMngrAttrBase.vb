@@ -183,7 +183,9 @@ Public Class SysEventMngrAttrBase
     systemEvent.NotificationPriorities = priorities
     'Get event states
     Dim statesNode As XmlNode = eventNode.SelectSingleNode(XML_ELEM_EVENT_STATES)
-    Me._UpdateStates(systemEvent, statesNode)
+    If Not statesNode Is Nothing Then
+      Me._UpdateStates(systemEvent, statesNode)
+    End If
 
     Return systemEvent
   End Function
