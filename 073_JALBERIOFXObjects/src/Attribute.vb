@@ -57,7 +57,7 @@ Namespace JALBERIO.FX.Objects
                     Dim subnode As Xml.XmlNode = xmlNode.SelectSingleNode(field.Name)
                     If (subnode IsNot Nothing) Then
                         Dim node As Xml.XmlNode = subnode.SelectSingleNode("DefaultValue")
-                        If (node IsNot Nothing) Then
+                        If (node IsNot Nothing AndAlso node.FirstChild IsNot Nothing) Then
                             Dim sDef As String = node.FirstChild.Value
                             field.SetDefault(sDef)
                         End If
