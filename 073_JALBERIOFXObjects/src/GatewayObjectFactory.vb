@@ -54,6 +54,7 @@ Namespace JALBERIO.FX.Objects
 
                         Case XML_ELEM_OBJ_OUTPUTS
                             For Each outSubNode As Xml.XmlNode In subNode.ChildNodes
+                                If outSubNode.NodeType = Xml.XmlNodeType.Comment Then Continue For
                                 Dim soutNode As Xml.XmlNode = outSubNode.SelectSingleNode("SNVT_Type")
                                 ' Used when an output has no SNVT_Type element.
                                 Dim sSNVTType As String = "51" 'SNVT base
