@@ -374,7 +374,7 @@ Partial Friend Class NativeObjectFactory
     ''' <param name="typeAtt">Variable type attribute</param>
     ''' <param name="outs">Outputs collection of the object</param>
     Private Sub pSetTypes(ByVal typeAtt As BehaviorAttribute, ByVal outs As Outputs)
-        If Not typeAtt Is Nothing Then
+        If Not typeAtt Is Nothing AndAlso Not outs Is Nothing Then
             ' The current state value of the type attribute names the type to build for every
             ' type-changeable output.
             Dim tstring As String = CType(typeAtt.CurrentState().Value, String)
