@@ -515,6 +515,9 @@ Public Class ObjectBuilder
             For Each oItemEl As XmlNode In oInpsEl.ChildNodes
                 If oItemEl.NodeType = XmlNodeType.Element Then
                     sName = oItemEl.Name
+                    sSnvtLst = Nothing
+                    bMand = False
+                    bVisible = False
                     For Each oSubItemEl As XmlNode In oItemEl.ChildNodes
                         If oSubItemEl.NodeType = XmlNodeType.Element Then
                             Select Case oSubItemEl.Name
@@ -544,6 +547,8 @@ Public Class ObjectBuilder
             For Each oItemEl As XmlNode In oOutsEl.ChildNodes
                 If oItemEl.NodeType = XmlNodeType.Element Then
                     sName = oItemEl.Name
+                    sSnvtLst = Nothing
+                    bVisible = False
                     For Each oSubItemEl In oItemEl.ChildNodes
                         If oSubItemEl.NodeType = XmlNodeType.Element Then
                             Select Case oSubItemEl.Name
