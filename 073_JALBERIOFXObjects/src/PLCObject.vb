@@ -288,6 +288,7 @@ Namespace JALBERIO.FX.Objects
             Dim iOutByte As Integer = 0
 
             sw = New StreamWriter(varFile)
+            Try
             For i As Integer = Inputs.Count - 1 To 0 Step -1
                 Dim tmpInput As PLCInput = CType(Me.Inputs(i), PLCInput)
 
@@ -401,7 +402,9 @@ Namespace JALBERIO.FX.Objects
                 Next
             End If
 
-            sw.Close()
+            Finally
+                sw.Close()
+            End Try
 
             Return varFile
 
