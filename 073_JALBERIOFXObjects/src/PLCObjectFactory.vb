@@ -184,9 +184,6 @@ Namespace JALBERIO.FX.Objects
                 Case ePLCType.PLC_FSM
                     plc = New PLC_FSM(tempObj.Name, tempObj.Description, tempObj.ObjIcon, tempObj.SwID, tempObj.Category, objFWDim, tempObj.FwID)
 
-                Case ePLCType.PLC_NONE
-                    MsgBox("ObjectBuilder, PLCObjectFactory_Update: Type Ladder not managed!")
-
                 Case Else
                     plc = New PLCObject(tempObj.Name, tempObj.Description, tempObj.ObjIcon, tempObj.SwID, tempObj.Category, objFWDim, tempObj.FwID)
             End Select
