@@ -234,6 +234,9 @@ Namespace JALBERIO.FX.Objects
                     Dim signalTypeItem As XmlNode
                     For Each signalTypeItem In signalTypeEl.ChildNodes
                         Dim signal As AnalogType = moTypeBuilder.BuildSignal(signalTypeItem.Name)
+                        If moSignalTypes Is Nothing Then
+                            moSignalTypes = New SignalTypes()
+                        End If
                         moSignalTypes.Add(signal)
                     Next
                 End If
@@ -243,6 +246,9 @@ Namespace JALBERIO.FX.Objects
                     Dim signalTypeItem As XmlNode
                     For Each signalTypeItem In signalTypeEl.ChildNodes
                         Dim signal As AnalogType = moTypeBuilder.BuildSignal(signalTypeItem.Name)
+                        If moSignalTypes Is Nothing Then
+                            moSignalTypes = New SignalTypes()
+                        End If
                         moSignalTypes.Add(signal)
                     Next
                 End If
