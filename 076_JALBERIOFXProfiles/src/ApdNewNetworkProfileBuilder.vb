@@ -166,10 +166,10 @@ Namespace JALBERIO.FX.Profiles
 	    ' Recursives save the fields that have overriden types.
 		Private Shared Sub pSaveFieldsOverride(ByVal doc As XmlDocument, _
 											   ByVal oExtElement As XmlElement, _
-											   ByVal oFieldsElement As XmlElement, _
+											   ByRef oFieldsElement As XmlElement, _
 											   ByVal fields As IFieldItems, _
 											   ByVal parentName As String, _
-											   ByVal count As Integer)
+											   ByRef count As Integer)
 			' Only leaf fields with a TypeOverride are written. If none has one, no wrapper
 			' element is created.
 			Dim oFieldElement As XmlElement = Nothing
