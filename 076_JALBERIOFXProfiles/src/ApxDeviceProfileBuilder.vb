@@ -79,7 +79,7 @@ Namespace JALBERIO.FX.Profiles
 			' Type, the item is an output NV.
 			If (Not typeItem Is Nothing) Then
 				direction = eDirection.Input
-				If typeItem.FirstChild.Value = INPUT_TYPE_CP Then vartype = eVarType.CP
+				If typeItem.FirstChild IsNot Nothing AndAlso typeItem.FirstChild.Value = INPUT_TYPE_CP Then vartype = eVarType.CP
 			End If
 				
 		    snvtNd = itemNode.SelectSingleNode(XML_ELEM_SNVT_TYPE)
