@@ -232,7 +232,7 @@ Public Class FXAPDNetworkProfileBuilder
         For Each cpChildNode As Xml.XmlNode In cpNode.ChildNodes()
             Select Case cpChildNode.Name
                 Case XML_ELEM_VISIBLE
-                    If Not cpChildNode.FirstChild.Value Is Nothing Then
+                    If Not cpChildNode.FirstChild Is Nothing AndAlso Not cpChildNode.FirstChild.Value Is Nothing Then
                         isVisible = cpChildNode.FirstChild.Value
                     Else : isVisible = True
                     End If
@@ -240,7 +240,7 @@ Public Class FXAPDNetworkProfileBuilder
                 Case XML_ELEM_SNVT_TYPE
                     sSnvtType = cpChildNode.FirstChild.Value
                 Case XML_ELEM_VALUE
-                    If Not cpChildNode.FirstChild.Value Is Nothing Then
+                    If Not cpChildNode.FirstChild Is Nothing AndAlso Not cpChildNode.FirstChild.Value Is Nothing Then
                         Value = JALBERIO.Common.Items.Converter.FixDecimal(cpChildNode.FirstChild.Value)
                     End If
                 Case XML_ELEM_MANDATORY
@@ -300,7 +300,7 @@ Public Class FXAPDNetworkProfileBuilder
             Next
         Else
             Dim valueTextNode As XmlNode = itemNode.SelectSingleNode(XML_ELEM_VALUE)
-            If Not valueTextNode Is Nothing Then
+            If Not valueTextNode Is Nothing AndAlso Not valueTextNode.FirstChild Is Nothing Then
                 Dim value As String = valueTextNode.FirstChild.Value
                 If TypeOf netItem.Type Is Common.Types.EnumType Then
                     netItem.Value = netItem.Type.CreateValue(CType(Integer.Parse(value), Integer))
