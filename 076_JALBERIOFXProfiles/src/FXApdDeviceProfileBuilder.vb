@@ -201,7 +201,7 @@ Public Class FXApdDeviceProfileBuilder
         Dim positionIndex As Integer = 0
         Dim currIdx As Integer = 0
         If itemCount > 0 Then
-            While positionIndex <> itemCount - 1
+            While positionIndex < itemCount
                 For Each cp As FXDeviceCP In profile.CPs
                     If cp.PositionIndex = positionIndex Then
                         cp.setIndex(CShort(currIdx))
@@ -211,7 +211,7 @@ Public Class FXApdDeviceProfileBuilder
                 positionIndex += 1
             End While
         End If
-        profile.CPs.Sort()
+        If Not profile Is Nothing Then profile.CPs.Sort()
     End Sub
 
     ''' <summary>
@@ -223,14 +223,14 @@ Public Class FXApdDeviceProfileBuilder
         If Not devItem.Fields Is Nothing AndAlso devItem.Fields.Count > 0 Then
             Dim productVersionNodes As XmlNodeList = itemNode.SelectNodes(XML_ELEM_FIELDS)
             Dim idx As Integer = productVersionNodes.Count - 1
-            productVersionNodes = productVersionNodes(idx).ChildNodes
+            If idx >= 0 Then productVersionNodes = productVersionNodes(idx).ChildNodes
             For Each fieldNode As Xml.XmlNode In productVersionNodes
                 Dim fieldCP As FXDeviceItem = DirectCast(devItem.GetItemByName(fieldNode.Name), FXDeviceItem)
-                Me.pLoadValues(fieldNode, fieldCP)
+                If Not fieldCP Is Nothing Then Me.pLoadValues(fieldNode, fieldCP)
             Next
         Else
             Dim valueTextNode As XmlNode = itemNode.SelectSingleNode(XML_ELEM_VALUE)
-            If Not valueTextNode Is Nothing Then
+            If Not valueTextNode Is Nothing AndAlso Not devItem.Type Is Nothing Then
                 Dim value As String = valueTextNode.FirstChild.Value
                 If TypeOf devItem.Type Is Common.Types.EnumType Then
                     devItem.Value = devItem.Type.CreateValue(CType(Integer.Parse(value), Integer))
