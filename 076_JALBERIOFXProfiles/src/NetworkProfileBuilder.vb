@@ -179,10 +179,13 @@ Namespace JALBERIO.FX.Profiles
             Dim endPos As Integer
 
             ' Example: "C:\prof\Room.xml" gives "Room". With no backslash, LastIndexOf returns -1
-            ' and the start is 0. The name must contain a dot after the last backslash; otherwise
-            ' Substring gets a negative length and throws ArgumentOutOfRangeException.
+            ' and the start is 0. Without a dot after the last backslash, the rest of the name is
+            ' used whole.
             startPos = fileName.LastIndexOf("\") + Len("\")
             endPos = fileName.LastIndexOf(".")
+            If endPos < startPos Then
+                endPos = fileName.Length
+            End If
 
             Return fileName.Substring(startPos, endPos - startPos)
         End Function
@@ -215,11 +218,14 @@ Namespace JALBERIO.FX.Profiles
 
             ' Every child node becomes one NV named after the node.
             For Each nvNode In nvsNode.ChildNodes
-                ' Only sISD and the type string are reset per NV. Direction, visibility, mandatory
-                ' flag, heartbeat flag and connection index keep the previous NV's values when an
-                ' element is missing.
+                ' Every per-NV value is reset, so a missing element gives its default.
                 sISD = String.Empty
                 snvtTypeString = String.Empty
+                direction = Nothing
+                visible = False
+                mandatory = False
+                enableRcvHeartBeat = False
+                nvConnIndex = 0
                 nvName = nvNode.Name
 
                 For Each valueNode In nvNode.ChildNodes
