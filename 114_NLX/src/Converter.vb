@@ -29,6 +29,7 @@ Public Class Converter : Implements IDisposable
     Private mTypeIndex As Int32
     Private mType As FieldType
     Private mProgramID As String
+    Private mTypeScope As Char
 
     Friend Sub New(ByVal parent As Converter, ByVal isRoot As Boolean)
       Dim iLevel As Integer
@@ -36,6 +37,8 @@ Public Class Converter : Implements IDisposable
         ' Drops the first two characters, which are the Char 255 and scope character that the
         ' GetValue overload and IsAKnownProgramIDScope place in front of the program ID.
         mProgramID = parent.moLNX.UsedProgramId.Substring(2)
+        ' The scope character is kept so that the full program ID can be selected again.
+        mTypeScope = parent.moLNX.UsedProgramId.Chars(1)
       End If
       If Convert.ToBoolean(parent.moLNX.IsCPT) Then
         mTypeIndex = parent.moLNX.Cpt
@@ -99,6 +102,12 @@ Public Class Converter : Implements IDisposable
     Friend ReadOnly Property Type() As FieldType
       Get
         Return Me.mType
+      End Get
+    End Property
+
+    Friend ReadOnly Property TypeScope() As Char
+      Get
+        Return mTypeScope
       End Get
     End Property
 
@@ -342,7 +351,7 @@ Public Class Converter : Implements IDisposable
         End If
       End Get
       Set(ByVal Value As Boolean)
-        mMark = False
+        mMark = Value
       End Set
     End Property
 
@@ -684,7 +693,7 @@ Public Class Converter : Implements IDisposable
     If source.ProgramID = String.Empty Then
       moLNX.UseStandardTypeFiles()
     Else
-      moLNX.UsedProgramId = source.ProgramID
+      moLNX.UsedProgramId = Convert.ToChar(255) & source.TypeScope & source.ProgramID
     End If
     ' init type
     If source.Type = FieldType.Nv Then
