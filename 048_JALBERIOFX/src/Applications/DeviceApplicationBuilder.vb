@@ -194,7 +194,7 @@ Public MustInherit Class DeviceApplicationBuilder
         '******************************************
         '******  Build HW Enum Type   *************
         '******************************************
-        Dim oHwEnumTypes As VariableTypes = moDevBuilder.BuildHwEnumTypes(Me.moTypeBuilder, oDevice.Name)
+        Dim oHwEnumTypes As VariableTypes = If(oDevice Is Nothing, Nothing, moDevBuilder.BuildHwEnumTypes(Me.moTypeBuilder, oDevice.Name))
 
         RaiseEvent ApplicationLoading(eLoadingState.StopLoadingDeviceInfo, 10)
 
@@ -252,7 +252,7 @@ Public MustInherit Class DeviceApplicationBuilder
             RaiseEvent ApplicationLoading(eLoadingState.StartLoadingPorts, 90)
 
             InnerBuildPorts(oDevice, oAppObjects, oDevApp)
-            RaiseEvent ApplicationLoading(eLoadingState.StartLoadingPorts, 100)
+            RaiseEvent ApplicationLoading(eLoadingState.StopLoadingPorts, 100)
 
         End If
 
@@ -340,7 +340,7 @@ Public MustInherit Class DeviceApplicationBuilder
         '******************************************
         '******  Build HW Enum Type   *************
         '******************************************
-        Dim oHwEnumTypes As VariableTypes = moDevBuilder.BuildHwEnumTypes(Me.moTypeBuilder, oDevice.Name)
+        Dim oHwEnumTypes As VariableTypes = If(oDevice Is Nothing, Nothing, moDevBuilder.BuildHwEnumTypes(Me.moTypeBuilder, oDevice.Name))
 
         RaiseEvent ApplicationLoading(eLoadingState.StopLoadingDeviceInfo, 10)
 
@@ -386,7 +386,7 @@ Public MustInherit Class DeviceApplicationBuilder
         '******************************************
         '******  Build HW Enum Type   *************
         '******************************************
-        Dim oHwEnumTypes As VariableTypes = moDevBuilder.BuildHwEnumTypes(Me.moTypeBuilder, oDevice.Name)
+        Dim oHwEnumTypes As VariableTypes = If(oDevice Is Nothing, Nothing, moDevBuilder.BuildHwEnumTypes(Me.moTypeBuilder, oDevice.Name))
 
         RaiseEvent ApplicationLoading(eLoadingState.StopLoadingDeviceInfo, 10)
 
