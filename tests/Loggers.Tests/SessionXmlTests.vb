@@ -113,6 +113,29 @@ Public Class SessionXmlTests
     End Sub
 
     <Fact>
+    Public Sub ALoadedSessionTakesFurtherTimeFrames()
+        Dim file As String = TempFile()
+        Try
+            Dim saved As Session = LogSession()
+            saved.Serializer = New XmlSerializer(file)
+            saved.Save()
+
+            Dim loaded As New Session()
+            loaded.Serializer = New XmlSerializer(file)
+            loaded.Load()
+
+            Dim third As New TimeFrame(New Date(2024, 3, 1, 10, 0, 2, 250))
+            third.Frames.Add(New Watch("AI1"), SpecialMode.Read, 22.75)
+            loaded.Frames.Add(third)
+
+            Assert.Equal(3, loaded.Frames.Count)
+            Assert.Equal(22.75, loaded.Frames(2).Frames(0).Value)
+        Finally
+            If IO.File.Exists(file) Then IO.File.Delete(file)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RemovedTrackTakesItsFramesAndLaterTracksMoveDown()
         Dim session As Session = LogSession()
 
