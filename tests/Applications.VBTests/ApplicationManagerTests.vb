@@ -97,4 +97,28 @@ Public Class ApplicationManagerTests
         Assert.Same(valvePos, pidOutput.Targets.Cast(Of Object)().Single())
     End Sub
 
+    ''' <summary>
+    ''' A connection whose target is of a kind the connections do not link (here a CP) links nothing;
+    ''' the entries before it keep their links.
+    ''' </summary>
+    <Fact()> _
+    Public Sub AConnectionToAnUnlinkableKindOfItemLeavesTheEarlierLinks()
+        Dim doc As New XmlDocument()
+        doc.Load(Path.Combine(DataPath, Path.Combine("Samples", "AHUSample.apd")))
+        Dim extra As XmlDocumentFragment = doc.CreateDocumentFragment()
+        extra.InnerXml = "<Item><Source><Type>8</Type><Index>0</Index><SubIndex>0</SubIndex></Source><Target><Type>3</Type><Index>0</Index><SubIndex>0</SubIndex></Target></Item>"
+        doc.SelectSingleNode("Configuration/Connections").AppendChild(extra)
+        Dim file As String = Path.Combine(Path.GetTempPath(), "apd_" & Guid.NewGuid().ToString("N") & ".apd")
+        doc.Save(file)
+        Try
+            Dim app As Application = Manager().LoadApplication(file)
+
+            Dim profile As DeviceProfile = CType(app.DeviceApplications(0).Profile, DeviceProfile)
+            Dim valvePos As JALBERIO.Common.Items.ITarget = CType(app.NetworkProfile.RetrieveItem("PGeneric_Profile\NVS\NV3"), JALBERIO.Common.Items.ITarget)
+            Assert.Same(profile.NVs(2), valvePos.Source)
+        Finally
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
 End Class
