@@ -263,12 +263,12 @@ Namespace JALBERIO.FX
       ''*****************************************************************************
 
       iStart = 149
-      sArrStruct = Mid(export, iArrStruct, Val(HEX_FORM & Mid(sDescritors, iStart, 2 * DESC_PNTR_AREA)) - 1)
+      sArrStruct = Mid(export, iArrStruct * 2 + 1, (Val(HEX_FORM & Mid(sDescritors, iStart, 2 * DESC_PNTR_AREA)) - iArrStruct) * 2)
 
       ' iControlAreaStart and iControlAreaDim are shared fields filled by createDescriptorsLogger,
       ' so this line must run after the descriptors are logged. The start is the offset of the
       ' last descriptor read, and the dimension is the sum over all descriptors.
-      sControlApplArea = Mid(export, iControlAreaStart, iControlAreaDim)
+      sControlApplArea = Mid(export, iControlAreaStart * 2 + 1, iControlAreaDim * 2)
 
       ' Runs iNDevice times over the same string, so each counted device repeats the same area in
       ' the log. With no descriptor of ID "20", nothing is logged here.
@@ -279,7 +279,7 @@ Namespace JALBERIO.FX
       oLOGGER.WriteLine("Other areas")
       ' Everything after the control area, from the last offset plus the summed dimension, is
       ' written unparsed.
-      oLOGGER.WriteLine(Mid(export, iControlAreaStart + iControlAreaDim - 1))
+      oLOGGER.WriteLine(Mid(export, (iControlAreaStart + iControlAreaDim) * 2 + 1))
 
       oLOGGER.Close()
 
@@ -293,7 +293,7 @@ Namespace JALBERIO.FX
     Public Shared Sub CreateStandAloneApplLogger(ByVal export As String, ByVal filename As String)
 
       Dim oFI As New IO.FileInfo(filename)
-      Dim sNewFileName As String = LSet(filename, oFI.FullName.Length - oFI.Extension.Length)
+      Dim sNewFileName As String = LSet(oFI.FullName, oFI.FullName.Length - oFI.Extension.Length)
 
       Dim oLOGGER As IO.StreamWriter
 
@@ -864,7 +864,7 @@ Namespace JALBERIO.FX
     Private Shared Function pCreateLogger(ByVal filename As String) As System.IO.StreamWriter
 
       Dim oFI As New IO.FileInfo(filename)
-      Dim sNewFileName As String = LSet(filename, oFI.FullName.Length - oFI.Extension.Length)
+      Dim sNewFileName As String = LSet(oFI.FullName, oFI.FullName.Length - oFI.Extension.Length)
 
       Return New IO.StreamWriter(String.Format("{0}{1}", sNewFileName, LOGGER_EXTENSION))
 
@@ -1205,7 +1205,7 @@ Namespace JALBERIO.FX
         ' ************************************************************************
         '   Extract LON table, container id, if present
         ' ************************************************************************
-        sLon = Right(export, Len(export) - iLONFrom * 2)
+        sLon = Right(sFreeSpace, Len(sFreeSpace) - iLONFrom * 2)
 
       End If
 
@@ -1219,7 +1219,7 @@ Namespace JALBERIO.FX
         ' ************************************************************************
         '   Extract N2 table [String]
         ' ************************************************************************
-        sN2Table = Right(export, Len(export) - iN2From * 2)
+        sN2Table = Right(sFreeSpace, Len(sFreeSpace) - iN2From * 2)
       End If
 
       ' *****************************************************************************
