@@ -92,4 +92,25 @@ Public Class CDBAreaTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' In the whole slave image a table follows the CP values (the seventh pointer): the CP values,
+    ''' one byte an entry, end where it starts, and the tables before them keep their places.
+    ''' </summary>
+    <Fact>
+    Public Sub ExportLoggerCutsTheCPValuesAtTheTableAfterThem()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "FXVBTests_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Try
+            ExportLogger.CreateStandAloneApplLogger(ExportManager.ByteToHex(SlaveImage()), Path.Combine(dir, "app.cdb"))
+
+            Dim log As String = File.ReadAllText(Path.Combine(dir, "app_Simul.txt"))
+            Assert.Contains("CP 4:C4", log)
+            Assert.DoesNotContain("CP 5:", log)
+            Assert.Contains("NUMBER OF NV (1) : 01", log)
+            Assert.Contains("OBJECT_ID : 1234", log)
+        Finally
+            Directory.Delete(dir, True)
+        End Try
+    End Sub
+
 End Class
