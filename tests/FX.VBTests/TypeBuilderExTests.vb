@@ -44,4 +44,17 @@ Public Class TypeBuilderExTests
         Assert.Equal("", tb.BuildNVOCompatibleList("63").ToString())
     End Sub
 
+    ''' <summary>
+    ''' A device whose NVO table file is missing gets no factors, as before any table is loaded.
+    ''' </summary>
+    <Fact>
+    Public Sub AMissingNVOTableGivesNoFactor()
+        Dim tb As TypeBuilderEx = Builder()
+        tb.SetNVOTablesPaths(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")), Nothing)
+
+        tb.SetNVOTableFileName("FX15")
+
+        Assert.Equal(0, tb.GetFactor("105", "39"))
+    End Sub
+
 End Class
