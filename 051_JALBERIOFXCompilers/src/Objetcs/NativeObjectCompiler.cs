@@ -48,9 +48,8 @@ namespace JALBERIO.FX.Compilers.Objetcs
                     {
                         values = att.GetRawValue();
 
-                        // The count is Size - 1, so the last byte of Raw is not cleared before the
-                        // copy.
-                        System.Array.Clear(att.FWInfo.Raw, 0, att.FWInfo.Size - 1);
+                        // Raw is cleared whole before the copy.
+                        System.Array.Clear(att.FWInfo.Raw, 0, att.FWInfo.Size);
 
                         // Throws if the raw value is longer than Raw.
                         values.CopyTo(att.FWInfo.Raw, 0);
