@@ -227,7 +227,7 @@ namespace JALBERIO.FX.Compilers.Objetcs
         private void _setValue(IAttribute att, byte numItems)
         {
             if (att.Type is INumericType)
-                att.Type.CreateValue(numItems);
+                att.Value = att.Type.CreateValue(numItems);
         }
 
         #endregion
