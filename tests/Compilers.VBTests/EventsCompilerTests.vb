@@ -40,5 +40,26 @@ Public Class EventsCompilerTests
             "00" & "19" & "4102" & "001F" & "221134000000", _
             "02" & "0100" & "0300"}, tables.ToArray())
     End Sub
+    ''' <summary>
+    ''' The event description table as the application compiler writes it (EventsCompiler.CompileEvents): a state
+    ''' with no notifications after one with two gets an empty treatment map of its own.
+    ''' </summary>
+    <Fact()> _
+    Public Sub AStateWithoutNotificationsAfterOneWithTwoGetsAnEmptyTreatmentMap()
+        Dim eventsXml As New XmlDocument()
+        eventsXml.LoadXml("<Events><Event Name=""HeatingMode"" ItemKey=""PGeneric_Profile\CPS\CP2"" Type=""User"" SendUI=""1"" AckReq=""0"" Broadcast=""0"">" & _
+            "<NotificationPriorities><NotificationPriority ServiceID=""F3"" Priority=""1"" /><NotificationPriority ServiceID=""F4"" Priority=""2"" /></NotificationPriorities>" & _
+            "<States><State Value=""1"" DisplayName=""Heating""><Notifications>" & _
+            "<Notification ServiceID=""F3"" Message=""Heating"" DestinationKey=""C1"" /><Notification ServiceID=""F4"" Message=""Heating"" DestinationKey=""C1"" />" & _
+            "</Notifications></State><State Value=""3"" DisplayName=""Cooling"" /></States></Event></Events>")
+        Dim events As EventsCollection = New EventMngrAttrBase().Build(eventsXml.DocumentElement)
+        Dim points As New XmlDocument()
+        points.LoadXml("<ApplicationPoints><Point Key=""PGeneric_Profile\CPS\CP2"" Reference=""4102"" Type=""108"" /></ApplicationPoints>")
+
+        Dim area As EventsArea = EventsCompiler.CompileEvents(New CompileDictionary(points.DocumentElement), events)
+
+        ' Two states: value 1 with treatment bits 0 and 1, value 3 with none.
+        Assert.Equal("02" & "0103" & "0300", ExportManager.ByteToHex(area.Tables(2).Area))
+    End Sub
 
 End Class
