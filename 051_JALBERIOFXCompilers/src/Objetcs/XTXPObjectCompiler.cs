@@ -524,10 +524,11 @@ namespace JALBERIO.FX.Compilers.Objetcs
         {
             IStandardAttribute attr;
             ByteArray DIprescalerAsByteArray = new ByteArray();
-            // Prescalers are read only from the first module's digital inputs.
+            // Prescalers are read only from the first module's digital inputs, at most one per
+            // counter.
             foreach (IXPInputPoint p in oXTXP.ExpModules[0].XPInputPoints)
             {
-                if (p.PointType == eChannelType.Digital)
+                if (p.PointType == eChannelType.Digital && DIprescalerAsByteArray.Count < oXTXP.NumberOfCounters)
                 {
                     attr = p.GetPointAttribute(eXPPointAttribute.Prescaler);
                     DIprescalerAsByteArray.Add(attr.GetValue<byte>());
