@@ -341,10 +341,10 @@ namespace JALBERIO.FX.Devices.Parsers
                     {
                         // Supported Versions
                         case XML_ELEM_DEV_FW_VERSION:
-                            // Every child of FWVersion is taken as a version, including comments,
-                            // whose name is "#comment".
+                            // Every child element of FWVersion is taken as a version.
                             foreach (XmlNode oFWNode in oChildNd.ChildNodes)
-                                oSupportedFWVersions.Add(new FwVersion(oFWNode.Name, "Unknown"));
+                                if (oFWNode.NodeType == XmlNodeType.Element)
+                                    oSupportedFWVersions.Add(new FwVersion(oFWNode.Name, "Unknown"));
                             break;
                         case XML_ELEM_DEV_CATEGORY:
                             sCategory = oChildNd.FirstChild.Value;
@@ -478,8 +478,6 @@ namespace JALBERIO.FX.Devices.Parsers
             XmlNode oTypeNd;
             HwResource oResourceObj = null;
             List<IHWResource> oResourceLst = null;
-            // sName and parameters carry over from the previous resource when an element is
-            // missing.
             String sName = null;
 
             ParameterBuilder builder;
@@ -495,6 +493,9 @@ namespace JALBERIO.FX.Devices.Parsers
 
                 foreach (XmlNode oNd in oTypeNd)
                 {
+                    oResourceObj = null;
+                    sName = null;
+                    parameters = null;
                     if (oNd.NodeType != XmlNodeType.Comment)
                     {
                         foreach (XmlNode oChldNd in oNd.ChildNodes)
@@ -523,7 +524,8 @@ namespace JALBERIO.FX.Devices.Parsers
                         }
 
                         // Add To The Array
-                        oResourceLst.Add(oResourceObj);
+                        if (oResourceObj != null)
+                            oResourceLst.Add(oResourceObj);
                     }
                 }
             }
@@ -766,9 +768,7 @@ namespace JALBERIO.FX.Devices.Parsers
             // settings
             String strGroup;
             Int16 iNum;
-            // iPinNumber is declared once outside the loop and is not reset for each element. An
-            // element without a PinNumber attribute therefore inherits the previous element's pin,
-            // or 0 for the first one.
+            // An element without a PinNumber attribute gets pin 0.
             Int16 iPinNumber = 0;
             IExternalDeviceType oDevice;
             // All channels of this direction and type receive the same list instance of external
@@ -821,6 +821,7 @@ namespace JALBERIO.FX.Devices.Parsers
                 {
                     // get infomration from XML
                     strGroup = oNd.Name;
+                    iPinNumber = 0;
 
                     iNum = pGetNumChannel(oNd.FirstChild.Value);
 
@@ -847,8 +848,7 @@ namespace JALBERIO.FX.Devices.Parsers
         {
             Int16 iNum = 0;
             String strGrp;
-            // As in pAddChannels, the pin number carries over from an earlier child when a later
-            // child has no PinNumber attribute.
+            // As in pAddChannels, a child without a PinNumber attribute gets pin 0.
             Int16 iPinNumber = 0;
             IEnumerable<String> oSignalTypes = null;
             HWPort oPort;
@@ -860,6 +860,7 @@ namespace JALBERIO.FX.Devices.Parsers
 
                     // Get Channel Name & Number , Loading Types
                     strGrp = oChildNd.Name;
+                    iPinNumber = 0;
                     iNum = pGetNumChannel(oChildNd.FirstChild.Value);
                     oSignalTypes = pGetSignalTypeIDs(oChildNd.FirstChild.Value);
 
