@@ -83,7 +83,9 @@ Public Class SysEventMngrNodeBase
     systemEvent.NotificationPriorities = priorities
     'get event states
     Dim statesNode As XmlNode = eventNode.SelectSingleNode(XML_ELEM_EVENT_STATES)
-    Me._UpdateStates(systemEvent, statesNode)
+    If Not statesNode Is Nothing Then
+      Me._UpdateStates(systemEvent, statesNode)
+    End If
 
     Return systemEvent
   End Function
