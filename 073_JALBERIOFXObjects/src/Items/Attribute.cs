@@ -46,10 +46,10 @@ namespace JALBERIO.FX.Objects.Items
 					if (nodeField != null)
 					{
 						XmlNode nodeVal = nodeField.SelectSingleNode("DefaultValue");
-						if (nodeVal != null)
+						if (nodeVal != null && nodeVal.FirstChild != null)
 						{
-							// Only the first child node's text is read, and an empty DefaultValue
-							// element with no child would fail on that access.
+							// Only the first child node's text is read; an empty DefaultValue
+							// element keeps the current default.
 							sVal = nodeVal.FirstChild.Value;
 							field.SetDefault(sVal);
 						}
