@@ -80,7 +80,7 @@ namespace JALBERIO.FX.Objects.Items
                     if (fieldNode != null)
                     {
                         XmlNode child = fieldNode.SelectSingleNode("DefaultValue");
-                        if (child != null)
+                        if (child != null && child.FirstChild != null)
                         {
                             String defaultValue = child.FirstChild.Value;
                             attribute.SetDefault(defaultValue);
