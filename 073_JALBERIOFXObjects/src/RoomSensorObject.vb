@@ -345,7 +345,7 @@ Namespace JALBERIO.FX.Objects
                     If Not sName Is Nothing Then
                         Dim node As System.Xml.XmlNode = sName.SelectSingleNode("DefaultValue")
 
-                        If Not node Is Nothing Then
+                        If Not node Is Nothing AndAlso Not node.FirstChild Is Nothing Then
                             Dim sDefaultValue As String = node.FirstChild.Value
                             f.SetDefault(sDefaultValue)
                         End If
