@@ -17,7 +17,7 @@ public class ObjectFactoryHelper
   public static void SetTypes(BehaviorAttribute typeAtt, IEnumerable<IOutput> outs)
   {
     var typeBuilder = TypeBuilder.GetInstance();
-    if (typeAtt != null)
+    if (typeAtt != null && outs != null)
     {
       // The behavior attribute's current value, as a string, selects the new type for every
       // type-dependent output.
