@@ -156,7 +156,8 @@ namespace JALBERIO.FX.Objects.PLC
 
             sAbsolutePath = Path.Combine(filePath, sKeyReplaced + ".var");
             oFile = new StreamWriter(sAbsolutePath);
-            
+            try
+            {
 
             //PLC Inputs:
             for (int inCounLoop = Inputs.Count - 1; inCounLoop >= 0; inCounLoop--)
@@ -306,7 +307,11 @@ namespace JALBERIO.FX.Objects.PLC
                 }
 
             }
-            oFile.Close();
+            }
+            finally
+            {
+                oFile.Close();
+            }
             return sAbsolutePath;
         }
 
