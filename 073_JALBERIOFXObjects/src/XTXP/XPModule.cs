@@ -51,8 +51,8 @@ namespace JALBERIO.FX.Objects.XTXP
         private const string AOPOINTS_SIGNAL_SETUP = "AOSetup";
 
         /// <summary>
-        /// Only this module gets a signal type list. For other modules SignalTypes stays null, so
-        /// their XML must not contain AI or AO sections.
+        /// This module always gets a signal type list. For other modules SignalTypes stays null
+        /// unless their XML holds AI or AO setup sections.
         /// </summary>
         private const string XTXP_ANALOG_MODULE = "XP102";
         #endregion
@@ -329,6 +329,8 @@ namespace JALBERIO.FX.Objects.XTXP
                     {
                         // For the current snvt build orb
                         analogInputSignalSetup = TypeBuilder.GetInstance().BuildAnalogSignal(eSignalSetup.Name);
+                        if (this.moSignalTypes == null)
+                            this.moSignalTypes = new List<ISignalType>();
                         this.moSignalTypes.Add(analogInputSignalSetup);
                     }
                 }
@@ -346,6 +348,8 @@ namespace JALBERIO.FX.Objects.XTXP
                     {
                         // For the current snvt build orb
                         analogOutputSignalSetup = TypeBuilder.GetInstance().BuildAnalogSignal(eSignalSetup.Name);
+                        if (this.moSignalTypes == null)
+                            this.moSignalTypes = new List<ISignalType>();
                         this.moSignalTypes.Add(analogOutputSignalSetup);
                     }
                 }
