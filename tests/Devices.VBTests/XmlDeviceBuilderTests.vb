@@ -63,4 +63,29 @@ Public Class XmlDeviceBuilderTests
         Assert.Equal("FX15 alarm", services(eServiceType.Email).DefaultMessage)
     End Sub
 
+    ''' <summary>
+    ''' A comment among the firmware versions is no version, and a service without a default
+    ''' message or parameters has none, whatever the service before it had.
+    ''' </summary>
+    <Fact>
+    Public Sub CommentsAndMissingServiceElementsTakeNothingFromTheNodeBefore()
+        Dim devicesPath As String = Path.Combine(Path.GetTempPath(), "XmlDevices" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(devicesPath, "DEV"))
+        File.WriteAllText(Path.Combine(devicesPath, Path.Combine("DEV", "DEV.xml")),
+            "<Device><FWVersion><!-- V1_0 withdrawn --><V2_0><Treatments><Services>" &
+            "<F3><Name>E-Mail</Name><HasDestinations>1</HasDestinations><DefaultPriority>2</DefaultPriority><DefaultMessage>Boiler alarm</DefaultMessage></F3>" &
+            "<F6><Name>Printer</Name><HasDestinations>0</HasDestinations><DefaultPriority>3</DefaultPriority></F6>" &
+            "</Services></Treatments></V2_0></FWVersion></Device>")
+        Try
+            Dim oBuilder As New XmlDeviceBuilder(devicesPath)
+
+            Assert.Equal(New String() {"V2_0"}, oBuilder.BuildTemplate("DEV").SupportedFWVersions.Select(Function(v) v.Code).ToArray())
+            Dim services As JALBERIO.FX.Devices.Services.Services = oBuilder.BuildServices(Nothing, "DEV", "V2_0")
+            Assert.Equal("Boiler alarm", services(eServiceType.Email).DefaultMessage)
+            Assert.Null(services(eServiceType.Printer).DefaultMessage)
+        Finally
+            Directory.Delete(devicesPath, True)
+        End Try
+    End Sub
+
 End Class
