@@ -98,4 +98,20 @@ Public Class EventManagerTests
         Assert.True(started.DestinationGroup)
     End Sub
 
+    <Fact>
+    Public Sub NotificationTagsSkipCommentsBetweenTags()
+        Dim doc As New XmlDocument()
+        doc.LoadXml(
+            "<NotificationTags>" &
+            "<Tag><FW_Name>$DT</FW_Name><Tool_Name>Date and time</Tool_Name><Description>Date and time of the event</Description></Tag>" &
+            "<!-- event tags -->" &
+            "<Tag><FW_Name>$EV</FW_Name><Tool_Name>Event name</Tool_Name><Description>Name of the event</Description></Tag>" &
+            "</NotificationTags>")
+
+        Dim tags As NotificationTags = New EventMngrAttrBase().BuildEventNotificationTags(doc.DocumentElement)
+
+        Assert.Equal(2, tags.Count)
+        Assert.Equal("$EV", tags(1).FwName)
+    End Sub
+
 End Class
