@@ -132,7 +132,7 @@ Public Class FXApdDeviceProfileBuilder
         End If
         Dim valueNode As XmlNode = itemNode.SelectSingleNode(XML_ELEM_VALUE)
         Dim value As Common.Types.IValue
-        If Not valueNode Is Nothing Then
+        If Not valueNode Is Nothing AndAlso Not valueNode.FirstChild Is Nothing Then
             Dim sValue As String = valueNode.FirstChild.Value
             ' Struct types get no single value here. Their fields are filled by pLoadValues.
             If Not TypeOf (snvtType) Is JALBERIO.Common.Types.StructType Then
@@ -230,7 +230,7 @@ Public Class FXApdDeviceProfileBuilder
             Next
         Else
             Dim valueTextNode As XmlNode = itemNode.SelectSingleNode(XML_ELEM_VALUE)
-            If Not valueTextNode Is Nothing AndAlso Not devItem.Type Is Nothing Then
+            If Not valueTextNode Is Nothing AndAlso Not valueTextNode.FirstChild Is Nothing AndAlso Not devItem.Type Is Nothing Then
                 Dim value As String = valueTextNode.FirstChild.Value
                 If TypeOf devItem.Type Is Common.Types.EnumType Then
                     devItem.Value = devItem.Type.CreateValue(CType(Integer.Parse(value), Integer))
