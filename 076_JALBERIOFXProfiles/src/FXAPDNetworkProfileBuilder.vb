@@ -295,7 +295,7 @@ Public Class FXAPDNetworkProfileBuilder
                 If Not itemNode.ChildNodes(i).ChildNodes.Count <= 0 AndAlso itemNode.ChildNodes(i).ChildNodes(0).HasChildNodes Then
                     Dim validNode As XmlNode = itemNode.ChildNodes(i)
                     Dim fieldCP As FXNetworkItem = DirectCast(netItem.GetItemByName(validNode.Name), FXNetworkItem)
-                    Me.pLoadValues(validNode, fieldCP)
+                    If Not fieldCP Is Nothing Then Me.pLoadValues(validNode, fieldCP)
                 End If
             Next
         Else
