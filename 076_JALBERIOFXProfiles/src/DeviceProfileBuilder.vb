@@ -171,7 +171,7 @@ Namespace JALBERIO.FX.Profiles
                 Dim CurrentCP As DeviceCP
                 ' Each pass scans every CP for one position, so the cost grows with positions
                 ' times CPs. CPs sharing a PositionIndex get consecutive indexes in list order.
-                Do While i <> MaxPosition - 1
+                Do While i < MaxPosition
                     For Each CurrentCP In profile.CPs
                         If CurrentCP.PositionIndex = i Then
                             ' CPs are renumbered from 0 in ascending PositionIndex order,
