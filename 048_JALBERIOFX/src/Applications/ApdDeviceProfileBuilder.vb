@@ -57,7 +57,7 @@ Namespace JALBERIO.FX.Applications
             Dim snvtNd As XmlNode = itemNode.SelectSingleNode(XML_ELEM_SNVT_TYPE)
             Dim exportIndexNd As XmlNode = itemNode.SelectSingleNode(XML_ELEM_EXPORT_INDEX)
 
-            isCP = isInput AndAlso typeNd IsNot Nothing AndAlso typeNd.FirstChild.Value = INPUT_TYPE_CP
+            isCP = isInput AndAlso typeNd IsNot Nothing AndAlso typeNd.FirstChild IsNot Nothing AndAlso typeNd.FirstChild.Value = INPUT_TYPE_CP
 
             If snvtNd IsNot Nothing Then
                 itemType = moSNVTTypeBuilder.Build(snvtNd.FirstChild.Value)
