@@ -113,7 +113,7 @@ Namespace JALBERIO.FX.Profiles
                 ' is an input network variable.
                 direction = eDirection.OutPut
             Else
-                typeStr = typeNode.FirstChild.Value
+                If typeNode.FirstChild IsNot Nothing Then typeStr = typeNode.FirstChild.Value
                 If typeStr = INPUT_TYPE_NV Then
                     itemType = eVarType.NV
                     direction = eDirection.InPut
