@@ -49,6 +49,50 @@ Public Class NetworkProfileBuilderTests
         Assert.Equal(doc.SelectSingleNode(ApdNewNetworkProfileBuilder.XML_APP_PROFILE).InnerXml, saved.InnerXml)
     End Sub
 
+    ' A schedule NV whose event1.status and event2.status fields, in two nested structs, have
+    ' enum overrides: both sit under one TypeOverride wrapper.
+    Private Const APD_STRUCT_OVERRIDE_TEXT As String = _
+        "<Configuration><Name>Room1</Name><ApplicationProfile>" & _
+        "<ApPoint Key=""P1"" Name=""nviOccSchedule"" Direction=""In"" Type=""40050""><ExtendedInfo Location=""10;20"" ExportIndex=""0"">" & _
+        "<TypeOverride Type=""Struct""><Fields>" & _
+        "<Field Name=""event1.status"" Type=""Enum""><States><State Value=""0"" Name=""Occupied"" /><State Value=""1"" Name=""Unoccupied"" /></States></Field>" & _
+        "<Field Name=""event2.status"" Type=""Enum""><States><State Value=""0"" Name=""Occupied"" /><State Value=""1"" Name=""Unoccupied"" /></States></Field>" & _
+        "</Fields></TypeOverride></ExtendedInfo></ApPoint>" & _
+        "</ApplicationProfile></Configuration>"
+
+    <Fact>
+    Public Sub ApdProfile_OverridesInSeveralNestedStructs_AreSavedBackUnderOneTypeOverride()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "room1_" & Guid.NewGuid().ToString("N") & ".apd")
+        System.IO.File.WriteAllText(file, APD_STRUCT_OVERRIDE_TEXT)
+
+        Dim profile As NetworkProfile = New ApdNewNetworkProfileBuilder(Types()).Build(file)
+
+        Dim doc As New XmlDocument()
+        doc.LoadXml(APD_STRUCT_OVERRIDE_TEXT)
+        Dim saved As XmlNode = ApdNewNetworkProfileBuilder.Save(doc, profile)
+        Assert.Equal(doc.SelectSingleNode(ApdNewNetworkProfileBuilder.XML_APP_PROFILE).InnerXml, saved.InnerXml)
+    End Sub
+
+    ' An NV profile as Data/Profiles holds it, in a file without extension; the second NV has no
+    ' Direction, Visible, Mandatory or ConnectionIndex element.
+    Private Const NV_PROFILE_TEXT As String = _
+        "<NetworkProfile><Name>Room2</Name><Description>Room</Description><NVs>" & _
+        "<nviSpaceTemp><Direction>Input</Direction><Visible>True</Visible><Mandatory>True</Mandatory><SNVTType>105</SNVTType><Priority>False</Priority><SISD></SISD><ConnectionIndex>4</ConnectionIndex></nviSpaceTemp>" & _
+        "<nvoSupplyTemp><SNVTType>105</SNVTType></nvoSupplyTemp>" & _
+        "</NVs></NetworkProfile>"
+
+    <Fact>
+    Public Sub NVProfile_FromAFileWithoutExtension_GivesAnNVWithoutElementsTheDefaults()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "room2_" & Guid.NewGuid().ToString("N"))
+        System.IO.File.WriteAllText(file, NV_PROFILE_TEXT)
+
+        Dim profile As NetworkProfile = New XMLNetworkProfileBuilder(Types()).Build(file)
+
+        Dim nvo As NetworkNV = DirectCast(profile.NVs(1), NetworkNV)
+        Assert.Equal(New Object() {"nvoSupplyTemp", eDirection.Output, False, False, CShort(0)}, _
+                     New Object() {nvo.Name, nvo.Direction, nvo.IsVisible, nvo.IsMandatory, nvo.ExportIndex})
+    End Sub
+
     <Fact>
     Public Sub OldApdProfile_NumbersPointsAcrossNVsThenCPs_AndTakesCPValuesFromTheFile()
         Dim profile As NetworkProfile = New ApdNetworkProfileBuilder(Types()).Build(Path.Combine(DataFolder, "Profiles", "FX15.xml"))
