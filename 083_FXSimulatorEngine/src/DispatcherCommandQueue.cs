@@ -138,6 +138,9 @@ namespace FXSimulatorEngine
 
 
             }
+
+            // The queue thread is the last user of the mutex, so it releases the handle on exit.
+            this.mtQueue.Close();
         }
     }
 }
