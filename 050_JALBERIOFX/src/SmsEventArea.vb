@@ -16,6 +16,8 @@ Public Class SmsEventArea
         MyBase.New(fwCode, description)
 
         maArea = area
+        moTables = New CDBTables
+        miAreaLength = -1
     End Sub
 
     Public Sub AddTable(ByVal table As CDBTable)
@@ -26,6 +28,8 @@ Public Class SmsEventArea
 
     Public Overrides ReadOnly Property Area() As Byte()
         Get
+            If maArea IsNot Nothing Then Return maArea
+
             Dim aArea(miAreaLength) As Byte
             Dim iCurrent As Integer
 
