@@ -42,6 +42,21 @@ Public Class CDBAreaTests
     ''' descriptors, 16-byte pointer table, 32-byte device address table, descriptors), then the areas
     ''' the descriptors place. Only application areas (id 32) become slave areas.
     ''' </summary>
+    ''' <summary>
+    ''' The control logic image is rebuilt at the new table's length, e.g. when the CP values are compiled
+    ''' again with more values than were loaded.
+    ''' </summary>
+    <Fact>
+    Public Sub ReplacingATableWithALongerOneRebuildsTheControlLogicAtTheNewLength()
+        Dim image As Byte() = SlaveImage()
+        Dim slave As SlaveArea = CType(New ApplicationDecompiler().LoadAreas(image, JALBERIO.Common.Types.eCDBApplicationFormat.Standalone)(0), SlaveArea)
+        Dim values As Byte() = {1, 2, 3, 4, 5, 6}
+
+        slave.ControlLogic.ReplaceTable(New CDBCpValueTable(values, -1, "", eCDBApplicationTable.CPsValuesTable))
+
+        Assert.Equal(image.Take(60).Concat(values).ToArray(), slave.ControlLogic.Area)
+    End Sub
+
     <Fact>
     Public Sub DistributedImageGivesTheHeaderAndOneSlavePerApplicationDescriptor()
         Dim slaveBytes As Byte() = SlaveImage()
