@@ -1163,9 +1163,9 @@ Public Class UIPlugInManager : Inherits PlugInManager
   Private Sub _ControlKeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
 
     Dim nud As NumericUpDown = DirectCast(sender, NumericUpDown)
-    Dim textLength As Integer = nud.Text.Length
+    Dim textLength As Integer = nud.Text.Length - DirectCast(nud.Controls(1), TextBox).SelectionLength
 
-    ' Allow digits up to the maximum length, and backspace
+    ' Allow digits up to the maximum length, less any selected text that they replace, and backspace
     If Not ((textLength < nud.Maximum.ToString.Length AndAlso Char.IsDigit(e.KeyChar)) OrElse e.KeyChar = ControlChars.Back) Then
       e.Handled = True
     End If
