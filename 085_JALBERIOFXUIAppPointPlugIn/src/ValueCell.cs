@@ -44,7 +44,8 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
                 System.Drawing.Region oldRegion = graphics.Clip;
                 // This stops an image larger than the cell from drawing over neighbouring cells.
                 // The saved region is put back afterwards.
-                graphics.Clip = new Region(cellBounds);
+                using (Region cellRegion = new Region(cellBounds))
+                    graphics.Clip = cellRegion;
 
                 // Draw the image
                 Image img = Resources.img_calendar;
@@ -54,6 +55,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
 
                 // Restore the old clip region
                 graphics.Clip = oldRegion;
+                oldRegion.Dispose();
             }
             else
             {
