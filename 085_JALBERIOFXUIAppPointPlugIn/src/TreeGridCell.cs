@@ -43,7 +43,8 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
             // Drawing is clipped to this cell so indented images and long text cannot spill into
             // neighbouring cells; the previous clip is restored at the end.
             Region regionOld = graphics.Clip;
-            graphics.Clip = new Region(cellBounds);
+            using (Region cellRegion = new Region(cellBounds))
+                graphics.Clip = cellRegion;
 
             switch (tnNode.Expanded)
             {
@@ -171,6 +172,7 @@ namespace JALBERIO.FX.UI.AppPointPlugIn
                         (float)cellBounds.Y + 5);
 
             graphics.Clip = regionOld;
+            regionOld.Dispose();
         }
 
         /// <summary>
