@@ -152,7 +152,8 @@ namespace JALBERIO.Common.UI.UserControls.TableDataGridView
             // The caller's clip is saved, and drawing is limited to this cell so indicator, image
             // and text stay inside it. The saved clip is restored at the end.
             Region region = graphics.Clip;
-			graphics.Clip = new Region(cellBounds);
+			using (Region cellRegion = new Region(cellBounds))
+				graphics.Clip = cellRegion;
 				
             //Determine and set up the data to display
             Image expandIndicator = null;
@@ -196,6 +197,7 @@ namespace JALBERIO.Common.UI.UserControls.TableDataGridView
             }
 
             graphics.Clip = region;
+            region.Dispose();
         }
 
         /// <summary>
