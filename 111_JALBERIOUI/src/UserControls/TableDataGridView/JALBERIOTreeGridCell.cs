@@ -75,7 +75,8 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
 			System.Drawing.Region oCliRegionOri = graphics.Clip;
 			// Clips to the cell so deep indents or wide images cannot draw into neighbouring
 			// cells.
-			graphics.Clip = new Region(cellBounds);
+			using (Region cellRegion = new Region(cellBounds))
+				graphics.Clip = cellRegion;
 
 			Image oDrawImage=null;
 			// Any state outside these three leaves oDrawImage null, and DrawImage would then
@@ -113,6 +114,7 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
 				graphics.DrawString(value.ToString(),cellStyle.Font,new SolidBrush(cellStyle.ForeColor),nLevelOffset,cellBounds.Y+5);
 			}
 			graphics.Clip=oCliRegionOri;
+			oCliRegionOri.Dispose();
 		}
 
 		
