@@ -21,6 +21,17 @@ Public Class ImgTextCell
         Me.m_nLevel = nLevel
     End Sub
 
+    Public Sub New()
+        Me.New(Nothing)
+    End Sub
+
+    Public Overrides Function Clone() As Object
+        Dim cell As ImgTextCell = CType(MyBase.Clone(), ImgTextCell)
+        cell.m_oIcon = m_oIcon
+        cell.m_nLevel = m_nLevel
+        Return cell
+    End Function
+
     Protected Overrides Sub Paint(ByVal graphics As Graphics, _
         ByVal clipBounds As Rectangle, ByVal cellBounds As Rectangle, _
         ByVal rowIndex As Integer, ByVal cellState As DataGridViewElementStates, _
