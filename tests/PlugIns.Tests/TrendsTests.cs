@@ -71,6 +71,33 @@ namespace PlugIns.Tests
                          ";5A000000" + "001E0001" + "537570706C7954656D704C6F6700" + "53706163652074656D706572617475726500", hex);
         }
 
+        [Fact]
+        public void OkKeepsTheStoredUnitSystemAndAClearedTrendName()
+        {
+            TrendsInterop trends = new TrendsInterop();
+            trends.Initialize(Host.DataPath, "FX15", "V2_0");
+            XmlDocument app = Host.SampleApplication();
+            ((XmlElement)app.SelectSingleNode("/*/Trends_Area")).SetAttribute("TrendUoM", "US");
+            string name = null;
+            Host.WhenShown<frmMain>(form =>
+            {
+                // No unit system is picked from the unit column's menu; the first trend's name is cleared.
+                DataGridView grid = Host.Find<DataGridView>(form, "dgvTrends");
+                name = (string)grid.Rows[0].Cells[3].Value;
+                TypeInto(grid.Rows[0].Cells[3], "");
+                Host.Find<Button>(form, "btnOK").PerformClick();
+            });
+
+            string trendStream = "";
+            trends.LaunchPlugIn(app.OuterXml, ref trendStream);
+            Host.ThrowIfFailed();
+
+            XmlDocument area = new XmlDocument();
+            area.LoadXml(trendStream);
+            Assert.Equal("US", area.DocumentElement.GetAttribute("TrendUoM"));
+            Assert.Equal(name, ((XmlElement)area.SelectSingleNode("Trends_Area/Trends/Trend")).GetAttribute("DisplayName"));
+        }
+
         /// <summary>A left click in the middle of the cell, as the grid takes it.</summary>
         private static void Click(DataGridView grid, DataGridViewCell cell)
         {
