@@ -1,4 +1,6 @@
+using System;
 using System.Drawing;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using System.Xml;
@@ -96,6 +98,49 @@ namespace PlugIns.Tests
             area.LoadXml(trendStream);
             Assert.Equal("US", area.DocumentElement.GetAttribute("TrendUoM"));
             Assert.Equal(name, ((XmlElement)area.SelectSingleNode("Trends_Area/Trends/Trend")).GetAttribute("DisplayName"));
+        }
+
+        [Fact]
+        public void TheNotificationWindowKeepsTheLastContactClicked()
+        {
+            TrendsInterop trends = new TrendsInterop();
+            trends.Initialize(Host.DataPath, "FX15", "V2_0");
+            XmlDocument app = Host.SampleApplication();
+            // Three contacts outside groups, each with an e-mail address.
+            app.SelectSingleNode("/*/Services_Area/AddressBook").InnerXml =
+                "<Contact><Name>Caretaker</Name><Key>C1</Key><Properties><Property><ServiceID>F3</ServiceID><Address>caretaker@example.com</Address></Property></Properties></Contact>" +
+                "<Contact><Name>Engineer</Name><Key>C2</Key><Properties><Property><ServiceID>F3</ServiceID><Address>engineer@example.com</Address></Property></Properties></Contact>" +
+                "<Contact><Name>Manager</Name><Key>C3</Key><Properties><Property><ServiceID>F3</ServiceID><Address>manager@example.com</Address></Property></Properties></Contact>";
+            Host.WhenShown<frmMain>(form =>
+            {
+                DataGridView states = Host.Find<DataGridView>(form, "dgvBufferFull");
+                // A right click on its e-mail cell (the grid's mouse up there), Edit Notification... in the menu shown.
+                typeof(DataGridView).GetMethod("OnCellMouseUp", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(states, new object[]
+                    { new DataGridViewCellMouseEventArgs(2, 0, 5, 5, new MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)) });
+                // The window opens with the first contact ticked; the third's box and then the second's are clicked, then
+                // the second's name, OK.
+                Host.WhenShown<FrmNotification>(dialog =>
+                {
+                    DataGridView contacts = Host.Find<DataGridView>(dialog, "dgvContacts");
+                    Click(contacts, contacts.Rows[2].Cells[0]);
+                    Click(contacts, contacts.Rows[1].Cells[0]);
+                    Click(contacts, contacts.Rows[1].Cells[1]);
+                    Host.Find<Button>(dialog, "btnOk").PerformClick();
+                });
+                // The menu, built for the click and shown unnamed, is found among Mono's tool strips.
+                ContextMenuStrip menu = ((System.Collections.Generic.List<WeakReference>)typeof(ToolStripManager)
+                    .GetField("toolstrips", BindingFlags.Static | BindingFlags.NonPublic).GetValue(null))
+                    .Select(strip => strip.Target).OfType<ContextMenuStrip>().Last(strip => strip.Visible);
+                menu.Items.Cast<ToolStripItem>().Single(item => item.Text == "Edit Notification...").PerformClick();
+                Host.Find<Button>(form, "btnOK").PerformClick();
+            });
+
+            string trendStream = "";
+            trends.LaunchPlugIn(app.OuterXml, ref trendStream);
+            Host.ThrowIfFailed();
+            XmlDocument area = new XmlDocument();
+            area.LoadXml(trendStream);
+            Assert.Equal("C2", area.SelectSingleNode("Trends_Area/TrendEvent/States/State/Notifications/Notification[@ServiceID='F3']/@DestinationKey").Value);
         }
 
         /// <summary>A left click in the middle of the cell, as the grid takes it.</summary>
