@@ -32,9 +32,13 @@ Public Class ImageComboBox
                     Offset = ico.Width
                     e.Graphics.DrawIcon(myItem.Icon, Bounds.Left, Bounds.Top)
                 End If
-                e.Graphics.DrawString(myItem.ToString, e.Font, New SolidBrush(e.ForeColor), Bounds.Left + Offset, Bounds.Top)
+                Using textBrush As New SolidBrush(e.ForeColor)
+                    e.Graphics.DrawString(myItem.ToString, e.Font, textBrush, Bounds.Left + Offset, Bounds.Top)
+                End Using
             Else
-                e.Graphics.DrawString(Items(e.Index).ToString(), e.Font, New SolidBrush(e.ForeColor), e.Bounds.Left, e.Bounds.Top)
+                Using textBrush As New SolidBrush(e.ForeColor)
+                    e.Graphics.DrawString(Items(e.Index).ToString(), e.Font, textBrush, e.Bounds.Left, e.Bounds.Top)
+                End Using
             End If
 
             MyBase.OnDrawItem(e)
