@@ -213,7 +213,8 @@ namespace JALBERIO.FX.Displays.UI.Controls
                     using (SolidBrush cellBackground = new SolidBrush(cellStyle.BackColor))
                     {
                         graphics.FillRectangle(cellBackground, cellBounds);
-                        graphics.DrawRectangle(new Pen(cellStyle.ForeColor), cellBounds);
+                        using (Pen border = new Pen(cellStyle.ForeColor))
+                            graphics.DrawRectangle(border, cellBounds);
                     }
                 }
             }
