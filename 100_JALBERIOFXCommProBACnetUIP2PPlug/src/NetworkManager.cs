@@ -690,11 +690,12 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
          //Draw the possibilities button
          string str = "...";
          Font font = DataGridView.Font;
-         graphics.DrawString(str, font, new SolidBrush(Color.Black), _GetTextArea(_buttonBounds, str, font));
+         graphics.DrawString(str, font, Brushes.Black, _GetTextArea(_buttonBounds, str, font));
 
          //Drawing the value
          str = _ResizeString(textBounds, this.Value.ToString(), font);
-         graphics.DrawString(str, font, new SolidBrush(foreColor), _GetTextArea(textBounds, str, font));
+         using (SolidBrush foreBrush = new SolidBrush(foreColor))
+            graphics.DrawString(str, font, foreBrush, _GetTextArea(textBounds, str, font));
          DataGridView.ResumeLayout();
       }
    }
