@@ -68,6 +68,7 @@ namespace DataGridViewCustomCell
                 // A strip of BAR_HDISTANCE_FROM_TEXT pixels in the cell back colour is painted
                 // left of the icon, so that long text stops short of the icon.
                 graphics.FillRectangle(backgroundBrush, X - BAR_HDISTANCE_FROM_TEXT, cellBounds.Y + 1, BAR_HDISTANCE_FROM_TEXT, cellBounds.Height - 3);
+                backgroundBrush.Dispose();
 
                 graphics.DrawIcon(_icoValue, X, Y);
 
