@@ -58,6 +58,7 @@ namespace JALBERIO.UI.DataGridViewCells
                 Brush brush = new SolidBrush(cellStyle.BackColor);
                 graphics.FillRectangle(brush, currentX - BAR_HDISTANCE_FROM_TEXT, cellBounds.Y + 1, 
                                     BAR_HDISTANCE_FROM_TEXT, cellBounds.Height - 3);
+                brush.Dispose();
                 graphics.DrawIcon(_icoValue, currentX, currentY);
 
                 // The bounds are stored relative to the cell, not the grid. Example: a 100x22 cell
