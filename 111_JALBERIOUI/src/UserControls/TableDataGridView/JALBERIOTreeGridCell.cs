@@ -111,7 +111,8 @@ namespace JALBERIO.UI.UserControls.TableDataGridView
 			if (value!=null)
 			{
 				// Text is drawn 5 pixels below the cell top, after the glyph and the item image.
-				graphics.DrawString(value.ToString(),cellStyle.Font,new SolidBrush(cellStyle.ForeColor),nLevelOffset,cellBounds.Y+5);
+				using (SolidBrush textBrush = new SolidBrush(cellStyle.ForeColor))
+					graphics.DrawString(value.ToString(),cellStyle.Font,textBrush,nLevelOffset,cellBounds.Y+5);
 			}
 			graphics.Clip=oCliRegionOri;
 			oCliRegionOri.Dispose();
