@@ -22,19 +22,19 @@ Friend Class ExpressFileDialog
         End If
 
         Try
-        With dialog
-            .Title = title
-            .Filter = filter
-            .AddExtension = True
-            .CheckPathExists = True
+            With dialog
+                .Title = title
+                .Filter = filter
+                .AddExtension = True
+                .CheckPathExists = True
 
-            ' Only OK stores a path. After a cancel, FileName still returns the earlier choice, so
-            ' callers check the return value first.
-            If .ShowDialog() = Windows.Forms.DialogResult.OK Then
-                _fileName = .FileName
-                Return True
-            End If
-        End With
+                ' Only OK stores a path. After a cancel, FileName still returns the earlier choice, so
+                ' callers check the return value first.
+                If .ShowDialog() = Windows.Forms.DialogResult.OK Then
+                    _fileName = .FileName
+                    Return True
+                End If
+            End With
         Finally
             If dialog IsNot Nothing Then dialog.Dispose()
         End Try

@@ -95,162 +95,162 @@ Namespace JALBERIO.FX.Compilers
 
 
             Try
-            'CDB calculation
-            Dim activeAppObj As AppObject
+                'CDB calculation
+                Dim activeAppObj As AppObject
 
-            activeAppObj = CType(appObj, AppObject)
-            ' CalculateCDBSize also runs BuildItem. That fills the counts, the item list and the
-            ' address/enable inputs used below, so it must run before them.
-            activeAppObj.FWDimension.CDB = CalculateCDBSize(appObj)
+                activeAppObj = CType(appObj, AppObject)
+                ' CalculateCDBSize also runs BuildItem. That fills the counts, the item list and the
+                ' address/enable inputs used below, so it must run before them.
+                activeAppObj.FWDimension.CDB = CalculateCDBSize(appObj)
 
-            'Copy fix part in CDB
-            Dim arSnsrCDB(6), arObjId() As Byte
-            i = 0
-            arSnsrCDB(i) = 0 'STOC
-            i += 1
-            arObjId = ExportManager.SwapBytes(BitConverter.GetBytes(CType(appObj, NativeObject).FwID))
-            arObjId.CopyTo(arSnsrCDB, i)
-            i += 2
-            If bDebugOn Then
-                swDebugOutput.WriteLine("Object ID: " + ExportManager.ByteToHex(arObjId))
-            End If
+                'Copy fix part in CDB
+                Dim arSnsrCDB(6), arObjId() As Byte
+                i = 0
+                arSnsrCDB(i) = 0 'STOC
+                i += 1
+                arObjId = ExportManager.SwapBytes(BitConverter.GetBytes(CType(appObj, NativeObject).FwID))
+                arObjId.CopyTo(arSnsrCDB, i)
+                i += 2
+                If bDebugOn Then
+                    swDebugOutput.WriteLine("Object ID: " + ExportManager.ByteToHex(arObjId))
+                End If
 
-            ' CShort throws above 32767, which bounds the block length.
-            baTempCDBSize = ExportManager.SwapBytes(BitConverter.GetBytes(CShort(activeAppObj.FWDimension.CDB)))
-            baTempCDBSize.CopyTo(arSnsrCDB, i)
-            i += 2
-            If bDebugOn Then
-                swDebugOutput.WriteLine("CDB length: " + ExportManager.ByteToHex(baTempCDBSize))
-            End If
+                ' CShort throws above 32767, which bounds the block length.
+                baTempCDBSize = ExportManager.SwapBytes(BitConverter.GetBytes(CShort(activeAppObj.FWDimension.CDB)))
+                baTempCDBSize.CopyTo(arSnsrCDB, i)
+                i += 2
+                If bDebugOn Then
+                    swDebugOutput.WriteLine("CDB length: " + ExportManager.ByteToHex(baTempCDBSize))
+                End If
 
-            ddbSize = CalculateDDBSize(appObj)
-            activeAppObj.FWDimension.DDB = ddbSize
+                ddbSize = CalculateDDBSize(appObj)
+                activeAppObj.FWDimension.DDB = ddbSize
 
-            baTempDDBSize = ExportManager.SwapBytes(BitConverter.GetBytes(CShort(ddbSize)))
-            baTempDDBSize.CopyTo(arSnsrCDB, i)
-            If bDebugOn Then
-                swDebugOutput.WriteLine("DDB length: " + ExportManager.ByteToHex(baTempDDBSize))
-            End If
-            i += 2
-
-
-            'Sensor general configuration
-            Dim arSnsrGnrlConf(DIM_SNSR_GNRL_CONF_SIZE - 1) As Byte
-            Dim byFlagsReset As Byte = 0
-
-            ' Only the object marked last carries the reset flag.
-            If (CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).IsLast) Then
-                byFlagsReset = K_RESET_FLAG
-            End If
-
-            If K_ENABLE_APPLICATION_ID_CHECK Then
-                ' The flag values are distinct bits, so the sum acts as a bitwise OR. A last
-                ' object with the ID check gives 2 + 8 + 16 = 26.
-                arSnsrGnrlConf(0) = CByte(FX_DEVICE_PROTOCOL + byFlagsReset + K_APPIDCHECK_FLAG) 'Flags
-            Else
-                arSnsrGnrlConf(0) = CByte(FX_DEVICE_PROTOCOL + byFlagsReset) 'Flags
-            End If
-
-            arSnsrGnrlConf(1) = N2_OPEN_PROTOCOL         'Protocol
-            arSnsrGnrlConf(2) = 0                        'Obsolete
-            arSnsrGnrlConf(3) = 0                        'Obsolete
-            arSnsrGnrlConf(4) = 255                      'Priority
-            ' CByte throws OverflowException when a count exceeds 255.
-            arSnsrGnrlConf(5) = CByte(m_nNumInps)      'NumInp
-            arSnsrGnrlConf(6) = CByte(m_nNumOuts)      'NumOut
-            arSnsrGnrlConf(7) = CByte(m_nNumAtts)      'NumAtt
-
-            Dim headerOffset As Integer = 0
-            If K_ENABLE_APPLICATION_ID_CHECK Then
-                headerOffset = 4
-            End If
-            ' These are stream offsets, not sizes: where the input, output and attribute records
-            ' begin. With the ID check on, 3 inputs and 2 outputs give 30, 54 and 64. They hold
-            ' only because BuildItem queues inputs, then outputs, then attributes.
-            ddb_size = 26 + headerOffset
-            ExportManager.SwapBytes(BitConverter.GetBytes(CShort(ddb_size))).CopyTo(arSnsrGnrlConf, 8)
-            ddb_size += m_nNumInps * 8
-            ExportManager.SwapBytes(BitConverter.GetBytes(CShort(ddb_size))).CopyTo(arSnsrGnrlConf, 10)
-            ddb_size += m_nNumOuts * 5
-            ExportManager.SwapBytes(BitConverter.GetBytes(CShort(ddb_size))).CopyTo(arSnsrGnrlConf, 12)
-
-            i += DIM_SNSR_GNRL_CONF_SIZE
-            If bDebugOn Then
-                swDebugOutput.WriteLine("General configuration: " + ExportManager.ByteToHex(arSnsrGnrlConf))
-            End If
-
-            'DDB
-            ReDim byTempCompiledStream(0 To appObj.FWDimension.CDB - 1)
-
-            byTempDevInfo = New Byte(0 To 4) {}
-
-            byTempDevInfo = CompileDeviceInfo()
-            Dim rawAppId As Byte()
+                baTempDDBSize = ExportManager.SwapBytes(BitConverter.GetBytes(CShort(ddbSize)))
+                baTempDDBSize.CopyTo(arSnsrCDB, i)
+                If bDebugOn Then
+                    swDebugOutput.WriteLine("DDB length: " + ExportManager.ByteToHex(baTempDDBSize))
+                End If
+                i += 2
 
 
-            ' This brings i to 26 (7 + 14 + 5). The device info is copied later at
-            ' DIM_HEADER_SIZE, so only its room is skipped here.
-            i += 5
-            If (K_ENABLE_APPLICATION_ID_CHECK) Then
-                ' Substring(2) drops the first two characters. ApplicationId must therefore carry
-                ' a two-character prefix followed by up to 8 hex digits; "0x00001234" parses as
-                ' 0x1234. Shorter strings or bad digits throw.
-                rawAppId = ExportManager.SwapBytes(BitConverter.GetBytes(Convert.ToInt32(CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).ApplicationId.Substring(2), 16)))
-                rawAppId.CopyTo(byTempCompiledStream, i)
-                i += 4
+                'Sensor general configuration
+                Dim arSnsrGnrlConf(DIM_SNSR_GNRL_CONF_SIZE - 1) As Byte
+                Dim byFlagsReset As Byte = 0
+
+                ' Only the object marked last carries the reset flag.
+                If (CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).IsLast) Then
+                    byFlagsReset = K_RESET_FLAG
+                End If
+
+                If K_ENABLE_APPLICATION_ID_CHECK Then
+                    ' The flag values are distinct bits, so the sum acts as a bitwise OR. A last
+                    ' object with the ID check gives 2 + 8 + 16 = 26.
+                    arSnsrGnrlConf(0) = CByte(FX_DEVICE_PROTOCOL + byFlagsReset + K_APPIDCHECK_FLAG) 'Flags
+                Else
+                    arSnsrGnrlConf(0) = CByte(FX_DEVICE_PROTOCOL + byFlagsReset) 'Flags
+                End If
+
+                arSnsrGnrlConf(1) = N2_OPEN_PROTOCOL         'Protocol
+                arSnsrGnrlConf(2) = 0                        'Obsolete
+                arSnsrGnrlConf(3) = 0                        'Obsolete
+                arSnsrGnrlConf(4) = 255                      'Priority
+                ' CByte throws OverflowException when a count exceeds 255.
+                arSnsrGnrlConf(5) = CByte(m_nNumInps)      'NumInp
+                arSnsrGnrlConf(6) = CByte(m_nNumOuts)      'NumOut
+                arSnsrGnrlConf(7) = CByte(m_nNumAtts)      'NumAtt
+
+                Dim headerOffset As Integer = 0
+                If K_ENABLE_APPLICATION_ID_CHECK Then
+                    headerOffset = 4
+                End If
+                ' These are stream offsets, not sizes: where the input, output and attribute records
+                ' begin. With the ID check on, 3 inputs and 2 outputs give 30, 54 and 64. They hold
+                ' only because BuildItem queues inputs, then outputs, then attributes.
+                ddb_size = 26 + headerOffset
+                ExportManager.SwapBytes(BitConverter.GetBytes(CShort(ddb_size))).CopyTo(arSnsrGnrlConf, 8)
+                ddb_size += m_nNumInps * 8
+                ExportManager.SwapBytes(BitConverter.GetBytes(CShort(ddb_size))).CopyTo(arSnsrGnrlConf, 10)
+                ddb_size += m_nNumOuts * 5
+                ExportManager.SwapBytes(BitConverter.GetBytes(CShort(ddb_size))).CopyTo(arSnsrGnrlConf, 12)
+
+                i += DIM_SNSR_GNRL_CONF_SIZE
+                If bDebugOn Then
+                    swDebugOutput.WriteLine("General configuration: " + ExportManager.ByteToHex(arSnsrGnrlConf))
+                End If
+
+                'DDB
+                ReDim byTempCompiledStream(0 To appObj.FWDimension.CDB - 1)
+
+                byTempDevInfo = New Byte(0 To 4) {}
+
+                byTempDevInfo = CompileDeviceInfo()
+                Dim rawAppId As Byte()
+
+
+                ' This brings i to 26 (7 + 14 + 5). The device info is copied later at
+                ' DIM_HEADER_SIZE, so only its room is skipped here.
+                i += 5
+                If (K_ENABLE_APPLICATION_ID_CHECK) Then
+                    ' Substring(2) drops the first two characters. ApplicationId must therefore carry
+                    ' a two-character prefix followed by up to 8 hex digits; "0x00001234" parses as
+                    ' 0x1234. Shorter strings or bad digits throw.
+                    rawAppId = ExportManager.SwapBytes(BitConverter.GetBytes(Convert.ToInt32(CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).ApplicationId.Substring(2), 16)))
+                    rawAppId.CopyTo(byTempCompiledStream, i)
+                    i += 4
+
+                    If (bDebugOn) Then
+                        swDebugOutput.WriteLine("Application ID: " + ExportManager.ByteToHex(rawAppId))
+                    End If
+                End If
 
                 If (bDebugOn) Then
-                    swDebugOutput.WriteLine("Application ID: " + ExportManager.ByteToHex(rawAppId))
+                    swDebugOutput.WriteLine("Compile variable part: ")
                 End If
-            End If
 
-            If (bDebugOn) Then
-                swDebugOutput.WriteLine("Compile variable part: ")
-            End If
+                'For each input in the list add at the sensor stream the relative information
+                Dim objItem As ObjectItem
 
-            'For each input in the list add at the sensor stream the relative information
-            Dim objItem As ObjectItem
+                For Each objItem In Me.m_arrVarObjItem
+                    byTempCpltSnsrStrm = pCompilerItem(objItem, bDebugOn, swDebugOutput)
+                    byTempCpltSnsrStrm.CopyTo(byTempCompiledStream, i)
+                    i += byTempCpltSnsrStrm.Length
+                Next
 
-            For Each objItem In Me.m_arrVarObjItem
-                byTempCpltSnsrStrm = pCompilerItem(objItem, bDebugOn, swDebugOutput)
-                byTempCpltSnsrStrm.CopyTo(byTempCompiledStream, i)
-                i += byTempCpltSnsrStrm.Length
-            Next
+                ' The header parts go in after the variable records. Their ranges 0–6, 7–20 and 21–25
+                ' lie before offset 26, so nothing is overwritten.
+                arSnsrCDB.CopyTo(byTempCompiledStream, 0)
+                arSnsrGnrlConf.CopyTo(byTempCompiledStream, 7)
+                byTempDevInfo.CopyTo(byTempCompiledStream, DIM_HEADER_SIZE)
 
-            ' The header parts go in after the variable records. Their ranges 0–6, 7–20 and 21–25
-            ' lie before offset 26, so nothing is overwritten.
-            arSnsrCDB.CopyTo(byTempCompiledStream, 0)
-            arSnsrGnrlConf.CopyTo(byTempCompiledStream, 7)
-            byTempDevInfo.CopyTo(byTempCompiledStream, DIM_HEADER_SIZE)
+                If bDebugOn Then
+                    swDebugOutput.Close()
+                    swDebugOutput.Dispose()
 
-            If bDebugOn Then
-                swDebugOutput.Close()
-                swDebugOutput.Dispose()
-
-                msDebugOutput.Close()
-                msDebugOutput.Dispose()
-            End If
-
-            ' This checks DEBUG again rather than bDebugOn, so the hex dump is still written when
-            ' the trace file could not be opened. An existing dump with the same name is replaced.
-            If Not (String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DEBUG"))) Then
-                If Not (Directory.Exists("C:\_DEBUG\IOMCompile")) Then
-                    Directory.CreateDirectory("C:\_DEBUG\IOMCompile")
+                    msDebugOutput.Close()
+                    msDebugOutput.Dispose()
                 End If
-                Dim devICEKEY As String = CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).DeviceKey
-                Dim iomobjnm As Integer = CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).IomObjNumber
-                Dim compilefilename As String = "C:\_DEBUG\IOMCompile\" & devICEKEY & "_" & iomobjnm.ToString() & "_OLD.txt"
-                If (IO.File.Exists(compilefilename)) Then
-                    IO.File.Delete(compilefilename)
-                End If
-                Dim info As New FileInfo(compilefilename)
-                Dim reportFile As StreamWriter = info.CreateText()
-                reportFile.Write(ExportManager.ByteToHex(byTempCompiledStream))
-                reportFile.Close()
-                reportFile.Dispose()
-            End If
 
-            Return byTempCompiledStream
+                ' This checks DEBUG again rather than bDebugOn, so the hex dump is still written when
+                ' the trace file could not be opened. An existing dump with the same name is replaced.
+                If Not (String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DEBUG"))) Then
+                    If Not (Directory.Exists("C:\_DEBUG\IOMCompile")) Then
+                        Directory.CreateDirectory("C:\_DEBUG\IOMCompile")
+                    End If
+                    Dim devICEKEY As String = CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).DeviceKey
+                    Dim iomobjnm As Integer = CType(appObj, JALBERIO.FX.Objects.Iom.IomObject).IomObjNumber
+                    Dim compilefilename As String = "C:\_DEBUG\IOMCompile\" & devICEKEY & "_" & iomobjnm.ToString() & "_OLD.txt"
+                    If (IO.File.Exists(compilefilename)) Then
+                        IO.File.Delete(compilefilename)
+                    End If
+                    Dim info As New FileInfo(compilefilename)
+                    Dim reportFile As StreamWriter = info.CreateText()
+                    reportFile.Write(ExportManager.ByteToHex(byTempCompiledStream))
+                    reportFile.Close()
+                    reportFile.Dispose()
+                End If
+
+                Return byTempCompiledStream
             Finally
                 If swDebugOutput IsNot Nothing Then
                     swDebugOutput.Dispose()

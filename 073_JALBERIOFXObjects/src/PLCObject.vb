@@ -289,118 +289,118 @@ Namespace JALBERIO.FX.Objects
 
             sw = New StreamWriter(varFile)
             Try
-            For i As Integer = Inputs.Count - 1 To 0 Step -1
-                Dim tmpInput As PLCInput = CType(Me.Inputs(i), PLCInput)
+                For i As Integer = Inputs.Count - 1 To 0 Step -1
+                    Dim tmpInput As PLCInput = CType(Me.Inputs(i), PLCInput)
 
-                If Not tmpInput.Type Is Nothing Then
-                    ' Input addresses count down from &HFF, so the first counted input gets &HFF
-                    ' and the next &HFE. A count above 255 makes CByte throw OverflowException.
-                    tmpByte(0) = Not CByte(iOutByte)
-                    newByteHex = ExportManager.ByteToHex(tmpByte)
-                    Dim j As Integer = 0
-                    mainBit = True
-                    ' j counts every slot, Nothing included, so each bit keeps its position
-                    ' number. Input bit names are upper-cased, while output and internal bit names
-                    ' are written as given.
-                    For Each groupVar As PLCBit In tmpInput.Bits
-                        If Not groupVar Is Nothing Then
-                            tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFL_EXT_VAR, vbTab, groupVar.Name.ToUpper), START_VAR_CHAR)
-                            tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}{5}{6}", tmpGroupVarStr, newByteHex, ".", CType(j, String), vbTab, vbTab, ";")
-                            sw.WriteLine(tmpGroupVarStr)
-                        End If
-                        j += 1
-                    Next
-                End If
-                If mainBit Then iOutByte += 1
-            Next
-            tmpByte(0) = 0
-            For outNum As Integer = 0 To Outputs.Count - 1
-                Dim tmpOutput As PLCOutput = CType(Me.Outputs(outNum), PLCOutput)
-                If Not tmpOutput.ConnectionType = PLC_Connection_Type.Is_Not_Connected Then
-                    If Not tmpOutput.Type Is Nothing Then
-                        ' The address is the output's index, so skipped outputs leave their
-                        ' addresses unused. An index above 255 throws OverflowException.
-                        tmpByte(0) = CType(outNum, Byte)
-                        newByteHex = ExportManager.ByteToHex1(tmpByte)
-                        tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFM_EXT_VAR, vbTab, tmpOutput.Name), START_VAR_CHAR)
-                        tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}", tmpGroupVarStr, newByteHex, vbTab, vbTab, ";")
-                        sw.WriteLine(tmpGroupVarStr)
+                    If Not tmpInput.Type Is Nothing Then
+                        ' Input addresses count down from &HFF, so the first counted input gets &HFF
+                        ' and the next &HFE. A count above 255 makes CByte throw OverflowException.
+                        tmpByte(0) = Not CByte(iOutByte)
+                        newByteHex = ExportManager.ByteToHex(tmpByte)
                         Dim j As Integer = 0
-                        If Not tmpOutput.Bits Is Nothing Then
-                            For Each groupVar As PLCBit In tmpOutput.Bits
-                                If Not groupVar Is Nothing Then
-                                    tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFL_EXT_VAR, vbTab, groupVar.Name), START_VAR_CHAR)
-                                    tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}{5}{6}", tmpGroupVarStr, newByteHex, ".", CType(j, String), vbTab, vbTab, ";")
-                                    sw.WriteLine(tmpGroupVarStr)
-                                End If
-                                j += 1
-                            Next
+                        mainBit = True
+                        ' j counts every slot, Nothing included, so each bit keeps its position
+                        ' number. Input bit names are upper-cased, while output and internal bit names
+                        ' are written as given.
+                        For Each groupVar As PLCBit In tmpInput.Bits
+                            If Not groupVar Is Nothing Then
+                                tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFL_EXT_VAR, vbTab, groupVar.Name.ToUpper), START_VAR_CHAR)
+                                tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}{5}{6}", tmpGroupVarStr, newByteHex, ".", CType(j, String), vbTab, vbTab, ";")
+                                sw.WriteLine(tmpGroupVarStr)
+                            End If
+                            j += 1
+                        Next
+                    End If
+                    If mainBit Then iOutByte += 1
+                Next
+                tmpByte(0) = 0
+                For outNum As Integer = 0 To Outputs.Count - 1
+                    Dim tmpOutput As PLCOutput = CType(Me.Outputs(outNum), PLCOutput)
+                    If Not tmpOutput.ConnectionType = PLC_Connection_Type.Is_Not_Connected Then
+                        If Not tmpOutput.Type Is Nothing Then
+                            ' The address is the output's index, so skipped outputs leave their
+                            ' addresses unused. An index above 255 throws OverflowException.
+                            tmpByte(0) = CType(outNum, Byte)
+                            newByteHex = ExportManager.ByteToHex1(tmpByte)
+                            tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFM_EXT_VAR, vbTab, tmpOutput.Name), START_VAR_CHAR)
+                            tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}", tmpGroupVarStr, newByteHex, vbTab, vbTab, ";")
+                            sw.WriteLine(tmpGroupVarStr)
+                            Dim j As Integer = 0
+                            If Not tmpOutput.Bits Is Nothing Then
+                                For Each groupVar As PLCBit In tmpOutput.Bits
+                                    If Not groupVar Is Nothing Then
+                                        tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFL_EXT_VAR, vbTab, groupVar.Name), START_VAR_CHAR)
+                                        tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}{5}{6}", tmpGroupVarStr, newByteHex, ".", CType(j, String), vbTab, vbTab, ";")
+                                        sw.WriteLine(tmpGroupVarStr)
+                                    End If
+                                    j += 1
+                                Next
+                            End If
                         End If
                     End If
-                End If
-            Next
-            mainBit = False
-            ' tmpByte(0) holds the last output index written, or 0 if no output was written. If it
-            ' holds 255, iOutByte becomes 256 and the first BIT, BITFIELD or WRD variable throws
-            ' OverflowException on the Byte conversion.
-            iOutByte = tmpByte(0) + 1
-
-            If Not moPLCIntVars Is Nothing Then
-
-                For Each tmpPLCIntVar As PLCIntVar In moPLCIntVars
-                    ' INT sets mainBit, so it takes no address. Every other type takes one byte.
-                    ' Starting at 6 with BIT a, INT k, WRD w, a goes to byte 6 and w to byte 7.
-                    Select Case tmpPLCIntVar.IntVarType
-
-                        Case eIntVarType.Int_Constant
-                            mainBit = True
-                            tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFC, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)
-                            ' An INT variable must be a PLCIntConstVar, otherwise
-                            ' InvalidCastException. Its value is written as hex, so 26 becomes
-                            ' "1A".
-                            tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}", tmpGroupVarStr, Hex(CType(tmpPLCIntVar, PLCIntConstVar).Value), vbTab, vbTab, ";")
-                            sw.WriteLine(tmpGroupVarStr)
-
-                        Case eIntVarType.Int_Bit
-                            tmpByte(0) = CType(iOutByte, Byte)
-                            newByteHex = ExportManager.ByteToHex1(tmpByte)
-                            tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFI, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)
-                            tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}{5}{6}", tmpGroupVarStr, newByteHex, ".", CType(0, String), vbTab, vbTab, ";")
-                            sw.WriteLine(tmpGroupVarStr)
-
-                        Case eIntVarType.Int_Bitfield
-                            tmpByte(0) = CType(iOutByte, Byte)
-                            newByteHex = ExportManager.ByteToHex1(tmpByte)
-                            tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFC, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)
-                            tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}", tmpGroupVarStr, newByteHex, vbTab, vbTab, ";")
-                            sw.WriteLine(tmpGroupVarStr)
-
-                            Dim j As Integer = 0
-                            ' A BITFIELD variable must be a PLCIntBitfieldVar. All its bits share
-                            ' the bitfield's byte and are numbered by slot.
-                            For Each groupVar As PLCBit In CType(tmpPLCIntVar, PLCIntBitfieldVar).Bits
-                                If Not groupVar Is Nothing Then
-                                    tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFI, vbTab, groupVar.Name), START_VAR_CHAR)
-                                    tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}{5}{6}", tmpGroupVarStr, newByteHex, ".", CType(j, String), vbTab, vbTab, ";")
-                                    sw.WriteLine(tmpGroupVarStr)
-                                End If
-                                j += 1
-                            Next
-
-
-                        Case eIntVarType.Int_Byte
-                            tmpByte(0) = CType(iOutByte, Byte)
-                            newByteHex = ExportManager.ByteToHex1(tmpByte)
-                            tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFB, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)
-                            tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}", tmpGroupVarStr, newByteHex, vbTab, vbTab, ";")
-                            sw.WriteLine(tmpGroupVarStr)
-
-                    End Select
-
-                    If Not mainBit Then iOutByte += 1
-                    mainBit = False
                 Next
-            End If
+                mainBit = False
+                ' tmpByte(0) holds the last output index written, or 0 if no output was written. If it
+                ' holds 255, iOutByte becomes 256 and the first BIT, BITFIELD or WRD variable throws
+                ' OverflowException on the Byte conversion.
+                iOutByte = tmpByte(0) + 1
+
+                If Not moPLCIntVars Is Nothing Then
+
+                    For Each tmpPLCIntVar As PLCIntVar In moPLCIntVars
+                        ' INT sets mainBit, so it takes no address. Every other type takes one byte.
+                        ' Starting at 6 with BIT a, INT k, WRD w, a goes to byte 6 and w to byte 7.
+                        Select Case tmpPLCIntVar.IntVarType
+
+                            Case eIntVarType.Int_Constant
+                                mainBit = True
+                                tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFC, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)
+                                ' An INT variable must be a PLCIntConstVar, otherwise
+                                ' InvalidCastException. Its value is written as hex, so 26 becomes
+                                ' "1A".
+                                tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}", tmpGroupVarStr, Hex(CType(tmpPLCIntVar, PLCIntConstVar).Value), vbTab, vbTab, ";")
+                                sw.WriteLine(tmpGroupVarStr)
+
+                            Case eIntVarType.Int_Bit
+                                tmpByte(0) = CType(iOutByte, Byte)
+                                newByteHex = ExportManager.ByteToHex1(tmpByte)
+                                tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFI, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)
+                                tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}{5}{6}", tmpGroupVarStr, newByteHex, ".", CType(0, String), vbTab, vbTab, ";")
+                                sw.WriteLine(tmpGroupVarStr)
+
+                            Case eIntVarType.Int_Bitfield
+                                tmpByte(0) = CType(iOutByte, Byte)
+                                newByteHex = ExportManager.ByteToHex1(tmpByte)
+                                tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFC, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)
+                                tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}", tmpGroupVarStr, newByteHex, vbTab, vbTab, ";")
+                                sw.WriteLine(tmpGroupVarStr)
+
+                                Dim j As Integer = 0
+                                ' A BITFIELD variable must be a PLCIntBitfieldVar. All its bits share
+                                ' the bitfield's byte and are numbered by slot.
+                                For Each groupVar As PLCBit In CType(tmpPLCIntVar, PLCIntBitfieldVar).Bits
+                                    If Not groupVar Is Nothing Then
+                                        tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFI, vbTab, groupVar.Name), START_VAR_CHAR)
+                                        tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}{5}{6}", tmpGroupVarStr, newByteHex, ".", CType(j, String), vbTab, vbTab, ";")
+                                        sw.WriteLine(tmpGroupVarStr)
+                                    End If
+                                    j += 1
+                                Next
+
+
+                            Case eIntVarType.Int_Byte
+                                tmpByte(0) = CType(iOutByte, Byte)
+                                newByteHex = ExportManager.ByteToHex1(tmpByte)
+                                tmpGroupVarStr = NormalizeLineLength(String.Format("{0}{1}{2}", DEFB, vbTab, tmpPLCIntVar.Name), START_VAR_CHAR)
+                                tmpGroupVarStr = String.Format("{0}{1}{2}{3}{4}", tmpGroupVarStr, newByteHex, vbTab, vbTab, ";")
+                                sw.WriteLine(tmpGroupVarStr)
+
+                        End Select
+
+                        If Not mainBit Then iOutByte += 1
+                        mainBit = False
+                    Next
+                End If
 
             Finally
                 sw.Close()
