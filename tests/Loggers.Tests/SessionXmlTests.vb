@@ -107,23 +107,8 @@ Public Class SessionXmlTests
                     Assert.IsType(expected.Value.GetType(), actual.Value)
                 Next
             Next
-        Finally
-            If IO.File.Exists(file) Then IO.File.Delete(file)
-        End Try
-    End Sub
 
-    <Fact>
-    Public Sub ALoadedSessionTakesFurtherTimeFrames()
-        Dim file As String = TempFile()
-        Try
-            Dim saved As Session = LogSession()
-            saved.Serializer = New XmlSerializer(file)
-            saved.Save()
-
-            Dim loaded As New Session()
-            loaded.Serializer = New XmlSerializer(file)
-            loaded.Load()
-
+            ' The loaded session takes further time frames.
             Dim third As New TimeFrame(New Date(2024, 3, 1, 10, 0, 2, 250))
             third.Frames.Add(New Watch("AI1"), SpecialMode.Read, 22.75)
             loaded.Frames.Add(third)
