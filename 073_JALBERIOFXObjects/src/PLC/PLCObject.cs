@@ -159,154 +159,154 @@ namespace JALBERIO.FX.Objects.PLC
             try
             {
 
-            //PLC Inputs:
-            for (int inCounLoop = Inputs.Count - 1; inCounLoop >= 0; inCounLoop--)
-            {
+                //PLC Inputs:
+                for (int inCounLoop = Inputs.Count - 1; inCounLoop >= 0; inCounLoop--)
+                {
                 
-                oPLCInp = (PLCInput)Inputs[inCounLoop];
-                if (oPLCInp.Type != null)
-                {
-                    byteArray[0] = (byte)(MAX_ADDRESS - (byte)nCounterAddress);
-                    result_string = BaseConverter.ByteToHex(byteArray);
-                    nvarBitCounter = 0;
-                    bAddressUsed = true;
-
-                    foreach (IPLCBit oInputBit in oPLCInp.Bits)
+                    oPLCInp = (PLCInput)Inputs[inCounLoop];
+                    if (oPLCInp.Type != null)
                     {
-                        PLCBit oBit = (PLCBit)oInputBit;
-                        if (oBit != null)
+                        byteArray[0] = (byte)(MAX_ADDRESS - (byte)nCounterAddress);
+                        result_string = BaseConverter.ByteToHex(byteArray);
+                        nvarBitCounter = 0;
+                        bAddressUsed = true;
+
+                        foreach (IPLCBit oInputBit in oPLCInp.Bits)
                         {
-                            sbyteString = NormalizeLineLength(DEFL_EXT_VAR + Constants.TAB + oBit.Name.ToUpper(), START_VAR_CHAR);
-                            sbyteString = sbyteString + result_string + "." + nvarBitCounter + Constants.TAB + Constants.TAB + ";";
-                            oFile.WriteLine(sbyteString);
-
-                        }
-                        // The bit index advances even for null bits, so each bit keeps its
-                        // position within the byte.
-                        nvarBitCounter += 1;
-                    }
-                }
-
-                // Once any typed input has been seen, every following input moves the address
-                // down, typed or not.
-                if (bAddressUsed)
-                {
-                    nCounterAddress++;
-                }
-            }
-
-            byteArray[0] = 0;
-
-            //PLC Internal INTS:
-            for (int intCounLoop = 0; intCounLoop <= Outputs.Count - 1; intCounLoop++)
-            {
-                oPLCOut = (PLCOutput)Outputs[intCounLoop];
-
-                // Espacio solo para outputs CDB
-                if (oPLCOut.ConnectionType != ePLCConnectionType.DDB && oPLCOut.Type != null)
-                {
-                    byteArray[0] = (byte)intCounLoop;
-                    result_string = BaseConverter.ByteToHex(byteArray, 1);
-
-                    sbyteString = NormalizeLineLength(DEFM_EXT_VAR + Constants.TAB + oPLCOut.Name, START_VAR_CHAR);
-                    sbyteString = sbyteString + result_string + Constants.TAB + Constants.TAB + ";";
-                    oFile.WriteLine(sbyteString);
-
-                    nvarBitCounter = 0;
-                    if (oPLCOut.Bits != null)
-                    {
-                        foreach (IPLCBit oOutputBit in oPLCOut.Bits)
-                        {
-                            PLCBit oBit1 = (PLCBit)oOutputBit;
-                            if (oBit1 != null)
+                            PLCBit oBit = (PLCBit)oInputBit;
+                            if (oBit != null)
                             {
-                                sbyteString = NormalizeLineLength(DEFL_EXT_VAR + Constants.TAB + oBit1.Name, START_VAR_CHAR);
+                                sbyteString = NormalizeLineLength(DEFL_EXT_VAR + Constants.TAB + oBit.Name.ToUpper(), START_VAR_CHAR);
                                 sbyteString = sbyteString + result_string + "." + nvarBitCounter + Constants.TAB + Constants.TAB + ";";
                                 oFile.WriteLine(sbyteString);
 
                             }
+                            // The bit index advances even for null bits, so each bit keeps its
+                            // position within the byte.
                             nvarBitCounter += 1;
                         }
                     }
-                }
-            }
 
-            //PLC Internal Variables:
-            bIntConst = false;
-            // Internal variables start one past the last CDB output address placed in the byte
-            // buffer, or at 1 when there is no CDB output.
-            nCounterAddress = byteArray[0] + 1;
-
-            if (moPLCIntVars != null)
-            {
-                foreach (PLCIntVar oIntVar in moPLCIntVars)
-                {
-                    switch (oIntVar.IntVarType)
+                    // Once any typed input has been seen, every following input moves the address
+                    // down, typed or not.
+                    if (bAddressUsed)
                     {
-                        // Constants get their value in hexadecimal and take no address.
-                        case eIntVarType.Int_Constant:
-                            bIntConst = true;
-                            sbyteString = NormalizeLineLength(DEFC + Constants.TAB + oIntVar.Name,START_VAR_CHAR);
-                            sbyteString = sbyteString + BaseConverter.DecimalToBase((Int64)(((PLCIntConstVar)oIntVar).Value), 16)
-                                                        + Constants.TAB + Constants.TAB + ";"; 
-                            oFile.WriteLine(sbyteString);
-                            break;
-                        
-                        case eIntVarType.Int_Byte:
-                            byteArray[0] = (byte)nCounterAddress;
-                            result_string = BaseConverter.ByteToHex(byteArray, 1);
-                            
-                            sbyteString = NormalizeLineLength(DEFI + Constants.TAB + oIntVar.Name,START_VAR_CHAR);
-                            sbyteString = sbyteString + result_string + "."+ 0 + Constants.TAB + Constants.TAB + ";";
-                            oFile.WriteLine(sbyteString);                            
-                            break;
+                        nCounterAddress++;
+                    }
+                }
 
-                        case eIntVarType.Int_Bitfield:
-                            byteArray[0] = (byte)nCounterAddress;
-                            result_string = BaseConverter.ByteToHex(byteArray, 1);
+                byteArray[0] = 0;
 
-                            sbyteString = NormalizeLineLength(DEFC + Constants.TAB + oIntVar.Name,START_VAR_CHAR);
-                            sbyteString = sbyteString + result_string + Constants.TAB + Constants.TAB + ";";
-                            oFile.WriteLine(sbyteString);
+                //PLC Internal INTS:
+                for (int intCounLoop = 0; intCounLoop <= Outputs.Count - 1; intCounLoop++)
+                {
+                    oPLCOut = (PLCOutput)Outputs[intCounLoop];
 
-                            nvarBitCounter = 0;
-                            foreach (IPLCBit oInputBit in ((PLCIntBitfieldVar)oIntVar).Bits)
+                    // Espacio solo para outputs CDB
+                    if (oPLCOut.ConnectionType != ePLCConnectionType.DDB && oPLCOut.Type != null)
+                    {
+                        byteArray[0] = (byte)intCounLoop;
+                        result_string = BaseConverter.ByteToHex(byteArray, 1);
+
+                        sbyteString = NormalizeLineLength(DEFM_EXT_VAR + Constants.TAB + oPLCOut.Name, START_VAR_CHAR);
+                        sbyteString = sbyteString + result_string + Constants.TAB + Constants.TAB + ";";
+                        oFile.WriteLine(sbyteString);
+
+                        nvarBitCounter = 0;
+                        if (oPLCOut.Bits != null)
+                        {
+                            foreach (IPLCBit oOutputBit in oPLCOut.Bits)
                             {
-                                PLCBit oBit = (PLCBit)oInputBit;
-                                if (oBit != null)
+                                PLCBit oBit1 = (PLCBit)oOutputBit;
+                                if (oBit1 != null)
                                 {
-                                    sbyteString = NormalizeLineLength(DEFI + Constants.TAB + oBit.Name, START_VAR_CHAR);
+                                    sbyteString = NormalizeLineLength(DEFL_EXT_VAR + Constants.TAB + oBit1.Name, START_VAR_CHAR);
                                     sbyteString = sbyteString + result_string + "." + nvarBitCounter + Constants.TAB + Constants.TAB + ";";
                                     oFile.WriteLine(sbyteString);
 
                                 }
                                 nvarBitCounter += 1;
                             }
-
-
-                            break;
-
-                        case eIntVarType.Int_Bit:
-                            byteArray[0] = (byte)nCounterAddress;
-                            result_string = BaseConverter.ByteToHex(byteArray, 1);
-
-                            sbyteString = NormalizeLineLength(DEFB + Constants.TAB + oIntVar.Name,START_VAR_CHAR);
-                            sbyteString = sbyteString + result_string + Constants.TAB + Constants.TAB + ";";
-                            oFile.WriteLine(sbyteString);
-                            break;
-
+                        }
                     }
-
-                    // Evaluar constantes
-                    if (bIntConst==false)
-                    {
-                        nCounterAddress += 1;    
-                    }
-                    bIntConst = false;
-                    
                 }
 
-            }
+                //PLC Internal Variables:
+                bIntConst = false;
+                // Internal variables start one past the last CDB output address placed in the byte
+                // buffer, or at 1 when there is no CDB output.
+                nCounterAddress = byteArray[0] + 1;
+
+                if (moPLCIntVars != null)
+                {
+                    foreach (PLCIntVar oIntVar in moPLCIntVars)
+                    {
+                        switch (oIntVar.IntVarType)
+                        {
+                            // Constants get their value in hexadecimal and take no address.
+                            case eIntVarType.Int_Constant:
+                                bIntConst = true;
+                                sbyteString = NormalizeLineLength(DEFC + Constants.TAB + oIntVar.Name,START_VAR_CHAR);
+                                sbyteString = sbyteString + BaseConverter.DecimalToBase((Int64)(((PLCIntConstVar)oIntVar).Value), 16)
+                                                            + Constants.TAB + Constants.TAB + ";"; 
+                                oFile.WriteLine(sbyteString);
+                                break;
+                        
+                            case eIntVarType.Int_Byte:
+                                byteArray[0] = (byte)nCounterAddress;
+                                result_string = BaseConverter.ByteToHex(byteArray, 1);
+                            
+                                sbyteString = NormalizeLineLength(DEFI + Constants.TAB + oIntVar.Name,START_VAR_CHAR);
+                                sbyteString = sbyteString + result_string + "."+ 0 + Constants.TAB + Constants.TAB + ";";
+                                oFile.WriteLine(sbyteString);                            
+                                break;
+
+                            case eIntVarType.Int_Bitfield:
+                                byteArray[0] = (byte)nCounterAddress;
+                                result_string = BaseConverter.ByteToHex(byteArray, 1);
+
+                                sbyteString = NormalizeLineLength(DEFC + Constants.TAB + oIntVar.Name,START_VAR_CHAR);
+                                sbyteString = sbyteString + result_string + Constants.TAB + Constants.TAB + ";";
+                                oFile.WriteLine(sbyteString);
+
+                                nvarBitCounter = 0;
+                                foreach (IPLCBit oInputBit in ((PLCIntBitfieldVar)oIntVar).Bits)
+                                {
+                                    PLCBit oBit = (PLCBit)oInputBit;
+                                    if (oBit != null)
+                                    {
+                                        sbyteString = NormalizeLineLength(DEFI + Constants.TAB + oBit.Name, START_VAR_CHAR);
+                                        sbyteString = sbyteString + result_string + "." + nvarBitCounter + Constants.TAB + Constants.TAB + ";";
+                                        oFile.WriteLine(sbyteString);
+
+                                    }
+                                    nvarBitCounter += 1;
+                                }
+
+
+                                break;
+
+                            case eIntVarType.Int_Bit:
+                                byteArray[0] = (byte)nCounterAddress;
+                                result_string = BaseConverter.ByteToHex(byteArray, 1);
+
+                                sbyteString = NormalizeLineLength(DEFB + Constants.TAB + oIntVar.Name,START_VAR_CHAR);
+                                sbyteString = sbyteString + result_string + Constants.TAB + Constants.TAB + ";";
+                                oFile.WriteLine(sbyteString);
+                                break;
+
+                        }
+
+                        // Evaluar constantes
+                        if (bIntConst==false)
+                        {
+                            nCounterAddress += 1;    
+                        }
+                        bIntConst = false;
+                    
+                    }
+
+                }
             }
             finally
             {
