@@ -355,7 +355,9 @@ namespace JALBERIO.FX.Applications.Data.Converters.GatewayConverter
                     string strUserName = oXmlNodeN2Device.SelectSingleNode("UserName").InnerText;
                     string strDeviceName = oXmlNodeN2Device.Name.ToUpper();
 
-                    Check.Assert(strEnable == "1", "Gateway Device disabled");
+                    // A disabled device is skipped like one without N2Objects.
+                    if (strEnable != "1")
+                        continue;
 
                     // Devices are keyed by address only, so the same address seen under another
                     // gateway object returns the existing device.
