@@ -42,7 +42,7 @@ namespace JALBERIO.FX.Applications.Data
 				string strType = oIteratorDisplays.Current.GetAttribute( "Type", "" );
 				eFXDisplayMode eType = (eFXDisplayMode)Enum.Parse( typeof( eFXDisplayMode ), strType );
 
-				if ( eType == eFXDisplayMode.PC )
+				if ( eType == eFXDisplayMode.Remote )
 				{
 					oNetworkStructureBuilder.AddDevice( oParentDeviceHandle,
 						eNetworkDeviceType.RemoteDisplay, null, 1 );
