@@ -158,15 +158,15 @@ namespace JALBERIO.FX.Applications.Data
 		{
 			while ( oIteratorDisplays.MoveNext() )
 			{
-				// Complex Display가 PC 혹은 CS인지 알아낸다.
+				// Complex Display가 Remote 혹은 Local인지 알아낸다.
 
 				string strType = oIteratorDisplays.Current.GetAttribute( "DisplayType", "" );
 				// Enum.Parse is case-sensitive and throws on an empty or unknown DisplayType.
 				eFXDisplayMode eType = (eFXDisplayMode)Enum.Parse( typeof( eFXDisplayMode ), strType );
 
-				if ( eType == eFXDisplayMode.PC )
+				if ( eType == eFXDisplayMode.Remote )
 				{
-					// Only PC displays become network devices; they get no key and a fixed address
+					// Only remote displays become network devices; they get no key and a fixed address
 					// of 1.
 					oNetworkStructureBuilder.AddDevice( oParentDeviceHandle, eNetworkDeviceType.RemoteDisplay, null, 1 );
 				}
