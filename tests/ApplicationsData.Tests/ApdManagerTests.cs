@@ -159,6 +159,17 @@ namespace ApplicationsData.Tests
             }
         }
 
+        [Fact]
+        public void ARemoteDisplayOfAFormat5FileIsADeviceOfTheNetwork()
+        {
+            string apd = File.ReadAllText(Path.Combine(Path.GetDirectoryName(Sample.File), "DisplaySample.apd")).Replace("DisplayType=\"0\" Type=\"0\"", "DisplayType=\"1\" Type=\"1\"");
+            Assert.Contains("Type=\"1\"", apd);
+
+            IApplication app = new ApdManager().LoadApplication(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(apd)), new ParseContext(true), null);
+
+            Assert.Equal(new[] { "FXDevice", "RemoteDisplay" }, app.NetworkStructure.AllNetworkDevices.Select(d => d.DeviceType.ToString()));
+        }
+
         private static string Regions(IApplication app)
         {
             IN2Profile n2 = (IN2Profile)app.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2Open);
