@@ -16,11 +16,11 @@ Public Class StateRows
     End Sub
 
     ''' <summary>
-    ''' Each stored item is cast to EventRow on read.
+    ''' Each stored item is cast back to StateRow on read.
     ''' </summary>
-    Friend Default ReadOnly Property item(ByVal index As Integer) As EventRow
+    Friend Default ReadOnly Property item(ByVal index As Integer) As StateRow
         Get
-            Return CType(InnerList(index), EventRow)
+            Return CType(InnerList(index), StateRow)
         End Get
     End Property
 
