@@ -56,10 +56,11 @@ Public Class ImageComboBox
         Set(ByVal value As Object)
             ' Matches by reference against either the wrapped item or the state. Every list entry
             ' must be an ImageComboBoxItem. If several match, the last one wins; if none match,
-            ' the selection is unchanged.
+            ' the selection is unchanged. Nothing clears the selection, as on a plain ComboBox.
+            If value Is Nothing Then MyBase.SelectedItem = Nothing
             For Each item As Object In Items
                 Dim i As ImageComboBoxItem = CType(item, ImageComboBoxItem)
-                If i.BaseItem Is value Or i.State Is value Then
+                If value IsNot Nothing AndAlso (i.BaseItem Is value Or i.State Is value) Then
                     MyBase.SelectedItem = item
                 End If
             Next
