@@ -65,8 +65,9 @@ Public Class HWProfileNode
         For Each oExtMod In CType(oItem, XTXPObject).ExpModules
           addressNode = oExtMod.Name
 
-          ' Only these names create a module node. XP104C and XP105C reuse the icons of XP104
-          ' and XP105, and XP106 and XP107 share one icon.
+          ' These names pick the module's icon; any other name gets the tree's default icon.
+          ' XP104C and XP105C reuse the icons of XP104 and XP105, and XP106 and XP107 share one
+          ' icon.
           If addressNode = "XP102" Then
             oExtModNode = New TreeNode(oExtMod.Name, 41, 41)
           ElseIf addressNode = "XP103" Then
@@ -83,6 +84,8 @@ Public Class HWProfileNode
             oExtModNode = New TreeNode(oExtMod.Name, 45, 45)
           ElseIf addressNode = "XP107" Then
             oExtModNode = New TreeNode(oExtMod.Name, 45, 45)
+          Else
+            oExtModNode = New TreeNode(oExtMod.Name)
           End If
 
           ' New group nodes for each module, so modules never share a subtree.
