@@ -43,12 +43,17 @@ Public Class FrmSettings
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
 
+        ' Time frames that are no number leave every setting as it was and the dialog open.
+        If Not IsNumeric(txtTimeFrame.Text) Then
+            MessageBox.Show("The time frames must be a number!", "No time frames")
+            Return
+        End If
         ' Values are stored before the folder check, so they stay changed even while the dialog
         ' stays open.
         moSettings.SaveEnabled = chkAutoSave.Checked
         moSettings.DirPath = txtDirectory.Text
         moSettings.FileName = txtFileName.Text
-        ' Text is converted to the integer field; non-numeric text throws.
+        ' Text is converted to the integer field.
         moSettings.TimeFrames = txtTimeFrame.Text
         If chkAutoSave.Checked Then
             If Directory.Exists(txtDirectory.Text) Then
