@@ -373,6 +373,42 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
+    Public Sub LogSavingRefusesTimeFramesThatAreNoNumberAndKeepsTheSettingsAsTheyWere()
+        Dim frm As FrmMain = Open(Nothing)
+        Dim failure As Exception = Nothing, warning As String = Nothing, shown As String() = Nothing
+        ' Saving on, a folder and a file name given, the time frames box left empty: OK, the warning's OK, then Cancel.
+        Answer(Of FrmSettings)(Sub(dialog)
+                                   CType(dialog.Controls.Find("chkAutoSave", True)(0), CheckBox).Checked = True
+                                   dialog.Controls.Find("txtDirectory", True)(0).Text = Path.GetTempPath()
+                                   dialog.Controls.Find("txtFileName", True)(0).Text = "Other.dat"
+                                   dialog.Controls.Find("txtTimeFrame", True)(0).Text = ""
+                                   Answer(Of Form)(Sub(box)
+                                                       warning = box.Text
+                                                       box.Controls.OfType(Of Button)().First().PerformClick()
+                                                   End Sub, Function(box) box.Text = "No time frames")
+                                   Try
+                                       CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                                   Catch ex As Exception
+                                       failure = ex
+                                   End Try
+                                   CType(dialog.Controls.Find("btnCancel", True)(0), Button).PerformClick()
+                               End Sub)
+        Item(frm, "brMainMenu", "bConfiguration").SubItems("bSettings").RaiseClick()
+        ' Opened again, the dialog shows the settings the window started with.
+        Answer(Of FrmSettings)(Sub(dialog)
+                                   shown = {CType(dialog.Controls.Find("chkAutoSave", True)(0), CheckBox).Checked.ToString(),
+                                            dialog.Controls.Find("txtFileName", True)(0).Text, dialog.Controls.Find("txtTimeFrame", True)(0).Text}
+                                   CType(dialog.Controls.Find("btnCancel", True)(0), Button).PerformClick()
+                               End Sub)
+        Item(frm, "brMainMenu", "bConfiguration").SubItems("bSettings").RaiseClick()
+        frm.Close()
+
+        Assert.Null(failure)
+        Assert.Equal("No time frames", warning)
+        Assert.Equal(New String() {"False", "Log.dat", "-1"}, shown)
+    End Sub
+
+    <Fact>
     Public Sub AValueSetOnAProfileInputIsShownByItsWatchInSIAndUSAndReachesTheController()
         Dim frm As FrmMain = Open(Nothing)
         Dim setpoint As JALBERIO.FX.Profiles.DeviceNV = SetInput(frm, "Setpoint", "21")
