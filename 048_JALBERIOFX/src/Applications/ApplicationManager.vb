@@ -164,7 +164,7 @@ Namespace JALBERIO.FX.Applications
                 ' Only application points are built here, with no N2 or LON protocol profile.
                 Dim prof As NetworkProfile = pLoadNetworkProfile(appDoc, True)
                 Dim oToken As New SkinStudioTokens(prof)
-                Dim expApp As Application = New ExpressApplication(root.SelectSingleNode(XML_ELEM_NAME).Value, bNewVersion, oToken.ApplicationToken)
+                Dim expApp As Application = New ExpressApplication(AppName, bNewVersion, oToken.ApplicationToken)
 
                 Dim XDocBuilder As DeviceApplicationBuilder
                 XDocBuilder = New ApdDeviceApplicationBuilder(moTypeBuilder, moObjBuilder, New ApdDeviceBuilder)
@@ -275,7 +275,7 @@ Namespace JALBERIO.FX.Applications
 
                 exportArr = Me._getExport(root)
 
-                Dim CommProbApplication As CommProN2Application = New CommProN2Application(root.SelectSingleNode(XML_ELEM_NAME).Value, exportArr(0), exportArr(1))
+                Dim CommProbApplication As CommProN2Application = New CommProN2Application(AppName, exportArr(0), exportArr(1))
 
                 Dim XDocBuilder As DeviceApplicationBuilder
                 XDocBuilder = New ApdDeviceApplicationBuilder(moTypeBuilder, moObjBuilder, New ApdDeviceBuilder)
@@ -994,7 +994,7 @@ Namespace JALBERIO.FX.Applications
                 Next
             End If
 
-            app = New Application(el.SelectSingleNode(XML_ELEM_NAME).Value)
+            app = New Application(el.SelectSingleNode(XML_ELEM_NAME).FirstChild.Value)
 
 
             For Each devApplication In coll
