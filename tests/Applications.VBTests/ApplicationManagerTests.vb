@@ -77,6 +77,18 @@ Public Class ApplicationManagerTests
     End Sub
 
     ''' <summary>
+    ''' The loaders of a new-version file name the application after its Name element.
+    ''' </summary>
+    <Fact()> _
+    Public Sub TheLoadersNameTheApplicationAfterItsNameElement()
+        Dim sample As String = Path.Combine(DataPath, Path.Combine("Samples", "AHUSample.apd"))
+        Assert.Equal("AHU Sample", CType(Manager().LoadExpressApplication(sample), Application).Name)
+        Assert.Equal("AHU Sample", Manager().LoadApplication(sample, eApplicationSection.NetProfile_DeviceApps_DevProfile).Name)
+        Dim n2 As Byte() = IO.File.ReadAllBytes(Path.Combine(DataPath, Path.Combine("Samples", "AHUSampleN2.apd")))
+        Assert.Equal("AHU Sample N2", CType(Manager().LoadCommProN2Application(n2), Application).Name)
+    End Sub
+
+    ''' <summary>
     ''' LoadApplication builds the objects too: the device items take their links to the objects'
     ''' inputs and outputs (the interfaces of the VB objects) beside those to the network points.
     ''' </summary>
