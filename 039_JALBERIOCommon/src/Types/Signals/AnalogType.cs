@@ -107,8 +107,7 @@ namespace JALBERIO.Common.Types.Signals
         }
 
         /// <summary>
-        /// Reads two bytes as an unsigned 16-bit count and maps it linearly as a percentage of the
-        /// range, e.g. min 0, max 50, raw 40 gives 0 + 50*40/100 = 20.
+        /// Reads two bytes as the signed 16-bit value that Serialize writes.
         /// </summary>
         public override IValue Deserialize(Stream inputStream, eSerializedFormat mode, bool reverse)
         {
@@ -122,8 +121,7 @@ namespace JALBERIO.Common.Types.Signals
 
             if (reverse) Array.Reverse(serializedValue);
 
-            returnVal = BitConverter.ToUInt16(serializedValue, 0);
-            returnVal = _min + ((_max - _min) * returnVal) / 100;
+            returnVal = BitConverter.ToInt16(serializedValue, 0);
 
             return this.CreateValue(returnVal);
         }
