@@ -148,6 +148,7 @@ namespace JALBERIO.Common.Types.UI
 		protected void _init(IType oType, IValue oValue)
 		{
 			UoM.ISystemUoM uom = null;
+			this._measureSystem = oValue != null ? ((INumericValue)oValue).System : UoM.eMeasureSystem.US;
 			if (oType is NumericType)
 			{
 				_numType = (INumericType)oType;
