@@ -306,9 +306,8 @@ namespace JALBERIO.UI.Editors.Items
 			{
 				this._anaType = oType as ISignalType;
 			}
-			// The unit system and format string are read with the _measureSystem held at call
-			// time, before it is taken from the value below. UnitsSystem sets the field first for
-			// this reason.
+			// The unit system and format string are read in the value's system.
+			this._measureSystem = oValue != null ? oValue.System : eMeasureSystem.SI;
 			oSystem = this._numType.UnitsOfMeasures[this._measureSystem];
 
 			this._formatString = "{0:" + this._numType.GetFormatString(this._measureSystem) + "}";
