@@ -161,6 +161,15 @@ namespace CommonTypes.Tests
         }
 
         [Fact]
+        public void AnAnalogSignalValueReadsBackAsItWasWritten()
+        {
+            // NTC 10K, -40 to 120 °C: the two bytes hold the value itself.
+            AnalogType ntc = SignalsManager.GetInstance().GetSignal("AI_NTC10K");
+            byte[] raw = Converter.ValueToRaw(ntc, ntc.CreateValue(-10.0), false);
+            Assert.Equal(-10, ((INumericValue)Converter.RawToValue(ntc, raw, false)).ToNumeric(), 6);
+        }
+
+        [Fact]
         public void EnumValuesComeFromTheirStatesAndUnknownOnesAreInvalid()
         {
             IEnumType occupancy = (IEnumType)Builder().Build("109");
@@ -199,6 +208,18 @@ namespace CommonTypes.Tests
             Assert.IsType<FrmDigital>(FormManager.GetEditor(MeasureSystem.SI, ItemBuilder.Build("pump", tb.BuildDigitalSignal())));
             Assert.IsType<FrmAnalog>(FormManager.GetEditor(MeasureSystem.SI, ItemBuilder.Build("sensor", tb.BuildAnalogSignal("AI_NTC10K"))));
             Assert.Throws<TypesException>(() => FormManager.GetEditor(MeasureSystem.SI, ItemBuilder.Build("fan", tb.Build("95"))));
+        }
+
+        [Fact]
+        public void TheNumericEditorGivenAValueShowsTheUnitAndLimitsOfTheValuesSystem()
+        {
+            IItem temp = ItemBuilder.Build("room", Builder().Build("105"));
+            temp.Value = ((INumericType)temp.Type).CreateValue(20.0);
+            IFormEditor editor = FormManager.GetEditor(MeasureSystem.SI, temp);
+
+            editor.Value = ((INumericType)temp.Type).CreateValue(68.0, eMeasureSystem.US);
+            System.Windows.Forms.Form form = (System.Windows.Forms.Form)editor;
+            Assert.Equal(new[] { "[°F]", "621.78" }, new[] { "lblUnits", "lblMax" }.Select(n => form.Controls.Find(n, true)[0].Text));
         }
     }
 }
