@@ -67,10 +67,7 @@ Public Class BACnetCompilerManager
                                 objectType = UInt16.MaxValue
                                 Dim cItem As IFXBACnetObjectProperty = CType(bacnetProp, IFXBACnetObjectProperty)
                                 If Not cItem.BACnetObject Is Nothing Then
-                                    ' The identifier passes through UInt16, so it must be within
-                                    ' 0..65535 or Convert throws before the value is widened to
-                                    ' UInteger.
-                                    objectInstance = Convert.ToUInt16(cItem.BACnetObject.Identifier)
+                                    objectInstance = Convert.ToUInt32(cItem.BACnetObject.Identifier)
                                     objectType = Convert.ToUInt16(cItem.BACnetObject.Type)
                                 End If
                                 cp = New BACnetCompilerPropObjectID(Convert.ToUInt16(compileQual.CDBOrder), objectType, objectInstance)
@@ -79,9 +76,7 @@ Public Class BACnetCompilerManager
                                 objectType = UInt16.MaxValue
                                 Dim objProp As IFXBACnetObjectProperty = CType(bacnetProp, IFXBACnetObjectProperty)
                                 If Not objProp.BACnetObject Is Nothing Then
-                                    ' Same 16-bit range rule for the instance as in the
-                                    ' ObjectIdentifier case.
-                                    objectInstance = Convert.ToUInt16(objProp.BACnetObject.Identifier)
+                                    objectInstance = Convert.ToUInt32(objProp.BACnetObject.Identifier)
                                     objectType = Convert.ToUInt16(objProp.BACnetObject.Type)
                                 End If
                                 ' The sub-reference is always PRESENT_VALUE, whatever property the
