@@ -152,9 +152,7 @@ namespace JALBERIO.FX.Compilers.Translators
                                 oFXBACnetObjectProperty = (IFXBACnetObjectProperty)oBACnetProperty;
                                 if (oFXBACnetObjectProperty.BACnetObject != null)
                                 {
-                                    // Convert.ToUInt16 throws once an identifier passes 65535,
-                                    // even though the field is 32 bits wide.
-                                    uiIdentifier = Convert.ToUInt16(oFXBACnetObjectProperty.BACnetObject.Identifier);
+                                    uiIdentifier = Convert.ToUInt32(oFXBACnetObjectProperty.BACnetObject.Identifier);
                                     sType = Convert.ToUInt16(oFXBACnetObjectProperty.BACnetObject.Type);
                                 }
                                 oBACnetCompilingProp = new BACnetCompilerPropObjectID(Convert.ToUInt16(oCompileQualifiers.CDBOrder),
@@ -166,7 +164,7 @@ namespace JALBERIO.FX.Compilers.Translators
                                 oFXBACnetObjectProperty = (IFXBACnetObjectProperty)oBACnetProperty;
                                 if (oFXBACnetObjectProperty.BACnetObject != null)
                                 {
-                                    uiIdentifier = Convert.ToUInt16(oFXBACnetObjectProperty.BACnetObject.Identifier);
+                                    uiIdentifier = Convert.ToUInt32(oFXBACnetObjectProperty.BACnetObject.Identifier);
                                     sType = Convert.ToUInt16(oFXBACnetObjectProperty.BACnetObject.Type);
                                 }
                                 // The reference always points at the present value property of the
