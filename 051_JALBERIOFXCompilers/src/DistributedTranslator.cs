@@ -583,11 +583,7 @@ namespace JALBERIO.FX.Compilers
                 {
                     m_numAreas++;
                 }
-                // WEB is counted here, but no WEB descriptor is written.
-                if (m_application.Services[eServiceType.Web] != null)
-                {
-                    m_numAreas++;
-                }
+                m_numAreas++; // STRINGS_AREA
             }
 
             if (m_application.DeviceApplications[0].TrendContainer.Trends.Count > 0)
