@@ -308,13 +308,12 @@ namespace JALBERIO.FX.Compilers
                     {
                         if (m_eCDBApplicationFormat == eCDBApplicationFormat.Standalone)
                         {
-                            // In STANDARD format each contact is re-numbered and added for every
-                            // service that exports the address book, so a second such service adds
-                            // the same contact key again.
+                            // In STANDARD format each contact is re-numbered for every service
+                            // that exports the address book; its key keeps the latest number.
                             contact.ExportIndex = index++;
 
                             String sEncoded = BaseConverter.ByteToHex(ReferenceGenerator.BuildDisplayReference(contact.ExportIndex, eDisplayRefType.ServiceParameter));
-                            m_innerDictionary.Add(contact.Key, sEncoded);
+                            m_innerDictionary[contact.Key] = sEncoded;
                         }
 
                         IContactProperty oProperty = contact.GetProperty(oService.Type);
