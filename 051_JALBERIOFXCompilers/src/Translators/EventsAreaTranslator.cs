@@ -306,13 +306,12 @@ namespace JALBERIO.FX.Compilers.Translators {
             Byte[] Treatment = new Byte[6];
             Byte bService;
             Int32 iPos = 0;
-            // Set once and never reset, so after the first matching service every later service in
-            // the loop skips its default-priority fallback.
             bool defined = false;
 
             if (services != null) {
 
                 foreach (IService item in services) {
+                    defined = false;
                     if (item.Type != eServiceType.Unknown) {
 
                         if(LogicEvent.NotificationPriorities != null) {
