@@ -10,8 +10,8 @@ using JALBERIO.Common.Displays.Pages;
 namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
 {
     /// <summary>
-    /// Builds the LED area: one eight-byte record for each LED condition whose source is set and is
-    /// not a page.
+    /// Builds the LED area: one eight-byte record for each LED that has a condition whose source is
+    /// set and is not a page.
     /// </summary>
     internal class LedCompiler : IAreaCompiler
     {
@@ -56,9 +56,10 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                         if(page == null)
                         {
                             // The record depends only on the LED, so an LED with several
-                            // qualifying conditions is written once for each of them.
+                            // qualifying conditions is written once, for the first of them.
                             ledArea.Append(CompileLed(charInfo, led));
                             ledCounter++;
+                            break;
                         }
                     }
                 }
