@@ -55,6 +55,28 @@ namespace Displays.Tests
         }
 
         [Fact]
+        public void AnLedLitByTwoControllerItemsIsWrittenOnceInTheLedArea()
+        {
+            // A second mode item, and LED 1 lit by both mode items as well as by the page.
+            string apd = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.Guid.NewGuid() + ".apd");
+            System.IO.File.WriteAllText(apd, System.IO.File.ReadAllText(Sample.File)
+                .Replace("  </ApplicationProfile>", @"    <ApPoint Key=""PGeneric_Profile\CPS\CP3"" Name=""nciOccMode"" Direction=""In"" Type=""108"" Value=""1"" Permanent=""1"" />
+  </ApplicationProfile>")
+                .Replace(@"<Condition SourceId=""F1/P1"">", @"<Condition SourceId=""PGeneric_Profile\CPS\CP2""><Modes><Mode BlinkingId=""3"" Value=""1"" /></Modes></Condition>
+            <Condition SourceId=""PGeneric_Profile\CPS\CP3""><Modes><Mode BlinkingId=""3"" Value=""1"" /></Modes></Condition>
+            <Condition SourceId=""F1/P1"">"));
+            IDisplayApplication display = LoadDisplay(apd);
+            System.IO.File.Delete(apd);
+            Assert.Equal(3, display.ApplicationLeds.Single(l => l.Led.Id == 1).LedConditions.Count);
+
+            DisplaysCompiler compiler = new DisplaysCompiler(display, new CompileDictionary("<Points/>"), "GUID");
+            compiler.Compile(true);
+
+            // One LED: the area id 14, the count 1 and a single record.
+            Assert.Matches(new Regex(@"Led Area \(8\) = 1401[0-9A-F]{12}\r?\n"), compiler.GetLog(eLogFormat.Txt).ToString());
+        }
+
+        [Fact]
         public void TheDisplayIsSerializedAndBuiltBackEqual()
         {
             IDisplayApplication display = LoadDisplay(Sample.File);
