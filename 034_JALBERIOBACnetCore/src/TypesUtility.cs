@@ -46,10 +46,10 @@ namespace JALBERIO.BACnet.Core
                     obj = Convert.ToInt64(val);
                     break;
                 case "Int32":
-                // Decimal is converted with ToInt32 and returned as an Int32, so a fractional
-                // value throws.
-                case "Decimal":
                     obj = Convert.ToInt32(val);
+                    break;
+                case "Decimal":
+                    obj = Convert.ToDecimal(val);
                     break;
                 case "Int16":
                     obj = Convert.ToInt16(val);
