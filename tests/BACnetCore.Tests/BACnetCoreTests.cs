@@ -82,11 +82,13 @@ namespace BACnetCore.Tests
         [Fact]
         public void GetValueConvertsTextToTheRequestedType()
         {
-            Assert.Equal(new object[] { false, true, 12, (ushort)65535, 2.5, "abc" }, new object[] {
+            Assert.Equal(new object[] { false, true, 12m, (ushort)65535, 2.5, "abc" }, new object[] {
                 TypesUtility.GetValue(typeof(bool), "0"), TypesUtility.GetValue(typeof(bool), "1"),
                 TypesUtility.GetValue(typeof(decimal), "12"), TypesUtility.GetValue(typeof(ushort), "65535"),
                 TypesUtility.GetValue(typeof(double), "2.5"), TypesUtility.GetValue(typeof(DateTime), "abc") });
             Assert.Throws<OverflowException>(() => TypesUtility.GetValue(typeof(byte), "256"));
+            // A decimal keeps its fraction.
+            Assert.Equal(2.5m, TypesUtility.GetValue(typeof(decimal), "2.5"));
         }
 
         [Fact]
