@@ -28,9 +28,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
 
         private void _scanCompletedEvent(object sender, EngineEventArgs e)
         {
-            // Listeners are told only when the scan reports success; every other status raises
-            // nothing.
-            if (e.OperationStatus == OperationStatus.eSuccess)
+            // Listeners are told only when the scan reports it was aborted; every other status
+            // raises nothing.
+            if (e.OperationStatus == OperationStatus.eAbort)
             {
                 if (AbortCompletedEvent != null)
                     AbortCompletedEvent(this, new EventArgs());
