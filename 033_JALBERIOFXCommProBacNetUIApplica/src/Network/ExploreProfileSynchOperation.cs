@@ -27,9 +27,9 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
 
         private void _exploreProfileEvent(object sender, ExploreProfileArgs e)
         {
-            // Only a succeeded report raises AbortCompletedEvent; any other status is ignored, so
+            // Only an aborted report raises AbortCompletedEvent; any other status is ignored, so
             // listeners hear nothing in those cases.
-            if (e.OperationStatus == OperationStatus.eSuccess)
+            if (e.OperationStatus == OperationStatus.eAbort)
             {
                 if (AbortCompletedEvent != null)
                     AbortCompletedEvent(this, new EventArgs());
