@@ -461,6 +461,18 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
       }
 
       /// <summary>
+      /// Removes a list of controllers from the device watch.
+      /// </summary>
+      /// <param name="controllerList"></param>
+      public void RemoveDeviceWatch(List<IController> controllerList)
+      {
+         foreach (IController controller in controllerList)
+         {
+            _UISessionManager.RemoveDevice(controller);
+         }
+      }
+
+      /// <summary>
       /// Launches the edit of the controller name.
       /// </summary>
       /// <param name="controller">The controller to rename.</param>
