@@ -415,6 +415,15 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
                 }
             }
 
+            newItem = new ToolStripMenuItem(strText);
+            newItem.Image = Resources.remove;
+            newItem.Enabled = bCreate;
+            if (newItem.Enabled)
+            {
+                newItem.Click += new EventHandler(_actionRemoveDeviceTemplate);
+            }
+            ctxMenu.Add(newItem);
+
             string group = Utilities.GetTextFromKey(_rsM, eControllerCtxMenuOperation.KEY_DEVICE_WATCH_TEMPLATE.ToString());
             AddGroupToContextMenu(ref ctxMenu, group, Resources.Watch.ToBitmap());
         }
@@ -707,6 +716,11 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.Network
                 BACnetResourcesManager rsM = BACnetResourcesManager.Instance();
                 MessageBox.Show(rsM.GetTextFromKey(eLocalization.KEY_WARNING_CLOSE_P2P_PLUGIN), rsM.GetTextFromKey(eLocalization.KEY_WARNING), MessageBoxButtons.OK, MessageBoxIcon.Warning);
             }
+        }
+
+        private void _actionRemoveDeviceTemplate(Object sender, EventArgs e)
+        {
+            _UINetworkManager.RemoveDeviceWatch(_selectedControllerList);
         }
 
         /// <summary>
