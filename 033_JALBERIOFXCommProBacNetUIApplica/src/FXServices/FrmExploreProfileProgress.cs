@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.Linq;
 using System.Windows.Forms;
 using JALBERIO.FXCommProBacNet.Engine;
 using JALBERIO.FXCommProBacNet.Engine.ObjectModel;
@@ -104,6 +105,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
             _bExploreStarted = false;
             if (_controllerList != null)
             {
+                // Only non-null online controllers get a row, so the explore list is kept to the same set.
+                _controllerList = _controllerList.Where(c => c != null && c.NetworkStatus == NetworkStatus.Online).ToList();
                 _numDevs = _controllerList.Count;
                 // One flag per entry of _controllerList, in list order; the same index picks the
                 // row and the flag for each device.
@@ -134,6 +137,8 @@ namespace JALBERIO.FXCommProBacNet.UI.Application.FXServices
             btOk.Tag = eKeyBtText.KEY_PROGRESS_BT_START.ToString();
             btOk.ForeColor = System.Drawing.Color.Green;
             btOk.Click += new EventHandler(btOk_Click);
+            // With every listed controller offline there is nothing to start, and no completion would end the run.
+            btOk.Enabled = _numDevs > 0;
 
             btStop.Text = _rsM.GetTextFromKey(eLocalization.KEY_CANCEL);
 
