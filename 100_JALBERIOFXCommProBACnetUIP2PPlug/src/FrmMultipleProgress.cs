@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 using JALBERIO.FXCommProBacNet.Engine;
 using JALBERIO.FXCommProBacNet.Engine.Services;
@@ -86,6 +87,8 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
             // With a null list no flags array is made and _numDevs stays 0.
             if (_controllerInfos != null)
             {
+                // Only non-null online controllers get a row, so the request list is kept to the same set.
+                _controllerInfos = _controllerInfos.Where(c => c != null && c.NetworkStatus == NetworkStatus.Online).ToList();
                 _numDevs = _controllerInfos.Count;
                 _exploreOkFlags = new bool[_numDevs];
                 _deviceIdxInExploring = 0;
@@ -112,6 +115,8 @@ namespace JALBERIO.FXCommProBACnet.UI.P2PPlugin
             btOk.ForeColor = Color.Green;
             // btOk gets its Click handler only here; the designer wires only btStop.
             btOk.Click += new EventHandler(btOk_Click);
+            // With every listed controller offline there is nothing to start, and no completion would end the run.
+            btOk.Enabled = _numDevs > 0;
 
             btStop.Text = _rsM.GetTextFromKey(eLocalization.KEY_BTN_CANCEL);
 
