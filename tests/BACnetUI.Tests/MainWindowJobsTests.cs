@@ -345,6 +345,9 @@ namespace BACnetUI.Tests
                 string[] exported = File.ReadAllLines(export);
                 Assert.StartsWith("\"Device_name\"\t\"Device_address\"\t\"TempSetpoint_In_", exported[0]);
                 Assert.Equal("\"FX15 (1)\"\t\"1\"\t\"" + BacDocNetwork.Current.FindDevice(1001).FindObjectByName("TempSetpoint").Properties[85] + "\"", exported[1]);
+                // Remove device template takes the controller off the device watch again.
+                probe.ClickControllerMenu(1001, "Remove device template");
+                Assert.Equal(0, probe.DeviceWatch().Count(c => c.StartsWith("row:")));
                 File.Delete(template);
                 File.Delete(export);
                 Assert.True(probe.Exit());
