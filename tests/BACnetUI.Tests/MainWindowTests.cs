@@ -137,6 +137,32 @@ namespace BACnetUI.Tests
             return item;
         }
 
+        /// <summary>
+        /// Network > Scan, and Abort in the wait window as soon as it shows. False when the window is
+        /// still open 30 s after Abort (it is then closed).
+        /// </summary>
+        public bool ScanAndAbort()
+        {
+            bool closed = true;
+            System.Diagnostics.Stopwatch aborted = null;
+            _answer(delegate(Form dialog)
+            {
+                if (dialog.GetType().Name == "ScanForm" && dialog.DialogResult == DialogResult.None)
+                    _click(dialog, "bScan");
+                else if (dialog.GetType().Name == "frmScanning" && aborted == null)
+                {
+                    aborted = System.Diagnostics.Stopwatch.StartNew();
+                    _click(dialog, "_btnAbort");
+                }
+                else if (aborted != null && aborted.Elapsed.TotalSeconds > 30)
+                {
+                    closed = false;
+                    dialog.Dispose();
+                }
+            }, "_mnuBarKEY_SCAN");
+            return closed;
+        }
+
         /// <summary>Controller menu > Explore profile; gives the object names of the profile tree.</summary>
         public string[] ExploreProfile(int deviceId)
         {
@@ -487,6 +513,8 @@ namespace BACnetUI.Tests
 
                 Assert.Contains("dialog:ScanForm", found);
                 Assert.Equal(4, found.Count(f => !f.StartsWith("dialog:")));
+                // Network > Scan, aborted at once: the wait window closes.
+                Assert.True(probe.ScanAndAbort());
                 // Network > Remove all empties the view and the engine's list.
                 Assert.Equal(new[] { 0, 0 }, probe.RemoveAll());
                 Assert.True(probe.Exit());
