@@ -17,18 +17,18 @@ namespace Compilers.Tests
     public class NetworkTableTests
     {
         /// <summary>
-        /// The sample application with the given network profiles, loaded as an .apd and compiled for a
-        /// standalone device (as the Express size check does): its main area.
+        /// The sample application with the given element (network profiles, services area) after its application
+        /// profile, loaded as an .apd and compiled for a standalone device (as the Express size check does): its main area.
         /// </summary>
-        private static IDBArea Compile(string networkProfiles)
+        internal static IDBArea Compile(string element)
         {
             string data = Path.Combine(Path.GetDirectoryName(typeof(NetworkTableTests).Assembly.Location), "Data");
             DBConnections.CreateInstance(data);
             XmlDocument apd = new XmlDocument();
             apd.Load(Path.Combine(data, "Samples", "AHUSample.apd"));
-            XmlDocumentFragment profiles = apd.CreateDocumentFragment();
-            profiles.InnerXml = "<NetworkProfiles>" + networkProfiles + "</NetworkProfiles>";
-            apd.DocumentElement.InsertAfter(profiles, apd.SelectSingleNode("Configuration/ApplicationProfile"));
+            XmlDocumentFragment fragment = apd.CreateDocumentFragment();
+            fragment.InnerXml = element;
+            apd.DocumentElement.InsertAfter(fragment, apd.SelectSingleNode("Configuration/ApplicationProfile"));
             IApplication app = new ApdManager().LoadApplication(new MemoryStream(Encoding.UTF8.GetBytes(apd.OuterXml)), new ParseContext(true), null);
 
             IApplicationCompiler compiler = FactoryRepository.GetFactory<ICompilerFactory>().CreateCompiler(eCDBApplicationFormat.Standalone, app);
@@ -42,10 +42,10 @@ namespace Compilers.Tests
         [Fact]
         public void AnApplicationWithAnN2ProfileCompilesItsPointsIntoTheStandardN2Table()
         {
-            string table = ((DBTable)Compile("<N2Profile><Region ID=\"1\">" +
+            string table = ((DBTable)Compile("<NetworkProfiles><N2Profile><Region ID=\"1\">" +
                 "<Point Number=\"0\" SName=\"OSPPLYTM\" LName=\"nvoSupplyTemp\" PointKey=\"PGeneric_Profile\\NVS\\NV2\" />" +
                 "<Point Number=\"2\" SName=\"OVLVePos\" LName=\"nvoValvePos\" PointKey=\"PGeneric_Profile\\NVS\\NV3\" />" +
-                "</Region></N2Profile>").GetTable(eDBTable.N2)).GetHexValue();
+                "</Region></N2Profile></NetworkProfiles>").GetTable(eDBTable.N2)).GetHexValue();
 
             // AI holds object numbers 0 and 2: three slots, the empty one compiled as zeros.
             Assert.Equal("000003", table.Substring(0, 6));
@@ -59,9 +59,9 @@ namespace Compilers.Tests
         [Fact]
         public void AnApplicationWithALonProfileCompilesItsLonTableAndProgramID()
         {
-            IDBArea main = Compile("<LONProfile><Header ProgramID=\"9000110600040415\" Location=\"\" PlugInMappingMode=\"FastMap\" NodeSelfDocString=\"\" UserCPFile=\"\" />" +
+            IDBArea main = Compile("<NetworkProfiles><LONProfile><Header ProgramID=\"9000110600040415\" Location=\"\" PlugInMappingMode=\"FastMap\" NodeSelfDocString=\"\" UserCPFile=\"\" />" +
                 "<FuncBlocks /><Items><Item Name=\"nvoSupplyTemp\" Index=\"0\" IsSystem=\"0\" StorageClass=\"NV\" SNVT=\"105\" SelfDoc=\"\" Direction=\"Output\" RawValue=\"\" FuncBlockKey=\"\" PointKey=\"PGeneric_Profile\\NVS\\NV2\" />" +
-                "</Items></LONProfile>");
+                "</Items></LONProfile></NetworkProfiles>");
 
             Assert.NotEqual(0, ((DBTable)main.GetTable(eDBTable.LON)).Size);
             Assert.EndsWith("9000110600040415", ((DBTable)main.GetTable(eDBTable.Header)).GetHexValue());
