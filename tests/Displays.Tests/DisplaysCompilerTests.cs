@@ -159,5 +159,49 @@ namespace Displays.Tests
 
             Assert.Equal(new[] { PointTypeEnum.Text, PointTypeEnum.Enum }, display.Folders[0].Pages[0].Points.Select(p => p.Type.Id).ToArray());
         }
+
+        [Fact]
+        public void TheTrendMenusAreaGivesItsSizeInBytes()
+        {
+            // A display model that has the trends and trend logs folders and the trend logs menu
+            // page, beside the one of the sample.
+            string models = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.IO.Path.GetDirectoryName(Sample.File)), "Displays");
+            string model = System.IO.Path.Combine(models, "MUITrends");
+            System.IO.Directory.CreateDirectory(model);
+            foreach (string file in System.IO.Directory.GetFiles(System.IO.Path.Combine(models, "MUI")))
+            {
+                System.IO.File.Copy(file, System.IO.Path.Combine(model, System.IO.Path.GetFileName(file).Replace("MUI_", "MUITrends_")), true);
+            }
+            System.IO.File.WriteAllText(System.IO.Path.Combine(model, "MUITrends_1.0.xml"), System.IO.File.ReadAllText(System.IO.Path.Combine(model, "MUITrends_1.0.xml"))
+                .Replace("</FolderTypes>", @"<FolderType Type=""TRENDS_FOLDER"" MaxPages=""1"" /><FolderType Type=""TREND_LOGS_FOLDER"" MaxPages=""1"" /></FolderTypes>")
+                .Replace("</PageTypes>", @"<PageType Type=""TREND_LOGS_MENU"" FWCode=""7"" DefaultEntryStateID=""1"" /></PageTypes>"));
+            string log;
+            try
+            {
+                string apd = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.Guid.NewGuid() + ".apd");
+                System.IO.File.WriteAllText(apd, System.IO.File.ReadAllText(Sample.File)
+                    .Replace(@"Name=""MUI""", @"Name=""MUITrends""")
+                    .Replace("      </Folders>", @"        <Folder Id=""F2"" Name=""Trends"" TypeId=""25"" MenuNameId=""1"" IsVisibleInMenu=""False"" PwdLevelId=""0"" OrderInMenu=""2"" />
+        <Folder Id=""F3"" Name=""Logs"" TypeId=""26"" MenuNameId=""1"" IsVisibleInMenu=""False"" PwdLevelId=""0"" OrderInMenu=""3"">
+          <Pages><Page Id=""P1"" Name=""Logs"" MenuNameId=""0"" TypeId=""18"" EntryStateId=""1"" TimeOutId=""0"" /></Pages>
+        </Folder>
+      </Folders>"));
+                IDisplayApplication display = LoadDisplay(apd);
+                System.IO.File.Delete(apd);
+                DisplaysCompiler compiler = new DisplaysCompiler(display, new CompileDictionary("<Points/>"), "GUID");
+                compiler.Compile(true);
+                log = compiler.GetLog(eLogFormat.Txt).ToString();
+            }
+            finally
+            {
+                System.IO.Directory.Delete(model, true);
+            }
+
+            // The area id 43, a zero byte, the size, then a zero byte and one menu; the size counts
+            // the bytes of the whole area, as its log does.
+            Match area = Regex.Match(log, @"Trends Area \((\d+)\) = 2B00([0-9A-F]{4})0001[0-9A-F]{6}\r?\n");
+            Assert.True(area.Success, log);
+            Assert.Equal(int.Parse(area.Groups[1].Value), System.Convert.ToInt32(area.Groups[2].Value, 16));
+        }
     }
 }

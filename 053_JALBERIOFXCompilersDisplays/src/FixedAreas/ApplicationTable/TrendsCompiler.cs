@@ -94,10 +94,9 @@ namespace JALBERIO.FX.Compilers.Displays.FixedAreas.ApplicationTable
                 // wide.
                 retval.Append(info.ToHex(43, 2));
                 retval.Append(info.ToHex(0, 2));
-                // The size is counted in hex characters, not bytes: it is items plus the 4
-                // characters of the two preceding bytes. For example, 2 menus give 4 + 2 × 6 = 16
-                // item characters, so size = 20.
-                int size = items.Length + 4; // Les 2 items précédant + le size.
+                // The size is counted in bytes: the items plus the 4 header bytes. For example,
+                // 2 menus give 2 + 2 × 3 = 8 item bytes, so size = 12.
+                int size = (items.Length >> 1) + 4; // Les 2 items précédant + le size.
                 retval.Append(info.ToHex(size, 4));
                 retval.Append(items.ToString());
 
