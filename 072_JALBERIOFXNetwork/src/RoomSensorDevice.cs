@@ -53,7 +53,7 @@ namespace JALBERIO.FX.Network
 
         public override eNetworkDeviceType DeviceType
         {
-            get { return eNetworkDeviceType.VlcLogic; }
+            get { return eNetworkDeviceType.RoomSensor; }
         }
 
         public override string Name

@@ -170,6 +170,18 @@ namespace ApplicationsData.Tests
             Assert.Equal(new[] { "FXDevice", "RemoteDisplay" }, app.NetworkStructure.AllNetworkDevices.Select(d => d.DeviceType.ToString()));
         }
 
+        [Fact]
+        public void ARoomSensorOfAFormat5FileIsARoomSensorOfTheNetwork()
+        {
+            string apd = File.ReadAllText(Path.Combine(Path.GetDirectoryName(Sample.File), "DisplaySample.apd")).Replace("          </O_PID_ID>",
+                "          </O_PID_ID>\n          <O_NRMSENS_ID><UserName>RoomSensor</UserName><X_Position>450</X_Position><Y_Position>60</Y_Position><Attributes><PhisicalAddress>200</PhisicalAddress></Attributes></O_NRMSENS_ID>");
+            Assert.Contains("O_NRMSENS_ID", apd);
+
+            IApplication app = new ApdManager().LoadApplication(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(apd)), new ParseContext(true), null);
+
+            Assert.Equal(new[] { "FXDevice", "RoomSensor" }, app.NetworkStructure.AllNetworkDevices.Select(d => d.DeviceType.ToString()));
+        }
+
         private static string Regions(IApplication app)
         {
             IN2Profile n2 = (IN2Profile)app.NetworkProfile.GetProtocolProfile(eProtocolProfiles.N2Open);
