@@ -572,8 +572,8 @@ namespace JALBERIO.FX.Displays
 					}
 
 					appLed.LedConditions.Add(ledCond);
-					appLed.LedConditions.UnFreezeEvents();
 				}
+				appLed.LedConditions.UnFreezeEvents();
 			}
 
 			dispAppl.ApplicationLeds.UnFreezeEvents();
