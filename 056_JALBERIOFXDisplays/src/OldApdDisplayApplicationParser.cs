@@ -873,8 +873,6 @@ namespace JALBERIO.FX.Displays
 
 		private void _parsePoints(DisplayApplication dispApp, Page page, XmlElement pageEl)
 		{
-            page.Points.FreezeEvents();
-
             PointsInfo pInfo = (PointsInfo)dispApp.Display.PointsInfo;
 			XmlNode iPsNode = pageEl.SelectSingleNode("InfoPoints");
 
@@ -882,6 +880,8 @@ namespace JALBERIO.FX.Displays
             {
                 return;
             }
+
+            page.Points.FreezeEvents();
 
             IPointsBuilder pBuilder = dispApp.BuildersPool.GetBuilder<IPointsBuilder>();
             int maxPtLength = dispApp.Display.PointsInfo.MaxPointLength;
