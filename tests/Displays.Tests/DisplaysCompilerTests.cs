@@ -113,6 +113,32 @@ namespace Displays.Tests
         }
 
         [Fact]
+        public void ControlPointsAddedTogetherOnADisplayWithAStartingRowTakeARowEach()
+        {
+            IDisplayApplication display = LoadDisplay(Sample.File);
+            IPointsInfo info = display.Display.PointsInfo;
+            // A display model whose points start on row 1.
+            System.Reflection.FieldInfo startingRow = info.GetType().GetField("_startingRow", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic);
+            startingRow.SetValue(info, 1);
+            try
+            {
+                IPage page = display.Folders[0].Pages[0];
+                foreach (IPoint point in page.Points.ToArray())
+                    page.Points.Remove(point);
+                // As the page designer adds the setpoint and the mode chosen together, from row 1.
+                PointCreationErrors errors;
+                System.Collections.Generic.IList<IApplicationItem> errorItems;
+                System.Collections.Generic.IList<IPoint> points = display.BuildersPool.GetBuilder<IPointsBuilder>().CreatePoints(new Location(0, 1), false,
+                    display.ControlApplication.PermanentItems.ToList(), page, out errors, out errorItems);
+                Assert.Equal(new[] { 1, 2 }, points.Select(p => p.PointLabel.CurrentLocation.Y).ToArray());
+            }
+            finally
+            {
+                startingRow.SetValue(info, 0);
+            }
+        }
+
+        [Fact]
         public void AFolderKeepsAMenuNameThatDiffersFromItsName()
         {
             IDisplayApplication display = LoadDisplayWith(@"<UserText Id=""1"" Text=""AHU"" />", @"<UserText Id=""1"" Text=""Air unit"" />");

@@ -173,15 +173,15 @@ namespace JALBERIO.FX.Displays.Points
             Int32 col = pointLocation.X;
             Int32 row = pointLocation.Y;
 
-            // A positive starting column or row configured for the display overrides the requested
-            // location; zero or less keeps the caller's value. For example, StartingRow 2 with a
-            // requested row of 7 gives row 2.
-            if (pointsInfo.StartingColumn > 0)
+            // A requested column or row before the starting column or row configured for the
+            // display moves up to it; one at or after it is kept. For example, StartingRow 2 with a
+            // requested row of 0 gives row 2, and with a requested row of 7 keeps row 7.
+            if (pointsInfo.StartingColumn > col)
             {
                 col = pointsInfo.StartingColumn;
             }
 
-            if (pointsInfo.StartingRow > 0)
+            if (pointsInfo.StartingRow > row)
             {
                 row = pointsInfo.StartingRow;
             }
