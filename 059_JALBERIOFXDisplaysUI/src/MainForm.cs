@@ -69,7 +69,7 @@ namespace JALBERIO.FX.Displays.UI
             mMainPresenter.PresenterCollection.Add(mEventsPresenter);
             mMainPresenter.PresenterCollection.Add(mSchedulersPresenter);
             mMainPresenter.PresenterCollection.Add(mTrendsPresenter);
-            mMainPresenter.PresenterCollection.Add(mSchedulersPresenter);
+            mMainPresenter.PresenterCollection.Add(mLanguagesPresenter);
             Text = mMainPresenter.Application.Name;
 
             // This must stay last. Selecting the home page raises PageSelected, which calls

@@ -384,6 +384,44 @@ namespace DisplayEditor.Tests
         }
 
         [Fact]
+        public void ATemplateLoadedWithAnotherLanguageShowsItInTheLanguages()
+        {
+            string folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName;
+            string file = Path.Combine(folder, "AHU.display");
+            string[] shown = null;
+            Edit(new User()
+                .Then("MainForm", main => Click(main, "btnSaveTemplate_Click"))
+                .ThenFile(file)
+                .Then("MainForm", main =>
+                {
+                    // The template as one saved from the display translated into Italian.
+                    XmlDocument template = new XmlDocument();
+                    template.Load(file);
+                    XmlElement english = (XmlElement)template.SelectSingleNode("//Languages/Language[@Id='en']");
+                    XmlElement italian = (XmlElement)english.ParentNode.AppendChild(english.CloneNode(true));
+                    italian.SetAttribute("Id", "it");
+                    italian.SetAttribute("Description", "Italiano");
+                    template.Save(file);
+                    // A click on the page, then Load template.
+                    TreeView tree = (TreeView)Field(Field(main, "folderExplorer"), "tvMain");
+                    tree.SelectedNode = tree.Nodes[0].Nodes[0].Nodes[0];
+                    Click(main, "btnLoadTemplate_Click");
+                })
+                .Then("OpenTemplateDialogForm", dialog =>
+                {
+                    Call(dialog, "pLoadFolder", folder);
+                    TabControl tabs = (TabControl)Field(dialog, "tabTemplates");
+                    tabs.SelectedTab = (TabPage)Field(dialog, "tabUser");
+                    ((ListView)Field(dialog, "lvUser")).Items.Cast<ListViewItem>().Single(i => i.Text == "AHU").Selected = true;
+                    ((Button)Field(dialog, "btnOK")).PerformClick();
+                })
+                .Then("MainForm", main => shown = ((ListView)Field(Field(main, "languagesEditor"), "lvLanguages")).Items.Cast<ListViewItem>().Select(i => i.SubItems[1].Text).ToArray()));
+
+            Assert.Equal(new[] { "English", "Italiano" }, shown);
+            Directory.Delete(folder, true);
+        }
+
+        [Fact]
         public void LanguagesExportedAndImportedAddATranslation()
         {
             string file = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".xml");
