@@ -51,10 +51,7 @@ namespace JALBERIO.FX.Displays.UI
         /// </summary>
         public override void Reload()
         {
-            // Reload leaves the editor as it is when the trend collection is empty, so it can
-            // still show stale contents after a template removes all trends.
-            if ( mApplication.ApplicationTrends.Count > 0 )
-                mEditor.SetContents( mApplication.ApplicationTrends, mApplication.Display );
+            mEditor.SetContents( mApplication.ApplicationTrends, mApplication.Display );
         }
     }
 }
