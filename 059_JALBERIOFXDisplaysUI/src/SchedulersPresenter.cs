@@ -128,9 +128,7 @@ namespace JALBERIO.FX.Displays.UI
         /// </summary>
         public override void Reload()
         {
-            // Contents are reloaded only when the application has at least one scheduler; with
-            // none, the editor keeps its previous contents.
-            if (mApplication.ApplicationSchedulers.Count > 0) _init();
+            _init();
         }
         #endregion
 
