@@ -68,6 +68,7 @@ Public Class EventMngrAttrBase
 
         Dim typeSystem As String = EnumStringConverter.EnumToString(Of eEventType)(eEventType.System_event)
         Dim typeLogic As String = EnumStringConverter.EnumToString(Of eEventType)(eEventType.Logic_event)
+        Dim typeTrend As String = EnumStringConverter.EnumToString(Of eEventType)(eEventType.Trend_system_event)
 
         ' Attributes are read before child elements because innerBuildStates needs eventType to
         ' choose the state list and classes.
@@ -86,12 +87,14 @@ Public Class EventMngrAttrBase
                 Case XML_ATTR_ACK_REQUIRED
                     ackRequired = attr.Value
                 Case XML_ATTR_TYPE
-                    ' Only the System and Logic strings are matched. Any other value leaves
+                    ' Only the System, Logic and Trend strings are matched. Any other value leaves
                     ' eventType at its default.
                     If (attr.Value = typeSystem) Then
                         eventType = eEventType.System_event
                     ElseIf (attr.Value = typeLogic) Then
                         eventType = eEventType.Logic_event
+                    ElseIf (attr.Value = typeTrend) Then
+                        eventType = eEventType.Trend_system_event
                     End If
             End Select
         Next

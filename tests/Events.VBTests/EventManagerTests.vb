@@ -55,6 +55,23 @@ Public Class EventManagerTests
     End Sub
 
     <Fact>
+    Public Sub SavedTrendEventIsReadBackAsTrendEvent()
+        Dim events As New EventsCollection()
+        events.Add(New TrendEvent("Trend Event", "255", Nothing, New ILogicEventState() {New TrendEventState("BUFFER_FULL", "Buffer full", 2, Nothing)}))
+        Dim doc As New XmlDocument()
+        Dim saved As XmlNode = New EventMngrAttrBase().SaveEventsArea(doc, events)
+        Assert.Equal("Trend", saved.FirstChild.Attributes("Type").Value)
+
+        Dim read As EventsCollection = New EventMngrAttrBase().Build(doc.DocumentElement)
+
+        Dim trend As TrendEvent = Assert.IsType(Of TrendEvent)(read(0))
+        Assert.Equal(eEventType.Trend_system_event, trend.Type)
+        Dim state As TrendEventState = Assert.IsType(Of TrendEventState)(trend.States(0))
+        Assert.Equal("Buffer full", state.DisplayName)
+        Assert.Equal(2, state.Value)
+    End Sub
+
+    <Fact>
     Public Sub ElementLayoutBuildsSystemAndLogicEvents()
         Dim doc As New XmlDocument()
         doc.LoadXml(
