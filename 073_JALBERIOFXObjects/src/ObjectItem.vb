@@ -643,7 +643,7 @@ Namespace JALBERIO.FX.Objects
             ' rather than its argument.
             Me.Type = oType
 
-            pCreateFields(oType, Me.mbVisible, Me.moFWInfo, Me.mbInternal, Me.mbDisplayOverridable, Me.mbTypeDependent)
+            pCreateFields(oType, Me.IsVisible, Me.FWInfo, Me.mbInternal, Me.mbDisplayOverridable, Me.mbTypeDependent)
         End Sub
 
         ''' <summary>

@@ -110,6 +110,26 @@ Public Class ApplicationManagerTests
     End Sub
 
     ''' <summary>
+    ''' An object output retyped to a struct gets one field per struct member, each with the
+    ''' output's visibility and firmware info.
+    ''' </summary>
+    <Fact()> _
+    Public Sub AnOutputRetypedToAStructGivesFieldsWithItsVisibilityAndFWInfo()
+        Dim app As Application = Manager().LoadApplication(Path.Combine(DataPath, Path.Combine("Samples", "AHUSample.apd")))
+        Dim valvePos As DeviceNV = CType(CType(app.DeviceApplications(0).Profile, DeviceProfile).NVs(2), DeviceNV)
+        Dim pidOutput As JALBERIO.FX.Objects.Output = CType(CType(valvePos, JALBERIO.FX.ITarget).Source, JALBERIO.FX.Objects.Output)
+        Assert.True(pidOutput.IsVisible)
+
+        pidOutput.UpdateType(JALBERIO.FX.Types.TypeBuilderEx.GetInstance(DBConnections.GetInstance().SNVTFile).Build("95"))
+
+        Assert.Equal(2, pidOutput.Fields.Count)
+        Dim field As JALBERIO.FX.Objects.Output = CType(pidOutput.Fields(1), JALBERIO.FX.Objects.Output)
+        Assert.Equal("state", field.Name)
+        Assert.True(field.IsVisible)
+        Assert.Same(pidOutput.FWInfo, field.FWInfo)
+    End Sub
+
+    ''' <summary>
     ''' A connection whose target is of a kind the connections do not link (here a CP) links nothing;
     ''' the entries before it keep their links.
     ''' </summary>
