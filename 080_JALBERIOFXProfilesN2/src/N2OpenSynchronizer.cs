@@ -17,9 +17,9 @@ namespace JALBERIO.FX.Profiles.N2
         {
             IKeyRetriever retriever = new KeyRetriever();
             retriever.LoadNetworkProfile(oApp.NetworkProfile);
-            // The cast yields null for a profile that does not implement IN2FXProfile. The loops
-            // below would then throw NullReferenceException.
-            IN2FXProfile profile = protocol as IN2FXProfile;
+            // A plain N2 profile has regions only; the custom points are those of an N2FX profile.
+            IN2Profile profile = protocol as IN2Profile;
+            IN2FXProfile fxProfile = protocol as IN2FXProfile;
 
             IList<IN2Point> notSupportedPoints = new List<IN2Point>();
             IList<ICustomPoint> notSupportedCustomPoints = new List<ICustomPoint>();
@@ -34,11 +34,12 @@ namespace JALBERIO.FX.Profiles.N2
                     notSupportedPoints.Add(point);
             }
 
-            foreach (ICustomPoint item in profile.CustomPoints)
-            {
-                if (!item.UpdateItem(retriever, device))
-                    notSupportedCustomPoints.Add(item);
-            }
+            if (fxProfile != null)
+                foreach (ICustomPoint item in fxProfile.CustomPoints)
+                {
+                    if (!item.UpdateItem(retriever, device))
+                        notSupportedCustomPoints.Add(item);
+                }
 
             // remove points that are no longer supported
             foreach (IN2Point point in notSupportedPoints)
@@ -48,7 +49,7 @@ namespace JALBERIO.FX.Profiles.N2
 
             foreach (ICustomPoint item in notSupportedCustomPoints)
             {
-                profile.CustomPoints.Remove(item);
+                fxProfile.CustomPoints.Remove(item);
             }
         }
     }

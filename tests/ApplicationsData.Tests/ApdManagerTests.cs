@@ -8,6 +8,7 @@ using JALBERIO.Common.Items;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common.Network;
 using JALBERIO.Common.Network.N2;
+using JALBERIO.Common.Types;
 using JALBERIO.FX.Applications.Data;
 using Xunit;
 
@@ -114,6 +115,27 @@ namespace ApplicationsData.Tests
             // The file's region IDs are the region numbers: 2 binary inputs, 5 analog data (float).
             Assert.Equal("Region_2 nvoSupplyTemp 0|Region_5 nvoValvePos 1", Regions(app));
             Assert.Equal(Regions(app), Regions(reloaded));
+        }
+
+        /// <summary>
+        /// A plain N2 profile from the N2 factory synchronizes with the application: a point in its item's own
+        /// region takes the application's item, one in a region its item may not use is dropped.
+        /// </summary>
+        [Fact]
+        public void APlainN2ProfileFromTheFactorySynchronizesWithTheApplication()
+        {
+            IApplication app = Load(Sample.File);
+            INetworkProfile other = Load(Sample.File).NetworkProfile;
+            IN2Factory factory = JALBERIO.FX.Common.FactoryRepository.GetFactory<IN2Factory>();
+            IN2Profile n2 = factory.CreateN2Profile();
+            IN2Region adf = n2.GetN2Region(eN2Type.Region_5), bi = n2.GetN2Region(eN2Type.Region_2);
+            adf.AddPoint(factory.CreateN2Point(adf, "nvoValvePos", "OVLVePos", 0, other.RetrieveItem("PGeneric_Profile\\NVS\\NV3")));
+            bi.AddPoint(factory.CreateN2Point(bi, "nvoSupplyTemp", "OSPPLYTM", 0, other.RetrieveItem("PGeneric_Profile\\NVS\\NV2")));
+
+            n2.Synchronize(app);
+
+            Assert.Equal("Region_5 nvoValvePos 0", string.Join("|", n2.Regions.SelectMany(r => r.Points.Select(p => "Region_" + (int)r.Index + " " + p.LongName + " " + p.ObjectNumber))));
+            Assert.Same(app.NetworkProfile.RetrieveItem("PGeneric_Profile\\NVS\\NV3"), n2.AllN2Points.Single().Item);
         }
 
         [Fact]
