@@ -710,9 +710,9 @@ namespace JALBERIO.FX.Profiles.N2
                     + "_" + ((N2Profile)n2Profile).GetPointPosition(pointKey);
 
                 // The result is held to 8 characters by overwriting the tail. For example,
-                // "OTMPSTPN" with suffix "AI_5" becomes "OTMPAI_5". The suffixed name is not
-                // checked again.
-                short2 = short2.Substring(0, 8 - appendName.Length) + appendName;
+                // "OTMPSTPN" with suffix "AI_5" becomes "OTMPAI_5"; a shorter name keeps all of
+                // its letters that fit. The suffixed name is not checked again.
+                short2 = short2.Substring(0, Math.Min(short2.Length, 8 - appendName.Length)) + appendName;
             }
 
             return short2;

@@ -63,6 +63,23 @@ namespace ProfilesLonN2.Tests
         }
 
         /// <summary>
+        /// Two configuration points whose names differ only in their prefix (cpT, nciT) get the same short short name:
+        /// the second keeps it with its region and position appended, and both are mapped.
+        /// </summary>
+        [Fact]
+        public void ShortNamesThatCollideAreMadeUnique()
+        {
+            NetworkProfile net = Sample.NetworkProfile();
+            IType type = net.RetrieveItem("PGeneric_Profile\\CPS\\CP1").Type;
+            net.AddItem(new NetworkCP("cpT", type) { Key = "PGeneric_Profile\\CPS\\CP8" });
+            net.AddItem(new NetworkCP("nciT", type) { Key = "PGeneric_Profile\\CPS\\CP9" });
+
+            IN2FXProfile n2 = new N2FXProfileBuilder("FX15", "V2_0").Build(net);
+
+            Assert.Equal("PT PTADF_5", n2.GetPointFromKey("PGeneric_Profile\\CPS\\CP8").ShortName + " " + n2.GetPointFromKey("PGeneric_Profile\\CPS\\CP9").ShortName);
+        }
+
+        /// <summary>
         /// A .PRN with a Key column after Units, whose point lines with units end at them (no
         /// trailing blanks up to the Key column), is read with its units.
         /// </summary>
