@@ -10,6 +10,10 @@ using JALBERIO.Common.Application;
 using JALBERIO.Common.Macro;
 using JALBERIO.Common.UoM;
 using JALBERIO.FX.Applications.Data;
+using JALBERIO.FXBuilder.Express.Server.HwObjects;
+using JALBERIO.FXBuilder.Plugins.Express.Server;
+using JALBERIO.FXBuilder.Plugins.Express.Server.IOM;
+using JALBERIO.FXBuilder.Plugins.Express.UI.Workflow;
 using Xunit;
 
 namespace Wizard.Tests
@@ -169,6 +173,37 @@ namespace Wizard.Tests
             Assert.True(File.Exists(Path.Combine(templates, "cat_HVAC", "AHU", "AHU.apx")));
             Assert.True(File.Exists(Path.Combine(templates, "cat_HVAC", "AHU", "Skins", "Standard", "Standard.skc")));
             Directory.Delete(templates, true);
+        }
+
+        /// <summary>
+        /// The hardware I/O summary of an FX15 with an XM07, which has no digital inputs: a digital input on the module
+        /// overloads it, and one counted on the controller after it leaves the step invalid.
+        /// </summary>
+        [Fact]
+        public void AModuleOverloadKeepsTheHardwareStepInvalid()
+        {
+            JALBERIO.Common.DBConnections.CreateInstance(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"));
+            JALBERIO.Common.Devices.IDeviceFactory factory = JALBERIO.FX.Common.FactoryRepository.GetFactory<JALBERIO.Common.Devices.IDeviceFactory>();
+            ExpressContext context = ExpressContext.GetInstance();
+            DeviceIOMCouple selected = context.SelectedDeviceIOM;
+            context.SelectedDeviceIOM = new DeviceIOMCouple(factory.CreateDevice("FX15", "V2_0"), factory.CreateIOMRepository().SupportedIOMs);
+            DI onModule = new DI(null, eObjectLocalization.IOM, "", null);
+            onModule.ExternalIndex = 0;
+            DI onController = new DI(null, eObjectLocalization.Device, "", null);
+            try
+            {
+                using (HwIOStep step = new HwIOStep())
+                {
+                    typeof(HwIOStep).GetMethod("pInitSummary", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(step, new object[] { context });
+                    MethodInfo count = typeof(HwIOStep).GetMethod("pShowChannelsUsage", BindingFlags.NonPublic | BindingFlags.Instance, null,
+                        new[] { typeof(ExpressContext), typeof(System.Collections.IEnumerable), typeof(int) }, null);
+                    Assert.False((bool)count.Invoke(step, new object[] { context, new[] { onModule, onController }, 2 }));
+                }
+            }
+            finally
+            {
+                context.SelectedDeviceIOM = selected;
+            }
         }
 
         static T Field<T>(object owner, string name)

@@ -317,6 +317,7 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.Workflow
 
 				// All the AI variants share one universal-input counter, and DI and DI_NEG share
 				// one digital-input counter. Any other destination type is not counted.
+				bool isValidBefore = isValidApplication;
 				switch (oHwObj.IOMDestinationChannel)
 				{
 					case eObjectType.AI:
@@ -340,14 +341,13 @@ namespace JALBERIO.FXBuilder.Plugins.Express.UI.Workflow
 						break;
 				}
 
-				// A controller object resets the running result to true after it is counted, so an
-				// overload in column 0 still shows in red but does not make the step invalid on
-				// its own. An earlier module overload in the same pass is also cleared by this
-				// reset.
+				// A controller object puts the running result back to what it was before it was
+				// counted, so an overload in column 0 still shows in red but does not make the step
+				// invalid on its own, while an earlier module overload in the same pass is kept.
 				if (oHwObj.Localization == eObjectLocalization.Device)
 				{
 					//local devices are counted just once
-					isValidApplication = true;
+					isValidApplication = isValidBefore;
 				}
 			}
 
