@@ -1216,7 +1216,6 @@ namespace JALBERIO.FX.UI.LON
                         else
                         {
                             _profile.NVItems.Remove((LONNetworkNV)row.LONNetworkItem);
-                            Utility.CompactLonIndexes(_profile);
                             oGrdNetworkItem.Rows.Remove(row);
 
                             // remove References to the NV from the SELF_DOC_NV_INFO of the cp_ReceiveHeartbeat
@@ -1226,9 +1225,8 @@ namespace JALBERIO.FX.UI.LON
                             {
                                 foreach (LONNetworkNV item in network.LinkedItem)
                                 {
-                                    // The NV has already been removed, but its LONIndex is read
-                                    // before the compaction above, so it is matched on its old
-                                    // index.
+                                    // The NV has already been removed, but the indexes are
+                                    // compacted only below, so no other NV holds its index yet.
                                     if (item.LONIndex == ((LONNetworkItem)row.LONNetworkItem).LONIndex && item.IsPermanent == row.LONNetworkItem.IsPermanent)
                                     {
                                         nv2 = item;
@@ -1253,6 +1251,7 @@ namespace JALBERIO.FX.UI.LON
                                     }
                                 }
                             }
+                            Utility.CompactLonIndexes(_profile);
 
                         Syncronizer oSyncronizer = Syncronizer.CreateInstance(_networkProfile, _profile);
                         oSyncronizer.SyncronizeCPSelfDocs(_measureSystem);
