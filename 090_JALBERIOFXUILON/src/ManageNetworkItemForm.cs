@@ -25,7 +25,8 @@ namespace JALBERIO.FX.UI.LON
             NetworkVariableInput    = 0,
             NetworkVariableOutput   = 1,
             ConfigurationProperty   = 2,
-            ChangeOfValue           = 3
+            ChangeOfValue           = 3,
+            SystemVariable          = 4
         }
 
         private LONNetworkItem  _networkItem;
@@ -218,7 +219,9 @@ namespace JALBERIO.FX.UI.LON
             txtIndex.Minimum    = 0;
             txtIndex.Value      = 0;
             // The cast relies on the combo items being added in the same order as the
-            // eStorageClass values. Any other selection throws StorageClassNotSupported.
+            // eStorageClass values. The class of a system CP that is shown is added after them,
+            // so it reads as SystemVariable, or as ChangeOfValue where the device has no COV
+            // CPs. Any other selection throws StorageClassNotSupported.
             switch ((eStorageClass)cbStorageClass.SelectedIndex)
             {
                 case eStorageClass.NetworkVariableInput:
@@ -231,6 +234,7 @@ namespace JALBERIO.FX.UI.LON
                     break;
                 case eStorageClass.ConfigurationProperty:
                 case eStorageClass.ChangeOfValue:
+                case eStorageClass.SystemVariable:
                     txtIndex.Maximum = _profile.DeviceCapabilities.MaxCPCount - 1;
                     if (txtIndex.Maximum > Utility.GetLonIndexMaxValueCPs(_profile) + 1)
                         txtIndex.Maximum = Utility.GetLonIndexMaxValueCPs(_profile) + 1;
@@ -293,11 +297,11 @@ namespace JALBERIO.FX.UI.LON
             if (_networkItem.IsPermanent)
             {
                 if (_networkItem.Equals(_profile.GetMinSendTimeVariable()))
-                    cbStorageClass.SelectedItem = STORAGE_CLASS_MIN_SEND_TIME;
+                    cbStorageClass.SelectedIndex = cbStorageClass.Items.Add(STORAGE_CLASS_MIN_SEND_TIME);
                 else if (_networkItem.Equals(_profile.GetReceiveHeartBeatVariable()))
-                    cbStorageClass.SelectedItem = STORAGE_CLASS_RECEIVE_HEART_BEAT;
+                    cbStorageClass.SelectedIndex = cbStorageClass.Items.Add(STORAGE_CLASS_RECEIVE_HEART_BEAT);
                 else if (_networkItem.Equals(_profile.GetSendHeartBeatVariable()))
-                    cbStorageClass.SelectedItem = STORAGE_CLASS_SEND_HEART_BEAT;
+                    cbStorageClass.SelectedIndex = cbStorageClass.Items.Add(STORAGE_CLASS_SEND_HEART_BEAT);
                 else if (_networkItem is LONNetworkTuningCP)
                     cbStorageClass.SelectedItem = STORAGE_CLASS_CHANGE_OF_VALUE;
                 else

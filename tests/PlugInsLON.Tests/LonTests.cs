@@ -88,5 +88,100 @@ namespace PlugInsLON.Tests
 
             Assert.Contains("ProgramID=\"8", profile);
         }
+
+        /// <summary>
+        /// Two inputs added one after the other with Add Network Variable; receive heartbeat ticked on the second, then on
+        /// the first; Remove Network Variable on the first: it leaves the receive heartbeat CP and the second one, which
+        /// takes its index, stays linked.
+        /// </summary>
+        [Fact]
+        public void RemovingAnInputUnlinksItFromTheReceiveHeartBeat()
+        {
+            string[] linked = null;
+            string kept = null;
+            Host.WhenShown<SelectMapping>(selection =>
+            {
+                ((RadioButton)Field(selection, "btnFastMap")).Checked = true;
+                Host.WhenShown<LONPlugInForm>(form =>
+                {
+                    DataGridViewPoint grid = form.GetTabPagePoints().GetNetworkItemGrid();
+                    foreach (string name in new[] { "nviFirst", "nviSecond" })
+                    {
+                        Host.WhenShown<ManageNetworkItemForm>(item =>
+                        {
+                            ((TextBox)Field(item, "txtName")).Text = name;
+                            ((Button)Field(item, "btnConfirm")).PerformClick();
+                        });
+                        Host.Call(grid, "OnAddNetworkVariable", grid, EventArgs.Empty);
+                    }
+                    DataGridViewRowFastMap[] inputs = grid.Rows.OfType<DataGridViewRowFastMap>().Where(r => r.LONNetworkItem is LONNetworkNV
+                        && r.LONNetworkItem.OnTheNetwork && !r.LONNetworkItem.IsSystemVariable && r.LONNetworkItem.Direction == JALBERIO.Common.Items.eDirection.Input)
+                        .OrderBy(r => r.LONNetworkItem.LONIndex).Skip(1).ToArray();
+                    LONPlugInFormControllerFastMap controller = (LONPlugInFormControllerFastMap)Field(form, "_controller");
+                    foreach (DataGridViewRowFastMap row in new[] { inputs[1], inputs[0] })
+                        controller.EnableReceiveHeartBeat(row, true);
+                    kept = inputs[1].LONNetworkItem.Name;
+                    grid.CurrentCell = inputs[0].Cells[0];
+                    Timer yes = AnswerMessageBox("Yes");
+                    Host.Call(grid, "OnRemoveNetworkVariable", grid, EventArgs.Empty);
+                    yes.Stop();
+                    linked = controller.Profile.GetReceiveHeartBeatVariable().LinkedItem.Select(nv => nv.Name).ToArray();
+                    ((Button)Field(form, "btnCancel")).PerformClick();
+                });
+                ((Button)Field(selection, "btnConfirm")).PerformClick();
+            });
+            FxBuilderHost.Program.Main(new[] { "lon", Host.SampleApd, "-", Path.Combine(Path.GetTempPath(), "lontests-" + Guid.NewGuid().ToString("N") + ".xml") });
+            Host.ThrowIfFailed();
+
+            Assert.Equal(new[] { kept }, linked);
+        }
+
+        /// <summary>
+        /// Edit Network Variable on the receive heartbeat CP shows it under its own storage class.
+        /// </summary>
+        [Fact]
+        public void EditingTheReceiveHeartBeatShowsItsClass()
+        {
+            object shownClass = null;
+            Host.WhenShown<SelectMapping>(selection =>
+            {
+                ((RadioButton)Field(selection, "btnFastMap")).Checked = true;
+                Host.WhenShown<LONPlugInForm>(form =>
+                {
+                    DataGridViewPoint grid = form.GetTabPagePoints().GetNetworkItemGrid();
+                    LONProfile profile = ((BaseLONPlugInFormController)Field(form, "_controller")).Profile;
+                    grid.CurrentCell = grid.Rows.OfType<DataGridViewRowFastMap>().Single(r => r.LONNetworkItem == profile.GetReceiveHeartBeatVariable()).Cells[0];
+                    Host.WhenShown<ManageNetworkItemForm>(item =>
+                    {
+                        shownClass = ((ComboBox)Field(item, "cbStorageClass")).SelectedItem;
+                        ((Button)Field(item, "btnCancel")).PerformClick();
+                    });
+                    Host.Call(grid, "OnEditNetworkVariable", grid, EventArgs.Empty);
+                    ((Button)Field(form, "btnCancel")).PerformClick();
+                });
+                ((Button)Field(selection, "btnConfirm")).PerformClick();
+            });
+            FxBuilderHost.Program.Main(new[] { "lon", Host.SampleApd, "-", Path.Combine(Path.GetTempPath(), "lontests-" + Guid.NewGuid().ToString("N") + ".xml") });
+            Host.ThrowIfFailed();
+
+            Assert.Equal("Receive Heart beat", shownClass);
+        }
+
+        /// <summary>
+        /// Answers the message boxes with the button of this text until the returned timer is stopped.
+        /// </summary>
+        private static Timer AnswerMessageBox(string button)
+        {
+            Timer timer = new Timer();
+            timer.Interval = 100;
+            timer.Tick += delegate
+            {
+                Form box = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "MessageBoxForm" && f.Visible);
+                if (box != null)
+                    box.Controls.OfType<Button>().First(b => b.Text.Replace("&", "") == button).PerformClick();
+            };
+            timer.Start();
+            return timer;
+        }
     }
 }
