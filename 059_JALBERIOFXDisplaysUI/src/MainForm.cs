@@ -204,7 +204,10 @@ namespace JALBERIO.FX.Displays.UI
             }
 
             // Nothing is hidden here, so the previous editor stays underneath. Its Visible flag is
-            // left as it was.
+            // left as it was. No editor is active yet when the Layout pane is reselected before any
+            // folder or page was shown (a display without a Menu folder has no home page).
+            if (mActiveEditor == null)
+                return;
             mActiveEditor.BringToFront();
             mActiveEditor.Visible = true;
         }

@@ -402,9 +402,7 @@ namespace DisplayEditor.Tests
                     italian.SetAttribute("Id", "it");
                     italian.SetAttribute("Description", "Italiano");
                     template.Save(file);
-                    // A click on the page, then Load template.
-                    TreeView tree = (TreeView)Field(Field(main, "folderExplorer"), "tvMain");
-                    tree.SelectedNode = tree.Nodes[0].Nodes[0].Nodes[0];
+                    // Load template, with no page shown yet: the sample has no Menu folder, so no home page.
                     Click(main, "btnLoadTemplate_Click");
                 })
                 .Then("OpenTemplateDialogForm", dialog =>
