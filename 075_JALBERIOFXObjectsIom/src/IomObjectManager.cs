@@ -449,6 +449,7 @@ namespace JALBERIO.FX.Objects.Iom
                     // "&" in names is written as "_" so the element name matches the one the
                     // module uses.
                     oAttribute = oXmlDocFile.CreateNode(XmlNodeType.Element, oInput.Name.Replace("&", "_"), "");//replace happens in the iom ext mod
+                    XMLUtility.AddNode(oXmlDocFile, oAttribute, K_SNVT_TYPE, oInput.Type.NumericID.ToString());
                     XMLUtility.AddNode(oXmlDocFile, oAttribute, K_SNVT_COMPATIBLE_LIST, oInput.CompatibleList.ToString());
 
                     // Input BitSet is written only when it is non-zero, while output BitSet is

@@ -52,5 +52,20 @@ namespace Gateway.Tests
             Assert.Equal(new[] { "8", "0", "3" }, new[] { "SNVTType", "LogicalAddress", "Value" }
                 .Select(n => first.SelectSingleNode("Attributes/UI1Setup/" + n).InnerText));
         }
+
+        [Fact]
+        public void AModuleWrittenInItsReducedFormReadsBackWithItsInputs()
+        {
+            GatewayConvertersTests.DataPath();
+            IomObjectManager manager = new IomObjectManager(DBConnections.GetInstance());
+            XmlNode reduced = manager.GetIomObjectsXmlStream(new IomObjectCollection { manager.Build(XM07Object) });
+            // A built module has no name of its own, and FakeBuild makes none without one.
+            reduced.SelectSingleNode("Iom/Name").InnerText = "XM07_1";
+
+            IomObject iom = manager.FakeBuild(reduced.SelectSingleNode("Iom").OuterXml);
+
+            IomInput ui1 = (IomInput)iom.Inputs.Single();
+            Assert.Equal(new object[] { "UI1", "0", 105 }, new object[] { ui1.Name, ui1.LogicalAddress, ui1.Type.NumericID });
+        }
     }
 }
