@@ -476,6 +476,8 @@ namespace JALBERIO.FX.Objects.Iom
                     XMLUtility.AddNode(oXmlDocFile, oAttribute, K_SNVT_TYPE, oOutput.TypeID);
                     XMLUtility.AddNode(oXmlDocFile, oAttribute, K_LOGICAL_ADDRESS, oOutput.LogicalAddress);
                     XMLUtility.AddNode(oXmlDocFile, oAttribute, K_BIT_SET, oOutput.BitSet.ToString());
+                    XMLUtility.AddNode(oXmlDocFile, oAttribute, K_OUTPUT_OBJ_OFFSET, oOutput.OutputObjOffset.ToString());
+                    XMLUtility.AddNode(oXmlDocFile, oAttribute, K_ABSOLUTE_OBJ_INDEX, oOutput.AbsoluteObjIndex.ToString());
                     if(oOutput.DisplayWritable)
                         XMLUtility.AddNode(oXmlDocFile, oAttribute, K_DISPLAY_WRITABLE, "1");
                     oOutputNode.AppendChild(oAttribute);

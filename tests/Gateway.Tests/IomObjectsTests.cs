@@ -54,7 +54,7 @@ namespace Gateway.Tests
         }
 
         [Fact]
-        public void AModuleWrittenInItsReducedFormReadsBackWithItsInputs()
+        public void AModuleWrittenInItsReducedFormReadsBackWithItsInputsAndOutputs()
         {
             GatewayConvertersTests.DataPath();
             IomObjectManager manager = new IomObjectManager(DBConnections.GetInstance());
@@ -66,6 +66,8 @@ namespace Gateway.Tests
 
             IomInput ui1 = (IomInput)iom.Inputs.Single();
             Assert.Equal(new object[] { "UI1", "0", 105 }, new object[] { ui1.Name, ui1.LogicalAddress, ui1.Type.NumericID });
+            IomOutput do1 = (IomOutput)iom.Outputs.Single();
+            Assert.Equal(new object[] { "DO_1", "4", 1, 7 }, new object[] { do1.Name, do1.LogicalAddress, do1.OutputObjOffset, do1.AbsoluteObjIndex });
         }
     }
 }
