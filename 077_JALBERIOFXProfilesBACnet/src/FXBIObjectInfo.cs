@@ -73,9 +73,9 @@ namespace JALBERIO.FX.Profiles.BACnet
       // pointing-to direction.
       _refInputKey = ConnectionParser.GetConnectedNetworkItemKey(obj, REMOTE_VALUE_INP_INDX, STATE_FIELD_INP_INDX, eDirection.Input);
 
-      // Polarity is looked up in the pointed-from direction, the opposite of the remote-value
+      // Polarity is followed from the polarity input, in the same direction as the remote-value
       // lookup just above.
-      _refPolarityKey = ConnectionParser.GetConnectedNetworkItemKey(obj, POLARITY_INP_INDX, eDirection.Output);
+      _refPolarityKey = ConnectionParser.GetConnectedNetworkItemKey(obj, POLARITY_INP_INDX, eDirection.Input);
 
       // The polarity is kept as a serialized string, so readers get text rather than a typed
       // value.

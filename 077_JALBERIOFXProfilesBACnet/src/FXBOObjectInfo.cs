@@ -67,7 +67,7 @@ namespace JALBERIO.FX.Profiles.BACnet
       // The reference input of a binary output is its disable input, not a value input.
       _refInputKey = ConnectionParser.GetConnectedNetworkItemKey(obj, DISABLE_INP_INDX, eDirection.Input);
 
-      // Unlike a binary input, polarity is followed in the pointing-to direction.
+      // As on a binary input, polarity is followed in the pointing-to direction.
       _refPolarityKey = ConnectionParser.GetConnectedNetworkItemKey(obj, POLARITY_INP_INDX, eDirection.Input);
 
       // The attribute is read by fixed position 1 and stored in serialized form.

@@ -15,6 +15,8 @@ using JALBERIO.Common.Types;
 using JALBERIO.Common.UoM;
 using JALBERIO.FX.Applications;
 using JALBERIO.FX.Common;
+using JALBERIO.FX.Objects;
+using JALBERIO.FX.Objects.Items;
 using JALBERIO.FX.Profiles.BACnet;
 using JALBERIO.FX.Profiles.BACnet.Interfaces;
 using JALBERIO.Utilities.Collections.Generics;
@@ -113,6 +115,36 @@ namespace BACnetProfiles.Tests
             // Synchronizing again keeps one pair of file objects.
             profile.Synchronize(app);
             Assert.Equal(5, profile.FXBACnetObjs.Count);
+        }
+
+        /// <summary>
+        /// A binary input object (2003) whose effective logic output feeds the supply temperature
+        /// and whose polarity input is fed by the HVAC mode: its BACnet item takes the polarity
+        /// from the item on that input.
+        /// </summary>
+        [Fact]
+        public void ABinaryInputTakesItsPolarityFromTheItemOnItsPolarityInput()
+        {
+            IApplication app = Application();
+            ObjectItemList<IInput> inputs = new ObjectItemList<IInput>();
+            ObjectItemList<IOutput> outputs = new ObjectItemList<IOutput>();
+            Attributes attributes = new Attributes();
+            for (int i = 0; i < 3; i++)
+            {
+                inputs.Add(new Input("In" + i, true, "95", false));
+                outputs.Add(new Output("Out" + i, TypeBuilder.GetInstance().Build("95"), true));
+                attributes.Add(new StandardAttribute("Att" + i, TypeBuilder.GetInstance().Build("95")));
+            }
+            NativeObject bi = new NativeObject("BI", "", "O_BI_ID", "Inputs", 2003);
+            bi.AttachProfile(new ObjectProfile(inputs, outputs, attributes));
+            ((Input)inputs[2]).Source = (ISource)m_mode;
+            ((Output)outputs[2]).Targets.Add((ITarget)m_temp);
+            ((DeviceApplication)app.DeviceApplications[0]).AddInternalObject(bi);
+
+            IBACnetItemsSupplier supplier = ((IBACnetProfileManager)new BACnetProfileManager()).BuildItemsSupplier(app);
+
+            IFXBIObjectInfo info = (IFXBIObjectInfo)((IFXBACnetItemExt)supplier.FXBACnetItems[m_temp.Key]).ObjectInfo;
+            Assert.Equal(m_mode.Key, info.RefPolarityKey);
         }
 
         /// <summary>
