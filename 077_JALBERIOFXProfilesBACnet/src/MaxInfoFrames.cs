@@ -10,9 +10,9 @@ namespace JALBERIO.FX.Profiles.BACnet
         #region Constants 
 
         /// <summary>
-        /// The default of 0 lies below MIN_VALUE, so it does not fall in the 1 to 255 range.
+        /// The default equals MIN_VALUE, so it falls in the 1 to 255 range.
         /// </summary>
-        private const byte  DEFAULT_VALUE = 0;
+        private const byte  DEFAULT_VALUE = MIN_VALUE;
         private const byte      MAX_VALUE = 255;
         private const byte      MIN_VALUE = 1;
 
