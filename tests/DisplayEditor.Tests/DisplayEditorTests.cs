@@ -361,15 +361,7 @@ namespace DisplayEditor.Tests
                     Click(main, "btnLoadTemplate_Click");
                 })
                 .ThenMessage("Yes")
-                .Then("OpenTemplateDialogForm", dialog =>
-                {
-                    // What Browse does once the folder is chosen; then the template is picked.
-                    Call(dialog, "pLoadFolder", folder);
-                    TabControl tabs = (TabControl)Field(dialog, "tabTemplates");
-                    tabs.SelectedTab = (TabPage)Field(dialog, "tabUser");
-                    ((ListView)Field(dialog, "lvUser")).Items.Cast<ListViewItem>().Single(i => i.Text == "AHU").Selected = true;
-                    ((Button)Field(dialog, "btnOK")).PerformClick();
-                }));
+                .Then("OpenTemplateDialogForm", dialog => PickTemplate(dialog, folder, "AHU")));
 
             XmlDocument template = new XmlDocument();
             template.Load(Path.Combine(folder, "AHU.display"));
@@ -381,6 +373,16 @@ namespace DisplayEditor.Tests
                 .Cast<XmlNode>().Select(n => n.Value).ToArray();
             Assert.Equal(layout(sample), layout(display));
             Directory.Delete(folder, true);
+        }
+
+        /// <summary>What Browse does once the folder is chosen; then the user's template is picked.</summary>
+        private static void PickTemplate(Form dialog, string folder, string name)
+        {
+            Call(dialog, "pLoadFolder", folder);
+            TabControl tabs = (TabControl)Field(dialog, "tabTemplates");
+            tabs.SelectedTab = (TabPage)Field(dialog, "tabUser");
+            ((ListView)Field(dialog, "lvUser")).Items.Cast<ListViewItem>().Single(i => i.Text == name).Selected = true;
+            ((Button)Field(dialog, "btnOK")).PerformClick();
         }
 
         [Fact]
@@ -405,14 +407,7 @@ namespace DisplayEditor.Tests
                     // Load template, with no page shown yet: the sample has no Menu folder, so no home page.
                     Click(main, "btnLoadTemplate_Click");
                 })
-                .Then("OpenTemplateDialogForm", dialog =>
-                {
-                    Call(dialog, "pLoadFolder", folder);
-                    TabControl tabs = (TabControl)Field(dialog, "tabTemplates");
-                    tabs.SelectedTab = (TabPage)Field(dialog, "tabUser");
-                    ((ListView)Field(dialog, "lvUser")).Items.Cast<ListViewItem>().Single(i => i.Text == "AHU").Selected = true;
-                    ((Button)Field(dialog, "btnOK")).PerformClick();
-                })
+                .Then("OpenTemplateDialogForm", dialog => PickTemplate(dialog, folder, "AHU"))
                 .Then("MainForm", main => shown = ((ListView)Field(Field(main, "languagesEditor"), "lvLanguages")).Items.Cast<ListViewItem>().Select(i => i.SubItems[1].Text).ToArray()));
 
             Assert.Equal(new[] { "English", "Italiano" }, shown);
