@@ -122,7 +122,7 @@ namespace PlugInsLON.Tests
                         controller.EnableReceiveHeartBeat(row, true);
                     kept = inputs[1].LONNetworkItem.Name;
                     grid.CurrentCell = inputs[0].Cells[0];
-                    Timer yes = AnswerMessageBox("Yes");
+                    Timer yes = PlugIns.Tests.Host.AnswerMessageBox("Yes");
                     Host.Call(grid, "OnRemoveNetworkVariable", grid, EventArgs.Empty);
                     yes.Stop();
                     linked = controller.Profile.GetReceiveHeartBeatVariable().LinkedItem.Select(nv => nv.Name).ToArray();
@@ -165,23 +165,6 @@ namespace PlugInsLON.Tests
             Host.ThrowIfFailed();
 
             Assert.Equal("Receive Heart beat", shownClass);
-        }
-
-        /// <summary>
-        /// Answers the message boxes with the button of this text until the returned timer is stopped.
-        /// </summary>
-        private static Timer AnswerMessageBox(string button)
-        {
-            Timer timer = new Timer();
-            timer.Interval = 100;
-            timer.Tick += delegate
-            {
-                Form box = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.GetType().Name == "MessageBoxForm" && f.Visible);
-                if (box != null)
-                    box.Controls.OfType<Button>().First(b => b.Text.Replace("&", "") == button).PerformClick();
-            };
-            timer.Start();
-            return timer;
         }
     }
 }
