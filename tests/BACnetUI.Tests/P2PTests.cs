@@ -448,6 +448,8 @@ namespace BACnetUI.Tests
                 // Network > Download: the table compiled from the bindings goes to the controller's P2P table
                 // object; the plug-in reports it and asks whether to close (No).
                 byte[] compiled = probe.ServicesManager().P2PManager.Compile();
+                // The header's table id folds the client object's identifier (AV 1: 00 80 00 01) into 01 80.
+                Assert.Equal(new byte[] { 0x01, 0x80 }, compiled.Skip(4).Take(2).ToArray());
                 driver.Click("menuItemDownload", DialogResult.OK, DialogResult.No);
                 Assert.True(probe.PumpUntil(() => driver.Answered().Length == 2));
                 Assert.Equal(new[] { "Success", string.Empty }, driver.Answered());

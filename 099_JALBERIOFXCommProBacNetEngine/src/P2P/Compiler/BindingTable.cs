@@ -193,8 +193,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P.Compiler {
         }
 
         private int _CalculateP2PTableID() {
-            // This table id depends only on the client object ids of the entries and their order;
-            // the table starts from zero.
+            // This table id depends only on the client object ids of the entries: each gives two
+            // bytes, folded into the id; the table starts from zero.
             UInt16 partialTableId = 0x0000;
             UInt16 val;
             byte[] bytes;
@@ -206,7 +206,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.P2P.Compiler {
                 b1 = Convert.ToByte(bytes[0] ^ bytes[3]);
                 b2 = Convert.ToByte(bytes[1] ^ bytes[2]);
                 val |= b1;
-                partialTableId <<= 8;
+                val <<= 8;
                 val |= b2;
                 partialTableId ^= val;
             }
