@@ -5,6 +5,8 @@ using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using JALBERIOBacDocLib;
+using JALBERIO.FXCommProBacNet.Engine;
+using JALBERIO.FXCommProBacNet.Engine.Services;
 using JALBERIO.FXCommProBacNet.UI.Application.Graphics;
 using Xunit;
 
@@ -68,6 +70,8 @@ namespace BACnetUI.Tests
                 string calendarKey = ahu.FindObjectByName("Holidays").Identifier.ToString("X8") + ":0002C2";
                 string weeklyKey = ahu.FindObjectByName("OccupancyProgram").Identifier.ToString("X8") + ":0003C0";
                 byte[] weekly = (byte[])ahu.CustomPoints[weeklyKey].Clone();
+                List<OperationStatus> writes = new List<OperationStatus>();
+                probe.ServicesManager().ServiceCompletedEvent += (s, e) => { if (e.type == ServiceType.eWriteFxCustomItem) writes.Add(e.OperationStatus); };
                 List<string> seen = new List<string>();
                 // The item's editor: change edits its scheduler control, then OK; any other box is
                 // noted and closed, and the editor cancelled.
@@ -130,6 +134,9 @@ namespace BACnetUI.Tests
                 });
                 weekly[3] = 3;
                 Assert.Equal(weekly, arrived(weeklyKey, weekly));
+                // Each write is reported done.
+                Assert.True(probe.PumpUntil(() => writes.Count == 3));
+                Assert.Equal(new[] { OperationStatus.eSuccess, OperationStatus.eSuccess, OperationStatus.eSuccess }, writes.ToArray());
                 Assert.Equal(new[] { "FrmSchedulerEditor:On Off Scheduler", "FrmSchedulerEditor:Exception Days Calendar", "FrmSchedulerEditor:Week Occupancy Scheduler" }, seen);
                 Assert.True(probe.Exit());
             }

@@ -1154,7 +1154,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
                         } //End if (wea.ProcedureType == ProcedureType.ProfileExplore)
                         else
                         {
-                            if (wea.ProcedureType == ProcedureType.ReadCustomItem)
+                            if (wea.ProcedureType == ProcedureType.ReadCustomItem || wea.ProcedureType == ProcedureType.WriteCustomItem)
                             {
                                 if (null != ServiceCompletedEvent)
                                 {
@@ -1163,10 +1163,10 @@ namespace JALBERIO.FXCommProBacNet.Engine.Services
 
                                     ServiceCompletedEvent(this, 
                                                           new FxCustomServiceArgs(param.FxCustomItem,
-                                                                                  ServiceType.eReadFxCustomItem, 
+                                                                                  wea.ProcedureType == ProcedureType.ReadCustomItem ? ServiceType.eReadFxCustomItem : ServiceType.eWriteFxCustomItem, 
                                                                                   status));
                                 } //End if
-                            } //End ReadCustomItem
+                            } //End ReadCustomItem, WriteCustomItem
                             else
                             {
                                 if (wea.ProcedureType == ProcedureType.P2PTableDownload)
