@@ -2,6 +2,8 @@ using System;
 using JALBERIO.FXCommProN2.Server.Interfaces;
 using JALBERIO.FXCommProN2.Server;
 using System.Threading;
+using System.Timers;
+using Timer = System.Timers.Timer;
 
 namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.SeqFwDwnldCommands
 {
@@ -12,6 +14,7 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.SeqFwDwnldCommands
     public class SDCmdFxVmaStart : SDCmdStart
     {
         private const UInt16 READ_CONFIGURATION_RECORD_ID = 0xFFF7;
+        private bool _timeElapsed;
         public SDCmdFxVmaStart(FxFwDownloadDelegatePercent pctCallBack, FxFwDownloadDelegateStatus opCallback, IN2NetworkDevice networkDevice, Int32 waitTime)
             : base(pctCallBack, opCallback, networkDevice, waitTime)
         {
@@ -54,12 +57,21 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.SeqFwDwnldCommands
             _networkDevice.DownloadRecord(recordId, rec, true);
 
             N2DeviceStatus status = _networkDevice.ReadStatus();
-            // This loop has no timeout; if the device never reports Bootloader, the method blocks
-            // forever.
-            while (status.RunMode != N2DeviceStatus.eRunMode.IDLE)
+            // The status is polled for at most 60 seconds; a device still not idle then fails the
+            // step.
+            Timer timeout = new Timer(60000);
+            _startTimer(timeout);
+            while ((status.RunMode != N2DeviceStatus.eRunMode.IDLE) && (!_timeElapsed))
             {
                 status = _networkDevice.ReadStatus();
                 Thread.Sleep(500);
+            }
+            timeout.Stop();
+            timeout.Dispose();
+
+            if (status.RunMode != N2DeviceStatus.eRunMode.IDLE)
+            {
+                throw new FxFwException(eFxFwExceptionType.GenericError);
             }
             #endregion
 
@@ -75,5 +87,20 @@ namespace JALBERIO.FXCommProN2.Client.Firmware.SubCommands.SeqFwDwnldCommands
             _networkDevice.DownloadRecord(nVA, buffer);
             Thread.Sleep(200);
         }
+
+        #region Time management
+        private void _startTimer(Timer timer)
+        {
+            timer.Elapsed += new ElapsedEventHandler(timer_Elapsed);
+            timer.Enabled = true;
+            timer.AutoReset = false;
+            timer.Start();
+        }
+
+        private void timer_Elapsed(Object sender, ElapsedEventArgs e)
+        {
+            _timeElapsed = true;
+        }
+        #endregion
     }
 }
