@@ -49,9 +49,7 @@ namespace JALBERIO.FXCommProN2.Client
         {
             _fileName = PRNpath;
 
-            // The path passed in is overwritten with a fixed path, so this constructor always
-            // reads that file. No value provider is given, so the points get no type or value.
-            _fileName = @"C:\Documents and Settings\user\Desktop\RT_4clg.prn";
+            // No value provider is given, so the points get no type or value.
 
             // The device address is never set on this path, so the points and the profile carry a
             // null address.

@@ -31,6 +31,13 @@ namespace N2.Tests
         }
 
         [Fact]
+        public void PrnListingIsReadFromTheGivenFile()
+        {
+            string prn = Path.Combine(Path.GetDirectoryName(typeof(PointTests).Assembly.Location), "Data", "Samples", "FX15.PRN");
+            Assert.Contains(new PRNParser(prn).GetPRNProfile4CommPro().Regions.SelectMany(r => r.N2Points), p => p.ShortName == "OSPPLYTM");
+        }
+
+        [Fact]
         public void PointWrittenIsReadBackThenOverriddenAndReleased()
         {
             using (N2Network net = new N2Network())
