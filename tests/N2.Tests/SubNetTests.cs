@@ -39,8 +39,11 @@ namespace N2.Tests
                 Assert.True(net.Client.SubNet_AttachDevice(slave));
                 Assert.True(net.WaitFor(() => (master.SubNetFlags[10] & 0x80) == 0, 20));
 
+                List<OperationEventArgs> closing = new List<OperationEventArgs>();
+                fx.OperationStatusChangedEvent += (s, e) => closing.Add(e);
                 Assert.True(net.Client.CloseSubNet(fx, false));
                 Assert.True(net.WaitFor(() => !master.PassThrough, 30));
+                Assert.True(net.WaitFor(() => closing.OfType<OperationStatusEventArgs>().Any(e => e.OperationType == ProcedureType.CloseSubNet && (eCloseSubNetResult)e.OperationStatus == eCloseSubNetResult.SubNetClosed), 20));
             }
         }
     }

@@ -85,7 +85,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
             if (m_OperationStatusHandler != null)
             {
                 // Creates the output and sends the message
-                OperationStatusEventArgs message = new OperationStatusEventArgs(ProcedureType.OpenSubNet, (object)result);
+                OperationStatusEventArgs message = new OperationStatusEventArgs(ProcedureType.CloseSubNet, (object)result);
                 m_OperationStatusHandler(this, message);
             }
             // Also sent when the procedure was cancelled. The device status is then reported only
