@@ -103,7 +103,7 @@ namespace N2Bus
         /// samples through file area 4 after the range is chosen (record 0xA013), cleared by 0xDA04.</summary>
         public readonly List<N2Trend> Trends = new List<N2Trend>();
         /// <summary>Sub-net of a master controller: the slaves it reaches while pass-through is on,
-        /// each with its flags in the slave list (record 0xE500: bit 7 detached, bits 3-4 the
+        /// each with its flags in the slave list (record 0xE500: bit 7 attached, bits 3-4 the
         /// connection, 1 FX direct, 2 gateway; bits 0-1 the device type, 1 FX).</summary>
         public readonly List<N2Device> SubNet = new List<N2Device>();
         public readonly Dictionary<byte, byte> SubNetFlags = new Dictionary<byte, byte>();
@@ -368,7 +368,7 @@ namespace N2Bus
 
         /// <summary>
         /// The slave that answers for the address through this master: pass-through on, attached or
-        /// detached (a detached slave still answers; the slave list reports its detached flag).
+        /// detached (a detached slave still answers; the slave list reports its attached flag clear).
         /// </summary>
         public N2Device Slave(byte address)
         {
@@ -549,7 +549,7 @@ namespace N2Bus
             slave.Records[0xFFFF] = (byte[])fx.Records[0xFFFF].Clone();
             slave.AddPoint(5, 0, Float(19.0f));
             fx.SubNet.Add(slave);
-            fx.SubNetFlags[10] = (2 << 3) | 1;
+            fx.SubNetFlags[10] = 0x80 | (2 << 3) | 1;
 
             N2Device vma = bus.Add(new N2Device(2, 0x10, "FXVMA"));
             vma.SetIdentity(0x0A01, 0x0001, 1, 2, 1, 0x0000);
@@ -866,7 +866,7 @@ namespace N2Bus
             if (mode == 0x10 || mode == 0x11)
                 dev.PassThrough = mode == 0x11;
             if ((mode == 0x20 || mode == 0x21) && dev.SubNetFlags.ContainsKey(address))
-                dev.SubNetFlags[address] = (byte)(mode == 0x20 ? dev.SubNetFlags[address] | 0x80 : dev.SubNetFlags[address] & 0x7F);
+                dev.SubNetFlags[address] = (byte)(mode == 0x20 ? dev.SubNetFlags[address] & 0x7F : dev.SubNetFlags[address] | 0x80);
             if (mode == 0)
                 dev.StatusWord = (ushort)(dev.StatusWord & ~N2Device.RUN_MODE_MASK);
             else if (mode == 1 || mode == 5)

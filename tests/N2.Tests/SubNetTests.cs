@@ -35,9 +35,9 @@ namespace N2.Tests
                 Assert.True(master.PassThrough);
 
                 Assert.True(net.Client.SubNet_DetachDevice(slave));
-                Assert.True(net.WaitFor(() => (master.SubNetFlags[10] & 0x80) != 0, 20));
-                Assert.True(net.Client.SubNet_AttachDevice(slave));
                 Assert.True(net.WaitFor(() => (master.SubNetFlags[10] & 0x80) == 0, 20));
+                Assert.True(net.Client.SubNet_AttachDevice(slave));
+                Assert.True(net.WaitFor(() => (master.SubNetFlags[10] & 0x80) != 0, 20));
 
                 List<OperationEventArgs> closing = new List<OperationEventArgs>();
                 fx.OperationStatusChangedEvent += (s, e) => closing.Add(e);

@@ -46,13 +46,13 @@ namespace N2UI.Tests
 
             IN2Device slave = _app.Items("_lvSubnetView").First(i => i.N2Device.N2Address == "10").N2Device;
             _app.DeviceMenu("10", eKeyDeviceOperation.KEY_SUBNET_DETACH_DEVICE.ToString());
-            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) != 0 && !slave.IsAttached, 60));
+            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) == 0 && !slave.IsAttached, 60));
             // Every listed device is polled: once the stand-in has answered a poll of the detached controller
             // (through its master), Attach is offered and attaches it at once; clicked, it shows Attached Yes.
             int detached = _app.Bus.Model.Requests.Count;
             Assert.True(_app.WaitFor(() => { lock (_app.Bus.Model) return _app.Bus.Model.Requests.Skip(detached).Any(r => r.StartsWith(">0A09")); }, 60));
             _app.DeviceMenu("10", eKeyDeviceOperation.KEY_SUBNET_ATTACH_DEVICE.ToString());
-            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) == 0 && slave.IsAttached, 20));
+            Assert.True(_app.WaitFor(() => (master.SubNetFlags[10] & 0x80) != 0 && slave.IsAttached, 20));
             _app.ClickItem("_lvSubnetView", null);
             _app.ClickItem("_lvSubnetView", "10");
             ListView details = N2Program.Get<ListView>(_app.Get<object>("_UIDetailsMngr"), "_lvDetailsView");

@@ -349,9 +349,8 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                         //      <device ID>	(XX)
                         ePassthruConnectionType Conn = (ePassthruConnectionType)((RecordDataList[Offset] & MASK_CONN_TYPE) >> SHIFT_CONN_TYPE);
                         bool Attached;
-                        // Per this code, a set bit 7 or a NONE connection type both mean not
-                        // attached.
-                        if (((RecordDataList[Offset] & MASK_DEVICE_ATTACHED) == MASK_DEVICE_ATTACHED) ||
+                        // A clear bit 7 or a NONE connection type both mean not attached.
+                        if (((RecordDataList[Offset] & MASK_DEVICE_ATTACHED) != MASK_DEVICE_ATTACHED) ||
                             (Conn == ePassthruConnectionType.NotConnected))
                         {
                             Attached = false;
