@@ -233,15 +233,16 @@ namespace JALBERIO.FXCommProN2.UI
                                     Thread thread = new Thread(this.threadConnect);
                                     ConnectionParams param 
                                         = new ConnectionParams(this._selectedInterface, this.TelNumber);
-                                    // _frmWait is assigned only after the thread has started, so
-                                    // the thread can still see it as null.
+                                    //digamos al cliente en el formulario, que indique la requerida informacion
+                                    // The wait dialog and its handle exist before the thread starts, so
+                                    // the thread's close or failure always reaches it (through ShowDialog's loop).
+                                    this._frmWait = new FormWaitForDialing(this._rsM
+                                                ,this._selectedInterface,TelNumber);
+                                    IntPtr waitHandle = this._frmWait.Handle;
                                     thread.Start(param);
 
                                     this.Refresh();
 
-                                    //digamos al cliente en el formulario, que indique la requerida informacion
-                                    this._frmWait = new FormWaitForDialing(this._rsM
-                                                ,this._selectedInterface,TelNumber);
                                     // This blocks the click handler until the wait dialog closes,
                                     // while dialing continues on the worker thread.
                                     this._frmWait.ShowDialog();
