@@ -63,6 +63,8 @@ namespace ApdGatewayConverter
             /************************************************************************/
             root = xmlApd.DocumentElement;
             gwProgramObject = root.SelectSingleNode(OGGETTI);
+            // New devices are keyed after the devices already under GatewayDevices.
+            int gwDevsCount = root.SelectSingleNode(GWDEVS) != null ? root.SelectSingleNode(GWDEVS).ChildNodes.Count : 0;
 
             // Only the first child of N2Devices is read per gateway object; objects sharing an
             // address are grouped into one device.
@@ -98,7 +100,7 @@ namespace ApdGatewayConverter
                         }
                     }
                     // Indexdev only advances for new addresses; an object grouped with an earlier
-                    // device takes that device's index as its DevKey.
+                    // device takes that device's index, after the existing devices, as its DevKey.
                     if (!Stored)
                     {
                         Indexdev += 1;
@@ -143,7 +145,7 @@ namespace ApdGatewayConverter
                     }
 
                     XmlNode DevKeyNode = xmlApd.CreateNode(XmlNodeType.Element, DEVKEY,"");
-                    DevKeyNode.InnerText = "Gw" + objDevIndex.ToString();
+                    DevKeyNode.InnerText = "Gw" + (gwDevsCount + objDevIndex).ToString();
 
                          
                     //Crea il punto GatewayPoint in base al progetto vecchio appena letto.
@@ -162,7 +164,7 @@ namespace ApdGatewayConverter
             /******************************************************************************************************/
             /* Conversione dei device in formato APD (deve essere fatta dopo la conversione dei punti applicativi */
             /******************************************************************************************************/
-            Indexdev = 0;
+            Indexdev = gwDevsCount;
             foreach (DeviceConvert device in gwCollection)
             {
                 Convert = new GatewayConverter(_dbPath);
@@ -173,9 +175,8 @@ namespace ApdGatewayConverter
 
                 if (root.SelectSingleNode(GWDEVS) != null)
                 {
-                    // When GatewayDevices already exists, the index restarts from its current
-                    // child count, so keys continue after existing devices; new DevKeys assume
-                    // that section starts empty.
+                    // The section's child count equals Indexdev here, so keys continue after the
+                    // existing devices, as the DevKeys written above do.
                     Indexdev = root.SelectSingleNode(GWDEVS).ChildNodes.Count;
                     xmlGWdevs = root.SelectSingleNode(GWDEVS);
                     XMLUtility.AppendNode(xmlApd, xmlGWdevs, DevXmlNode);                                        

@@ -210,5 +210,23 @@ namespace Gateway.Tests
             Assert.Equal(new[] { "IN:1:1" }, Binds(vav, "VAV1_ZNT_AV"));
             Assert.Equal(new[] { "OUT:2:1" }, Binds(vav, "VAV1_ZNT_STAT"));
         }
+
+        [Fact]
+        public void GwConverterServerKeysTheNewDevicesAfterThoseAlreadyInGatewayDevices()
+        {
+            string file = CopyOfSample();
+            XmlDocument apd = new XmlDocument();
+            apd.Load(file);
+            ((XmlElement)apd.DocumentElement.AppendChild(apd.CreateElement("GatewayDevices")).AppendChild(apd.CreateElement("GwDev"))).SetAttribute("Key", "Gw0");
+            apd.Save(file);
+
+            new GwConverterServer(DataPath()).ConvertNewGWApdFormat(file);
+
+            apd.Load(file);
+            File.Delete(file);
+            Assert.Equal(new[] { "Gw1", "Gw2" }, Objects(apd).Cast<XmlNode>().Take(2).Select(n => n.SelectSingleNode("DevKey").InnerText));
+            Assert.Equal(new[] { "Gw0", "Gw1DX1", "Gw2VAV1" },
+                apd.SelectNodes("Configuration/GatewayDevices/GwDev").Cast<XmlElement>().Select(d => d.GetAttribute("Key") + d.GetAttribute("Name")));
+        }
     }
 }
