@@ -32,7 +32,6 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
 		{
 			if (_fileSizesBytes == null)
 			{
-				_fileSizesBytes = new byte[HEADER_SIZE];
 				int totalNVConfigSize = this.getNVConfigByteStream().Length;
 				int totalSCPT1Size = base.getSCPT1ByteStream().Length;
 				int totalSCPT2Size = base.getSCPT2ByteStream(false).Length + 4;
@@ -46,6 +45,7 @@ namespace JALBERIO.PlugIns.LON.FXPlugIn.MD
 				if (this.applicationByteStream == null)
 					throw new ApplicationException("You must first set ApplicationByteStream before calling this method");
 
+				_fileSizesBytes = new byte[HEADER_SIZE];
 				// The application length may exceed 16 bits, so it is split across two words. For
 				// example, 70000 bytes gives high 1 and low 4464.
 				ushort appSizeWordHigh = (ushort)(this.applicationByteStream.Length/65536);
