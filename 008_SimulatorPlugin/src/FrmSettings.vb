@@ -48,22 +48,17 @@ Public Class FrmSettings
             MessageBox.Show("The time frames must be a number!", "No time frames")
             Return
         End If
-        ' Values are stored before the folder check, so they stay changed even while the dialog
-        ' stays open.
+        ' So does a folder that doesn't exist while saving is on.
+        If chkAutoSave.Checked AndAlso Not Directory.Exists(txtDirectory.Text) Then
+            MessageBox.Show("The folder path selected doesn't exist!", "No folder path")
+            Return
+        End If
         moSettings.SaveEnabled = chkAutoSave.Checked
         moSettings.DirPath = txtDirectory.Text
         moSettings.FileName = txtFileName.Text
         ' Text is converted to the integer field.
         moSettings.TimeFrames = txtTimeFrame.Text
-        If chkAutoSave.Checked Then
-            If Directory.Exists(txtDirectory.Text) Then
-                Me.Close()
-            Else
-                MessageBox.Show("The folder path selected doesn't exist!", "No folder path")
-            End If
-        Else
-            Me.Close()
-        End If
+        Me.Close()
     End Sub
 
     ''' <summary>

@@ -372,20 +372,22 @@ Public Class SimulatorWindowTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub LogSavingRefusesTimeFramesThatAreNoNumberAndKeepsTheSettingsAsTheyWere()
+    <Theory>
+    <InlineData("", "", "No time frames")>
+    <InlineData("NoSuchLogFolder", "5", "No folder path")>
+    Public Sub LogSavingRefusesTimeFramesThatAreNoNumberOrAMissingFolderAndKeepsTheSettingsAsTheyWere(ByVal folder As String, ByVal frames As String, ByVal expected As String)
         Dim frm As FrmMain = Open(Nothing)
         Dim failure As Exception = Nothing, warning As String = Nothing, shown As String() = Nothing
-        ' Saving on, a folder and a file name given, the time frames box left empty: OK, the warning's OK, then Cancel.
+        ' Saving on, a file name, and time frames that are no number or a folder that is missing: OK, the warning's OK, then Cancel.
         Answer(Of FrmSettings)(Sub(dialog)
                                    CType(dialog.Controls.Find("chkAutoSave", True)(0), CheckBox).Checked = True
-                                   dialog.Controls.Find("txtDirectory", True)(0).Text = Path.GetTempPath()
+                                   dialog.Controls.Find("txtDirectory", True)(0).Text = Path.Combine(Path.GetTempPath(), folder)
                                    dialog.Controls.Find("txtFileName", True)(0).Text = "Other.dat"
-                                   dialog.Controls.Find("txtTimeFrame", True)(0).Text = ""
+                                   dialog.Controls.Find("txtTimeFrame", True)(0).Text = frames
                                    Answer(Of Form)(Sub(box)
                                                        warning = box.Text
                                                        box.Controls.OfType(Of Button)().First().PerformClick()
-                                                   End Sub, Function(box) box.Text = "No time frames")
+                                                   End Sub, Function(box) box.Text = expected)
                                    Try
                                        CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
                                    Catch ex As Exception
@@ -404,7 +406,7 @@ Public Class SimulatorWindowTests
         frm.Close()
 
         Assert.Null(failure)
-        Assert.Equal("No time frames", warning)
+        Assert.Equal(expected, warning)
         Assert.Equal(New String() {"False", "Log.dat", "-1"}, shown)
     End Sub
 
