@@ -420,7 +420,6 @@ Partial Public Class FrmMain : Inherits Form
         mbFirstActivation = True
 
         moDispatcher = New Dispatcher()
-        AddHandler moDispatcher.ChangeDspWatchList, AddressOf moDispatcher_ChangeDspWatchList
 
         moWatchMngr.SetDispatcher(moDispatcher)
 

@@ -325,6 +325,24 @@ Public Class SimulatorWindowTests
     End Sub
 
     <Fact>
+    Public Sub EachChangeOfAWatchedOutputThatTheControllerReportsUpdatesItsWatchOnce()
+        Dim frm As FrmMain = Open(Nothing)
+        RightClick(frm, "tvApplication", Function(item) TypeOf item Is JALBERIO.FX.Objects.Output AndAlso CType(item, JALBERIO.FX.Objects.Output).CompleteName = "SupplyTempLoop.Output")
+        Bars(frm).ContextMenus("cTreeMenu").SubItems("bAddWatch").RaiseClick()
+        Dim changes As Integer = 0, updates As Integer = 0
+        AddHandler Dispatcher(frm).ChangeDspWatchList, Sub(output, mode) Interlocked.Increment(changes)
+        AddHandler Control(Of WatchManager)(frm, "moWatchMngr").UpdatedWatch, Sub(watch) Interlocked.Increment(updates)
+        Item(frm, "tlbProcessor", "bRun").RaiseClick()
+        Pump(Function() changes > 0)
+        Halt(frm)
+        Item(frm, "tlbSession", "bSave").RaiseClick()
+        frm.Close()
+
+        Assert.True(changes > 0)
+        Assert.Equal(changes, updates)
+    End Sub
+
+    <Fact>
     Public Sub TheLoggerSavesItsFileWhereTheLogSettingsSayAndOnSaveLogAndTheGraphShowsTheTrack()
         Dim folder As String = Path.Combine(Path.GetTempPath(), "SimulatorLog" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
@@ -336,7 +354,7 @@ Public Class SimulatorWindowTests
                                        CType(dialog.Controls.Find("chkAutoSave", True)(0), CheckBox).Checked = True
                                        CType(dialog.Controls.Find("txtDirectory", True)(0), TextBox).Text = folder
                                        CType(dialog.Controls.Find("txtFileName", True)(0), TextBox).Text = "Log.dat"
-                                       CType(dialog.Controls.Find("txtTimeFrame", True)(0), TextBox).Text = "3"
+                                       CType(dialog.Controls.Find("txtTimeFrame", True)(0), TextBox).Text = "2"
                                        CType(dialog.Controls.Find("btnOK", True)(0), Button).PerformClick()
                                    End Sub)
             Item(frm, "brMainMenu", "bConfiguration").SubItems("bSettings").RaiseClick()
