@@ -143,6 +143,7 @@ Public Class ItemSkinVariable
             Dim iV As IValue
             iV = oValue
             _item.Value = iV
+            RaiseEvent ValueChanged(Me, iV)
         End Set
     End Property
 
