@@ -473,6 +473,8 @@ namespace JALBERIO.FXBuilder.Plugin.Express.DataProvider
                 IValue oVal = value;
 
                 _item.Value = oVal;
+                if (ValueChanged != null)
+                    ValueChanged(this, oVal);
             }
         }
 
