@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Xml;
 using JALBERIO.FXCommProBacNet.Engine;
 using Xunit;
@@ -29,6 +30,24 @@ namespace BACnetEngine.Tests
             });
 
             Assert.Equal(new[] { SerializeOperationStatus.eSuccess }, statuses.ToArray());
+        }
+
+        [Fact]
+        public void ALoadCancelledWhileTheControllersAreCheckedLeavesNoController()
+        {
+            List<SerializeOperationStatus> statuses = new List<SerializeOperationStatus>();
+            _host.Invoke(() =>
+            {
+                _host.Engine.SerializeSessionEvent += (s, e) => statuses.Add(e.SerializeOperationStatus);
+                XmlReader reader = XmlReader.Create(new StringReader("<Session Version=\"1\"><Devices><FxMasterDevice Name=\"AHU-1\" " +
+                    "PhysicalAddress=\"1\" NetworkNumber=\"1000\" DeviceId=\"1001\" MaxAPDULength=\"480\" SegmentationSupport=\"3\" " +
+                    "FamilyId=\"1025\" ApplicationId=\"5\" /></Devices><UI /></Session>"));
+                // The user cancels as soon as the load shows its progress.
+                Assert.True(_host.Engine.LoadSession(reader, p => _host.Engine.AbortCurrentService()));
+            });
+
+            Assert.True(_host.WaitFor(() => statuses.Contains(SerializeOperationStatus.eAbort), 30));
+            Assert.Empty(_host.Invoke(() => _host.Engine.NetworkManager.ControllerList().ToArray()));
         }
     }
 }

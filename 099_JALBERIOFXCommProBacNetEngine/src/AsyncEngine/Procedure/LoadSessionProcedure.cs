@@ -177,8 +177,8 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         bIsDeviceConsistent = false;
 
                         // On cancel every controller already added to the site loses its profile
-                        // and watches and the site list is emptied; the outer loop still goes on
-                        // adding the remaining controllers.
+                        // and watches, the site list is emptied and the check stops, so no
+                        // remaining controller is added.
                         if (this._worker.CancellationPending)
                         {
                             foreach (IController controller in this._site.Controllers())
@@ -186,7 +186,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                                 this._removeProfileAndWatchesFromController(controller);
                             }
                             this._site.Controllers().Clear();
-                            break;
+                            return bRes;
                         }
                         if (ctrl.MacAddress == deviceInfo.MacAddress)
                         {
