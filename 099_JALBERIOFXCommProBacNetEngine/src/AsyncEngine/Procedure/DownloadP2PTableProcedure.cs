@@ -130,10 +130,9 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                         // The cold start is sent with an empty password.
                         _remoteDeviceService.ReinitializeDevice(controller.DeviceId, ReinitializeType.Cold, strPassword);
 
-                        // This assignment replaces any false set by the failed write or end
-                        // request above, so the return value is true whenever the final idle wait
-                        // succeeds.
-                        result = true;
+                        // A failed write or end request above left its code in the parameters, so
+                        // the download is reported as failed even though the restart was sent.
+                        result = (downloadParameters.ErrorCode == 0);
                     }
                     else
                     {
