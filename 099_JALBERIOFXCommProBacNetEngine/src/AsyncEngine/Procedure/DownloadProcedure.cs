@@ -271,6 +271,7 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                     // successful read with another status keeps polling.
                     if ((ret == (int)ErrorType.Resp_OK) && (CommProConverter.ToBACnetFxStatus(pd.Value) == eBACnetFxStatus.Idle))
                     {
+                        status = (int)ErrorType.Resp_OK;
                         looping = false;
                     }
                     else
@@ -284,8 +285,9 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 }
                 catch (Exception error)
                 {
-                    // An exception does not end the loop; the status is overwritten on the next
-                    // pass, so it is returned only if a timeout or cancellation follows.
+                    // An exception does not end the loop; the status is cleared when a later read
+                    // finds the device idle, so it is returned only if a timeout or cancellation
+                    // follows.
                     LogTracer.WriteException("DownloadApplicationProcedure::_waitForIdleStatus", error);
                     status = (int)ErrorType.Resp_ObjectAccessError;
                 }
