@@ -354,6 +354,9 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                     return false;
                 }
 
+                // The upload counts as done unless the read loop or the end request fails.
+                ok = true;
+
                 errorCode = _performUpload(controller, objId, bufferList);
 
                 _updateProgressBar(0, ProcedureProgressState.eUploadStarting);
@@ -374,8 +377,6 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
 
                     ok = false;
                 }
-
-                ok = true;
             }
             else
             {
