@@ -150,6 +150,20 @@ namespace N2.Tests
         }
 
         [Fact]
+        public void FileTransferAskedToSendTheDeviceToInitLeavesItRunning()
+        {
+            using (N2Network net = new N2Network())
+            {
+                IN2Device fx = Scan(net, 1);
+                net.Client.StopDevicesPolling();
+                // The transfer sets the controller idle; asked to, it sends it to init once the file is complete.
+                Assert.Equal(eDownloadingResult.DownloadOperationOK, new JALBERIO.FXCommProN2.Client.Procedures.FTP_Helper().Download(eFTPFileType.ApplicationByteCode, new byte[] { 1, 2, 3 }, fx.NetworkDevice, true));
+                Assert.Equal(new byte[] { 1, 2, 3 }, net.Model.Devices[1].Files[0]);
+                Assert.Equal(3, net.Model.Devices[1].StatusWord & 0x0003);
+            }
+        }
+
+        [Fact]
         public void ApplicationOfAnotherCustomerIsRefusedBeforeAnythingIsSent()
         {
             using (N2Network net = new N2Network())

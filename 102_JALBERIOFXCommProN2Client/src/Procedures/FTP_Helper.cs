@@ -514,7 +514,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
         }
         /****************************************************************************************
         *  DownloadComplete is the final procedure after downloading the record-sequence
-        *  ... it sends the complete-command.
+        *  ... it sends the complete-command and, if asked, sends the device to init.
         ****************************************************************************************/
 
         private bool DownloadComplete(eFTPFileType FileType, Server.Interfaces.IN2NetworkDevice Device, bool SendDeviceToInit)
@@ -523,6 +523,10 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
             {
                 if (SendDownloadComplete(Device, FileType))
                 {
+                    if (SendDeviceToInit)
+                    {
+                        NetworkUtils.SendChangeOperationMode(Device, eOperationMode.Initialize);
+                    }
                     return true;
                 }
             }
