@@ -23,7 +23,7 @@ namespace N2UI.Tests
         {
             // The FX15 at 1 reaches an FX controller at 10 on its sub-net.
             N2Bus.N2Device master = _app.Bus.Model.Devices[1];
-            _app.Answer<frmPassthruWizard>(f =>
+            Action<frmPassthruWizard> wizard = f =>
             {
                 Button next = (Button)N2Program.Find(f, "btNext");
                 next.PerformClick();
@@ -39,7 +39,8 @@ namespace N2UI.Tests
                     }
                 };
                 timer.Start();
-            });
+            };
+            _app.Answer(wizard);
             _app.DeviceMenu("1", eKeyDeviceOperation.KEY_SUBNET_OPEN.ToString());
             Assert.True(_app.WaitFor(() => _app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 60));
             Assert.True(master.PassThrough);
@@ -65,6 +66,14 @@ namespace N2UI.Tests
             _app.DeviceMenu("1", eKeyDeviceOperation.KEY_SUBNET_CLOSE.ToString());
             Assert.True(_app.WaitFor(() => !master.PassThrough, 60));
             Assert.True(_app.WaitFor(() => !_app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10"), 60));
+
+            // Opened again, the sub-net lists its device again; closed, it is emptied again.
+            Assert.True(_app.WaitFor(() => !fx.IsPassThroughEnabled, 60));
+            _app.Answer(wizard);
+            _app.DeviceMenu("1", eKeyDeviceOperation.KEY_SUBNET_OPEN.ToString());
+            Assert.True(_app.WaitFor(() => _app.Items("_lvSubnetView").Any(i => i.N2Device.N2Address == "10") && fx.IsPassThroughEnabled, 60));
+            _app.DeviceMenu("1", eKeyDeviceOperation.KEY_SUBNET_CLOSE.ToString());
+            Assert.True(_app.WaitFor(() => !master.PassThrough && !_app.Items("_lvSubnetView").Any(), 60));
         }
     }
 }
