@@ -119,7 +119,7 @@ namespace JALBERIO.FXCommProN2.Client.Procedures
                             {
                                 _CurrentFileType = eFTPFileType.ZippedArea;
                                 SendOperationStatusEvent(eDownloadingResult.DownloadFileRequest);
-                                Result = _SeqDownload.Download(_CurrentFileType, FilesArea, _CurrentDevice.N2NetworkDevice, true);
+                                Result = _SeqDownload.Download(_CurrentFileType, FilesArea, _CurrentDevice.N2NetworkDevice, false);
                             }
                             else
                             {
