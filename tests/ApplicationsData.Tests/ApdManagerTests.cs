@@ -162,6 +162,21 @@ namespace ApplicationsData.Tests
         }
 
         [Fact]
+        public void AMacroOutputFeedingTwoNetworkOutputsSavesInFormat5()
+        {
+            // The macro's SupplyTemp also feeds a fourth NV: neither NV has a compatibility list of its own.
+            string apd = File.ReadAllText(Sample.File).Replace("  </ApplicationProfile>",
+                "    <ApPoint Key=\"PGeneric_Profile\\NVS\\NV4\" Name=\"nvoSupplyTemp2\" Direction=\"Out\" Type=\"105\"><ExtendedInfo Location=\"400;160\" ExportIndex=\"3\" /></ApPoint>\n  </ApplicationProfile>").Replace("</Connections>\n  <Events>",
+                "<Item><Source><Type>8</Type><Index>0</Index><SubIndex>0</SubIndex></Source><Target><Type>2</Type><Index>3</Index><SubIndex>0</SubIndex></Target></Item></Connections>\n  <Events>");
+            IApplication app = new ApdManager().LoadApplication(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(apd)), new ParseContext(true), null);
+
+            XmlDocument doc = new XmlDocument();
+            doc.Load(ApdManager.Serialize(app, eFileFormat.WCIIaSsc5XP, null, null));
+
+            Assert.Equal("105", doc.SelectSingleNode("//OutReferences/SupplyTemp/SNVTCompatibilityList").InnerText);
+        }
+
+        [Fact]
         public void ALabelFontSizeWithADecimalPointLoadsOnACommaCulture()
         {
             string apd = File.ReadAllText(Sample.File).Replace("</Configuration>", "<Labels><Label><Text>AHU</Text><Position>0,0,80,20</Position>" +

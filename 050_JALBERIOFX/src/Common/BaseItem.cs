@@ -490,8 +490,8 @@ namespace JALBERIO.FX.Common
         }
         /// <summary>
         /// Intersects the lists of all targets. For example, targets allowing {A, B} and {B, C}
-        /// give {B}. Returns null when there are no targets; if the item is not a source, the call
-        /// fails.
+        /// give {B}. A target with no list (null) accepts any type and is skipped. Returns null when
+        /// no target has a list; if the item is not a source, the call fails.
         /// </summary>
         private ITypeInfoList pCalculateCompatibilityList(ISource oSource)
         {
@@ -502,7 +502,8 @@ namespace JALBERIO.FX.Common
                 for (int i = 1; i < oSource.Targets.Count; i++)
                 {
                     TypeInfoList oTargetList = oSource.Targets[i].GetCalculatedCompatibilityList() as TypeInfoList;
-                    oResult = oResult.Intersection(oTargetList) as TypeInfoList;
+                    if (oTargetList != null)
+                        oResult = (oResult == null) ? oTargetList : oResult.Intersection(oTargetList) as TypeInfoList;
                 }
             }
             return oResult;

@@ -29,8 +29,8 @@ namespace JALBERIO.FX.Common
             return i;
         }
         /// <summary>
-        /// Intersects the compatibility lists of all targets. Null when there are no targets; a
-        /// list that is not a TypeInfoList makes the result null or throws.
+        /// Intersects the compatibility lists of all targets; a target with no list (null) accepts
+        /// any type and is skipped. Null when no target has a list.
         /// </summary>
         public ITypeInfoList GetCalculatedCompatibilityList()
         {
@@ -42,7 +42,8 @@ namespace JALBERIO.FX.Common
                 for (int i = 1; i < this.Count; i++)
                 {
                     TypeInfoList ilst2 = this[i].GetCalculatedCompatibilityList() as TypeInfoList;
-                    ilst = ilst.Intersection(ilst2) as TypeInfoList;
+                    if (ilst2 != null)
+                        ilst = (ilst == null) ? ilst2 : ilst.Intersection(ilst2) as TypeInfoList;
                 }
             }
             return ilst;
