@@ -289,9 +289,13 @@ Namespace JALBERIO.FX.Profiles
             Dim sISD As String = Nothing
             Dim cpConnIndex As Short
 
-            ' None of the per-CP variables are reset between CPs. A CP missing an element reuses
-            ' the previous CP's value for it.
+            ' The value, flags and export index are reset per CP, so a missing element gives its default.
             For Each cpNode In cpsNode.ChildNodes
+                oValue = Nothing
+                cpValue = Nothing
+                visible = False
+                mandatory = False
+                cpConnIndex = 0
                 For Each valueNode In cpNode.ChildNodes
                     Select Case valueNode.Name
                         Case XML_ELEM_VISIBLE

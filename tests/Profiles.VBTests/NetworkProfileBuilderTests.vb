@@ -93,6 +93,25 @@ Public Class NetworkProfileBuilderTests
                      New Object() {nvo.Name, nvo.Direction, nvo.IsVisible, nvo.IsMandatory, nvo.ExportIndex})
     End Sub
 
+    ' A CP profile; the second CP has only its type.
+    Private Const CP_PROFILE_TEXT As String = _
+        "<NetworkProfile><Name>Room3</Name><Description>Room</Description><CPs>" & _
+        "<nciSetpoint><Visible>True</Visible><SNVTType>105</SNVTType><Value>21.5</Value><Mandatory>True</Mandatory><SISD></SISD><ConnectionIndex>4</ConnectionIndex></nciSetpoint>" & _
+        "<nciMaxFlow><SNVTType>15</SNVTType></nciMaxFlow>" & _
+        "</CPs></NetworkProfile>"
+
+    <Fact>
+    Public Sub CPProfile_GivesACPWithoutElementsTheDefaults()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "room3_" & Guid.NewGuid().ToString("N"))
+        System.IO.File.WriteAllText(file, CP_PROFILE_TEXT)
+
+        Dim profile As NetworkProfile = New XMLNetworkProfileBuilder(Types()).Build(file)
+
+        Dim cp As NetworkCP = DirectCast(profile.CPs(1), NetworkCP)
+        Assert.Equal(New Object() {"nciMaxFlow", True, False, False, CShort(0)}, _
+                     New Object() {cp.Name, cp.Value.IsInvalid, cp.IsVisible, cp.IsMandatory, cp.ExportIndex})
+    End Sub
+
     <Fact>
     Public Sub OldApdProfile_NumbersPointsAcrossNVsThenCPs_AndTakesCPValuesFromTheFile()
         Dim profile As NetworkProfile = New ApdNetworkProfileBuilder(Types()).Build(Path.Combine(DataFolder, "Profiles", "FX15.xml"))
