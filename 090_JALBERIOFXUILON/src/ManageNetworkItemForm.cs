@@ -315,13 +315,12 @@ namespace JALBERIO.FX.UI.LON
             if (_networkItem is LONNetworkTuningCP && _networkItem.Type is NumericType)
             {
                 lbMeasureValue.Text = ((NumericType)_networkItem.Type).UnitsOfMeasures[(eMeasureSystem)_measureSystem].Unit.Label;
+                pSetLimit((NumericType)_networkItem.Type);
 
                 if (_measureSystem == MeasureSystem.SI)
                     txtValue.Value = Convert.ToDecimal(((NumericValue)_networkItem.Value).ToNumeric());
                 else
                     txtValue.Value = Convert.ToDecimal(Utility.ConvertFromInternalValueToMeasureSystem((eMeasureSystem)_measureSystem, (NumericType)_networkItem.Type, (NumericValue)_networkItem.Value));
-            
-                pSetLimit((NumericType)_networkItem.Type);
             }
 
             cbStorageClass.Enabled  = false;

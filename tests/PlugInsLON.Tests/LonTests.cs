@@ -166,5 +166,48 @@ namespace PlugInsLON.Tests
 
             Assert.Equal("Receive Heart beat", shownClass);
         }
+
+        /// <summary>
+        /// A change-of-value CP added with Add Network Variable on a pressure (SNVT_press_p) with -50 Pa shows -50 in
+        /// Edit Network Variable.
+        /// </summary>
+        [Fact]
+        public void EditingAChangeOfValueCPShowsItsValue()
+        {
+            decimal shown = 0;
+            Host.WhenShown<SelectMapping>(selection =>
+            {
+                ((RadioButton)Field(selection, "btnFastMap")).Checked = true;
+                Host.WhenShown<LONPlugInForm>(form =>
+                {
+                    DataGridViewPoint grid = form.GetTabPagePoints().GetNetworkItemGrid();
+                    Host.WhenShown<ManageNetworkItemForm>(item =>
+                    {
+                        ((ComboBox)Field(item, "cbStorageClass")).SelectedItem = "Change of value";
+                        ComboBox types = (ComboBox)Field(item, "cbSNVTType");
+                        types.SelectedItem = types.Items.Cast<JALBERIO.Common.Types.Type>().Single(t => t.NumericID == 113);
+                        ((TextBox)Field(item, "txtName")).Text = "cpPressDelta";
+                        ((NumericUpDown)Field(item, "txtValue")).Value = -50;
+                        ((Button)Field(item, "btnConfirm")).PerformClick();
+                    });
+                    Timer ok = PlugIns.Tests.Host.AnswerMessageBox("OK");
+                    Host.Call(grid, "OnAddNetworkVariable", grid, EventArgs.Empty);
+                    ok.Stop();
+                    grid.CurrentCell = grid.Rows.OfType<DataGridViewRowFastMap>().Single(r => r.LONNetworkItem.Name == "cpPressDelta").Cells[0];
+                    Host.WhenShown<ManageNetworkItemForm>(item =>
+                    {
+                        shown = ((NumericUpDown)Field(item, "txtValue")).Value;
+                        ((Button)Field(item, "btnCancel")).PerformClick();
+                    });
+                    Host.Call(grid, "OnEditNetworkVariable", grid, EventArgs.Empty);
+                    ((Button)Field(form, "btnCancel")).PerformClick();
+                });
+                ((Button)Field(selection, "btnConfirm")).PerformClick();
+            });
+            FxBuilderHost.Program.Main(new[] { "lon", Host.SampleApd, "-", Path.Combine(Path.GetTempPath(), "lontests-" + Guid.NewGuid().ToString("N") + ".xml") });
+            Host.ThrowIfFailed();
+
+            Assert.Equal(-50m, shown);
+        }
     }
 }
