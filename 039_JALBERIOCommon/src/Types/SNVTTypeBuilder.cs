@@ -675,6 +675,15 @@ namespace JALBERIO.Common.Types
 					if (myType.oMinVal==null) myType.oMinVal = new NumericValue(Constants.MIN_BF4);
 					return eGenericType.Numeric;
 				case eNativeType.Enumeration:
+					// InvalidValue and DefaultValue elements are read as numbers; an enum keeps
+					// them as the state of that value.
+					if (myType.oInvalidVal is NumericValue)
+					{
+						int invalid = (int)((NumericValue)myType.oInvalidVal).InternalValue;
+						myType.oInvalidVal = new EnumValue(new State(myType.states.GetStateName(invalid) ?? "Invalid", invalid));
+					}
+					if (myType.oDefaultVal is NumericValue)
+						myType.oDefaultVal = new EnumValue(myType.states.GetStateByValue((int)((NumericValue)myType.oDefaultVal).InternalValue));
 					// For enums, a state named "Invalid" with a positive value wins. Otherwise the
 					// state at value 255 is used if one exists, and if not, no invalid value is
 					// set.

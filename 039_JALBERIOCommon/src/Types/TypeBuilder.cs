@@ -906,6 +906,15 @@ namespace JALBERIO.Common.Types
 
                 #region Enum types
                 case eNativeType.Enumeration:
+                    // InvalidValue and DefaultValue elements are read as numbers; an enum keeps
+                    // them as the state of that value.
+                    if (myType.oInvalidVal is NumericValue)
+                    {
+                        int invalid = (int)((NumericValue)myType.oInvalidVal).InternalValue;
+                        myType.oInvalidVal = new EnumValue(new State(myType.states.GetStateName(invalid) ?? "Invalid", invalid));
+                    }
+                    if (myType.oDefaultVal is NumericValue)
+                        myType.oDefaultVal = new EnumValue(myType.states.GetStateByValue((int)((NumericValue)myType.oDefaultVal).InternalValue));
 
                     //Setta o InvalidValue do tipo se não foi setado
                     
