@@ -18,6 +18,7 @@ using JALBERIO.FX.Displays.Languages;
 using JALBERIO.FX.Profiles.Displays;
 using JALBERIO.Common.Devices;
 using JALBERIO.Common.Trends;
+using JALBERIO.Utilities.Cloning;
 
 namespace JALBERIO.FX.Displays.Folders
 {
@@ -1074,7 +1075,7 @@ namespace JALBERIO.FX.Displays.Folders
 
                     if ((tmo != null) && tmo.DisplayChangeable)
                     {
-                        IApplicationItem tmp = tmo;
+                        IApplicationItem tmp = CloningUtility.Clone<IParameter>(tmo);
                         tmp.Key = "TR" + ixTrend + @"\" + tmo.Key;
 
                         if (addSeparator)
@@ -1100,7 +1101,7 @@ namespace JALBERIO.FX.Displays.Folders
 
                     if ((tmo != null) && tmo.DisplayChangeable)
                     {
-                        IApplicationItem tmp = tmo;
+                        IApplicationItem tmp = CloningUtility.Clone<IParameter>(tmo);
                         tmp.Key = "TR" + ixTrend + @"\" + tmo.Key;
 
                         if (addSeparator)
