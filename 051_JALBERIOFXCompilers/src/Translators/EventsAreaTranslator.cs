@@ -183,8 +183,8 @@ namespace JALBERIO.FX.Compilers.Translators {
 
                 arrEvtDescRow[0] = (byte)Event.Type;
                 arrEvtDescRow[1] = pCalculateEventModeDescriptor(Event);
-                // Manual events have no application reference, so bValue keeps whatever the
-                // previous event wrote, or zeros if a manual event comes first.
+                // Manual events have no application reference, so they get zeros.
+                bValue = new byte[DIM_EVENT_REFERENCE];
                 if (Event.Type != eEventType.Manual) {
                     bValue = BaseConverter.HexToByte(m_References.GetApplicationReference(Event.EventKey));
                 }
