@@ -144,9 +144,10 @@ Namespace JALBERIO.FX.Compilers
             For Each logicEvent As ILogicEvent In eCollection
                 eventDescRow(0) = CByte(logicEvent.Type)
                 eventDescRow(1) = CreateEventModeDescriptor(CType(logicEvent, BaseEvent))
-                ' Manual events have no application reference and keep the previous one.
+                ' Manual events, and events the dictionary holds no reference for, get zeros.
+                ReDim reference(DIM_EVENT_REFERENCE - 1)
                 If logicEvent.Type <> JALBERIO.Common.Events.eEventType.Manual Then
-                    reference = ExportManager.HexToByte(itemDictionary.GetApplicationReference(logicEvent.EventKey))
+                    ExportManager.HexToByte(itemDictionary.GetApplicationReference(logicEvent.EventKey)).CopyTo(reference, 0)
                 End If
                 reference.CopyTo(eventDescRow, 2)
                 ExportManager.SwapBytes(BitConverter.GetBytes(Convert.ToUInt16(conditionOffset))).CopyTo(eventDescRow, 4)

@@ -28,9 +28,10 @@ Public Class CompilersInteropTests
         result.Load(output)
         File.Delete(output)
         Dim fixedArea As String = result.SelectSingleNode("ExtendedApplication/ExportExtended/Section[@Description='GlobalFixedArea']").InnerText
-        ' The events area: the user event's two states, each a descriptor with the reference of CP2 (permanent, 6001).
+        ' The events area: the user event's descriptor with the reference of CP2 (permanent, 6001), the system event's
+        ' with none.
         Assert.Contains("196001001A", fixedArea)
-        Assert.Contains("196001001F", fixedArea)
+        Assert.Contains("190000001F", fixedArea)
         ' The trends' names.
         Assert.Contains("537570706C792074656D7065726174757265", fixedArea)
         ' The device's resources: the modem (dial 0, baud rate code 4, auto baud, 2 rings; 3 retries; ATZ) and the

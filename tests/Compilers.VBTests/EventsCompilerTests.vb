@@ -34,10 +34,11 @@ Public Class EventsCompilerTests
         For Each table As CDBTable In area.Tables
             tables.Add(ExportManager.ByteToHex(table.Area))
         Next
+        ' The system event after the user event has no point reference: zeros, not the user event's 4102.
         Assert.Equal(New String() { _
             "0102", _
             "02" & "19" & "4102" & "001A" & "122134000000" & _
-            "00" & "19" & "4102" & "001F" & "221134000000", _
+            "00" & "19" & "0000" & "001F" & "221134000000", _
             "02" & "0100" & "0300"}, tables.ToArray())
     End Sub
     ''' <summary>

@@ -58,11 +58,12 @@ Public Class EventsTests
             renamed.SelectNodes("NotificationPriorities/NotificationPriority").Cast(Of XmlElement)().Select(Function(p) p.GetAttribute("ServiceID") & "=" & p.GetAttribute("Priority")).ToArray())
         Assert.NotNull(renamed.SelectSingleNode("States/State[@Value='1']/Notifications/Notification[@ServiceID='F6']"))
         Assert.NotNull(renamed.SelectSingleNode("States/State[@Value='1']/Notifications/Notification[@ServiceID='F3'][@DestinationKey='G1'][@Message='Heating on']"))
-        ' Header (1, two events), the descriptors of both events with the point's reference and the priorities per
-        ' service (priority, service: 2 E-Mail, 1 SMS, 4 Printer), then the renamed event's states: Heating mailed and printed.
+        ' Header (1, two events), the descriptors of both events (the user event's with the point's reference, the system
+        ' event's with none) and the priorities per service (priority, service: 2 E-Mail, 1 SMS, 4 Printer), then the renamed
+        ' event's states: Heating mailed and printed.
         Assert.Equal("0102" & _
                      "02" & "19" & "6001" & "001A" & "221134000000" & _
-                     "00" & "19" & "6001" & "001F" & "221134000000" & _
+                     "00" & "19" & "0000" & "001F" & "221134000000" & _
                      "02" & "0105" & "0300", File.ReadAllText(hexFile))
         File.Delete(eventsFile)
         File.Delete(hexFile)
