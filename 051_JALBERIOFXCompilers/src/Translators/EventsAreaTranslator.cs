@@ -203,11 +203,11 @@ namespace JALBERIO.FX.Compilers.Translators {
 
                 iEndTable += DIM_EVENT_DESCRIPTORS_TABLE;
 
-                // Advances by one count byte plus two bytes per state, using all states, while the
-                // conditions table writes only enabled states and only for Binary and Manual
-                // events; the two stay in step only when every state is enabled and every event is
-                // one of those types.
-                iConditionOffset += Event.States.Count * 2 + 1;
+                // Advances by one count byte plus two bytes per state, using all states, for the
+                // events the conditions table writes (Logic and Manual); that table writes only
+                // enabled states, so the two stay in step only when every state is enabled.
+                if (Event.Type == eEventType.Logic_event | Event.Type == eEventType.Manual)
+                    iConditionOffset += Event.States.Count * 2 + 1;
             } /* end ForEach Event */
 
             return arrEventDescTable;
