@@ -155,7 +155,11 @@ Namespace JALBERIO.FX.Compilers
 
                 eventDescRow.CopyTo(eventDescTable, endTable)
                 endTable += DIM_EVENT_DESCRIPTORS_TABLE
-                conditionOffset += logicEvent.States.Count * 2 + 1
+                ' Only events whose conditions the description table holds (Logic; ValueChangeEvent in
+                ' CreateEventDecriptionTables) move the offset on.
+                If logicEvent.Type = JALBERIO.Common.Events.eEventType.Logic_event Or logicEvent.Type = JALBERIO.Common.Events.eEventType.ValueChangeEvent Then
+                    conditionOffset += logicEvent.States.Count * 2 + 1
+                End If
             Next
 
             Return eventDescTable

@@ -63,4 +63,22 @@ Public Class EventsCompilerTests
         Assert.Equal("02" & "0103" & "0300", ExportManager.ByteToHex(area.Tables(2).Area))
     End Sub
 
+    ''' <summary>
+    ''' A user event after a system event (EventsCompiler.CompileEvents): the system event has no conditions block,
+    ''' so the user event's descriptor points at the first one, right after the descriptors.
+    ''' </summary>
+    <Fact()> _
+    Public Sub AUserEventAfterASystemEventPointsAtItsOwnConditions()
+        Dim eventsXml As New XmlDocument()
+        eventsXml.LoadXml("<Events><Event Name=""ControllerRestart"" Type=""System"" SendUI=""1"" AckReq=""0"" Broadcast=""0""><States><State Value=""1"" DisplayName=""Restarted"" /></States></Event>" & _
+            "<Event Name=""HeatingMode"" ItemKey=""PGeneric_Profile\CPS\CP2"" Type=""User"" SendUI=""1"" AckReq=""0"" Broadcast=""0""><States><State Value=""1"" DisplayName=""Heating"" /><State Value=""3"" DisplayName=""Cooling"" /></States></Event></Events>")
+        Dim points As New XmlDocument()
+        points.LoadXml("<ApplicationPoints><Point Key=""PGeneric_Profile\CPS\CP2"" Reference=""4102"" Type=""108"" /></ApplicationPoints>")
+
+        Dim area As EventsArea = EventsCompiler.CompileEvents(New CompileDictionary(points.DocumentElement), New EventMngrAttrBase().Build(eventsXml.DocumentElement))
+
+        ' Header 2 bytes and two 12-byte descriptors: the user event's conditions start at 26 (001A).
+        Assert.Equal("0219" & "4102" & "001A", ExportManager.ByteToHex(area.Tables(1).Area).Substring(24, 12))
+    End Sub
+
 End Class
