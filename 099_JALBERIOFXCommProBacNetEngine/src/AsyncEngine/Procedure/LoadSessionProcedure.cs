@@ -153,11 +153,11 @@ namespace JALBERIO.FXCommProBacNet.Engine.AsyncEngine.Procedure
                 Thread.Sleep(200);
 
                 // Slave controllers do not answer WhoIs, so they are probed directly by reading
-                // the object name through their direct address.
+                // the object identifier through their direct address.
                 if(ctrl is ISlaveController)
                 {
                     int deviceName = BACnetUtility.MakeObjIdentifier(8, 4194303);
-                    IPropertyData pName = new PropertyData(deviceName, (int)BACnetPropertyIdentifier.ObjectName);
+                    IPropertyData pName = new PropertyData(deviceName, (int)BACnetPropertyIdentifier.ObjectIdentifier);
                     DirectAddressParameter adr = new DirectAddressParameter((ctrl as ISlaveController).DirectAddressPars);
                     bFound = (this._objectAccessService.ReadProperty(adr, ref pName, this._parms.NetParams.PingWaitTimeOut) == 0);
 
