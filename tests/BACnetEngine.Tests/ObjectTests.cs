@@ -102,5 +102,19 @@ namespace BACnetEngine.Tests
             _write(setpoint, null, true);
             _host.Invoke(() => _host.Engine.WatchManager.RemoveWatch(setpoint));
         }
+
+        [Fact]
+        public void AnObjectIsNoLongerWatchedOnceTheWatchesOfItsControllerAreRemoved()
+        {
+            ICommProObject setpoint = _exploredObject(eBACnetObjectTypes.AV);
+            _host.Invoke(() =>
+            {
+                _host.Engine.WatchManager.AddWatch(setpoint);
+                // As a loaded session does for a controller whose application changed.
+                _host.Engine.WatchManager.RemoveWatchesBelongingToController(setpoint.Owner);
+            });
+
+            Assert.False(_host.Invoke(() => _host.Engine.WatchManager.isUnderWatch(setpoint)));
+        }
     }
 }

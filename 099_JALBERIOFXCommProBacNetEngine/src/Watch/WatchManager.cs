@@ -63,15 +63,14 @@ namespace JALBERIO.FXCommProBacNet.Engine.Watch
         public void RemoveWatchByController(IController Controller)
         //--------------------------------------------------------
         {
-            // This path does not update the local list, so isUnderWatch may still return true for
-            // objects of the removed controller.
+            _watchList.RemoveAll(o => o.Owner.DeviceId == Controller.DeviceId);
             _pollingManager.RemoveController(Controller);
         }
         //--------------------------------------------------------
         public void RemoveWatchesBelongingToController(IController Controller)
         //--------------------------------------------------------
         {
-            // Also leaves the local list unchanged.
+            _watchList.RemoveAll(o => o.Owner.DeviceId == Controller.DeviceId);
             _pollingManager.RemovePolledObjectByController(Controller);
         }
         //--------------------------------------------------------
