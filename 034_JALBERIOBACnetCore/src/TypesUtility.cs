@@ -38,9 +38,9 @@ namespace JALBERIO.BACnet.Core
             switch (typeString)
             {
                 case "Boolean":
-                    // Any text other than "0" counts as true, so "false" and an empty string both
-                    // give true.
-                    obj = (val != "0" ? 1 : 0) == 1;
+                    // "0", "false" (in any case) and an empty string give false; any other text
+                    // counts as true.
+                    obj = val != "0" && !String.IsNullOrEmpty(val) && !String.Equals(val, Boolean.FalseString, StringComparison.OrdinalIgnoreCase);
                     break;
                 case "Int64":
                     obj = Convert.ToInt64(val);

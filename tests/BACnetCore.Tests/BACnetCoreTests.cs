@@ -86,6 +86,9 @@ namespace BACnetCore.Tests
                 TypesUtility.GetValue(typeof(bool), "0"), TypesUtility.GetValue(typeof(bool), "1"),
                 TypesUtility.GetValue(typeof(decimal), "12"), TypesUtility.GetValue(typeof(ushort), "65535"),
                 TypesUtility.GetValue(typeof(double), "2.5"), TypesUtility.GetValue(typeof(DateTime), "abc") });
+            // The word false, in either case, and an empty string give false, as "0" does.
+            Assert.Equal(new object[] { false, false, false }, new object[] { TypesUtility.GetValue(typeof(bool), "false"),
+                TypesUtility.GetValue(typeof(bool), "False"), TypesUtility.GetValue(typeof(bool), "") });
             Assert.Throws<OverflowException>(() => TypesUtility.GetValue(typeof(byte), "256"));
             // A decimal keeps its fraction.
             Assert.Equal(2.5m, TypesUtility.GetValue(typeof(decimal), "2.5"));
