@@ -542,7 +542,7 @@ namespace JALBERIO.FX.Profiles.BACnet
                                     if (schedulerInfo.IsRefExceptionDayConnected == false || String.IsNullOrEmpty(schedulerInfo.RefAlternateEventKey) == true)
                                     {
                                         exceptionObjProp = altObj.GetPropertyById(eBACnetPropertyIdentifier.ListOfObjectPropertyReferences) as IFXBACnetObjectProperty;
-                                        profile.RemoveObject(exceptionObjProp.BACnetObject);
+                                        exceptionObjProp.BACnetObject = null;
                                         profile.RemoveObject(altObj);
                                         everyThingSynchronized = false;
                                         break;

@@ -173,6 +173,51 @@ namespace BACnetProfiles.Tests
         }
 
         /// <summary>
+        /// A saved profile with an on/off scheduler's (1101) schedule on the HVAC mode and its
+        /// alternate schedule, both driving one multi-state value, loads for an application whose
+        /// scheduler no longer has its exception days connected: the alternate schedule goes, the
+        /// multi-state value stays with the schedule.
+        /// </summary>
+        [Fact]
+        public void AScheduleKeepsItsValueObjectWhenItsAlternateScheduleGoes()
+        {
+            IApplication app = Application();
+            IProfileFactory profiles = FactoryRepository.GetFactory<IProfileFactory>();
+            ObjectItemList<IInput> inputs = new ObjectItemList<IInput>();
+            ObjectItemList<IOutput> outputs = new ObjectItemList<IOutput>();
+            for (int i = 0; i < 5; i++)
+                inputs.Add(new Input("In" + i, true, "40060", false));
+            outputs.Add(new Output("Out0", TypeBuilder.GetInstance().Build("40060"), true));
+            NativeObject scheduler = new NativeObject("SCH", "", "O_SCH_ID", "Schedulers", 1101);
+            scheduler.UserName = "SCH";
+            scheduler.AttachProfile(new ObjectProfile(inputs, outputs, new Attributes()));
+            foreach (string key in new[] { "S1", "S2" })
+            {
+                INetworkItem item = profiles.CreateNetworkItem(eStorageType.Permanent, "nci" + key, TypeBuilder.GetInstance().Build("40060"), eDirection.Input);
+                item.Key = key;
+                app.NetworkProfile.AddItem(item);
+                ((Input)inputs[key == "S1" ? 0 : 1]).Source = (ISource)item;
+            }
+            ((Output)outputs[0]).Targets.Add((ITarget)m_mode);
+            ((DeviceApplication)app.DeviceApplications[0]).AddInternalObject(scheduler);
+            string schedule = "<Obj Id=\"{0}\"><Props><Prop Id=\"{2}\" FXItmKey=\"I2\" /><Prop Id=\"{3}\" FXItmKey=\"{5}\" Value=\"{5}\" />" +
+                "<Prop Id=\"{4}\" ObjId=\"0\" ObjType=\"{1}\" /></Props></Obj>";
+            XmlDocument doc = new XmlDocument();
+            doc.LoadXml(string.Format("<BACnetProfile UoM=\"SI\"><Objs>" + schedule.Replace("{5}", "S1") + "<Obj Id=\"{1}\"><Props><Prop Id=\"{2}\" FXItmKey=\"I2\" /></Props></Obj>" +
+                schedule.Replace("{5}", "S2") + "</Objs></BACnetProfile>", (int)eBACnetObjectTypes.Schedule, (int)eBACnetObjectTypes.MSV,
+                (int)eBACnetPropertyIdentifier.PresentValue, (int)eBACnetPropertyIdentifier.WeeklySchedule, (int)eBACnetPropertyIdentifier.ListOfObjectPropertyReferences));
+            IBACnetProfileManager manager = new BACnetProfileManager();
+            manager.BuildItemsSupplier(app);
+
+            IBACnetProfile profile = manager.Load(doc.DocumentElement);
+
+            IFXBACnetObject msv = ((IFXBACnetObjectProperty)profile.FXBACnetObjs.Single(o => o.Type == eBACnetObjectTypes.Schedule)
+                .GetPropertyById(eBACnetPropertyIdentifier.ListOfObjectPropertyReferences)).BACnetObject;
+            Assert.Equal(eBACnetObjectTypes.MSV, msv.Type);
+            Assert.Contains(msv, profile.FXBACnetObjs);
+        }
+
+        /// <summary>
         /// A profile as the .apd saves it (no device object, links by FX key) loads without its
         /// application, linked to the network items (an object on an unknown key is dropped);
         /// Update names the device.
