@@ -495,6 +495,7 @@ namespace JALBERIO.FX.Objects.Iom
                     XmlNode oAttribute = oXmlDocFile.CreateNode(XmlNodeType.Element, oAttr.Name.Replace("&", "_"), "");//replace happens in the iom ext mod
                     XMLUtility.AddNode(oXmlDocFile, oAttribute, K_SNVT_TYPE, oAttr.Type.NumericID.ToString());
                     XMLUtility.AddNode(oXmlDocFile, oAttribute, K_LOGICAL_ADDRESS, oAttr.LogicalAddress);
+                    XMLUtility.AddNode(oXmlDocFile, oAttribute, K_IS_PERMANENT, Convert.ToInt32(oAttr.MappedOnPermanentInput).ToString());
                     // Enum values are written as numbers so that they can be parsed back through
                     // the type.
                     if (oAttr.Value is IEnumValue)//enum values are written as their numeric value

@@ -54,7 +54,7 @@ namespace Gateway.Tests
         }
 
         [Fact]
-        public void AModuleWrittenInItsReducedFormReadsBackWithItsInputsAndOutputs()
+        public void AModuleWrittenInItsReducedFormReadsBackWithItsInputsOutputsAndAttributes()
         {
             GatewayConvertersTests.DataPath();
             IomObjectManager manager = new IomObjectManager(DBConnections.GetInstance());
@@ -68,6 +68,8 @@ namespace Gateway.Tests
             Assert.Equal(new object[] { "UI1", "0", 105 }, new object[] { ui1.Name, ui1.LogicalAddress, ui1.Type.NumericID });
             IomOutput do1 = (IomOutput)iom.Outputs.Single();
             Assert.Equal(new object[] { "DO_1", "4", 1, 7 }, new object[] { do1.Name, do1.LogicalAddress, do1.OutputObjOffset, do1.AbsoluteObjIndex });
+            IomAttribute setup = (IomAttribute)iom.Attributes.Single();
+            Assert.Equal(new object[] { "UI1Setup", "3", true }, new object[] { setup.Name, setup.Value.ToString(), setup.MappedOnPermanentInput });
         }
     }
 }
